@@ -1,0 +1,9 @@
+namespace Dokumentenmanagement.Utils {
+    /// <summary>
+    /// Where document content is stored: in the database or in the file system.
+    /// </summary>
+    public enum Dokumentspeicherung {
+        DB = 0,
+        Filesystem = 1
+    }
+}

@@ -1,0 +1,16 @@
+Imports System.Windows
+
+Class Application
+    Inherits System.Windows.Application
+
+    ''' <summary>
+    ''' Builds a new AssemblyInfo for the executing assembly on every read.
+    ''' </summary>
+    Friend ReadOnly Property Info() As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        <DebuggerHidden()>
+        Get
+            Return New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
+        End Get
+    End Property
+
+End Class

@@ -1,0 +1,15 @@
+Namespace My
+
+	<Global.Microsoft.VisualBasic.HideModuleName(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>
+	Friend Module MySettingsProperty
+
+		<Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>
+		Friend ReadOnly Property Settings() As MySettings
+			Get
+				Return MySettings.Default
+			End Get
+		End Property
+
+	End Module
+
+End Namespace

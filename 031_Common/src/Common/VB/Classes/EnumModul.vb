@@ -1,0 +1,72 @@
+Namespace Common.VB.Classes
+''' <summary>Enthält die Programm-Module, sowie die jeweils zugehörige Modulnummer.</summary>
+<System.Runtime.InteropServices.ComVisible(True)>
+Public Enum EnumModul As Integer
+    ''' <summary>
+    ''' Zero is the default of an unset EnumModul, so it means no known module. Keep all numbers
+    ''' fixed, because COM clients and the rest of the suite identify modules by them.
+    ''' </summary>
+    Unbekannt = 0
+    ''' <summary>
+    ''' Numbers come in blocks of 100. The entries after a round number share its block, e.g. 101 to
+    ''' 133 follow VelveLor = 100.
+    ''' </summary>
+    VelveLor = 100
+    ProjektHolzliste = 101
+    VelveLorStandard = 102
+    Outlook = 103
+    VariantenRechnung = 104
+    OeNorm = 105
+    BRZSchnittstelle = 106
+    WinCAD3DImport = 107
+    GBG = 108
+    GoBD = 109
+    GAEB = 110
+    Akkordlohn = 111
+    WinZeit = 112
+    CaldeCalc = 113
+    ChefInfoSystem = 114
+    CodexApp = 115
+    Immo = 116
+    TelBuchCD = 117
+    TomTomWebfleet = 118
+    DiTime = 119
+    LANNOVEL = 120
+    AusschreibenDE = 121
+    WinAusbau = 122
+    Rapport = 123
+    Mareon = 124
+    LeistungenDach = 125
+    QuickLohn = 126
+    Lodas = 127
+    LohnUndGehalt = 128
+    XRechnung = 129
+    SageHRSuiteImportExport = 130
+    DrohnenAufmass = 131
+    ERechPaket = 132
+    IDSSchnittstelle = 133
+    WinBZP = 200
+    WinPlaner = 300
+    ProjektStundenNachweis = 301
+    WinArchiv = 400
+    WinOpos = 500
+    Budgetplanung = 501
+    DATEV = 502
+    SIMBA = 503
+    ProfiBuchen = 504
+    Pelsaria = 505
+    Rechnungspruefung = 506
+    WinJournal = 600
+    WinMemo = 700
+    WordMakro = 800
+    WinTelefonie = 900
+    WinFotoPlus = 1000
+    WinControl = 1100
+    WinMail = 1200
+    WinMailPro = 1201
+    WinBarcode = 1300
+    WinTelefoniePlus = 1400
+    WinArchivDMS = 1500
+    WinGALLENEX = 1600
+End Enum
+End Namespace

@@ -1,0 +1,13 @@
+Namespace Common.VB.Classes.Transactions
+
+    ''' <summary>
+    ''' Inherits IDisposable, so a scope belongs in a Using block.
+    ''' </summary>
+    Public Interface ITransactionScope
+        Inherits IDisposable
+
+        Sub Complete()
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,86 @@
+Imports Telerik.Windows.Controls
+Imports Telerik.Windows.Data
+Imports System.Windows
+Imports System.Windows.Ink
+Imports Calvario.AppLicenseCheck.Contract
+Imports Telerik.Windows
+Imports CommonPlanBZP.DataObjects
+
+Imports Common.VB.BaseClasses
+
+Partial Public Class Main
+
+    Inherits System.Windows.Window
+
+#Region "Fenster starten"
+
+    ''' <summary>
+    ''' The window hides itself as soon as it has loaded. It stays hidden until FensterLaden sets it
+    ''' visible again, because nothing else in this class shows it.
+    ''' </summary>
+    Private Sub WindowShown() Handles Me.Loaded
+
+        'Hauptfenster ausblenden
+        Me.Visibility = Windows.Visibility.Hidden
+
+
+    End Sub
+
+    ''' <summary>
+    ''' This method reverses the hiding done in WindowShown. The window is made visible before the
+    ''' splash screen is shown, so with topMost set the splash screen appears above an already
+    ''' visible main window.
+    ''' </summary>
+    Private Sub FensterLaden()
+
+        'Hauptfenster einblenden
+        Me.Visibility = Windows.Visibility.Visible
+        'Splashscreen anzeigen
+        Dim splash As New SplashScreen("graphics/" & AppSettings.SplashImage)
+        ' The first True closes the splash screen by itself once the application has finished
+        ' loading. The second True keeps it above all other windows until then.
+        splash.Show(True, True)
+
+
+    End Sub
+
+#End Region
+
+#Region "Sonstige Sub's"
+
+    ''' <summary>
+    ''' Only the NewWindow event of the Mitarbeiterplanung view triggers this refresh. A new window
+    ''' opened from any other view leaves the planning layout as it is.
+    ''' </summary>
+    Private Sub NewWindowProjekte(sender As Object, e As EventArgs) Handles Mitarbeiterplanung.NewWindow
+        UpdateLayoutPlanung()
+    End Sub
+
+#Region "Kontextmenü Projekte"
+
+    Private Sub radmnuitmBearbeiten_Click(sender As Object, e As EventArgs) Handles radmnuitmEdit.Click
+        Call ProjektDelete(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' The context menu item is passed on as sender, so ProjektDelete sees the menu item rather
+    ''' than the grid row it was opened on.
+    ''' </summary>
+    Private Sub radmnuitmLöschen_Click(sender As Object, e As EventArgs) Handles radmnuitmDelete.Click
+        ProjektDelete(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' One handler serves the delete requests of all six embedded views. The raising view is passed
+    ''' on unchanged as sender, so ProjektDelete receives that view and not this window. A view
+    ''' added later only takes part once it is listed in this Handles clause.
+    ''' </summary>
+    Private Sub Projekt_DeleteRequest(sender As Object, e As EventArgs) Handles Stundenerfassung.ProjektDeleteRequest, ucMitarbeiterplanung.ProjektDeleteRequest, ucTagesplanung.ProjektDeleteRequest, ucWochenplanungProjekt.ProjektDeleteRequest, ucWochenplanungMitarbeiter.ProjektDeleteRequest, ProjektAnsicht.ProjektDeleteRequest
+        ProjektDelete(sender, e)
+    End Sub
+
+#End Region
+
+#End Region
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class DruckAuswahl
+    Inherits System.Windows.Controls.UserControl
+
+End Class

@@ -1,0 +1,7 @@
+Imports Telerik.Windows.Controls
+
+
+Partial Public Class DruckAuswahl
+    Inherits System.Windows.Controls.UserControl
+
+End Class   ' Class DruckAuswahl

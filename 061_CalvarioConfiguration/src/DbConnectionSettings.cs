@@ -1,0 +1,15 @@
+namespace Calvario.Configuration
+{
+    /// <summary>
+    /// Connection values for the settings databases; only SqlServer is turned into a connection
+    /// string here.
+    /// </summary>
+    public class DbConnectionSettings
+    {
+        public DbProvider DbProvider { get; set; }
+        public string Server { get; set; }
+        public string Password { get; set; }
+        public string UserId { get; set; }
+        public string DbPath { get; set; }
+    }
+}

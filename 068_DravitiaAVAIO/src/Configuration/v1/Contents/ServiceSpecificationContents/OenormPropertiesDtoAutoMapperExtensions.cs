@@ -1,0 +1,16 @@
+using Dravitia.AVA.Contents.ServiceSpecificationContents;
+using Dravitia.AVA.IO.Dto.v1.Contents.ServiceSpecificationContents;
+
+namespace Dravitia.AVA.IO.Configuration.v1.Contents.ServiceSpecificationContents
+{
+    public static class OenormPropertiesDtoAutoMapperExtensions
+    {
+        public static void InitializeMapping(DravitiaAvaIoProfile mapperProfile)
+        {
+            // Reference tracking applies to the inbound map only, because it follows ReverseMap.
+            mapperProfile.CreateMap<OenormProperties, OenormPropertiesDto>()
+                .ReverseMap()
+                .PreserveReferences();
+        }
+    }
+}

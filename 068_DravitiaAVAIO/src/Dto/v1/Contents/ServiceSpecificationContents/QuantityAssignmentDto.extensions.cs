@@ -1,0 +1,23 @@
+using AutoMapper;
+using Newtonsoft.Json;
+using Dravitia.AVA.IO.Enums;
+using Dravitia.AVA.IO.Dto.v1.Enums;
+
+namespace Dravitia.AVA.IO.Dto.v1.Contents.ServiceSpecificationContents
+{
+    /// <summary>
+    /// Converts quantity assignments in both directions through the shared mapper.
+    /// </summary>
+    public static class QuantityAssignmentDtoExtensions
+    {
+        public static QuantityAssignmentDto ConvertToDto(this Dravitia.AVA.Contents.ServiceSpecificationContents.QuantityAssignment source)
+        {
+            return AvaIoMapperFactory.Mapper.Map<QuantityAssignmentDto>(source);
+        }
+
+        public static Dravitia.AVA.Contents.ServiceSpecificationContents.QuantityAssignment ConvertFromDto(this QuantityAssignmentDto source)
+        {
+            return AvaIoMapperFactory.Mapper.Map<Dravitia.AVA.Contents.ServiceSpecificationContents.QuantityAssignment>(source);
+        }
+    }
+}

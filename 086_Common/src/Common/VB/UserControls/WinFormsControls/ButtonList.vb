@@ -1,0 +1,29 @@
+Imports System.Windows.Forms
+
+Namespace Common.VB.UserControls.WinFormsControls
+  ''' <summary>
+  ''' Forwards Click from each numbered button. The sender is that button, so GetIndex on it gives
+  ''' its number.
+  ''' </summary>
+  Public Class ButtonList
+    Inherits BaseControlList(Of Button)
+
+    '============================================
+    ' Ereignisse der Buttons abfangen
+    '
+
+    ' Click
+    Public Event Click As EventHandler
+    Private Sub Evt_OnClick(sender As Object, e As EventArgs)
+      RaiseEvent Click(sender, e)
+    End Sub
+
+    Public Sub New(pOwnerControl As Control, pstrName As String)
+      MyBase.New(pOwnerControl, pstrName)
+    End Sub
+
+    Protected Overrides Sub AddEventHandlers(pItem As Button)
+      AddHandler pItem.Click, AddressOf Evt_OnClick
+    End Sub
+  End Class
+End Namespace

@@ -1,0 +1,46 @@
+using Calvobex.Google.ConvertHATIR;
+using Calvobex.GoogleMap.GeoData;
+
+namespace Calvobex.GoogleMap.Places
+{
+    /// <summary>
+    /// Location and viewport of a place. Either may be null when the response lacks it.
+    /// </summary>
+    public class PlaceGeometry
+    {
+        private LatLng _location;
+        private LatLngBounds _viewport;
+
+        public LatLng Location
+        {
+            get { return _location; }
+            set { _location = value; }
+        }
+
+        public LatLngBounds Viewport
+        {
+            get { return _viewport; }
+            set { _viewport = value; }
+        }
+
+        public PlaceGeometry(LatLng location, LatLngBounds viewport)
+        {
+            Location = location;
+            Viewport = viewport;
+        }
+
+        /// <summary>
+        /// Reads slots 0 and 2 of the decoded response, using the key derived from hatir. Slots
+        /// equal to HATIRConvert.Empty become null.
+        /// </summary>
+        internal PlaceGeometry(string source, uint hatir)
+        {
+            string key = HATIRConvert.MakeKey(hatir);
+            string[] house = HATIRConvert.MakeHAT(source, key);
+
+            Location = (house[0] == HATIRConvert.Empty) ? null : new LatLng(house[0]);
+
+            Viewport = (house[2] == HATIRConvert.Empty) ? null : new LatLngBounds(house[2]);
+        }
+    }
+}

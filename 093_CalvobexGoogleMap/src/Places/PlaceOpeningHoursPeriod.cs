@@ -1,0 +1,44 @@
+using Calvobex.Google.ConvertHATIR;
+
+namespace Calvobex.GoogleMap.Places
+{
+    /// <summary>
+    /// One open/close pair. Close may be null when the response gives only an opening time.
+    /// </summary>
+    public class PlaceOpeningHoursPeriod
+    {
+        private PlaceOpeningHoursTime _open;
+        private PlaceOpeningHoursTime _close;
+
+        public PlaceOpeningHoursTime Open
+        {
+            get { return _open; }
+            set { _open = value; }
+        }
+
+        public PlaceOpeningHoursTime Close
+        {
+            get { return _close; }
+            set { _close = value; }
+        }
+
+        public PlaceOpeningHoursPeriod(PlaceOpeningHoursTime open, PlaceOpeningHoursTime close)
+        {
+            Open = open;
+            Close = close;
+        }
+
+        /// <summary>
+        /// Slot 0 is the opening time and slot 2 the closing time. Both are read with hatir + 2,
+        /// matching the offset the parent uses for its own children.
+        /// </summary>
+        internal PlaceOpeningHoursPeriod(string source, uint hatir)
+        {
+            string key = HATIRConvert.MakeKey(hatir);
+            string[] house = HATIRConvert.MakeHAT(source, key);
+
+            Open = (house[0] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(house[0], hatir + 2);
+            Close = (house[2] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(house[2], hatir + 2);
+        }
+    }
+}

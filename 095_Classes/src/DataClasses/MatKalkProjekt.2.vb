@@ -1,0 +1,7 @@
+Imports Common.VB.Classes
+
+Namespace DataClasses
+    Partial Public Class MatKalkProjekt
+
+    End Class
+End Namespace

@@ -1,0 +1,5 @@
+using Calvobex.GoogleMap.Directions.Request;
+
+internal class RequestHelpers
+{
+}

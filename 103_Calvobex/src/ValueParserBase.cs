@@ -1,0 +1,4 @@
+internal abstract class ValueParserBase
+{
+    internal abstract StatusCode TryParse(ValidatedRecord p0, out int p1);
+}

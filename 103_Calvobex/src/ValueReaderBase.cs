@@ -1,0 +1,4 @@
+internal abstract class ValueReaderBase
+{
+    internal abstract StatusCode Parse(ValidatedRecord p0);
+}

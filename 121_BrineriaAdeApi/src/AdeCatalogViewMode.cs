@@ -1,0 +1,21 @@
+namespace Brineria.Ade.Api
+{
+    /// <summary>
+    /// Modus wie der Katalog angezeigt werden soll
+    /// </summary>
+    public enum AdeCatalogViewMode
+    {
+        /// <summary>
+        /// Standardansicht
+        /// </summary>
+        Default,
+        /// <summary>
+        /// Standardansicht ohne Linke Seite (die Liste)
+        /// </summary>
+        WithoutList,
+        /// <summary>
+        /// Baumansicht
+        /// </summary>
+        Tree,
+    }
+}

@@ -1,0 +1,118 @@
+using System;
+using System.IO;
+using System.IO.Pipes;
+using System.Security.AccessControl;
+using System.Security.Principal;
+using Dokumentenmanagement.API;
+using Microsoft.Extensions.Configuration;
+using NLog;
+using ServiceWire;
+using ServiceWire.NamedPipes;
+
+namespace WinMail.Host
+{
+    //----------------------------------------------------------------------------------------------
+    public class Program
+    {
+        private static readonly Logger _logger = LogManager.GetCurrentClassLogger();
+
+        //------------------------------------------------------------------------------------------
+        static void Main(string[] args)
+        {
+            string stepDescription = "";
+
+            try
+            {
+                stepDescription = "Sicherstellen, dass nur eine Programm-Instanz läuft";
+
+                const string mutexName = "WinMail.Host";
+                // The mutex is never stored or released, and initial ownership is requested, so a
+                // second process sees createdNew false while this one runs.
+                _ = new System.Threading.Mutex(true, mutexName, out bool createdNew);
+
+                if (!createdNew)
+                {
+                    Console.WriteLine($"{mutexName} is already running! Exiting the application.");
+                    return;
+                }
+
+                stepDescription = "Einlesen der Kommandozeilenparameter";
+
+                IConfigurationRoot configuration = new ConfigurationBuilder().AddCommandLine(args).Build();
+                var cmdlineArgs = new CmdLineArgs();
+                // Binding is by key name, so switches like --DbServerName=x fill the matching
+                // properties; unknown keys are ignored.
+                configuration.Bind(cmdlineArgs);
+
+                stepDescription = "Überprüfen der Kommandozeilenparameter";
+
+                var validator = new CmdLineValidator(cmdlineArgs);
+
+                if (!validator.ValidateParameters())
+                {
+                    Console.WriteLine($"Fehlerhalfte Kommandozeilenparameter\n{validator.Error}");
+                    return;
+                }
+
+                stepDescription = "Einrichten des Loggers";
+                // Set before any further logging so NLog layouts that reference this context value
+                // resolve to the server path.
+                GlobalDiagnosticsContext.Set("VelvelorServerPath", cmdlineArgs.VelvelorServerPath);
+
+                stepDescription = "Initialisieren der Schnittstelle zu WinArchivDMS";
+                IDokumentenmanagement dms = DokumentenmanagementFactory.Create();
+                dms.Init(cmdlineArgs.DbServerName, cmdlineArgs.DbUserName, cmdlineArgs.DbPassword, "WinMail", 0, "WinMail");
+
+                // Init reports failure through LastError rather than throwing, so the host stops
+                // quietly here without logging.
+                if (!string.IsNullOrEmpty(dms.LastError))
+                {
+                    return;
+                }
+
+                stepDescription = "Erstellen des MailImporters";
+                var exec = new MailImporter(
+                                new DbConnection
+                                {
+                                    ServerName = cmdlineArgs.DbServerName,
+                                    UserName = cmdlineArgs.DbUserName,
+                                    Password = cmdlineArgs.DbPassword
+                                },
+                                new MsLoggerWrapepr(_logger),
+                                dms);
+
+                stepDescription = "Hosten des MailImporters";
+
+                var pipeSecurity = new PipeSecurity();
+                // The running account gets full control so it can create further pipe instances;
+                // authenticated users get read/write only, enough to call the service.
+                pipeSecurity.AddAccessRule(new PipeAccessRule(WindowsIdentity.GetCurrent().User, PipeAccessRights.FullControl, AccessControlType.Allow));
+                pipeSecurity.AddAccessRule(new PipeAccessRule(new SecurityIdentifier(WellKnownSidType.AuthenticatedUserSid, null), PipeAccessRights.ReadWrite, AccessControlType.Allow));
+                var newPipeStreamFactory = new CustomNamedPipeServerStreamFactory(pipeSecurity);
+
+                // The pipe name "WinMail" is what clients must connect to; the custom factory
+                // applies the access rules above to each pipe instance.
+                var host = new NpHost("WinMail", new ServiceWireNlogWrapper(_logger), new Stats(), null, null, newPipeStreamFactory);
+                host.AddService<Calvario.WinMail.Contract.IMailImporter>(exec);
+                host.Open();
+
+                stepDescription = "Warten auf Benutzereingaben";
+                Console.WriteLine("WinMail.Host running...");
+                Console.WriteLine("Press Enter to quit.");
+                // Blocks the main thread; the host serves calls on other threads until Enter is
+                // pressed.
+                Console.ReadLine();
+
+                stepDescription = "Herunterfahren des Hosts";
+                host.Close();
+            }
+            catch (Exception ex)
+            {
+                // stepDescription names the step that was running, so the log shows where startup
+                // or shutdown failed.
+                string msg = string.Format("Unerwarteter Fehler beim {0}\n\n{1}", stepDescription, ex);
+                _logger.Error(msg);
+            }
+        }
+    }
+}
