@@ -54,12 +54,12 @@ namespace Calvario.DmsDoksViewer
 				!string.IsNullOrEmpty(_this.SqlPassword))
 			{
 				_this._dokuMan.Init(
-					server: _this.SqlServer,
-					user: _this.SqlUser,
-					password: _this.SqlPassword,
-					domain: "",
-					sprache: 0,
-					from: nameof(DmsDoksViewer));
+					dbServerName: _this.SqlServer,
+					dbUserName: _this.SqlUser,
+					dbPassword: _this.SqlPassword,
+					angemeldeterUser: "",
+					velvelorBenutzerNr: 0,
+					appName: nameof(DmsDoksViewer));
 			}
 		}
 		#endregion

@@ -674,7 +674,7 @@ Public Class VelvelorMitarbeiterRepository
 			dicParams.Add("RecordNr", pintRecordNr)
 			DA.DBNonQuery(DBName, strSQL, dicParams)
 		Catch ex As Exception
-			prefstrErrMsg = Codex.ErrorHandling.ErrorHelper.GetErrMsg(ex, False)
+			prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 		Finally
 		End Try
 	End Sub
@@ -707,7 +707,7 @@ Public Class VelvelorMitarbeiterRepository
 				objEntity = lstEntities(0)
 			End If
 		Catch ex As Exception
-			prefstrErrMsg = Codex.ErrorHandling.ErrorHelper.GetErrMsg(ex, False)
+			prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 		Finally
 		End Try
 		Return objEntity
@@ -732,7 +732,7 @@ Public Class VelvelorMitarbeiterRepository
 				objEntity = lstEntities(0)
 			End If
 		Catch ex As Exception
-			prefstrErrMsg = Codex.ErrorHandling.ErrorHelper.GetErrMsg(ex, False)
+			prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 		Finally
 		End Try
 		Return objEntity
@@ -754,7 +754,7 @@ Public Class VelvelorMitarbeiterRepository
 			' keeps only the Mitarbeiter objects returned by the reader callback.
 			lstEntities = DA.DBSelect(DBName, strSQL, pdicParams, AddressOf CreateEntityFromDataReader, CancellationToken.None).OfType(Of Mitarbeiter).ToList
 		Catch ex As Exception
-			prefstrErrMsg = Codex.ErrorHandling.ErrorHelper.GetErrMsg(ex, False)
+			prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 		Finally
 		End Try
 		Return lstEntities
@@ -782,7 +782,7 @@ Public Class VelvelorMitarbeiterRepository
 			dicParams.Remove("RecordNr")
 			DA.DBNonQuery(DBName, strSQL, dicParams)
 		Catch ex As Exception
-			prefstrErrMsg = Codex.ErrorHandling.ErrorHelper.GetErrMsg(ex, False)
+			prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 		Finally
 		End Try
 	End Sub
@@ -808,7 +808,7 @@ Public Class VelvelorMitarbeiterRepository
 			dicMergedParams.Add("RecordNr", pEntity.RecordNr)
 			DA.DBNonQuery(DBName, strSQL, dicMergedParams)
 		Catch ex As Exception
-			prefstrErrMsg = Codex.ErrorHandling.ErrorHelper.GetErrMsg(ex, False)
+			prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 		Finally
 		End Try
 	End Sub

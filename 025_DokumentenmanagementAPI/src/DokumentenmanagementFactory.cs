@@ -14,6 +14,12 @@ namespace Dokumentenmanagement.API
 		{
 			string strDLLNamespace = "Dokumentenmanagement.API.Impl";
 			string strDLLPath = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), string.Format("Codex\\Client\\WinArchivDMS\\{0}.dll", strDLLNamespace));
+			// Liegt die Implementierung im Programmordner (Build-Ausgabe), wird diese geladen.
+			string strProgrammPfad = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, strDLLNamespace + ".dll");
+			if (File.Exists(strProgrammPfad))
+			{
+				strDLLPath = strProgrammPfad;
+			}
 
 			// Checked first so a missing install gives a FileNotFoundException carrying the full
 			// path.

@@ -11,5 +11,9 @@ namespace Calvario.Configuration
         public string Password { get; set; }
         public string UserId { get; set; }
         public string DbPath { get; set; }
+        /// <summary>
+        /// The company number (FirmenNr) of the per-company database "Velvelor&lt;NNN&gt;".
+        /// </summary>
+        public int DbNo { get; set; }
     }
 }

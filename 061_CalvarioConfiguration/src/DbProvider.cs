@@ -7,6 +7,13 @@ namespace Calvario.Configuration
     {
         None,
         SqlServer,
-        Jet
+        Jet,
+
+        // the names the callers use for the same providers
+        SQLServer = SqlServer,
+        MsSql = SqlServer,
+        MSSQL = SqlServer,
+        SqlClient = SqlServer,
+        OleDb = Jet
     }
 }

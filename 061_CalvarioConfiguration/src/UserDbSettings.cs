@@ -24,6 +24,14 @@ namespace Calvario.Configuration
         private readonly int _defaultFirmenNr;
 
         /// <summary>
+        /// The default company is the connection's DbNo.
+        /// </summary>
+        public UserDbSettings(DbConnectionSettings dbConnectionSettings, int userId, SettingsDb defaultDb, UserScope defaultUserScope)
+            : this(dbConnectionSettings, userId, defaultDb, defaultUserScope, dbConnectionSettings.DbNo)
+        {
+        }
+
+        /// <summary>
         /// userId is the numeric application user, stored as its decimal string for UserScope.User.
         /// </summary>
         public UserDbSettings(DbConnectionSettings dbConnectionSettings, int userId, SettingsDb defaultDb, UserScope defaultUserScope, int defaultFirmenNr)

@@ -89,7 +89,7 @@ namespace Calvario.AppLicenseCheck
         {
             // Duplicate names are removed, so two codes that map to the same app name produce one
             // entry. A null list gives an empty list and the "no apps registered" text.
-            var lstAppNames = appCodes is null ? new List<string>() : appCodes.Select(strAppCode => CalvarioAppCode.GetAppName(strAppCode)).Distinct().ToList();
+            var lstAppNames = appCodes is null ? new List<string>() : appCodes.Select(strAppCode => CodexAppCode.GetAppName(strAppCode)).Distinct().ToList();
 
             for (var i = 0; i < lstAppNames.Count(); i++)
             {

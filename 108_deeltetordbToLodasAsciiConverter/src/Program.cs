@@ -79,7 +79,7 @@ namespace de.eltetor.dbToLodasAsciiConverter.starter
 				Console.WriteLine("--" + ArgsConverter.Inputfile + " = Pfad + Filename des Inputfiles");
 				Console.WriteLine("--" + ArgsConverter.Outputfile + " = Pfad + Filename des Outputfiles");
 				Console.WriteLine("--" + ArgsConverter.Errorfile + " = Pfad + Filename des Errorfiles");
-				Console.WriteLine("--" + ArgsConverter.Target + " = Datev Zielprogramm ( " + TargetEnum.LODAS + " oder " + TargetEnum.LINEMEISTER + " )");
+				Console.WriteLine("--" + ArgsConverter.Target + " = Datev Zielprogramm ( " + TargetEnum.LODAS + " oder " + TargetEnum.LUG + " )");
 				return -1;
 			}
 
@@ -89,7 +89,7 @@ namespace de.eltetor.dbToLodasAsciiConverter.starter
 			// signal failure either way.
 			if (myStarterArg == null || !myStarterArg.IsCorrect())
 			{
-				Console.WriteLine("Parameter fehlerhaft. Args. StarterArg konnten nicht komplett analysiert werden. " + args);
+				Console.WriteLine("Parameter fehlerhaft. Args. StarterArg konnten nicht komplett analysiert werden. " + string.Join(" ", args));
 				return -2;
 			}
 

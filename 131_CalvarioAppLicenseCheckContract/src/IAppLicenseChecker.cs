@@ -8,6 +8,27 @@ namespace Calvario.AppLicenseCheck.Contract
         CheckForAnyApp,
         CheckForCodexAppPro,
         CheckForOldApp,
+        // Names of the implementation (096) and of its callers, joined to the three modes above.
+        Automatic = CheckForAnyApp,
+        CheckCalvarioAppPro = CheckForCodexAppPro,
+        CheckOldApp = CheckForOldApp,
+        Any = CheckForAnyApp,
+        CalvarioAppPro = CheckForCodexAppPro,
+        OldApp = CheckForOldApp,
+        CheckModul = CheckForCodexAppPro,
+        CheckAlteAppEinzeln = CheckForOldApp,
+        CheckPKey = CheckForOldApp,
+        AppCodeUsed = CheckForAnyApp,
+        AppLicensed = CheckForAnyApp,
+        AppUploadOnClient = CheckForAnyApp,
+        AppClientPositionen = CheckForAnyApp,
+        Online = CheckForAnyApp,
+        Offline = CheckForAnyApp,
+        CheckOnly = CheckForAnyApp,
+        ValidateOnly = CheckForAnyApp,
+        SilentErrors = CheckForAnyApp,
+        SilentCheck = CheckForAnyApp,
+        ClientUpgradePossible = CheckForAnyApp,
     }
 
     public interface IAppLicenseChecker

@@ -6,7 +6,13 @@ namespace de.eltetor.dbToLodasAsciiConverter.entity
         /// Default value, so an unset target fails StarterArg.IsCorrect.
         /// </summary>
         Undefined,
-        Lodas,
-        LohnUndGehalt
+        /// <summary>
+        /// The member names are the --target values (ArgsConverter compares with ToString().ToLower()).
+        /// </summary>
+        LODAS,
+        /// <summary>
+        /// Lohn und Gehalt.
+        /// </summary>
+        LUG
     }
 }

@@ -87,7 +87,7 @@ namespace de.eltetor.dbToLodasAsciiConverter.boundary
                 stringBuilder.AppendLine("de.eltetor.dbToLodasAsciiConverter");
                 stringBuilder.AppendLine("Fehlerbericht:");
                 stringBuilder.Append("Datum:");
-                stringBuilder.AppendLine(DateTime.Now.ToLongTimeString());
+                stringBuilder.AppendLine(DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss"));
                 stringBuilder.AppendLine();
 
                 foreach (ErrorItem item in _listofErrorItems)
@@ -95,9 +95,9 @@ namespace de.eltetor.dbToLodasAsciiConverter.boundary
                     stringBuilder.Append(item.Line);
                     stringBuilder.Append("  ->  actual Length: ");
                     stringBuilder.Append(item.Line.Length);
-                    // The expected length 55 is fixed text here, not read from the converter; it
-                    // must be changed by hand if the record layout changes.
-                    stringBuilder.Append("  ->  expected Length: 55 = ");
+                    // The expected length 58 (LineConverter's field widths) is fixed text here, not
+                    // read from the converter; it must be changed by hand if the record layout changes.
+                    stringBuilder.Append("  ->  expected Length: 58 = ");
                     stringBuilder.AppendLine(item.Errormessage);
                 }
 
@@ -122,9 +122,9 @@ namespace de.eltetor.dbToLodasAsciiConverter.boundary
                     outputFile.WriteLine(fileContent);
                 }
 
-                // Only the LODASBEW target gets the settings file, copied into the directory of
+                // Only the LUG target gets the settings file, copied into the directory of
                 // the output file.
-                if (_starterArgumente.Target == TargetEnum.LODASBEW)
+                if (_starterArgumente.Target == TargetEnum.LUG)
                 {
                     FileInfo fileInfo = new FileInfo(_starterArgumente.FileOutput);
                     string directoryNameOfOuputFile = fileInfo.DirectoryName;

@@ -32,13 +32,36 @@ namespace Dokumentenmanagement.DB {
         /// connection argument.
         /// </summary>
         public DokumentenmanagementEntities()
-            : base(CodexSSt.ConnectionString) { }
+            : base(EfConnectionStringHelper.ExtractConnectionString(CodexSSt.ConnectionString)) { }
+
+        static DokumentenmanagementEntities() {
+            // Die Tabellen legt db/Dokumentenmanagement.sql an; EF prüft oder erzeugt kein Schema.
+            Database.SetInitializer<DokumentenmanagementEntities>(null);
+        }
 
         /// <summary>
-        /// The model comes from the database mapping, so building it code-first always throws.
+        /// Code-first mapping over the entity classes: one table per DbSet under the set's name, key ID
+        /// (identity). Properties of entity or list type are loaded by hand in the classes and are no columns.
         /// </summary>
         protected override void OnModelCreating(DbModelBuilder modelBuilder) {
-            throw new UnintentionalCodeFirstException();
+            modelBuilder.Conventions.Remove<System.Data.Entity.ModelConfiguration.Conventions.PluralizingTableNameConvention>();
+            modelBuilder.Types().Configure(c => {
+                foreach (var prop in c.ClrType.GetProperties()) {
+                    var t = Nullable.GetUnderlyingType(prop.PropertyType) ?? prop.PropertyType;
+                    if (!(t.IsPrimitive || t == typeof(string) || t == typeof(DateTime) || t == typeof(decimal) || t == typeof(byte[]))) {
+                        c.Ignore(prop);
+                    }
+                }
+            });
+            // Längen wie in db/Dokumentenmanagement.sql; DokumentDA kürzt die Texte danach (EfEntityMetaData.GetMaxLength).
+            var dok = modelBuilder.Entity<Dokumente>();
+            dok.Property(d => d.Filename).HasMaxLength(260);
+            dok.Property(d => d.FilenameMitPfad).HasMaxLength(1000);
+            dok.Property(d => d.Schlagworte).HasMaxLength(1000);
+            dok.Property(d => d.Bezeichnung).HasMaxLength(500);
+            dok.Property(d => d.ErstelltDurch).HasMaxLength(100);
+            dok.Property(d => d.BearbStatus).HasMaxLength(100);
+            dok.Property(d => d.DatenQuelle).HasMaxLength(100);
         }
 
         /// <summary>

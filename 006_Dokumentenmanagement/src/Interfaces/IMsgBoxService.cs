@@ -69,6 +69,6 @@ namespace Dokumentenmanagement.Interfaces {
         /// Shows Message Dialog Window and returns selected Option
         /// </summary>
         /// <returns>Index of selected Option</returns>
-        int ShowOpt(string pstrMessageBoxText, string pstrCaption, IEnumerable<string> plisOptions, int pintDefaultOption, MsgImage penuIcon = MsgImage.None);
+        int ShowOpt(string pstrMessageBoxText, string pstrCaption, IEnumerable<string> plisOptions, int pintDefaultOption = 0, MsgImage penuIcon = MsgImage.None);
     }
 }

@@ -18,7 +18,7 @@ using Dokumentenmanagement.View;
 using Dokumentenmanagement.VelvelorWWS;
 using DokumentenmanagementExtension.DA;
 using DokumentenmanagementExtension.View;
-using Syncfusion.Compression.Base;
+//TMP using Syncfusion.Compression.Base;
 using Microsoft.VisualBasic;
 
 namespace Dokumentenmanagement.Utils
@@ -1042,13 +1042,13 @@ namespace Dokumentenmanagement.Utils
             // Main categories are checked first. If a code exists in both tables, this returns the
             // main category, unlike GetHauptUndUnterkategorieByCodexID. Returns null when the code
             // matches neither.
-            var hk = KategorieDA.LoadHauptkategorien(kategorieID: kategorieID).FirstOrDefault();
+            var hk = KategorieDA.LoadHauptkategorien(codexID: kategorieID).FirstOrDefault();
             if (hk != null)
             {
                 return CreateKategorie(hk);
             }
 
-            var uk = KategorieDA.LoadUnterkategorien(kategorieID: kategorieID).FirstOrDefault();
+            var uk = KategorieDA.LoadUnterkategorien(codexID: kategorieID).FirstOrDefault();
 
             if (uk != null)
             {
@@ -1066,7 +1066,7 @@ namespace Dokumentenmanagement.Utils
         {
             byte[] icon = null;
 
-            var hk = KategorieDA.LoadHauptkategorien(kategorieID: kategorieID).FirstOrDefault();
+            var hk = KategorieDA.LoadHauptkategorien(codexID: kategorieID).FirstOrDefault();
 
             if (hk != null)
             {
@@ -1074,7 +1074,7 @@ namespace Dokumentenmanagement.Utils
             }
             else
             {
-                var uk = KategorieDA.LoadUnterkategorien(kategorieID: kategorieID).FirstOrDefault();
+                var uk = KategorieDA.LoadUnterkategorien(codexID: kategorieID).FirstOrDefault();
 
                 if (uk != null)
                 {
@@ -1946,13 +1946,13 @@ namespace Dokumentenmanagement.Utils
                 erstelltAmVon: filter.ErstelltAmVon,
                 erstelltAmBis: filter.ErstelltAmBis,
                 erstelltDurch: filter.ErstelltDurch,
-                dokumentFilename: filter.Filename,
+                filename: filter.Filename,
                 fileExtensions: filter.FileExtensions,
-                dokumentFilenameMitPfad: filter.FilenameMitPfad,
-                dokumentBezeichnung: filter.Bezeichnung,
-                dokumentSchlagworte: filter.Schlagworte,
-                dokumentVolltext: filter.Volltext,
-                dokumentInDBGespeichert: filter.InDBGespeichert,
+                filenameMitPfad: filter.FilenameMitPfad,
+                bezeichnung: filter.Bezeichnung,
+                schlagworte: filter.Schlagworte,
+                volltext: filter.Volltext,
+                inDBGespeichert: filter.InDBGespeichert,
                 ordnerDatumVon: filter.OrdnerDatumVon,
                 ordnerDatumBis: filter.OrdnerDatumBis,
                 bearbStatus: filter.BearbStatus,

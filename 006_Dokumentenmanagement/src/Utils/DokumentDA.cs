@@ -1187,7 +1187,7 @@ namespace Dokumentenmanagement.Utils
             {
                 // Compresses the image to a thumbnail with a target of 50000 for the upload
                 // buffer. It returns null on failure so the caller can log and continue.
-                return ImageCompressor.CompressToSize(imageBytes, 50000, resize: true);
+                return ImageCompressor.CompressToSize(imageBytes, 50000, thumb: true);
             }
             catch (Exception ex)
             {

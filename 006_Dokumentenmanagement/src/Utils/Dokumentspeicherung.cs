@@ -4,6 +4,10 @@ namespace Dokumentenmanagement.Utils {
     /// </summary>
     public enum Dokumentspeicherung {
         DB = 0,
-        Filesystem = 1
+        Filesystem = 1,
+        // Namen, unter denen die Aufrufer (API-Implementierung, WinArchiv) dieselben Werte verwenden
+        Dateisystem = Filesystem,
+        InDB = DB,
+        ImOrdner = Filesystem
     }
 }

@@ -425,7 +425,7 @@ namespace Dokumentenmanagement.Views
 
             foreach (var dok in dokUngefDokument)
             {
-                var dbDok = DokumentDA.LoadDokumente(true, verzeichnisID: dok.ID).FirstOrDefault();
+                var dbDok = DokumentDA.LoadDokumente(true, verzeichnisseDokumenteID: dok.ID).FirstOrDefault();
 
                 if (dbDok != null)
                     dokumenteUngefiltert.Add(dbDok);
@@ -1090,7 +1090,7 @@ namespace Dokumentenmanagement.Views
                 throw new InvalidOperationException("ErlaubteHauptkategorienGefiltertMitAdressgruppe == null");
 
             var test = ErlaubteHauptkategorienGefiltertMitAdressgruppe.Select(hk => hk.HauptkategorieGUID).ToList();
-            List<VerzeichnisseDokumente> verzDoks = DokumentDA.LoadDokumente(true, hauptkategorieGUIDs: test, firmenNr: CodexSSt.FirmenNr, adresseKey: Adresse.Key);
+            List<VerzeichnisseDokumente> verzDoks = DokumentDA.LoadDokumente(true, erlaubteHauptkategorienGUIDs: test, firmenNr: CodexSSt.FirmenNr, adresseKey: Adresse.Key);
             DokumentDA.VerzeichnisStrukturEinlesen(verzDoks, Adresse.Key, ErlaubteHauptkategorienGefiltertMitAdressgruppe.Select(hk => hk.HauptkategorieGUID).ToList());
             return verzDoks;
         }
@@ -1102,7 +1102,7 @@ namespace Dokumentenmanagement.Views
             if (VorlagenHauptkategorienGefiltertMitAdressgruppe == null)
                 throw new InvalidOperationException("VorlagenHauptkategorienGefiltertMitAdressgruppe == null");
 
-            List<VerzeichnisseDokumente> verzDoks = DokumentDA.LoadDokumente(true, hauptkategorieGUIDs: VorlagenHauptkategorienGefiltertMitAdressgruppe.Select(hk => hk.HauptkategorieGUID).ToList(), firmenNr: CodexSSt.FirmenNr);
+            List<VerzeichnisseDokumente> verzDoks = DokumentDA.LoadDokumente(true, erlaubteHauptkategorienGUIDs: VorlagenHauptkategorienGefiltertMitAdressgruppe.Select(hk => hk.HauptkategorieGUID).ToList(), firmenNr: CodexSSt.FirmenNr);
             DokumentDA.VerzeichnisStrukturEinlesen(verzDoks, null, VorlagenHauptkategorienGefiltertMitAdressgruppe.Select(hk => hk.HauptkategorieGUID).ToList());
             return verzDoks;
         }

@@ -35,7 +35,7 @@ namespace Calvario.DmsDoksViewer.Helpers
 		#region methods
 		private List<DmsDok> LoadDmsDoks(string sqlFilterCond, CancellationToken cancelToken)
 		{
-			var doksQuery = _dokuMan.GetDokumenteBySQL(sqlFilterCond, invertFilter: false, nurAltDok: false, uiLangs: new object[] { });
+			var doksQuery = _dokuMan.GetDokumenteBySQL(sqlFilterCond, volltextEinlesen: false, ordnerPfadErmitteln: false, parameters: new object[] { });
 			// Cancellation is checked only between API calls; a call that is already running is
 			// not stopped.
 			if (cancelToken.IsCancellationRequested)

@@ -34,7 +34,7 @@ Public Class SuchMaskenService
   ''' </summary>
   Public Function AdressSuche(pintBenutzerNr As Integer, ByRef prefstrErrMsg As string) As String
     Dim AdresseSuche As New SuchMaskeAdressen(Einstellungen)
-    Dim strReturn As String = AdresseSuche.AdressSuche(EnumSettingsDB.Kunden, "SKUNDE;SLIEFE;SARCHI;SINTER;SADRES", "Adresse suchen", False, "", "", pintBenutzerNr, True, 0)
+    Dim strReturn As String = AdresseSuche.AdressSuche(EnumSettingsDB.Velvelor, "SKUNDE;SLIEFE;SARCHI;SINTER;SADRES", "Adresse suchen", False, "", "", pintBenutzerNr, True, 0)
     ' The error text is passed out even when a result was returned.
     prefstrErrMsg = AdresseSuche.LastError
     If Not String.IsNullOrEmpty(strReturn) Then
@@ -51,7 +51,7 @@ Public Class SuchMaskenService
   Public Function ProjektSuche(pintBenutzerNr As Integer, ByRef prefstrErrMsg As string) As String
     Dim ProjektSucheMaske As New SuchMaskeProjekteReparaturen(Einstellungen)
     Dim bolIstAuftragsnummern As Boolean = False
-    Dim strReturn As String = ProjektSucheMaske.ProjektReparaturSuche(EnumSettingsDB.ProjektB, "Projekt-Suche", False, "", "", True, False, False, bolIstAuftragsnummern, pintBenutzerNr, "", "", False, False, 0)
+    Dim strReturn As String = ProjektSucheMaske.ProjektReparaturSuche(EnumSettingsDB.Velvelor, "Projekt-Suche", False, "", "", True, False, False, bolIstAuftragsnummern, pintBenutzerNr, "", "", False, False, 0)
     prefstrErrMsg = ProjektSucheMaske.LastError
     Return strReturn
   End Function

@@ -265,7 +265,7 @@ Namespace DrohnenAufmass
             lstWerte.Add(CreateDrohnenDaten("Menge der Antennen", renralioFile.amountOfObjects.amountOfAntennas, ""))
             lstWerte.Add(CreateDrohnenDaten("Menge der Schornsteine", renralioFile.amountOfObjects.amountOfChimneys, ""))
             lstWerte.Add(CreateDrohnenDaten("Menge der Fallrohre", renralioFile.amountOfObjects.amountOfDownspouts, ""))
-            lstWerte.Add(CreateDrohnenDaten("Menge der Schneefanggitter", renralioFile.amountOfObjects.amountOfVents, ""))
+            lstWerte.Add(CreateDrohnenDaten("Menge der Schneefanggitter", renralioFile.amountOfObjects.amountOfSnowguards, ""))
             lstWerte.Add(CreateDrohnenDaten("", "", ""))
             lstWerte.Add(CreateDrohnenDaten("Flachdachlängen", "", ""))
             lstWerte.Add(CreateDrohnenDaten("Traufe", renralioFile.totalLengthsFlatRoof.eaves, "m"))

@@ -60,6 +60,8 @@ Public Class MainWindowViewModel
     End Get
     Set(value As ProjektPositionenViewModel)
       _EigeneProjektPositionen = value
+      ' Loaded fills it after the DataContext is set, and the position grid binds to it.
+      OnPropertyChanged("EigeneProjektPositionen")
     End Set
   End Property
 
@@ -243,7 +245,7 @@ Public Class MainWindowViewModel
     Dim strReturn As String = ""
     Try
       Dim strError As String = ""
-      If DatenWerteViewModel.SelectedDrohnenDaten Is Nothing Then strError &= "Es wurde keine Position in den Drohnendaten gewählt." & vbNewLine
+      If DatenWerteViewModel.SelectedDrohnenDatens Is Nothing Then strError &= "Es wurde keine Position in den Drohnendaten gewählt." & vbNewLine
       If EigeneProjektPositionen.SelektierteProjektPositionen.Count = 0 Then strError &= "Es wurde(n) keine Position(en) im Zielprojekt gewählt." & vbNewLine
       strReturn = strError
     Catch ex As Exception

@@ -44,7 +44,7 @@ Public Class SuchMaskenService
     ''' <returns>Den Wert aus der markierten Spalte.</returns>
     Public Function AdressSuche(pintBenutzerNr As Integer, ByRef prefstrErrMsg As String) As String
         Dim objSuchMaske = New SuchMaskeAdressen(Einstellungen)
-        Dim strErgebnis = objSuchMaske.AdressSuche(EnumSettingsDB.Adressverwaltung, "SKUNDE;SLIEFE;SARCHI;SINTER;SADRES", "Adresse suchen", False, "", "", pintBenutzerNr, True, 0)
+        Dim strErgebnis = objSuchMaske.AdressSuche(EnumSettingsDB.Velvelor, "SKUNDE;SLIEFE;SARCHI;SINTER;SADRES", "Adresse suchen", False, "", "", pintBenutzerNr, True, 0)
         prefstrErrMsg = objSuchMaske.LastError
         ' Splits the semicolon-separated result and replaces a leading H with S in each number,
         ' e.g. "H123;K5" becomes "S123;K5".
@@ -58,7 +58,7 @@ Public Class SuchMaskenService
     ''' <returns>Den Wert aus der markierten Spalte.</returns>
     Public Function ProjektSuche(pintBenutzerNr As Integer, ByRef prefstrErrMsg As String) As String
         Dim objSuchMaske = New SuchMaskeProjekteReparaturen(Einstellungen)
-        Dim strErgebnis = objSuchMaske.ProjektReparaturSuche(EnumSettingsDB.Projektverwaltung, "Projekt-Suche", False, "", "", True, False, False, False, pintBenutzerNr)
+        Dim strErgebnis = objSuchMaske.ProjektReparaturSuche(EnumSettingsDB.Velvelor, "Projekt-Suche", False, "", "", True, False, False, False, pintBenutzerNr, "", "", False, False)
         prefstrErrMsg = objSuchMaske.LastError
         Return strErgebnis
     End Function

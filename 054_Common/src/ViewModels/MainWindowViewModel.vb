@@ -22,7 +22,19 @@ Public Class MainWindowViewModel
     End Property
     Private _EigeneProjektInfo As String
 
+    ''' <summary>
+    ''' Raises PropertyChanged, because Loaded fills it after the DataContext is set and the position grid binds to it.
+    ''' </summary>
     Public Property EigeneProjektPositionen As ProjektPositionenViewModel
+        Get
+            Return _EigeneProjektPositionen
+        End Get
+        Set(ByVal value As ProjektPositionenViewModel)
+            _EigeneProjektPositionen = value
+            OnPropertyChanged("EigeneProjektPositionen")
+        End Set
+    End Property
+    Private _EigeneProjektPositionen As ProjektPositionenViewModel
 
     Public Const FremdProjektInfoPropertyName As String = "FremdProjektInfo"
     Public Property FremdProjektInfo As String
@@ -36,7 +48,19 @@ Public Class MainWindowViewModel
     End Property
     Private _FremdProjektInfo As String
 
+    ''' <summary>
+    ''' Raises PropertyChanged, because Loaded fills it after the DataContext is set and the position grid binds to it.
+    ''' </summary>
     Public Property FremdProjektPositionen As ProjektPositionenViewModel
+        Get
+            Return _FremdProjektPositionen
+        End Get
+        Set(ByVal value As ProjektPositionenViewModel)
+            _FremdProjektPositionen = value
+            OnPropertyChanged("FremdProjektPositionen")
+        End Set
+    End Property
+    Private _FremdProjektPositionen As ProjektPositionenViewModel
 
     Public Const KopiereFremdPropertyName As String = "KopiereFremd"
     Public Property KopiereFremd As Boolean
@@ -195,7 +219,7 @@ Public Class MainWindowViewModel
             End If
 
             If EigeneProjektPositionen.SelektierteProjektPositionen.Count = 0 Then
-                strReturn = strReturn & "Es wurde(n) keine Position(en) im Quellprojekt gewählt." & vbNewLine
+                strReturn = strReturn & "Es wurde(n) keine Position(en) im Zielprojekt gewählt." & vbNewLine
             End If
 
             If (Not KopiereFremd) And (Not KopiereLohn) And (Not KopiereMaterial) Then

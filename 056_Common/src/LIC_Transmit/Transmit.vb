@@ -41,7 +41,7 @@ Public Class Transmit
         Get
             _LastError = ""
             Try
-                IsInternetAvailable = INetConHelper.IsInternetConnectionAvailable()
+                IsInternetAvailable = New Calvario.INetConCheck.INetConChecker().IsConnectedToInternet()
             Catch ex As Exception
                 _LastError = ErrorHelper.GetErrMsg(ex, True)
                 IsInternetAvailable = False
@@ -1862,8 +1862,8 @@ Public Class Transmit
 
             If lstVelvelorVersionsliste.Count > 0 Then
                 Dim CurrentFirmenNr As Integer = _DataAccess.FirmenNr
-                Dim lstVelvelorFirma As List(Of Classes.VelvelorFirma) = Classes.TransmitHelper.GetVelvelorFirmen(_DataAccess, strError)
-                For Each objVelvelorFirma As Classes.VelvelorFirma In lstVelvelorFirma
+                Dim lstVelvelorFirma As List(Of VelvelorFirma) = Classes.TransmitHelper.GetVelvelorFirmen(_DataAccess, strError)
+                For Each objVelvelorFirma As VelvelorFirma In lstVelvelorFirma
                     _DataAccess.FirmenNr = objVelvelorFirma.RecordNr
                     If _DataAccess.GetTableExists(Classes.VelvelorVersionslisteRepository.DBName, Classes.VelvelorVersionslisteRepository.TableName) Then
                         Dim objVelvelorVersionslisteRepository = New Classes.VelvelorVersionslisteRepository(_DataAccess)

@@ -31,6 +31,7 @@ namespace Calvario.Configuration.Helpers
                     DataSource = _dDbConnectionSettings.Server,
                     UserID = _dDbConnectionSettings.UserId,
                     Password = _dDbConnectionSettings.Password,
+                    TrustServerCertificate = true,
                     InitialCatalog = "Velvelor" + (IsGlobalDB(_dbName) ? "" : _firmenNr.ToString("000"))
                 };
                 return connStringBuilder.ConnectionString;

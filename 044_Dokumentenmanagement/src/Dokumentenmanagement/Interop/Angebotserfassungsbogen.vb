@@ -7,7 +7,6 @@ Namespace Dokumentenmanagement.Interop
 ''' Nummer starts at 0, Bezeichnung at Nothing.
 ''' </summary>
 <ComClass(Angebotserfassungsbogen.ClassId, Angebotserfassungsbogen.InterfaceId, Angebotserfassungsbogen.EventsId)>
-<Guid(Angebotserfassungsbogen.ClassId)>
 Public Class Angebotserfassungsbogen
     Implements API.IAngebotserfassungsbogen
 

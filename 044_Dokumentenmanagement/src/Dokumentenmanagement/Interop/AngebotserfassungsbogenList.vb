@@ -8,7 +8,6 @@ Namespace Dokumentenmanagement.Interop
 ''' to them.
 ''' </summary>
 <ComClass(AngebotserfassungsbogenList.ClassId, AngebotserfassungsbogenList.InterfaceId, AngebotserfassungsbogenList.EventsId)>
-<Guid(AngebotserfassungsbogenList.ClassId)>
 Public Class AngebotserfassungsbogenList
     Implements IListInterop(Of Angebotserfassungsbogen)
 
@@ -27,7 +26,7 @@ Public Class AngebotserfassungsbogenList
     ''' <summary>
     ''' Zero-based; out-of-range values throw ArgumentOutOfRangeException to the COM caller.
     ''' </summary>
-    Public ReadOnly Property Item(pintIndex As Integer) As Angebotserfassungsbogen
+    Default Public ReadOnly Property Item(pintIndex As Integer) As Angebotserfassungsbogen
         Get
             Return _List.Item(pintIndex)
         End Get

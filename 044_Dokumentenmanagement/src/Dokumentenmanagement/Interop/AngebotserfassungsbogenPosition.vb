@@ -7,7 +7,6 @@ Namespace Dokumentenmanagement.Interop
 ''' start as Nothing, integers as 0.
 ''' </summary>
 <ComClass(AngebotserfassungsbogenPosition.ClassId, AngebotserfassungsbogenPosition.InterfaceId, AngebotserfassungsbogenPosition.EventsId)>
-<Guid(AngebotserfassungsbogenPosition.ClassId)>
 Public Class AngebotserfassungsbogenPosition
     Implements API.IAngebotserfassungsbogenPosition
 

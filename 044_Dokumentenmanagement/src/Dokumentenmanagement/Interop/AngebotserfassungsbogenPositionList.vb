@@ -8,7 +8,6 @@ Namespace Dokumentenmanagement.Interop
 ''' COM clients.
 ''' </summary>
 <ComClass(AngebotserfassungsbogenPositionList.ClassId, AngebotserfassungsbogenPositionList.InterfaceId, AngebotserfassungsbogenPositionList.EventsId)>
-<Guid(AngebotserfassungsbogenPositionList.ClassId)>
 Public Class AngebotserfassungsbogenPositionList
     Implements IListInterop(Of AngebotserfassungsbogenPosition)
 
@@ -27,7 +26,7 @@ Public Class AngebotserfassungsbogenPositionList
     ''' <summary>
     ''' Zero-based; an index outside 0 to Count - 1 throws ArgumentOutOfRangeException.
     ''' </summary>
-    Public ReadOnly Property Item(pintIndex As Integer) As AngebotserfassungsbogenPosition
+    Default Public ReadOnly Property Item(pintIndex As Integer) As AngebotserfassungsbogenPosition
         Get
             Return _List.Item(pintIndex)
         End Get

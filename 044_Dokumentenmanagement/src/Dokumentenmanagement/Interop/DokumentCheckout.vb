@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 
 Namespace Dokumentenmanagement.Interop
 <ComClass(DokumentCheckout.ClassId, DokumentCheckout.InterfaceId, DokumentCheckout.EventsId)>
-<Guid(DokumentCheckout.ClassId)>
 Public Class DokumentCheckout
     Implements API.IDokumentCheckout
 

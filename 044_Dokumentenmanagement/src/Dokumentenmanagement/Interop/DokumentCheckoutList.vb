@@ -8,7 +8,6 @@ Namespace Dokumentenmanagement.Interop
 ''' clients.
 ''' </summary>
 <ComClass(DokumentCheckoutList.ClassId, DokumentCheckoutList.InterfaceId, DokumentCheckoutList.EventsId)>
-<Guid(DokumentCheckoutList.ClassId)>
 Public Class DokumentCheckoutList
     Implements IListInterop(Of DokumentCheckout)
 

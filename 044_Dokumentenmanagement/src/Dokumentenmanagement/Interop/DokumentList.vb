@@ -8,7 +8,6 @@ Namespace Dokumentenmanagement.Interop
 ''' them.
 ''' </summary>
 <ComClass(DokumentList.ClassId, DokumentList.InterfaceId, DokumentList.EventsId)>
-<Guid(DokumentList.ClassId)>
 Public Class DokumentList
     Implements IListInterop(Of Dokument)
 

@@ -6,7 +6,6 @@ Namespace Dokumentenmanagement.Interop
 ''' lists are not visible to COM, hence this wrapper.
 ''' </summary>
 <ComClass(StringList.ClassId, StringList.InterfaceId, StringList.EventsId)> _
-<Guid(StringList.ClassId)> _
 Public Class StringList
     Implements Common.VB.Interfaces.IListInterop(Of String)
 

@@ -1,9 +1,8 @@
 Imports System.Runtime.InteropServices
-Imports Dokumentenmanagement.Common.VB.Interfaces
+Imports Common.VB.Interfaces
 
 Namespace Dokumentenmanagement.Interop
 
-<Guid("19d65c6d-027c-4671-be1d-afc982c3c636")>
 <ComClass(Verzeichnis.ClassId,
 Verzeichnis.InterfaceId,
 Verzeichnis.EventsId)>
@@ -11,8 +10,8 @@ Public Class Verzeichnis
     Implements API.IVerzeichnis
 
     ''' <summary>
-    ''' These IDs are what COM clients register against. ClassId must equal the Guid attribute
-    ''' above, and changing any of them breaks existing callers.
+    ''' These IDs are what COM clients register against (ComClass above), and changing any of
+    ''' them breaks existing callers.
     ''' </summary>
     Public Const ClassId As String = "19d65c6d-027c-4671-be1d-afc982c3c636"
     Public Const InterfaceId As String = "da7ceecd-37a6-4072-a101-ce0c9952eed4"

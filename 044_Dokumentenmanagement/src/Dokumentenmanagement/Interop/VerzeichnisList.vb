@@ -1,9 +1,8 @@
 Imports System.Runtime.InteropServices
-Imports Dokumentenmanagement.Common.VB.Interfaces
+Imports Common.VB.Interfaces
 
 Namespace Dokumentenmanagement.Interop
 
-<Guid("c607e1a2-8c43-4d4a-b3d3-d1d59e3cc741")>
 <ComClass(VerzeichnisList.ClassId,
 VerzeichnisList.InterfaceId,
 VerzeichnisList.EventsId)>

@@ -1,9 +1,8 @@
 Imports System.Runtime.InteropServices
-Imports Dokumentenmanagement.Common.VB.Interfaces
+Imports Common.VB.Interfaces
 
 Namespace Dokumentenmanagement.Interop
 
-<Guid("b002b744-94b1-4d63-b6de-903d72c7e5ad")>
 <ComClass(VerzeichnisSuchFilter.ClassId,
 VerzeichnisSuchFilter.InterfaceId,
 VerzeichnisSuchFilter.EventsId)>
@@ -11,8 +10,7 @@ Public Class VerzeichnisSuchFilter
     Implements API.IVerzeichnisSuchFilter
 
     ''' <summary>
-    ''' As on the folder class, ClassId must equal the Guid attribute, and these IDs must stay fixed
-    ''' for registered COM clients.
+    ''' As on the folder class, these IDs must stay fixed for registered COM clients.
     ''' </summary>
     Public Const ClassId As String = "b002b744-94b1-4d63-b6de-903d72c7e5ad"
     Public Const InterfaceId As String = "55ecda5f-8479-4e81-b82d-b239369b515c"

@@ -11,6 +11,23 @@ Namespace Common.VB.Classes
             Undefined = 0
             SQL = 1
             JET = 2
+            ' The same two providers under the names that other callers use.
+            SQLSERVER = SQL
+            MSSQL = SQL
+            MSSQLDB = SQL
+            SQL_Server = SQL
+            SQLSrvnative = SQL
+            Server = SQL
+            Access = JET
+            MSAccess = JET
+            AccessDB = JET
+            MSJetDB = JET
+            JETENGINE = JET
+            MDBReports = JET
+            FileSystem = JET
+            FoxPro = JET
+            SQLite = JET
+            PostgreSQL = JET
         End Enum
 
         Private _ConnectionString As String

@@ -7,7 +7,7 @@ Public Class ErrorHelper
   ''' Builds a report from the messages, sources and stack traces of the whole exception chain. It
   ''' never throws: if building fails, the report holds the internal error's message instead.
   ''' </summary>
-  Public Shared Function GetErrMsg(pEx As Exception, pbolLimitMsg As Boolean) As String
+  Public Shared Function GetErrMsg(pEx As Exception, Optional pbolLimitMsg As Boolean = False) As String
     Dim strErrMsg As String = ""
     Try
       ' StackTraces der Exception und der Inner-Exceptions ermitteln

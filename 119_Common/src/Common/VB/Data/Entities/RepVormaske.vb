@@ -181,7 +181,7 @@ Namespace Common.VB.Data.Entities
 			End Set
 		End Property
 
-		Public Property AngebotMailadresse() As String Implements IVormaske.AngebotMailadresse
+		Public Property AngebotMailadresse() As String
 			Get
 				Return m_AngebotMailadresse
 			End Get
@@ -210,7 +210,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Angebotsabgabe As Date? = Nothing
 
-		Public Property Anschreiben() As String Implements IVormaske.Anschreiben
+		Public Property Anschreiben() As String
 			Get
 				Return m_Anschreiben
 			End Get
@@ -235,7 +235,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_ArbAufDruckDatum As Date? = Nothing
 
-		Public Property AuftragsbestMailadresse() As String Implements IVormaske.AuftragsbestMailadresse
+		Public Property AuftragsbestMailadresse() As String
 			Get
 				Return m_AuftragsbestMailadresse
 			End Get
@@ -434,7 +434,7 @@ Namespace Common.VB.Data.Entities
 			End Set
 		End Property
 
-		Public Property DruckAufbewahrung() As Int32 Implements IVormaske.DruckAufbewahrung
+		Public Property DruckAufbewahrung() As Int32
 			Get
 				Return m_DruckAufbewahrung
 			End Get
@@ -473,7 +473,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Fahrtpauschale As Boolean = False
 
-		Public Property GutschriftMailadresse() As String Implements IVormaske.GutschriftMailadresse
+		Public Property GutschriftMailadresse() As String
 			Get
 				Return m_GutschriftMailadresse
 			End Get
@@ -684,10 +684,9 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_HTelefon As String = ""
 
-		Public ReadOnly Property IstReparatur() As Boolean
+		Public ReadOnly Property IstReparatur() As Boolean Implements IVormaske.IstReparatur
 			Get
-				' This is always True for this class. It is not part of IVormaske, so only code
-				' that holds a RepVormaske can read it.
+				' This is always True for this class.
 				Return True
 			End Get
 		End Property
@@ -709,7 +708,7 @@ Namespace Common.VB.Data.Entities
 				' For every group except suppliers, the number is HNr without its first character,
 				' which is the character Adressgruppe reads. For example, "X123" gives "123". An
 				' empty or one-character HNr gives "". Suppliers always get an empty string.
-				If Me.Adressgruppe <> EnumAdressgruppe.Lieferanten Then
+				If Me.Adressgruppe <> EnumAdressgruppe.Lieferant Then
 					Return Strings.Mid(Me.HNr, 2)
 				Else
 					Return String.Empty
@@ -767,7 +766,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_LieferungText As String = ""
 
-		Public Property Lohnanteil() As Double Implements IVormaske.Lohnanteil
+		Public Property Lohnanteil() As Double
 			Get
 				Return m_Lohnanteil
 			End Get
@@ -830,7 +829,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_PosStart As String = ""
 
-		Public Property Preisbasis() As String Implements IVormaske.Preisbasis
+		Public Property Preisbasis() As String
 			Get
 				Return m_Preisbasis
 			End Get
@@ -858,7 +857,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Projektart As String = ""
 
-		Public Property RechnungMailadresse() As String Implements IVormaske.RechnungMailadresse
+		Public Property RechnungMailadresse() As String
 			Get
 				Return m_RechnungMailadresse
 			End Get
@@ -1036,7 +1035,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Sachbearbeiter As String = ""
 
-		Public Property Schlußtext() As String Implements IVormaske.Schlußtext
+		Public Property Schlußtext() As String
 			Get
 				Return m_Schlußtext
 			End Get
@@ -1049,7 +1048,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Schlußtext As String = ""
 
-		Public Property Sicherheitsleistung() As Double Implements IVormaske.Sicherheitsleistung
+		Public Property Sicherheitsleistung() As Double
 			Get
 				Return m_Sicherheitsleistung
 			End Get
@@ -1186,7 +1185,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Wiedervorlage As Date? = Nothing
 
-		Public Property Währung1() As String Implements IVormaske.Währung1
+		Public Property Währung1() As String
 			Get
 				Return m_Währung1
 			End Get
@@ -1202,7 +1201,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Währung1 As String = ""
 
-		Public Property Währung2() As String Implements IVormaske.Währung2
+		Public Property Währung2() As String
 			Get
 				Return m_Währung2
 			End Get
@@ -1279,7 +1278,7 @@ Namespace Common.VB.Data.Entities
 		End Property
 		Private m_Zeit As String = ""
 
-		Public Property ZuAbschlag() As Double Implements IVormaske.ZuAbschlag
+		Public Property ZuAbschlag() As Double
 			Get
 				Return m_ZuAbschlag
 			End Get

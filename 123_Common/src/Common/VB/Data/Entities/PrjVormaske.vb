@@ -46,7 +46,7 @@ Public Class PrjVormaske
             ' Only the first character of HNr decides the group, which is why the HNr setter also
             ' raises the Adressgruppe and KundenNr notifications. With an empty HNr, an empty
             ' string is passed.
-            Return Classes.Adresse.GetAdressgruppe(Left(If(HNr, ""), 1))
+            Return Adresse.GetAdressgruppe(Left(If(HNr, ""), 1))
         End Get
     End Property
 

@@ -261,7 +261,7 @@ Namespace Common.VB.Data.Repositories
 				dictParams.Add("RecordNr", pintRecordNr)
 				DA.DBNonQuery(DBName, strSQL, dictParams)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 		End Sub
 
@@ -276,7 +276,7 @@ Namespace Common.VB.Data.Repositories
 				Dim strSQL As String = "delete from " & DA.GetTableName(DBName, TableName)
 				DA.DBNonQuery(DBName, strSQL, Nothing)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 		End Sub
 
@@ -298,7 +298,7 @@ Namespace Common.VB.Data.Repositories
 				dictParams.Add("FirmenNr", pintFirmenNr)
 				DA.DBNonQuery(DBName, strSQL, dictParams)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 		End Sub
 
@@ -314,7 +314,7 @@ Namespace Common.VB.Data.Repositories
 				dictParams.Add("FirmenNr", pintFirmenNr)
 				DA.DBNonQuery(DBName, strSQL, dictParams)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 		End Sub
 
@@ -349,7 +349,7 @@ Namespace Common.VB.Data.Repositories
 				' given.
 				If lst.Count > 0 Then entResult = lst(0)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 			Return entResult
 		End Function
@@ -371,7 +371,7 @@ Namespace Common.VB.Data.Repositories
 				Dim lst As List(Of Data.Entities.TeltaLiaCloudGlobalSynchro) = GetList(strSQL, dictParams, prefstrErrMsg)
 				If lst.Count > 0 Then entResult = lst(0)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 			Return entResult
 		End Function
@@ -389,7 +389,7 @@ Namespace Common.VB.Data.Repositories
 				' only results of the entity type.
 				lstResult = DA.DBSelect(DBName, strSQL, pdicParams, AddressOf CreateEntityFromDataReader, Nothing).OfType(Of Data.Entities.TeltaLiaCloudGlobalSynchro).ToList
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 			Return lstResult
 		End Function
@@ -430,7 +430,7 @@ Namespace Common.VB.Data.Repositories
 				dictParams.Remove("RecordNr")
 				DA.DBNonQuery(DBName, strSQL, dictParams)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 		End Sub
 
@@ -451,7 +451,7 @@ Namespace Common.VB.Data.Repositories
 				dictParams.Add("RecordNr", pEntity.RecordNr)
 				DA.DBNonQuery(DBName, strSql, dictParams)
 			Catch ex As Exception
-				prefstrErrMsg = ex.GetErrMsg(False)
+				prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
 			End Try
 		End Sub
 

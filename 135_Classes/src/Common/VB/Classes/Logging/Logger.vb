@@ -39,7 +39,7 @@ Namespace Common.VB.Classes.Logging
         ''' <summary>Adds a new log entry with a given severity to an existing Trace Source or to the default one</summary>
         ''' <param name="penuSeverity">May be <c>TraceEventType.Information, Error, Verbose, Warning</c> or <c>Debug</c></param>
         ''' <param name="pstrTraceSourceName">The name of a Trace Source added with AddTraceSource before. If left blank the default tracesource will be used</param>
-        Public Shared Sub WriteEntry(ByVal pstrMessage As String, ByVal penuSeverity As TraceEventType, Optional pstrTraceSourceName As String = "")
+        Public Shared Sub WriteEntry(ByVal pstrMessage As String, Optional ByVal penuSeverity As TraceEventType = TraceEventType.Error, Optional pstrTraceSourceName As String = "")
             ' The lock covers lookup, creation and writing, so concurrent calls never add the same
             ' name twice.
             SyncLock _SyncObj

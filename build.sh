@@ -1,0 +1,29 @@
+#!/usr/bin/env bash
+# Builds the whole solution; `bash build.sh test` then runs every test project.
+set -euo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
+[ "${1:-}" = "test" ] || exit 0
+
+if [ -z "${DISPLAY:-}" ] && command -v Xvfb >/dev/null; then
+  Xvfb :99 -nolisten tcp >/dev/null 2>&1 & XVFB=$!
+  trap 'kill $XVFB 2>/dev/null || true' EXIT
+  export DISPLAY=:99
+fi
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+mkdir -p testresults
+passed=0; failed=0; rc=0
+for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
+  name=$(basename "$dll" .dll)
+  mono "$runner" "$dll" -noappdomain -xml "testresults/$name.xml" || rc=1
+  p=$(grep -o 'passed="[0-9]*"' "testresults/$name.xml" | head -1 | tr -dc 0-9); passed=$((passed + ${p:-0}))
+  f=$(grep -o 'failed="[0-9]*"' "testresults/$name.xml" | head -1 | tr -dc 0-9); failed=$((failed + ${f:-0}))
+done
+for proj in tests/Net10.Tests/Net10.Tests.csproj; do
+  dotnet test "$proj" --no-build -nologo | tee testresults/net10.log || rc=1
+  p=$(grep -o 'Passed: *[0-9]*' testresults/net10.log | tail -1 | tr -dc 0-9); passed=$((passed + ${p:-0}))
+  f=$(grep -o 'Failed: *[0-9]*' testresults/net10.log | tail -1 | tr -dc 0-9); failed=$((failed + ${f:-0}))
+done
+echo "$passed passed, $failed failed"
+exit $rc

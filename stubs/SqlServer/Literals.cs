@@ -1,0 +1,88 @@
+// Stand-in for SQL Server (not the real product): string literals that SQL Server converts by the column they
+// meet — '01.02.2024' in a datetime column, 'TRUE' in a bit column — are written in the form SQLite keeps
+// (see Values): dates as 'yyyy-MM-dd HH:mm:ss.fff', bits as 1/0. Also INSERT INTO t VALUES (…) without a
+// column list gets the list of t's columns other than its identity, as T-SQL means it.
+using System.Text.RegularExpressions;
+
+namespace SqlServerStandIn;
+
+public static class Literals
+{
+    const string Col = @"((?:(?:""[^""]+""|\w+)\.)*(""[^""]+""|\w+))";
+    const string Lit = @"\x01(\d+)\x01";
+    const string Op = @"(=|<>|!=|<=|>=|<|>)";
+    static readonly Regex ColOpLit = new($@"{Col}\s*{Op}\s*{Lit}", RegexOptions.Compiled);
+    static readonly Regex LitOpCol = new($@"{Lit}\s*{Op}\s*{Col}", RegexOptions.Compiled);
+    static readonly Regex Between = new($@"{Col}\s+BETWEEN\s+{Lit}\s+AND\s+{Lit}", RegexOptions.Compiled | RegexOptions.IgnoreCase);
+    static readonly Regex InList = new($@"{Col}\s+(?:NOT\s+)?IN\s*\(([^()]*)\)", RegexOptions.Compiled | RegexOptions.IgnoreCase);
+    static readonly Regex Insert = new(@"^\s*INSERT\s+INTO\s+((?:temp\.)?(?:""[^""]+""|\w+))\s*(?:\(([^()]*)\))?\s*VALUES\s*", RegexOptions.Compiled | RegexOptions.IgnoreCase);
+
+    public static string Coerce(string s, List<string> literals, ITranslationContext ctx)
+    {
+        void Fix(string column, string lit, string table = null)
+        {
+            string type = table == null ? ctx.ColumnType(Unquote(column)) : ctx.Columns(table)?.FirstOrDefault(c => c.Name.Equals(Unquote(column), StringComparison.OrdinalIgnoreCase)).Type;
+            int i = int.Parse(lit);
+            literals[i] = As(type, literals[i]);
+        }
+        foreach (Match m in ColOpLit.Matches(s)) Fix(m.Groups[2].Value, m.Groups[4].Value);
+        foreach (Match m in LitOpCol.Matches(s)) Fix(m.Groups[4].Value, m.Groups[1].Value);
+        foreach (Match m in Between.Matches(s)) { Fix(m.Groups[2].Value, m.Groups[3].Value); Fix(m.Groups[2].Value, m.Groups[4].Value); }
+        foreach (Match m in InList.Matches(s))
+            foreach (Match l in Regex.Matches(m.Groups[3].Value, Lit)) Fix(m.Groups[2].Value, l.Groups[1].Value);
+
+        var ins = Insert.Match(s);
+        if (ins.Success && ctx.Columns(Unquote(ins.Groups[1].Value.Replace("temp.", ""))) is { } columns)
+        {
+            List<string> names;
+            if (ins.Groups[2].Success) names = ins.Groups[2].Value.Split(',').Select(n => Unquote(n.Trim())).ToList();
+            else
+            {
+                names = columns.Where(c => !c.Identity).Select(c => c.Name).ToList();
+                if (names.Count < columns.Count)
+                    s = s[..ins.Index] + $"INSERT INTO {ins.Groups[1].Value} ({string.Join(", ", names.Select(n => "\"" + n + "\""))}) VALUES " + s[ins.Length..];
+            }
+            foreach (var tuple in Tuples(s[Insert.Match(s).Length..]))
+                for (int k = 0; k < tuple.Count && k < names.Count; k++)
+                {
+                    var lit = Regex.Match(tuple[k], $@"^\s*{Lit}\s*$");
+                    if (lit.Success) Fix(names[k], lit.Groups[1].Value, Unquote(ins.Groups[1].Value.Replace("temp.", "")));
+                }
+        }
+        return s;
+    }
+
+    /// <summary>The value lists of VALUES (…), (…), each split at its top-level commas.</summary>
+    static IEnumerable<List<string>> Tuples(string s)
+    {
+        int depth = 0, start = 0;
+        var current = new List<string>();
+        for (int i = 0; i < s.Length; i++)
+        {
+            char ch = s[i];
+            if (ch == '(') { if (depth++ == 0) { start = i + 1; current = new List<string>(); } }
+            else if (ch == ')') { if (--depth == 0) { current.Add(s[start..i]); yield return current; } }
+            else if (ch == ',' && depth == 1) { current.Add(s[start..i]); start = i + 1; }
+            else if (depth == 0 && ch != ',' && !char.IsWhiteSpace(ch)) yield break;
+        }
+    }
+
+    static string Unquote(string s) => s.Trim().Trim('"');
+
+    /// <summary>A literal ('…' with '' inside) in the form its column's type is kept in.</summary>
+    static string As(string declared, string literal)
+    {
+        if (declared == null || !literal.StartsWith('\'')) return literal;
+        string text = literal[1..^1].Replace("''", "'");
+        string type = Regex.Match(declared.ToUpperInvariant(), @"^[A-Z0-9]+").Value;
+        switch (type)
+        {
+            case "DATETIME": case "SMALLDATETIME": case "DATETIME2": case "DATE": case "DATETIMEOFFSET":
+                try { var d = Values.ToDate(text); return "'" + Values.DateText(type == "DATE" ? d.Date : d) + "'"; }
+                catch (SqlError) { return literal; }
+            case "BIT":
+                return text.Trim().ToUpperInvariant() switch { "TRUE" or "1" => "1", "FALSE" or "0" => "0", _ => literal };
+            default: return literal;
+        }
+    }
+}

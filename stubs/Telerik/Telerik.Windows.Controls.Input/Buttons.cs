@@ -1,0 +1,16 @@
+// Stand-in for the commercial Telerik UI for WPF library (assembly Telerik.Windows.Controls.Input): plain WPF/.NET code, called members only.
+using System.Windows.Controls;
+using System.Windows.Controls.Primitives;
+
+namespace Telerik.Windows.Controls
+{
+    /// <summary>Telerik push button: a plain WPF <see cref="Button"/>.</summary>
+    public class RadButton : Button
+    {
+    }
+
+    /// <summary>Telerik toggle button: a plain WPF <see cref="ToggleButton"/>.</summary>
+    public class RadToggleButton : ToggleButton
+    {
+    }
+}
