@@ -16,6 +16,12 @@ public sealed class DataFolder
         if (FileOf("master") == null) Create("master");
     }
 
+    readonly Dictionary<string, long> _viewsVersions = new(StringComparer.OrdinalIgnoreCase);
+
+    /// <summary>Counts changes of a database's views over other databases, so other sessions make them anew.</summary>
+    public long ViewsVersion(string database) { lock (_lock) return _viewsVersions.GetValueOrDefault(database); }
+    public long ChangeViews(string database) { lock (_lock) return _viewsVersions[database] = _viewsVersions.GetValueOrDefault(database) + 1; }
+
     public IEnumerable<string> Names() =>
         Directory.GetFiles(Folder, "*.sqlite").Select(Path.GetFileNameWithoutExtension).OrderBy(n => n, StringComparer.OrdinalIgnoreCase);
 

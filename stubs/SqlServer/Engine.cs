@@ -6,7 +6,7 @@ using Microsoft.Data.Sqlite;
 
 namespace SqlServerStandIn;
 
-public sealed class Engine : IDisposable, ITranslationContext
+public sealed partial class Engine : IDisposable, ITranslationContext
 {
     readonly DataFolder _data;
     SqliteConnection _conn;
@@ -39,6 +39,7 @@ public sealed class Engine : IDisposable, ITranslationContext
         _conn.Open();
         Values.Register(_conn, this);
         Run("PRAGMA foreign_keys=OFF");
+        _viewsVersion = -1;
         CreateCatalogViews();
     }
 
@@ -60,84 +61,11 @@ public sealed class Engine : IDisposable, ITranslationContext
         cmd.ExecuteNonQuery();
     }
 
-    // ---- catalog ------------------------------------------------------------------------
-
-    void CreateCatalogViews()
-    {
-        string db = Database.Replace("'", "''");
-        const string tables = "main.sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite_%'";
-        Run($@"
-CREATE TEMP TABLE sys_databases (name TEXT COLLATE NOCASE, database_id INT, dbid INT, crdate DATETIME, create_date DATETIME, state INT, state_desc TEXT, compatibility_level INT);
-CREATE TEMP VIEW ""INFORMATION_SCHEMA_TABLES"" AS SELECT '{db}' AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME,
-  CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM {tables};
-CREATE TEMP VIEW ""INFORMATION_SCHEMA_VIEWS"" AS SELECT '{db}' AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME, sql AS VIEW_DEFINITION
-  FROM main.sqlite_master WHERE type = 'view';
-CREATE TEMP VIEW ""INFORMATION_SCHEMA_COLUMNS"" AS SELECT '{db}' AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name AS TABLE_NAME, p.name AS COLUMN_NAME,
-  p.cid + 1 AS ORDINAL_POSITION, p.dflt_value AS COLUMN_DEFAULT, CASE WHEN p.""notnull"" OR p.pk THEN 'NO' ELSE 'YES' END AS IS_NULLABLE,
-  TSQL_TYPEINFO(p.type, 'name') AS DATA_TYPE, TSQL_TYPEINFO(p.type, 'length') AS CHARACTER_MAXIMUM_LENGTH,
-  TSQL_TYPEINFO(p.type, 'precision') AS NUMERIC_PRECISION, TSQL_TYPEINFO(p.type, 'scale') AS NUMERIC_SCALE
-  FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite_%';
-CREATE TEMP VIEW sys_objects AS SELECT name, rowid AS object_id, rowid AS id, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'X' END AS type,
-  CASE type WHEN 'table' THEN 'USER_TABLE' WHEN 'view' THEN 'VIEW' ELSE 'INDEX' END AS type_desc, 1 AS schema_id, 0 AS parent_object_id
-  FROM main.sqlite_master WHERE name NOT LIKE 'sqlite_%' AND type IN ('table','view');
-CREATE TEMP VIEW sys_tables AS SELECT * FROM sys_objects WHERE type = 'U';
-CREATE TEMP VIEW sys_views AS SELECT * FROM sys_objects WHERE type = 'V';
-CREATE TEMP VIEW sysobjects AS SELECT name, object_id AS id, type AS xtype, type, 1 AS uid FROM sys_objects;
-CREATE TEMP VIEW sys_columns AS SELECT m.rowid AS object_id, p.name, p.cid + 1 AS column_id, CASE WHEN p.""notnull"" THEN 0 ELSE 1 END AS is_nullable,
-  CASE WHEN p.pk AND p.type LIKE 'INTEGER%' THEN 1 ELSE 0 END AS is_identity FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type IN ('table','view');
-CREATE TEMP VIEW syscolumns AS SELECT object_id AS id, name, column_id AS colid FROM sys_columns;
-CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i.sql LIKE 'CREATE UNIQUE%' THEN 1 ELSE 0 END AS is_unique, 0 AS is_primary_key
-  FROM main.sqlite_master i JOIN main.sqlite_master t ON t.name = i.tbl_name AND t.type = 'table' WHERE i.type = 'index';");
-    }
-
-    void RefreshDatabases()
-    {
-        Run("DELETE FROM temp.sys_databases");
-        int id = 0;
-        foreach (var n in _data.Names())
-        {
-            id++;
-            using var cmd = _conn.CreateCommand();
-            cmd.Transaction = _tx;
-            cmd.CommandText = "INSERT INTO temp.sys_databases VALUES (@n, @id, @id, @d, @d, 0, 'ONLINE', 150)";
-            cmd.Parameters.AddWithValue("@n", n);
-            cmd.Parameters.AddWithValue("@id", id);
-            cmd.Parameters.AddWithValue("@d", Values.DateText(File.GetCreationTime(_data.FileOf(n))));
-            cmd.ExecuteNonQuery();
-        }
-    }
-
-    public long? ObjectId(string name)
-    {
-        var parts = name.Split('.').Select(p => p.Trim().Trim('[', ']', '"')).ToArray();
-        string table = parts[^1];
-        string schema = table.StartsWith('#') ? "temp" : parts.Length >= 3 && parts[0].Length > 0 && !parts[0].Equals(Database, StringComparison.OrdinalIgnoreCase) ? parts[0] : "main";
-        if (schema != "main" && schema != "temp") { if (_data.FileOf(schema) == null) return null; Attach(schema); }
-        using var cmd = _conn.CreateCommand();
-        cmd.Transaction = _tx;
-        cmd.CommandText = $"SELECT rowid FROM \"{schema}\".sqlite_master WHERE name = @n COLLATE NOCASE AND type IN ('table','view','index')";
-        cmd.Parameters.AddWithValue("@n", table);
-        return cmd.ExecuteScalar() as long?;
-    }
-
-    public long? ColLength(string table, string column)
-    {
-        using var cmd = _conn.CreateCommand();
-        cmd.Transaction = _tx;
-        cmd.CommandText = "SELECT type FROM pragma_table_info(@t) WHERE name = @c COLLATE NOCASE";
-        cmd.Parameters.AddWithValue("@t", table.Split('.')[^1].Trim('[', ']', '"'));
-        cmd.Parameters.AddWithValue("@c", column);
-        if (cmd.ExecuteScalar() is not string type) return null;
-        var m = Regex.Match(type, @"_(\d+|MAX)");
-        bool unicode = type.StartsWith("N", StringComparison.OrdinalIgnoreCase);
-        return m.Success ? (m.Groups[1].Value == "MAX" ? -1 : long.Parse(m.Groups[1].Value) * (unicode ? 2 : 1)) : type.Contains("TEXT", StringComparison.OrdinalIgnoreCase) ? 16 : 8;
-    }
-
-    public long? DbId(string name) => _data.Names().Select((n, i) => (n, i)).Where(x => x.n.Equals(name, StringComparison.OrdinalIgnoreCase)).Select(x => (long?)x.i + 1).FirstOrDefault();
-
     public void Attach(string database)
     {
-        if (database.Equals("temp", StringComparison.OrdinalIgnoreCase) || _attached.Contains(database)) return;
+        if (database.Equals("temp", StringComparison.OrdinalIgnoreCase)) return;
+        _otherDatabase = true;
+        if (_attached.Contains(database)) return;
         var file = _data.FileOf(database) ?? throw new SqlError(208, $"Invalid object name: database '{database}' does not exist.");
         using var cmd = _conn.CreateCommand();
         cmd.CommandText = "ATTACH DATABASE @f AS \"" + _data.CanonicalName(database) + "\"";
@@ -161,13 +89,19 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
         long version = (long)v.ExecuteScalar();
         if (_tables != null && version == _schemaVersion) return _tables;
         _tables = new(StringComparer.OrdinalIgnoreCase);
-        v.CommandText = "SELECT m.name, p.name, p.type, p.pk FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table' ORDER BY m.name, p.cid";
+        v.CommandText = "SELECT m.name, p.name, p.type, p.pk, m.sql FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table' ORDER BY m.name, p.cid";
         using var r = v.ExecuteReader();
         while (r.Read())
         {
             if (!_tables.TryGetValue(r.GetString(0), out var list)) _tables[r.GetString(0)] = list = new();
             string type = r.GetString(2);
-            list.Add((r.GetString(1), type, r.GetInt64(3) == 1 && type.Equals("INTEGER", StringComparison.OrdinalIgnoreCase)));
+            bool identity = r.GetInt64(3) == 1 && type.Equals("INTEGER", StringComparison.OrdinalIgnoreCase);
+            if (identity) // "ID" INTEGER /*bigint*/ PRIMARY KEY: the T-SQL type, see Translator.CreateTable
+            {
+                var m = Regex.Match(r.GetString(4), $@"(?:""{Regex.Escape(r.GetString(1))}""|\b{Regex.Escape(r.GetString(1))})\s+INTEGER\s*/\*(\w+)\*/", RegexOptions.IgnoreCase);
+                type = m.Success ? m.Groups[1].Value : "int";
+            }
+            list.Add((r.GetString(1), type, identity));
         }
         _schemaVersion = version;
         return _tables;
@@ -261,6 +195,8 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
             (515, 16, $"Cannot insert the value NULL into column '{Regex.Match(e.Message, @"NOT NULL constraint failed: (.*?)'?\.?$").Groups[1].Value}'; column does not allow nulls."),
         SqliteException e when e.SqliteErrorCode == 1 && e.Message.Contains("syntax error") => (102, 15, "Incorrect syntax: " + e.Message),
         SqliteException e => (50000, 16, e.Message),
+        InvalidOperationException e when e.Message.StartsWith("Must add values for the following parameters") =>
+            (137, 15, $"Must declare the scalar variable \"{Regex.Match(e.Message, @"@\w+").Value}\"."),
         _ => (50000, 16, ex.Message),
     };
 
@@ -307,6 +243,7 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
 
     SqliteCommand Command(string sql)
     {
+        LoadOtherDatabaseViews();
         if (sql.Contains("sys_databases", StringComparison.OrdinalIgnoreCase)) RefreshDatabases();
         var cmd = _conn.CreateCommand();
         cmd.Transaction = _tx;
@@ -410,6 +347,14 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
             ExecuteSql(Convert.ToString(Scalar("SELECT " + m.Groups[1].Value)), m.Groups[2].Value, w, done);
             return;
         }
+        if (ViewStatement(stmt)) { w.Done(0x01, 0, 0, done); return; }
+        if ((m = Regex.Match(stmt, @"^\s*INSERT\s+BULK\s+((?:\[[^\]]+\]|""[^""]+""|\w+)(?:\s*\.\s*(?:\[[^\]]+\]|""[^""]+""|\w+))*)[\s\S]*?(?:\bWITH\s*\(([^)]*)\))?\s*$", RegexOptions.IgnoreCase)).Success)
+        {
+            _bulk = (LastName(m.Groups[1].Value), Regex.IsMatch(m.Groups[2].Value, @"\bKEEPIDENTITY\b", RegexOptions.IgnoreCase), Regex.IsMatch(m.Groups[2].Value, @"\bKEEP_NULLS\b", RegexOptions.IgnoreCase));
+            w.Done(0x01, 0, 0, done);
+            return;
+        }
+        if (SystemProcedure(stmt, w, done)) return;
         if (head is "EXEC" or "EXECUTE")
             throw new SqlError(2812, $"Could not find stored procedure '{Regex.Match(stmt, @"^\s*EXEC(?:UTE)?\s+(?:@\w+\s*=\s*)?([^\s(]+)", RegexOptions.IgnoreCase).Groups[1].Value}'.");
         if (head == "RETURN") throw new ReturnException();
@@ -420,38 +365,72 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
             return;
         }
 
-        foreach (var sql in Translator.Translate(stmt, this))
+        var types = ExpressionTypes(stmt);
+        foreach (var sql in Translator.Translate(stmt, this)) Execute(sql, w, done, types);
+    }
+
+    /// <summary>Runs one SQLite statement and writes its result set or row count.</summary>
+    void Execute(string sql, TdsWriter w, byte done, (Dictionary<string, string> ByName, Dictionary<int, string> ByPosition) types = default)
+    {
+        using var cmd = Command(sql);
+        using var reader = cmd.ExecuteReader();
+        if (reader.FieldCount == 0)
         {
-            using var cmd = Command(sql);
-            using var reader = cmd.ExecuteReader();
-            if (reader.FieldCount == 0)
-            {
-                _rowCount = Math.Max(0, reader.RecordsAffected);
-                if (reader.RecordsAffected >= 0 && !_noCount) w.Done(0x01 | 0x10, 0xC3, reader.RecordsAffected, done);
-                else w.Done(0x01, 0, 0, done);
-                continue;
-            }
-            var declared = Enumerable.Range(0, reader.FieldCount).Select(reader.GetDataTypeName).ToArray();
-            var rows = new List<object[]>();
-            while (reader.Read())
-            {
-                var row = new object[reader.FieldCount];
-                for (int c = 0; c < row.Length; c++) row[c] = reader.IsDBNull(c) ? null : reader.GetValue(c);
-                rows.Add(row);
-            }
-            var cols = Enumerable.Range(0, reader.FieldCount).Select(c => Values.ColumnFor(ColumnName(reader.GetName(c)), declared[c], rows.Select(r => r[c]))).ToList();
-            DescribeBaseColumns(reader, cols);
-            w.ColMetadata(cols, _browse);
-            if (_browse) w.BrowseInfo(cols);
-            if (_fmtOnly) rows.Clear();
-            foreach (var row in rows) w.Row(cols, row.Select((v, c) => Values.Convert(cols[c], v)).ToArray());
-            _rowCount = rows.Count;
-            w.Done(_noCount ? 0x01 : 0x01 | 0x10, 0xC1, rows.Count, done);
+            _rowCount = Math.Max(0, reader.RecordsAffected);
+            if (reader.RecordsAffected >= 0 && !_noCount) w.Done(0x01 | 0x10, 0xC3, reader.RecordsAffected, done);
+            else w.Done(0x01, 0, 0, done);
+            return;
         }
+        var declared = Enumerable.Range(0, reader.FieldCount).Select(reader.GetDataTypeName).ToArray();
+        var rows = new List<object[]>();
+        while (reader.Read())
+        {
+            var row = new object[reader.FieldCount];
+            for (int c = 0; c < row.Length; c++) row[c] = reader.IsDBNull(c) ? null : reader.GetValue(c);
+            rows.Add(row);
+        }
+        for (int c = 0; c < declared.Length; c++) // an expression's type from its CAST / CONVERT, as SQL Server types it
+            if (declared[c] is "INTEGER" or "TEXT" or "REAL" or "BLOB"
+                && (types.ByPosition?.TryGetValue(c, out var t) == true || types.ByName?.TryGetValue(reader.GetName(c), out t) == true))
+                declared[c] = t;
+        var cols = Enumerable.Range(0, reader.FieldCount).Select(c => Values.ColumnFor(ColumnName(reader.GetName(c)), declared[c], rows.Select(r => r[c]))).ToList();
+        DescribeBaseColumns(reader, cols);
+        w.ColMetadata(cols, _browse);
+        if (_browse) w.BrowseInfo(cols);
+        if (_fmtOnly) rows.Clear();
+        foreach (var row in rows) w.Row(cols, row.Select((v, c) => Values.Convert(cols[c], v)).ToArray());
+        _rowCount = rows.Count;
+        w.Done(_noCount ? 0x01 : 0x01 | 0x10, 0xC1, rows.Count, done);
+    }
+
+    static readonly string TypeName = @"((?:big|small|tiny)?int|bit|float|real|decimal|numeric|money|smallmoney|n?varchar|n?char|n?text|datetime2?|smalldatetime|date|time|uniqueidentifier|varbinary|binary)(?:\s*\(\s*(\d+|max)\s*(?:,\s*(\d+)\s*)?\))?";
+    static readonly Regex CastAlias = new($@"\bAS\s+{TypeName}\s*\)\s*(?:END\s+)?(?:AS\s+)?(\[[^\]]+\]|""[^""]+""|\w+)", RegexOptions.IgnoreCase | RegexOptions.Compiled);
+    static readonly Regex ConvertAlias = new($@"\bCONVERT\s*\(\s*{TypeName}\s*,[^()]*(?:\([^()]*\)[^()]*)*\)\s*(?:AS\s+)?(\[[^\]]+\]|""[^""]+""|\w+)", RegexOptions.IgnoreCase | RegexOptions.Compiled);
+
+    /// <summary>SQLite gives expressions no type. Result columns named after a CAST(… AS type) / CONVERT(type, …) /
+    /// CASE … THEN CAST(…) END (also inside derived tables), and SCOPE_IDENTITY() (numeric(38,0)) get SQL Server's
+    /// type, in the declared-type form of Values.ColumnFor.</summary>
+    static (Dictionary<string, string>, Dictionary<int, string>) ExpressionTypes(string stmt)
+    {
+        var byName = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        var byPosition = new Dictionary<int, string>();
+        if (!Regex.IsMatch(stmt, @"^\s*SELECT\b", RegexOptions.IgnoreCase)) return (byName, byPosition);
+        static string Declared(Match m) => m.Groups[1].Value.ToUpperInvariant() + (m.Groups[2].Success ? "_" + m.Groups[2].Value.ToUpperInvariant() : "") + (m.Groups[3].Success ? "_" + m.Groups[3].Value : "");
+        foreach (Match m in CastAlias.Matches(stmt)) byName.TryAdd(m.Groups[4].Value.Trim('[', ']', '"'), Declared(m));
+        foreach (Match m in ConvertAlias.Matches(stmt)) byName.TryAdd(m.Groups[4].Value.Trim('[', ']', '"'), Declared(m));
+        var list = Regex.Match(stmt, @"^\s*SELECT\s+([\s\S]*?)(?:\s+FROM\s[\s\S]*)?$", RegexOptions.IgnoreCase).Groups[1].Value;
+        int i = 0;
+        foreach (var item in SplitTop(list))
+        {
+            var id = Regex.Match(item, @"^\s*(SCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY|IDENT_CURRENT\s*\([^)]*\))(\s+(AS\s+)?\S+)?\s*$", RegexOptions.IgnoreCase);
+            if (id.Success) byPosition[i] = "NUMERIC_38_0";
+            i++;
+        }
+        return (byName, byPosition);
     }
 
     /// <summary>Nullability, identity, key and base table of the columns that come straight from a table.</summary>
-    static void DescribeBaseColumns(SqliteDataReader reader, List<Column> cols)
+    void DescribeBaseColumns(SqliteDataReader reader, List<Column> cols)
     {
         var schema = reader.GetSchemaTable();
         for (int i = 0; i < cols.Count && i < schema.Rows.Count; i++)
@@ -463,6 +442,8 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
             cols[i].Nullable = r["AllowDBNull"] is not false;
             cols[i].Key = r["IsKey"] is true;
             cols[i].Identity = r["IsAutoIncrement"] is true;
+            if (cols[i].Identity && Columns(table)?.FirstOrDefault(c => c.Name.Equals(column, StringComparison.OrdinalIgnoreCase)).Type is string type)
+                cols[i].Kind = type switch { "bigint" => ColKind.BigInt, "smallint" => ColKind.SmallInt, "tinyint" => ColKind.TinyInt, _ => ColKind.Int };
         }
     }
 
@@ -617,6 +598,57 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
             throw new SqlError(number, message.Replace("__alter_table", table), cls);
         }
         finally { Run("PRAGMA legacy_alter_table = OFF"); }
+    }
+
+    (string Table, bool KeepIdentity, bool KeepNulls)? _bulk;
+
+    /// <summary>SqlBulkCopy: after INSERT BULK t, the BULK LOAD message brings COLMETADATA and ROW tokens; the rows are
+    /// inserted in one transaction. Without KEEPIDENTITY the identity is made anew; without KEEP_NULLS a NULL takes the default.</summary>
+    public TdsWriter BulkLoad(byte[] msg)
+    {
+        var w = new TdsWriter();
+        try
+        {
+            var (table, keepIdentity, keepNulls) = _bulk ?? throw new SqlError(4022, "Bulk load data was expected but not sent. The batch will be terminated.");
+            _bulk = null;
+            var r = new TdsReader(msg, 0);
+            if (r.Byte() != 0x81) throw new SqlError(4804, "While reading current row from host, a premature end-of-message was encountered.");
+            var cols = new List<(string Name, TdsReader.TypeInfo Type)>();
+            for (int n = r.UShort(); n > 0; n--)
+            {
+                r.Int(); r.UShort();
+                var type = r.Type(withTableName: true);
+                cols.Add((r.Chars(r.Byte()), type));
+            }
+            var identity = Columns(table)?.Where(c => c.Identity).Select(c => c.Name).ToHashSet(StringComparer.OrdinalIgnoreCase) ?? new();
+            long count = 0;
+            Run("SAVEPOINT bulk_load");
+            try
+            {
+                while (!r.End && r.Byte() == 0xD1)
+                {
+                    var values = cols.Select(c => r.Value(c.Type, rowText: true)).ToList();
+                    var use = Enumerable.Range(0, cols.Count).Where(i => (keepIdentity || !identity.Contains(cols[i].Name)) && (keepNulls || values[i] != null)).ToList();
+                    using var cmd = _conn.CreateCommand();
+                    cmd.Transaction = _tx;
+                    cmd.CommandText = use.Count == 0 ? $"INSERT INTO \"{table}\" DEFAULT VALUES"
+                        : $"INSERT INTO \"{table}\" ({string.Join(", ", use.Select(i => "\"" + cols[i].Name + "\""))}) VALUES ({string.Join(", ", use.Select(i => "@p" + i))})";
+                    foreach (int i in use) cmd.Parameters.AddWithValue("@p" + i, values[i] ?? DBNull.Value);
+                    cmd.ExecuteNonQuery();
+                    count++;
+                }
+                Run("RELEASE bulk_load");
+            }
+            catch { Run("ROLLBACK TO bulk_load"); Run("RELEASE bulk_load"); throw; }
+            w.Done(0x10, 0, count, TdsWriter.TokDone);
+        }
+        catch (Exception ex)
+        {
+            var (number, cls, message) = ErrorOf(ex);
+            w.Error(number, 1, cls, message);
+            w.Done(0x02, 0, 0, TdsWriter.TokDone);
+        }
+        return w;
     }
 
     static object Typed(string type, object v) => v == null ? null : Values.ConvertTo(type, v, 0);

@@ -239,9 +239,37 @@ public sealed class TdsReader(byte[] m, int pos)
 
     static readonly DateTime Epoch1900 = new(1900, 1, 1);
 
-    public object TypedValue()
+    /// <summary>A TYPE_INFO: the type byte and its length / precision / scale.</summary>
+    public record struct TypeInfo(byte Type, int MaxLen, int Scale);
+
+    public object TypedValue() => Value(Type());
+
+    public TypeInfo Type(bool withTableName = false)
     {
         byte t = Byte();
+        switch (t)
+        {
+            case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F: case 0x24: return new(t, Byte(), 0);
+            case 0x6A: case 0x6C: { int len = Byte(); Byte(); return new(t, len, Byte()); }
+            case 0x29: case 0x2A: case 0x2B: return new(t, 0, Byte());
+            case 0xA7: case 0xAF: case 0xE7: case 0xEF: { int max = UShort(); Bytes(5); return new(t, max, 0); }
+            case 0xA5: case 0xAD: return new(t, UShort(), 0);
+            case 0x23: case 0x63: case 0x22:
+                {
+                    int max = Int(); if (t != 0x22) Bytes(5);
+                    if (withTableName) for (int parts = Byte(); parts > 0; parts--) Chars(UShort());
+                    return new(t, max, 0);
+                }
+            case 0xF1: if (Byte() != 0) throw new NotSupportedException("typed XML"); return new(t, 0xFFFF, 0);
+            default: return new(t, 0, 0); // fixed-length types and DATEN: nothing more
+        }
+    }
+
+    /// <summary>A value of the given type, as SQLite keeps it (see Values). rowText: text/ntext/image in a ROW token
+    /// come with a text pointer and timestamp.</summary>
+    public object Value(TypeInfo ti, bool rowText = false)
+    {
+        byte t = ti.Type;
         switch (t)
         {
             case 0x1F: return null;
@@ -258,7 +286,7 @@ public sealed class TdsReader(byte[] m, int pos)
             case 0x3A: return DateTimeValue(4);
             case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F: case 0x24:
                 {
-                    Byte(); int len = Byte();
+                    int len = Byte();
                     if (len == 0) return null;
                     switch (t)
                     {
@@ -272,11 +300,11 @@ public sealed class TdsReader(byte[] m, int pos)
                 }
             case 0x6A: case 0x6C:
                 {
-                    Byte(); Byte(); int scale = Byte(); int len = Byte();
+                    int len = Byte();
                     if (len == 0) return null;
                     bool positive = Byte() == 1;
                     var mag = new BigInteger(Bytes(len - 1), isUnsigned: true);
-                    double v = (double)mag / Math.Pow(10, scale);
+                    double v = (double)mag / Math.Pow(10, ti.Scale);
                     return positive ? v : -v;
                 }
             case 0x28:
@@ -286,7 +314,7 @@ public sealed class TdsReader(byte[] m, int pos)
                 }
             case 0x29: case 0x2A: case 0x2B:
                 {
-                    int scale = Byte(); int len = Byte(); if (len == 0) return null;
+                    int scale = ti.Scale, len = Byte(); if (len == 0) return null;
                     int tlen = scale <= 2 ? 3 : scale <= 4 ? 4 : 5;
                     long time = 0; var tb = Bytes(tlen);
                     for (int i = tlen - 1; i >= 0; i--) time = time * 256 + tb[i];
@@ -299,29 +327,20 @@ public sealed class TdsReader(byte[] m, int pos)
                 }
             case 0xA7: case 0xAF: case 0xE7: case 0xEF:
                 {
-                    int max = UShort(); Bytes(5);
-                    byte[] b = max == 0xFFFF ? Plp() : ReadShortLen();
+                    byte[] b = ti.MaxLen == 0xFFFF ? Plp() : ReadShortLen();
                     if (b == null) return null;
                     return t is 0xE7 or 0xEF ? Encoding.Unicode.GetString(b) : Encoding.Latin1.GetString(b);
                 }
-            case 0xA5: case 0xAD:
-                {
-                    int max = UShort();
-                    return max == 0xFFFF ? Plp() : ReadShortLen();
-                }
+            case 0xA5: case 0xAD: return ti.MaxLen == 0xFFFF ? Plp() : ReadShortLen();
             case 0x23: case 0x63: case 0x22:
                 {
-                    Int(); if (t != 0x22) Bytes(5);
+                    if (rowText) { int ptr = Byte(); if (ptr == 0) return null; Bytes(ptr + 8); }
                     int len = Int(); if (len == -1) return null;
                     var b = Bytes(len);
                     return t == 0x22 ? b : t == 0x63 ? Encoding.Unicode.GetString(b) : Encoding.Latin1.GetString(b);
                 }
-            case 0xF1:
-                {
-                    if (Byte() != 0) throw new NotSupportedException("typed XML parameters");
-                    var b = Plp(); return b == null ? null : Encoding.Unicode.GetString(b);
-                }
-            default: throw new NotSupportedException($"parameter type 0x{t:X2}");
+            case 0xF1: { var b = Plp(); return b == null ? null : Encoding.Unicode.GetString(b); }
+            default: throw new NotSupportedException($"TDS type 0x{t:X2}");
         }
     }
 

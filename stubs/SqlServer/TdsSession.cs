@@ -12,7 +12,7 @@ namespace SqlServerStandIn;
 
 public sealed class TdsSession
 {
-    const byte PktBatch = 0x01, PktRpc = 0x03, PktReply = 0x04, PktAttention = 0x06, PktTm = 0x0E, PktLogin7 = 0x10, PktPrelogin = 0x12;
+    const byte PktBatch = 0x01, PktRpc = 0x03, PktBulkLoad = 0x07, PktReply = 0x04, PktAttention = 0x06, PktTm = 0x0E, PktLogin7 = 0x10, PktPrelogin = 0x12;
 
     readonly TcpClient _client;
     readonly DataFolder _data;
@@ -64,6 +64,7 @@ public sealed class TdsSession
             case PktLogin7: var login = Login(msg); return (login, _engine == null);
             case PktBatch: return (_engine.ExecuteBatch(Encoding.Unicode.GetString(msg, SkipAllHeaders(msg), msg.Length - SkipAllHeaders(msg)), null, false), false);
             case PktRpc: return (Rpc(msg), false);
+            case PktBulkLoad: return (_engine.BulkLoad(msg), false);
             case PktTm: return (TransactionRequest(msg), false);
             case PktAttention: var w = new TdsWriter(); w.Done(0x20, 0, 0, TdsWriter.TokDone); return (w, false);
             default: throw new InvalidDataException("unknown TDS packet type " + type);

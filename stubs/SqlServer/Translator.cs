@@ -63,7 +63,7 @@ public static class Splitter
         var result = new List<string>();
         int start = -1, last = -1, depth = 0, caseDepth = 0;
         string first = null, prev = null;
-        bool sawValues = false, forceSplit = false, wholeBatch = false;
+        bool sawValues = false, forceSplit = false, wholeBatch = false, viewOnly = false;
 
         void Flush()
         {
@@ -75,7 +75,8 @@ public static class Splitter
         {
             var t = toks[i];
             if (t.Kind == TokKind.Ws) continue;
-            if (wholeBatch) { last = i; continue; }
+            if (wholeBatch && !(viewOnly && t.Kind == TokKind.Semi)) { last = i; continue; }
+            if (wholeBatch) { Flush(); wholeBatch = false; continue; }
             string u = t.Kind == TokKind.Word ? t.Text.ToUpperInvariant() : null;
             if (t.Kind == TokKind.Semi && depth == 0) { Flush(); forceSplit = false; continue; }
             if (depth == 0 && start >= 0 && (forceSplit || (u != null && Starters.Contains(u) && StartsNew(u, first, prev, sawValues, caseDepth))))
@@ -91,7 +92,11 @@ public static class Splitter
             else if (depth == 0 && u is "ELSE" or "END" && first == u) forceSplit = Next(toks, i) is not ("TRY" or "CATCH");
             else if (depth == 0 && u == "BEGIN" && first == "BEGIN") forceSplit = Next(toks, i) is not ("TRAN" or "TRANSACTION" or "TRY" or "CATCH" or "DISTRIBUTED");
             else if (u is "TRY" or "CATCH" && prev is "BEGIN" or "END") forceSplit = true;
-            else if (u is "PROCEDURE" or "PROC" or "FUNCTION" or "TRIGGER" or "VIEW" && prev is "CREATE" or "ALTER" && (first is "CREATE" or "ALTER")) wholeBatch = true;
+            else if (u is "PROCEDURE" or "PROC" or "FUNCTION" or "TRIGGER" or "VIEW" && prev is "CREATE" or "ALTER" && (first is "CREATE" or "ALTER"))
+            {
+                wholeBatch = true; // their body runs to the end of the batch; a view's may end at ';'
+                viewOnly = u == "VIEW";
+            }
             prev = u ?? t.Text;
         }
         Flush();
@@ -163,6 +168,7 @@ public static class Translator
         R("ISNULL", @"\bISNULL\s*\(", "IFNULL("),
         R("LEN/LEFT/RIGHT/SPACE", @"\b(LEN|LEFT|RIGHT|SPACE)\s*\(", "TSQL_$1("),
         R("SUBSTRING", @"\bSUBSTRING\s*\(", "SUBSTR("),
+        R("COUNT_BIG", @"\bCOUNT_BIG\s*\(", "COUNT("),
         R("DATALENGTH", @"\bDATALENGTH\s*\(", "LENGTH("),
         R("SCOPE_IDENTITY()", @"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY\b|\bIDENT_CURRENT\s*\([^)]*\)", "last_insert_rowid()"),
         R("@@ROWCOUNT", @"@@ROWCOUNT\b", "@__rowcount"),
@@ -187,6 +193,8 @@ public static class Translator
         R("ON [PRIMARY]", @"\b(?:ON|TEXTIMAGE_ON)\s+""?PRIMARY""?(?=\s|$|;)", ""),
         R("index options", @"\bWITH\s*\(\s*(?:PAD_INDEX|STATISTICS_NORECOMPUTE|IGNORE_DUP_KEY|ALLOW_ROW_LOCKS|ALLOW_PAGE_LOCKS|FILLFACTOR|SORT_IN_TEMPDB|DROP_EXISTING|ONLINE|OPTIMIZE_FOR_SEQUENTIAL_KEY|DATA_COMPRESSION)[^)]*\)", ""),
         R("INCLUDE (cols)", @"\bINCLUDE\s*\([^)]*\)", ""),
+        R("OFFSET … FETCH", @"\bOFFSET\s+(\d+|@\w+)\s+ROWS?\s+FETCH\s+(?:NEXT|FIRST)\s+(\d+|@\w+)\s+ROWS?\s+ONLY\b", "LIMIT $2 OFFSET $1"),
+        R("OFFSET … ROWS", @"\bOFFSET\s+(\d+|@\w+)\s+ROWS?\b", "LIMIT -1 OFFSET $1"),
         R("TOP 100 PERCENT", @"\bTOP\s*\(?\s*100\s*\)?\s*PERCENT\b", ""),
     };
 
@@ -240,12 +248,6 @@ public static class Translator
         s = Literals.Coerce(s, literals, ctx);
 
         var output = new List<string>();
-        var view = Regex.Match(s, @"^\s*(?:CREATE\s+OR\s+)?ALTER\s+VIEW\s+(" + Ident + @")\s+AS\s", RegexOptions.IgnoreCase);
-        if (view.Success) // SQLite has no ALTER VIEW: the view is made anew
-        {
-            output.Add($"DROP VIEW IF EXISTS {view.Groups[1].Value}");
-            s = $"CREATE VIEW {view.Groups[1].Value} AS " + s[view.Length..];
-        }
         var ddl = Regex.Match(s, @"^\s*(CREATE\s+TABLE|ALTER\s+TABLE)\s+((?:temp\.|""[^""]+""\.)?" + Ident + @")\s*", RegexOptions.IgnoreCase);
         if (ddl.Success)
         {
@@ -266,7 +268,7 @@ public static class Translator
     // ---- CREATE TABLE / ALTER TABLE ------------------------------------------------------
 
     static readonly Regex IdentityColumn = new(
-        $@"({Ident})\s+(?:BIG|SMALL|TINY)?INT(?:EGER)?\s+(?:NOT\s+NULL\s+)?IDENTITY\s*(?:\(\s*(-?\d+)\s*,\s*-?\d+\s*\))?(?:\s+NOT\s+NULL)?(?:\s+NULL)?(\s+(?:CONSTRAINT\s+{Ident}\s+)?PRIMARY\s+KEY(?:\s+(?:ASC|DESC))?)?",
+        $@"({Ident})\s+((?:BIG|SMALL|TINY)?INT(?:EGER)?)\s+(?:NOT\s+NULL\s+)?IDENTITY\s*(?:\(\s*(-?\d+)\s*,\s*-?\d+\s*\))?(?:\s+NOT\s+NULL)?(?:\s+NULL)?(\s+(?:CONSTRAINT\s+{Ident}\s+)?PRIMARY\s+KEY(?:\s+(?:ASC|DESC))?)?",
         RegexOptions.IgnoreCase | RegexOptions.Compiled);
 
     static IEnumerable<string> CreateTable(string s, string table)
@@ -274,7 +276,9 @@ public static class Translator
         var id = IdentityColumn.Match(s);
         if (!id.Success) { yield return s; yield break; }
         string col = Unquote(id.Groups[1].Value);
-        s = s[..id.Index] + id.Groups[1].Value + " INTEGER PRIMARY KEY AUTOINCREMENT" + s[(id.Index + id.Length)..];
+        // SQLite's identity must be declared INTEGER; a comment keeps the T-SQL type (bigint, smallint) for the results
+        string type = id.Groups[2].Value.ToUpperInvariant() is "INT" or "INTEGER" ? "" : $" /*{id.Groups[2].Value.ToLowerInvariant()}*/";
+        s = s[..id.Index] + id.Groups[1].Value + " INTEGER" + type + " PRIMARY KEY AUTOINCREMENT" + s[(id.Index + id.Length)..];
         // the table's own PRIMARY KEY: dropped when it names the identity column alone, else kept as UNIQUE
         s = Regex.Replace(s, $@",\s*(?:CONSTRAINT\s+{Ident}\s+)?PRIMARY\s+KEY\s*\(([^)]*)\)", m =>
         {
@@ -282,8 +286,8 @@ public static class Translator
             return cols.Count == 1 && cols[0].Equals(col, StringComparison.OrdinalIgnoreCase) ? "" : $", UNIQUE ({m.Groups[1].Value})";
         }, RegexOptions.IgnoreCase);
         yield return s;
-        if (id.Groups[2].Success && long.Parse(id.Groups[2].Value) != 1)
-            yield return $"INSERT INTO sqlite_sequence(name, seq) VALUES ('{Unquote(table.Replace("temp.", ""))}', {long.Parse(id.Groups[2].Value) - 1})";
+        if (id.Groups[3].Success && long.Parse(id.Groups[3].Value) != 1)
+            yield return $"INSERT INTO sqlite_sequence(name, seq) VALUES ('{Unquote(table.Replace("temp.", ""))}', {long.Parse(id.Groups[3].Value) - 1})";
     }
 
     /// <summary>A column definition ("Name nvarchar(20) NULL") in SQLite's form.</summary>

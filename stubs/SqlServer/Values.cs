@@ -160,6 +160,11 @@ public static class Values
         c.CreateFunction("TSQL_CONVERT", (string type, object v) => ConvertTo(type, v, 0));
         c.CreateFunction("TSQL_CONVERT", (string type, object v, long style) => ConvertTo(type, v, (int)style));
         c.CreateFunction("TSQL_TRYCONVERT", (string type, object v) => { try { return ConvertTo(type, v, 0); } catch (SqlError) { return null; } });
+        c.CreateFunction("SERVERPROPERTY", (string name) => name.ToLowerInvariant() switch
+        {
+            "productversion" => "15.0.2000.5", "productlevel" => "RTM", "edition" => "Developer Edition (stand-in)", "engineedition" => (object)3L,
+            "machinename" or "servername" => "localhost", "collation" => "Latin1_General_CI_AS", "isintegratedsecurityonly" => 0L, _ => null,
+        });
         c.CreateFunction("TSQL_TYPEINFO", (string declared, string what) => TypeInfo(declared, what));
         c.CreateFunction("OBJECT_ID", (string name) => engine.ObjectId(name));
         c.CreateFunction("OBJECT_ID", (string name, string type) => engine.ObjectId(name));

@@ -5,12 +5,16 @@ using System.Windows.Controls.Primitives;
 namespace Telerik.Windows.Controls
 {
     /// <summary>Telerik push button: a plain WPF <see cref="Button"/>.</summary>
-    public class RadButton : Button
-    {
-    }
+    public class RadButton : Button { }
 
     /// <summary>Telerik toggle button: a plain WPF <see cref="ToggleButton"/>.</summary>
-    public class RadToggleButton : ToggleButton
+    public class RadToggleButton : ToggleButton { }
+
+    public enum ButtonSizeVariant { Mini, Small, Normal, Large }
+
+    /// <summary>Round button: a plain WPF <see cref="Button"/>.</summary>
+    public class RadRoundButton : Button
     {
+        public ButtonSizeVariant SizeVariant { get; set; }
     }
 }

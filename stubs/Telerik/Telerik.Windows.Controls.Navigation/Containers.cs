@@ -1,0 +1,154 @@
+// Stand-in for the commercial Telerik UI for WPF library (assembly Telerik.Windows.Controls.Navigation): plain WPF/.NET code, called members only.
+using System.Collections;
+using System.Collections.ObjectModel;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Controls.Primitives;
+using Telerik.Windows;
+
+namespace Telerik.Windows.Controls
+{
+    /// <summary>Tab control whose SelectionChanged carries RadSelectionChangedEventArgs.</summary>
+    public class RadTabControl : TabControl
+    {
+        public static readonly new RoutedEvent SelectionChangedEvent = EventManager.RegisterRoutedEvent("SelectionChanged", RoutingStrategy.Bubble, typeof(RadSelectionChangedEventHandler), typeof(RadTabControl));
+        public new event RadSelectionChangedEventHandler SelectionChanged { add => AddHandler(SelectionChangedEvent, value); remove => RemoveHandler(SelectionChangedEvent, value); }
+
+        protected override void OnSelectionChanged(SelectionChangedEventArgs e)
+        {
+            base.OnSelectionChanged(e);
+            RaiseEvent(new RadSelectionChangedEventArgs(SelectionChangedEvent, e.RemovedItems, e.AddedItems));
+        }
+    }
+
+    public class RadTabItem : TabItem { }
+
+    public class RadOutlookBar : TabControl { }
+
+    public class RadOutlookBarItem : TabItem { }
+
+    public class RadPanelBar : TreeView { }
+
+    public class RadPanelBarItem : TreeViewItem { }
+
+    /// <summary>Tree view with a multi-selection list and a SelectionChanged event.</summary>
+    public class RadTreeView : TreeView
+    {
+        public static readonly RoutedEvent SelectionChangedEvent = EventManager.RegisterRoutedEvent("SelectionChanged", RoutingStrategy.Bubble, typeof(SelectionChangedEventHandler), typeof(RadTreeView));
+        public event SelectionChangedEventHandler SelectionChanged { add => AddHandler(SelectionChangedEvent, value); remove => RemoveHandler(SelectionChangedEvent, value); }
+
+        public SelectionMode SelectionMode { get; set; }
+        public ObservableCollection<object> SelectedItems { get; } = new ObservableCollection<object>();
+
+        protected override void OnSelectedItemChanged(RoutedPropertyChangedEventArgs<object> e)
+        {
+            base.OnSelectedItemChanged(e);
+            var removed = e.OldValue == null ? new object[0] : new[] { e.OldValue };
+            var added = e.NewValue == null ? new object[0] : new[] { e.NewValue };
+            if (SelectionMode == SelectionMode.Single) SelectedItems.Clear();
+            if (e.NewValue != null && !SelectedItems.Contains(e.NewValue)) SelectedItems.Add(e.NewValue);
+            RaiseEvent(new SelectionChangedEventArgs(SelectionChangedEvent, removed, added));
+        }
+
+        protected override DependencyObject GetContainerForItemOverride() => new RadTreeViewItem();
+        protected override bool IsItemItsOwnContainerOverride(object item) => item is RadTreeViewItem;
+    }
+
+    /// <summary>Tree item whose Selected / Expanded carry RadRoutedEventArgs.</summary>
+    public class RadTreeViewItem : TreeViewItem
+    {
+        public static readonly new RoutedEvent SelectedEvent = EventManager.RegisterRoutedEvent("Selected", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadTreeViewItem));
+        public static readonly new RoutedEvent ExpandedEvent = EventManager.RegisterRoutedEvent("Expanded", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadTreeViewItem));
+        public static readonly new RoutedEvent CollapsedEvent = EventManager.RegisterRoutedEvent("Collapsed", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadTreeViewItem));
+        public new event RadRoutedEventHandler Selected { add => AddHandler(SelectedEvent, value); remove => RemoveHandler(SelectedEvent, value); }
+        public new event RadRoutedEventHandler Expanded { add => AddHandler(ExpandedEvent, value); remove => RemoveHandler(ExpandedEvent, value); }
+        public new event RadRoutedEventHandler Collapsed { add => AddHandler(CollapsedEvent, value); remove => RemoveHandler(CollapsedEvent, value); }
+
+        public string DefaultImageSrc { get; set; }
+        public string SelectedImageSrc { get; set; }
+
+        protected override void OnSelected(RoutedEventArgs e) { base.OnSelected(e); RaiseEvent(new RadRoutedEventArgs(SelectedEvent, this)); }
+        protected override void OnExpanded(RoutedEventArgs e) { base.OnExpanded(e); RaiseEvent(new RadRoutedEventArgs(ExpandedEvent, this)); }
+        protected override void OnCollapsed(RoutedEventArgs e) { base.OnCollapsed(e); RaiseEvent(new RadRoutedEventArgs(CollapsedEvent, this)); }
+        protected override DependencyObject GetContainerForItemOverride() => new RadTreeViewItem();
+        protected override bool IsItemItsOwnContainerOverride(object item) => item is RadTreeViewItem;
+    }
+
+    public enum TileViewItemState { Restored, Maximized, Minimized, Hidden, Normal }
+    public enum TileViewMaximizeMode { Zero, ZeroOrOne, One }
+
+    /// <summary>Tiles in a uniform grid; one tile may be maximized (the others are then minimized).</summary>
+    public class RadTileView : ListBox
+    {
+        public static readonly RoutedEvent TileStateChangedEvent = EventManager.RegisterRoutedEvent("TileStateChanged", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadTileView));
+        public static readonly RoutedEvent TilesStateChangedEvent = EventManager.RegisterRoutedEvent("TilesStateChanged", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadTileView));
+        public event RadRoutedEventHandler TileStateChanged { add => AddHandler(TileStateChangedEvent, value); remove => RemoveHandler(TileStateChangedEvent, value); }
+        public event RadRoutedEventHandler TilesStateChanged { add => AddHandler(TilesStateChangedEvent, value); remove => RemoveHandler(TilesStateChangedEvent, value); }
+        public event SelectionChangedEventHandler TileSelectionChanged { add => SelectionChanged += value; remove => SelectionChanged -= value; }
+
+        public RadTileView()
+        {
+            ItemsPanel = new ItemsPanelTemplate(new FrameworkElementFactory(typeof(UniformGrid)));
+            AddHandler(TileStateChangedEvent, new RadRoutedEventHandler(OnTileStateChanged));
+        }
+
+        public TileViewMaximizeMode MaximizeMode { get; set; } = TileViewMaximizeMode.ZeroOrOne;
+        public bool IsItemSwappingEnabled { get; set; }
+        public int ColumnsCount { get; set; }
+        public GridLength RowHeight { get; set; }
+        public GridLength ColumnWidth { get; set; }
+        public double MinimizedRowHeight { get; set; }
+        public double MinimizedColumnWidth { get; set; }
+        public Style ItemHeaderStyle { get; set; }
+        public Style GroupHeaderStyle { get; set; }
+        public DataTemplate ContentTemplate { get; set; }
+
+        /// <summary>The maximized tile (its item), if any.</summary>
+        public object MaximizedItem
+        {
+            get
+            {
+                foreach (var item in Items)
+                    if ((item as RadTileViewItem ?? ItemContainerGenerator.ContainerFromItem(item) as RadTileViewItem)?.TileState == TileViewItemState.Maximized) return item;
+                return null;
+            }
+        }
+
+        private bool _adjusting;
+
+        private void OnTileStateChanged(object sender, RadRoutedEventArgs e)
+        {
+            if (_adjusting || !(e.OriginalSource is RadTileViewItem changed)) return;
+            _adjusting = true;
+            try
+            {
+                foreach (var item in Items)
+                {
+                    var tile = item as RadTileViewItem ?? ItemContainerGenerator.ContainerFromItem(item) as RadTileViewItem;
+                    if (tile == null || tile == changed) continue;
+                    if (changed.TileState == TileViewItemState.Maximized) tile.TileState = TileViewItemState.Minimized;
+                    else if (changed.TileState == TileViewItemState.Restored) tile.TileState = TileViewItemState.Restored;
+                }
+            }
+            finally { _adjusting = false; }
+            RaiseEvent(new RadRoutedEventArgs(TilesStateChangedEvent, this));
+        }
+
+        protected override DependencyObject GetContainerForItemOverride() => new RadTileViewItem { ContentTemplate = ContentTemplate };
+        protected override bool IsItemItsOwnContainerOverride(object item) => item is RadTileViewItem;
+    }
+
+    public class RadTileViewItem : ListBoxItem
+    {
+        public static readonly RoutedEvent TileStateChangedEvent = RadTileView.TileStateChangedEvent.AddOwner(typeof(RadTileViewItem));
+        public event RadRoutedEventHandler TileStateChanged { add => AddHandler(TileStateChangedEvent, value); remove => RemoveHandler(TileStateChangedEvent, value); }
+
+        public static readonly DependencyProperty TileStateProperty = DependencyProperty.Register(nameof(TileState), typeof(TileViewItemState), typeof(RadTileViewItem),
+            new FrameworkPropertyMetadata(TileViewItemState.Restored, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault,
+                (d, e) => ((RadTileViewItem)d).RaiseEvent(new RadRoutedEventArgs(TileStateChangedEvent, d))));
+        public TileViewItemState TileState { get => (TileViewItemState)GetValue(TileStateProperty); set => SetValue(TileStateProperty, value); }
+
+        public static readonly DependencyProperty HeaderProperty = DependencyProperty.Register(nameof(Header), typeof(object), typeof(RadTileViewItem));
+        public object Header { get => GetValue(HeaderProperty); set => SetValue(HeaderProperty, value); }
+    }
+}

@@ -1,0 +1,40 @@
+// Stand-in for the commercial Telerik UI for WPF library (assembly Telerik.Windows.Controls): plain WPF/.NET code, called members only.
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows;
+using System.Windows.Media;
+
+namespace Telerik.Windows.Controls
+{
+    /// <summary>Visual tree walks (parents up, children down).</summary>
+    public static class ParentOfTypeExtensions
+    {
+        public static T ParentOfType<T>(this DependencyObject element) where T : DependencyObject
+        {
+            for (var p = Parent(element); p != null; p = Parent(p))
+                if (p is T t) return t;
+            return null;
+        }
+
+        public static T GetVisualParent<T>(this DependencyObject element) where T : DependencyObject => element.ParentOfType<T>();
+
+        internal static DependencyObject Parent(DependencyObject d)
+            => d is Visual || d is System.Windows.Media.Media3D.Visual3D ? VisualTreeHelper.GetParent(d) ?? LogicalTreeHelper.GetParent(d) : LogicalTreeHelper.GetParent(d);
+    }
+
+    public static class ChildrenOfTypeExtensions
+    {
+        public static IEnumerable<T> ChildrenOfType<T>(this DependencyObject element) where T : DependencyObject
+        {
+            var count = element is Visual ? VisualTreeHelper.GetChildrenCount(element) : 0;
+            for (var i = 0; i < count; i++)
+            {
+                var child = VisualTreeHelper.GetChild(element, i);
+                if (child is T t) yield return t;
+                foreach (var grand in child.ChildrenOfType<T>()) yield return grand;
+            }
+        }
+
+        public static T FindChildByType<T>(this DependencyObject element) where T : DependencyObject => element.ChildrenOfType<T>().FirstOrDefault();
+    }
+}
