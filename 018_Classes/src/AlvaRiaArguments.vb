@@ -375,6 +375,10 @@ Public Class AlvaRiaResult
         Info = 0
         Warning = 1
         [Exception] = 2
+        ' The names the window (098) uses for the same three kinds
+        CommonInfo = Info
+        Precheck = Warning
+        Fatal = [Exception]
     End Enum
 
 

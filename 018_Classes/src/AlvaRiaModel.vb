@@ -68,8 +68,9 @@ Public Module AlvaRiaModel
                 Case "DEBITOREN/KREDITOREN"
                 Case "BUCHUNGSSTAPEL"
                     AppSettings.AdressArt = parguments.AdressArt
-                    AppSettings.Datum_von = parguments.DatumVon
-                    AppSettings.Datum_bis = parguments.DatumBis
+                    ' The tables take the dates as yyyyMMdd text (the batch header parses that form).
+                    AppSettings.Datum_von = parguments.DatumVon.ToString("yyyyMMdd")
+                    AppSettings.Datum_bis = parguments.DatumBis.ToString("yyyyMMdd")
                     AppSettings.WKZ = "EUR"
                     AppSettings.BezeichnungBuchungsstapel = ""
                     AppSettings.Buchungstext = ""

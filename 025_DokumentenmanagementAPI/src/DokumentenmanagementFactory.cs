@@ -14,8 +14,8 @@ namespace Dokumentenmanagement.API
 		{
 			string strDLLNamespace = "Dokumentenmanagement.API.Impl";
 			string strDLLPath = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), string.Format("Codex\\Client\\WinArchivDMS\\{0}.dll", strDLLNamespace));
-			// Liegt die Implementierung im Programmordner (Build-Ausgabe), wird diese geladen.
-			string strProgrammPfad = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, strDLLNamespace + ".dll");
+			// Liegt die Implementierung neben dieser API im Programmordner (Build-Ausgabe), wird diese geladen.
+			string strProgrammPfad = Path.Combine(Path.GetDirectoryName(typeof(DokumentenmanagementFactory).Assembly.Location), strDLLNamespace + ".dll");
 			if (File.Exists(strProgrammPfad))
 			{
 				strDLLPath = strProgrammPfad;

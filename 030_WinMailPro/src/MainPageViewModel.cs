@@ -90,6 +90,9 @@ namespace WinMailPro
             ICOnClickDelimiterCheckBox = new RelayCommand(OnClickDelimiterCheckbox);
         }
 
+        // The loop reads the look-back weeks on its next pass.
+        partial void OnSelectedLookBackWeeksChanged(int value) => _mailDetectionService.LookBackWeeksSelected = value;
+
         private void OnClickDelimiterCheckbox()
         {
             var selectedDelimiters = Delimiters.Where(delimiter => delimiter.IsSelected).Select(delimiter => delimiter.Delimiter).ToList();

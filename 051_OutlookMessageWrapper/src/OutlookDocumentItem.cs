@@ -568,6 +568,8 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
+            if (!disposing) { base.Dispose(disposing); return; }
             this.UnRegisterEvents();
             base.Dispose(disposing);
             // Releases this wrapper's reference to the runtime callable wrapper for the document

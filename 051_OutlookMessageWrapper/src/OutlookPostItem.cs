@@ -381,6 +381,8 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
+            if (!disposing) { base.Dispose(disposing); return; }
             UnRegisterEvents();
             base.Dispose(disposing);
             // Releases this wrapper's reference to the post. Objects already handed out through

@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports Common.VB.ErrorHelper
+Imports Common.VB.Classes.ErrorHelper
 Imports microsoft.Extensions.Logging
 Imports Microsoft.Office.Interop
 

@@ -22,7 +22,7 @@ Public Class PelsariaViewModel
 
     ' -- LOCALS --
     ' ---*---*---*---*---*---*
-    Private _pelsariaCSVRow As ObjectModel.ObservableCollection(Of AlvaRia.ViewModels.Classes.PelsariaCSVRow) = New ObjectModel.ObservableCollection(Of AlvaRia.ViewModels.Classes.PelsariaCSVRow)
+    Private _pelsariaCSVRow As ObjectModel.ObservableCollection(Of Global.Classes.PelsariaCSVRow) = New ObjectModel.ObservableCollection(Of Global.Classes.PelsariaCSVRow)
     Private _pelsariaArguments As AlvaRiaArguments
     Private _importExportButtonText As String = ""
     Private _importGridVisibility As Visibility = Visibility.Visible
@@ -317,11 +317,11 @@ Public Class PelsariaViewModel
     ''' The setter raises no change notification, so the methods below add and clear items in
     ''' the existing collection instead of assigning a new one.
     ''' </summary>
-    Public Property PelsariaCSVRow As ObjectModel.ObservableCollection(Of AlvaRia.ViewModels.Classes.PelsariaCSVRow)
+    Public Property PelsariaCSVRow As ObjectModel.ObservableCollection(Of Global.Classes.PelsariaCSVRow)
         Get
             Return _pelsariaCSVRow
         End Get
-        Set(value As ObjectModel.ObservableCollection(Of AlvaRia.ViewModels.Classes.PelsariaCSVRow))
+        Set(value As ObjectModel.ObservableCollection(Of Global.Classes.PelsariaCSVRow))
             _pelsariaCSVRow = value
         End Set
     End Property
@@ -467,7 +467,7 @@ Public Class PelsariaViewModel
                     ' Every row starts out selected, so importing without changing the
                     ' selection imports all rows.
                     row("Selected") = True
-                    Dim CsvRowViewModel = New AlvaRia.ViewModels.Classes.PelsariaCSVRow(row, True)
+                    Dim CsvRowViewModel = New Global.Classes.PelsariaCSVRow(row, True)
                     PelsariaCSVRow.Add(CsvRowViewModel)
                 Next
 

@@ -101,7 +101,7 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
                 // firstName "Hans".
                 var idxComma = strName.LastIndexOf(",") != -1 ? strName.LastIndexOf(",") : 0;
 
-                var contact = new Calvario.AddressSynchronizer.DataSource.MsSqlDb.Contact<Int32>
+                var contact = new Contact<Int32>
                 {
                     customerID = adr.KundenNr,
                     lastName = strName.Substring(0, strName.Length - strName.Substring(idxComma).Length).Trim(),

@@ -50,7 +50,7 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
 
                 return query.Select((mit) =>
                 {
-                    return new Calvario.AddressSynchronizer.DataSource.MsSqlDb.Contact<Int32>
+                    return new Contact<Int32>
                     {
                         key = mit.RecordNr,
                         customerID = mit.RecordNr.ToString(),

@@ -14,7 +14,7 @@ namespace WinMail.Host
     //----------------------------------------------------------------------------------------------
     public class Program
     {
-        private static readonly Logger _logger = LogManager.GetCurrentClassLogger();
+        private static readonly NLog.Logger _logger = LogManager.GetCurrentClassLogger();
 
         //------------------------------------------------------------------------------------------
         static void Main(string[] args)
@@ -83,16 +83,10 @@ namespace WinMail.Host
 
                 stepDescription = "Hosten des MailImporters";
 
-                var pipeSecurity = new PipeSecurity();
-                // The running account gets full control so it can create further pipe instances;
-                // authenticated users get read/write only, enough to call the service.
-                pipeSecurity.AddAccessRule(new PipeAccessRule(WindowsIdentity.GetCurrent().User, PipeAccessRights.FullControl, AccessControlType.Allow));
-                pipeSecurity.AddAccessRule(new PipeAccessRule(new SecurityIdentifier(WellKnownSidType.AuthenticatedUserSid, null), PipeAccessRights.ReadWrite, AccessControlType.Allow));
-                var newPipeStreamFactory = new CustomNamedPipeServerStreamFactory(pipeSecurity);
-
-                // The pipe name "WinMail" is what clients must connect to; the custom factory
-                // applies the access rules above to each pipe instance.
-                var host = new NpHost("WinMail", new ServiceWireNlogWrapper(_logger), new Stats(), null, null, newPipeStreamFactory);
+                // The pipe name "WinMail" is what clients must connect to. ServiceWire 5.5.4 (the
+                // served version) creates the pipe itself and takes no pipe-stream factory, so the
+                // pipe gets the default access rules (the running account).
+                var host = new NpHost("WinMail", new ServiceWireNlogWrapper(_logger), new Stats(), null, null);
                 host.AddService<Calvario.WinMail.Contract.IMailImporter>(exec);
                 host.Open();
 

@@ -46,7 +46,7 @@ namespace Calvario.OutlookConnector
 					// client was closed, is replaced by a fresh one instead of being reused.
 					if (_application == null || !IsApplicationValid())
 					{
-						_application = (Microsoft.Office.Interop.Outlook.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+						_application = new Microsoft.Office.Interop.Outlook.Application();
 					}
 
 					return _application;
@@ -71,7 +71,7 @@ namespace Calvario.OutlookConnector
 				{
 					try
 					{
-						if (OperatingSystem.IsWindows())
+						if (Environment.OSVersion.Platform == PlatformID.Win32NT)
 						{
 							_isOutlookInstalled = Type.GetTypeFromProgID("Outlook.Application") != null;
 						}
@@ -176,7 +176,7 @@ namespace Calvario.OutlookConnector
 				// from categoryName.
 				if (category.Name.Equals(categoryName, StringComparison.OrdinalIgnoreCase))
 				{
-					return new Category { Name = category.Name, Color = category.Color };
+					return new Category { Name = category.Name, Color = (CategoryColor)category.Color };
 				}
 			}
 			return null;
@@ -188,7 +188,7 @@ namespace Calvario.OutlookConnector
 			{
 				// The mail client stores categories as one comma-separated string; items are
 				// trimmed so "A, B" yields "A" and "B".
-				return mailItem.Categories.Split(",").ToList().Select(c => c.Trim()).ToList();
+				return mailItem.Categories.Split(',').ToList().Select(c => c.Trim()).ToList();
 			}
 			else
 			{
@@ -471,7 +471,7 @@ namespace Calvario.OutlookConnector
 							_logger.LogWarning("{ErrorMessage}", ex.GetErrMsg());
 							ocErrors.Add(new OCError
 							{
-								ErrorType = OCErrorType.Unknown,
+								ErrorType = OCErrorType.Standart,
 								Exception = new Exception("Error in OLMailItemPassesFilter, Filter: " + subjectFilterRegEx + ", Mailitem : " + olMailItem.Subject ?? "")
 							});
 							continue;
@@ -493,7 +493,7 @@ namespace Calvario.OutlookConnector
 			{
 				return (new List<MailItem>(), new OCError
 				{
-					ErrorType = OCErrorType.InvalidFolderId,
+					ErrorType = OCErrorType.NoValidFolderId,
 					Exception = ex,
 					Message = "InvalidFolderId: '" + folderEntryID + "'"
 				});
@@ -632,7 +632,7 @@ namespace Calvario.OutlookConnector
 				{
 					return (true, new OCError
 					{
-						ErrorType = OCErrorType.MailAlreadyExistsInTargetOLFolder,
+						ErrorType = OCErrorType.MailAlreadyExists,
 						Exception = new Exception(),
 						Message = $"The mail ({newMail.EntryID}) with subject [{newMail.Subject}] already exists in the folder"
 					});
@@ -652,7 +652,7 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.InvalidMailId,
+					ErrorType = OCErrorType.NoValidMailEntryId,
 					Exception = ex
 				};
 			}
@@ -660,7 +660,7 @@ namespace Calvario.OutlookConnector
 			(bool? mailOnFolderExists, OCError? ocErrorReturn) = MailItemAlreadyExistsInOLFolder(olMailItem, targetFolderID, lookbackTimespan);
 			// A MailAlreadyExistsInTargetOLFolder error is not returned here; the boolean below
 			// turns it into a new error without the subject and entry ID message.
-			if (ocErrorReturn != null && ocErrorReturn.ErrorType != OCErrorType.MailAlreadyExistsInTargetOLFolder)
+			if (ocErrorReturn != null && ocErrorReturn.ErrorType != OCErrorType.MailAlreadyExists)
 			{
 				return ocErrorReturn;
 			}
@@ -669,7 +669,7 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.MailAlreadyExistsInTargetOLFolder,
+					ErrorType = OCErrorType.MailAlreadyExists,
 					Exception = new Exception("MailAlready exists")
 				};
 			}
@@ -683,7 +683,7 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.FailedToMoveMailToOLFolder,
+					ErrorType = OCErrorType.CopyMailFailed,
 					Exception = ex,
 					Message = "Copying Email(" + olMailItem.EntryID + "/" + olMailItem.Subject + ") to folder(" + targetFolderID + ") failed"
 				};
@@ -708,13 +708,13 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.InvalidMailId,
+					ErrorType = OCErrorType.NoValidMailEntryId,
 					Exception = ex
 				};
 			}
 
 			(bool? mailOnFolderExists, OCError? ocErrorReturn) = MailItemAlreadyExistsInOLFolder(olMailItem, targetFolderID, lookBackTimeSpan);
-			if (ocErrorReturn != null && ocErrorReturn.ErrorType != OCErrorType.MailAlreadyExistsInTargetOLFolder)
+			if (ocErrorReturn != null && ocErrorReturn.ErrorType != OCErrorType.MailAlreadyExists)
 			{
 				return ocErrorReturn;
 			}
@@ -723,7 +723,7 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.MailAlreadyExistsInTargetOLFolder,
+					ErrorType = OCErrorType.MailAlreadyExists,
 					Exception = new Exception("MailAlready exists")
 				};
 			}
@@ -739,7 +739,7 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.FolderNotFound,
+					ErrorType = OCErrorType.NoOutlookProjectFolder,
 					Exception = ex,
 					Message = $"Folder({targetFolderID}) does not exist. Mail subject was: [{olMailItem.Subject}]"
 				};
@@ -752,7 +752,7 @@ namespace Calvario.OutlookConnector
 			{
 				return new OCError
 				{
-					ErrorType = OCErrorType.FailedToMoveMailToOLFolder,
+					ErrorType = OCErrorType.MovingMailFailed,
 					Exception = ex,
 					Message = "Moving Email(" + olMailItem.EntryID + "/" + olMailItem.Subject + ") to folder(" + targetFolderID + ") failed"
 				};

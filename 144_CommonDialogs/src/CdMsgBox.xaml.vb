@@ -238,6 +238,27 @@ Public Class CdMsgBox
    End Function
 
    '-----------------------------------------------------------------------------
+   ''' <summary>
+   ''' Shows an error: the message up to its first blank line as text, the whole message as details,
+   ''' each after the extra info.
+   ''' </summary>
+   Public Shared Function ShowErr(pEx As System.Exception, Optional pstrExtraInfo As String = "", Optional penuButton As MessageBoxButton = MessageBoxButton.OK) As MessageBoxResult
+      Dim enuRes As MessageBoxResult = MessageBoxResult.None
+
+      Try
+         Dim strErrMsg As String = Common.VB.Classes.ErrorHelper.GetErrMsg(pEx, False)
+         Dim strExtra As String = If(String.IsNullOrEmpty(pstrExtraInfo), "", pstrExtraInfo & vbCrLf & vbCrLf)
+         Dim intPos As Integer = strErrMsg.IndexOf(vbCrLf & vbCrLf)
+         enuRes = ShowMsg(strExtra & If(intPos >= 0, strErrMsg.Substring(0, intPos), strErrMsg), "Fehlermeldung", strExtra & strErrMsg, "Details",
+                          penuButton, MessageBoxImage.Error, MessageBoxResult.None)
+      Catch ex As Exception
+         MessageBox.Show(Common.VB.Classes.ErrorHelper.GetErrMsg(pEx, True), "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
+      End Try
+
+      Return enuRes
+   End Function
+
+   '-----------------------------------------------------------------------------
    Public Shared Function ShowMsg( _
       pstrMessageBoxText As String, _
       pstrCaption As String, _

@@ -14,6 +14,7 @@ public static class Literals
     static readonly Regex ColOpLit = new($@"{Col}\s*{Op}\s*{Lit}", RegexOptions.Compiled);
     static readonly Regex LitOpCol = new($@"{Lit}\s*{Op}\s*{Col}", RegexOptions.Compiled);
     static readonly Regex Between = new($@"{Col}\s+BETWEEN\s+{Lit}\s+AND\s+{Lit}", RegexOptions.Compiled | RegexOptions.IgnoreCase);
+    static readonly Regex ColOpParam = new($@"{Col}\s*{Op}\s*(@\w+)", RegexOptions.Compiled);
     static readonly Regex InList = new($@"{Col}\s+(?:NOT\s+)?IN\s*\(([^()]*)\)", RegexOptions.Compiled | RegexOptions.IgnoreCase);
     static readonly Regex Insert = new(@"^\s*INSERT\s+INTO\s+((?:temp\.)?(?:""[^""]+""|\w+))\s*(?:\(([^()]*)\))?\s*VALUES\s*", RegexOptions.Compiled | RegexOptions.IgnoreCase);
 
@@ -25,6 +26,18 @@ public static class Literals
             int i = int.Parse(lit);
             literals[i] = As(type, literals[i]);
         }
+        // A parameter met by a datetime column is converted as SQL Server converts it: '01.11.2026' is a date, not text.
+        // The column's table is the one its alias (or the only table) names in FROM/JOIN; else any table holding it.
+        string TypeOf(Match m)
+        {
+            var alias = Regex.Match(m.Groups[1].Value, @"(""[^""]+""|\w+)\.(""[^""]+""|\w+)$");
+            var tables = Regex.Matches(s, @"\b(?:FROM|JOIN|UPDATE)\s+(""[^""]+""|\w+)(?:\s+(?:AS\s+)?(?!WHERE\b|SET\b|INNER\b|LEFT\b|JOIN\b|ON\b|ORDER\b|GROUP\b)(""[^""]+""|\w+))?", RegexOptions.IgnoreCase);
+            var table = tables.Cast<Match>().FirstOrDefault(t => alias.Success ? Unquote(t.Groups[t.Groups[2].Success ? 2 : 1].Value).Equals(Unquote(alias.Groups[1].Value), StringComparison.OrdinalIgnoreCase) : tables.Count == 1);
+            var col = table == null ? null : ctx.Columns(Unquote(table.Groups[1].Value))?.FirstOrDefault(c => c.Name.Equals(Unquote(m.Groups[2].Value), StringComparison.OrdinalIgnoreCase));
+            return col?.Type ?? ctx.ColumnType(Unquote(m.Groups[2].Value));
+        }
+        s = ColOpParam.Replace(s, m => Regex.IsMatch(TypeOf(m) ?? "", @"^(SMALL)?DATETIME", RegexOptions.IgnoreCase)
+            ? $"{m.Groups[1].Value} {m.Groups[3].Value} TSQL_CONVERT('datetime', {m.Groups[4].Value})" : m.Value);
         foreach (Match m in ColOpLit.Matches(s)) Fix(m.Groups[2].Value, m.Groups[4].Value);
         foreach (Match m in LitOpCol.Matches(s)) Fix(m.Groups[4].Value, m.Groups[1].Value);
         foreach (Match m in Between.Matches(s)) { Fix(m.Groups[2].Value, m.Groups[3].Value); Fix(m.Groups[2].Value, m.Groups[4].Value); }

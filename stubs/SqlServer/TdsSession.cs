@@ -1,6 +1,6 @@
 // Stand-in for SQL Server (not the real product): one client connection speaking TDS 7.4 —
 // pre-login (TLS inside TDS when the client demands it), login, SQL batches, RPC sp_executesql,
-// transaction manager requests and attention.
+// transaction manager requests, bulk load, attention, pooled-connection reset and MARS (SMP).
 using System.Net.Security;
 using System.Net.Sockets;
 using System.Security.Authentication;

@@ -168,9 +168,13 @@ public static class Translator
         R("ISNULL", @"\bISNULL\s*\(", "IFNULL("),
         R("LEN/LEFT/RIGHT/SPACE", @"\b(LEN|LEFT|RIGHT|SPACE)\s*\(", "TSQL_$1("),
         R("SUBSTRING", @"\bSUBSTRING\s*\(", "SUBSTR("),
+        R("OUTPUT INSERTED.x (INSERT … OUTPUT … VALUES)", @"^(\s*INSERT\s+INTO\s+\S+\s*(?:\([^)]*\))?)\s*OUTPUT\s+([\s\S]+?)\s+((?:VALUES|SELECT|DEFAULT\s+VALUES)\b[\s\S]*?);?\s*$",
+            (m, _) => $"{m.Groups[1].Value} {m.Groups[3].Value} RETURNING {Regex.Replace(m.Groups[2].Value, @"\b(?:INSERTED|DELETED)\s*\.\s*", "", RegexOptions.IgnoreCase)}"),
+        R("OUTPUT in UPDATE / DELETE", @"^(\s*(?:UPDATE|DELETE)\b[\s\S]*?)\s+OUTPUT\s+([\s\S]+?)(\s+(?:WHERE|FROM)\b[\s\S]*?)?;?\s*$",
+            (m, _) => $"{m.Groups[1].Value}{m.Groups[3].Value} RETURNING {Regex.Replace(m.Groups[2].Value, @"\b(?:INSERTED|DELETED)\s*\.\s*", "", RegexOptions.IgnoreCase)}"),
         R("COUNT_BIG", @"\bCOUNT_BIG\s*\(", "COUNT("),
         R("DATALENGTH", @"\bDATALENGTH\s*\(", "LENGTH("),
-        R("SCOPE_IDENTITY()", @"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY\b|\bIDENT_CURRENT\s*\([^)]*\)", "last_insert_rowid()"),
+        R("SCOPE_IDENTITY()", @"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY\b|\bIDENT_CURRENT\s*\([^)]*\)", "NULLIF(last_insert_rowid(), 0)"),
         R("@@ROWCOUNT", @"@@ROWCOUNT\b", "@__rowcount"),
         R("@@TRANCOUNT", @"@@TRANCOUNT\b", "@__trancount"),
         R("@@ERROR", @"@@ERROR\b", "0"),
@@ -187,6 +191,18 @@ public static class Translator
             (m, _) => $"DELETE FROM {m.Groups[2].Value} WHERE rowid IN (SELECT rowid FROM {m.Groups[2].Value} {m.Groups[3].Value} LIMIT {m.Groups[1].Value})"),
         R("UPDATE TOP (n)", $@"^\s*UPDATE\s+TOP\s*\(?\s*(\d+|@\w+)\s*\)?\s+((?:temp\.)?{Ident})\s+SET\s+([\s\S]*?)(?:\s+WHERE\s+([\s\S]*))?$",
             (m, _) => $"UPDATE {m.Groups[2].Value} SET {m.Groups[3].Value} WHERE rowid IN (SELECT rowid FROM {m.Groups[2].Value}{(m.Groups[4].Success ? " WHERE " + m.Groups[4].Value : "")} LIMIT {m.Groups[1].Value})"),
+        R("UPDATE alias SET … FROM a JOIN b ON …", $@"^\s*UPDATE\s+(\w+)\s+SET\s+([\s\S]*?)\s+FROM\s+({Ident})(?:\s+AS)?\s+(\w+)\s+(?:INNER\s+)?JOIN\s+({Ident})(?:\s+AS)?\s+(\w+)\s+ON\s+([\s\S]*?)(?:\s+WHERE\s+([\s\S]*))?$",
+            (m, _) =>
+            {
+                // SQLite's UPDATE … FROM: the target table comes after UPDATE, SET names its own columns unqualified,
+                // the other table goes into FROM and the join condition into WHERE.
+                string target = m.Groups[1].Value;
+                bool first = target.Equals(m.Groups[4].Value, StringComparison.OrdinalIgnoreCase);
+                string set = Regex.Replace(m.Groups[2].Value, $@"(^|,)\s*{Regex.Escape(target)}\s*\.\s*", "$1 ", RegexOptions.IgnoreCase);
+                string where = $"({m.Groups[7].Value})" + (m.Groups[8].Success ? $" AND ({m.Groups[8].Value})" : "");
+                return first ? $"UPDATE {m.Groups[3].Value} AS {target} SET{set} FROM {m.Groups[5].Value} AS {m.Groups[6].Value} WHERE {where}"
+                             : $"UPDATE {m.Groups[5].Value} AS {target} SET{set} FROM {m.Groups[3].Value} AS {m.Groups[4].Value} WHERE {where}";
+            }),
         R("DELETE without FROM", @"^\s*DELETE\s+(?!FROM\b)", "DELETE FROM "),
         R("TRUNCATE TABLE", @"^\s*TRUNCATE\s+TABLE\s+", "DELETE FROM "),
         R("(NON)CLUSTERED", @"\b(?:NON)?CLUSTERED\b", ""),
@@ -268,7 +284,7 @@ public static class Translator
     // ---- CREATE TABLE / ALTER TABLE ------------------------------------------------------
 
     static readonly Regex IdentityColumn = new(
-        $@"({Ident})\s+((?:BIG|SMALL|TINY)?INT(?:EGER)?)\s+(?:NOT\s+NULL\s+)?IDENTITY\s*(?:\(\s*(-?\d+)\s*,\s*-?\d+\s*\))?(?:\s+NOT\s+NULL)?(?:\s+NULL)?(\s+(?:CONSTRAINT\s+{Ident}\s+)?PRIMARY\s+KEY(?:\s+(?:ASC|DESC))?)?",
+        $@"({Ident})\s+((?:BIG|SMALL|TINY)?INT(?:EGER)?)\s+(?:NOT\s+NULL\s+)?IDENTITY(?:\s*\(\s*(-?\d+)\s*,\s*-?\d+\s*\))?(?:\s+NOT\s+NULL)?(?:\s+NULL)?(\s+(?:CONSTRAINT\s+{Ident}\s+)?PRIMARY\s+KEY(?:\s+(?:ASC|DESC))?)?",
         RegexOptions.IgnoreCase | RegexOptions.Compiled);
 
     static IEnumerable<string> CreateTable(string s, string table)

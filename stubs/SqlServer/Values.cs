@@ -138,6 +138,11 @@ public static class Values
 
     public static void Register(SqliteConnection c, Engine engine)
     {
+        // SQL Server's default collation ignores case beyond ASCII too (Müller = MÜLLER); so do NOCASE and LIKE here,
+        // and LIKE knows [a-z] / [^0-9] as T-SQL's does
+        c.CreateCollation("NOCASE", (x, y) => string.Compare(x, y, StringComparison.OrdinalIgnoreCase));
+        c.CreateFunction("like", (string pattern, object value) => Like(pattern, value, null));
+        c.CreateFunction("like", (string pattern, object value, string escape) => Like(pattern, value, escape));
         c.CreateFunction("TSQL_GETDATE", () => DateText(DateTime.Now), isDeterministic: false);
         c.CreateFunction("TSQL_GETUTCDATE", () => DateText(DateTime.UtcNow), isDeterministic: false);
         c.CreateFunction("TSQL_NEWID", () => GuidText(Guid.NewGuid()), isDeterministic: false);
@@ -150,6 +155,7 @@ public static class Values
         c.CreateFunction("CHARINDEX", (object f, object s, long start) => f == null || s == null ? (long?)null
             : Str(s).IndexOf(Str(f), (int)Math.Clamp(start - 1, 0, Str(s).Length), StringComparison.OrdinalIgnoreCase) + 1);
         c.CreateFunction("ISNUMERIC", (object s) => s is long or double || s is string t && double.TryParse(t, NumberStyles.Float, Inv, out _) ? 1L : 0L);
+        c.CreateFunction("ISDATE", (object v) => { if (v is not string) return 0L; try { ToDate(v); return 1L; } catch (SqlError) { return 0L; } });
         c.CreateFunction("TSQL_ADD", (object a, object b) => Add(a, b));
         c.CreateFunction("YEAR", (object d) => d == null ? (long?)null : ToDate(d).Year);
         c.CreateFunction("MONTH", (object d) => d == null ? (long?)null : ToDate(d).Month);
@@ -188,6 +194,33 @@ public static class Values
             "scale" => name is "decimal" or "numeric" ? (m.Groups[3].Success ? long.Parse(m.Groups[3].Value) : 0L) : name is "money" ? 4L : name.Contains("int") ? 0L : null,
             _ => null,
         };
+    }
+
+    static readonly System.Collections.Concurrent.ConcurrentDictionary<(string, string), Regex> LikePatterns = new();
+
+    static long? Like(string pattern, object value, string escape)
+    {
+        if (pattern == null || value == null) return null;
+        var rx = LikePatterns.GetOrAdd((pattern, escape), k =>
+        {
+            var sb = new System.Text.StringBuilder("^");
+            for (int i = 0; i < k.Item1.Length; i++)
+            {
+                char ch = k.Item1[i];
+                if (k.Item2 != null && k.Item2.Length > 0 && ch == k.Item2[0] && i + 1 < k.Item1.Length) sb.Append(Regex.Escape(k.Item1[++i].ToString()));
+                else if (ch == '%') sb.Append("[\\s\\S]*");
+                else if (ch == '_') sb.Append("[\\s\\S]");
+                else if (ch == '[' && k.Item1.IndexOf(']', i + 1) is int close and > 0)
+                {
+                    string set = k.Item1[(i + 1)..close];
+                    sb.Append('[').Append(set.Replace("\\", "\\\\")).Append(']'); // [^…] means "not" in both
+                    i = close;
+                }
+                else sb.Append(Regex.Escape(ch.ToString()));
+            }
+            return new Regex(sb.Append('$').ToString(), RegexOptions.IgnoreCase | RegexOptions.CultureInvariant);
+        });
+        return rx.IsMatch(Str(value)) ? 1 : 0;
     }
 
     static string Str(object v) => v as string ?? System.Convert.ToString(v, Inv);

@@ -10,6 +10,16 @@ namespace Dokumentenmanagement.DB {
     using Dokumentenmanagement.Utils;
 
     // Partial class for DbContext
+    /// <summary>
+    /// Registers the SQL Server provider in code (the programs that load this DLL have no entityFramework config section).
+    /// </summary>
+    public class DokumentenmanagementDbConfiguration : DbConfiguration {
+        public DokumentenmanagementDbConfiguration() {
+            SetProviderServices(System.Data.Entity.SqlServer.SqlProviderServices.ProviderInvariantName, System.Data.Entity.SqlServer.SqlProviderServices.Instance);
+        }
+    }
+
+    [DbConfigurationType(typeof(DokumentenmanagementDbConfiguration))]
     public partial class DokumentenmanagementEntities {
         /// <summary>
         /// Any entity validation failure is rethrown with every individual error message appended,

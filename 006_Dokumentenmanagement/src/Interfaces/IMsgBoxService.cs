@@ -72,3 +72,13 @@ namespace Dokumentenmanagement.Interfaces {
         int ShowOpt(string pstrMessageBoxText, string pstrCaption, IEnumerable<string> plisOptions, int pintDefaultOption = 0, MsgImage penuIcon = MsgImage.None);
     }
 }
+
+namespace Dokumentenmanagement.Interfaces {
+    /// <summary>
+    /// ShowMsg in the form the view models call it: caption optional, options named buttons/image/defResult.
+    /// </summary>
+    public static class MsgBoxServiceExtensions {
+        public static MsgResult ShowMsg(this IMsgBoxService service, string pstrMessageBoxText, string pstrCaption = "", MsgButton buttons = MsgButton.OK, MsgImage image = MsgImage.None, MsgResult defResult = MsgResult.None)
+            => service.ShowMsg(pstrMessageBoxText, pstrCaption, buttons, image, defResult);
+    }
+}

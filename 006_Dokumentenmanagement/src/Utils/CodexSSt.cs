@@ -18,7 +18,7 @@ using Dokumentenmanagement.View;
 using Dokumentenmanagement.VelvelorWWS;
 using DokumentenmanagementExtension.DA;
 using DokumentenmanagementExtension.View;
-//TMP using Syncfusion.Compression.Base;
+using Syncfusion.Compression.Base;
 using Microsoft.VisualBasic;
 
 namespace Dokumentenmanagement.Utils

@@ -603,7 +603,7 @@ namespace Dokumentenmanagement.Utils
         /// extension. Otherwise it goes to a unique temp file. At least one of edit or create must
         /// be true. With only edit, the path is returned without writing.
         /// </summary>
-        public static string Filename(Dokumente dok, bool edit, bool create, bool readFromDownloadBuffer = true)
+        public static string Filename(Dokumente dok, bool edit = false, bool create = false, bool readFromDownloadBuffer = true)
         {
             if (dok == null)
                 throw new ArgumentNullException(nameof(dok));

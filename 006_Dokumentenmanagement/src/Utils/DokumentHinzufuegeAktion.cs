@@ -5,6 +5,7 @@ namespace Dokumentenmanagement.Utils {
     public enum DokumentHinzufuegeAktion {
         NachfragenObLoeschen = 0,
         Loeschen = 1,
-        NichtLoeschen = 2
+        NichtLoeschen = 2,
+        Fragen = NachfragenObLoeschen
     }
 }

@@ -5,6 +5,7 @@ namespace Dokumentenmanagement.Utils {
     public enum MerklistenSchliessAktion {
         NachfragenObLeeren = 0,
         Leeren = 1,
-        NichtLeeren = 2
+        NichtLeeren = 2,
+        Nachfragen = NachfragenObLeeren
     }
 }

@@ -1,4 +1,5 @@
 using Microsoft.Office.Interop.Outlook;
+using Dokumentenmanagement.Interfaces;
 using System;
 using System.Collections.Generic;
 using System.IO;

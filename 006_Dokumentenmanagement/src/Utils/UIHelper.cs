@@ -4,7 +4,7 @@ using System.Windows.Media;
 
 namespace Dokumentenmanagement.Utils
 {
-    class UIHelper
+    static class UIHelper
     {
         /// <summary>
         /// Depth-first, pre-order search of the visual tree that yields every descendant of type T,
@@ -34,7 +34,7 @@ namespace Dokumentenmanagement.Utils
         /// Same traversal over the logical tree. Logical children can be plain objects such as
         /// strings, so only DependencyObjects are tested and descended into.
         /// </summary>
-        public static IEnumerable<T> FindLogicalChildren<T>(DependencyObject parent) where T : DependencyObject
+        public static IEnumerable<T> FindLogicalChildren<T>(this DependencyObject parent) where T : DependencyObject
         {
             if (parent != null)
             {
@@ -86,7 +86,7 @@ namespace Dokumentenmanagement.Utils
         /// Logical-tree counterpart of FindVisualParent, with the same nearest-ancestor rule and
         /// null at the root.
         /// </summary>
-        public static T FindLogicalParent<T>(DependencyObject child)
+        public static T FindLogicalParent<T>(this DependencyObject child)
           where T : DependencyObject
         {
             DependencyObject parent = LogicalTreeHelper.GetParent(child);

@@ -4,12 +4,12 @@ using System.Windows.Media.Imaging;
 
 namespace Dokumentenmanagement.Utils
 {
-    class Util
+    static class Util
     {
         /// <summary>
         /// Always returns a 16x16 Image control, with no source when bytesArr is null.
         /// </summary>
-        public static Image ByteArrayToImage(byte[] bytesArr)
+        public static Image ByteArrayToImage(this byte[] bytesArr)
         {
             Image image = new Image() { Width = 16, Height = 16 };
             if (bytesArr != null)

@@ -331,7 +331,7 @@ namespace Dokumentenmanagement.Utils
         /// <param name="verzeichnisGUID">Verzeichnis-GUID</param>
         /// <param name="ordnerLöschenErlaubt">Gibt an, ob ein Ordner gelöscht werden darf</param>
         /// <returns>TRUE, wenn das Verzeichnis in der Datenbank gelöscht wurde, ansonsten FALSE</returns>
-        public static bool DeleteVerzeichnis(string verzeichnisGUID, bool ordnerLöschenErlaubt)
+        public static bool DeleteVerzeichnis(string verzeichnisGUID, bool ordnerLöschenErlaubt = true)
         {
             using (DokumentenmanagementEntities ctx = new DokumentenmanagementEntities())
             {

@@ -19,6 +19,7 @@ using System.Threading.Tasks;
 using System.Windows;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.GridView;
+using ProgressViewModel = Common.VB.Classes.ProgressViewModel;
 
 namespace Dokumentenmanagement.Viewmodels
 {
@@ -145,7 +146,7 @@ namespace Dokumentenmanagement.Viewmodels
 
         public ObservableCollection<DokumenteVM> Dokumente { get; }
         private List<DokumenteVM> ZuSpeicherndeDokumente { get; }
-        public List<(VerzeichnisseDokumente d, long oldId)> GespeicherteDokumente { get; }
+        public List<(VerzeichnisseDokumente doc, long dokumentenID)> GespeicherteDokumente { get; }
 
 
         public ObservableCollection<Hauptkategorien> Hauptkategorien { get; }
@@ -177,7 +178,7 @@ namespace Dokumentenmanagement.Viewmodels
 
 
             ZuSpeicherndeDokumente = new List<DokumenteVM>();
-            GespeicherteDokumente = new List<(VerzeichnisseDokumente d, long oldId)>();
+            GespeicherteDokumente = new List<(VerzeichnisseDokumente doc, long dokumentenID)>();
 
 
             // Only the first document decides the mode. ID 0 means add mode with a template
@@ -971,11 +972,11 @@ namespace Dokumentenmanagement.Viewmodels
                     // the save time is used instead.
                     if (mail.SentOn.HasValue && mail.SentOn.Value != new DateTime(4501, 01, 01))
                     {
-                        sentOn = mail.SentOn.Value;
+                        sentOn = mail.SentOn.Value.LocalDateTime;
                     }
                     else if (mail.ReceivedOn.HasValue && mail.ReceivedOn.Value != new DateTime(4501, 01, 01))
                     {
-                        sentOn = mail.ReceivedOn.Value;
+                        sentOn = mail.ReceivedOn.Value.LocalDateTime;
                     }
                 }
             }

@@ -17,13 +17,8 @@ using Telerik.Windows.Controls;
 
 namespace Dokumentenmanagement.Views
 {
-    public class OrdnerAuswaehlen : UserControl, IComponentConnector
+    public partial class OrdnerAuswaehlen : UserControl
     {
-        internal RadTreeView treeOrdner;
-        internal Button btnOK;
-        internal Button btnAbbrechen;
-        internal Button btnNeu;
-        private bool _contentLoaded;
 
         private OrdnerAuswaehlenVM VM
         { 
@@ -108,67 +103,15 @@ namespace Dokumentenmanagement.Views
                 Dokumentenmanagement.Utils.Message.Instance.ShowErr(ex);
             }
         }
-        [DebuggerNonUserCode]
-        [GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-        public void InitializeComponent()
-        {
-            if (this._contentLoaded)
-                return;
-            this._contentLoaded = true;
-            Uri resourceLocator = new Uri("/Dokumentenmanagement;component/views/ordnerauswaehlen.xaml", UriKind.Relative);
-            Application.LoadComponent((object)this, resourceLocator);
-        }
-        [GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-        [DebuggerNonUserCode]
-        [EditorBrowsable(EditorBrowsableState.Never)]
-        void IComponentConnector.Connect(int connectionId, object target)
-        {
-            switch (connectionId)
-            {
-                case 1:
-                    this.treeOrdner = (RadTreeView)target;
-                    break;
-                case 2:
-                    this.btnOK = (Button)target;
-                    this.btnOK.Click += new RoutedEventHandler(this.Evt_btnOK_Click);
-                    break;
-                case 3:
-                    this.btnAbbrechen = (Button)target;
-                    this.btnAbbrechen.Click += new RoutedEventHandler(this.Evt_btnAbbrechen_Click);
-                    break;
-                case 4:
-                    this.btnNeu = (Button)target;
-                    this.btnNeu.Click += new RoutedEventHandler(this.Evt_btnNeu_Click);
-                    break;
-                default:
-                    this._contentLoaded = true;
-                    break;
-            }
-        }
     }
 
-    public class OrdnerAuswaehlenWnd : Window, IComponentConnector
+    public partial class OrdnerAuswaehlenWnd : Window
     {
-        private bool _contentLoaded;
 
         public OrdnerAuswaehlenWnd()
         {
             this.InitializeComponent();
         }
-        [DebuggerNonUserCode]
-        [GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-        public void InitializeComponent()
-        {
-            if (this._contentLoaded)
-                return;
-            this._contentLoaded = true;
-            Uri resourceLocator = new Uri("/Dokumentenmanagement;component/views/ordnerauswaehlenwnd.xaml", UriKind.Relative);
-            Application.LoadComponent((object)this, resourceLocator);
-        }
-        [DebuggerNonUserCode]
-        [GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-        [EditorBrowsable(EditorBrowsableState.Never)]
-        void IComponentConnector.Connect(int connectionId, object target) => this._contentLoaded = true;
     }
 
 }

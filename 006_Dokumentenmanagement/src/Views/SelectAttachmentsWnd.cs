@@ -19,10 +19,8 @@ using Telerik.Windows.Controls.GridView;
 
 namespace Dokumentenmanagement.Views
 {
-    public class SelectAttachmentsWnd : Window, IComponentConnector
+    public partial class SelectAttachmentsWnd : Window
     {
-        internal RadGridView lstDokumente;
-        private bool _contentLoaded;
 
         private SelectAttachmentsWnd.OnDocumentSelectCompleted DocumentSelectCompleted { get; set; }
 
@@ -74,35 +72,7 @@ namespace Dokumentenmanagement.Views
             }
         }
 
-        [DebuggerNonUserCode]
-        [GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-        public void InitializeComponent()
-        {
-            if (this._contentLoaded)
-                return;
-            this._contentLoaded = true;
-            Uri resourceLocator = new Uri("/Dokumentenmanagement;component/views/selectattachmentswnd.xaml", UriKind.Relative);
-            Application.LoadComponent((object)this, resourceLocator);
-        }
 
-        [GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-        [DebuggerNonUserCode]
-        [EditorBrowsable(EditorBrowsableState.Never)]
-        void IComponentConnector.Connect(int connectionId, object target)
-        {
-            switch (connectionId)
-            {
-                case 1:
-                    ((ButtonBase)target).Click += new RoutedEventHandler(this.Uebernehmen_Click);
-                    break;
-                case 2:
-                    this.lstDokumente = (RadGridView)target;
-                    break;
-                default:
-                    this._contentLoaded = true;
-                    break;
-            }
-        }
 
         public delegate void OnDocumentSelectCompleted(List<DokumenteVM> docs);
 

@@ -221,6 +221,20 @@ Public MustInherit Class CSVTabelleBase
         Return fieldText
     End Function
 
+    ''' <summary>
+    ''' Fills Tabelle from the database; each exporting table overrides it.
+    ''' </summary>
+    Protected Overridable Function AusDBLesen() As AlvaRiaResult Implements ITabelle.AusDBLesen
+        Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>
+    ''' Writes records read from a file to the database; each importing table overrides it.
+    ''' </summary>
+    Protected Overridable Sub InDBSchreiben(ByVal plstImportBuchungen As List(Of Dictionary(Of String, Object))) Implements ITabelle.InDBSchreiben
+        Throw New NotImplementedException()
+    End Sub
+
     Protected Sub InDateiSchreiben(ByVal pstrDateiPfad As String) Implements ITabelle.InDateiSchreiben
         ' File.WriteAllText replaces existing content and cannot open a file marked read-only.
         FileHelper.SetFileAttributeReadOnly(pstrDateiPfad, False)

@@ -12,7 +12,15 @@ Public Class PelsariaXMLTabelleRechnung
     Implements Interfaces.ITabelle
     Private _Invoice As XNode
 
-    Public Function AusDBLesen() As AlvaRiaResult
+    Public Function AusDateiLesen(pstrDateiPfad As String) As List(Of Dictionary(Of String, Object)) Implements Interfaces.ITabelle.AusDateiLesen
+        Throw New NotImplementedException()
+    End Function
+
+    Public Sub InDBSchreiben(plstImportBuchungen As List(Of Dictionary(Of String, Object))) Implements Interfaces.ITabelle.InDBSchreiben
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Function AusDBLesen() As AlvaRiaResult Implements Interfaces.ITabelle.AusDBLesen
         ' Amounts are formatted with en-US so the decimal separator is always a dot, whatever the
         ' thread culture. For example, 1061.2 becomes "1061.20".
         Dim usCult As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")

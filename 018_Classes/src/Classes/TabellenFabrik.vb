@@ -109,7 +109,7 @@ Public Class TabellenFabrik
                                                      _KundenNrBis,
                                                      _Datum_von,
                                                      _Datum_bis,
-                                                     _Buchungstext,
+                                                     _BezeichnungBuchungsstapel,
                                                      _Kostenstelle1,
                                                      _Kostenstelle2,
                                                      _Buchungstext,
@@ -135,7 +135,7 @@ Public Class TabellenFabrik
                                                      _KundenNrBis,
                                                      _Datum_von,
                                                      _Datum_bis,
-                                                     _Buchungstext,
+                                                     _BezeichnungBuchungsstapel,
                                                      _Kostenstelle1,
                                                      _Kostenstelle2,
                                                      _Buchungstext,
@@ -154,6 +154,9 @@ Public Class TabellenFabrik
                     ' An unknown address kind gets the same message as an unknown table name.
                     Throw New ArgumentException("Tabellen Name nicht korrekt erkannt")
                 End If
+
+            Case "ZAHLUNGSBEDINGUNGEN"
+                objRueck = New PelsariaTabelleZahlungsbedingungen(Me._DA, "")
 
             Case Else
                 Throw New ArgumentException("Tabellen Name nicht korrekt erkannt")

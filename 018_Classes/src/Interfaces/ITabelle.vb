@@ -7,5 +7,15 @@ Namespace Interfaces
 
         Sub InDateiSchreiben(ByVal pstrDateiPfad As String)
 
+        ''' <summary>
+        ''' Fills the table from the database.
+        ''' </summary>
+        Function AusDBLesen() As AlvaRiaResult
+
+        ''' <summary>
+        ''' Writes the given records (as returned by AusDateiLesen) to the database.
+        ''' </summary>
+        Sub InDBSchreiben(ByVal plstImportBuchungen As List(Of Dictionary(Of String, Object)))
+
     End Interface
 End Namespace

@@ -2,7 +2,6 @@ using Calvario.OutlookConnector.Contract;
 using Calvario.OutlookConnector.Contract.Models;
 using CommunityToolkit.Mvvm.Input;
 using System.Collections.Generic;
-using WinMailPro.Contracts.Outlook;
 using System.Collections.Generic;
 using WinMailPro.ViewModel;
 

@@ -7,12 +7,8 @@ using WinMailPro.ViewModel;
 using WinMailPro.Service;
 using System.Windows.Controls;
 using System.Windows;
-using WinMailPro.Service.Mail;
 using CommunityToolkit.Mvvm.ComponentModel;
 using CommunityToolkit.Mvvm.Input;
-using WinMailPro.Contracts.DMS;
-using WinMailPro.Contracts.Outlook;
-using static WinMailPro.Service.Utils.FolderUtils;
 using WinMailPro.Data.Repositories.VelvelorGlobal;
 
 namespace WinMailPro.Models;

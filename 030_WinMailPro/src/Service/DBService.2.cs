@@ -186,9 +186,10 @@ public class DBService : IDBService
             if (exception != null)
                 return ("", exception);
 
-            // Unlike GetAllMonitoredPrjWithFirmenNr, this overload takes no company number.
+            // The setting is read from the company's own database, as in GetAllMonitoredPrjWithFirmenNr.
             if (
                 userSettings.TryReadSetting<string>(
+                    companyNr,
                     "WinMail_" + prjNr + "_OutlookFolderID",
                     GetUserScope(mailÜberwachungBenutzerSpez),
                     out projectFolderId

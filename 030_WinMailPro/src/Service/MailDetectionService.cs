@@ -307,13 +307,13 @@ namespace WinMailPro.Service
                     {
                         switch (errror.ErrorType)
                         {
-                            case OCErrorType.ProjectFolderNotFound:
+                            case OCErrorType.NoOutlookProjectFolder:
                             {
                                 var msg = errror.ErrorType.ToString() + ": " + errror.Exception.Message.ToString() + " .The Project folder with the project id: " + prjNr + " does not exist!";
                                 _iLogger.LogError(errror.Exception, msg);
                                 continue;
                             }
-                            case OCErrorType.MailAlreadyExistsInTarget:
+                            case OCErrorType.MailAlreadyExists:
                             {
                                 _iLogger.LogInformation($" .The mail with the subject: {mail.Subject} and Firmen number {firmNrWithPrjNrMatch[0]} already exists in the target folder!");
                                 continue;

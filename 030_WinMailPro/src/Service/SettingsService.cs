@@ -81,13 +81,12 @@ namespace WinMailPro.Service
         public void SaveAllDelimiters(List<string> delimiters)
         {
             string delimitersString = ConvertToString(delimiters);
-            _iSettings.WriteSetting("WinMailPro", "delimiters", delimitersString);
+            _iSettings.WriteSetting("WinMailPro", "delimiters", delimitersString, UserScope.User);
         }
 
         public void SaveSelectedDelimiters(List<string> selectedDelimiters)
         {
-            // Selections are saved in user scope, while the full delimiter list is written without
-            // a scope argument.
+            // Selections are saved in user scope, like the full delimiter list.
             _iSettings.WriteSetting("WinMailPro", "Selected_Delimiter", ConvertToString(selectedDelimiters), UserScope.User);
         }
 

@@ -15,7 +15,6 @@ using WinMailPro.Helpers;
 using Microsoft.Extensions.DependencyInjection;
 using Microsoft.Extensions.Logging;
 using Calvario.OutlookConnector.Contract;
-using WinMailPro.Service.Mail;
 using WinMailPro.Services;
 using WinMailPro.Data.Repositories.VelvelorGlobal;
 

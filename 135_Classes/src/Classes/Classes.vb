@@ -180,7 +180,7 @@ Public Class DATEVXMLTabelleRechnung
         Throw New NotImplementedException()
     End Sub
 
-    Public Sub AusDBLesen()
+    Public Sub AusDBLesen() Implements Interfaces.ITabelle.AusDBLesen
         ' en-US together with "F2" gives a decimal point and two decimals on any machine culture,
         ' so 1061.2 is written as "1061.20".
         Dim US As Globalization.CultureInfo = Globalization.CultureInfo.CreateSpecificCulture("en-US")
@@ -303,7 +303,7 @@ Public Class DATEVXMLTabelleRechnung
         xdoc.Save(pstrDateiPfad)
     End Sub
 
-    Public Sub InDBSchreiben()
+    Public Sub InDBSchreiben() Implements Interfaces.ITabelle.InDBSchreiben
         Throw New NotImplementedException()
     End Sub
 

@@ -118,13 +118,13 @@ Public Class TabellenFabrik
               tITabelle = New DATEVTabelleDebitorenKreditoren(_DA, tDateiFormat, True, _BeraterNr, _MandantenNr, _WJ_Beginn, _SachkontenLaenge, _KontoNrNachSachkonto, _KundenNrVon, _KundenNrBis, _KontoNrSachkontoAuffuellen, _NurGeänderteAdressenAusgeben, _LetztesExportDatum, Me._GegenkontoStattLieferantNr)
 
             Case UCase(pstrTabellenName) = "BUCHUNGSSTAPEL" And UCase(pstrAdressArt) = "KUNDE"
-              tITabelle = New DATEVTabelleBuchungsstapel(_DA, tDateiFormat, False, _BeraterNr, _MandantenNr, _WJ_Beginn, _SachkontenLaenge, _KontoNrNachSachkonto, _KundenNrVon, _KundenNrBis, _Datum_von, _Datum_bis, _Buchungstext, _Kostenstelle1, _Kostenstelle2, _Buchungstext, _ZahlungExportieren, _GutschriftExportieren, _ZahlungKontoGegenkontoTauschen, _RechGutKontoGegenkontoTauschen, _BeiSchlussRechNurRestbetrag, False, _StandardBankKonto, _KontoNrSachkontoAuffuellen, _BuchungstypUebergabe, _MitBelegen, _Festschreibung, _AusgabeBemerkung, _BeiZahlungTRKundenkontoStattErloese)
+              tITabelle = New DATEVTabelleBuchungsstapel(_DA, tDateiFormat, False, _BeraterNr, _MandantenNr, _WJ_Beginn, _SachkontenLaenge, _KontoNrNachSachkonto, _KundenNrVon, _KundenNrBis, _Datum_von, _Datum_bis, _BezeichnungBuchungsstapel, _Kostenstelle1, _Kostenstelle2, _Buchungstext, _ZahlungExportieren, _GutschriftExportieren, _ZahlungKontoGegenkontoTauschen, _RechGutKontoGegenkontoTauschen, _BeiSchlussRechNurRestbetrag, False, _StandardBankKonto, _KontoNrSachkontoAuffuellen, _BuchungstypUebergabe, _MitBelegen, _Festschreibung, _AusgabeBemerkung, _BeiZahlungTRKundenkontoStattErloese)
 
             Case UCase(pstrTabellenName) = "BUCHUNGSSTAPEL" And UCase(pstrAdressArt) = "LIEFERANT"
               ' For suppliers, the options BeiSchlussRechNurRestbetrag, BuchungstypUebergabe,
               ' AusgabeBemerkung and BeiZahlungTRKundenkontoStattErloese are passed as False
               ' whatever was configured.
-              tITabelle = New DATEVTabelleBuchungsstapel(_DA, tDateiFormat, True, _BeraterNr, _MandantenNr, _WJ_Beginn, _SachkontenLaenge, _KontoNrNachSachkonto, _KundenNrVon, _KundenNrBis, _Datum_von, _Datum_bis, _Buchungstext, _Kostenstelle1, _Kostenstelle2, _Buchungstext, _ZahlungExportieren, _GutschriftExportieren, _ZahlungKontoGegenkontoTauschen, _RechGutKontoGegenkontoTauschen, False, _GegenkontoStattLieferantNr, _StandardBankKonto, _KontoNrSachkontoAuffuellen, False, _MitBelegen, _Festschreibung, False, False)
+              tITabelle = New DATEVTabelleBuchungsstapel(_DA, tDateiFormat, True, _BeraterNr, _MandantenNr, _WJ_Beginn, _SachkontenLaenge, _KontoNrNachSachkonto, _KundenNrVon, _KundenNrBis, _Datum_von, _Datum_bis, _BezeichnungBuchungsstapel, _Kostenstelle1, _Kostenstelle2, _Buchungstext, _ZahlungExportieren, _GutschriftExportieren, _ZahlungKontoGegenkontoTauschen, _RechGutKontoGegenkontoTauschen, False, _GegenkontoStattLieferantNr, _StandardBankKonto, _KontoNrSachkontoAuffuellen, False, _MitBelegen, _Festschreibung, False, False)
 
             ' Payment terms ignore pstrAdressArt and take only the header values.
             Case UCase(pstrTabellenName) = "ZAHLUNGSBEDINGUNGEN"

@@ -14,6 +14,14 @@ Public Interface ITabelle
     ''' </summary>
     ''' <param name="pstrDateiPfad">Der komplette Pfad, wo die Datei geschrieben werden soll</param>
     Sub InDateiSchreiben(ByVal pstrDateiPfad As String)
+    ''' <summary>
+    ''' Daten aus der Datenbank lesen
+    ''' </summary>
+    Sub AusDBLesen()
+    ''' <summary>
+    ''' Daten in die Datenbank schreiben
+    ''' </summary>
+    Sub InDBSchreiben()
 #End Region
 End Interface
 End Namespace

@@ -3,3 +3,6 @@ using System.Windows.Markup;
 
 [assembly: XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Controls")]
 [assembly: XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Controls.GridView")]
+
+// Some XAML reaches the theme manager through this assembly (clr-namespace:Telerik.Windows.Controls;assembly=Telerik.Windows.Controls.GridView).
+[assembly: System.Runtime.CompilerServices.TypeForwardedTo(typeof(Telerik.Windows.Controls.StyleManager))]

@@ -34,11 +34,22 @@ namespace Telerik.Windows.Controls
     /// <summary>Tree view with a multi-selection list and a SelectionChanged event.</summary>
     public class RadTreeView : TreeView
     {
-        public static readonly RoutedEvent SelectionChangedEvent = EventManager.RegisterRoutedEvent("SelectionChanged", RoutingStrategy.Bubble, typeof(SelectionChangedEventHandler), typeof(RadTreeView));
-        public event SelectionChangedEventHandler SelectionChanged { add => AddHandler(SelectionChangedEvent, value); remove => RemoveHandler(SelectionChangedEvent, value); }
+        public static readonly RoutedEvent SelectionChangedEvent = EventManager.RegisterRoutedEvent("SelectionChanged", RoutingStrategy.Bubble, typeof(RadSelectionChangedEventHandler), typeof(RadTreeView));
+        public event RadSelectionChangedEventHandler SelectionChanged { add => AddHandler(SelectionChangedEvent, value); remove => RemoveHandler(SelectionChangedEvent, value); }
 
         public SelectionMode SelectionMode { get; set; }
         public ObservableCollection<object> SelectedItems { get; } = new ObservableCollection<object>();
+
+        /// <summary>A single click on an item opens or closes it.</summary>
+        public bool AutoChangeExpandAndCollapseOnSingleClick { get; set; }
+        public bool AutoScrollToCurrentItem { get; set; }
+
+        protected override void OnPreviewMouseLeftButtonUp(System.Windows.Input.MouseButtonEventArgs e)
+        {
+            base.OnPreviewMouseLeftButtonUp(e);
+            if (AutoChangeExpandAndCollapseOnSingleClick && (e.OriginalSource as DependencyObject)?.ParentOfType<TreeViewItem>() is TreeViewItem item && item.HasItems)
+                item.IsExpanded = !item.IsExpanded;
+        }
 
         protected override void OnSelectedItemChanged(RoutedPropertyChangedEventArgs<object> e)
         {
@@ -47,7 +58,7 @@ namespace Telerik.Windows.Controls
             var added = e.NewValue == null ? new object[0] : new[] { e.NewValue };
             if (SelectionMode == SelectionMode.Single) SelectedItems.Clear();
             if (e.NewValue != null && !SelectedItems.Contains(e.NewValue)) SelectedItems.Add(e.NewValue);
-            RaiseEvent(new SelectionChangedEventArgs(SelectionChangedEvent, removed, added));
+            RaiseEvent(new RadSelectionChangedEventArgs(SelectionChangedEvent, removed, added));
         }
 
         protected override DependencyObject GetContainerForItemOverride() => new RadTreeViewItem();

@@ -46,6 +46,15 @@ namespace Telerik.Windows.Controls
         public static readonly RoutedEvent OpeningEvent = EventManager.RegisterRoutedEvent("Opening", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadContextMenu));
         public event RadRoutedEventHandler Opening { add => AddHandler(OpeningEvent, value); remove => RemoveHandler(OpeningEvent, value); }
 
+        public static readonly RoutedEvent ItemClickEvent = EventManager.RegisterRoutedEvent("ItemClick", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadContextMenu));
+        /// <summary>A menu item of this menu was clicked (OriginalSource is the item).</summary>
+        public event RadRoutedEventHandler ItemClick { add => AddHandler(ItemClickEvent, value); remove => RemoveHandler(ItemClickEvent, value); }
+
+        public RadContextMenu()
+        {
+            AddHandler(RadMenuItem.ClickEvent, new RadRoutedEventHandler((s, e) => RaiseEvent(new RadRoutedEventArgs(ItemClickEvent, e.OriginalSource))));
+        }
+
         private DependencyObject _clicked;
 
         public static readonly DependencyProperty ContextMenuProperty = DependencyProperty.RegisterAttached("ContextMenu", typeof(RadContextMenu), typeof(RadContextMenu),
@@ -72,14 +81,6 @@ namespace Telerik.Windows.Controls
             if (opening.Handled) { IsOpen = false; return; }
             base.OnOpened(e);
         }
-    }
-
-    /// <summary>Context menu on elements that are not FrameworkElement-based menus (Opening on the WPF ContextMenuOpening).</summary>
-    public class RadContextMenuExtension : DependencyObject
-    {
-        public HorizontalAlignment ContextMenuHorizontalAlignment { get; set; }
-        public event ContextMenuEventHandler Opening;
-        internal void RaiseOpening(object sender, ContextMenuEventArgs e) => Opening?.Invoke(sender, e);
     }
 
     public class RadToolBar : ToolBar

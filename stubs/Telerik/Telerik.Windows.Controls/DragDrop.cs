@@ -208,6 +208,12 @@ namespace Telerik.Windows.DragDrop.Behaviors
     {
     }
 
+    /// <summary>Drag and drop settings of a list box (AllowReorder: items may be moved within the list).</summary>
+    public class ListBoxDragDropBehavior
+    {
+        public bool AllowReorder { get; set; }
+    }
+
     /// <summary>Converts dragged data into other formats.</summary>
     public abstract class DataConverter
     {

@@ -12,7 +12,7 @@ using CS.Tests.Shared;
 using Dokumentenmanagement.API;
 using Microsoft.Win32;
 
-namespace CS.Tests.Dokumentenmanagement
+namespace CS.Tests.DMS
 {
     public class DmsFixture : IDisposable
     {

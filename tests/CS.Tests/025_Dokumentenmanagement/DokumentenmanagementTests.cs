@@ -7,7 +7,7 @@ using System.Linq;
 using Dokumentenmanagement.API;
 using Xunit;
 
-namespace CS.Tests.Dokumentenmanagement
+namespace CS.Tests.DMS
 {
     public class DokumentenmanagementTests : IClassFixture<DmsFixture>
     {
@@ -63,6 +63,19 @@ namespace CS.Tests.Dokumentenmanagement
             var ohneA = _dms.GetDokumenteBySQL("NOT (d.DokumentGUID = {0})", false, false, a).Select(d => d.DokumentGUID).ToList();
             Assert.DoesNotContain(a, ohneA);
             Assert.Contains(b, ohneA);
+        }
+
+        [Fact]
+        public void ComSchicht_LiefertDieDokumenteDerApi()
+        {
+            string guid = Ablegen("com.txt", "COM");
+            var com = new Dokumentenmanagement.Interop.DokumentenmanagementInterop();
+            var liste = com.GetDokumente(new Dokumentenmanagement.Interop.DokumentSuchFilter { DokumentGUID = guid, DokumentGUIDSuchen = true }, false, false);
+            Assert.Equal("", com.LastError);
+            Assert.Equal(1, liste.Count);
+            var dok = liste.get_Item(0);
+            Assert.Equal(("K10001", "P1000", "I91"), (dok.AdresseKey, dok.AuftragKey, dok.KategorieCodexID));
+            Assert.Equal(DateTime.Today, dok.ErstelltAm.Date);
         }
 
         [Fact]
@@ -142,7 +155,7 @@ namespace CS.Tests.Dokumentenmanagement
             File.Delete(_dms.GetDokumentDatei(guid));
             string pfad = _f.Scalar("Dokumentenmanagement", "SELECT FilenameMitPfad FROM Dokumente WHERE DokumentGUID = @p0", guid).ToString();
             File.Delete(_f.VelvelorPfad + pfad.Substring(pfad.IndexOf("\\Dokumente\\")));
-            Assert.Null(_dms.GetDokumentDatei(guid));
+            Assert.Equal("", _dms.GetDokumentDatei(guid));
             Assert.Contains("nicht gefunden", _dms.LastError);
         }
 

@@ -58,7 +58,7 @@ namespace Common.CS.Utils {
                 // Recognition always uses the German language data, which must be in TessLangDir.
                 ocrObj.Settings.Language = "deu";
                 ocrObj.Settings.AutoDetectRotation = true;
-                ocrObj.Settings.TesseractVersion = TessVer;
+                ocrObj.Settings.TesseractVersion = (Syncfusion.OCRProcessor.TesseractVersion)TessVer;
 
                 var outText = string.Empty;
                 var fileExt = Path.GetExtension(inFilePath);

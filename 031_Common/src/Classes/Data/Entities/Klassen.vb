@@ -453,6 +453,11 @@ Namespace Classes.Data.Entities
             End Get
         End Property
 
+        ' Columns that the OP repositories of the DATEV/Pelsaria interfaces (135/018) read and write.
+        Public Property StatusExportRechnung As Integer
+        Public Property ForderungZweifelhaft As Boolean
+        Public Property Zahlbetrag As Double
+
     End Class
 
 

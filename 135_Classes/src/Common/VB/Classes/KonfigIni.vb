@@ -43,19 +43,19 @@ Namespace Common.VB.Classes
             Get
                 ' Any stored text other than "0" reads as True, so both "-1" and "1" count as set.
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="Adressverwaltung",
-                    strKey:="NaechsteNummer",
-                    strDefaultValue:="0",
-                    strFilePath:=KonfigIniFilePath) <> "0"
+                    pstrApplikation:="Adressverwaltung",
+                    pstrSchluessel:="NaechsteNummer",
+                    pstrDefaultText:="0",
+                    pstrDatei:=KonfigIniFilePath) <> "0"
             End Get
             Set(value As Boolean)
                 ' True is stored as "-1" for this key, while some other flags in this class store
                 ' "1". The getters accept either form.
                 IniFileHelper.WriteToIni(
-                    strSection:="Adressverwaltung",
-                    strKey:="NaechsteNummer",
-                    strValue:=If(value, "-1", "0"),
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="Adressverwaltung",
+                    pstrSchluessel:="NaechsteNummer",
+                    pstrEintrag:=If(value, "-1", "0"),
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -67,10 +67,10 @@ Namespace Common.VB.Classes
                 ' A missing key yields "2", and text that is not an integer also falls back to 2.
                 ' The value comes from the per-company file of the current FirmenNr.
                 If Integer.TryParse(IniFileHelper.ReadFromIni(
-                        strSection:="Allgemein",
-                        strKey:="Nachkommastellen",
-                        strDefaultValue:="2",
-                        strFilePath:=KonfigIniFilePath(FirmenNr)), intTmp) = True Then
+                        pstrApplikation:="Allgemein",
+                        pstrSchluessel:="Nachkommastellen",
+                        pstrDefaultText:="2",
+                        pstrDatei:=KonfigIniFilePath(FirmenNr)), intTmp) = True Then
 
                     Return intTmp
 
@@ -80,10 +80,10 @@ Namespace Common.VB.Classes
             End Get
             Set(value As Integer)
                 IniFileHelper.WriteToIni(
-                    strSection:="Allgemein",
-                    strKey:="Nachkommastellen",
-                    strValue:=value.ToString(),
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="Allgemein",
+                    pstrSchluessel:="Nachkommastellen",
+                    pstrEintrag:=value.ToString(),
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -91,34 +91,34 @@ Namespace Common.VB.Classes
             Get
                 ' The default "0" means a missing key reads as False.
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="Projekt",
-                    strKey:="Scrolleiste",
-                    strDefaultValue:="0",
-                    strFilePath:=KonfigIniFilePath) <> "0"
+                    pstrApplikation:="Projekt",
+                    pstrSchluessel:="Scrolleiste",
+                    pstrDefaultText:="0",
+                    pstrDatei:=KonfigIniFilePath) <> "0"
             End Get
             Set(value As Boolean)
                 IniFileHelper.WriteToIni(
-                    strSection:="Projekt",
-                    strKey:="Scrolleiste",
-                    strValue:=If(value, "1", "0"),
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="Projekt",
+                    pstrSchluessel:="Scrolleiste",
+                    pstrEintrag:=If(value, "1", "0"),
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
         Public Property Reparatur_Scrolleiste As Boolean
             Get
                 Return (IniFileHelper.ReadFromIni(
-                    strSection:="Reparatur",
-                    strKey:="Scrolleiste",
-                    strDefaultValue:="0",
-                    strFilePath:=KonfigIniFilePath) <> "0")
+                    pstrApplikation:="Reparatur",
+                    pstrSchluessel:="Scrolleiste",
+                    pstrDefaultText:="0",
+                    pstrDatei:=KonfigIniFilePath) <> "0")
             End Get
             Set(value As Boolean)
                 IniFileHelper.WriteToIni(
-                    strSection:="Reparatur",
-                    strKey:="Scrolleiste",
-                    strValue:=If(value, "1", "0"),
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="Reparatur",
+                    pstrSchluessel:="Scrolleiste",
+                    pstrEintrag:=If(value, "1", "0"),
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -126,17 +126,17 @@ Namespace Common.VB.Classes
         Public Property Nachka_NachkaAkkordlohn As Boolean
             Get
                 Return IniFileHelper.ReadFromIni(
-                        strSection:="Nachka",
-                        strKey:="NachkaAkkordlohn",
-                        strDefaultValue:="0",
-                        strFilePath:=KonfigIniFilePath) <> "0"
+                        pstrApplikation:="Nachka",
+                        pstrSchluessel:="NachkaAkkordlohn",
+                        pstrDefaultText:="0",
+                        pstrDatei:=KonfigIniFilePath) <> "0"
             End Get
             Set(value As Boolean)
                 IniFileHelper.WriteToIni(
-                        strSection:="Nachka",
-                        strKey:="NachkaAkkordlohn",
-                        strValue:=If(value, "-1", "0"),
-                        strFilePath:=KonfigIniFilePath)
+                        pstrApplikation:="Nachka",
+                        pstrSchluessel:="NachkaAkkordlohn",
+                        pstrEintrag:=If(value, "-1", "0"),
+                        pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -144,17 +144,17 @@ Namespace Common.VB.Classes
         Public Property Nachka_NachkaAnzeigeStdNichtRechnen As Boolean
             Get
                 Return IniFileHelper.ReadFromIni(
-                        strSection:="Nachka",
-                        strKey:="NachkaAnzeigeStdNichtRechnen",
-                        strDefaultValue:="0",
-                        strFilePath:=KonfigIniFilePath) <> "0"
+                        pstrApplikation:="Nachka",
+                        pstrSchluessel:="NachkaAnzeigeStdNichtRechnen",
+                        pstrDefaultText:="0",
+                        pstrDatei:=KonfigIniFilePath) <> "0"
             End Get
             Set(value As Boolean)
                 IniFileHelper.WriteToIni(
-                        strSection:="Nachka",
-                        strKey:="NachkaAnzeigeStdNichtRechnen",
-                        strValue:=If(value, "1", "0"),
-                        strFilePath:=KonfigIniFilePath)
+                        pstrApplikation:="Nachka",
+                        pstrSchluessel:="NachkaAnzeigeStdNichtRechnen",
+                        pstrEintrag:=If(value, "1", "0"),
+                        pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -162,17 +162,17 @@ Namespace Common.VB.Classes
         Public Property Projekt_LeistungAutomatischPrjSpeziefisch As Boolean
             Get
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="Projekt",
-                    strKey:="LeistungAutomatischPrjSpeziefisch",
-                    strDefaultValue:="0",
-                    strFilePath:=KonfigIniFilePath) <> "0"
+                    pstrApplikation:="Projekt",
+                    pstrSchluessel:="LeistungAutomatischPrjSpeziefisch",
+                    pstrDefaultText:="0",
+                    pstrDatei:=KonfigIniFilePath) <> "0"
             End Get
             Set(value As Boolean)
                 IniFileHelper.WriteToIni(
-                    strSection:="Projekt",
-                    strKey:="LeistungAutomatischPrjSpeziefisch",
-                    strValue:=If(value, "-1", "0"),
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="Projekt",
+                    pstrSchluessel:="LeistungAutomatischPrjSpeziefisch",
+                    pstrEintrag:=If(value, "-1", "0"),
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -182,7 +182,7 @@ Namespace Common.VB.Classes
             Get
                 ' Values come back in the order ReadSection returns them. Keys are dropped, so
                 ' gaps or non-numeric keys are not visible to callers.
-                Dim dict As Generic.IDictionary(Of String, String) = IniFileHelper.ReadSection(strSection:="Einheiten", strFilePath:=KonfigIniFilePath)
+                Dim dict As Generic.IDictionary(Of String, String) = IniFileHelper.ReadSection(pstrApplikation:="Einheiten", pstrDatei:=KonfigIniFilePath)
                 Return dict.Values.ToArray
             End Get
             Set(value As String())
@@ -193,7 +193,7 @@ Namespace Common.VB.Classes
                 value.Select(Function(val, i) New Generic.KeyValuePair(Of String, String)((i + 1).ToString(), val)).ToList
                 Dim items As New Generic.Dictionary(Of String, String)
                 kvpList.ForEach(Sub(kvp) items.Add(kvp.Key, kvp.Value))
-                IniFileHelper.WriteSection(strSection:="Einheiten", dict:=items, strFilePath:=KonfigIniFilePath)
+                IniFileHelper.WriteSection(pstrApplikation:="Einheiten", pdicSections:=items, pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -204,7 +204,7 @@ Namespace Common.VB.Classes
         Public Property Anreden As String()
             Get
                 ' Keys are dropped, and the values keep the order ReadSection returns.
-                Dim dict As Generic.IDictionary(Of String, String) = IniFileHelper.ReadSection(strSection:="Anreden", strFilePath:=KonfigIniFilePath)
+                Dim dict As Generic.IDictionary(Of String, String) = IniFileHelper.ReadSection(pstrApplikation:="Anreden", pstrDatei:=KonfigIniFilePath)
                 Return dict.Values.ToArray
             End Get
             Set(value As String())
@@ -213,7 +213,7 @@ Namespace Common.VB.Classes
                 value.Select(Function(val, i) New Generic.KeyValuePair(Of String, String)((i + 1).ToString(), val)).ToList
                 Dim items As New Generic.Dictionary(Of String, String)
                 kvpList.ForEach(Sub(kvp) items.Add(kvp.Key, kvp.Value))
-                IniFileHelper.WriteSection(strSection:="Anreden", dict:=items, strFilePath:=KonfigIniFilePath)
+                IniFileHelper.WriteSection(pstrApplikation:="Anreden", pdicSections:=items, pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -224,7 +224,7 @@ Namespace Common.VB.Classes
         Public Property Titelbezeichnungen As String()
             Get
                 ' Keys are dropped, and the values keep the order ReadSection returns.
-                Dim dict As Generic.IDictionary(Of String, String) = IniFileHelper.ReadSection(strSection:="Titelbezeichnungen", strFilePath:=KonfigIniFilePath)
+                Dim dict As Generic.IDictionary(Of String, String) = IniFileHelper.ReadSection(pstrApplikation:="Titelbezeichnungen", pstrDatei:=KonfigIniFilePath)
                 Return dict.Values.ToArray
             End Get
             Set(value As String())
@@ -233,7 +233,7 @@ Namespace Common.VB.Classes
                 value.Select(Function(val, i) New Generic.KeyValuePair(Of String, String)((i + 1).ToString(), val)).ToList
                 Dim items As New Generic.Dictionary(Of String, String)
                 kvpList.ForEach(Sub(kvp) items.Add(kvp.Key, kvp.Value))
-                IniFileHelper.WriteSection(strSection:="Titelbezeichnungen", dict:=items, strFilePath:=KonfigIniFilePath)
+                IniFileHelper.WriteSection(pstrApplikation:="Titelbezeichnungen", pdicSections:=items, pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
@@ -245,86 +245,86 @@ Namespace Common.VB.Classes
             Get
                 ' An empty string means no start number is configured for this kind of number.
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="FreieKundenNrSucheAb",
-                    strKey:="KundenNr",
-                    strDefaultValue:="",
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="KundenNr",
+                    pstrDefaultText:="",
+                    pstrDatei:=KonfigIniFilePath)
             End Get
             Set(ByVal value As String)
                 ' The value is written as given, with no check that it is numeric.
                 IniFileHelper.WriteToIni(
-                     strSection:="FreieKundenNrSucheAb",
-                    strKey:="KundenNr",
-                    strValue:=value,
-                    strFilePath:=KonfigIniFilePath)
+                     pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="KundenNr",
+                    pstrEintrag:=value,
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
         Public Property FreieKundenNrSucheAb_LieferantNr() As String
             Get
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="FreieKundenNrSucheAb",
-                    strKey:="LieferantNr",
-                    strDefaultValue:="",
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="LieferantNr",
+                    pstrDefaultText:="",
+                    pstrDatei:=KonfigIniFilePath)
             End Get
             Set(ByVal value As String)
                 IniFileHelper.WriteToIni(
-                     strSection:="FreieKundenNrSucheAb",
-                    strKey:="LieferantNr",
-                    strValue:=value,
-                    strFilePath:=KonfigIniFilePath)
+                     pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="LieferantNr",
+                    pstrEintrag:=value,
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
         Public Property FreieKundenNrSucheAb_InteressentNr() As String
             Get
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="FreieKundenNrSucheAb",
-                    strKey:="InteressentNr",
-                    strDefaultValue:="",
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="InteressentNr",
+                    pstrDefaultText:="",
+                    pstrDatei:=KonfigIniFilePath)
             End Get
             Set(ByVal value As String)
                 IniFileHelper.WriteToIni(
-                     strSection:="FreieKundenNrSucheAb",
-                    strKey:="InteressentNr",
-                    strValue:=value,
-                    strFilePath:=KonfigIniFilePath)
+                     pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="InteressentNr",
+                    pstrEintrag:=value,
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
         Public Property FreieKundenNrSucheAb_SonstigeNr() As String
             Get
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="FreieKundenNrSucheAb",
-                    strKey:="SonstigeNr",
-                    strDefaultValue:="",
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="SonstigeNr",
+                    pstrDefaultText:="",
+                    pstrDatei:=KonfigIniFilePath)
             End Get
             Set(ByVal value As String)
                 IniFileHelper.WriteToIni(
-                     strSection:="FreieKundenNrSucheAb",
-                    strKey:="SonstigeNr",
-                    strValue:=value,
-                    strFilePath:=KonfigIniFilePath)
+                     pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="SonstigeNr",
+                    pstrEintrag:=value,
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 
         Public Property FreieKundenNrSucheAb_ArchitektNr() As String
             Get
                 Return IniFileHelper.ReadFromIni(
-                    strSection:="FreieKundenNrSucheAb",
-                    strKey:="ArchitektNr",
-                    strDefaultValue:="",
-                    strFilePath:=KonfigIniFilePath)
+                    pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="ArchitektNr",
+                    pstrDefaultText:="",
+                    pstrDatei:=KonfigIniFilePath)
             End Get
             Set(ByVal value As String)
                 IniFileHelper.WriteToIni(
-                     strSection:="FreieKundenNrSucheAb",
-                    strKey:="ArchitektNr",
-                    strValue:=value,
-                    strFilePath:=KonfigIniFilePath)
+                     pstrApplikation:="FreieKundenNrSucheAb",
+                    pstrSchluessel:="ArchitektNr",
+                    pstrEintrag:=value,
+                    pstrDatei:=KonfigIniFilePath)
             End Set
         End Property
 

@@ -1,4 +1,4 @@
-// Stand-in for the commercial Telerik UI for WPF library (assembly Telerik.Windows.Controls.Input): plain WPF/.NET code, called members only.
+// Stand-in for the commercial Telerik UI for WPF library (assembly Telerik.Windows.Controls): plain WPF/.NET code, called members only.
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 

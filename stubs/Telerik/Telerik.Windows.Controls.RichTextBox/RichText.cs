@@ -1,0 +1,222 @@
+// Stand-in for the commercial Telerik UI for WPF library (rich text box, document model, format providers, image editor): plain WPF/.NET code, called members only.
+using System;
+using System.Collections.Generic;
+using System.ComponentModel.Composition.Primitives;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Text.RegularExpressions;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Documents;
+using System.Windows.Markup;
+using System.Windows.Media;
+using System.Windows.Media.Imaging;
+using Telerik.Windows.Documents.FormatProviders;
+using Telerik.Windows.Documents.Model;
+
+[assembly: XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Controls")]
+
+namespace Telerik.Windows.Documents.Model
+{
+    /// <summary>A document: a WPF flow document and its page size.</summary>
+    public class RadDocument
+    {
+        public RadDocument() : this(new FlowDocument()) { }
+        public RadDocument(FlowDocument flow) { FlowDocument = flow; }
+        public FlowDocument FlowDocument { get; }
+        public Size SectionDefaultPageSize { get; set; } = PaperTypeConverter.ToSize(PaperTypes.A4);
+        public string Text => new TextRange(FlowDocument.ContentStart, FlowDocument.ContentEnd).Text;
+    }
+
+    public enum PaperTypes { A3, A4, A5, Letter, Legal }
+
+    public static class PaperTypeConverter
+    {
+        /// <summary>Paper size in device-independent pixels (1/96 inch).</summary>
+        public static Size ToSize(PaperTypes type)
+        {
+            switch (type)
+            {
+                case PaperTypes.A3: return Mm(297, 420);
+                case PaperTypes.A5: return Mm(148, 210);
+                case PaperTypes.Letter: return new Size(8.5 * 96, 11 * 96);
+                case PaperTypes.Legal: return new Size(8.5 * 96, 14 * 96);
+                default: return Mm(210, 297);
+            }
+        }
+        private static Size Mm(double w, double h) => new Size(w / 25.4 * 96, h / 25.4 * 96);
+    }
+
+    public enum DocumentLayoutMode { Flow, Paged, FlowNoWrap }
+}
+
+namespace Telerik.Windows.Documents.FormatProviders
+{
+    public interface IDocumentFormatProvider
+    {
+        IEnumerable<string> SupportedExtensions { get; }
+        RadDocument Import(Stream input);
+        void Export(RadDocument document, Stream output);
+    }
+
+    /// <summary>Reads and writes a document through a WPF data format (RTF, text, XAML).</summary>
+    public abstract class DocumentFormatProviderBase : IDocumentFormatProvider
+    {
+        protected abstract string DataFormat { get; }
+        public abstract IEnumerable<string> SupportedExtensions { get; }
+
+        public virtual RadDocument Import(Stream input)
+        {
+            var doc = new RadDocument();
+            new TextRange(doc.FlowDocument.ContentStart, doc.FlowDocument.ContentEnd).Load(input, DataFormat);
+            return doc;
+        }
+
+        public RadDocument Import(string input) => Import(new MemoryStream(Encoding.UTF8.GetBytes(input ?? "")));
+        public RadDocument Import(byte[] input) => Import(new MemoryStream(input));
+
+        public virtual void Export(RadDocument document, Stream output)
+            => new TextRange(document.FlowDocument.ContentStart, document.FlowDocument.ContentEnd).Save(output, DataFormat);
+
+        public string Export(RadDocument document)
+        {
+            using (var ms = new MemoryStream()) { Export(document, ms); return Encoding.UTF8.GetString(ms.ToArray()); }
+        }
+    }
+
+    /// <summary>Knows the providers by file extension.</summary>
+    public static class DocumentFormatProvidersManager
+    {
+        private static readonly List<IDocumentFormatProvider> Providers = new List<IDocumentFormatProvider>
+        {
+            new Rtf.RtfFormatProvider(), new Html.HtmlFormatProvider(), new Txt.TxtFormatProvider()
+        };
+
+        public static void RegisterFormatProvider(IDocumentFormatProvider provider) => Providers.Insert(0, provider);
+
+        public static IDocumentFormatProvider GetProviderByExtension(string extension)
+            => Providers.FirstOrDefault(p => p.SupportedExtensions.Contains(extension, StringComparer.OrdinalIgnoreCase));
+
+        public static IEnumerable<IDocumentFormatProvider> FormatProviders => Providers;
+    }
+}
+
+namespace Telerik.Windows.Documents.FormatProviders.Rtf
+{
+    public class RtfFormatProvider : DocumentFormatProviderBase
+    {
+        protected override string DataFormat => DataFormats.Rtf;
+        public override IEnumerable<string> SupportedExtensions => new[] { ".rtf" };
+    }
+}
+
+namespace Telerik.Windows.Documents.FormatProviders.Txt
+{
+    public class TxtFormatProvider : DocumentFormatProviderBase
+    {
+        protected override string DataFormat => DataFormats.Text;
+        public override IEnumerable<string> SupportedExtensions => new[] { ".txt" };
+    }
+}
+
+namespace Telerik.Windows.Documents.FormatProviders.Html
+{
+    /// <summary>HTML in: the text of the page, one paragraph per block element (no styles); HTML out: paragraphs.</summary>
+    public class HtmlFormatProvider : DocumentFormatProviderBase
+    {
+        protected override string DataFormat => DataFormats.Text;
+        public override IEnumerable<string> SupportedExtensions => new[] { ".htm", ".html" };
+
+        public override RadDocument Import(Stream input)
+        {
+            var html = new StreamReader(input, Encoding.UTF8, true).ReadToEnd();
+            html = Regex.Replace(html, @"<(script|style)[^>]*>.*?</\1>", "", RegexOptions.Singleline | RegexOptions.IgnoreCase);
+            html = Regex.Replace(html, @"<(br|/p|/div|/h\d|/li|/tr)[^>]*>", "\n", RegexOptions.IgnoreCase);
+            var text = System.Net.WebUtility.HtmlDecode(Regex.Replace(html, "<[^>]+>", ""));
+            var doc = new RadDocument();
+            foreach (var line in text.Split('\n')) doc.FlowDocument.Blocks.Add(new Paragraph(new Run(line.TrimEnd('\r'))));
+            return doc;
+        }
+
+        public override void Export(RadDocument document, Stream output)
+        {
+            var sb = new StringBuilder("<html><body>");
+            foreach (var p in document.FlowDocument.Blocks.OfType<Paragraph>())
+                sb.Append("<p>").Append(System.Net.WebUtility.HtmlEncode(new TextRange(p.ContentStart, p.ContentEnd).Text)).Append("</p>");
+            sb.Append("</body></html>");
+            var bytes = Encoding.UTF8.GetBytes(sb.ToString());
+            output.Write(bytes, 0, bytes.Length);
+        }
+    }
+}
+
+namespace Telerik.Windows.Documents.UI.Extensibility
+{
+    /// <summary>Parts catalog of the rich text box (kept).</summary>
+    public static class RadCompositionInitializer
+    {
+        public static ComposablePartCatalog Catalog { get; set; }
+    }
+}
+
+namespace Telerik.Windows.Media.Imaging
+{
+    /// <summary>A bitmap (a WPF bitmap source).</summary>
+    public class RadBitmap
+    {
+        public RadBitmap(BitmapSource source) { Bitmap = source; }
+        public RadBitmap(Stream stream) { Bitmap = BitmapFrame.Create(stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad); }
+        public BitmapSource Bitmap { get; }
+        public int Width => Bitmap.PixelWidth;
+        public int Height => Bitmap.PixelHeight;
+    }
+}
+
+namespace Telerik.Windows.Controls
+{
+    using Telerik.Windows.Media.Imaging;
+
+    /// <summary>Rich text box on the WPF RichTextBox; Document is the Telerik document model.</summary>
+    public class RadRichTextBox : RichTextBox
+    {
+        private RadDocument _document = new RadDocument();
+
+        public new RadDocument Document
+        {
+            get => _document;
+            set { _document = value ?? new RadDocument(); base.Document = _document.FlowDocument; }
+        }
+
+        public DocumentLayoutMode LayoutMode { get; set; }
+        public bool IsSelectionEnabled { get; set; } = true;
+        public bool IsSpellCheckingEnabled { get => SpellCheck.IsEnabled; set => SpellCheck.IsEnabled = value; }
+        public TimeSpan ScaleFactorAutoHideInterval { get; set; }
+        public double ScaleIncrement { get; set; }
+
+        private Size _scale = new Size(1, 1);
+        /// <summary>Zoom (width and height factor), applied as a layout transform.</summary>
+        public Size ScaleFactor
+        {
+            get => _scale;
+            set { _scale = value; LayoutTransform = new ScaleTransform(value.Width, value.Height); }
+        }
+    }
+
+    /// <summary>Image viewer on a WPF Image; ScaleFactor zooms.</summary>
+    public class RadImageEditor : ContentControl
+    {
+        private readonly System.Windows.Controls.Image _image = new System.Windows.Controls.Image { Stretch = Stretch.None };
+        private RadBitmap _bitmap;
+        private double _scale = 1;
+
+        public RadImageEditor() { Content = new ScrollViewer { Content = _image, HorizontalScrollBarVisibility = ScrollBarVisibility.Auto }; }
+
+        public RadBitmap Image { get => _bitmap; set { _bitmap = value; _image.Source = value?.Bitmap; } }
+        public double ScaleFactor { get => _scale; set { _scale = value; _image.LayoutTransform = new ScaleTransform(value, value); } }
+        public TimeSpan ScaleFactorAutoHideInterval { get; set; }
+        public double ScaleIncrement { get; set; }
+        [System.ComponentModel.TypeConverter(typeof(SizeConverter))]
+        public Size ScaleFactorBounds { get; set; }
+    }
+}

@@ -1,0 +1,18 @@
+-- Test data of the DATEV (135) and Pelsaria (018) tests: customers, suppliers, open items, tax rates, payment terms, bank (Velvelor001).
+INSERT INTO SKunde_Adressen (KundenNr, RecordNr, Name1, Name2, Straße, NKZ, PLZ1, Ort, Telefon1, eMail, UStID, GeändertWann) VALUES ('0010001', 1, 'Bau Müller GmbH', 'Hochbau', 'Hauptstraße 1', 'D', '80331', 'München', '089 123', 'info@mueller.example', 'DE123456789', '05.12.2026');
+INSERT INTO SKunde_Adressen (KundenNr, RecordNr, Name1, Straße, NKZ, PLZ1, Ort, GeändertWann) VALUES ('0010002', 2, 'Schmidt; Sohn "KG"', 'Ring 5', 'A', '1010', 'Wien', '20.11.2026');
+INSERT INTO SKunde_FIBU (KundenNr, Kontonummer, Bankleitzahl, [Bank-Name], IBAN, BIC, ZBedDATEVNr, Gegenkonto) VALUES ('0010001', '', '', 'Stadtsparkasse', 'DE02701500000000594937', 'SSKMDEMMXXX', 10, 0);
+INSERT INTO SLiefe_Adressen (KundenNr, RecordNr, Name1, Straße, NKZ, PLZ1, Ort, GeändertWann) VALUES ('0070001', 1, 'Holz Maier AG', 'Waldweg 3', 'D', '86150', 'Augsburg', '05.12.2026');
+INSERT INTO SLiefe_Adressen (KundenNr, RecordNr, Name1, Straße, NKZ, PLZ1, Ort, GeändertWann) VALUES ('0070002', 2, 'Stahl Huber', 'Gleis 7', 'D', '90402', 'Nürnberg', '01.03.2019');
+INSERT INTO SLiefe_FIBU (KundenNr, IBAN, BIC, Gegenkonto) VALUES ('0070001', 'DE89370400440532013000', 'COBADEFFXXX', 0);
+INSERT INTO Firmen_MWSt (Nummer, MWSt, FKonto, VKonto, SKonto, EKonto, MinKonto, TRKonto, SRKonto) VALUES (1, 19, 8400, 3400, 8736, 3736, 1776, 8401, 8402);
+INSERT INTO Firmen_MWSt (Nummer, MWSt, FKonto, VKonto, SKonto, EKonto, MinKonto, TRKonto, SRKonto) VALUES (2, 7, 8300, 3300, 8731, 3731, 1771, 8301, 8302);
+INSERT INTO Firmen_ZBed (Nummer, Zeitraum1, Skonto, Zeitraum2, Text, DATEVNummer) VALUES (1, 10, 2, 30, '10 Tage 2 % Skonto, 30 Tage netto', 10);
+INSERT INTO Firmen_ZBed (Nummer, Zeitraum1, Skonto, Zeitraum2, Text, DATEVNummer) VALUES (2, 0, 0, 14, 'sofort netto ohne Abzug innerhalb von vierzehn Tagen nach Rechnung', 11);
+INSERT INTO OP_Bankverbindungen (Nr, Name, Kürzel, FIBUKonto, DATEVKonto, IBAN, BIC) VALUES (1, 'Stadtsparkasse', 'SSK', '1200', '1200', 'DE02701500000000594937', 'SSKMDEMMXXX');
+INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug, ZBedDATEVNr) VALUES (1, '', '0010001', 'Bau Müller GmbH', '2026001', 1234.5, 19, '03.11.2026', 'Rechnung', '', 0, 10);
+INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (2, '', '0010001', 'Bau Müller GmbH', '2026001', 1000, 19, '20.11.2026', 'Zahlung', 'SSK', 1);
+INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (3, '', '0010002', 'Schmidt; Sohn KG', 'G2026002', -107, 7, '25.11.2026', 'Gutschrift', '', 0);
+INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (4, '', '0010002', 'Schmidt; Sohn KG', '2025099', 500, 19, '15.12.2025', 'Rechnung', '', 0);
+INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, LieferantName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug, Datevkonto, Datevkonto2) VALUES (1, '0070001', 'Holz Maier AG', 'R-4711', -2380, 19, '10.11.2026', 'Rechnung', '', 0, 3400, '3400');
+INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, LieferantName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug, Datevkonto, Datevkonto2) VALUES (2, '0070001', 'Holz Maier AG', 'R-4711', 2380, 19, '24.11.2026', 'Zahlung', 'SSK', 1, 3400, '3400');

@@ -1,0 +1,178 @@
+Imports System.Data.SqlClient
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Reflection
+Imports System.Text
+Imports Microsoft.VisualBasic.FileIO
+Imports Xunit
+
+Namespace DATEV
+
+    ''' <summary>Velvelor001 with the customers, suppliers, open items and payment terms of Buchungsdaten.sql.</summary>
+    Public Class DatevDb
+        Inherits [Shared].SqlServerStandIn
+
+        Public Sub New()
+            MyBase.New("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql", "Dokumentenmanagement=db/Dokumentenmanagement.sql")
+            Execute(File.ReadAllText(Path.Combine(RepoRoot, "tests/VB.Tests/135_DATEV/Buchungsdaten.sql")))
+            ' the Codex customer number that the DMS (018's receipts) needs to start
+            Dim strFehler = ""
+            Dim da As New Common.VB.Classes.DataAccess With {.DBType = Common.VB.Classes.DataAccess.EnumDBType.SQL, .Server = DataSource, .User = User, .Password = Password}
+            Call New Common.VB.Data.Repositories.VelvelorTransmitRepository(da).Insert(New Common.VB.Data.Entities.VelvelorTransmit With {.Kunde = "12345"}, strFehler)
+        End Sub
+
+        Public Sub Execute(pstrSQL As String, ParamArray pParams As SqlParameter())
+            Using con As New SqlConnection(ConnectionString("Velvelor001")), cmd As New SqlCommand(pstrSQL, con)
+                cmd.Parameters.AddRange(pParams)
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+    End Class
+
+    ''' <summary>The DATEV exports as a user starts them: DATEVImportExport.exe Name=Value … (German culture, as on the customer's PC).</summary>
+    Public Class DatevExportTests
+        Implements IClassFixture(Of DatevDb)
+
+        Private ReadOnly _db As DatevDb
+
+        Public Sub New(db As DatevDb)
+            _db = db
+        End Sub
+
+        ''' <summary>Runs the program and returns the lines of the file it wrote (header, column names, rows).</summary>
+        Private Function Export(ParamArray pArgs As String()) As String()
+            Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
+            Dim lstArgs As New List(Of String)(pArgs) From {
+                "Modus=export", "DateiFormat=DATEV_2018", "DateiPfad=" & strDatei, "BeraterNr=1001", "MandantenNr=42",
+                "WJ_Beginn=20260101", "Sachkontenlaenge=4", "KundenNrNachSachkonto=1", "KundenNrSachkontoAuffuellen=0",
+                "FirmenNr=1", "DBType=sql", "SQLServer=" & _db.DataSource, "SQLUser=" & DatevDb.User, "SQLPassword=" & DatevDb.Password}
+            Dim exe = Path.Combine(Path.GetDirectoryName(GetType(DatevExportTests).Assembly.Location), "DATEVImportExport.exe")
+            Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", lstArgs.Select(Function(a) """" & a & """"))) With {
+                .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
+            psi.EnvironmentVariables("LANG") = "de_DE.UTF-8"
+            Using p = Process.Start(psi)
+                Dim strFehler = p.StandardError.ReadToEnd() & p.StandardOutput.ReadToEnd()
+                p.WaitForExit()
+                Assert.True(File.Exists(strDatei), "no file written: " & strFehler)
+            End Using
+            Dim strText = File.ReadAllText(strDatei)
+            File.Delete(strDatei)
+            Return strText.Split({vbCrLf}, StringSplitOptions.None)
+        End Function
+
+        <Fact>
+        Public Sub Zahlungsbedingungen_Category46_SkontoAsAmount_TextCutTo40()
+            Dim z = Export("Tabelle=Zahlungsbedingungen")
+
+            Assert.StartsWith("""EXTF"";700;46;""Zahlungsbedingungen"";2;", z(0))
+            Assert.Contains(";1001;42;20260101;4;", z(0))
+            Assert.StartsWith("Nummer;Bezeichnung;F", z(1))
+            Assert.Equal(4, z.Length)
+            Assert.StartsWith("10;""10 Tage 2 % Skonto, 30 Tage netto"";1;2,00;10;;;30;", z(2))
+            Assert.StartsWith("11;""sofort netto ohne Abzug innerhalb von vi"";1;0,00;0;;;14;", z(3))
+        End Sub
+
+        <Fact>
+        Public Sub Debitoren_AccountFromCustomerNr_TextsCleaned_UStIdSplit()
+            Dim z = Export("Tabelle=Debitoren/Kreditoren", "AdressArt=Kunde", "AdressenNurGeänderte=0")
+
+            Assert.StartsWith("""EXTF"";700;16;""Debitoren/Kreditoren"";5;", z(0))
+            Assert.Equal(4, z.Length)
+            Dim k1 = z(2).Split(";"c), k2 = z(3).Split(";"c)
+            Assert.Equal("10001", k1(0))
+            Assert.Equal({"""DE""", """123456789"""}, k1.Skip(8).Take(2))
+            Assert.Contains(";""DE02701500000000594937"";", z(2))
+            Assert.Equal("10002", k2(0))
+            ' the separator becomes a blank, double quotes become apostrophes
+            Assert.Equal("""Schmidt  Sohn 'KG'""", k2(5))
+            Assert.Equal({"""Ring 5""", """""", """1010""", """Wien""", """AT"""}, k2.Skip(15).Take(5))
+        End Sub
+
+        <Fact>
+        Public Sub Kreditoren_NurGeaenderte_OnlyAddressesChangedSinceTheLastExport()
+            _db.Execute("UPDATE SLiefe_Adressen SET GeändertWann = @neu WHERE KundenNr = '0070001'", New SqlParameter("neu", Date.Today.AddDays(-3)))
+
+            Dim z = Export("Tabelle=Debitoren/Kreditoren", "AdressArt=Lieferant", "GegenkontoStattLieferantenNr=0",
+                           "AdressenNurGeänderte=1", "LetztesExportDatum=" & Date.Today.AddDays(-10).ToString("dd.MM.yyyy"))
+            Assert.Equal(3, z.Length)
+            Assert.StartsWith("70001;", z(2))
+
+            Assert.Equal(4, Export("Tabelle=Debitoren/Kreditoren", "AdressArt=Lieferant", "GegenkontoStattLieferantenNr=0", "AdressenNurGeänderte=0").Length)
+        End Sub
+
+        Private ReadOnly _Buchungsstapel As String() = {"Tabelle=Buchungsstapel", "DatumVon=01.11.2026", "DatumBis=30.11.2026",
+            "StandardBankKonto=1200", "BezBuchungsstapel=November", "ZahlungExportieren=1", "GutschriftExportieren=1",
+            "ZahlungKontoGegenkontoTauschen=0", "RechGutschriftKontoGegenkontoTauschen=0", "MitBelegen=0", "Festschreibung=1"}
+
+        <Fact>
+        Public Sub Buchungsstapel_Kunden_BookingsOfTheRange_AmountsDatesAndAccounts()
+            Dim z = Export(_Buchungsstapel.Concat({"AdressArt=Kunde", "BeiSchlussRechnungNurRestbetrag=0", "BuchungstypUebergabe=0",
+                                                   "AusgabeBemerkung=0", "BeiZahlungTRKundenkontoStattErloese=0"}).ToArray())
+
+            Assert.StartsWith("""EXTF"";700;21;""Buchungsstapel"";9;", z(0))
+            Assert.Contains(";1001;42;20260101;4;20261101;20261130;", z(0))
+            ' invoice, payment and credit note of November; the invoice of December 2025 is outside the range
+            Assert.Equal(5, z.Length)
+            Assert.DoesNotContain(z, Function(l) l.Contains("2025099"))
+            Assert.StartsWith("1234,50;""H"";"""";;;"""";3736;10001;"""";03112026;""2026001"";", z(2))
+            Assert.StartsWith("1000,00;""H"";"""";;;"""";1200;10001;"""";20112026;""2026001"";", z(3))
+            Assert.StartsWith("107,00;""S"";"""";;;"""";3731;10002;"""";25112026;", z(4))
+        End Sub
+
+        <Fact>
+        Public Sub Buchungsstapel_Lieferanten_InvoiceOnTheExpenseAccount_PaymentOnTheBank()
+            Dim z = Export(_Buchungsstapel.Concat({"AdressArt=Lieferant", "GegenkontoStattLieferantenNr=0"}).ToArray())
+
+            Assert.Equal(4, z.Length)
+            Assert.StartsWith("2380,00;""S"";"""";;;"""";3400;70001;"""";10112026;""R-4711"";", z(2))
+            Assert.StartsWith("2380,00;""H"";"""";;;"""";1200;70001;"""";24112026;""R-4711"";", z(3))
+        End Sub
+
+    End Class
+
+    ''' <summary>Reading a DATEV file back (the import's first step), through the table's ITabelle.</summary>
+    Public Class DatevDateiTests
+
+        Private Shared Function Lesen(pstrText As String) As Global.Classes.DATEVTabelleZahlungsbedingungen
+            Dim tab As New Global.Classes.DATEVTabelleZahlungsbedingungen(Nothing, Global.Classes.EnumDATEVVersion.DATEV_2018, "1001", "42", "20260101", 4)
+            Dim strDatei = Path.GetTempFileName()
+            File.WriteAllText(strDatei, pstrText, Encoding.Default)
+            Try
+                ' ITabelle is named alike in 135 and 018, hence by reflection
+                Dim iface = GetType(Global.Classes.DATEVHeader).Assembly.GetType("Interfaces.ITabelle")
+                iface.GetMethod("AusDateiLesen").Invoke(tab, {strDatei})
+            Catch ex As TargetInvocationException
+                Throw ex.InnerException
+            Finally
+                File.Delete(strDatei)
+            End Try
+            Return tab
+        End Function
+
+        Private Shared ReadOnly Kopf As String = """EXTF"";700;46;""Zahlungsbedingungen"";2;;;"""";"""";"""";1001;42;20260101;4" & vbCrLf &
+            String.Join(";", New Global.Classes.DATEVTabelleZahlungsbedingungen(Nothing, Global.Classes.EnumDATEVVersion.DATEV_2018, "", "", "", 0).FeldBeschreibungen.Select(Function(f) f.Feldname)) & vbCrLf
+
+        <Fact>
+        Public Sub AusDateiLesen_SkipsTheDatevHeader_RowsByFieldName()
+            Dim tab = Lesen(Kopf & "10;""2 % Skonto; 30 Tage"";1;2,00;10" & vbCrLf & "11;""netto"";1;0,00;0;;;14")
+
+            Assert.Equal(2, tab.Tabelle.Count)
+            Assert.Equal("10", tab.Tabelle(0)("Nummer"))
+            Assert.Equal("2 % Skonto; 30 Tage", tab.Tabelle(0)("Bezeichnung"))
+            Assert.Equal("2,00", tab.Tabelle(0)("Skonto 1%"))
+            Assert.Equal("14", tab.Tabelle(1)("Fällig Tage"))
+        End Sub
+
+        <Fact>
+        Public Sub AusDateiLesen_MalformedLines_FailWithTheirLineNumber()
+            Dim zuLang = Assert.Throws(Of MalformedLineException)(Function() Lesen(Kopf & "10;""a"";1" & vbCrLf & String.Join(";", Enumerable.Range(1, 32))))
+            Assert.Equal(4, zuLang.LineNumber)
+
+            Assert.Throws(Of MalformedLineException)(Function() Lesen(Kopf & "10;""offen;1" & vbCrLf & "11;""b"";1"))
+            Assert.Throws(Of InvalidDataException)(Function() Lesen("10;""a"";1"))
+        End Sub
+
+    End Class
+
+End Namespace
