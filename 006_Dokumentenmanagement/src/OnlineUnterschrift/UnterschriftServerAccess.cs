@@ -1,8 +1,11 @@
 using Dokumentenmanagement.DB;
+using Dokumentenmanagement.Utils;
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Net.Http;
 using System.Threading.Tasks;
+using System.Web.Script.Serialization;
 
 namespace Dokumentenmanagement.OnlineUnterschrift
 {
@@ -39,6 +42,25 @@ namespace Dokumentenmanagement.OnlineUnterschrift
 				response.EnsureSuccessStatusCode();
 				return await response.Content.ReadAsStringAsync().ConfigureAwait(false);
 			}
+		}
+
+		/// <summary>
+		/// Fetches the documents signed meanwhile ([{DokumentGUID, Filename, Content (base64)}]) and puts each signed file
+		/// in place of its document's file. Returns how many were taken over.
+		/// </summary>
+		public async Task<int> DownloadSignedDocs()
+		{
+			var response = await _Client.GetAsync("api/Unterschrift/Unterschrieben").ConfigureAwait(false);
+			response.EnsureSuccessStatusCode();
+			var docs = new JavaScriptSerializer().Deserialize<List<Dictionary<string, object>>>(await response.Content.ReadAsStringAsync().ConfigureAwait(false));
+			foreach (var doc in docs)
+			{
+				string tempFile = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + Path.GetExtension((string)doc["Filename"]));
+				File.WriteAllBytes(tempFile, Convert.FromBase64String((string)doc["Content"]));
+				CodexSSt.DokumentDateiAustauschen((string)doc["DokumentGUID"], tempFile, checkoutStatusPruefen: false);
+				File.Delete(tempFile);
+			}
+			return docs.Count;
 		}
 	}
 }

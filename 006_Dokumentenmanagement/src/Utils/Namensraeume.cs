@@ -22,3 +22,5 @@ namespace Dokumentenmanagement.DataBaseAccess
 {
 	public static class DBDataAccess { }
 }
+// imported by CodexSSt.cs, nothing of it is called (the Syncfusion stand-in has no such namespace)
+namespace Syncfusion.Compression.Base { }

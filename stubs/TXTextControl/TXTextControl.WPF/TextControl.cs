@@ -87,6 +87,18 @@ namespace TXTextControl
 
         public string Text { get => _owner.WpfSelection.Text; set => _owner.WpfSelection.Text = value ?? ""; }
 
+        public string FontName
+        {
+            get => (_owner.WpfSelection.GetPropertyValue(TextElement.FontFamilyProperty) as FontFamily)?.Source;
+            set => _owner.WpfSelection.ApplyPropertyValue(TextElement.FontFamilyProperty, new FontFamily(value));
+        }
+
+        public int FontSize
+        {
+            get => _owner.WpfSelection.GetPropertyValue(TextElement.FontSizeProperty) is double d ? (int)Math.Round(d * 72 / 96) : 0;
+            set => _owner.WpfSelection.ApplyPropertyValue(TextElement.FontSizeProperty, value * 96.0 / 72);
+        }
+
         public System.Drawing.Color ForeColor
         {
             get => ToDrawing(_owner.WpfSelection.GetPropertyValue(TextElement.ForegroundProperty));
@@ -107,6 +119,78 @@ namespace TXTextControl
         {
             using (var ms = new MemoryStream(Encoding.UTF8.GetBytes(text ?? "")))
                 _owner.WpfSelection.Load(ms, TXTextControl.WPF.TextControl.DataFormatOf(type));
+        }
+    }
+
+    /// <summary>A table inserted at the input position (a WPF table of empty cells).</summary>
+    public class TableCollection
+    {
+        private readonly TXTextControl.WPF.TextControl _owner;
+        internal TableCollection(TXTextControl.WPF.TextControl owner) { _owner = owner; }
+        public int Count { get; private set; }
+
+        public bool Add(int rows, int columns) => Add(rows, columns, Count + 1);
+
+        public bool Add(int rows, int columns, int id)
+        {
+            if (rows < 1 || columns < 1) return false;
+            var table = new System.Windows.Documents.Table { CellSpacing = 0, BorderBrush = System.Windows.Media.Brushes.Black, BorderThickness = new Thickness(1) };
+            for (var c = 0; c < columns; c++) table.Columns.Add(new TableColumn());
+            var group = new TableRowGroup();
+            for (var r = 0; r < rows; r++)
+            {
+                var row = new TableRow();
+                for (var c = 0; c < columns; c++)
+                    row.Cells.Add(new TableCell(new Paragraph()) { BorderBrush = System.Windows.Media.Brushes.Black, BorderThickness = new Thickness(0.5) });
+                group.Rows.Add(row);
+            }
+            table.RowGroups.Add(group);
+            var at = _owner.WpfSelection.Start.Paragraph;
+            if (at != null) _owner.Document.Blocks.InsertAfter(at, table); else _owner.Document.Blocks.Add(table);
+            Count++;
+            return true;
+        }
+    }
+
+    public enum ImageSaveMode { Auto, SaveAsData, SaveAsFileReference }
+
+    /// <summary>An image to insert (file and display scaling in percent).</summary>
+    public class Image
+    {
+        public Image(string fileName, int filterIndex) { FileName = fileName; FilterIndex = filterIndex; }
+        public string FileName { get; }
+        public int FilterIndex { get; }
+        public ImageSaveMode SaveMode { get; set; }
+        public bool Sizeable { get; set; }
+        public bool Moveable { get; set; }
+        public int HorizontalScaling { get; set; } = 100;
+        public int VerticalScaling { get; set; } = 100;
+        public int ExportFilterIndex { get; set; }
+    }
+
+    /// <summary>Images of the text: inserted as WPF images (read into memory, so the file may be deleted afterwards).</summary>
+    public class ImageCollection
+    {
+        private readonly TXTextControl.WPF.TextControl _owner;
+        internal ImageCollection(TXTextControl.WPF.TextControl owner) { _owner = owner; }
+        public int Count { get; private set; }
+
+        public bool Add(Image image, int textPosition)
+        {
+            var bitmap = new System.Windows.Media.Imaging.BitmapImage();
+            bitmap.BeginInit();
+            bitmap.CacheOption = System.Windows.Media.Imaging.BitmapCacheOption.OnLoad;
+            bitmap.UriSource = new Uri(Path.GetFullPath(image.FileName));
+            bitmap.EndInit();
+            var element = new System.Windows.Controls.Image
+            {
+                Source = bitmap, Stretch = System.Windows.Media.Stretch.Fill,
+                Width = bitmap.Width * image.HorizontalScaling / 100.0, Height = bitmap.Height * image.VerticalScaling / 100.0
+            };
+            _owner.Selection.Start = textPosition;
+            new InlineUIContainer(element, _owner.WpfSelection.Start);
+            Count++;
+            return true;
         }
     }
 
@@ -167,6 +251,13 @@ namespace TXTextControl.WPF
         TXTextControl.Selection IFormattedText.Selection => Selection;
         public TextPartCollection TextParts { get; }
         public SectionCollection Sections { get; } = new SectionCollection();
+        /// <summary>Page size and margins of the (first) section, in PageUnit.</summary>
+        public PageSize PageSize { get => Sections.GetItem().Format.PageSize; set => Sections.GetItem().Format.PageSize = value; }
+        public PageMargins PageMargins { get => Sections.GetItem().Format.PageMargins; set => Sections.GetItem().Format.PageMargins = value; }
+        public TableCollection Tables => _tables ?? (_tables = new TableCollection(this));
+        public ImageCollection Images => _images ?? (_images = new ImageCollection(this));
+        private ImageCollection _images;
+        private TableCollection _tables;
         public LineCollection Lines { get; } = new LineCollection();
         public ParagraphFormat InputFormat { get; } = new ParagraphFormat();
         public TXTextControl.MeasuringUnit PageUnit { get; set; } = TXTextControl.MeasuringUnit.Millimeter;

@@ -182,6 +182,9 @@ namespace Telerik.Windows.Controls
         public event EventHandler SelectedColorChanged;
     }
 
+    /// <summary>Color selector (the color picker without its drop-down).</summary>
+    public class RadColorSelector : RadColorPicker { }
+
     /// <summary>Auto-complete box on an editable combo box: items whose <see cref="TextSearchPath"/> starts with the text.</summary>
     public class RadAutoCompleteBox : ComboBox
     {

@@ -108,8 +108,8 @@ namespace Telerik.Windows.Controls
         public int ColumnsCount { get; set; }
         public GridLength RowHeight { get; set; }
         public GridLength ColumnWidth { get; set; }
-        public double MinimizedRowHeight { get; set; }
-        public double MinimizedColumnWidth { get; set; }
+        public GridLength MinimizedRowHeight { get; set; }
+        public GridLength MinimizedColumnWidth { get; set; }
         public Style ItemHeaderStyle { get; set; }
         public Style GroupHeaderStyle { get; set; }
         public DataTemplate ContentTemplate { get; set; }

@@ -180,8 +180,8 @@ namespace Telerik.Windows.Controls.ScheduleView
         public DateTime End { get; set; }
         public bool IsReadOnly { get; set; }
         public ResourceCollection Resources { get; } = new ResourceCollection();
-        public Slot Copy() => new Slot(Start, End, Resources) { IsReadOnly = IsReadOnly };
-        public void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
+        public virtual Slot Copy() { var s = new Slot(); s.CopyFrom(this); return s; }
+        public virtual void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
     }
 
     public class DragDropSlot : Slot { }

@@ -122,6 +122,15 @@ namespace Telerik.Windows.Controls
         public override Style SelectStyle(object item, DependencyObject container) => SelectStyle(item, container, null);
     }
 
+    /// <summary>Chooses the style of an appointment item by its orientation in the view.</summary>
+    public class OrientedAppointmentItemStyleSelector : ScheduleViewStyleSelector
+    {
+        public Style HorizontalStyle { get; set; }
+        public Style VerticalStyle { get; set; }
+        public override Style SelectStyle(object item, DependencyObject container, ViewDefinitionBase activeViewDefinition)
+            => activeViewDefinition is TimelineViewDefinition ? HorizontalStyle : VerticalStyle;
+    }
+
     public class DayViewDefinition : ViewDefinitionBase { }
     public class WeekViewDefinition : ViewDefinitionBase
     {

@@ -8,6 +8,7 @@ using System.Globalization;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Windows;
+using Expression = System.Linq.Expressions.Expression;
 
 namespace Telerik.Windows.Data
 {
@@ -203,4 +204,46 @@ namespace Telerik.Windows.Data
     public class MinFunction : AggregateFunction { public override object Calculate(IEnumerable items) { var v = Values(items).ToList(); return v.Count == 0 ? (object)null : v.Min(); } }
     public class MaxFunction : AggregateFunction { public override object Calculate(IEnumerable items) { var v = Values(items).ToList(); return v.Count == 0 ? (object)null : v.Max(); } }
     public class AggregateFunctionCollection : ObservableCollection<AggregateFunction> { }
+}
+
+namespace Telerik.Windows.Data
+{
+    /// <summary>Base of filters that build a LINQ expression over the item (compiled once per item type).</summary>
+    public abstract class FilterDescriptorBase : IFilterDescriptor, INotifyPropertyChanged
+    {
+        private readonly Dictionary<Type, Func<object, bool>> _compiled = new Dictionary<Type, Func<object, bool>>();
+
+        public event PropertyChangedEventHandler PropertyChanged;
+
+        protected virtual void OnPropertyChanged(string propertyName)
+        {
+            _compiled.Clear();
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(propertyName));
+        }
+
+        /// <summary>The condition on <paramref name="parameterExpression"/> (the item).</summary>
+        protected abstract Expression CreateFilterExpression(ParameterExpression parameterExpression);
+
+        public Expression CreateFilterExpression(Expression instance)
+        {
+            var p = instance as ParameterExpression ?? Expression.Parameter(instance.Type, "item");
+            return CreateFilterExpression(p);
+        }
+
+        public bool SatisfiesFilter(object item)
+        {
+            if (item == null) return false;
+            var type = item.GetType();
+            if (!_compiled.TryGetValue(type, out var test))
+            {
+                var obj = Expression.Parameter(typeof(object), "o");
+                var typed = Expression.Parameter(type, "item");
+                var body = CreateFilterExpression(typed);
+                var lambda = Expression.Lambda<Func<object, bool>>(Expression.Block(new[] { typed },
+                    Expression.Assign(typed, Expression.Convert(obj, type)), body), obj);
+                _compiled[type] = test = lambda.Compile();
+            }
+            return test(item);
+        }
+    }
 }

@@ -9,6 +9,8 @@ using Xunit;
 
 namespace CS.Tests.DMS
 {
+    // The DMS keeps its state process-wide: the classes that start it (here and 128's host) run one after the other.
+    [Collection("Outlook stand-in")]
     public class DokumentenmanagementTests : IClassFixture<DmsFixture>
     {
         readonly DmsFixture _f;

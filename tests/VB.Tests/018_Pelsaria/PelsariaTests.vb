@@ -95,9 +95,18 @@ Namespace Pelsaria
             Assert.Empty(Lieferantenbuchungen("R-5000"))
 
             ' second click: the chosen rows are written
-            Assert.Null(AlvaRiaModel.ExecuteImportExport(Args("IMPORT", "Buchungsstapel", "Lieferant", "import.csv")).Error)
-            Assert.Empty(AlvaRiaModel.BuchungenImport)
-            Assert.Equal({"Rechnung|-595|0070001|Holz Maier AG", "Zahlung|595|0070001|Holz Maier AG"}, Lieferantenbuchungen("R-5000"))
+            Try
+                Assert.Null(AlvaRiaModel.ExecuteImportExport(Args("IMPORT", "Buchungsstapel", "Lieferant", "import.csv")).Error)
+                Assert.Empty(AlvaRiaModel.BuchungenImport)
+                Assert.Equal({"Rechnung|-595|0070001|Holz Maier AG", "Zahlung|595|0070001|Holz Maier AG"}, Lieferantenbuchungen("R-5000"))
+            Finally
+                ' the imported bookings have no DATEV accounts: the export tests on the same database must not see them
+                Using con As New SqlConnection(_db.ConnectionString("Velvelor001")), cmd As New SqlCommand("DELETE FROM OP_BuchungenLieferanten WHERE RechnungsNr = @r", con)
+                    cmd.Parameters.AddWithValue("r", "R-5000")
+                    con.Open()
+                    cmd.ExecuteNonQuery()
+                End Using
+            End Try
         End Sub
 
         <Fact>

@@ -49,3 +49,37 @@ Public Class DataAccessTests
     End Sub
 
 End Class
+
+''' <summary>DataAccess against the SQL Server stand-in: each logical database name reaches its own database.</summary>
+Public Class DataAccessSqlTests
+    Implements IClassFixture(Of DataAccessSqlTests.Databases)
+
+    Public Class Databases
+        Inherits [Shared].SqlServerStandIn
+        Public Sub New()
+            MyBase.New("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql")
+        End Sub
+    End Class
+
+    Private ReadOnly _Sql As Databases
+
+    Public Sub New(pSql As Databases)
+        _Sql = pSql
+    End Sub
+
+    <Fact>
+    Public Sub GlobalAndCompanyNames_ReachTheirOwnDatabase_WrongPasswordIsReported()
+        Dim da As New DataAccess With {.DBType = DataAccess.EnumDBType.SQLSERVER, .Server = _Sql.DataSource, .User = Databases.User, .Password = Databases.Password, .FirmenNr = 1}
+
+        Assert.True(da.GetTableExists("Velvelor", "Firma"))
+        Assert.True(da.GetTableExists("Projek", "Nachtrag"))
+        Assert.False(da.GetTableExists("Projek", "Firma"))
+        Assert.False(da.GetTableExists("Velvelor", "Nachtrag"))
+
+        Dim strErr As String = ""
+        da.Password = "falsch"
+        Assert.False(da.CheckDBConnection("Projek", strErr))
+        Assert.Contains("Login failed", strErr)
+    End Sub
+
+End Class
