@@ -3,6 +3,8 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+# kernel32 ini-API stand-in for Mono (stubs/kernel32); Common.VB copies it beside every program and test
+mkdir -p stubs/kernel32/bin && gcc -shared -fPIC -O2 -o stubs/kernel32/bin/libkernel32.so stubs/kernel32/kernel32.c
 dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = "test" ] || exit 0
 

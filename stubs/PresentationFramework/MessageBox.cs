@@ -27,11 +27,34 @@ namespace System.Windows
         }
     }
 
+    /// <summary>Base of the windows; the members that CdMsgBox.ShowDlg sets, so that its code compiles under Mono.</summary>
+    public class FrameworkElement
+    {
+        public object DataContext { get; set; }
+    }
+
     /// <summary>A window cannot be shown here; the type exists so that dialog classes load.</summary>
-    public class Window
+    public class Window : FrameworkElement
     {
         public Window() => throw new PlatformNotSupportedException("WPF windows cannot be shown here.");
+        public Window Owner { get; set; }
+        public bool ShowInTaskbar { get; set; }
+        public WindowStartupLocation WindowStartupLocation { get; set; }
+        public bool IsActive => false;
+        public bool? ShowDialog() => throw new PlatformNotSupportedException("WPF windows cannot be shown here.");
+        public event System.ComponentModel.CancelEventHandler Closing;
     }
+
+    public enum WindowStartupLocation { Manual = 0, CenterScreen = 1, CenterOwner = 2 }
+
+    /// <summary>No WPF application runs here: Current is null, as in a WinForms program.</summary>
+    public class Application
+    {
+        public static Application Current => null;
+        public WindowCollection Windows { get; } = new WindowCollection();
+    }
+
+    public sealed class WindowCollection : System.Collections.Generic.List<Window> { }
 }
 
 namespace System.Windows.Controls

@@ -227,7 +227,7 @@ namespace Syncfusion.UI.Xaml.Grid
         public GridSelectionController SelectionController { get; set; }
         public GridColumnSizerHelper GridColumnSizer { get; }
 
-        public static readonly new DependencyProperty SelectedItemsProperty = DependencyProperty.Register(nameof(SelectedItems), typeof(ObservableCollection<object>), typeof(SfDataGrid),
+        public static readonly DependencyProperty SelectedItemsProperty = DependencyProperty.Register(nameof(SelectedItems), typeof(ObservableCollection<object>), typeof(SfDataGrid),
             new FrameworkPropertyMetadata(new ObservableCollection<object>(), FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
         /// <summary>The selected items (the grid's selection is copied into it).</summary>
         public new ObservableCollection<object> SelectedItems { get => (ObservableCollection<object>)GetValue(SelectedItemsProperty); set => SetValue(SelectedItemsProperty, value); }

@@ -46,18 +46,62 @@ namespace Telerik.Windows.Controls.Map
 
     public abstract class MapProviderBase : DependencyObject { }
     public class OpenStreetMapProvider : MapProviderBase { public string APIKey { get; set; } public string StandardModeUserAgent { get; set; } }
-    public enum BingRestMapMode { Road, Aerial, AerialOnDemand, CanvasDark, CanvasLight, CanvasGray }
+    public enum MapMode { Road, Aerial, AerialOnDemand, CanvasDark, CanvasLight, CanvasGray }
+    public enum ArcGisMapMode { Aerial, Street, Topographic, Terrain, Physical, Shaded }
+
+    public class ArcGisMapProvider : MapProviderBase { public ArcGisMapMode Mode { get; set; } }
+
+    public class BingRestSearchLocationRequest
+    {
+        public string Query { get; set; }
+        public System.Globalization.CultureInfo Culture { get; set; }
+    }
+
+    public class BingRestSearchLocationCompletedEventArgs : EventArgs
+    {
+        public IList<object> Locations { get; } = new List<object>();
+    }
+
+    public class BingRestSearchLocationErrorEventArgs : EventArgs
+    {
+        public BingRestSearchLocationErrorEventArgs(Exception error) { Error = error; }
+        public Exception Error { get; }
+    }
+
+    /// <summary>
+    /// Bing Maps (REST). The map service is a signed-in web service that is not rebuilt here: a location search always ends in
+    /// SearchLocationError.
+    /// </summary>
     public class BingRestMapProvider : MapProviderBase
     {
         public BingRestMapProvider() { }
-        public BingRestMapProvider(BingRestMapMode mode, bool labelVisible, string key) { Mode = mode; IsLabelVisible = labelVisible; ApplicationId = key; }
+        public BingRestMapProvider(MapMode mode, bool labelVisible, string key) { Mode = mode; IsLabelVisible = labelVisible; ApplicationId = key; }
         public string ApplicationId { get; set; }
-        public BingRestMapMode Mode { get; set; }
+        public MapMode Mode { get; set; }
         public bool IsLabelVisible { get; set; }
+        public bool IsTileCachingEnabled { get; set; }
+
+        public event EventHandler<BingRestSearchLocationCompletedEventArgs> SearchLocationCompleted;
+        public event EventHandler<BingRestSearchLocationErrorEventArgs> SearchLocationError;
+
+        public void SearchLocationAsync(BingRestSearchLocationRequest request)
+            => SearchLocationError?.Invoke(this, new BingRestSearchLocationErrorEventArgs(new InvalidOperationException("Der Kartendienst (Bing Maps) ist hier nicht verfügbar.")));
     }
 
+    public enum DataMember { Location, Latitude, Longitude, ZoomRange, ZoomLevel, BaseZoomLevel, MinScale, MaxScale }
+
+    /// <summary>Which member of an item gives its place on the layer.</summary>
+    public class DataMapping
+    {
+        public DataMapping(string fieldName, DataMember member) { FieldName = fieldName; DataMember = member; }
+        public string FieldName { get; }
+        public DataMember DataMember { get; }
+    }
+
+    public class DataMappingCollection : ObservableCollection<DataMapping> { }
+
     /// <summary>Layer of map items (each item may carry its Location as an attached value).</summary>
-    public class InformationLayer : ItemsControl { }
+    public class InformationLayer : ItemsControl { public DataMappingCollection DataMappings { get; } = new DataMappingCollection(); }
     public class VisualizationLayer : ItemsControl { }
 
     public static class MapLayer
@@ -126,4 +170,16 @@ namespace Telerik.Windows.Controls
             ZoomLevel = span <= 0 ? 18 : (int)Math.Floor(Math.Log(360.0 / span, 2));
         }
     }
+}
+
+namespace Telerik.Windows.Controls.DataVisualization.Map.BingRest
+{
+    /// <summary>A search result: its bounding box (south, west, north, east).</summary>
+    public class Resource
+    {
+        public double[] BoundingBox { get; set; }
+        public string Name { get; set; }
+    }
+
+    public class Route { public double TravelDistance { get; set; } public double TravelDuration { get; set; } }
 }

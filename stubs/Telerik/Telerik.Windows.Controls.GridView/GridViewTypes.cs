@@ -159,6 +159,10 @@ namespace Telerik.Windows.Controls.GridView
         }
     }
 
+    public class GridViewHeaderRow : GridViewRow { }
+    public class GridViewFooterRow : GridViewRow { }
+    public class GridViewNewRow : GridViewRow { }
+
     /// <summary>Cell of the grid (made by <see cref="GridViewCellsPresenter"/>, target type of CellStyle).</summary>
     public class GridViewCell : DataGridCell
     {

@@ -47,7 +47,7 @@ namespace Telerik.Windows.Controls
             }));
         public int PageIndex { get => (int)GetValue(PageIndexProperty); set => SetValue(PageIndexProperty, value); }
 
-        public ObservableCollection<object> PagedSource { get; } = new ObservableCollection<object>();
+        public Telerik.Windows.Data.DataItemCollection PagedSource { get; } = new Telerik.Windows.Data.DataItemCollection();
         public int ItemCount => Source?.Cast<object>().Count() ?? 0;
         public int PageCount => PageSize <= 0 ? 1 : Math.Max(1, (ItemCount + PageSize - 1) / PageSize);
         public PagerDisplayModes DisplayMode { get; set; } = PagerDisplayModes.FirstLastPreviousNextNumeric;

@@ -53,6 +53,9 @@ namespace Telerik.Windows.Controls.GridView
 
         private static ControlTemplate _rowTemplate;
 
+        /// <summary>The grid's data (typed object as on the real control; a sequence is shown row by row).</summary>
+        public new object ItemsSource { get => base.ItemsSource; set => base.ItemsSource = (IEnumerable)value; }
+
         public GridViewDataControl()
         {
             SelectedItems = new ObservableCollection<object>();
@@ -118,7 +121,7 @@ namespace Telerik.Windows.Controls.GridView
         public event EventHandler<RowEventArgs> RowActivated;
         public event EventHandler DataLoaded;
         public event EventHandler<GridViewDataLoadingEventArgs> DataLoading;
-        public new event EventHandler<GridViewSortedEventArgs> Sorted;
+        public event EventHandler<GridViewSortedEventArgs> Sorted;
         public new event EventHandler<GridViewColumnEventArgs> ColumnReordered;
         public event EventHandler<ColumnWidthChangedEventArgs> ColumnWidthChanged;
         public new event EventHandler<GridViewSelectedCellsChangedEventArgs> SelectedCellsChanged;

@@ -202,7 +202,7 @@ namespace Telerik.Windows.Controls
 
         public string TextSearchPath { get => TextSearch.GetTextPath(this); set => TextSearch.SetTextPath(this, value); }
         public string SearchText { get => Text; set => Text = value; }
-        public new SelectionMode SelectionMode { get; set; }
+        public SelectionMode SelectionMode { get; set; }
         public ObservableCollection<object> SelectedItems { get; }
     }
 
@@ -212,5 +212,23 @@ namespace Telerik.Windows.Controls
         public static readonly DependencyProperty ValueMemberPathProperty = DependencyProperty.RegisterAttached("ValueMemberPath", typeof(string), typeof(AutoCompleteBox));
         public static string GetValueMemberPath(DependencyObject d) => (string)d.GetValue(ValueMemberPathProperty);
         public static void SetValueMemberPath(DependencyObject d, string value) => d.SetValue(ValueMemberPathProperty, value);
+    }
+}
+
+namespace Telerik.Windows.Controls.Calendar
+{
+    public enum CalendarButtonType { Day, TodayDay, Month, Year, Decade, WeekName, WeekNumber }
+
+    /// <summary>What a calendar button shows (the item given to day-button template/style selectors).</summary>
+    public class CalendarButtonContent
+    {
+        public CalendarButtonContent(DateTime date, string text, CalendarButtonType buttonType) { Date = date; Text = text; ButtonType = buttonType; }
+        public DateTime Date { get; }
+        public string Text { get; }
+        public CalendarButtonType ButtonType { get; }
+        public bool IsInAnotherView { get; set; }
+        public bool IsSelected { get; set; }
+        public bool IsEnabled { get; set; } = true;
+        public override string ToString() => Text;
     }
 }

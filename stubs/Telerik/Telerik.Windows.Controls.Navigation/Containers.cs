@@ -51,9 +51,63 @@ namespace Telerik.Windows.Controls
                 item.IsExpanded = !item.IsExpanded;
         }
 
+        /// <summary>Selected item, settable and bound two-way by default; setting it selects the item's container.</summary>
+        public static readonly new DependencyProperty SelectedItemProperty = DependencyProperty.Register(nameof(SelectedItem), typeof(object), typeof(RadTreeView),
+            new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => ((RadTreeView)d).SelectContainer(e.NewValue)));
+        public new object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
+
+        private void SelectContainer(object item)
+        {
+            if (item != null && !Equals(base.SelectedItem, item) && FindContainer(this, item) is TreeViewItem container) container.IsSelected = true;
+        }
+
+        private static TreeViewItem FindContainer(ItemsControl parent, object item)
+        {
+            foreach (var child in parent.Items)
+            {
+                if (!(parent.ItemContainerGenerator.ContainerFromItem(child) is TreeViewItem container)) continue;
+                if (Equals(child, item)) return container;
+                if (FindContainer(container, item) is TreeViewItem found) return found;
+            }
+            return null;
+        }
+
+        /// <summary>The item reached by the path's segments, level by level: a segment matches an item's text
+        /// (the property named by TextSearch.TextPath, else the item's header or ToString()). Opens the items on the way.</summary>
+        public RadTreeViewItem GetItemByPath(string path, string separator)
+        {
+            if (string.IsNullOrEmpty(path)) return null;
+            ItemsControl parent = this;
+            RadTreeViewItem found = null;
+            foreach (var segment in path.Split(new[] { separator }, System.StringSplitOptions.None))
+            {
+                if (found != null) found.IsExpanded = true;
+                parent.ApplyTemplate();
+                parent.UpdateLayout();
+                found = null;
+                foreach (var child in parent.Items)
+                {
+                    var container = parent.ItemContainerGenerator.ContainerFromItem(child) as RadTreeViewItem ?? child as RadTreeViewItem;
+                    if (container != null && string.Equals(ItemText(child), segment)) { found = container; break; }
+                }
+                if (found == null) return null;
+                parent = found;
+            }
+            return found;
+        }
+
+        private string ItemText(object item)
+        {
+            var textPath = TextSearch.GetTextPath(this);
+            if (!string.IsNullOrEmpty(textPath))
+                return item?.GetType().GetProperty(textPath)?.GetValue(item)?.ToString();
+            return (item is HeaderedItemsControl h ? h.Header : item)?.ToString();
+        }
+
         protected override void OnSelectedItemChanged(RoutedPropertyChangedEventArgs<object> e)
         {
             base.OnSelectedItemChanged(e);
+            SelectedItem = e.NewValue;
             var removed = e.OldValue == null ? new object[0] : new[] { e.OldValue };
             var added = e.NewValue == null ? new object[0] : new[] { e.NewValue };
             if (SelectionMode == SelectionMode.Single) SelectedItems.Clear();

@@ -57,7 +57,7 @@ namespace Telerik.Windows.Controls
 
         private DependencyObject _clicked;
 
-        public static readonly DependencyProperty ContextMenuProperty = DependencyProperty.RegisterAttached("ContextMenu", typeof(RadContextMenu), typeof(RadContextMenu),
+        public static readonly new DependencyProperty ContextMenuProperty = DependencyProperty.RegisterAttached("ContextMenu", typeof(RadContextMenu), typeof(RadContextMenu),
             new PropertyMetadata(null, (d, e) => { if (d is FrameworkElement fe) fe.ContextMenu = (ContextMenu)e.NewValue; }));
         public static RadContextMenu GetContextMenu(DependencyObject d) => (RadContextMenu)d.GetValue(ContextMenuProperty);
         public static void SetContextMenu(DependencyObject d, RadContextMenu value) => d.SetValue(ContextMenuProperty, value);

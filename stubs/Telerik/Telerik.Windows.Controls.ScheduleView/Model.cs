@@ -10,6 +10,8 @@ using System.Windows.Media;
 
 namespace Telerik.Windows.Controls.ScheduleView
 {
+    using Telerik.Windows.Controls;
+
     public interface IDateSpan
     {
         DateTime Start { get; }
@@ -26,13 +28,6 @@ namespace Telerik.Windows.Controls.ScheduleView
     public interface IOccurrence : IDateSpan
     {
         IAppointment Appointment { get; }
-    }
-
-    public interface IResource
-    {
-        string ResourceName { get; }
-        string ResourceType { get; }
-        string DisplayName { get; }
     }
 
     public interface IAppointment : INotifyPropertyChanged
@@ -130,45 +125,6 @@ namespace Telerik.Windows.Controls.ScheduleView
         public DateTime End => Appointment.End;
     }
 
-    /// <summary>A resource (person, machine, project) that appointments are booked on.</summary>
-    public class Resource : IResource, INotifyPropertyChanged
-    {
-        public Resource() { }
-        public Resource(string resourceName) { ResourceName = resourceName; DisplayName = resourceName; }
-        public Resource(string resourceName, string resourceType) : this(resourceName) { ResourceType = resourceType; }
-        public string ResourceName { get; set; }
-        public string ResourceType { get; set; }
-        public string DisplayName { get; set; }
-        public event PropertyChangedEventHandler PropertyChanged;
-        protected void OnPropertyChanged(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
-        public override string ToString() => DisplayName ?? ResourceName;
-        public override bool Equals(object obj) => obj is IResource r && r.ResourceName == ResourceName && r.ResourceType == ResourceType;
-        public override int GetHashCode() => (ResourceName ?? "").GetHashCode() ^ (ResourceType ?? "").GetHashCode();
-    }
-
-    public class ResourceCollection : ObservableCollection<IResource> { }
-
-    public class Category
-    {
-        public Category() { }
-        public Category(string categoryName, Brush categoryBrush) { CategoryName = categoryName; CategoryBrush = categoryBrush; DisplayName = categoryName; }
-        public string CategoryName { get; set; }
-        public string DisplayName { get; set; }
-        public Brush CategoryBrush { get; set; }
-    }
-
-    public class TimeMarker
-    {
-        public TimeMarker() { }
-        public TimeMarker(string timeMarkerName, Brush timeMarkerBrush) { TimeMarkerName = timeMarkerName; TimeMarkerBrush = timeMarkerBrush; }
-        public string TimeMarkerName { get; set; }
-        public Brush TimeMarkerBrush { get; set; }
-        public static TimeMarker Free { get; } = new TimeMarker("Free", Brushes.White);
-        public static TimeMarker Tentative { get; } = new TimeMarker("Tentative", Brushes.LightBlue);
-        public static TimeMarker Busy { get; } = new TimeMarker("Busy", Brushes.Blue);
-        public static TimeMarker OutOfOffice { get; } = new TimeMarker("OutOfOffice", Brushes.Purple);
-    }
-
     /// <summary>A span of time on some resources (a cell of the schedule).</summary>
     public class Slot : IDateSpan
     {
@@ -201,6 +157,53 @@ namespace Telerik.Windows.Controls.ScheduleView
 namespace Telerik.Windows.Controls
 {
     using Telerik.Windows.Controls.ScheduleView;
+
+    public class Category
+    {
+        public Category() { }
+        public Category(string categoryName, Brush categoryBrush) { CategoryName = categoryName; CategoryBrush = categoryBrush; DisplayName = categoryName; }
+        public string CategoryName { get; set; }
+        public string DisplayName { get; set; }
+        public Brush CategoryBrush { get; set; }
+    }
+
+    public interface IResource
+    {
+        string ResourceName { get; }
+        string ResourceType { get; }
+        string DisplayName { get; }
+    }
+
+    /// <summary>A resource (person, machine, project) that appointments are booked on.</summary>
+    public class Resource : IResource, INotifyPropertyChanged
+    {
+        public Resource() { }
+        public Resource(string resourceName) { ResourceName = resourceName; DisplayName = resourceName; }
+        public Resource(string resourceName, string resourceType) : this(resourceName) { ResourceType = resourceType; }
+        public string ResourceName { get; set; }
+        public string ResourceType { get; set; }
+        public string DisplayName { get; set; }
+        public event PropertyChangedEventHandler PropertyChanged;
+        protected void OnPropertyChanged(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
+        public override string ToString() => DisplayName ?? ResourceName;
+        public override bool Equals(object obj) => obj is IResource r && r.ResourceName == ResourceName && r.ResourceType == ResourceType;
+        public override int GetHashCode() => (ResourceName ?? "").GetHashCode() ^ (ResourceType ?? "").GetHashCode();
+    }
+
+    public class ResourceCollection : ObservableCollection<IResource> { }
+
+    public class TimeMarker
+    {
+        public TimeMarker() { }
+        public TimeMarker(string timeMarkerName, Brush timeMarkerBrush) { TimeMarkerName = timeMarkerName; TimeMarkerBrush = timeMarkerBrush; }
+        public string TimeMarkerName { get; set; }
+        public Brush TimeMarkerBrush { get; set; }
+        public static TimeMarker Free { get; } = new TimeMarker("Free", Brushes.White);
+        public static TimeMarker Tentative { get; } = new TimeMarker("Tentative", Brushes.LightBlue);
+        public static TimeMarker Busy { get; } = new TimeMarker("Busy", Brushes.Blue);
+        public static TimeMarker OutOfOffice { get; } = new TimeMarker("OutOfOffice", Brushes.Purple);
+    }
+
 
     /// <summary>A kind of resource with its resources (shown as rows or columns of a grouped schedule).</summary>
     [System.Windows.Markup.ContentProperty(nameof(Resources))]

@@ -21,19 +21,6 @@ namespace Telerik.Windows.Controls.ScheduleView
     public enum StepScale { Day, Hour, Minute, Month }
     public enum GroupBy { None, HorizontalLocation, VerticalLocation }
 
-    public class SchedulerDialogViewModel : INotifyPropertyChanged
-    {
-        public event PropertyChangedEventHandler PropertyChanged;
-        protected void OnPropertyChanged(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
-    }
-
-    public class AppointmentDialogViewModel : SchedulerDialogViewModel
-    {
-        public AppointmentDialogViewModel(IOccurrence occurrence, AppointmentViewMode mode) { Occurrence = occurrence; ViewMode = mode; }
-        public IOccurrence Occurrence { get; }
-        public AppointmentViewMode ViewMode { get; }
-    }
-
     /// <summary>Formats the labels of the time ruler.</summary>
     public class TimeRulerFormatProvider
     {
@@ -78,6 +65,19 @@ namespace Telerik.Windows.Controls.ScheduleView
 
 namespace Telerik.Windows.Controls
 {
+    public class SchedulerDialogViewModel : INotifyPropertyChanged
+    {
+        public event PropertyChangedEventHandler PropertyChanged;
+        protected void OnPropertyChanged(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
+    }
+
+    public class AppointmentDialogViewModel : SchedulerDialogViewModel
+    {
+        public AppointmentDialogViewModel(IOccurrence occurrence, AppointmentViewMode mode) { Occurrence = occurrence; ViewMode = mode; }
+        public IOccurrence Occurrence { get; }
+        public AppointmentViewMode ViewMode { get; }
+    }
+
     /// <summary>How one view of the schedule shows time (day, week, month, timeline).</summary>
     public abstract class ViewDefinitionBase : DependencyObject
     {

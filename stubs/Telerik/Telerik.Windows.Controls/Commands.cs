@@ -49,6 +49,9 @@ namespace Telerik.Windows.Controls
         protected virtual void OnPropertyChanged(string propertyName)
             => PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(propertyName));
 
+        protected void RaisePropertyChanged([System.Runtime.CompilerServices.CallerMemberName] string propertyName = null)
+            => OnPropertyChanged(propertyName);
+
         protected void OnPropertyChanged<T>(System.Linq.Expressions.Expression<System.Func<T>> property)
             => OnPropertyChanged(((System.Linq.Expressions.MemberExpression)property.Body).Member.Name);
 

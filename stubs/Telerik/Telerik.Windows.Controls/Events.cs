@@ -42,6 +42,20 @@ namespace Telerik.Windows.Controls
 
     public delegate void SelectionChangeEventHandler(object sender, SelectionChangeEventArgs e);
 
+    /// <summary>Selection about to change: the handler may set Cancel to keep the old selection.</summary>
+    public class SelectionChangingEventArgs : Telerik.Windows.RadRoutedEventArgs
+    {
+        public SelectionChangingEventArgs(IList<object> removedItems, IList<object> addedItems)
+        {
+            RemovedItems = removedItems;
+            AddedItems = addedItems;
+        }
+
+        public IList<object> AddedItems { get; }
+        public IList<object> RemovedItems { get; }
+        public bool Cancel { get; set; }
+    }
+
     /// <summary>Selection change of a Telerik selector (tab control, list box…): the WPF arguments.</summary>
     public class RadSelectionChangedEventArgs : SelectionChangedEventArgs
     {

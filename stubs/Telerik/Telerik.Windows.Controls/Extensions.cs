@@ -38,3 +38,12 @@ namespace Telerik.Windows.Controls
         public static T FindChildByType<T>(this DependencyObject element) where T : DependencyObject => element.ChildrenOfType<T>().FirstOrDefault();
     }
 }
+
+namespace Telerik.Windows.Input.Touch
+{
+    /// <summary>Touch support of the Telerik controls (switched on or off for the whole application).</summary>
+    public static class TouchManager
+    {
+        public static bool IsTouchEnabled { get; set; } = true;
+    }
+}

@@ -7,6 +7,9 @@ using System.Windows.Data;
 
 namespace Telerik.Windows.Data
 {
+    /// <summary>The items shown by a data control (a page of a pager).</summary>
+    public class DataItemCollection : System.Collections.ObjectModel.ObservableCollection<object> { }
+
     /// <summary>A group of a collection view: its key and its items (or subgroups).</summary>
     public class QueryableCollectionViewGroup
     {

@@ -51,8 +51,8 @@ namespace Net10.Tests.Windows.Part030
             Assert.Equal(new[] { "AW: Projekt 24017 Dachsanierung" }, world.Subjects(world.ProjectFolder("24017")));
             Assert.Equal(new[] { "Projekt P31005 Angebot" }, world.Subjects(world.ProjectFolder("31005")));
             Assert.Equal(3, world.Subjects(WinMailProWorld.Inbox).Count);
-            Assert.Contains((1, "K1001", "P24017", false), _dms.Calls);
-            Assert.Contains((2, "K2001", "P31005", false), _dms.Calls);
+            Assert.True(_dms.Calls.Contains((1, "K1001", "P24017", false)) && _dms.Calls.Contains((2, "K2001", "P31005", false)),
+                "Imports: " + string.Join(", ", _dms.Calls) + "\nLog:\n" + string.Join("\n", world.Logs.Messages));
         }
 
         [Fact]
