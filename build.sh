@@ -22,7 +22,7 @@ for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   p=$(grep -o 'passed="[0-9]*"' "testresults/$name.xml" | head -1 | tr -dc 0-9); passed=$((passed + ${p:-0}))
   f=$(grep -o 'failed="[0-9]*"' "testresults/$name.xml" | head -1 | tr -dc 0-9); failed=$((failed + ${f:-0}))
 done
-for proj in tests/Net10.Tests/Net10.Tests.csproj; do
+for proj in tests/Net10.Tests/Net10.Tests.csproj tests/Net10.Tests.Windows/Net10.Tests.Windows.csproj; do
   dotnet test "$proj" --no-build -nologo | tee testresults/net10.log || rc=1
   p=$(grep -o 'Passed: *[0-9]*' testresults/net10.log | tail -1 | tr -dc 0-9); passed=$((passed + ${p:-0}))
   f=$(grep -o 'Failed: *[0-9]*' testresults/net10.log | tail -1 | tr -dc 0-9); failed=$((failed + ${f:-0}))

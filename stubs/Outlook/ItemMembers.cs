@@ -14,7 +14,7 @@ namespace Microsoft.Office.Interop.Outlook
     public enum OlFlagIcon { }
     public enum OlFlagStatus { }
     public enum OlGender { }
-    public enum OlImportance { }
+    public enum OlImportance { olImportanceLow = 0, olImportanceNormal = 1, olImportanceHigh = 2 }
     public enum OlMailingAddress { }
     public enum OlMarkInterval { }
     public enum OlMeetingResponse { }

@@ -227,5 +227,15 @@ namespace Microsoft.Office.Interop.Outlook
         public int Count => list.Count;
         public Attachment this[object index] => list[Convert.ToInt32(index) - 1];
         public IEnumerator GetEnumerator() => list.GetEnumerator();
+
+        /// <summary>Attaches a file (Source is its path); the attachment is named after the file unless DisplayName is given.</summary>
+        public Attachment Add(object Source, object Type = null, object Position = null, object DisplayName = null)
+        {
+            var path = Convert.ToString(Source);
+            var name = DisplayName as string ?? System.IO.Path.GetFileName(path);
+            var attachment = new Attachment(list.Count + 1, name, System.IO.File.ReadAllBytes(path));
+            list.Add(attachment);
+            return attachment;
+        }
     }
 }

@@ -20,6 +20,9 @@ namespace Microsoft.Office.Interop.Outlook
         public NameSpace Session { get; } = new NameSpace();
         public NameSpace GetNamespace(string type) => Session;
 
+        /// <summary>The explorer window: there is none here, so nothing is ever selected in it.</summary>
+        public Explorer ActiveExplorer() => new Explorer();
+
         public object CreateItem(OlItemType itemType)
         {
             switch (itemType)
@@ -29,6 +32,19 @@ namespace Microsoft.Office.Interop.Outlook
                 default: return new MailItem();
             }
         }
+    }
+
+    public class Explorer
+    {
+        public Selection Selection { get; } = new Selection();
+    }
+
+    public class Selection : IEnumerable
+    {
+        private readonly List<object> list = new List<object>();
+        public int Count => list.Count;
+        public object this[object index] => list[Convert.ToInt32(index) - 1];
+        public IEnumerator GetEnumerator() => list.GetEnumerator();
     }
 
     public class NameSpace
