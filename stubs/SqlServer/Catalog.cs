@@ -195,6 +195,17 @@ CREATE TEMP VIEW sys_indexes AS SELECT i.name, t.rowid AS object_id, CASE WHEN i
         return cmd.ExecuteScalar() as long?;
     }
 
+    /// <summary>INDEXPROPERTY(object_id, index, …): the index's id when the table has an index of that name, else NULL.</summary>
+    public long? IndexId(long? objectId, string index)
+    {
+        using var cmd = _conn.CreateCommand();
+        cmd.Transaction = _tx;
+        cmd.CommandText = "SELECT i.rowid FROM sqlite_master i JOIN sqlite_master t ON t.name = i.tbl_name WHERE i.type = 'index' AND i.name = @i COLLATE NOCASE AND t.rowid = @t";
+        cmd.Parameters.AddWithValue("@i", index);
+        cmd.Parameters.AddWithValue("@t", (object)objectId ?? DBNull.Value);
+        return cmd.ExecuteScalar() as long?;
+    }
+
     public long? ColLength(string table, string column)
     {
         using var cmd = _conn.CreateCommand();

@@ -205,6 +205,7 @@ public static class Translator
             }),
         R("DELETE without FROM", @"^\s*DELETE\s+(?!FROM\b)", "DELETE FROM "),
         R("TRUNCATE TABLE", @"^\s*TRUNCATE\s+TABLE\s+", "DELETE FROM "),
+        R("DROP INDEX i ON t", $@"^\s*DROP\s+INDEX\s+({Ident})\s+ON\s+(?:temp\.)?{Ident}\s*;?\s*$", "DROP INDEX $1"),
         R("(NON)CLUSTERED", @"\b(?:NON)?CLUSTERED\b", ""),
         R("ON [PRIMARY]", @"\b(?:ON|TEXTIMAGE_ON)\s+""?PRIMARY""?(?=\s|$|;)", ""),
         R("index options", @"\bWITH\s*\(\s*(?:PAD_INDEX|STATISTICS_NORECOMPUTE|IGNORE_DUP_KEY|ALLOW_ROW_LOCKS|ALLOW_PAGE_LOCKS|FILLFACTOR|SORT_IN_TEMPDB|DROP_EXISTING|ONLINE|OPTIMIZE_FOR_SEQUENTIAL_KEY|DATA_COMPRESSION)[^)]*\)", ""),

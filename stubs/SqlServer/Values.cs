@@ -175,6 +175,7 @@ public static class Values
         c.CreateFunction("OBJECT_ID", (string name) => engine.ObjectId(name));
         c.CreateFunction("OBJECT_ID", (string name, string type) => engine.ObjectId(name));
         c.CreateFunction("COL_LENGTH", (string table, string col) => engine.ColLength(table, col));
+        c.CreateFunction("INDEXPROPERTY", (long? objectId, string index, string property) => engine.IndexId(objectId, index));
         c.CreateFunction("DB_ID", (string name) => engine.DbId(name));
         c.CreateFunction("DB_NAME", () => engine.Database);
     }

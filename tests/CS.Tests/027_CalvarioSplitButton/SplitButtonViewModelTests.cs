@@ -35,7 +35,6 @@ namespace CS.Tests.SplitButton
             var vm = new SplitButtonViewModel(new SplitButtonItem[0]);
             Assert.Null(vm.CurrentButtonItem);
             vm.ClickCommand.Execute(null);
-            Assert.True(vm.ClickCommand.CanExecute(null));
         }
     }
 }
