@@ -18,7 +18,8 @@ mkdir -p testresults
 passed=0; failed=0; rc=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   name=$(basename "$dll" .dll)
-  mono "$runner" "$dll" -noappdomain -xml "testresults/$name.xml" || rc=1
+  # one test class at a time: the programs keep process-wide state (registry, DMS, console)
+  mono "$runner" "$dll" -noappdomain -parallel none -xml "testresults/$name.xml" || rc=1
   p=$(grep -o 'passed="[0-9]*"' "testresults/$name.xml" | head -1 | tr -dc 0-9); passed=$((passed + ${p:-0}))
   f=$(grep -o 'failed="[0-9]*"' "testresults/$name.xml" | head -1 | tr -dc 0-9); failed=$((failed + ${f:-0}))
 done

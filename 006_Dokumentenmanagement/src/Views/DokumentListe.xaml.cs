@@ -15,6 +15,7 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
+using Label = System.Windows.Controls.Label;
 
 namespace Dokumentenmanagement.Views
 {

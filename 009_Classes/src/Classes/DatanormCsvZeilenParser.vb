@@ -176,13 +176,97 @@ Namespace Classes
 
     End Class
 
+    ''' <summary>
+    ''' DATANORM 5 carries one article per P record and one text line per T record:
+    ''' P;Artikelnummer;Preiskennzeichen;Preiseinheit;Preis;Rabattgruppe;Rabattkennzeichen;Rabatt (three pairs);Gültig ab
+    ''' T;Verarbeitungskennzeichen;Textnummer;Textart;Zeilennummer;Text
+    ''' Trailing empty fields may be left off, so a missing column reads as empty.
+    ''' </summary>
     Public Class DatanormCsvZeilenParserDN5
         Inherits DatanormCsvZeilenParserBase
 
+        Private Shared Function Feld(parrCsvZeile() As String, piSpalte As Integer) As String
+            Return If(piSpalte < parrCsvZeile.Length, parrCsvZeile(piSpalte), "")
+        End Function
+
         Protected Overrides Sub PSatzParsen(pPreisAenderung As DatanormZeilePSatz, parrCsvZeile() As String)
+
+            ' The P record of version 5 has no processing flag: it always changes the price of an
+            ' existing article.
+            pPreisAenderung.VerarbeitungsKz = "A"
+
+            'ArtikelNr ermitteln
+            Dim strArtikelNr = Feld(parrCsvZeile, 1)
+            If String.IsNullOrWhiteSpace(strArtikelNr) Then
+                Exit Sub
+            End If
+
+            'Preis
+            Dim iPreisKz As Integer
+            Dim strPreisKz = Feld(parrCsvZeile, 2)
+            If String.IsNullOrWhiteSpace(strPreisKz) Then
+                iPreisKz = Nothing
+            Else
+                iPreisKz = strPreisKz
+            End If
+
+            'Bruttopreis in hundredths; column 3, the price unit, is not used (as in DATANORM 4)
+            Dim strBruttopreis = Feld(parrCsvZeile, 4)
+            Dim dblBruttopreis As Double?
+            If String.IsNullOrWhiteSpace(strBruttopreis) Or Not IsNumeric(strBruttopreis) Then
+                dblBruttopreis = Nothing
+            Else
+                dblBruttopreis = CDbl(strBruttopreis) / 100
+            End If
+
+            'Rabatte: the discount group has a column of its own, then three code/value pairs
+            Dim listRabatte As New List(Of DatanormZeilePSatzRabatt)
+            Dim strRabattgruppe = Feld(parrCsvZeile, 5)
+            If Not String.IsNullOrWhiteSpace(strRabattgruppe) Then
+                listRabatte.Add(New DatanormZeilePSatzRabatt With {.RabattKz = RabattKz.Rabattgruppe, .RabattGruppe = strRabattgruppe})
+            End If
+            For iRabatt = 6 To 10 Step 2
+                Dim strRabattKz = Feld(parrCsvZeile, iRabatt)
+                Dim strRabattValue = Feld(parrCsvZeile, iRabatt + 1)
+
+                If Not String.IsNullOrWhiteSpace(strRabattKz) Then
+                    Dim pRabatt = New DatanormZeilePSatzRabatt
+                    Select Case CInt(strRabattKz)
+                        Case 0
+                            pRabatt.RabattKz = RabattKz.Rabattgruppe
+                            pRabatt.RabattGruppe = strRabattValue
+                        Case 1
+                            pRabatt.RabattKz = RabattKz.Rabattsatz
+                            pRabatt.Rabatt = CDbl(strRabattValue) / 100
+                        Case 2
+                            pRabatt.RabattKz = RabattKz.Multi
+                            pRabatt.Rabatt = CDbl(strRabattValue) / 1000
+                        Case 3
+                            pRabatt.RabattKz = RabattKz.Teuerungszuschlag
+                            pRabatt.Rabatt = CDbl(strRabattValue) / 100
+                    End Select
+                    listRabatte.Add(pRabatt)
+                End If
+            Next
+
+            'Preis hinzufügen, wenn vorhanden
+            If iPreisKz <> Nothing Then
+                pPreisAenderung.Artikel.Add(New DatanormZeilePSatzArtikel With {.Zeile = pPreisAenderung, .ArtikelNr = strArtikelNr, .PreisKz = iPreisKz, .Preis = dblBruttopreis, .Rabatte = listRabatte})
+            End If
+
         End Sub
 
         Protected Overrides Sub TSatzParsen(plisDatanormZeilen As List(Of IDatanormZeile), parrCsvZeile() As String)
+
+            'Wenn keine Zeilennummer dort, Satz verlassen
+            Dim strZeilennummer = Feld(parrCsvZeile, 4)
+            If String.IsNullOrEmpty(strZeilennummer) Then
+                Exit Sub
+            End If
+
+            Dim TSatz = New DatanormZeileTSatz With {.VerarbeitungsKz = Feld(parrCsvZeile, 1), .Langtextnummer = Feld(parrCsvZeile, 2), .Zeilennummer = CInt(strZeilennummer), .Langtext = Feld(parrCsvZeile, 5) & vbCrLf}
+            plisDatanormZeilen.Add(TSatz)
+
         End Sub
     End Class
 

@@ -47,6 +47,14 @@ namespace Telerik.Windows.Controls
 
         internal GridViewDataControl Owner { get; set; }
 
+        public static readonly DependencyProperty DataContextProperty = DependencyProperty.Register(nameof(DataContext), typeof(object), typeof(GridViewColumn));
+        /// <summary>Source of the bindings set with <see cref="SetBinding"/>.</summary>
+        public object DataContext { get => GetValue(DataContextProperty); set => SetValue(DataContextProperty, value); }
+        /// <summary>Binds a property of the column to the path on its <see cref="DataContext"/>.</summary>
+        public BindingExpressionBase SetBinding(DependencyProperty dp, string path)
+            => BindingOperations.SetBinding(this, dp, new Binding(path) { Source = DataContext });
+        public GridViewTabStop TabStopMode { get; set; }
+
         /// <summary>Key pressed in a cell of this column.</summary>
         public event KeyEventHandler PreviewKeyDown;
         internal void RaisePreviewKeyDown(object cell, KeyEventArgs e) => PreviewKeyDown?.Invoke(cell, e);
@@ -92,7 +100,8 @@ namespace Telerik.Windows.Controls
             }
         }
 
-        public string DataFormatString { get; set; }
+        public static readonly DependencyProperty DataFormatStringProperty = DependencyProperty.Register(nameof(DataFormatString), typeof(string), typeof(GridViewBoundColumnBase));
+        public string DataFormatString { get => (string)GetValue(DataFormatStringProperty); set => SetValue(DataFormatStringProperty, value); }
         public string GroupMemberPath { get; set; }
 
         /// <summary>The column's filter (by its bound member).</summary>
@@ -145,6 +154,9 @@ namespace Telerik.Windows.Controls
     }
 
     public class GridViewDataColumn : GridViewBoundColumnBase { }
+
+    /// <summary>Whether the cells of a column take the keyboard focus on Tab.</summary>
+    public enum GridViewTabStop { Default, Skip }
 
     public class GridViewDecimalColumn : GridViewDataColumn { }
 

@@ -33,17 +33,10 @@ namespace Telerik.Windows.Controls
         public static implicit operator GridViewLength(double pixels) => new GridViewLength(pixels);
 
         public override string ToString() => new DataGridLengthConverter().ConvertToInvariantString((DataGridLength)this);
-    }
-
-    /// <summary>Reads "Auto", "*", "2*", "100" (the WPF DataGridLength syntax).</summary>
-    public class GridViewLengthConverter : TypeConverter
-    {
-        private static readonly DataGridLengthConverter Inner = new DataGridLengthConverter();
-        public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType) => Inner.CanConvertFrom(context, sourceType);
-        public override bool CanConvertTo(ITypeDescriptorContext context, Type destinationType) => destinationType == typeof(string) || base.CanConvertTo(context, destinationType);
-        public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value) => (GridViewLength)(DataGridLength)Inner.ConvertFrom(context, culture, value);
-        public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, object value, Type destinationType)
-            => value is GridViewLength l && destinationType == typeof(string) ? Inner.ConvertTo(context, culture, (DataGridLength)l, destinationType) : base.ConvertTo(context, culture, value, destinationType);
+        public static bool operator ==(GridViewLength a, GridViewLength b) => a.Value == b.Value && a.UnitType == b.UnitType;
+        public static bool operator !=(GridViewLength a, GridViewLength b) => !(a == b);
+        public override bool Equals(object obj) => obj is GridViewLength l && l == this;
+        public override int GetHashCode() => Value.GetHashCode() ^ (int)UnitType;
     }
 
     /// <summary>The grid's columns, also by UniqueName (kept in step with the DataGrid's own column list).</summary>
@@ -141,6 +134,17 @@ namespace Telerik.Windows.Controls
 
 namespace Telerik.Windows.Controls.GridView
 {
+    /// <summary>Reads "Auto", "*", "2*", "100" (the WPF DataGridLength syntax).</summary>
+    public class GridViewLengthConverter : TypeConverter
+    {
+        private static readonly DataGridLengthConverter Inner = new DataGridLengthConverter();
+        public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType) => Inner.CanConvertFrom(context, sourceType);
+        public override bool CanConvertTo(ITypeDescriptorContext context, Type destinationType) => destinationType == typeof(string) || base.CanConvertTo(context, destinationType);
+        public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value) => (GridViewLength)(DataGridLength)Inner.ConvertFrom(context, culture, value);
+        public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, object value, Type destinationType)
+            => value is GridViewLength l && destinationType == typeof(string) ? Inner.ConvertTo(context, culture, (DataGridLength)l, destinationType) : base.ConvertTo(context, culture, value, destinationType);
+    }
+
     /// <summary>Row of the grid (the DataGrid's row container).</summary>
     public class GridViewRow : DataGridRow
     {

@@ -24,10 +24,16 @@ namespace Telerik.Windows.Controls
     }
 }
 
+namespace Telerik.Windows.Controls
+{
+    /// <summary>Base of the Telerik data controls (items of the grid).</summary>
+    public class DataControl : DataGrid { }
+}
+
 namespace Telerik.Windows.Controls.GridView
 {
     /// <summary>The grid on the WPF DataGrid: Telerik columns, descriptors, events and commands.</summary>
-    public class GridViewDataControl : DataGrid
+    public class GridViewDataControl : DataControl
     {
         private bool _syncing;
         private GridViewCell _currentCell;

@@ -167,6 +167,19 @@ namespace Telerik.Windows.Data
                 ? FilterDescriptors.All(f => f.SatisfiesFilter(item))
                 : FilterDescriptors.Any(f => f.SatisfiesFilter(item));
         }
+
+        /// <summary>The condition of all (And) or any (Or) descriptors on <paramref name="instance"/> (the item).</summary>
+        public Expression CreateFilterExpression(Expression instance)
+        {
+            Expression result = null;
+            foreach (var f in FilterDescriptors)
+            {
+                var part = f is FilterDescriptorBase b ? b.CreateFilterExpression(instance)
+                    : Expression.Call(Expression.Constant(f), typeof(IFilterDescriptor).GetMethod(nameof(IFilterDescriptor.SatisfiesFilter)), Expression.Convert(instance, typeof(object)));
+                result = result == null ? part : LogicalOperator == FilterCompositionLogicalOperator.And ? Expression.AndAlso(result, part) : Expression.OrElse(result, part);
+            }
+            return result ?? Expression.Constant(true);
+        }
     }
 
     public class FilterDescriptorCollection : ObservableCollection<IFilterDescriptor>

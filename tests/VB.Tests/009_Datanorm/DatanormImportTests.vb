@@ -98,6 +98,30 @@ Public Class DatanormImportTests
     End Sub
 
     <Fact>
+    Public Sub Datanorm5_ArticleAndPriceFiles_FillLongTextsArticlesAndSupplierData()
+        Exec("DELETE FROM [SArtik_Einfügetexte]")
+        Exec("DELETE FROM SArtik_Stammdaten")
+        Exec("DELETE FROM SArtik_Lieferantendaten")
+        Exec("DELETE FROM Firmen_Rabatt")
+        Exec("INSERT INTO SArtik_Stammdaten (ArtikelNr, RecordNr, NettoEK, Lagerpreis, Verwaltung, Festpreis) VALUES " &
+             "('5711', 1, 100, 100, '', 0), ('5712', 2, 100, 100, '', 0), ('5713', 3, 100, 100, '', 0)")
+        Exec("INSERT INTO SArtik_Lieferantendaten (ArtikelNr, LieferantenNr, NettoEK, Rabatt) VALUES ('5711', 'L100', 1, 0)")
+        Exec("INSERT INTO Firmen_Rabatt (LieferantNr, Nummer, Gruppe, Rabatt) VALUES ('L100', 1, 'RG1', 25)")
+
+        ' Version 5: header "V;050;…", one text line per T record (number, kind, line, text).
+        RunImport("Datanorm5", "DATANORM")
+        Assert.Equal({"TX5711|Kupferrohr für Heizung" & vbCrLf & "Länge 25 m" & vbCrLf & "|T|ADDNEW", "TX5712|Pressfitting 18 mm" & vbCrLf & "|T|ADDNEW"},
+                     Rows("SELECT TextNr, [Text], DatanormSatzArt, ActionInDB FROM [SArtik_Einfügetexte] ORDER BY TextNr"))
+
+        ' One article per P record: 5711 gross 200 with 15.5 % from the record; 5712 net 98 on a line cut short after
+        ' the price; 5713 gross 200 with its discount group in a column of its own (RG1: the supplier's 25 %).
+        RunImport("Datpreis5", "DATPREIS")
+        Assert.Equal({"5711|169.00|15.50||DATANORM4 (DATPREIS)", "5712|98.00|0.00||DATANORM4 (DATPREIS)", "5713|150.00|25.00|RG1|DATANORM4 (DATPREIS)"},
+                     Rows("SELECT ArtikelNr, NettoEK, Rabatt, Rabattgruppe, [GeändertWer] FROM SArtik_Stammdaten ORDER BY ArtikelNr"))
+        Assert.Equal({"5711|L100|169.00|15.50"}, Rows("SELECT ArtikelNr, LieferantenNr, NettoEK, Rabatt FROM SArtik_Lieferantendaten"))
+    End Sub
+
+    <Fact>
     Public Sub Parser_ReadsTheDatanorm4RecordLayouts()
         Dim strVorlauf As String = File.ReadAllLines(Path.Combine(DataDir, "Datanorm4", "Datanorm.001"), Encoding.GetEncoding(852))(0)
         Dim strDatei As String = Path.GetTempFileName()

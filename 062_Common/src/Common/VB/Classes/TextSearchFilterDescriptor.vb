@@ -112,7 +112,7 @@ Public Class TextSearchFilterDescriptor
 
         ' Generate a set of filters (one for each search term).
         For Each _SearchTerm As String In plisSearchTerms
-            Me._CompositeFilterDescriptor.FilterDescriptors.Add(New Global.CustomFilterDescriptor(Me.Columns) With
+            Me._CompositeFilterDescriptor.FilterDescriptors.Add(New CustomFilterDescriptor(Me.Columns) With
                                                                 {
                                                                     .FilterValue = _SearchTerm
                                                                 }
