@@ -151,6 +151,65 @@ namespace Telerik.Windows.Documents.FormatProviders.Html
     }
 }
 
+namespace Telerik.Windows.Documents.FormatProviders.Xaml
+{
+    public class XamlFormatProvider : DocumentFormatProviderBase
+    {
+        protected override string DataFormat => DataFormats.Xaml;
+        public override IEnumerable<string> SupportedExtensions => new[] { ".xaml" };
+    }
+}
+
+namespace Telerik.Windows.Documents.FormatProviders.OpenXml.Docx
+{
+    /// <summary>DOCX in and out: the paragraphs' text (word/document.xml of the package, no styles).</summary>
+    public class DocxFormatProvider : DocumentFormatProviderBase
+    {
+        private const string W = "http://schemas.openxmlformats.org/wordprocessingml/2006/main";
+        protected override string DataFormat => DataFormats.Text;
+        public override IEnumerable<string> SupportedExtensions => new[] { ".docx" };
+
+        public override RadDocument Import(Stream input)
+        {
+            var doc = new RadDocument();
+            using (var package = System.IO.Packaging.Package.Open(input, FileMode.Open, FileAccess.Read))
+            {
+                var part = package.GetPart(new Uri("/word/document.xml", UriKind.Relative));
+                var xml = System.Xml.Linq.XDocument.Load(part.GetStream());
+                foreach (var p in xml.Descendants(System.Xml.Linq.XName.Get("p", W)))
+                    doc.FlowDocument.Blocks.Add(new Paragraph(new Run(string.Concat(p.Descendants(System.Xml.Linq.XName.Get("t", W)).Select(t => t.Value)))));
+            }
+            return doc;
+        }
+
+        public override void Export(RadDocument document, Stream output)
+        {
+            System.Xml.Linq.XNamespace w = W;
+            var body = new System.Xml.Linq.XElement(w + "body", document.FlowDocument.Blocks.OfType<Paragraph>().Select(p =>
+                new System.Xml.Linq.XElement(w + "p", new System.Xml.Linq.XElement(w + "r", new System.Xml.Linq.XElement(w + "t",
+                    new System.Xml.Linq.XAttribute(System.Xml.Linq.XNamespace.Xml + "space", "preserve"), new TextRange(p.ContentStart, p.ContentEnd).Text)))));
+            using (var package = System.IO.Packaging.Package.Open(output, FileMode.Create, FileAccess.ReadWrite))
+            {
+                var part = package.CreatePart(new Uri("/word/document.xml", UriKind.Relative), "application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml");
+                using (var s = part.GetStream()) new System.Xml.Linq.XDocument(new System.Xml.Linq.XElement(w + "document", new System.Xml.Linq.XAttribute(System.Xml.Linq.XNamespace.Xmlns + "w", W), body)).Save(s);
+                package.CreateRelationship(part.Uri, System.IO.Packaging.TargetMode.Internal, "http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument");
+            }
+        }
+    }
+}
+
+namespace Telerik.Windows.Documents.FormatProviders.Pdf
+{
+    /// <summary>PDF export provider: named in the parts catalog; this stand-in writes no PDF.</summary>
+    public class PdfFormatProvider : DocumentFormatProviderBase
+    {
+        protected override string DataFormat => DataFormats.Text;
+        public override IEnumerable<string> SupportedExtensions => new[] { ".pdf" };
+        public override RadDocument Import(Stream input) => throw new NotSupportedException("PDF import is not supported.");
+        public override void Export(RadDocument document, Stream output) => throw new NotSupportedException("PDF export is not part of this stand-in.");
+    }
+}
+
 namespace Telerik.Windows.Documents.UI.Extensibility
 {
     /// <summary>Parts catalog of the rich text box (kept).</summary>

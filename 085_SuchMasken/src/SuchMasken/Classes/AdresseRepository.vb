@@ -35,7 +35,7 @@ Namespace SuchMasken.Classes
 
                 Return lstKataloge
             Catch ex As Exception
-                prefstrErrMsg = GetErrMsg(ex, False)
+                prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
                 Return New List(Of String)
             End Try
 
@@ -80,7 +80,7 @@ Namespace SuchMasken.Classes
 
                 Return lstAdressen
             Catch ex As Exception
-                prefstrErrMsg = GetErrMsg(ex, False)
+                prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
                 Return New List(Of Adresse)
             End Try
 

@@ -109,7 +109,7 @@ Public Class AdressSucheErweitertViewModel
                     .AnsprechpartnerFieldInfos.TelefonAnzeigen = True
                     'das Laden der Items wird benötigt, da ansonsten weder die Spalten beim ersten Aufruf angezeigt werden,
                     'noch das Laden der Spalten mit den korrekten Breiten geschieht.
-                    Me._APSucheVM.LoadItems()
+                    Me._APSucheVM.LoadItems(True)
                 End With
                 AddHandler Me._APSucheVM.AnsprechpartnerFieldInfos.PropertyChanged, AddressOf Evt_APSucheVM_AnsprechpartnerFieldInfos_PropertyChanged
                 AddHandler Me._APSucheVM.FindListVM.PropertyChanged, AddressOf Evt_APSucheVM_FindListVM_PropertyChanged

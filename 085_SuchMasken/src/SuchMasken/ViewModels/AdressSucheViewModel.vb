@@ -299,7 +299,7 @@ Namespace SuchMasken.ViewModels
                  ' empty list AdressenLaden returned, which removes the loading row.
                  If Not String.IsNullOrEmpty(lstrErrMsg) Then
                    Logging.Logger.WriteEntry("Fehler beim Laden der Adressen" & vbCrLf & vbCrLf & lstrErrMsg,
-                                             Diagnostics.TraceEventType.Error, "")
+                                             TraceEventType.Error, "")
                  End If
                  ' This callback runs later on the UI thread. Exceptions thrown inside it are not
                  ' caught by the surrounding Try.
@@ -314,7 +314,7 @@ Namespace SuchMasken.ViewModels
                              End Sub)
                Catch ex As Exception
                  Logging.Logger.WriteEntry("Fehler beim Laden der Adressen" & vbCrLf & vbCrLf & ErrorHelper.GetErrMsg(ex, False),
-                                           Diagnostics.TraceEventType.Error, "")
+                                           TraceEventType.Error, "")
                End Try
              End Sub)
     End Sub

@@ -172,7 +172,7 @@ Namespace SuchMasken.ViewModels
         Private Sub Evt_ArtikLeistVM_FindListVM_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
             Try
                 Select Case e.PropertyName
-                    Case NameOf(FindListViewModel.SelectedItem)
+                    Case NameOf(FindListUserControlViewModel.SelectedItem)
                         ' The database is only queried while the panel is open, not on every
                         ' selection change.
                         If RightAreaExpanded = True Then

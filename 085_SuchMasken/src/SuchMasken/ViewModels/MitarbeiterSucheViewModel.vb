@@ -72,7 +72,7 @@ Public Class MitarbeiterSucheViewModel
                 ' Replacing _FindListVM or EVM elsewhere would leave them without handlers.
                 Dim EVM As New MitarbeiterSucheExtraSettingsViewModel(Settings, StorageKey)
                 _FindListVM = New Common.VB.UserControls.FindListUserControl.FindListUserControlViewModel(Settings, StorageKey) With {
-                    .FieldInfos = Classes.MitarbeiterFieldInfos.FieldInfos,
+                    .FieldInfos = MitarbeiterFieldInfos.FieldInfos,
                     .SearchAsYouType = True,
                     .ExtraSettingsVM = EVM
                 }
