@@ -1,6 +1,6 @@
 using Ardalis.Result;
 using BauAppServices.Client.Contract;
-using Codex.Mapper;
+using Calvario.Mapping;
 using System;
 using System.Collections.Generic;
 using System.Net.Http;
