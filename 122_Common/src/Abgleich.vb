@@ -11,7 +11,7 @@ Public Class Abgleich
     Public Shared Sub StartAbgleich()
 
         Dim LauncherSettings As New Calvario.AbgleichLauncher.Contract.LauncherSettings()
-        LauncherSettings.CodexKundenNr = SynchroData.GetKundeNr()
+        LauncherSettings.CalvarioKundenNr = SynchroData.GetKundeNr()
         LauncherSettings.FirmenNr = 0
         LauncherSettings.SqlServer = AppSettings.DataAccess.Server
         LauncherSettings.SqlUser = AppSettings.DataAccess.User
