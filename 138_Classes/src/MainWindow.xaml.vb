@@ -6,6 +6,8 @@ Imports Common.VB.Classes
 Imports Common.VB.Classes.Logging
 Imports Common.VB.ExtensionMethods
 Imports Microsoft.Extensions.Logging
+' Console is System.Console, not the namespace Microsoft.Extensions.Logging.Console of the import above
+Imports Console = System.Console
 
 
 Class MainWindow

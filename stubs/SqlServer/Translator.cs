@@ -146,7 +146,7 @@ public static class Translator
     {
         R("table hints", @"\bWITH\s*\(\s*(?:NOLOCK|ROWLOCK|UPDLOCK|HOLDLOCK|READPAST|TABLOCKX?|READUNCOMMITTED|XLOCK|PAGLOCK)(?:\s*,\s*\w+)*\s*\)", ""),
         R("bare (NOLOCK)", @"\(\s*NOLOCK\s*\)", ""),
-        R("sys.databases", @"\b(?:master\s*\.\s*(?:dbo\s*)?\.\s*)?(?:sys\s*\.\s*databases|sysdatabases)\b", "temp.sys_databases"),
+        R("sys.databases", @"\b(?:master\s*\.\s*(?:dbo\s*)?\.\s*)?(?:sys\s*\.\s*(?:sys)?databases|sysdatabases)\b", "temp.sys_databases"),
         R("INFORMATION_SCHEMA", @"\b(?:\w+\s*\.\s*)?INFORMATION_SCHEMA\s*\.\s*(TABLES|COLUMNS|VIEWS)\b", (m, _) => $"temp.\"INFORMATION_SCHEMA_{m.Groups[1].Value.ToUpperInvariant()}\""),
         R("sys catalog views", @"\b(?:\w+\s*\.\s*)?sys\s*\.\s*(tables|objects|columns|views|indexes)\b", (m, _) => $"temp.\"sys_{m.Groups[1].Value.ToLowerInvariant()}\""),
         R("sysobjects", @"\b(?:dbo\s*\.\s*)?(sysobjects|syscolumns)\b", (m, _) => $"temp.\"{m.Groups[1].Value.ToLowerInvariant()}\""),

@@ -20,14 +20,7 @@ End Enum
 ''' <summary>
 ''' Filled once by GetAppSettings from the command line before any action runs.
 ''' </summary>
-Public Module AppSettings
-
-    Friend Action As Action
-    Friend ScriptsPath As String
-    Friend Databases As List(Of String)
-    Friend SQLPassword As String
-    Friend SQLServer As String
-    Friend SQLUser As String
-
-End Module
+Partial Public Class AppSettings
+    ' The settings themselves are the Shared properties of AppSettings.vb.
+End Class
 End Namespace

@@ -3,7 +3,7 @@ Namespace Classes
   ''' <summary>
   ''' Process-wide shared settings; every reader sees the same values.
   ''' </summary>
-  Public Class AppSettings
+  Partial Public Class AppSettings
 
     Public Shared Property Action As Action
     Public Shared Property Databases As List(Of String)

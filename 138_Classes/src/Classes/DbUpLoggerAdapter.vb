@@ -22,11 +22,11 @@ Namespace Classes
         Dim message As String = formatter(state, ex)
 
         If level >= LogLevel.Error Then
-          _logger.WriteError(message)
+          _logger.LogError(message)
         ElseIf level >= LogLevel.Warning Then
-          _logger.WriteWarning(message)
+          _logger.LogWarning(message)
         Else
-          _logger.WriteInformation(message)
+          _logger.LogInformation(message)
         End If
       End If
     End Sub

@@ -44,7 +44,9 @@ Namespace Classes
       ' ------------------------------------------------------------------------------------------------
       '   Basis Verbindung erstellen zu master-DB
       ' ------------------------------------------------------------------------------------------------
-      strConnectionString = "Server=""" & pstrServer & """;Integrated Security=false;" &
+      ' Encrypt=false: as with System.Data.SqlClient, which these scripts were written for (DbUp's Microsoft.Data.SqlClient
+      ' otherwise demands a server certificate that the machine trusts).
+      strConnectionString = "Server=""" & pstrServer & """;Integrated Security=false;Encrypt=false;" &
                             "password=""" & pstrPassword & """;user=""" & pstrUser & """"
       ' Without a database name, the connection goes to the login's default database.
       If Not String.IsNullOrEmpty(pstrDatabase) Then
@@ -80,7 +82,7 @@ Namespace Classes
 
         dbType = Classes.CodexDbType.FromDbName(pstrDatabase)
         If String.IsNullOrEmpty(dbType) Then
-          _logger.WriteError($"Unbekannte Datenbank: {pstrDatabase}")
+          _logger.LogError($"Unbekannte Datenbank: {pstrDatabase}")
           Return False
         End If
 
@@ -116,7 +118,7 @@ Namespace Classes
         Dim repl As New Classes.Replikation(replicationLogger)
         If repl.ReplikationEingerichtet(pstrServer, pstrUser, pstrPassword, pstrDatabase) Then
 
-          _logger.WriteInformation("Replikation erkannt")
+          _logger.LogInformation("Replikation erkannt")
 
           Dim allTbls As List(Of String) = repl.GetAlleTabellenInDB(pstrServer, pstrUser, pstrPassword, pstrDatabase)
 
@@ -133,7 +135,7 @@ Namespace Classes
           Dim removeTbls As List(Of String) = excludeTbls.Intersect(rTabellen).ToList
 
           For Each aTbl As String In removeTbls
-            _logger.WriteInformation($"Entferne Tabelle {aTbl} aus der Replikation")
+            _logger.LogInformation($"Entferne Tabelle {aTbl} aus der Replikation")
             repl.TabelleAusReplikationEntfernen(pstrServer, pstrUser, pstrPassword, pstrDatabase, aTbl)
           Next
 
@@ -143,7 +145,7 @@ Namespace Classes
           If addTbls.Count > 0 Then
             For Each aTbl As String In addTbls
 
-              _logger.WriteInformation($"Füge Tabelle {aTbl} zur Replikation hinzu")
+              _logger.LogInformation($"Füge Tabelle {aTbl} zur Replikation hinzu")
               repl.TabelleInReplikationEinfuegen(pstrServer, pstrUser, pstrPassword, pstrDatabase, aTbl)
 
             Next

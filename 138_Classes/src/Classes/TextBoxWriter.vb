@@ -6,7 +6,7 @@ Namespace Classes
 ''' TextWriter that appends output to a WPF TextBox. Writes from other threads are passed to the
 ''' box's dispatcher.
 ''' </summary>
-Public Class TextBoxWriter
+Partial Public Class TextBoxWriter
 
     Inherits TextWriter
 
@@ -23,20 +23,6 @@ Public Class TextBoxWriter
         If Not txtTextBox.Dispatcher.CheckAccess() Then
 
             ' Invoke blocks the calling thread until the UI thread has appended the text.
-            txtTextBox.Dispatcher.Invoke(Sub() Write(value))
-
-        Else
-
-            txtTextBox.Text += value
-
-        End If
-
-    End Sub
-
-    Public Overrides Sub Write(ByVal value As String)
-
-        If Not txtTextBox.Dispatcher.CheckAccess() Then
-
             txtTextBox.Dispatcher.Invoke(Sub() Write(value))
 
         Else
