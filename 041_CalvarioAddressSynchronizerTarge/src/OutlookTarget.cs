@@ -193,7 +193,7 @@ namespace Calvario.AddressSynchronizer.Target.Outlook
         contactItem.HomeAddressState = contact.homeAddressState;
         contactItem.HomeTelephoneNumber = contact.homeTelephoneNumber;
         contactItem.HomeFaxNumber = contact.homeFaxNumber;
-        contactItem.HomeAddressStreet = contact.homeAddressStreet;
+        contactItem.HomeAddressCity = contact.homeAddressCity;
         contactItem.Email2Address = contact.email2Address;
         contactItem.Department = contact.department;
         contactItem.Children = contact.customerID;

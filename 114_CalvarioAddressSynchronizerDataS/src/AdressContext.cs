@@ -53,7 +53,7 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
                                       .Select(adr => CreateContactFromAdrAndAsp(adr, null, Category));
 
                 // Contact persons without phone, fax, car phone, email or name are skipped in SQL.
-                var queryableAnspechpartner = this.Ansprechpartner.FromSqlRaw($"Select * from {TablePrefix}Ansprechpartner Where Len(Telefon) + Len(Telefax) + Len(Autotelefon) + Len(eMail) + Len(Name) > 0");
+                var queryableAnspechpartner = this.Ansprechpartner.FromSqlRaw($"Select * from {TablePrefix}Ansprechpartner Where IsNull(Len(Telefon), 0) + IsNull(Len(Telefax), 0) + IsNull(Len(Autotelefon), 0) + IsNull(Len(eMail), 0) + IsNull(Len(Name), 0) > 0");
                 var queryableAdressen = this.Adressen.FromSqlRaw($"Select RecordNr, KundenNr, AdressAnrede, BriefAnsprech, Name1, Name2, Name3, Name4, Straße, Postfach, NKZ, PLZ1, Ort, PLZ2,  Telefon1,Telefon2,  Telefax, Branche, Notizen, AnzahlBaustellen ,AngelegtWann, GeändertWann, AngelegtWer,GeändertWer,EigenKundenNr,DatanormKZ, eMail ,Homepage,SAPKundenNr,  UStID,Stadtteil,Mobil1, Mobil2, NotizenRTF,BildArchivDMSGUID, LeitwegID  from {TablePrefix}Adressen");
 
                 // The join on KundenNr runs in the database; each contact person yields one entry

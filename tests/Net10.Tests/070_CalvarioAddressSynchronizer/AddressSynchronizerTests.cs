@@ -26,7 +26,7 @@ namespace Net10.Tests.Part070
             Environment.SetEnvironmentVariable("OUTLOOK_STANDIN_STORE", Path.Combine(_dir, "store"));
             Sql("INSERT INTO SKunde_Adressen (KundenNr, RecordNr, Name1, Straße, PLZ1, Ort, Telefon1, GeändertWann) VALUES ('10001', 1, 'Muster, Hans', 'Hauptstr. 1', '30159', 'Hannover', '0511/123-45', '01.12.2026')",
                 "INSERT INTO SKunde_Adressen (KundenNr, RecordNr, Name1, Ort, Telefon1, GeändertWann) VALUES ('10002', 2, 'Bau GmbH', 'Rostock', '0049 381 4455', '02.12.2026')",
-                "INSERT INTO SKunde_Ansprechpartner (RecordNr, KundenNr, Name, Telefon, Autotelefon, Telefax, eMail) VALUES (7, '10002', 'Eva, Schmidt', '0381 4456', '', '', 'eva@bau.de')");
+                "INSERT INTO SKunde_Ansprechpartner (RecordNr, KundenNr, Name, Telefon, eMail) VALUES (7, '10002', 'Eva, Schmidt', '0381 4456', 'eva@bau.de')");
         }
 
         public void Dispose()
@@ -58,7 +58,7 @@ namespace Net10.Tests.Part070
             var texts = files.Select(File.ReadAllText).ToArray();
             Assert.Equal(3, files.Length);
             Assert.Contains(texts, t => t.Contains("LastName: Muster") && t.Contains("FirstName: Hans") && t.Contains("BusinessTelephoneNumber: +49 (511) 123 45"));
-            Assert.Contains(texts, t => t.Contains("LastName: Schmidt") && t.Contains("User3: 7") && t.Contains("CompanyName:  Bau GmbH"));
+            Assert.Contains(texts, t => t.Contains("LastName: Schmidt") && t.Contains("User3: 7") && t.Contains("CompanyName:  Bau GmbH") && t.Contains("HomeAddressCity: Rostock"));
             Assert.All(texts, t => Assert.Contains("Categories: Velvelor", t));
             Assert.Equal(DateTime.Today, DateTime.Parse(File.ReadAllText(StateFile)).Date);
 
