@@ -102,11 +102,10 @@ namespace Calvario.AppLicenseCheck
                     aName = $"{aName}-App";
                 }
 
-                // An unknown code gives an empty name. The fallback always shows the first
-                // supplied code, whatever position the unknown name has.
+                // An unknown code gives an empty name; the fallback shows that code.
                 if (string.IsNullOrEmpty(aName))
                 {
-                    aName = $"App (AppCode: {appCodes.ElementAt(0)})";
+                    aName = $"App (AppCode: {appCodes.First(strAppCode => string.IsNullOrEmpty(CodexAppCode.GetAppName(strAppCode)))})";
                 }
 
                 lstAppNames[i] = aName;

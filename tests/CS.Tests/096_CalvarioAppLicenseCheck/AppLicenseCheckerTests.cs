@@ -63,11 +63,11 @@ namespace CS.Tests.AppLicenseCheck
             var today = DateTime.Today.ToString("yyyy-MM-dd");
             var url = TestHttp.ServeJson("[{\"AppCode\":\"X\",\"AnzahlLizenzen\":5,\"AblaufDatum\":\"" + today + "\"}]");
 
-            var result = await Checker("velvelor", url).CheckAppLicenseAsync(AppLicenseCheckMode.CheckCalvarioAppPro, new[] { "X" });
+            var result = await Checker("velvelor", url).CheckAppLicenseAsync(AppLicenseCheckMode.CheckCalvarioAppPro, new[] { "T", "X" });
 
             Assert.True(result.Success);
             Assert.False(result.Licensed);
-            Assert.Equal("Die App (AppCode: X) wurde nicht registriert.", result.Message);
+            Assert.Equal("Es wurde keine der folgenden Apps registriert: ZeitApp, App (AppCode: X)", result.Message);
         }
 
         [Fact]
