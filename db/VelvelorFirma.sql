@@ -324,18 +324,30 @@ CREATE TABLE Projek_Position2 (
     [ErstelltVon] nvarchar(255) NULL
 );
 
--- 064 (DMS API callbacks: address and search term of an order)
+-- 064 (DMS API callbacks: address and search term of an order); 135/018 (booking batch: project and repair data)
 
 CREATE TABLE Projek_Vormaske (
     [PrjNr] nvarchar(20) NULL,
     [HNr] nvarchar(20) NULL,
-    [PrjSuchbegriff] nvarchar(100) NULL
+    [PrjSuchbegriff] nvarchar(100) NULL,
+    [PrjBezeichnung] nvarchar(255) NULL,
+    [BNr] nvarchar(50) NULL,
+    [Projektart] nvarchar(50) NULL,
+    [Sachbearbeiter] nvarchar(50) NULL
+);
+
+CREATE TABLE Projek_Vormaske2 (
+    [PrjNr2] nvarchar(20) NULL,
+    [WartungPrjNr] nvarchar(20) NULL
 );
 
 CREATE TABLE Repara_Vormaske (
     [RepNr] nvarchar(20) NULL,
     [HNr] nvarchar(20) NULL,
-    [RepSuchbegriff] nvarchar(100) NULL
+    [RepSuchbegriff] nvarchar(100) NULL,
+    [RepBezeichnung] nvarchar(255) NULL,
+    [BNr] nvarchar(50) NULL,
+    [Sachbearbeiter] nvarchar(50) NULL
 );
 
 -- 009 (DATANORM/DATPREIS import: long texts, supplier discount groups)

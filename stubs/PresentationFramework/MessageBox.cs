@@ -1,7 +1,8 @@
 // Stand-in for WPF (not the real product): PresentationFramework for runs where WPF can't run (Mono; .NET 10 on Linux).
 // Only what the program code running there touches: the message box (no window: the text goes to standard error and the
-// box answers with its default, else as a user who clicks OK/Yes), and the window types a dialog class is declared with,
-// so that Mono can compile the methods that name such a dialog (Common.VB.Dialogs.CdMsgBox). No window is ever shown.
+// box answers with its default, else as a user who clicks OK/Yes), and the window types a dialog class is declared with
+// (Common.VB.Dialogs.CdMsgBox), whose ShowDialog writes the dialog's text to standard error the same way. No window is
+// ever shown.
 using System;
 
 namespace System.Windows
@@ -27,22 +28,34 @@ namespace System.Windows
         }
     }
 
-    /// <summary>Base of the windows; the members that CdMsgBox.ShowDlg sets, so that its code compiles under Mono.</summary>
-    public class FrameworkElement
+    /// <summary>Base of the windows; the members that CdMsgBox sets and hooks.</summary>
+    public class FrameworkElement : UIElement
     {
         public object DataContext { get; set; }
+        public event RoutedEventHandler Loaded;
     }
 
-    /// <summary>A window cannot be shown here; the type exists so that dialog classes load.</summary>
+    /// <summary>
+    /// A window cannot be shown here. ShowDialog writes what a message dialog shows, its view model's (DataContext)
+    /// Caption, Text and Details, to standard error as MessageBox.Show does, and leaves the view model's result (its
+    /// default) as it is; a window with no text to show fails.
+    /// </summary>
     public class Window : FrameworkElement
     {
-        public Window() => throw new PlatformNotSupportedException("WPF windows cannot be shown here.");
         public Window Owner { get; set; }
         public bool ShowInTaskbar { get; set; }
         public WindowStartupLocation WindowStartupLocation { get; set; }
         public bool IsActive => false;
-        public bool? ShowDialog() => throw new PlatformNotSupportedException("WPF windows cannot be shown here.");
         public event System.ComponentModel.CancelEventHandler Closing;
+
+        public bool? ShowDialog()
+        {
+            string Shown(string name) => DataContext?.GetType().GetProperty(name)?.GetValue(DataContext, null)?.ToString();
+            if (Shown("Text") == null) throw new PlatformNotSupportedException("WPF windows cannot be shown here.");
+            var details = string.IsNullOrEmpty(Shown("Details")) ? "" : Environment.NewLine + Shown("Details");
+            Console.Error.WriteLine($"[{Shown("MsgBoxImage")}] {Shown("Caption")}: {Shown("Text")}{details}");
+            return false;
+        }
     }
 
     public enum WindowStartupLocation { Manual = 0, CenterScreen = 1, CenterOwner = 2 }
@@ -51,6 +64,8 @@ namespace System.Windows
     public class Application
     {
         public static Application Current => null;
+        /// <summary>No XAML is loaded here: the window is never shown.</summary>
+        public static void LoadComponent(object component, Uri resourceLocator) { }
         public WindowCollection Windows { get; } = new WindowCollection();
     }
 

@@ -310,6 +310,7 @@ Namespace Classes
             _Festschreibung = pblnFestschreibung
             _AusgabeBemerkung = pblnAusgabeBemerkung
             _BeiZahlungTRKundenkontoStattErloese = pblnBeiZahlungTRKundenkontoStattErloese
+            _WKZ = AppSettings.WKZ
 
         End Sub
 

@@ -40,11 +40,10 @@ Namespace DATEV
             _db = db
         End Sub
 
-        ''' <summary>Runs the program and returns the lines of the file it wrote (header, column names, rows).</summary>
-        Private Function Export(ParamArray pArgs As String()) As String()
-            Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
+        ''' <summary>Runs the program with the given and the common arguments; returns what it wrote to standard error and output.</summary>
+        Private Function Run(pstrDatei As String, ParamArray pArgs As String()) As String
             Dim lstArgs As New List(Of String)(pArgs) From {
-                "Modus=export", "DateiFormat=DATEV_2018", "DateiPfad=" & strDatei, "BeraterNr=1001", "MandantenNr=42",
+                "Modus=export", "DateiFormat=DATEV_2018", "DateiPfad=" & pstrDatei, "BeraterNr=1001", "MandantenNr=42",
                 "WJ_Beginn=20260101", "Sachkontenlaenge=4", "KundenNrNachSachkonto=1", "KundenNrSachkontoAuffuellen=0",
                 "FirmenNr=1", "DBType=sql", "SQLServer=" & _db.DataSource, "SQLUser=" & DatevDb.User, "SQLPassword=" & DatevDb.Password}
             Dim exe = Path.Combine(Path.GetDirectoryName(GetType(DatevExportTests).Assembly.Location), "DATEVImportExport.exe")
@@ -52,10 +51,17 @@ Namespace DATEV
                 .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
             psi.EnvironmentVariables("LANG") = "de_DE.UTF-8"
             Using p = Process.Start(psi)
-                Dim strFehler = p.StandardError.ReadToEnd() & p.StandardOutput.ReadToEnd()
+                Dim strAusgabe = p.StandardError.ReadToEnd() & p.StandardOutput.ReadToEnd()
                 p.WaitForExit()
-                Assert.True(File.Exists(strDatei), "no file written: " & strFehler)
+                Return strAusgabe
             End Using
+        End Function
+
+        ''' <summary>Runs the program and returns the lines of the file it wrote (header, column names, rows).</summary>
+        Private Function Export(ParamArray pArgs As String()) As String()
+            Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
+            Dim strFehler = Run(strDatei, pArgs)
+            Assert.True(File.Exists(strDatei), "no file written: " & strFehler)
             Dim strText = File.ReadAllText(strDatei)
             File.Delete(strDatei)
             Return strText.Split({vbCrLf}, StringSplitOptions.None)
@@ -67,7 +73,7 @@ Namespace DATEV
 
             Assert.StartsWith("""EXTF"";700;46;""Zahlungsbedingungen"";2;", z(0))
             Assert.Contains(";1001;42;20260101;4;", z(0))
-            Assert.StartsWith("Nummer;Bezeichnung;F", z(1))
+            Assert.StartsWith("Nummer;Bezeichnung;Fälligkeitstyp;", z(1))
             Assert.Equal(4, z.Length)
             Assert.StartsWith("10;""10 Tage 2 % Skonto, 30 Tage netto"";1;2,00;10;;;30;", z(2))
             Assert.StartsWith("11;""sofort netto ohne Abzug innerhalb von vi"";1;0,00;0;;;14;", z(3))
@@ -112,6 +118,8 @@ Namespace DATEV
 
             Assert.StartsWith("""EXTF"";700;21;""Buchungsstapel"";9;", z(0))
             Assert.Contains(";1001;42;20260101;4;20261101;20261130;", z(0))
+            ' no WKZ argument: the currency defaults to EUR
+            Assert.Contains(";""EUR"";", z(0))
             ' invoice, payment and credit note of November; the invoice of December 2025 is outside the range
             Assert.Equal(5, z.Length)
             Assert.DoesNotContain(z, Function(l) l.Contains("2025099"))
@@ -127,6 +135,40 @@ Namespace DATEV
             Assert.Equal(4, z.Length)
             Assert.StartsWith("2380,00;""S"";"""";;;"""";3400;70001;"""";10112026;""R-4711"";", z(2))
             Assert.StartsWith("2380,00;""H"";"""";;;"""";1200;70001;"""";24112026;""R-4711"";", z(3))
+        End Sub
+
+        <Fact>
+        Public Sub Buchungsstapel_ProjectAndRepairBookings_TextAndCostCentresFromTheirMasks()
+            _db.Execute("INSERT INTO Projek_Vormaske (PrjNr, PrjSuchbegriff, PrjBezeichnung, BNr, Projektart, Sachbearbeiter) VALUES ('1001', 'Halle', 'Neubau Lagerhalle', 'B-17', 'Neubau', 'Maier');" &
+                        "INSERT INTO Projek_Vormaske2 (PrjNr2, WartungPrjNr) VALUES ('1001', '');" &
+                        "INSERT INTO Repara_Vormaske (RepNr, RepSuchbegriff, RepBezeichnung, BNr, Sachbearbeiter) VALUES ('501', 'Dach', 'Dachreparatur', 'B-23', 'Huber');" &
+                        "INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (5, 'P1001', '0010001', 'Bau Müller GmbH', '2026101', 500, 19, '05.10.2026', 'Rechnung', '', 0);" &
+                        "INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (6, 'R501', '0010002', 'Schmidt; Sohn KG', '2026102', 200, 19, '12.10.2026', 'Rechnung', '', 0);" &
+                        "INSERT INTO OP_BuchungenLieferanten (BuchungsNr, ProjektNr, LieferantNr, LieferantName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug, Datevkonto, Datevkonto2) VALUES (3, 'R501', '0070001', 'Holz Maier AG', 'R-4800', -300, 19, '15.10.2026', 'Rechnung', '', 0, 3400, '3400')")
+            ' October: these bookings only
+            Dim oktober = _Buchungsstapel.Select(Function(a) a.Replace(".11.2026", ".10.2026")).Concat({"Buchungstext=Projektbezeichnung", "Kostenstelle1=Baustelle", "Kostenstelle2=Sachbearbeiter"})
+
+            Dim k = Export(oktober.Concat({"AdressArt=Kunde", "BeiSchlussRechnungNurRestbetrag=0", "BuchungstypUebergabe=0", "AusgabeBemerkung=0", "BeiZahlungTRKundenkontoStattErloese=0"}).ToArray())
+            Assert.Equal(4, k.Length)
+            Assert.StartsWith("500,00;""H"";", k(2))
+            Assert.Contains(";""Neubau Lagerhalle"";", k(2))
+            Assert.Contains(";""B-17"";""Maier"";", k(2))
+            Assert.StartsWith("200,00;""H"";", k(3))
+            Assert.Contains(";""Dachreparatur"";", k(3))
+            Assert.Contains(";""B-23"";""Huber"";", k(3))
+
+            Dim l = Export(oktober.Concat({"AdressArt=Lieferant", "GegenkontoStattLieferantenNr=0"}).ToArray())
+            Assert.Equal(3, l.Length)
+            Assert.StartsWith("300,00;""S"";", l(2))
+        End Sub
+
+        <Fact>
+        Public Sub MissingArgument_MessageOnStandardErrorAsWorded_NoFile()
+            Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
+            Dim strAusgabe = Run(strDatei, "Tabelle=Buchungsstapel")
+
+            Assert.Equal("[Hand] DATEVImportExport - Parameter-Prüfung: Parameter 'AdressArt' fehlt.", strAusgabe.Trim())
+            Assert.False(File.Exists(strDatei))
         End Sub
 
     End Class
