@@ -196,7 +196,7 @@ namespace Syncfusion.XlsIO
                     while (reader.Read())
                     {
                         var values = new object[reader.FieldCount];
-                        reader.GetValues(values);
+                        for (var i = 0; i < values.Length; i++) values[i] = reader.GetValue(i);
                         rows.Add(values);
                     }
                 return new Workbook(rows);
