@@ -71,11 +71,11 @@ Public Class DialogService
 		' to Information.
 		Select Case penuIcon
 			Case MsgImage.Error
-				enuEventType = Diagnostics.TraceEventType.Error
+				enuEventType = System.Diagnostics.TraceEventType.Error
 			Case MsgImage.Exclamation
-				enuEventType = Diagnostics.TraceEventType.Warning
+				enuEventType = System.Diagnostics.TraceEventType.Warning
 			Case Else
-				enuEventType = Diagnostics.TraceEventType.Information
+				enuEventType = System.Diagnostics.TraceEventType.Information
 		End Select
 
 		' Console and log are written even when no box is shown.
@@ -107,6 +107,14 @@ Public Class DialogService
 
 		Return enuRetVal
 
+	End Function
+
+	Public Function ShowMsg(pstrMessageBoxText As String, pstrCaption As String, pstrDetails As String, pstrDetailsCaption As String, Optional penuButton As MsgButton = MsgButton.OK, Optional penuIcon As MsgImage = MsgImage.None, Optional penuDefaultResult As MsgResult = MsgResult.None) As MsgResult Implements IDialogServiceBase.ShowMsg
+		Throw New NotImplementedException()
+	End Function
+
+	Public Function ShowOpt(pstrMessageBoxText As String, pstrCaption As String, plisOptions As IEnumerable(Of String), pintDefaultOption As Integer, Optional penuIcon As MsgImage = MsgImage.None) As Integer Implements IDialogServiceBase.ShowOpt
+		Throw New NotImplementedException()
 	End Function
 
 #End Region

@@ -60,7 +60,8 @@ namespace Syncfusion.HtmlConverter
     public class IEConverterSettings : IHtmlConverterSettings { public bool DisableIEWarning { get; set; } }
 
     /// <summary>
-    /// HTML to PDF. The browser engine is not rebuilt: the stand-in gives a PDF with one empty A4 page for an existing file or URL.
+    /// HTML to PDF. The browser engine is not rebuilt and no served package renders HTML on net48/Mono: the stand-in reports
+    /// that it cannot convert (after checking that the file exists).
     /// </summary>
     public class HtmlToPdfConverter
     {
@@ -73,9 +74,7 @@ namespace Syncfusion.HtmlConverter
         {
             var path = url.StartsWith("file:", StringComparison.OrdinalIgnoreCase) ? new Uri(url).LocalPath : url;
             if (!url.Contains("://") && !File.Exists(path)) throw new FileNotFoundException("HTML file not found", path);
-            var doc = new PdfDocument();
-            doc.Pages.Add();
-            return doc;
+            throw new NotSupportedException("HTML-Konvertierung nicht verfügbar: keine Browser-Engine (" + RenderingEngine + ") auf diesem System.");
         }
     }
 }

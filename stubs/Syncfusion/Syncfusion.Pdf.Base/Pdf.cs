@@ -27,7 +27,7 @@ namespace Syncfusion.Pdf
     public enum PdfCompressionLevel { None, BestSpeed, Normal, Best }
     public enum PdfConformanceLevel { None, Pdf_A1B, Pdf_A2B, Pdf_A3B }
     public enum ZugferdConformanceLevel { None, Minimum, Basic, Comfort, Extended, EN16931 }
-    public enum ZugferdVersion { ZugferdVersion1_0, ZugferdVersion2_0, ZugferdVersion2_1, FacturX }
+    public enum ZugferdVersion { ZugferdVersion1_0, ZugferdVersion2_0, ZugferdVersion2_1, FacturX, Xrechnung1p2 }
 
     public class PdfCompressionOptions
     {
@@ -242,7 +242,13 @@ namespace Syncfusion.Pdf.Graphics
         public SizeF ClientSize => new SizeF((float)_page.Width.Point, (float)_page.Height.Point);
 
         public void DrawImage(PdfImage image, float x, float y) => G.DrawImage(image.Image, x, y);
-        public void DrawImage(PdfImage image, float x, float y, float width, float height) => G.DrawImage(image.Image, x, y, width, height);
+        public void DrawImage(PdfImage image, float x, float y, float width, float height)
+        {
+            if (!_multiply) { G.DrawImage(image.Image, x, y, width, height); return; }
+            // Multiply over a white page: the image shows where the page is empty and its content stays on top.
+            Dispose();
+            using (var under = XGraphics.FromPdfPage(_page, XGraphicsPdfPageOptions.Prepend)) under.DrawImage(image.Image, x, y, width, height);
+        }
         public void DrawImage(PdfImage image, PointF point, SizeF size) => DrawImage(image, point.X, point.Y, size.Width, size.Height);
 
         /// <summary>Draws page <see cref="PdfTemplate.PageIndex"/> of the template's PDF as a form.</summary>
@@ -253,12 +259,13 @@ namespace Syncfusion.Pdf.Graphics
             G.DrawImage(form, location.X, location.Y, size.Width, size.Height);
         }
 
+        private bool _multiply;
         public PdfGraphicsState Save() => new PdfGraphicsState { State = G.Save() };
-        public void Restore(PdfGraphicsState state) => G.Restore(state.State);
+        public void Restore(PdfGraphicsState state) { if (_g != null) _g.Restore(state.State); _multiply = false; }
         public void Restore() { }
 
-        /// <summary>Transparency and blend mode only change the look; the stand-in draws opaque.</summary>
-        public void SetTransparency(float alphaPen, float alphaBrush, PdfBlendMode mode) { }
+        /// <summary>Transparency only changes the look; the stand-in draws opaque, Multiply images beneath the page's content.</summary>
+        public void SetTransparency(float alphaPen, float alphaBrush, PdfBlendMode mode) { _multiply = mode == PdfBlendMode.Multiply; }
         public void SetTransparency(float alpha) { }
 
         public void Dispose() { _g?.Dispose(); _g = null; }
