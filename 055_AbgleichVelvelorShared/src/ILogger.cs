@@ -16,7 +16,15 @@ namespace AbgleichVelvelor.Shared
     {
         Error,
         Warning,
+        Important,
         Info,
-        Security
+        Security,
+        Debug,
+        Fine,
+
+        // the names the callers use for the same levels
+        Critical = Error,
+        Warn = Warning,
+        Information = Info
     }
 }

@@ -24,7 +24,7 @@ namespace AbgleichVelvelor.Lib
         private readonly string _kennungServices;
         private readonly string _passwordServices;
         private readonly string _baseUrlServices;
-        private readonly List<XVELVELORGlobal_Sichten> _sichten;
+        private readonly List<Data.ModelVelvelor.XVELVELORGlobal_Sichten> _sichten;
 
 
         public AbgleichService(
@@ -34,7 +34,7 @@ namespace AbgleichVelvelor.Lib
             VelvelorDbSettings velvelorDbSettings,
             string dokuPath,
             string baseUrlServices,
-            List<XVELVELORGlobal_Sichten> sichten)
+            List<Data.ModelVelvelor.XVELVELORGlobal_Sichten> sichten)
             : this (logger, dokuMan, kundenNummer, velvelorDbSettings, dokuPath, "", "", baseUrlServices, sichten)
         {
         }
@@ -48,7 +48,7 @@ namespace AbgleichVelvelor.Lib
             string kennungServices,
             string passwordServices,
             string baseUrlServices,
-            List<XVELVELORGlobal_Sichten> sichten)
+            List<Data.ModelVelvelor.XVELVELORGlobal_Sichten> sichten)
         {
             _logger = logger;
             _dokuMan = dokuMan;
@@ -284,7 +284,7 @@ namespace AbgleichVelvelor.Lib
 
                     _logger.Log("Hauptkategorien abgleichen von DMS", Severity.Important);
                     {
-                        var hauptkategorien = new Hauptkategorien(codexServices, _logger, _velvelorDbSettings.ConnectionStringDms);
+                        var hauptkategorien = new Abgleich.Hauptkategorien(codexServices, _logger, _velvelorDbSettings.ConnectionStringDms);
                         var success = await hauptkategorien.AbgleichenVonVelvelor(_kundenNummer, benutzername, passwort);
                         if (!success)
                         {
@@ -294,7 +294,7 @@ namespace AbgleichVelvelor.Lib
 
                     _logger.Log("Unterkategorien abgleichen von DMS", Severity.Important);
                     {
-                        var unterkategorien = new Unterkategorien(codexServices, _logger, _velvelorDbSettings.ConnectionStringDms);
+                        var unterkategorien = new Abgleich.Unterkategorien(codexServices, _logger, _velvelorDbSettings.ConnectionStringDms);
                         var success = await unterkategorien.AbgleichenVonVelvelor(_kundenNummer, benutzername, passwort);
                         if (!success)
                         {
@@ -310,7 +310,7 @@ namespace AbgleichVelvelor.Lib
                     {
                         var previousAbgleichTime = await abgleich.GetLetzterAbgleich(_kundenNummer, tabelle, firmenNr, isUp);
                         _logger.Log($"Letzter Abgleich {tabelle}_{(isUp ? "Up" : "Down")}: {previousAbgleichTime:dd.MM.yyyy HH:mm:ss}", Severity.Important);
-                        var dokumente = new Dokumente(codexServices, _logger, _dokuMan, _dokuPath, _velvelorDbSettings.ConnectionStringDms, _velvelorDbSettings.ConnectionStringVelvelorFirma(firmenNr), _velvelorDbSettings.ConnectionStringVelvelorGlobal);
+                        var dokumente = new Abgleich.Dokumente(codexServices, _logger, _dokuMan, _dokuPath, _velvelorDbSettings.ConnectionStringDms, _velvelorDbSettings.ConnectionStringVelvelorFirma(firmenNr), _velvelorDbSettings.ConnectionStringVelvelorGlobal);
 
                         var success = await dokumente.AbgleichenZuVelvelor(_kundenNummer, benutzername, passwort, previousAbgleichTime);
                         if (!success)
@@ -351,7 +351,7 @@ namespace AbgleichVelvelor.Lib
                             var firmenNrFilterListDk = firmenNrFilter == 0 ? _sichten.Where(x => x.Projek.HasValue).Select(x => x.Projek.Value).Distinct().OrderBy(x => x).ToList() : new List<int> { firmenNrFilter };
                             foreach (var firmenNr in firmenNrFilterListDk)
                             {
-                                var dokumente = new Dokumente(codexServices, _logger, _dokuMan, _dokuPath, _velvelorDbSettings.ConnectionStringDms, _velvelorDbSettings.ConnectionStringVelvelorFirma(firmenNr), _velvelorDbSettings.ConnectionStringVelvelorGlobal);
+                                var dokumente = new Abgleich.Dokumente(codexServices, _logger, _dokuMan, _dokuPath, _velvelorDbSettings.ConnectionStringDms, _velvelorDbSettings.ConnectionStringVelvelorFirma(firmenNr), _velvelorDbSettings.ConnectionStringVelvelorGlobal);
                                 if (!await dokumente.LoescheDoksOhneSynchroHaken(_kundenNummer, firmenNr, false))
                                 {
                                     performingErrors = true;
@@ -363,7 +363,7 @@ namespace AbgleichVelvelor.Lib
                             var firmenNrFilterListDk = firmenNrFilter == 0 ? _sichten.Where(x => x.Repara.HasValue).Select(x => x.Repara.Value).Distinct().OrderBy(x => x).ToList() : new List<int> { firmenNrFilter };
                             foreach (var firmenNr in firmenNrFilterListDk)
                             {
-                                var dokumente = new Dokumente(codexServices, _logger, _dokuMan, _dokuPath, _velvelorDbSettings.ConnectionStringDms, _velvelorDbSettings.ConnectionStringVelvelorFirma(firmenNr), _velvelorDbSettings.ConnectionStringVelvelorGlobal);
+                                var dokumente = new Abgleich.Dokumente(codexServices, _logger, _dokuMan, _dokuPath, _velvelorDbSettings.ConnectionStringDms, _velvelorDbSettings.ConnectionStringVelvelorFirma(firmenNr), _velvelorDbSettings.ConnectionStringVelvelorGlobal);
                                 if (!await dokumente.LoescheDoksOhneSynchroHaken(_kundenNummer, firmenNr, true))
                                 {
                                     performingErrors = true;

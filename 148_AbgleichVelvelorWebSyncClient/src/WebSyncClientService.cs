@@ -3,6 +3,7 @@ using AbgleichVelvelor.Shared;
 using AbgleichVelvelor.WebSyncClient.Logic;
 using Dotmim.Sync;
 using Dotmim.Sync.Enumerations;
+using SyncType = Dotmim.Sync.Enumerations.SyncType;
 using Dotmim.Sync.SqlServer;
 using Dotmim.Sync.Web.Client;
 using AbgleichVelvelor.WebSyncClient.Exceptions;

@@ -11,6 +11,7 @@ using AbgleichVelvelor.Lib;
 using AbgleichVelvelor.Shared;
 using Calvario.Configuration.Contract;
 using Dotmim.Sync;
+using XVELVELORGlobal_Sichten = AbgleichVelvelor.Data.ModelVelvelor.XVELVELORGlobal_Sichten;
 
 namespace AbgleichVelvelor.Console.Logic;
 
@@ -178,14 +179,14 @@ internal class SyncHelper
 
                     var webSyncClientService = new WebSyncClientService(
                         logger: _logger,
-                        appName: "Velvelor",
+                        clientType: "Velvelor",
                         kundenNummer: _settings.KundenNummer,
                         velvelorDbSettings: velvelorDbSettings,
-                        webSyncServerBaseUrl: webSyncServerBaseUrl,
+                        baseUrlWebSyncServer: webSyncServerBaseUrl,
                         clientSyncOptions: syncOptions,
-                        sichtList: velvelorGlobalSichten,
+                        sichten: velvelorGlobalSichten,
                         localDataService: velvelorLocalDataService,
-                        scopeParametersFactory: velvelorScopeParametersFactory,
+                        scopeParamsFactory: velvelorScopeParametersFactory,
                         clientChangeTracking: _settings.ClientChangeTracking,
                         updateUntrackedRows: _settings.UpdateUntrackedRows
                     );

@@ -1,4 +1,3 @@
-using AbgleichVelvelor.Shared.Extensions;
 
 namespace AbgleichVelvelor.Lib.Logic
 {

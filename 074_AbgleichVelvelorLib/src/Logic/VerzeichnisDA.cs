@@ -5,6 +5,8 @@ using AbgleichVelvelor.Data.ModelDMS;
 
 namespace AbgleichVelvelor.Lib.Logic
 {
+    using Verzeichnisse = AbgleichVelvelor.Data.ModelDMS.Verzeichnisse;
+
     /// <summary>
     /// Keeps one folder tree per company, address, order and main category. Each node is found or
     /// created in turn, so repeated calls add nothing new.

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.CompilerServices;
-using AbgleichVelvelor.Shared.Extensions;
 using Newtonsoft.Json;
 
 namespace AbgleichVelvelor.Lib.Utils
@@ -13,7 +12,7 @@ namespace AbgleichVelvelor.Lib.Utils
         /// <summary>
         /// Copy a class to another class
         /// </summary>
-        public static TTarget Convert<TSource, TTarget>(TSource sourceItem)
+        public static TTarget Convert<TSource, TTarget>(this TSource sourceItem)
         {
             // A null source yields default(TTarget), so null for reference types.
             if (sourceItem == null) return default;

@@ -1,5 +1,4 @@
 using System;
-using AbgleichVelvelor.Shared.Extensions;
 
 namespace AbgleichVelvelor.Lib.Utils
 {

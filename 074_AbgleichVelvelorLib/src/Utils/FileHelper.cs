@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.IO;
 using System.Runtime.InteropServices;
-using AbgleichVelvelor.Shared.Extensions;
 
 namespace AbgleichVelvelor.Lib.Utils
 {

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using System.Reflection;
-using AbgleichVelvelor.Shared.Extensions;
 
 namespace AbgleichVelvelor.Lib.Utils
 {

@@ -1,7 +1,5 @@
 using AbgleichVelvelor.Shared;
 using Dotmim.Sync;
-using Dotmim.Sync.Builders;
-using Dotmim.Sync.Serialization;
 using Dotmim.Sync.SqlServer;
 using Microsoft.Data.SqlClient;
 using System.Data.Common;
