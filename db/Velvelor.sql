@@ -239,3 +239,15 @@ CREATE TABLE Velvelor_LIC_Reg (
     DeviceID varchar(255) NULL,
     RegDatum datetime NULL
 );
+
+-- 048/074/077 (AbgleichVelvelor: which projects/repairs the apps synchronise)
+
+CREATE TABLE XEVDAVELGlobal_Synchro (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BezugAuf] nvarchar(100) NULL,
+    [Bereich] nvarchar(50) NULL,
+    [SynchronisiertAm] datetime NULL,
+    [SynchronisiertVon] nvarchar(50) NULL,
+    [Löschen] bit NULL,
+    [FirmenNr] int NULL
+);

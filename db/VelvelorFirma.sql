@@ -327,15 +327,60 @@ CREATE TABLE Projek_Position2 (
 -- 064 (DMS API callbacks: address and search term of an order)
 
 CREATE TABLE Projek_Vormaske (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [PrjNr] nvarchar(20) NULL,
     [HNr] nvarchar(20) NULL,
-    [PrjSuchbegriff] nvarchar(100) NULL
+    [PrjSuchbegriff] nvarchar(100) NULL,
+    [PrjBezeichnung] nvarchar(255) NULL,
+    [PrjEDatum] datetime NULL,
+    [PrjEName] nvarchar(50) NULL,
+    [PrjBDatum] datetime NULL,
+    [PrjBName] nvarchar(50) NULL,
+    [Status] nvarchar(20) NULL,
+    [HAnrede] nvarchar(50) NULL,
+    [HName1] nvarchar(100) NULL,
+    [HName2] nvarchar(100) NULL,
+    [HName3] nvarchar(100) NULL,
+    [HName4] nvarchar(100) NULL,
+    [HStraße] nvarchar(100) NULL,
+    [HNKZ] nvarchar(10) NULL,
+    [HPLZ] nvarchar(10) NULL,
+    [HOrt] nvarchar(100) NULL,
+    [HTelefon] nvarchar(50) NULL,
+    [HTelefon2] nvarchar(50) NULL,
+    [HFax] nvarchar(50) NULL,
+    [HMobil] nvarchar(50) NULL,
+    [BNr] nvarchar(20) NULL,
+    [BAdresse] nvarchar(255) NULL,
+    [AngebotAdresse] nvarchar(20) NULL,
+    [RechnungsAdresse] nvarchar(20) NULL,
+    [ArchAdresse] nvarchar(20) NULL,
+    [AufbestAdresse] nvarchar(20) NULL
 );
 
 CREATE TABLE Repara_Vormaske (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [RepNr] nvarchar(20) NULL,
     [HNr] nvarchar(20) NULL,
-    [RepSuchbegriff] nvarchar(100) NULL
+    [RepSuchbegriff] nvarchar(100) NULL,
+    [RepBezeichnung] nvarchar(255) NULL,
+    [RepEDatum] datetime NULL,
+    [RepEName] nvarchar(50) NULL,
+    [RepBDatum] datetime NULL,
+    [RepBName] nvarchar(50) NULL,
+    [Status] nvarchar(20) NULL,
+    [HAnrede] nvarchar(50) NULL,
+    [HName1] nvarchar(100) NULL,
+    [HName2] nvarchar(100) NULL,
+    [HName3] nvarchar(100) NULL,
+    [HName4] nvarchar(100) NULL,
+    [HStraße] nvarchar(100) NULL,
+    [HPLZ] nvarchar(10) NULL,
+    [HOrt] nvarchar(100) NULL,
+    [HTelefon] nvarchar(50) NULL,
+    [HFax] nvarchar(50) NULL,
+    [BNr] nvarchar(20) NULL,
+    [BAdresse] nvarchar(255) NULL
 );
 
 -- 009 (DATANORM/DATPREIS import: long texts, supplier discount groups)
@@ -765,4 +810,34 @@ CREATE TABLE SLiefe_FIBU (
     [PalettenLadung] float NULL,
     [PalettenAbholung] float NULL,
     [ZBedDATEVNr] int NULL
+);
+
+-- 048/074/077 (AbgleichVelvelor: working times downloaded from the cloud)
+
+CREATE TABLE Nachka_ZeitwertDownload (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Import] bit NULL,
+    [PrjNr] nvarchar(20) NULL,
+    [Reparatur] bit NULL,
+    [MitarbeiterNr] nvarchar(20) NULL,
+    [LohnartNr] nvarchar(20) NULL,
+    [Beginn] datetime NULL,
+    [Ende] datetime NULL,
+    [Tätigkeit] nvarchar(255) NULL,
+    [Bemerkung] nvarchar(max) NULL,
+    [Quelle] nvarchar(50) NULL,
+    [Hinweis_Fehler] nvarchar(max) NULL,
+    [Hinweis_Warnung] nvarchar(max) NULL,
+    [Hinweis_Zeit] nvarchar(max) NULL,
+    [Hinweis_Info] nvarchar(max) NULL,
+    [GeprüftAm] datetime NULL,
+    [GeprüftVon] nvarchar(50) NULL,
+    [DownloadAm] datetime NULL,
+    [DownloadVon] nvarchar(50) NULL,
+    [ImportiertAm] datetime NULL,
+    [ImportiertVon] nvarchar(50) NULL,
+    [ID_Zeitwert] int NULL,
+    [PosSchluessel] nvarchar(50) NULL,
+    [ErstelltAm] datetime NULL,
+    [ErstelltVon] nvarchar(50) NULL
 );

@@ -12,8 +12,6 @@ namespace Calvario.Configuration.Contract
 
         void WriteSetting<TValue>(string key, TValue value, UserScope userScope);
 
-        void WriteSetting<TValue>(string category, string key, TValue value);
-
         void WriteSetting<TValue>(string category, string key, TValue value, UserScope userScope);
     }
 }

@@ -12,5 +12,11 @@ namespace Calvario.Configuration.Contract
             value = found;
             return true;
         }
+
+        /// <summary>
+        /// The form without scope: the value is written for everyone (UserScope.None).
+        /// </summary>
+        public static void WriteSetting<TValue>(this ISettings settings, string category, string key, TValue value) =>
+            settings.WriteSetting(category, key, value, UserScope.None);
     }
 }
