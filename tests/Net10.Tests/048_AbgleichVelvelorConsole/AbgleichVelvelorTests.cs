@@ -31,7 +31,7 @@ namespace Net10.Tests.Part048
             listener.Start();
             ServerUrl = $"http://127.0.0.1:{((IPEndPoint)listener.LocalEndpoint).Port}/";
             listener.Stop();
-            Server = Process.Start(new ProcessStartInfo("dotnet", $"{RepoRoot}/stubs/DatenServer/bin/Debug/net10.0/DatenServer.dll --port {new Uri(ServerUrl).Port} --scope Velvelor_v6=Velvelor_Mitarbeiter")
+            Server = Process.Start(new ProcessStartInfo("dotnet", $"{RepoRoot}/stubs/DatenServer/bin/Debug/net10.0/DatenServer.dll --port {new Uri(ServerUrl).Port} --scope Velvelor_v6=Velvelor_Mitarbeiter --scope Velvelor_v6_Projek=Projek_Vormaske --scope Velvelor_v6_PrjPos=Projek_Position2 --scope Velvelor_v6_Nachka=Nachka_ZeitwertDownload --scope Velvelor_v6_Repara=Repara_Vormaske")
             { RedirectStandardOutput = true })!;
             Server.OutputDataReceived += (s, e) => { lock (Requests) Requests.Add(e.Data ?? ""); };
             Server.BeginOutputReadLine();
@@ -40,6 +40,7 @@ namespace Net10.Tests.Part048
                 "VALUES (1, 'Musterbau', 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1)");
             Sql("Velvelor", "INSERT INTO Velvelor_Mitarbeiter (MitarbeiterGUID, FirmenNr, Nummer, Name1, GeaendertWann) VALUES ('m-1', 1, '0001', 'Maier', '2026-01-01'), ('m-2', 1, '0002', 'Huber', '2026-01-01')");
             Sql("Velvelor001", "INSERT INTO Projek_Vormaske (PrjNr, HNr, PrjBezeichnung, Status) VALUES ('1001', 'K100', 'Neubau Schule', 'offen'), ('1002', 'K101', 'Dach', 'offen')");
+            Sql("Velvelor", "INSERT INTO XEVDAVELGlobal_Synchro (BezugAuf, Bereich, FirmenNr, Löschen) VALUES ('Projekt 1001', 'ProjektPositionen', 1, 0)");
             Sql("Velvelor001", "INSERT INTO Repara_Vormaske (RepNr, HNr, Status) VALUES ('77', 'K100', 'offen')");
         }
 
@@ -129,6 +130,17 @@ namespace Net10.Tests.Part048
             var logger = new ListLogger();
             Assert.True(await WebSync(logger).SynchronizeVelvelorGlobalAsync());
             Assert.Contains(logger.Lines, l => l.Contains("Total changes downloaded: 0"));
+
+            // the company: its sub-scopes by the view's columns, and one PrjPos scope per synchronised project
+            Assert.True(await WebSync(logger).SynchronizeVelvelorFirmaAsync(1));
+            using (var connection = new SqlConnection(_hosts.ConnectionString("Velvelor001") + ";Encrypt=false"))
+            {
+                connection.Open();
+                var scopes = new SqlCommand("SELECT sync_scope_name + ' ' + ISNULL(sync_scope_parameters, '') FROM [_scope_info_client]", connection).ExecuteReader();
+                var rows = new List<string>();
+                while (scopes.Read()) rows.Add(scopes.GetString(0));
+                Assert.Contains(rows, r => r.StartsWith("Velvelor_v6_PrjPos") && r.Contains("1001"));
+            }
 
             // a newer program has set the client up (v7): this one (v6) must not touch it
             _hosts.Sql("Dokumentenmanagement", "IF OBJECT_ID('_scope_info') IS NULL CREATE TABLE [_scope_info] (sync_scope_name NVARCHAR(100) NOT NULL PRIMARY KEY, sync_scope_schema NVARCHAR(MAX) NULL); " +
