@@ -5,6 +5,8 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 # kernel32 ini-API stand-in for Mono (stubs/kernel32); Common.VB copies it beside every program and test
 mkdir -p stubs/kernel32/bin && gcc -shared -fPIC -O2 -o stubs/kernel32/bin/libkernel32.so stubs/kernel32/kernel32.c
+# Tfd.dll phone-book stand-in for Mono (stubs/Tfd); 078 copies it beside the program
+mkdir -p stubs/Tfd/bin && gcc -shared -fPIC -O2 -o stubs/Tfd/bin/libTfd.so stubs/Tfd/tfd.c -lm
 dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = "test" ] || exit 0
 
