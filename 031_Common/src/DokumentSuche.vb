@@ -47,7 +47,7 @@ Public Class DokumentSuche
 
         prefstrErrMsg = ""
 
-        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCalvarioIDSuchen = True, .KategorieCalvarioID = pstrKategorieID, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .FilenameSuchen = True, .Filename = pstrFileName, .AuftragKeySuchen = Not IsNothing(pstrAuftragKey), .AuftragKey = pstrAuftragKey, .BezeichnungSuchen = Not IsNothing(pstrBezeichnung), .Bezeichnung = pstrBezeichnung}
+        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCodexIDSuchen = True, .KategorieCodexID = pstrKategorieID, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .FilenameSuchen = True, .Filename = pstrFileName, .AuftragKeySuchen = Not IsNothing(pstrAuftragKey), .AuftragKey = pstrAuftragKey, .BezeichnungSuchen = Not IsNothing(pstrBezeichnung), .Bezeichnung = pstrBezeichnung}
         Dim dokumente As List(Of Dokument) = DokumenteSuchen(filter, prefstrErrMsg, pstrOrdnerPfad)
 
         If (Not String.IsNullOrEmpty(prefstrErrMsg)) Then
@@ -66,7 +66,7 @@ Public Class DokumentSuche
 
         prefstrErrMsg = ""
 
-        Dim filter = New DokumentSuchFilter With {.FilenameSuchen = True, .Filename = pstrFilename, .FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCalvarioIDSuchen = True, .KategorieCalvarioID = pstrKategorieID, .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey}
+        Dim filter = New DokumentSuchFilter With {.FilenameSuchen = True, .Filename = pstrFilename, .FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCodexIDSuchen = True, .KategorieCodexID = pstrKategorieID, .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey}
         Dim dokumente As List(Of Dokument) = DokumenteSuchen(filter, prefstrErrMsg, pstrOrdnerPfad)
 
         ' Return early before FileInfo, so an empty result does not touch the local file. Length
@@ -97,7 +97,7 @@ Public Class DokumentSuche
 
         prefstrErrMsg = ""
 
-        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCalvarioIDSuchen = True, .KategorieCalvarioID = "I55", .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .BezeichnungSuchen = True, .Bezeichnung = pstrBezeichnung, .SchlagworteSuchen = True, .Schlagworte = pstrSchlagworte, .ErstelltDurchSuchen = True, .ErstelltDurch = pstrErstelltDurch, .ErstelltAmVonSuchen = True, .ErstelltAmVon = pdatErstelltAm, .ErstelltAmBisSuchen = True, .ErstelltAmBis = pdatErstelltAm}
+        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCodexIDSuchen = True, .KategorieCodexID = "I55", .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .BezeichnungSuchen = True, .Bezeichnung = pstrBezeichnung, .SchlagworteSuchen = True, .Schlagworte = pstrSchlagworte, .ErstelltDurchSuchen = True, .ErstelltDurch = pstrErstelltDurch, .ErstelltAmVonSuchen = True, .ErstelltAmVon = pdatErstelltAm, .ErstelltAmBisSuchen = True, .ErstelltAmBis = pdatErstelltAm}
         Dim dokumente As List(Of Dokument) = DokumenteSuchen(filter, prefstrErrMsg, pstrOrdnerPfad)
 
         If (Not String.IsNullOrEmpty(prefstrErrMsg)) Then
@@ -116,7 +116,7 @@ Public Class DokumentSuche
 
         prefstrErrMsg = ""
 
-        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCalvarioIDSuchen = True, .KategorieCalvarioID = pstrKategorieID, .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .BezeichnungSuchen = True, .Bezeichnung = pstrBezeichnung, .SchlagworteSuchen = True, .Schlagworte = pstrSchlagworte, .VolltextSuchen = True, .Volltext = pstrBeschreibung, .ErstelltDurchSuchen = True, .ErstelltDurch = pstrErstelltDurch, .ErstelltAmVonSuchen = True, .ErstelltAmVon = pdatErstelltAm, .ErstelltAmBisSuchen = True, .ErstelltAmBis = pdatErstelltAm}
+        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCodexIDSuchen = True, .KategorieCodexID = pstrKategorieID, .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .BezeichnungSuchen = True, .Bezeichnung = pstrBezeichnung, .SchlagworteSuchen = True, .Schlagworte = pstrSchlagworte, .VolltextSuchen = True, .Volltext = pstrBeschreibung, .ErstelltDurchSuchen = True, .ErstelltDurch = pstrErstelltDurch, .ErstelltAmVonSuchen = True, .ErstelltAmVon = pdatErstelltAm, .ErstelltAmBisSuchen = True, .ErstelltAmBis = pdatErstelltAm}
         Dim dokumente As List(Of Dokument) = DokumenteSuchen(filter, prefstrErrMsg)
 
         If (Not String.IsNullOrEmpty(prefstrErrMsg)) Then
@@ -141,7 +141,7 @@ Public Class DokumentSuche
             Return Nothing
         End If
 
-        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCalvarioIDSuchen = True, .KategorieCalvarioID = pstrKategorieID, .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .FileExtensionsSuchen = True, .FileExtensions = "pdf"}
+        Dim filter = New DokumentSuchFilter With {.FirmenNrSuchen = True, .FirmenNr = pintFirmenNr, .KategorieCodexIDSuchen = True, .KategorieCodexID = pstrKategorieID, .AuftragKeySuchen = True, .AuftragKey = pstrAuftragKey, .AdresseKeySuchen = True, .AdresseKey = pstrAdresseKey, .FileExtensionsSuchen = True, .FileExtensions = "pdf"}
         Dim dokumente As List(Of Dokument) = DokumenteSuchen(filter, prefstrErrMsg, pstrOrdnerPfad)
 
         ' Checked before extraction so the external tool is not started when there is nothing to

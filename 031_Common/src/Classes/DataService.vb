@@ -280,7 +280,7 @@ Public Class DataService
 
 
         sEinstellung = If(sEinstellung, New Common.VB.Data.Entities.Einstellung)
-        sEinstellung.gx = "DmsImportHistorie"
+        sEinstellung.Einstellung = "DmsImportHistorie"
         sEinstellung.Wert = pstrDmsImportHistorie
         sEinstellung.UserID = ""
         sEinstellung.GeändertWer = $"{System.Environment.MachineName}\{System.Environment.UserName}"

@@ -1,9 +1,9 @@
 Option Strict On
 Option Explicit On
 
-Imports Common.Classes
+Imports Common.VB.Classes
 
-Namespace Common.Data.Entities
+Namespace Common.VB.Data.Entities
 
 ''' <summary>
 ''' Call-log record. Every setter returns early when the new value equals the stored one, so

@@ -158,7 +158,7 @@ Public Class PathHelper
       lscope.Options.EnablePrivileges = True
       Dim lsearcher As ManagementObjectSearcher
       lsearcher = New ManagementObjectSearcher(lscope, ltyQueryObj)
-      For Each mgmtObj As Management.ManagementObject In lsearcher.Get
+      For Each mgmtObj As ManagementObject In lsearcher.Get
          dicMappings.Add(mgmtObj("DeviceID").ToString, mgmtObj("ProviderName").ToString)
       Next
       ' WMI is queried again on every call, so drives mapped at runtime are seen, at the cost of a
