@@ -239,3 +239,9 @@ CREATE TABLE Velvelor_LIC_Reg (
     DeviceID varchar(255) NULL,
     RegDatum datetime NULL
 );
+
+-- 031 (WinArchivDMSUpdate): the archive categories (own categories: KategorieNr E…)
+CREATE TABLE Velvelor_ArchivKategorien (
+    [Bezeichnung] nvarchar(50) NULL, [IconPath] nvarchar(255) NULL, [Reihenfolge] int NULL, [Typ] nvarchar(5) NULL,
+    [KategorieNr] nvarchar(10) NULL, [Ausblenden] bit NULL, [Dateiordner] nvarchar(255) NULL, [SortierungBarcodeDrucken] int NULL
+);

@@ -766,3 +766,30 @@ CREATE TABLE SLiefe_FIBU (
     [PalettenAbholung] float NULL,
     [ZBedDATEVNr] int NULL
 );
+
+-- 031 (WinArchivDMSUpdate): the other address groups, the call list and the journal (Tat), picture notes
+CREATE TABLE SArchi_Adressen ([KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL);
+CREATE TABLE SInter_Adressen ([KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL);
+CREATE TABLE SAdres_Adressen ([KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL);
+CREATE TABLE SKunde_Bilder ([Kundennr] nvarchar(20) NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL);
+CREATE TABLE Projek_Bilder ([PrjNr] nvarchar(20) NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL);
+CREATE TABLE Tat_Anrufliste (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY,
+    [KundenNr] nvarchar(20) NULL, [KundenArt] nvarchar(5) NULL, [Datum] datetime NULL,
+    [ReparaturNr] nvarchar(20) NULL, [ProjektNr] nvarchar(20) NULL, [BaustellenNr] int NULL, [AnsprechNr] int NULL,
+    [Titel] nvarchar(100) NULL, [Notiz] nvarchar(max) NULL, [Benutzer] nvarchar(50) NULL, [TelNrBenutzer] nvarchar(50) NULL,
+    [BenutzerNummer] int NULL, [KundenNameOrt] nvarchar(100) NULL, [BenutzerNrRueckruf] int NULL, [DatumRueckruf] datetime NULL,
+    [TelefonNummer] nvarchar(50) NULL, [Status] nvarchar(20) NULL, [CallGUID] nvarchar(36) NULL, [AnrufID] int NULL,
+    [AnruflisteGUID] nvarchar(36) NULL, [ErstelltAm] datetime NULL, [BearbeitetAm] datetime NULL,
+    [ErstelltVon] nvarchar(50) NULL, [BearbeitetVon] nvarchar(50) NULL
+);
+CREATE TABLE [Tat_Tätigkeiten] (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY,
+    [KundenNr] nvarchar(20) NULL, [KundenArt] nvarchar(5) NULL, [KundenAdr] nvarchar(255) NULL, [Datum] datetime NULL,
+    [Uhrzeit] datetime NULL, [Titel] nvarchar(100) NULL, [Tätigkeit] nvarchar(max) NULL, [ReparaturNr] nvarchar(20) NULL,
+    [ReparaturSuchwort] nvarchar(50) NULL, [ProjektNr] nvarchar(20) NULL, [ProjektSuchwort] nvarchar(50) NULL,
+    [BaustellenNr] int NULL, [BaustellenSuchwort] nvarchar(50) NULL, [BaustellenAdr] nvarchar(255) NULL, [AnsprechNr] int NULL,
+    [AnsprechName] nvarchar(50) NULL, [AnsprechAbteilung] nvarchar(20) NULL, [Mitarbeiter] nvarchar(50) NULL, [LfdNr] int NULL,
+    [DateiName] nvarchar(255) NULL, [RecordNrVorUmstellung] int NULL, [DateiNameAlt] nvarchar(255) NULL,
+    [Direktdruck] bit NULL, [DokuQuelle] nvarchar(50) NULL, [KeinZeitstempel] bit NULL
+);

@@ -36,13 +36,13 @@ Public Class DokumentImportierer
     End Sub
 
     ''' <summary>
-    ''' Bilder bekommen die Notiz, die Velvelor zum Bild gespeichert hat, als Beschreibung.
+    ''' Bilder bekommen die Notiz, die Velvelor zum Bild gespeichert hat, als Bezeichnung (den Volltext liest das DMS aus der Datei).
     ''' </summary>
     Public Shared Sub BilderEinfuegen(pstrPfad As String, pstrAdressNr As String, pstrAdressArt As String, pDA As DataAccess, pDokuMan As IDokumentenmanagement, pdatAb As Date?, pdatBis As Date?, pblnOrdnerAnlegen As Boolean)
         Dim strErrMsg As String = ""
         Dim strNotiz As String = DataService.GetBildNotiz(pDA, pstrPfad, AuftragKeyAusPfad(pstrPfad), pstrAdressArt & pstrAdressNr, strErrMsg)
         If Not String.IsNullOrEmpty(strErrMsg) Then Protokoll.WriteEntry("Bild-Notiz nicht gelesen: " & pstrPfad & vbCrLf & strErrMsg, TraceEventType.Warning)
-        DateiEinfuegen(pstrPfad, pstrAdressNr, pstrAdressArt, "I54", "Bilder", pDA, pDokuMan, pdatAb, pdatBis, pblnOrdnerAnlegen, If(strNotiz, ""))
+        DateiEinfuegen(pstrPfad, pstrAdressNr, pstrAdressArt, "I54", "Bilder", pDA, pDokuMan, pdatAb, pdatBis, pblnOrdnerAnlegen, strNotiz)
     End Sub
 
     Public Shared Sub BriefeEinfuegen(pstrPfad As String, pstrAdressNr As String, pstrAdressArt As String, pDA As DataAccess, pDokuMan As IDokumentenmanagement, pdatAb As Date?, pdatBis As Date?, pblnOrdnerAnlegen As Boolean)
@@ -155,7 +155,7 @@ Public Class DokumentImportierer
     ''' </summary>
     Private Shared Function DateiEinfuegen(pstrPfad As String, pstrAdressNr As String, pstrAdressArt As String, pstrKategorieID As String, pstrKategorieOrdner As String,
                                            pDA As DataAccess, pDokuMan As IDokumentenmanagement, pdatAb As Date?, pdatBis As Date?, pblnOrdnerAnlegen As Boolean,
-                                           Optional pstrBeschreibung As String = "", Optional pstrOriginalPfad As String = Nothing) As String
+                                           Optional pstrBezeichnung As String = Nothing, Optional pstrOriginalPfad As String = Nothing) As String
         Dim strOriginal As String = If(pstrOriginalPfad, pstrPfad)
         If Not ImZeitraum(strOriginal, pdatAb, pdatBis) Then Return ""
 
@@ -176,7 +176,8 @@ Public Class DokumentImportierer
             Return ""
         End If
 
-        Return Hinzufuegen(pDokuMan, pDA.FirmenNr, pstrPfad, pstrKategorieID, Path.GetFileNameWithoutExtension(strDateiname), "", pstrBeschreibung, strAuftragKey,
+        If String.IsNullOrEmpty(pstrBezeichnung) Then pstrBezeichnung = Path.GetFileNameWithoutExtension(strDateiname)
+        Return Hinzufuegen(pDokuMan, pDA.FirmenNr, pstrPfad, pstrKategorieID, pstrBezeichnung, "", "", strAuftragKey,
                            pstrAdressNr, pstrAdressArt, "", File.GetLastWriteTime(strOriginal), strOrdnerPfad)
     End Function
 
