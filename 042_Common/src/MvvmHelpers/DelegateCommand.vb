@@ -47,7 +47,7 @@ Public Class DelegateCommand
     End Sub
     Public Function CanExecute(parameter As Object) As Boolean Implements ICommand.CanExecute
         ' The parameter is ignored because CanExecuteFunc takes no argument.
-        Return Me.CanExecuteFunc Is Nothing OrElse Me.CanExecuteFunc()
+        Return Me.CanExecuteFunc Is Nothing OrElse Me.CanExecuteFunc.Invoke()
 
     End Function
 
