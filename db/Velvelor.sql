@@ -251,3 +251,9 @@ CREATE TABLE XEVDAVELGlobal_Synchro (
     [Löschen] bit NULL,
     [FirmenNr] int NULL
 );
+
+-- 031 (WinArchivDMSUpdate): the archive categories (own categories: KategorieNr E…)
+CREATE TABLE Velvelor_ArchivKategorien (
+    [Bezeichnung] nvarchar(50) NULL, [IconPath] nvarchar(255) NULL, [Reihenfolge] int NULL, [Typ] nvarchar(5) NULL,
+    [KategorieNr] nvarchar(10) NULL, [Ausblenden] bit NULL, [Dateiordner] nvarchar(255) NULL, [SortierungBarcodeDrucken] int NULL
+);

@@ -1,7 +1,8 @@
-// Stand-in for DistributedLock.FileSystem (not the real library), with the provider that 048 creates.
-// A lock is the file <directory>/<name>.lock opened exclusively: while one process holds it open,
-// no other can open it; disposing the handle closes the file and frees the lock.
+// Stand-in for DistributedLock.FileSystem (not the real library): a lock is a file "<name>.lock" in the given folder,
+// held open with no sharing while its handle lives, so a second holder (another provider on the same folder, another
+// process) is refused until the handle is disposed. Only what the code calls: the provider and its locks.
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Threading;
 using System.Threading.Tasks;
@@ -10,69 +11,60 @@ namespace Medallion.Threading.FileSystem
 {
     public sealed class FileDistributedSynchronizationProvider : IDistributedLockProvider
     {
-        private readonly DirectoryInfo _lockFileDirectory;
+        readonly DirectoryInfo _directory;
 
-        public FileDistributedSynchronizationProvider(DirectoryInfo lockFileDirectory) => _lockFileDirectory = lockFileDirectory;
+        public FileDistributedSynchronizationProvider(DirectoryInfo directory) =>
+            _directory = directory ?? throw new ArgumentNullException(nameof(directory));
 
-        public FileDistributedLock CreateLock(string name) => new FileDistributedLock(_lockFileDirectory, name);
-
-        IDistributedLock IDistributedLockProvider.CreateLock(string name) => CreateLock(name);
+        public IDistributedLock CreateLock(string name) => new FileDistributedLock(_directory, name);
     }
 
     public sealed class FileDistributedLock : IDistributedLock
     {
-        public FileDistributedLock(DirectoryInfo lockFileDirectory, string name)
-        {
-            Name = name;
-            LockFile = new FileInfo(Path.Combine(lockFileDirectory.FullName, name + ".lock"));
-        }
+        readonly DirectoryInfo _directory;
+
+        public FileDistributedLock(DirectoryInfo directory, string name) { _directory = directory; Name = name; }
 
         public string Name { get; }
 
-        public FileInfo LockFile { get; }
-
-        public IDistributedSynchronizationHandle? TryAcquire(TimeSpan timeout = default, CancellationToken cancellationToken = default)
+        public IDistributedSynchronizationHandle TryAcquire(TimeSpan timeout = default, CancellationToken cancellationToken = default)
         {
-            Directory.CreateDirectory(LockFile.DirectoryName!);
-            var until = DateTime.UtcNow + timeout;
+            var watch = Stopwatch.StartNew();
             while (true)
             {
+                _directory.Create();
                 try
                 {
-                    return new Handle(new FileStream(LockFile.FullName, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None));
+                    return new Handle(new FileStream(Path.Combine(_directory.FullName, Name + ".lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None));
                 }
-                catch (IOException) when (timeout == Timeout.InfiniteTimeSpan || DateTime.UtcNow < until)
+                catch (IOException) when (watch.Elapsed < timeout || timeout == Timeout.InfiniteTimeSpan)
                 {
-                    Thread.Sleep(50);
+                    cancellationToken.WaitHandle.WaitOne(50);
+                    cancellationToken.ThrowIfCancellationRequested();
                 }
                 catch (IOException)
                 {
                     return null;
                 }
-                cancellationToken.ThrowIfCancellationRequested();
             }
         }
 
         public IDistributedSynchronizationHandle Acquire(TimeSpan? timeout = null, CancellationToken cancellationToken = default) =>
-            TryAcquire(timeout ?? Timeout.InfiniteTimeSpan, cancellationToken) ?? throw new TimeoutException($"Lock {Name} not acquired");
+            TryAcquire(timeout ?? Timeout.InfiniteTimeSpan, cancellationToken) ?? throw new TimeoutException("Lock " + Name + " not acquired");
 
-        public ValueTask<IDistributedSynchronizationHandle?> TryAcquireAsync(TimeSpan timeout = default, CancellationToken cancellationToken = default) =>
-            new ValueTask<IDistributedSynchronizationHandle?>(TryAcquire(timeout, cancellationToken));
+        public ValueTask<IDistributedSynchronizationHandle> TryAcquireAsync(TimeSpan timeout = default, CancellationToken cancellationToken = default) =>
+            new ValueTask<IDistributedSynchronizationHandle>(TryAcquire(timeout, cancellationToken));
 
         public ValueTask<IDistributedSynchronizationHandle> AcquireAsync(TimeSpan? timeout = null, CancellationToken cancellationToken = default) =>
             new ValueTask<IDistributedSynchronizationHandle>(Acquire(timeout, cancellationToken));
 
-        private sealed class Handle : IDistributedSynchronizationHandle
+        sealed class Handle : IDistributedSynchronizationHandle
         {
-            private readonly FileStream _stream;
-
-            public Handle(FileStream stream) => _stream = stream;
-
+            readonly FileStream _file;
+            public Handle(FileStream file) { _file = file; }
             public CancellationToken HandleLostToken => CancellationToken.None;
-
-            public void Dispose() => _stream.Dispose();
-
-            public ValueTask DisposeAsync() => _stream.DisposeAsync();
+            public void Dispose() => _file.Dispose();
+            public ValueTask DisposeAsync() { Dispose(); return default; }
         }
     }
 }
