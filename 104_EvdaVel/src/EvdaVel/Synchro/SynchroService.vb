@@ -32,8 +32,8 @@ Public Class SynchroService
 #End Region
 
 #Region "Fields"
-    Private _PASGlobalSettings As UserDbSettings
-    Private _VelvelorGlobalSettings As UserDbSettings
+    Private _PASGlobalSettings As Calvario.Configuration.UserDbSettings
+    Private _VelvelorGlobalSettings As Calvario.Configuration.UserDbSettings
     Private _VelvelorTransmit As VelvelorTransmit
 #End Region
 
@@ -64,22 +64,22 @@ Public Class SynchroService
             Return VelvelorTransmit.Kunde
         End Get
     End Property
-    Public ReadOnly Property PASGlobalSettings As UserDbSettings
+    Public ReadOnly Property PASGlobalSettings As Calvario.Configuration.UserDbSettings
         Get
             If IsNothing(_PASGlobalSettings) Then
                 Dim da As DataAccess = DataAccessFactory.CreateDataAccess(0)
                 Dim dbs As New DbConnectionSettings With {.DbProvider = DbProvider.SqlServer, .Server = da.Server, .UserId = da.User, .Password = da.Password}
-                _PASGlobalSettings = New UserDbSettings(dbs, 0, SettingsDb.PASGlobal, UserScope.Global)
+                _PASGlobalSettings = New Calvario.Configuration.UserDbSettings(dbs, 0, SettingsDb.PASGlobal, UserScope.Global)
             End If
             Return _PASGlobalSettings
         End Get
     End Property
-    Public ReadOnly Property VelvelorGlobalSettings As UserDbSettings
+    Public ReadOnly Property VelvelorGlobalSettings As Calvario.Configuration.UserDbSettings
         Get
             If IsNothing(_VelvelorGlobalSettings) Then
                 Dim da As DataAccess = DataAccessFactory.CreateDataAccess(0)
                 Dim dbs As New DbConnectionSettings With {.DbProvider = DbProvider.SqlServer, .Server = da.Server, .UserId = da.User, .Password = da.Password}
-                _VelvelorGlobalSettings = New UserDbSettings(dbs, 0, SettingsDb.VelvelorEinstellungen, UserScope.Global)
+                _VelvelorGlobalSettings = New Calvario.Configuration.UserDbSettings(dbs, 0, SettingsDb.VelvelorEinstellungen, UserScope.Global)
             End If
             Return _VelvelorGlobalSettings
         End Get
@@ -165,15 +165,15 @@ Public Class SynchroService
 
             ' Artikel und Leistungen einlesen (beinhaltet ArtikelBilder)
             strActivity = "Laden der Artikel aus der Datenbank"
-            Dim aleRepository As New TeltaLiaCloudArtikelLeistungRepository(da)
-            Dim lsteAArtikel As List(Of TeltaLiaCloudArtikelLeistung) =
+            Dim aleRepository As New XEvdaVelArtikelLeistungRepository(da)
+            Dim lsteAArtikel As List(Of XEvdaVelArtikelLeistung) =
                 aleRepository.GetListByFirmenNrPosArtGruppe(intFirmenNrA, "A", pstrGruppe, prefstrErrMsg)
             If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Try
-            Dim lsteAleSource As New List(Of TeltaLiaCloudArtikelLeistung)
+            Dim lsteAleSource As New List(Of XEvdaVelArtikelLeistung)
             lsteAleSource.AddRange(lsteAArtikel)
             Logger.WriteEntry(String.Format("{0}: {1} Artikel zu Firma {2} und Gruppe '{3}' gefunden", NameOf(ArtikelLeistungenUploaden), lsteAArtikel.Count, intFirmenNrA, pstrGruppe), TraceEventType.Verbose)
             strActivity = "Laden der Leistungen aus der Datenbank"
-            Dim lsteAleLeistungen As List(Of TeltaLiaCloudArtikelLeistung) =
+            Dim lsteAleLeistungen As List(Of XEvdaVelArtikelLeistung) =
                 aleRepository.GetListByFirmenNrPosArtGruppe(intFirmenNrL, "L", pstrGruppe, prefstrErrMsg)
             If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Try
             lsteAleSource.AddRange(lsteAleLeistungen)
@@ -181,7 +181,7 @@ Public Class SynchroService
 
             ' Artikel und Leistungen mappen
             strActivity = "Mappen der Artikel/Leistungen"
-            Dim mpp As New MappingProfile_TeltaLiaCloudArtikelLeistung_WebArtikelLeistung(CodexKundenNr)
+            Dim mpp As New MappingProfile_XEvdaVelArtikelLeistung_WebArtikelLeistung(CodexKundenNr)
             Dim mcfg As New MapperConfiguration(Sub(cfg As IMapperConfigurationExpression) cfg.AddProfile(mpp))
             Dim mpr As IMapper = mcfg.CreateMapper
             ' Mapping finishes before the server deletes, so a mapping exception leaves the server
@@ -303,7 +303,7 @@ Public Class SynchroService
             Dim strBezugAuf As String = CType(If(pbolReparatur, EnumBezug.Reparatur, EnumBezug.Projekt), EnumBezug).ToString & " " & pstrPrjRepNr
             ' Repairs and projects use different Bezug and Bereich names, so the same number can
             ' have one entry of each kind.
-            Dim strBereich As String = CType(If(pbolReparatur, EnumBereich.Reparaturen, EnumBereich.Projekte), EnumBereich).ToString
+            Dim strBereich As String = CType(If(pbolReparatur, EnumBereich.Reparatur, EnumBereich.Projekt), EnumBereich).ToString
 
             ' Instanzieren des Repositories
             Dim rep As New TeltaLiaCloudGlobalSynchroRepository(da)
@@ -423,7 +423,7 @@ Public Class SynchroService
 
             ' Einlesen
             Dim enuBezug As EnumBezug = If(pbolReparatur, EnumBezug.Reparatur, EnumBezug.Projekt)
-            Dim enuBereich As EnumBereich = If(pbolReparatur, EnumBereich.Reparaturen, EnumBereich.Projekte)
+            Dim enuBereich As EnumBereich = If(pbolReparatur, EnumBereich.Reparatur, EnumBereich.Projekt)
             Dim strBezugAuf As String = enuBezug.ToString & " " & pstrPrjRepNr
             Dim rep As New TeltaLiaCloudGlobalSynchroRepository(da)
             Dim strErrMsg As String = ""
@@ -834,7 +834,7 @@ Public Class SynchroService
             strActivity = "Einlesen des Synchro-Eintrags"
             rep = New TeltaLiaCloudGlobalSynchroRepository(da)
             enuB = If(pbolReparatur, EnumBezug.Reparatur, EnumBezug.Projekt)
-            enuBereich = If(pbolReparatur, EnumBereich.Reparaturen, EnumBereich.Projekte)
+            enuBereich = If(pbolReparatur, EnumBereich.Reparatur, EnumBereich.Projekt)
             strBezugAuf = enuB.ToString & " " & pstrPrjRepNr
             strBereich = enuBereich.ToString
             gse = rep.GetByBezugAufBereichFirmenNr(strBezugAuf, strBereich, intFirmenNr, prefstrErrMsg)
@@ -906,7 +906,7 @@ Public Class SynchroService
             strActivity = "Einlesen des Synchro-Eintrags"
             Dim rep2 As New TeltaLiaCloudGlobalSynchroRepository(da)
             Dim enuB As EnumBezug = If(pbolReparatur, EnumBezug.Reparatur, EnumBezug.Projekt)
-            Dim enuBereich As EnumBereich = If(pbolReparatur, EnumBereich.Reparaturen, EnumBereich.Projekte)
+            Dim enuBereich As EnumBereich = If(pbolReparatur, EnumBereich.Reparatur, EnumBereich.Projekt)
             Dim op As TeltaLiaCloudGlobalSynchro =
                 rep2.GetByBezugAufBereichFirmenNr(enuB.ToString & " " & pstrPrjRepNr,
                                                   enuBereich.ToString,
@@ -1084,7 +1084,7 @@ Public Class SynchroService
             Dim intFirmenNrA As Integer = da.GetFirmenNrFromView(If(pbolReparatur, RepVormaskeRepository.DBName, PrjVormaskeRepository.DBName))
             Dim rep As New TeltaLiaCloudGlobalSynchroRepository(da)
             Dim enuB As EnumBezug = If(pbolReparatur, EnumBezug.Reparatur, EnumBezug.Projekt)
-            Dim enuBereich As EnumBereich = If(pbolReparatur, EnumBereich.Reparaturen, EnumBereich.Projekte)
+            Dim enuBereich As EnumBereich = If(pbolReparatur, EnumBereich.Reparatur, EnumBereich.Projekt)
             Dim op As TeltaLiaCloudGlobalSynchro =
                 rep.GetByBezugAufBereichFirmenNr(enuB.ToString & " " & pstrPrjRepNr,
                                                  enuBereich.ToString,

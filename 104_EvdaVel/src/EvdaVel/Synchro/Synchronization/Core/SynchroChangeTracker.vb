@@ -4,7 +4,7 @@ Imports AutoMapper
 
 Namespace EvdaVel.Synchro.Synchronization.Core
 
-    Public Class SynchroChangeTracker(Of TClientEntity As ISynchronizable, TServerEntity As ISynchronizable)
+    Public Class SynchroChangeTracker(Of TClientEntity As {Class, ISynchronizable}, TServerEntity As {Class, ISynchronizable})
 
         Private _Mapper As IMapper
         Private _MappingProfile As Profile

@@ -4,7 +4,7 @@ Namespace EvdaVel.Synchro.Synchronization.Core
 ''' Two-way sync for one entity type. It reads both sides and detects changes against the last sync
 ''' date. It applies the changes the permissions allow and logs the rest.
 ''' </summary>
-Public MustInherit Class SynchronizerBase(Of TClientEntity As ISynchronizable, TServerEntity As ISynchronizable)
+Public MustInherit Class SynchronizerBase(Of TClientEntity As {Class, ISynchronizable}, TServerEntity As {Class, ISynchronizable})
     Implements ISynchronizer
 
     Private _LastSynchroDate As Date?

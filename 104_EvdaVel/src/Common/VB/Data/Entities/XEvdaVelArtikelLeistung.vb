@@ -3,7 +3,7 @@ Namespace Common.VB.Data.Entities
 ''' Item catalogue record. Text setters turn null into "", trim it to its MaxLen, then compare, so
 ''' the stored text never exceeds the column length.
 ''' </summary>
-Public Class TeltaLiaCloudArtikelLeistung
+Public Class XEvdaVelArtikelLeistung
     Inherits Common.VB.Classes.PropertyChangedBase
 
     ''' <summary>
