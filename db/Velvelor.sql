@@ -239,3 +239,29 @@ CREATE TABLE Velvelor_LIC_Reg (
     DeviceID varchar(255) NULL,
     RegDatum datetime NULL
 );
+
+-- 104/060 EvdaVel synchro: synchronisation entries (which projects, positions, uploads are synchronised) and the
+-- articles/services chosen for the apps
+CREATE TABLE XEVDAVELGlobal_Synchro (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BezugAuf] nvarchar(50) NULL,
+    [Bereich] nvarchar(50) NULL,
+    [SynchronisiertAm] datetime NULL,
+    [SynchronisiertVon] nvarchar(100) NULL,
+    [Löschen] bit NULL,
+    [FirmenNr] int NULL
+);
+
+CREATE TABLE XEVDAVELGlobal_ArtikelLeistungen (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FirmenNr] int NULL,
+    [PosArt] nvarchar(1) NULL,
+    [Nr] nvarchar(50) NULL,
+    [Kurztext] nvarchar(80) NULL,
+    [Mengeneinheit] nvarchar(10) NULL,
+    [ErstelltAm] datetime NULL,
+    [ErstelltVon] nvarchar(100) NULL,
+    [Gruppe] nvarchar(80) NULL,
+    [LfdNr] int NULL,
+    [Bezeichnung] nvarchar(80) NULL
+);

@@ -766,3 +766,206 @@ CREATE TABLE SLiefe_FIBU (
     [PalettenAbholung] float NULL,
     [ZBedDATEVNr] int NULL
 );
+
+-- 104/060 EvdaVel synchro: the project masks as PrjVormaskeRepository/RepVormaskeRepository read them, work progress,
+-- planner data and vehicles
+ALTER TABLE Projek_Vormaske ADD [RecordNr] int NULL;
+ALTER TABLE Projek_Vormaske ADD [PrjBezeichnung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [PrjEDatum] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [PrjEName] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [PrjBDatum] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [PrjBName] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Status] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Erledigt] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Lohngruppe] int NULL;
+ALTER TABLE Projek_Vormaske ADD [Materialgruppe] int NULL;
+ALTER TABLE Projek_Vormaske ADD [Fremdgruppe] int NULL;
+ALTER TABLE Projek_Vormaske ADD [HAnrede] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HName1] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HName2] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HName3] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HName4] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HStraße] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HNKZ] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HPLZ] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HOrt] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HTelefon] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HFax] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [HMobil] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [BNr] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [BAdresse] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AngebotAdresse] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [RechnungsAdresse] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [ArchAdresse] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AufbestAdresse] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Bestellzeichen] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AnschreibenAngebot] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [SchlußtextAngebot] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AnschreibenAuftragsbest] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [SchlußtextAuftragsbest] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AnschreibenRechnung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [SchlußtextRechnung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [MWSt] float NULL;
+ALTER TABLE Projek_Vormaske ADD [Werbezeilen1] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [Werbezeilen2] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [Endwert] float NULL;
+ALTER TABLE Projek_Vormaske ADD [RechnungsNr] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [RechnungsDatum] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [GutschriftNr] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [ZBedSkontoZeit] int NULL;
+ALTER TABLE Projek_Vormaske ADD [ZBedSkonto] float NULL;
+ALTER TABLE Projek_Vormaske ADD [ZBedFrist] int NULL;
+ALTER TABLE Projek_Vormaske ADD [ZBedText] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [LBed] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AuszuführendeArbeiten] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Lieferung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Material] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Zeit] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Bemerkung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Fahrtpauschale] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [PosStart] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [PosErhöhen] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [TitelStart] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [TitelErhöhen] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [GewerkStart] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [GewerkErhöhen] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [LosStart] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [LosErhöhen] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AutoNr] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [GAEBIMPOFile] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Wiedervorlage] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [Technischer Leiter] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Projektart] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Auftragseingang] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [AusführungGeplantVon] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [AusführungGeplantBis] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [AbnahmeAm] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [AusführungIstVon] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [AusführungIstBis] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [Volumen] float NULL;
+ALTER TABLE Projek_Vormaske ADD [Angebotsabgabe] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [Zuschlagsfrist] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [Wetterabhängig] int NULL;
+ALTER TABLE Projek_Vormaske ADD [DruckNotizAngebot] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [DruckNotizAuftragsbest] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [DruckNotizRechnung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AuslBetrag] float NULL;
+ALTER TABLE Projek_Vormaske ADD [AuslBerechnung] int NULL;
+ALTER TABLE Projek_Vormaske ADD [LohnMatgruppenausLV] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [Sachbearbeiter] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Rundung] int NULL;
+ALTER TABLE Projek_Vormaske ADD [Streckenpreis] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [DBVersion] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [KorrekturNotwendig] int NULL;
+ALTER TABLE Projek_Vormaske ADD [Gebäudebezeichnung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Verfügungsbetrag] float NULL;
+ALTER TABLE Projek_Vormaske ADD [SAPAngebotsNr] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AnsprechpartnerNr] int NULL;
+ALTER TABLE Projek_Vormaske ADD [Kontierungsobjekt] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [LetztenPreisVerwenden] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [Musterprojekt] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [Gebäudetyp] int NULL;
+ALTER TABLE Projek_Vormaske ADD [ProjektGesperrt] bit NULL;
+ALTER TABLE Projek_Vormaske ADD [ZeitZuschlag] float NULL;
+ALTER TABLE Projek_Vormaske ADD [Projektgruppe] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [GewaehrleistungProz] float NULL;
+ALTER TABLE Projek_Vormaske ADD [GewaehrleistungBez] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [GewaehrleistungDatum] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonJobERP] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonEP] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AnschreibenDeckblattAngebot] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AnschreibenDeckblattRechnung] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Privatkunde] int NULL;
+ALTER TABLE Projek_Vormaske ADD [AktVariante] int NULL;
+ALTER TABLE Projek_Vormaske ADD [HStadtteil] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [Kostenstelle] int NULL;
+ALTER TABLE Projek_Vormaske ADD [ObjektwertPlan] float NULL;
+ALTER TABLE Projek_Vormaske ADD [KurztextWV] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [LieferDatum] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [AnschreibenDeckblattAuftragsbest] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [AngebotGueltigDatum] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonUNR] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonSubUNR] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonPN] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonSchaetzkosten] float NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonChangeDate] datetime NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonInvoiceNr] nvarchar(255) NULL;
+ALTER TABLE Projek_Vormaske ADD [MareonAuftragsart] int NULL;
+ALTER TABLE Repara_Vormaske ADD [RepBezeichnung] nvarchar(255) NULL;
+ALTER TABLE Repara_Vormaske ADD [RepEDatum] datetime NULL;
+ALTER TABLE Repara_Vormaske ADD [RepEName] nvarchar(255) NULL;
+ALTER TABLE Repara_Vormaske ADD [RepBDatum] datetime NULL;
+ALTER TABLE Repara_Vormaske ADD [RepBName] nvarchar(255) NULL;
+ALTER TABLE Repara_Vormaske ADD [LieferungText] nvarchar(255) NULL;
+ALTER TABLE Repara_Vormaske ADD [LieferungDatum] datetime NULL;
+ALTER TABLE Repara_Vormaske ADD [HTelefon] nvarchar(255) NULL;
+
+CREATE TABLE Projek_Vormaske2 (
+    [RecordNr2] int NULL,
+    [PrjNr2] nvarchar(255) NULL,
+    [Synchronisierung] bit NULL,
+    [IstSynchronisiert] bit NULL,
+    [HEMail] nvarchar(255) NULL,
+    [HMobil2] nvarchar(255) NULL,
+    [WartungPrjNr] nvarchar(255) NULL,
+    [WartungsProjekt] bit NULL,
+    [WartungsIntervall] int NULL,
+    [WartungsErinnerungTageVor] int NULL,
+    [WartungFolgeDatum] datetime NULL,
+    [WartungAuftrNr] nvarchar(255) NULL,
+    [ArbAufDruckDatum] datetime NULL,
+    [VarPrjSpez] bit NULL
+);
+
+CREATE TABLE Projek_Arbeitsfortschritt (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrjNr] nvarchar(20) NULL,
+    [Variante] int NULL,
+    [PosSchluessel] nvarchar(50) NULL,
+    [Tagesdatum] datetime NULL,
+    [Reihenfolge] int NULL,
+    [AnzahlMitarbeiter] int NULL,
+    [Stunden] float NULL,
+    [Prozent] float NULL,
+    [ErstelltAm] datetime NULL,
+    [ErstelltVon] nvarchar(100) NULL,
+    [BearbeitetAm] datetime NULL,
+    [BearbeitetVon] nvarchar(100) NULL
+);
+
+CREATE TABLE Plan_Projektdaten (
+    [GUID] nvarchar(40) NULL,
+    [PrjNr] nvarchar(20) NULL,
+    [Datum] datetime NULL,
+    [FM_Index] int NULL,
+    [Nummer] nvarchar(10) NULL,
+    [Dauer] int NULL,
+    [BL] bit NULL,
+    [TL] bit NULL,
+    [VM] bit NULL,
+    [NM] bit NULL,
+    [Typ] nvarchar(10) NULL,
+    [BZPGUID] nvarchar(40) NULL,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Reparatur] bit NULL,
+    [PlanerEdit] datetime NULL,
+    [StdPrjIndex] int NULL
+);
+
+CREATE TABLE Plan_Fahrzeuge_Maschinen (
+    [FM_Index] int NULL,
+    [Bezeichnung] nvarchar(40) NULL,
+    [FahrerNummer] nvarchar(10) NULL,
+    [TomTomID] nvarchar(50) NULL,
+    [Anzeigen] bit NULL,
+    [Nummer] int NULL,
+    [Notizen] nvarchar(max) NULL,
+    [Defekt] bit NULL,
+    [Erinnerung] datetime NULL,
+    [BildPfad] nvarchar(255) NULL,
+    [Anschaffungsdatum] datetime NULL,
+    [SerienNr] nvarchar(50) NULL,
+    [BezugsQuelle] nvarchar(100) NULL,
+    [GarantieEnde] datetime NULL,
+    [Zubehör] nvarchar(max) NULL
+);
