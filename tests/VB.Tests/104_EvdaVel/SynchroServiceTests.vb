@@ -16,7 +16,7 @@ Namespace EvdaVel
 
     ''' <summary>
     ''' 104 SynchroService as 060's COM class and 059/117's factory create it, between company 1 (Velvelor001) and the
-    ''' cloud database (EvdaVelCloud), with the licence stand-in (stubs/LicenceServer) as admin web service.
+    ''' cloud database (EvdaVelCloud).
     ''' </summary>
     Public Class SynchroServiceTests
         Implements IClassFixture(Of SynchroServiceTests.Hosts)
@@ -27,25 +27,13 @@ Namespace EvdaVel
 
             Public Sub New()
                 MyBase.New("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql", "EvdaVelCloud=db/EvdaVelCloud.sql")
-                Dim url = "http://127.0.0.1:" & FreePort() & "/"
-                LicenceServer.Program.Start(url)
                 ' the Velvelor folder with calsavex.ini, found through the registry as DataAccessFactory reads it
                 Directory.CreateDirectory(Folder)
                 File.WriteAllText(Path.Combine(Folder, "calsavex.ini"), $"[Version]{vbCrLf}SQLServer={DataSource}{vbCrLf}SQLUser={User}{vbCrLf}SQLPasswort={Password}{vbCrLf}")
                 RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey("Software\Codex\Pfade").SetValue("Velvelor", Folder)
                 ConnectionSettings.WebServerConnectionString = ConnectionString("EvdaVelCloud")
                 Execute("Velvelor", "INSERT INTO Velvelor_Transmit (Kunde, [GUID]) VALUES (@p0, @p1)", "K100", "6a1f0c52-4d1e-4a55-9a51-3f1e2b7c9d10")
-                Execute("Velvelor", "INSERT INTO XPASGLOBAL_Einstellungen (Einstellung, Wert) VALUES (@p0, @p1)", "AdminWebServiceBaseUrl", url)
-                Execute("Velvelor", "INSERT INTO XVELVELORGLOBAL_Einstellungen (Einstellung, Wert) VALUES (@p0, @p1)", "AbgleichVelvelor_Benutzername", "buero")
             End Sub
-
-            Private Shared Function FreePort() As Integer
-                Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-                l.Start()
-                Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-                l.Stop()
-                Return port
-            End Function
 
             Public Sub Execute(pstrDb As String, pstrSql As String, ParamArray pvalues As Object())
                 Using con As New SqlConnection(ConnectionString(pstrDb)), cmd As New SqlCommand(pstrSql, con)
