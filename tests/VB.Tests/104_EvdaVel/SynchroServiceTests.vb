@@ -32,7 +32,6 @@ Namespace EvdaVel
                 File.WriteAllText(Path.Combine(Folder, "calsavex.ini"), $"[Version]{vbCrLf}SQLServer={DataSource}{vbCrLf}SQLUser={User}{vbCrLf}SQLPasswort={Password}{vbCrLf}")
                 RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey("Software\Codex\Pfade").SetValue("Velvelor", Folder)
                 ConnectionSettings.WebServerConnectionString = ConnectionString("EvdaVelCloud")
-                Execute("Velvelor", "INSERT INTO Velvelor_Transmit (Kunde, [GUID]) VALUES (@p0, @p1)", "K100", "6a1f0c52-4d1e-4a55-9a51-3f1e2b7c9d10")
             End Sub
 
             Public Sub Execute(pstrDb As String, pstrSql As String, ParamArray pvalues As Object())
@@ -60,9 +59,8 @@ Namespace EvdaVel
         Private Shared ReadOnly NullDatum As New Date(1899, 12, 30)
 
         ''' <summary>
-        ''' Job 2 as the COM host runs it: every call that needs the app licence stops at the check. Under Mono the settings
-        ''' library (Microsoft.Data.SqlClient for .NET Framework) can't open its connection, so the check answers with
-        ''' that error; nothing reaches the cloud or the synchro entries.
+        ''' Job 2 as the COM host runs it: every call that needs the app licence stops at the check (the customer has no
+        ''' transmit record here, so the checker refuses to start); nothing reaches the cloud or the synchro entries.
         ''' </summary>
         <Fact>
         Public Sub ComClass_UploadsActivationAndSynchronisation_StopAtTheAppLicenceCheck()
