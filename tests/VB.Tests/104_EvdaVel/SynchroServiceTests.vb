@@ -7,6 +7,7 @@ Imports EvdaVel.ServiceClient
 Imports EvdaVel.ServiceClient.Classes
 Imports EvdaVel.Shared.Classes
 Imports EvdaVel.Synchro.Interop
+Imports EvdaVel.Synchro.Mapping
 Imports EvdaVel.Synchro.Synchronization.Core
 Imports EvdaVel.Synchro.Synchronization.Synchronizers
 Imports Microsoft.Win32
@@ -65,6 +66,8 @@ Namespace EvdaVel
         <Fact>
         Public Sub ComClass_UploadsActivationAndSynchronisation_StopAtTheAppLicenceCheck()
             Dim com As New SynchroServiceInterop()
+            Dim CloudRows = Function() _Hosts.Count("EvdaVelCloud", "ArtikelLeistungen") + _Hosts.Count("EvdaVelCloud", "Sichten") + _Hosts.Count("EvdaVelCloud", "Tagesplanung")
+            Dim intCloudRows As Integer = CloudRows()
             Dim lisErr As New List(Of String)
             Dim strErr As String = ""
             com.ProjektPositionenSynchroAktivieren(1, "1001", strErr) : lisErr.Add(strErr)
@@ -74,7 +77,7 @@ Namespace EvdaVel
             com.TagesplanungUploaden(1, NullDatum, NullDatum, strErr) : lisErr.Add(strErr)
             Assert.All(lisErr, Sub(e) Assert.StartsWith("Fehler beim Prüfen der App-Registrierung:", e))
             Assert.False(com.GetIstProjektPositionenSynchroAktiv(1, "1001", strErr))
-            Assert.Equal(0, _Hosts.Count("EvdaVelCloud", "ArtikelLeistungen") + _Hosts.Count("EvdaVelCloud", "Sichten") + _Hosts.Count("EvdaVelCloud", "Tagesplanung"))
+            Assert.Equal(intCloudRows, CloudRows())
             ' a project that was never activated has no synchro date: COM gets the zero date
             Assert.Equal(NullDatum, com.GetProjektSynchroDatum(1, "1001", False, strErr))
             Assert.Equal("", strErr)
@@ -123,5 +126,45 @@ Namespace EvdaVel
             Assert.Equal("", strErr)
             Assert.False(service.GetIstProjektSynchroAktiv(1, "2001", False, strErr) Or service.GetIstProjektPositionenSynchroAktiv(1, "2001", strErr))
         End Sub
+
+        ''' <summary>
+        ''' Job 2's uploads behind the licence check, step by step as SynchroService runs them once the check has passed:
+        ''' articles/services of a group, the views and the day planning (only plans of a project known to the cloud and
+        ''' with an employee or a vehicle go up).
+        ''' </summary>
+        <Fact>
+        Public Sub BehindTheCheck_ArticlesViewsAndDayPlanning_AreUploaded()
+            _Hosts.Execute("Velvelor", "INSERT INTO XEVDAVELGlobal_ArtikelLeistungen (FirmenNr, PosArt, Nr, Bezeichnung, Gruppe, Mengeneinheit) VALUES (1, 'A', 'A-100', 'Zinkblech', 'Dach', 'm2'), (1, 'L', 'L-7', 'Rinne montieren', 'Dach', 'm'), (1, 'A', 'A-200', 'Fliese', 'Bad', 'St')")
+            _Hosts.Execute("Velvelor", "INSERT INTO XVELVELORGlobal_Sichten (FirmenNr, Firmenname, Projek, SArtik) VALUES (1, 'Dachbau GmbH', 1, 1)")
+            _Hosts.Execute("Velvelor001", "INSERT INTO Plan_Fahrzeuge_Maschinen (FM_Index, Bezeichnung) VALUES (3, 'H-DB 100')")
+            _Hosts.Execute("Velvelor001", "INSERT INTO Plan_Projektdaten ([GUID], PrjNr, Datum, FM_Index, Nummer, Reparatur, VM) VALUES ('g1', '3001', @p0, 3, '', 0, 1), ('g2', '3001', @p0, 0, '', 0, 1), ('g3', '9999', @p0, 3, '', 0, 1)", #2026-12-07#)
+            Dim csc As New EvdaVelServiceClient()
+            csc.ProjekteInsert(New Global.EvdaVel.Shared.Models.WebProjekt With {.KundeNr = "K100", .FirmenNr = 1, .PrjNr = "3001"})
+            Dim da As DataAccess = DataAccessFactory.CreateDataAccess(1)
+            Dim strErr As String = ""
+
+            Dim lisAle = New XEvdaVelArtikelLeistungRepository(da).GetListByFirmenNrPosArtGruppe(1, "A", "Dach", strErr)
+            lisAle.AddRange(New XEvdaVelArtikelLeistungRepository(da).GetListByFirmenNrPosArtGruppe(1, "L", "Dach", strErr))
+            csc.ArtikelLeistungInsertList(Mapper(New MappingProfile_XEvdaVelArtikelLeistung_WebArtikelLeistung("K100")).Map(Of List(Of Global.EvdaVel.Shared.Models.WebArtikelLeistung))(lisAle))
+
+            Dim xws = New XVelvelorGlobalSichtRepository(da).GetByFirmenNr(1, strErr)
+            csc.SichtenInsert(Mapper(New MappingProfile_XVelvelorGlobalSicht_WebSicht("K100")).Map(Of Global.EvdaVel.Shared.Models.WebSicht)(xws))
+
+            Dim lisPlan = New PlanProjektdatenRepository(da).GetListByMinMaxDatum(#2026-12-01#, #2026-12-31#, strErr)
+            Dim lisWp = {csc.ProjekteGetByPrjNr("K100", 1, "3001", False)}.ToList()
+            Dim lisFm = New PlanFahrzeugeMaschinenRepository(da).GetList(strErr)
+            Dim lisTp = Mapper(New MappingProfile_PlanProjektdaten_WebTagesplanung(lisWp, New List(Of Global.EvdaVel.Shared.Models.WebMitarbeiter), lisFm)).Map(Of List(Of Global.EvdaVel.Shared.Models.WebTagesplanung))(lisPlan)
+            csc.TagesplanungInsertList(lisTp.Where(Function(wtp) wtp.ID_Projekt > 0 And (wtp.ID_Mitarbeiter > 0 Or Not String.IsNullOrEmpty(wtp.KFZ_Bezeichnung))).ToList())
+            Assert.Equal("", strErr)
+
+            Assert.Equal(2, _Hosts.Count("EvdaVelCloud", "ArtikelLeistungen WHERE KundeNr = 'K100' AND Gruppe = 'Dach'"))
+            Assert.Equal(("Dachbau GmbH", 1), (csc.SichtenGetList("K100").Single().Firmenname, csc.SichtenGetList("K100").Single().Projek))
+            Assert.Equal(1, _Hosts.Count("EvdaVelCloud", "Tagesplanung WHERE KFZ_Bezeichnung = 'H-DB 100' AND PrjNr = '3001'"))
+            Assert.Equal(1, _Hosts.Count("EvdaVelCloud", "Tagesplanung"))
+        End Sub
+
+        Private Shared Function Mapper(pProfile As AutoMapper.Profile) As AutoMapper.IMapper
+            Return New AutoMapper.MapperConfiguration(Sub(cfg) cfg.AddProfile(pProfile)).CreateMapper()
+        End Function
     End Class
 End Namespace
