@@ -240,14 +240,15 @@ CREATE TABLE Velvelor_LIC_Reg (
     RegDatum datetime NULL
 );
 
--- 048/074/077 (AbgleichVelvelor: which projects/repairs the apps synchronise)
+-- 048/074/077 (AbgleichVelvelor) and 104/060 EvdaVel synchro: synchronisation entries (which projects, positions,
+-- uploads are synchronised); the articles/services chosen for the apps below
 
 CREATE TABLE XEVDAVELGlobal_Synchro (
     [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BezugAuf] nvarchar(100) NULL,
     [Bereich] nvarchar(50) NULL,
     [SynchronisiertAm] datetime NULL,
-    [SynchronisiertVon] nvarchar(50) NULL,
+    [SynchronisiertVon] nvarchar(100) NULL,
     [Löschen] bit NULL,
     [FirmenNr] int NULL
 );
@@ -256,4 +257,18 @@ CREATE TABLE XEVDAVELGlobal_Synchro (
 CREATE TABLE Velvelor_ArchivKategorien (
     [Bezeichnung] nvarchar(50) NULL, [IconPath] nvarchar(255) NULL, [Reihenfolge] int NULL, [Typ] nvarchar(5) NULL,
     [KategorieNr] nvarchar(10) NULL, [Ausblenden] bit NULL, [Dateiordner] nvarchar(255) NULL, [SortierungBarcodeDrucken] int NULL
+);
+
+CREATE TABLE XEVDAVELGlobal_ArtikelLeistungen (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FirmenNr] int NULL,
+    [PosArt] nvarchar(1) NULL,
+    [Nr] nvarchar(50) NULL,
+    [Kurztext] nvarchar(80) NULL,
+    [Mengeneinheit] nvarchar(10) NULL,
+    [ErstelltAm] datetime NULL,
+    [ErstelltVon] nvarchar(100) NULL,
+    [Gruppe] nvarchar(80) NULL,
+    [LfdNr] int NULL,
+    [Bezeichnung] nvarchar(80) NULL
 );
