@@ -8,10 +8,13 @@
  * backslashes become slashes (no drive letters here). Strings are what Mono hands over (UTF-8 for "Ansi"); lengths
  * are returned in characters, as the caller counts them. Mono itself passes a string only up to its first NUL (so
  * WritePrivateProfileSectionA gets the first entry only) and throws after the call where an argument is Nothing.
+ * GetVersionExA (OSVersionHelper of the setup 086) answers the version of the running kernel (uname), on the NT
+ * platform id that every Windows the programs support reports.
  * Build (build.sh): gcc -shared -fPIC -O2 -o bin/libkernel32.so kernel32.c */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
+#include <sys/utsname.h>
 
 typedef struct { char **line; int count; } Ini;
 
@@ -341,4 +344,20 @@ int WritePrivateProfileSectionA(const char *app, const char *entries, const char
     if (entries) mono_fit(entries, (size_t)(e - entries));
     fit(app, file, NULL, NULL);
     return r;
+}
+
+/* OSVERSIONINFOEXA: size, major, minor, build, platform id, service-pack text, service pack, suite, product type */
+typedef struct { unsigned size, major, minor, build, platform; char csd[128]; unsigned short sp_major, sp_minor, suite;
+                 unsigned char product, reserved; } OsVersionInfoEx;
+
+int GetVersionExA(OsVersionInfoEx *info) {
+    struct utsname u;
+    if (!info || info->size < 148 || uname(&u) != 0) return 0;
+    unsigned size = info->size;
+    memset(info, 0, size);
+    info->size = size;
+    sscanf(u.release, "%u.%u.%u", &info->major, &info->minor, &info->build);
+    info->platform = 2;
+    info->product = 1;
+    return 1;
 }

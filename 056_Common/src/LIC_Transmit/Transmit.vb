@@ -872,6 +872,9 @@ Public Class Transmit
                 _DEBUG = False
                 _ConnectionStringWebServer = "Data Source=licence-server.example;Initial Catalog=SelreVex;Persist Security Info=True;User ID=sa;Password=<PASSWORD>"
             End If
+            ' Lizenz-Server aus der calsavex.ini ([Transmit] WebServer), sonst die Adresse oben
+            Dim strWebServer As String = IniFileHelper.ReadFromIni("Transmit", "WebServer", "", New Classes.InstallInfo().GetCalsavexIniFilePath())
+            If strWebServer <> "" Then _ConnectionStringWebServer = New SqlClient.SqlConnectionStringBuilder(_ConnectionStringWebServer) With {.DataSource = strWebServer}.ConnectionString
 
         Catch ex As Exception
             _LastError = ErrorHelper.GetErrMsg(ex, True)

@@ -59,7 +59,7 @@ Public Class AppSettings
     Public Shared Property CDPfadClients As String = ""
     Public Shared Property CDPfadRestore As String = ""
     Public Shared Property ListerAllerClientRestoreZips As New List(Of String)
-    Public Shared Property ListeAllerCodexProgramme As New List(Of String)
+    Public Shared Property ListeAllerCalvarioProgramme As New List(Of String)
     Public Shared Property LokalArbeiten As Boolean
     Public Shared Property SqlServerInstallieren As Boolean
 
