@@ -203,7 +203,7 @@ Public Class HelperFunctionsSetup
         Dim objProgress As New ProgressBarHelper(pProgressBar)
         objProgress.SetProgressbar(0, aryDateien.Length, 0, 1)
         For Each strDatei As String In aryDateien
-            Dim strZiel As String = Path.Combine(pstrZiel, strDatei.Substring(pstrQuelle.TrimEnd("\"c, "/"c).Length + 1))
+            Dim strZiel As String = Path.Combine(pstrZiel, strDatei.Substring(pstrQuelle.Length).TrimStart("\"c, "/"c))
             pInfo?.Invoke(strZiel)
             Try
                 Directory.CreateDirectory(Path.GetDirectoryName(strZiel))
