@@ -292,7 +292,7 @@ Public Class frmReplikation
         'LoginRoutine aufrufen
         Dim myLoginDialog As New LoginDialog
         ' Make sure we are the parent window of the open dialog
-        WindowHelper.SetParentWindow(Me.Handle, myLoginDialog)
+        VB.Classes.WindowHelper.SetParentWindow(Me.Handle, myLoginDialog)
         myLoginDialog.SetLoginUsers(LoginUsers)
         ' A False result closes the form before any server enumeration.
         If myLoginDialog.ShowDialog <> True Then

@@ -42,12 +42,12 @@ Public Class DataAccess
         Return If(IsNothing(pDBField) Or IsDBNull(pDBField), 0, CType(pDBField, [Double]))
     End Function
 
-    Public Shared Function [CInt](ByVal pDBField As Object) As [Integer]
-        Return If(IsNothing(pDBField) Or IsDBNull(pDBField), 0, CType(pDBField, [Integer]))
+    Public Shared Function [CInt](ByVal pDBField As Object) As Integer
+        Return If(IsNothing(pDBField) Or IsDBNull(pDBField), 0, CType(pDBField, Integer))
     End Function
 
-    Public Shared Function [CLng](ByVal pDBField As Object) As [Long]
-        Return If(IsNothing(pDBField) Or IsDBNull(pDBField), 0, CType(pDBField, [Long]))
+    Public Shared Function [CLng](ByVal pDBField As Object) As Long
+        Return If(IsNothing(pDBField) Or IsDBNull(pDBField), 0, CType(pDBField, Long))
     End Function
 
     Public Shared Function [CStr](ByVal pDBField As Object) As [String]

@@ -54,7 +54,7 @@ Namespace Dialogs
     Private Sub Evt_CdMsgBox_Loaded(sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
       Try
         ' With CanUserAbort off, Closing also refuses every close that has no button result.
-        If Not VM.CanUserAbort Then Classes.WindowHelper.DisableCloseButton(Me)
+        If Not VM.CanUserAbort Then VB.Classes.WindowHelper.DisableCloseButton(Me)
 
         If VM.HasOptions Then
           System.Windows.Input.Keyboard.Focus(lstOptions)
@@ -92,7 +92,7 @@ Namespace Dialogs
         ' None so that Closing can tell a close without any button press apart from a button
         ' click. Without the reset, the title-bar close would return the default.
         VM.MsgBoxResult = System.Windows.MessageBoxResult.None
-        Classes.WindowHelper.BringToFront(Me)
+        VB.Classes.WindowHelper.BringToFront(Me)
       Catch ex As System.Exception
         System.Windows.MessageBox.Show(GetErrMsg(ex, VM.Text, VM.Details), "Fehler", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
       End Try
