@@ -4,6 +4,7 @@ Imports Common.VB.Dialogs
 Imports Classes
 Imports System.Threading
 Imports System.Windows
+Imports Diagnostics = System.Diagnostics
 Imports System.Windows.Threading
 Imports System.Security.Principal
 

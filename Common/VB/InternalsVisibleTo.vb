@@ -2,3 +2,4 @@
 ' Built once here, it is opened to the programs that call it (one line a program).
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("GoBD")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Setup")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Velvelor")>

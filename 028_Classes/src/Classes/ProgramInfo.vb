@@ -37,5 +37,10 @@ Public Class ProgramInfo
             _ZipName = If(value, "")
         End Set
     End Property
+
+    ''' <summary>
+    ''' Ordner des Programms im bzw. neben dem Velvelor-Ordner (OrdnerGroesseErmitteln)
+    ''' </summary>
+    Public Property VerzeichnisName As String
 End Class
 End Namespace

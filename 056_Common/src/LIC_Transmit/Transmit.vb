@@ -873,7 +873,7 @@ Public Class Transmit
                 _ConnectionStringWebServer = "Data Source=licence-server.example;Initial Catalog=SelreVex;Persist Security Info=True;User ID=sa;Password=<PASSWORD>"
             End If
             ' Lizenz-Server aus der calsavex.ini ([Transmit] WebServer), sonst die Adresse oben
-            Dim strWebServer As String = IniFileHelper.ReadFromIni("Transmit", "WebServer", "", New Classes.InstallInfo().GetCalsavexIniFilePath())
+            Dim strWebServer As String = IniFileHelper.ReadFromIni("Transmit", "WebServer", "", New InstallInfo().GetCalsavexIniFilePath())
             If strWebServer <> "" Then _ConnectionStringWebServer = New SqlClient.SqlConnectionStringBuilder(_ConnectionStringWebServer) With {.DataSource = strWebServer}.ConnectionString
 
         Catch ex As Exception
