@@ -27,6 +27,10 @@ namespace DokUploadTool.ViewModels
         /// </summary>
         public List<Velvelor_Mitarbeiter> SelectedMitarbeiters => SelectedItems.OfType<Velvelor_Mitarbeiter>().ToList();
         private List<string>? _mitarbeiterGUIDsFromDoks;
+        /// <summary>
+        /// Employees the documents are assigned to in the DMS, read once; an empty GUID stands for all.
+        /// </summary>
+        public List<string> MitarbeiterGUIDsFromDoks => _mitarbeiterGUIDsFromDoks ??= DokumentGUIDs.SelectMany(_dokuMan.GetMitarbeiterGUIDsByDokumentGUID).ToList();
 
         /// <summary>
         /// Read by App when the window closes to decide the exit code.
