@@ -272,3 +272,21 @@ CREATE TABLE XEVDAVELGlobal_ArtikelLeistungen (
     [LfdNr] int NULL,
     [Bezeichnung] nvarchar(80) NULL
 );
+
+-- 071/146 (MailAnhangImport): the fetched mail attachments and their state (Abgerufen, Importiert, Verworfen)
+CREATE TABLE Velvelor_ImportMailAnhang (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MailEntryIDNeu] nvarchar(1000) NOT NULL,
+    [AttachmentIndex] int NOT NULL,
+    [AttachmentFileName] nvarchar(100) NULL,
+    [Subject] nvarchar(300) NULL,
+    [Sender] nvarchar(100) NULL,
+    [Recipients] ntext NULL,
+    [ReceivedTime] datetime NULL,
+    [FolderEntryIDNeu] nvarchar(1000) NULL,
+    [FolderPath] nvarchar(300) NULL,
+    [ImportPfad] nvarchar(300) NULL,
+    [Status] nvarchar(100) NULL,
+    [GespeichertAm] datetime NULL,
+    [GespeichertVon] nvarchar(100) NULL
+);

@@ -1,0 +1,106 @@
+namespace MailAnhangImport.Data;
+
+/// <summary>
+/// A project's master record (table Projek_Vormaske of the company database); keyless, read only. Column names and
+/// lengths are set in VelvelorFirmaDbContext.
+/// </summary>
+public class ProjekVormaske
+{
+    public DateTime? AbnahmeAm { get; set; }
+    public string? AngebotAdresse { get; set; }
+    public DateTime? AngebotGueltigDatum { get; set; }
+    public DateTime? Angebotsabgabe { get; set; }
+    public string? AnschreibenAngebot { get; set; }
+    public string? AnschreibenAuftragsbest { get; set; }
+    public string? AnschreibenDeckblattAngebot { get; set; }
+    public string? AnschreibenDeckblattAuftragsbest { get; set; }
+    public string? AnschreibenDeckblattRechnung { get; set; }
+    public string? AnschreibenRechnung { get; set; }
+    public string? ArchAdresse { get; set; }
+    public string? AufbestAdresse { get; set; }
+    public DateTime? Auftragseingang { get; set; }
+    public DateTime? AusführungGeplantBis { get; set; }
+    public DateTime? AusführungGeplantVon { get; set; }
+    public DateTime? AusführungIstBis { get; set; }
+    public DateTime? AusführungIstVon { get; set; }
+    public string? AuszuführendeArbeiten { get; set; }
+    public string? Badresse { get; set; }
+    public string? Bemerkung { get; set; }
+    public string? Bestellzeichen { get; set; }
+    public string? Bnr { get; set; }
+    public string? Dbversion { get; set; }
+    public string? DruckNotizAngebot { get; set; }
+    public string? DruckNotizAuftragsbest { get; set; }
+    public string? DruckNotizRechnung { get; set; }
+    public string? Erledigt { get; set; }
+    public string? Gaebimpofile { get; set; }
+    public string? Gebäudebezeichnung { get; set; }
+    public string? GewaehrleistungBez { get; set; }
+    public DateTime? GewaehrleistungDatum { get; set; }
+    public string? GewerkErhöhen { get; set; }
+    public string? GewerkStart { get; set; }
+    public string? GutschriftNr { get; set; }
+    public string? Hanrede { get; set; }
+    public string? Hfax { get; set; }
+    public string? Hmobil { get; set; }
+    public string? Hname1 { get; set; }
+    public string? Hname2 { get; set; }
+    public string? Hname3 { get; set; }
+    public string? Hname4 { get; set; }
+    public string? Hnkz { get; set; }
+    public string? Hnr { get; set; }
+    public string? Hort { get; set; }
+    public string? Hplz { get; set; }
+    public string? Hstadtteil { get; set; }
+    public string? Hstraße { get; set; }
+    public string? Htelefon { get; set; }
+    public string? Htelefon2 { get; set; }
+    public string? Kontierungsobjekt { get; set; }
+    public string? KurztextWv { get; set; }
+    public string? Lbed { get; set; }
+    public DateTime? LieferDatum { get; set; }
+    public string? Lieferung { get; set; }
+    public bool? LohnMatgruppenausLv { get; set; }
+    public string? LosErhöhen { get; set; }
+    public string? LosStart { get; set; }
+    public DateTime? MareonChangeDate { get; set; }
+    public string? MareonEp { get; set; }
+    public string? MareonInvoiceNr { get; set; }
+    public string? MareonJobErp { get; set; }
+    public string? MareonPn { get; set; }
+    public string? MareonSubUnr { get; set; }
+    public string? MareonUnr { get; set; }
+    public string? Material { get; set; }
+    public double? Mwst { get; set; }
+    public string? PosErhöhen { get; set; }
+    public string? PosStart { get; set; }
+    public DateTime? PrjBdatum { get; set; }
+    public string? PrjBezeichnung { get; set; }
+    public string? PrjBname { get; set; }
+    public DateTime? PrjEdatum { get; set; }
+    public string? PrjEname { get; set; }
+    public string? PrjNr { get; set; }
+    public string? PrjSuchbegriff { get; set; }
+    public string? Projektart { get; set; }
+    public string? Projektgruppe { get; set; }
+    public string? RechnungsAdresse { get; set; }
+    public DateTime? RechnungsDatum { get; set; }
+    public string? RechnungsNr { get; set; }
+    public int RecordNr { get; set; }
+    public string? Sachbearbeiter { get; set; }
+    public string? SapangebotsNr { get; set; }
+    public string? SchlußtextAngebot { get; set; }
+    public string? SchlußtextAuftragsbest { get; set; }
+    public string? SchlußtextRechnung { get; set; }
+    public string? Status { get; set; }
+    public string? TechnischerLeiter { get; set; }
+    public string? TitelErhöhen { get; set; }
+    public string? TitelStart { get; set; }
+    public DateTime? Wiedervorlage { get; set; }
+    public int? ZbedFrist { get; set; }
+    public double? ZbedSkonto { get; set; }
+    public int? ZbedSkontoZeit { get; set; }
+    public string? ZbedText { get; set; }
+    public string? Zeit { get; set; }
+    public DateTime? Zuschlagsfrist { get; set; }
+}
