@@ -34,6 +34,17 @@ namespace Syncfusion.Windows.PdfViewer
         public PdfDocumentView() { Content = _status; Background = Brushes.White; }
 
         public PdfLoadedDocument LoadedDocument => _doc;
+        /// <summary>Document to show: a loaded document, a file path or a stream; null unloads.</summary>
+        public object ItemSource { get => GetValue(ItemSourceProperty); set => SetValue(ItemSourceProperty, value); }
+        public static readonly DependencyProperty ItemSourceProperty = DependencyProperty.Register(nameof(ItemSource), typeof(object), typeof(PdfDocumentView),
+            new PropertyMetadata(null, (d, e) =>
+            {
+                var view = (PdfDocumentView)d;
+                if (e.NewValue is PdfLoadedDocument doc) view.Load(doc);
+                else if (e.NewValue is string path) view.Load(path);
+                else if (e.NewValue is Stream stream) view.Load(stream);
+                else view.Unload();
+            }));
         public int PageCount => _doc?.Pages.Count ?? 0;
         public int CurrentPageIndex { get => _current; private set { _current = value; _status.Text = PageCount == 0 ? "" : $"Seite {_current} / {PageCount}"; CurrentPageChanged?.Invoke(this, EventArgs.Empty); } }
         public bool CanGoToNextPage => _current < PageCount;

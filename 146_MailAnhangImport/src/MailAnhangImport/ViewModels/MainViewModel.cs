@@ -346,9 +346,9 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
             _outlookService.AddCategory("Importiert", Microsoft.Office.Interop.Outlook.OlCategoryColor.olCategoryColorGreen);
         }
 
-        foreach (var mailAnhang in mailAnhaenge)
+        foreach (var item in mailAnhaenge)
         {
-            var mailItem = _outlookService.GetMailItemByEntryID(mailAnhang.MailEntryIDNeu);
+            var mailItem = _outlookService.GetMailItemByEntryID(item.MailEntryIDNeu);
             if (mailItem != null)
             {
                 // Importing overrides an earlier discard: the "Verworfen" tag is removed before
@@ -358,7 +358,7 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
             }
             else
             {
-                _logger.LogInformation($"Mail mit Betreff '{mailAnhang.Subject}' in Outlook nicht gefunden.");
+                _logger.LogInformation($"Mail mit Betreff '{item.Subject}' in Outlook nicht gefunden.");
             }
         }
 

@@ -1,0 +1,6 @@
+namespace MailAnhangImport.Core.Contracts.Services;
+
+public interface IDirectoryService
+{
+    void CreateDirectory(string path);
+}
