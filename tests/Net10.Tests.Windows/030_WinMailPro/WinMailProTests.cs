@@ -16,6 +16,7 @@ namespace Net10.Tests.Windows.Part030
     /// (MailDetectionService), the DMS sync of the monitored project folders (DMSSyncService over the "WinMail" pipe)
     /// and the settings page (MainPageViewModel). One run at a time: the pipe name and the Outlook store are per process.
     /// </summary>
+    [Collection("Outlook stand-in")] // both set OUTLOOK_STANDIN_STORE: one after the other with 146's tests
     public class WinMailProTests : IClassFixture<WinMailHostStub>
     {
         private readonly WinMailHostStub _dms;

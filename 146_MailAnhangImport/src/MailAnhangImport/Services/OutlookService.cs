@@ -24,7 +24,17 @@ public class OutlookService(OutlookHelper outlookHelper) : IOutlookService
 
     public bool GetIsCategoryAssigned(MailItem mailItem, string categoryName) => outlookHelper.GetIsCategoryAssigned(mailItem, categoryName);
 
-    public void AssignCategory(MailItem mailItem, string categoryName) => outlookHelper.AssignCategory(mailItem, categoryName);
+    /// <summary>Assigns the category and saves the mail.</summary>
+    public void AssignCategory(MailItem mailItem, string categoryName)
+    {
+        outlookHelper.AssignCategory(mailItem, categoryName);
+        mailItem.Save();
+    }
 
-    public void RemoveCategoryAssignment(MailItem mailItem, string categoryName) => outlookHelper.RemoveCategoryAssignment(mailItem, categoryName);
+    /// <summary>Removes the category and saves the mail.</summary>
+    public void RemoveCategoryAssignment(MailItem mailItem, string categoryName)
+    {
+        outlookHelper.RemoveCategoryAssignment(mailItem, categoryName);
+        mailItem.Save();
+    }
 }
