@@ -96,7 +96,8 @@ CREATE TABLE Velvelor_Mitarbeiter (
     [LohnartZeitAppAbweichend] nvarchar(4) NULL,
     [BildArchivDMSGUID] nvarchar(40) NULL,
     [ArbeitszeitGruppenGuid] nvarchar(36) NULL,
-    [AuslastungPlaner] int NULL
+    [AuslastungPlaner] int NULL,
+    [OutlookKalender] nvarchar(50) NULL
 );
 
 CREATE TABLE XVELVELORGlobal_Sichten (
