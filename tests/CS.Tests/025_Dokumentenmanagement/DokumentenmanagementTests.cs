@@ -181,5 +181,21 @@ namespace CS.Tests.DMS
             Assert.Equal("Foto Baustelle", _f.Scalar("Velvelor", "SELECT DokuBezeichnung FROM Velvelor_ImportDokuApp"));
             Assert.Equal(0, _dms.DokumenteDownloaden());
         }
+
+        [Fact]
+        public void CodexAppPro_MitarbeiterZuordnenLesenEntfernen()
+        {
+            // the calls of DokUploadTool (081): upload for employees, read the assignment, remove, share for all
+            string guid = Ablegen("plan.txt", "Plan");
+            _dms.DokumentUploadenZuCodexAppPro(guid, "g-adam,g-berg");
+            Assert.True(_dms.LastError == "", _dms.LastError);
+            Assert.Equal(new[] { "g-adam", "g-berg" }, _dms.GetMitarbeiterGUIDsByDokumentGUID(guid).OrderBy(x => x));
+            _dms.DokumentEntfernenVonCodexAppPro(guid, "g-berg");
+            Assert.Equal(new[] { "g-adam" }, _dms.GetMitarbeiterGUIDsByDokumentGUID(guid));
+            _dms.DokumentUploadenZuCodexAppProFuerAlle(guid);
+            Assert.True(string.IsNullOrEmpty(Assert.Single(_dms.GetMitarbeiterGUIDsByDokumentGUID(guid))));
+            _dms.DokumentEntfernenVonCodexAppProFuerAlle(guid);
+            Assert.Empty(_dms.GetMitarbeiterGUIDsByDokumentGUID(guid));
+        }
     }
 }
