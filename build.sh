@@ -7,6 +7,8 @@ export MONO_IOMAP=all
 mkdir -p stubs/kernel32/bin && gcc -shared -fPIC -O2 -o stubs/kernel32/bin/libkernel32.so stubs/kernel32/kernel32.c
 # Tfd.dll phone-book stand-in for Mono (stubs/Tfd); 078 copies it beside the program
 mkdir -p stubs/Tfd/bin && gcc -shared -fPIC -O2 -o stubs/Tfd/bin/libTfd.so stubs/Tfd/tfd.c -lm
+# MwmOnrmXml.dll ÖNORM reader stand-in for Mono (stubs/MwmOnrmXml); 017 copies it beside the program
+mkdir -p stubs/MwmOnrmXml/bin && gcc -shared -fPIC -O2 -o stubs/MwmOnrmXml/bin/libMwmOnrmXml.so stubs/MwmOnrmXml/mwmonrmxml.c
 dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = "test" ] || exit 0
 

@@ -1042,3 +1042,33 @@ CREATE TABLE Plan_Fahrzeuge_Maschinen (
     [GarantieEnde] datetime NULL,
     [Zubehör] nvarchar(max) NULL
 );
+
+-- 017 (ÖNORM import) and 014 (WinCAD 3D measurement import): the measurements of the positions (as 106 DBUpdate
+-- creates them from IstMengenText); 017 clears the project's items when it has no positions left
+CREATE TABLE Projek_Aufmass (
+    [RecordNr] int IDENTITY(1,1) NOT NULL,
+    [PrjNr] nvarchar(8) NULL,
+    [AufmassNr] int NULL,
+    [Bezeichnung] nvarchar(40) NULL
+);
+CREATE TABLE Projek_AufmassPositionen (
+    [RecordNr] int IDENTITY(1,1) NOT NULL,
+    [PrjNr] nvarchar(8) NULL,
+    [AufmassNr] int NULL,
+    [Schluessel] nvarchar(32) NULL,
+    [Zeile] int NULL,
+    [Bezeichnung] ntext NULL,
+    [Ort1] nvarchar(40) NULL,
+    [Ort2] nvarchar(40) NULL,
+    [Berechnung] ntext NULL,
+    [Benutzer] nvarchar(50) NULL,
+    [DatumAenderung] datetime NULL
+);
+CREATE TABLE PLeist_Stammdaten (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LeistNr] nvarchar(255) NULL
+);
+CREATE TABLE PLeist_Bilder2 (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LeistNr] nvarchar(255) NULL
+);

@@ -174,7 +174,7 @@ Public Class Program
 				If String.IsNullOrEmpty(fileSource) Then
 					Const filter As String = "LV-Dateien|*.onlv;*.dat|Alle Dateien|*.*"
 					Dim FNs As String()
-					FNs = PathHelper.OpenFileBrowser(Nothing, "", "LV-Datei öffnen", filter, False)
+					FNs = PathHelper.OpenFileBrowser(CType(Nothing, Window), "", "LV-Datei öffnen", filter, False)
 					If FNs.Count() <= 0 Then
 						ret = 1
 						Exit Try

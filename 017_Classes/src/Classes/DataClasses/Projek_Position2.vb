@@ -35,6 +35,8 @@ Public Class Projek_Position2
         POSITION_TITEL = 84            ' T
         POSITION_UMBRUCH = 85          ' U
         POSITION_ZUSCHLAG = 90         ' Z
+        POSITION_STANDARD = 76         ' L (the ÖNORM import's positions: Standardposition)
+        POSITION_KALKULATION = 76      ' L
     End Enum
 
     Public Enum EnumPositionUnterart
