@@ -108,6 +108,18 @@ Partial Public Class MainWindow
     End Sub
 
 
+    Private Sub InitControls()
+        chkAufmasseAusblenden.IsChecked = GetViewModel().AufmasseAusblenden
+    End Sub
+
+    ''' <summary>
+    ''' The details of a position list its measurement rows.
+    ''' </summary>
+    Private Sub radgrdPositionen_LoadingRowDetails(sender As Object, e As Telerik.Windows.Controls.GridView.GridViewRowDetailsEventArgs)
+        Dim nGrid As RadGridView = TryCast(e.DetailsElement, RadGridView)
+        If nGrid IsNot Nothing Then nGrid.ItemsSource = CType(e.Row.DataContext, Classes.ViewModels.ProjektPosViewModel).AufmassPositionen
+    End Sub
+
     Private Sub radbtnAbbrechen_Click(sender As Object, e As RoutedEventArgs)
         Close()
     End Sub
