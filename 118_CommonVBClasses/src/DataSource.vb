@@ -407,7 +407,7 @@ Friend Class DataSource
                                    .Typ = pstrTyp,
                                    .Suchbegriff = row.Item("AnBezeichnung").ToString,
                                          .Status = "",
-                                         .RTFTextNeu = row.Item("AnText").ToString,
+                                         .RTFText = row.Item("AnText").ToString,
                                          .Projektspezifisch = False
                          })
                         ElseIf AppSettings.StartTyp = "SCHLUSSTEXT" Then
@@ -415,7 +415,7 @@ Friend Class DataSource
                                    .Typ = pstrTyp,
                                    .Suchbegriff = row.Item("SBezeichnung").ToString,
                                          .Status = "",
-                                         .RTFTextNeu = row.Item("SchlussText").ToString,
+                                         .RTFText = row.Item("SchlussText").ToString,
                                          .Projektspezifisch = False
                          })
                         End If
@@ -424,7 +424,7 @@ Friend Class DataSource
                                    .Typ = pstrTyp,
                                    .Suchbegriff = row.Item("Suchbegriff").ToString,
                                          .Status = "",
-                                         .RTFTextNeu = row.Item("Text").ToString,
+                                         .RTFText = row.Item("Text").ToString,
                                          .Projektspezifisch = False
                          })
                 End Select
@@ -689,7 +689,7 @@ Friend Class DataSource
                                   .Typ = pstrTyp,
                                   .Suchbegriff = strSuchbegriff,
                                           .Status = "",
-                                          .RTFTextNeu = strRTFText2,
+                                          .RTFText = strRTFText2,
                                           .Projektspezifisch = True
                         })
                     End If
@@ -760,7 +760,7 @@ Friend Class DataSource
             If String.IsNullOrEmpty(strSuchbegriff) Then
                 strSuchbegriff = "[Leerer Suchbegr.]"
             End If
-            Dim strRTFText As String = pDataRTFText.RTFTextNeu
+            Dim strRTFText As String = pDataRTFText.RTFText
             Dim strColumn As String = String.Empty
             Select Case AppSettings.StartTyp
                 Case "ANSCHREIBEN"
@@ -853,15 +853,15 @@ Friend Class DataSource
                     ' on a quote gives "1|Standard|{\rtf1...}".
                     Select Case AppSettings.Quelle
                         Case "REPARATUR"
-                            strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFTextNeu
+                            strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFText
                         Case "PROJEKT", "PROJEKTNACHTRAG"
                             If AppSettings.Kategorie = "SUBUNTERNEHMER" Then
-                                strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFTextNeu
+                                strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFText
                             Else
-                                strTextFeld = "1|" & strSuchbegriff & "|" & pDataRTFText.RTFTextNeu
+                                strTextFeld = "1|" & strSuchbegriff & "|" & pDataRTFText.RTFText
                             End If
                         Case "BESTELLUNG"
-                            strTextFeld = pDataRTFText.RTFTextNeu
+                            strTextFeld = pDataRTFText.RTFText
                     End Select
                     Dim strSelect As String = String.Empty
                     Dim strSuchbegriffUmwandeln As String = strSuchbegriff
@@ -990,15 +990,15 @@ Friend Class DataSource
                     Dim strTextFeld As String = String.Empty
                     Select Case AppSettings.Quelle
                         Case "REPARATUR"
-                            strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFTextNeu
+                            strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFText
                         Case "PROJEKT", "PROJEKTNACHTRAG"
                             If AppSettings.Kategorie = "SUBUNTERNEHMER" Then
-                                strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFTextNeu
+                                strTextFeld = strSuchbegriff & "|" & pDataRTFText.RTFText
                             Else
-                                strTextFeld = "1|" & strSuchbegriff & "|" & pDataRTFText.RTFTextNeu
+                                strTextFeld = "1|" & strSuchbegriff & "|" & pDataRTFText.RTFText
                             End If
                         Case "BESTELLUNG"
-                            strTextFeld = pDataRTFText.RTFTextNeu
+                            strTextFeld = pDataRTFText.RTFText
                     End Select
                     Dim strSelect As String = String.Empty
                     Dim strSuchbegriffNeu As String = strSuchbegriff

@@ -468,7 +468,7 @@ Partial Public Class Main
             Dim strText As String
             If Not IsNothing(pRTFText) Then
                 With TXControlMain
-                    strText = pRTFText.cb
+                    strText = pRTFText.RTFText
                     .Load(strText, TXTextControl.StringStreamType.RichTextFormat)
                     ' Page settings are set after Load so every text is shown on the same 180 mm
                     ' page, whatever the loaded RTF contains.
@@ -550,7 +550,7 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
-    ''' Serializes the current editor content into pRTF.cb and writes it via DataSource: to the
+    ''' Serializes the current editor content into pRTF.RTFText and writes it via DataSource: to the
     ''' project when pbolPrjSpez is True, otherwise to master data. Returns False when no text is
     ''' selected or writing throws.
     ''' </summary>
@@ -565,10 +565,10 @@ Partial Public Class Main
 
             'Neuen Inhalt refresh in Textfeld schreiben
             Dim strText As String = String.Empty
-            ' pRTF.cb is overwritten before the write, so the in-memory text holds the new content
+            ' pRTF.RTFText is overwritten before the write, so the in-memory text holds the new content
             ' even if the write fails.
             TXControlMain.Save(strText, TXTextControl.StringStreamType.RichTextFormat)
-            pRTF.cb = strText
+            pRTF.RTFText = strText
 
             DataSource.SetDataAnschreibenSchlusstext(pRTF, pbolPrjSpez)
             SaveRTFText = True
@@ -612,7 +612,7 @@ Partial Public Class Main
             End If
 
             Dim neuerText As New RTFText
-            neuerText.cb = "{\rtf1\ansi\ansicpg1252\uc1\deff0{\fonttbl{\f0\fnil\fcharset0\fprq2 Arial;}{\f1\fswiss\fcharset0\fprq2 Arial;}{\f2\froman\fcharset2\fprq2 Symbol;}}{\colortbl;}{\stylesheet{\s0\itap0\nowidctlpar\f0\fs24 [Normal];}{\*\cs10\additive Default Paragraph Font;}}{\*\generator TX_RTF32 18.0.541.501;}\paperw10206\paperh15840\margl283\margt1440\margr283\margb1440\deftab1134\widowctrl\lytexcttp\formshade\sectd\headery720\footery720\pgwsxn12240\pghsxn15840\marglsxn150\margtsxn1440\margrsxn2700\margbsxn1440\pgbrdropt32\pard\itap0\nowidctlpar\plain\f1\fs20\par }"
+            neuerText.RTFText = "{\rtf1\ansi\ansicpg1252\uc1\deff0{\fonttbl{\f0\fnil\fcharset0\fprq2 Arial;}{\f1\fswiss\fcharset0\fprq2 Arial;}{\f2\froman\fcharset2\fprq2 Symbol;}}{\colortbl;}{\stylesheet{\s0\itap0\nowidctlpar\f0\fs24 [Normal];}{\*\cs10\additive Default Paragraph Font;}}{\*\generator TX_RTF32 18.0.541.501;}\paperw10206\paperh15840\margl283\margt1440\margr283\margb1440\deftab1134\widowctrl\lytexcttp\formshade\sectd\headery720\footery720\pgwsxn12240\pghsxn15840\marglsxn150\margtsxn1440\margrsxn2700\margbsxn1440\pgbrdropt32\pard\itap0\nowidctlpar\plain\f1\fs20\par }"
             neuerText.Suchbegriff = pstrSuchbegriff
             neuerText.IstNeu = True
 

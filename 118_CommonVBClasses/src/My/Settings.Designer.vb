@@ -43,6 +43,30 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Arial")>  _
+        Public Property DefaultFontName() As String
+            Get
+                Return CType(Me("DefaultFontName"),String)
+            End Get
+            Set
+                Me("DefaultFontName") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Rechtschreibprüfung() As String
+            Get
+                Return CType(Me("Rechtschreibprüfung"),String)
+            End Get
+            Set
+                Me("Rechtschreibprüfung") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
