@@ -1072,3 +1072,23 @@ CREATE TABLE PLeist_Bilder2 (
     [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [LeistNr] nvarchar(255) NULL
 );
+
+-- 075 WinRTFLight: the picture notes (RTF) of a project or repair
+CREATE TABLE Plan_RTF (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrjNr] nvarchar(20) NULL,
+    [Reparatur] bit NULL,
+    [NotizenBildDoku] nvarchar(max) NULL
+);
+
+-- 118 WinRTF: the master cover letters and closing texts of projects
+CREATE TABLE Projek_Anschreiben (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Suchbegriff] nvarchar(255) NULL,
+    [Text] nvarchar(max) NULL
+);
+CREATE TABLE [Projek_Schlußtext] (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Suchbegriff] nvarchar(255) NULL,
+    [Text] nvarchar(max) NULL
+);

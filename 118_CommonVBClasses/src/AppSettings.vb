@@ -65,6 +65,30 @@ Public Class AppSettings
     Public Shared Property Textbausteine As List(Of Textbaustein)       'Texte für Bearbeitung
 
     ''' <summary>
+    ''' WinRTFLight (075): what the editor works on (RTF_Id, one of RTF_Ids), the RTF file (DateiPfad) or the
+    ''' database (ConnectionString) and whether PrjRepNr is a repair ("R…") or a project ("P…").
+    ''' </summary>
+    Public Class RTF_Ids
+        Public Const WinPlanerBildDoku = "1000"
+        Public Const DateiSpeichern = "DATEISPEICHERN"
+    End Class
+    Public Shared Property RTF_Id As String
+    Public Shared Property DateiPfad As String
+    Public Shared Property ConnectionString As String
+    Public Shared Property Reparatur As Boolean
+
+    ''' <summary>
+    ''' The parameters as given on the command line: PrjRepNr keeps its prefix until CheckPrjRepNr takes it off.
+    ''' </summary>
+    Public Class CommandLineArgs
+        Public Shared ReadOnly Property PrjRepNr As String
+            Get
+                Return AppSettings.PrjRepNr
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
     ''' Only a project whose category is not the subcontractor one, or a project supplement, gets a
     ''' cover page. Any other source, including an unset one, gets none.
     ''' </summary>

@@ -366,4 +366,43 @@ Public Class DataAccess
 
         Return strDateiname
     End Function
+
+    '--------------------------------------------------------------------------------
+    ' Procedure    : GetDataRTFNotizenBildDoku / SetDataRTFNotizenBildDoku
+    ' Purpose      : Bildnotizen (RTF) des Projekts / der Reparatur aus Plan_RTF laden bzw. speichern (WinRTFLight)
+    '--------------------------------------------------------------------------------
+    Public Shared Function GetDataRTFNotizenBildDoku() As String
+        ' No row gives an empty string.
+        Dim strNotizenBildDoku As String = String.Empty
+
+        Try
+            Using mySQLConnection As New SqlConnection(AppSettings.ConnectionString)
+                Dim mySQLCommand As New SqlCommand("SELECT NotizenBildDoku FROM Plan_RTF WHERE PrjNr = @PrjNr AND Reparatur = @Reparatur", mySQLConnection)
+                mySQLCommand.Parameters.AddWithValue("@PrjNr", AppSettings.PrjRepNr)
+                mySQLCommand.Parameters.AddWithValue("@Reparatur", AppSettings.Reparatur)
+                mySQLConnection.Open()
+                strNotizenBildDoku = If(TryCast(mySQLCommand.ExecuteScalar(), String), String.Empty)
+            End Using
+
+        Catch ex As Exception
+            MessageBox.Show("Fehler: " & ex.Message & " in Modul:DataAccess.GetDataRTFNotizenBildDoku()", "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error)
+        End Try
+
+        Return strNotizenBildDoku
+    End Function
+
+    Public Shared Sub SetDataRTFNotizenBildDoku(pstrRTF As String)
+        ' Updates the row of the project / repair, or adds it.
+        Using mySQLConnection As New SqlConnection(AppSettings.ConnectionString)
+            Dim mySQLCommand As New SqlCommand("UPDATE Plan_RTF SET NotizenBildDoku = @NotizenBildDoku WHERE PrjNr = @PrjNr AND Reparatur = @Reparatur", mySQLConnection)
+            mySQLCommand.Parameters.AddWithValue("@NotizenBildDoku", pstrRTF)
+            mySQLCommand.Parameters.AddWithValue("@PrjNr", AppSettings.PrjRepNr)
+            mySQLCommand.Parameters.AddWithValue("@Reparatur", AppSettings.Reparatur)
+            mySQLConnection.Open()
+            If mySQLCommand.ExecuteNonQuery() = 0 Then
+                mySQLCommand.CommandText = "INSERT INTO Plan_RTF (PrjNr, Reparatur, NotizenBildDoku) VALUES (@PrjNr, @Reparatur, @NotizenBildDoku)"
+                mySQLCommand.ExecuteNonQuery()
+            End If
+        End Using
+    End Sub
 End Class
