@@ -5,7 +5,8 @@ Imports Xunit
 
 ''' <summary>
 ''' 106 "VelveLor DB-Update": DbUpdater.PerformDBUpdate, as the window's worker runs it, over every company of
-''' Velvelor_Firma. Velvelor002 has a Projek_Position2 of before the update (without the four new columns).
+''' Velvelor_Firma. Both companies are of before the update (no measurement tables); Velvelor002's Projek_Position2 also
+''' lacks the four new columns.
 ''' </summary>
 Public Class DBUpdateTests
     Implements IDisposable
@@ -20,6 +21,8 @@ Public Class DBUpdateTests
         Execute("Velvelor002", "DROP TABLE Projek_Position2")
         Execute("Velvelor002", "CREATE TABLE Projek_Position2 (RecordNr int NULL, PrjNr nvarchar(8) NULL, Schluessel nvarchar(32) NULL, IstMengenText nvarchar(255) NULL, ZuAbschlagBerücksichtigen bit NULL)")
         For Each strDb In {"Velvelor001", "Velvelor002"}
+            Execute(strDb, "DROP TABLE Projek_Aufmass")
+            Execute(strDb, "DROP TABLE Projek_AufmassPositionen")
             Execute(strDb, "INSERT INTO Projek_Position2 (RecordNr, PrjNr, Schluessel, IstMengenText) VALUES (1, 'P1', '01.001', @m), (2, 'P1', '01.002', NULL), (3, 'P2', '01.001', '12|')",
                     New SqlParameter("@m", MENGEN))
         Next
