@@ -232,7 +232,7 @@ namespace Syncfusion.Pdf.Graphics
     }
 
     /// <summary>Drawing on a page (on a PDFsharp XGraphics).</summary>
-    public class PdfGraphics : IDisposable
+    public partial class PdfGraphics : IDisposable
     {
         private readonly Sharp.PdfPage _page;
         private XGraphics _g;
@@ -348,15 +348,8 @@ namespace Syncfusion.Pdf.Parsing
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
-    /// <summary>The document's form (read-only flag kept).</summary>
-    public class PdfLoadedForm
-    {
-        public bool ReadOnly { get; set; }
-        public bool Flatten { get; set; }
-    }
-
     /// <summary>An existing PDF opened for reading and changing (PDFsharp, modify mode).</summary>
-    public class PdfLoadedDocument : PdfDocumentBase
+    public partial class PdfLoadedDocument : PdfDocumentBase
     {
         private readonly Sharp.PdfDocument _inner;
         internal override Sharp.PdfDocument Inner => _inner;
@@ -373,19 +366,19 @@ namespace Syncfusion.Pdf.Parsing
             DocumentInformation = new PdfDocumentInformation(_inner);
             var files = ReadAttachments(data);
             if (files.Count > 0) { Attachments = new PdfAttachmentCollection(); foreach (var f in files) Attachments.AddLoaded(f); }
-            if (_inner.Internals.Catalog.Elements.ContainsKey("/AcroForm")) Form = new PdfLoadedForm();
+            if (_inner.Internals.Catalog.Elements.ContainsKey("/AcroForm")) Form = new PdfLoadedForm(_inner);
         }
 
         public PdfLoadedPageCollection Pages { get; }
         public PdfDocumentInformation DocumentInformation { get; }
         /// <summary>The embedded files (null when the document has none, as the code expects).</summary>
         public PdfAttachmentCollection Attachments { get; private set; }
-        public PdfLoadedForm Form { get; }
+        public PdfLoadedForm Form { get; private set; }
 
         public void CreateAttachment() { if (Attachments == null) Attachments = new PdfAttachmentCollection(); }
 
-        public override void Save(string fileName) { Attachments?.WriteTo(_inner); base.Save(fileName); }
-        public override void Save(Stream stream) { Attachments?.WriteTo(_inner); base.Save(stream); }
+        public override void Save(string fileName) { Attachments?.WriteTo(_inner); Form?.WriteTo(_inner); base.Save(fileName); }
+        public override void Save(Stream stream) { Attachments?.WriteTo(_inner); Form?.WriteTo(_inner); base.Save(stream); }
 
         private static byte[] ReadAll(Stream s)
         {
