@@ -235,7 +235,7 @@ namespace Syncfusion.Pdf.Parsing
 
         /// <summary>
         /// Finds each search text on the page (PdfPig, ignoring case; words and lines joined by one space) and gives the
-        /// rectangle of each occurrence.
+        /// rectangle of each occurrence (from the first letter's start to the last letter's end, glyphs' height).
         /// </summary>
         public bool FindText(List<string> searchItems, int pageIndex, out List<MatchedItem> searchResults)
         {
@@ -262,8 +262,8 @@ namespace Syncfusion.Pdf.Parsing
                 {
                     for (var i = all.IndexOf(search, StringComparison.OrdinalIgnoreCase); i >= 0; i = all.IndexOf(search, i + search.Length, StringComparison.OrdinalIgnoreCase))
                     {
-                        var hit = letters.Skip(i).Take(search.Length).Where(l => l != null).Select(l => l.GlyphRectangle).ToList();
-                        double left = hit.Min(r => r.Left), right = hit.Max(r => r.Right), top = hit.Max(r => r.Top), bottom = hit.Min(r => r.Bottom);
+                        var hit = letters.Skip(i).Take(search.Length).Where(l => l != null).ToList();
+                        double left = hit[0].StartBaseLine.X, right = hit[hit.Count - 1].EndBaseLine.X, top = hit.Max(l => l.BoundingBox.Top), bottom = hit.Min(l => l.BoundingBox.Bottom);
                         searchResults.Add(new MatchedItem { Text = all.Substring(i, search.Length), Bounds = new RectangleF((float)(left - box.Left), (float)(box.Top - top), (float)(right - left), (float)(top - bottom)) });
                     }
                 }
