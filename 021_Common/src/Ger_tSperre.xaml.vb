@@ -94,7 +94,7 @@ Partial Public Class GerätSperre
 
       ' DateDiff by month counts month boundaries, not elapsed time: 1 Jan to 30 Apr gives 3 and
       ' passes, 31 Jan to 1 May gives 4 and fails.
-      If (DateDiff(Month, raddtpZeitraumVon.SelectedValue, raddtpZeitraumBis.SelectedValue) > 3) Then
+      If (DateDiff(DateInterval.Month, raddtpZeitraumVon.SelectedValue.Value, raddtpZeitraumBis.SelectedValue.Value) > 3) Then
         pstrInfoText = "der max. Zeitraum beträgt 3 Monate."
         raddtpZeitraumVon.Focus()
         CheckData = False

@@ -22,7 +22,7 @@ Class Main
 	''' Minutes between automatic refreshes, counted down by Event_dispTimer_Tick.
 	''' </summary>
 	Private _intRefreshIntervall As Integer = 3
-	Private _CustomFilterDescriptorGeräte As Classes.CustomFilterDescriptor = Nothing
+	Private _CustomFilterDescriptorGeräte As Common.VB.Classes.CustomFilterDescriptor = Nothing
 	''' <summary>
 	''' Scanned values joined with "|". It is Nothing until the first scan arrives.
 	''' </summary>
@@ -34,10 +34,10 @@ Class Main
 	''' The getter creates the descriptor on first access and adds it to the grid's filters. Going
 	''' through this property ensures only one search filter is ever added.
 	''' </summary>
-	Public ReadOnly Property CustomFilterDescriptor() As Classes.CustomFilterDescriptor
+	Public ReadOnly Property CustomFilterDescriptor() As Common.VB.Classes.CustomFilterDescriptor
 		Get
 			If _CustomFilterDescriptorGeräte Is Nothing Then
-				_CustomFilterDescriptorGeräte = New Classes.CustomFilterDescriptor(radgrdGeräte.Columns.OfType(Of GridViewDataColumn)())
+				_CustomFilterDescriptorGeräte = New Common.VB.Classes.CustomFilterDescriptor(radgrdGeräte.Columns.OfType(Of GridViewDataColumn)())
 				radgrdGeräte.FilterDescriptors.Add(_CustomFilterDescriptorGeräte)
 			End If
 			Return _CustomFilterDescriptorGeräte
@@ -517,7 +517,7 @@ Class Main
 						If win.chkAlarm.IsChecked Then
 							' The alarm is due radnumAlarm days before the start date. A start on
 							' day 10 with 3 gives day 7.
-							datAlarm = DateAdd(DateInterval.Day, -win.radnumAlarm.Value, win.raddtpZeitraumVon.SelectedDate.Value)
+							datAlarm = DateAdd(DateInterval.Day, -CDbl(win.radnumAlarm.Value), win.raddtpZeitraumVon.SelectedDate.Value)
 						End If
 
 						' Prüfung ob in diesem Zeitraum schon gebucht/gesperrt wurde

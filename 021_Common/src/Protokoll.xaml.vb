@@ -97,7 +97,7 @@ Partial Public Class Protokoll
 
     Private Sub Event_radcboZeitKriterien_DropDownClosed(sender As Object, e As EventArgs) Handles radcboZeitKriterien.DropDownClosed
         Try
-            If Me.VM.ZeitKriteriumSelected <> ViewModels.ProtokollViewModel.ZEIT_KRITERIUM.OHNE Then
+            If Me.VM.ZeitKriteriumSelected <> EnumProtokollZeitKriterium.Kein Then
                 Me.raddtpDatumVon.Focus() 'fokus
             End If
         Catch ex As Exception

@@ -47,7 +47,7 @@ Namespace DataObjects
             End Set
         End Property
         Public Property GUID As String
-        Public Property ScanData As String
+        Public Property ScanTypSingle As String
         Public Property IsValid As Boolean
         Public Property Warning As String
         Public Property EntnahmeScheinID As String

@@ -137,6 +137,17 @@ namespace Telerik.Windows.Controls
     public class RadBarcode93 : ContentControl
     {
         public string Text { get => Content as string; set => Content = value; }
+
+        /// <summary>Writes the control as drawn (here its text) to an image file with the given encoder.</summary>
+        public void ExportToImage(string fileName, System.Windows.Media.Imaging.BitmapEncoder encoder)
+        {
+            Measure(new Size(double.PositiveInfinity, double.PositiveInfinity));
+            Arrange(new Rect(DesiredSize));
+            var bitmap = new System.Windows.Media.Imaging.RenderTargetBitmap(Math.Max(1, (int)ActualWidth), Math.Max(1, (int)ActualHeight), 96, 96, PixelFormats.Pbgra32);
+            bitmap.Render(this);
+            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(bitmap));
+            using (var stream = System.IO.File.Create(fileName)) encoder.Save(stream);
+        }
     }
 
     public class PropertyDefinition : DependencyObject

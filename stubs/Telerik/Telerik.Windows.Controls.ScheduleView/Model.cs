@@ -49,12 +49,10 @@ namespace Telerik.Windows.Controls.ScheduleView
     public class RecurrencePattern
     {
         public RecurrencePattern() { }
-        public RecurrencePattern(int[] daysOfMonth, RecurrenceDays daysOfWeekMask, RecurrenceFrequency frequency, int interval, int? monthOfYear, int? dayOrdinal)
+        public RecurrencePattern(int? dayOfMonth, RecurrenceDays daysOfWeekMask, RecurrenceFrequency frequency, int interval, int? monthOfYear = null, int? dayOrdinal = null)
         {
-            DaysOfMonth = daysOfMonth; DaysOfWeekMask = daysOfWeekMask; Frequency = frequency; Interval = interval; MonthOfYear = monthOfYear; DayOrdinal = dayOrdinal;
+            DaysOfMonth = dayOfMonth.HasValue ? new[] { dayOfMonth.Value } : null; DaysOfWeekMask = daysOfWeekMask; Frequency = frequency; Interval = interval; MonthOfYear = monthOfYear; DayOrdinal = dayOrdinal;
         }
-        public RecurrencePattern(int?[] daysOfMonth, RecurrenceDays daysOfWeekMask, RecurrenceFrequency frequency, int interval, int? monthOfYear, int? dayOrdinal)
-            : this(daysOfMonth?.Where(d => d.HasValue).Select(d => d.Value).ToArray(), daysOfWeekMask, frequency, interval, monthOfYear, dayOrdinal) { }
         public int[] DaysOfMonth { get; set; }
         public RecurrenceDays DaysOfWeekMask { get; set; }
         public RecurrenceFrequency Frequency { get; set; }
@@ -136,8 +134,9 @@ namespace Telerik.Windows.Controls.ScheduleView
         public DateTime End { get; set; }
         public bool IsReadOnly { get; set; }
         public ResourceCollection Resources { get; } = new ResourceCollection();
+        public RecurrencePattern RecurrencePattern { get; set; }
         public virtual Slot Copy() { var s = new Slot(); s.CopyFrom(this); return s; }
-        public virtual void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
+        public virtual void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; RecurrencePattern = other.RecurrencePattern; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
     }
 
     public class DragDropSlot : Slot { }

@@ -78,7 +78,7 @@ Namespace CommonPlanBZP.Classes
 					End If
 
 
-					prj(0).Bauphasen.Add(New Bauphase() With {.Counter = intCounter,
+					prj(0).Bauphasen.Add(New Bauphase() With {.Bauphase = intCounter,
 																			  .Beginn = CDate(strBeginn),
 																			  .Bemerkung = strBemerkung,
 																			  .Bezeichnung = strBezeichnung,

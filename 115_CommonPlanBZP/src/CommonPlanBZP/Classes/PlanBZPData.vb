@@ -262,7 +262,7 @@ Public Class PlanBZPData
   ''' Every filter is optional. .Date drops the time part, so both bounds are midnight of the given
   ''' days. pbolReparatur only applies together with pstrPrjNr.
   ''' </summary>
-  Public Shared Function GetDataLohnwerteZeitraum(pdatStichtagVon As Nullable(Of Date), pdatStichtagBis As Nullable(Of Date), ByRef prefstrErrMsg As String, Optional pstrPrjNr As String = Nothing, Optional pbolReparatur As Boolean = False, Optional pintMitarbeiterRecNr As Nullable(Of Integer) = Nothing) As Data.DataSet
+  Public Shared Function GetDataLohnwerteZeitraum(pdatStichtagVon As Nullable(Of Date), pdatStichtagBis As Nullable(Of Date), ByRef prefstrErrMsg As String, Optional pstrPrjNr As String = Nothing, Optional pbolReparatur As Boolean = False, Optional pintMitarbeiterRecNr As Nullable(Of Integer) = Nothing) As System.Data.DataSet
 
     prefstrErrMsg = ""
 
@@ -552,7 +552,7 @@ Public Class PlanBZPData
   ''' pdatStart and pdatEnd apply only when pbolDateFilter is True. On error the result is Nothing,
   ''' not an empty DataSet, and pstrErrMsg is set.
   ''' </summary>
-  Public Shared Function GetDataProjektDatenZeitraum(ByRef pstrErrMsg As String, Optional pstrPrjNr As String = "", Optional pbolReparatur As Boolean = False, Optional pdatStart As Date = Nothing, Optional pdatEnd As Date = Nothing, Optional pbolDateFilter As Boolean = False, Optional pbolMitStandardProjekt As Boolean = True) As Data.DataSet
+  Public Shared Function GetDataProjektDatenZeitraum(ByRef pstrErrMsg As String, Optional pstrPrjNr As String = "", Optional pbolReparatur As Boolean = False, Optional pdatStart As Date = Nothing, Optional pdatEnd As Date = Nothing, Optional pbolDateFilter As Boolean = False, Optional pbolMitStandardProjekt As Boolean = True) As System.Data.DataSet
 
     Dim strSQL As String = "SELECT * FROM Plan_ProjektDaten "
 
@@ -840,7 +840,7 @@ Public Class PlanBZPData
                              "Beginn, VorgängerBauphase, Verzug, MitarbeiterNachkalk, Bemerkung, " +
                              "Reparatur, BZPGUID, PA_Index, KO_Index) " +
                              "VALUES " +
-                             "(@PrjNr, " & Bauph.BauphaseNr.ToString & ", @Bezeichnung" &
+                             "(@PrjNr, " & Bauph.Bauphase.ToString & ", @Bezeichnung" &
                               ", " & Bauph.Dauer.ToString & ", " & Bauph.MitarbeiterAnzahl.ToString & ", " & Bauph.Aufwand.ToString &
                               ", '" & Bauph.Beginn.ToString("dd.MM.yyyy") & "', 0, 0, @MitarbeiterNachkalk, @Bemerkung, '" & Bauph.Reparatur.ToString & "', @BZPGUID, 0, 0)"
       Dim CommandP As SqlCommand = New SqlCommand(strSQL, ConnectionP)

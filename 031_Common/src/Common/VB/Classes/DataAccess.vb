@@ -383,7 +383,7 @@ Namespace Common.VB.Classes
             Return Nothing
         End Function
 
-        Public Function DBScalar(pstrDBName As String, pstrSQL As String, pdicParams As Generic.Dictionary(Of String, Object)) As Object
+        Public Function DBScalar(pstrDBName As String, pstrSQL As String, Optional pdicParams As Generic.Dictionary(Of String, Object) = Nothing) As Object
             Dim objResult As Object = DBNull.Value
             Dim objScalar As Object = DBNull.Value
 

@@ -39,7 +39,7 @@ Namespace Common.VB.Classes
 		''' Diese Methode wird aufgerufen um die PropertyChanged-Benachrichtigung auszulösen.
 		''' </summary>
 		''' <param name="pstrPropertyName">Der Name der geänderten Property.</param>
-		Protected Sub OnPropertyChanged(pstrPropertyName As String)
+		Protected Sub OnPropertyChanged(Optional pstrPropertyName As String = Nothing)
 			' Verification runs even while notifications are switched off.
 			If Me.PropertyNameVerificationEnabled Then
 				VerifyPropertyName(pstrPropertyName)
