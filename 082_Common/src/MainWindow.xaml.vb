@@ -15,10 +15,6 @@ Imports Common.VB.Data.Repositories
 Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents radgrdDokumente As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents btnEinstellungen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents btnUebertragen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents btnSchliessen As Telerik.Windows.Controls.RadButton
 
 #Region "Private"
 

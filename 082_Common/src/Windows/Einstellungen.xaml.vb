@@ -13,10 +13,6 @@ Namespace Windows
 Public Class Einstellungen
     Inherits Window
 
-    Friend WithEvents btnVelvelorDir As Button
-    Friend WithEvents btnDocDir As Button
-    Friend WithEvents btnScanDir As Button
-    Friend WithEvents btnClose As Telerik.Windows.Controls.RadButton
 
 #Region "Private"
 

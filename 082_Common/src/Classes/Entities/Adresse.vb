@@ -16,6 +16,7 @@ Public Class Adresse
         Lieferant = 3
         Architekt = 4
         Sonstige = 5
+        Unbekannt = Manuell
     End Enum
 
     Public Const KZLMANUE = "M"

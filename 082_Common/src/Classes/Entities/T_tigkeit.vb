@@ -221,6 +221,7 @@ Namespace Classes.Entities
         _LfdNr = Value
       End Set
     End Property
+    Public Property MachineName As String
     Public Property Mitarbeiter As String
       Get
         Return _Mitarbeiter

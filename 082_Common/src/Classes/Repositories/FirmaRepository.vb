@@ -159,7 +159,7 @@ Namespace Classes.Repositories
         ''' Shared so it can be passed as the row factory to DBSelect. Expects columns aliased as in
         ''' SQLSelectString.
         ''' </summary>
-        Friend Shared Function CreateEntityFromDataReader(pDataReader As Data.IDataReader) As Classes.Entities.Firma
+        Friend Shared Function CreateEntityFromDataReader(pDataReader As IDataReader) As Classes.Entities.Firma
             Dim objNew As New Classes.Entities.Firma
             objNew.RecordNr = DataAccess.CInt(pDataReader.Item(TableAlias & "RecordNr"))
             objNew.Firmenname = DataAccess.CStr(pDataReader.Item(TableAlias & "Firmenname"))
