@@ -1042,3 +1042,18 @@ CREATE TABLE Plan_Fahrzeuge_Maschinen (
     [GarantieEnde] datetime NULL,
     [Zubehör] nvarchar(max) NULL
 );
+
+-- 021 (WinControl: device check-out/in, locks and alarms; columns as 002's TableDefinitions)
+CREATE TABLE [Plan_GeräteVerwaltung] (
+    [GUID] nvarchar(50) NULL,
+    [FM_Index] bigint NULL,
+    [Nummer] varchar(10) NULL,
+    [CheckOut] datetime NULL,
+    [CheckIn] datetime NULL,
+    [PrjNr] varchar(8) NULL,
+    [Reparatur] bit NULL,
+    [Notizen] nvarchar(100) NULL,
+    [Sperre] bit NOT NULL,
+    [Alarm] datetime NULL,
+    [Auftrag] nvarchar(15) NULL
+);
