@@ -1,6 +1,6 @@
 // Stand-in for the commercial Syncfusion WPF PDF viewer (assembly Syncfusion.PdfViewer.WPF). The page renderer is not rebuilt: the
-// viewer keeps the loaded document, its page count, current page and zoom, and shows "Seite n / m"; exported page images are white
-// bitmaps of the page size.
+// viewer keeps the loaded document, its page count, current page and zoom, and shows "Seite n / m"; exported page images are
+// rendered with PDFtoImage (PDFium).
 using System;
 using System.IO;
 using System.Windows;
@@ -97,13 +97,16 @@ namespace Syncfusion.Windows.PdfViewer
         {
             var count = Math.Max(0, Math.Min(endPageIndex, PageCount - 1) - startPageIndex + 1);
             var images = new BitmapSource[count];
-            for (var i = 0; i < count; i++)
+            using (var pdf = new MemoryStream())
             {
-                var size = _doc.Pages[startPageIndex + i].Size;
-                int w = Math.Max(1, (int)(size.Width / 72 * dpiX)), h = Math.Max(1, (int)(size.Height / 72 * dpiY));
-                var pixels = new byte[w * h * 4];
-                for (var p = 0; p < pixels.Length; p++) pixels[p] = 255;
-                images[i] = BitmapSource.Create(w, h, dpiX, dpiY, PixelFormats.Bgra32, null, pixels, w * 4);
+                _doc.Save(pdf);
+                for (var i = 0; i < count; i++)
+                {
+                    pdf.Position = 0;
+                    using (var page = PDFtoImage.Conversion.ToImage(pdf, leaveOpen: true, page: startPageIndex + i, options: new PDFtoImage.RenderOptions(Dpi: (int)dpiX, BackgroundColor: SkiaSharp.SKColors.White)))
+                    using (var bgra = page.Copy(SkiaSharp.SKColorType.Bgra8888))
+                        images[i] = BitmapSource.Create(bgra.Width, bgra.Height, dpiX, dpiY, PixelFormats.Bgra32, null, bgra.Bytes, bgra.RowBytes);
+                }
             }
             return images;
         }
