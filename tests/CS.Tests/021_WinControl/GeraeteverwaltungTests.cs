@@ -90,3 +90,21 @@ namespace CS.Tests.WinControlTests
         }
     }
 }
+
+namespace CS.Tests.WinControlTests
+{
+    public class DemodatenTests
+    {
+        /// <summary>The demo data shipped beside the program, read as DemoData.Import reads it (all ten fields a device).</summary>
+        [Fact]
+        public void Shipped_demo_data_reads_as_demo_devices()
+        {
+            var geräte = new List<Gerät>();
+            string fehler = "";
+            Assert.True(XML.ReadXMLDemoData(System.IO.Path.Combine(SqlServerStandIn.RepoRoot, "021_Common/src/Demodaten/Demodaten.xml"), ref geräte, ref fehler), fehler);
+            Assert.Equal(3, geräte.Count);
+            Assert.All(geräte, g => Assert.StartsWith("D0", g.TomTomID));
+            Assert.True(geräte.Single(g => g.TomTomID == "D003").Defekt);
+        }
+    }
+}
