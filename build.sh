@@ -7,6 +7,14 @@ export MONO_IOMAP=all
 mkdir -p stubs/kernel32/bin && gcc -shared -fPIC -O2 -o stubs/kernel32/bin/libkernel32.so stubs/kernel32/kernel32.c
 # Tfd.dll phone-book stand-in for Mono (stubs/Tfd); 078 copies it beside the program
 mkdir -p stubs/Tfd/bin && gcc -shared -fPIC -O2 -o stubs/Tfd/bin/libTfd.so stubs/Tfd/tfd.c -lm
+# Java tools started by the e-invoice converter 047 (stubs/ERechnungTools: Saxon, KoSIT validator and Mustang stand-ins; README)
+t=stubs/ERechnungTools; rm -rf $t/bin && mkdir -p $t/bin/classes $t/bin/converter $t/bin/validator $t/bin/ZUGFeRD
+javac -nowarn -d $t/bin/classes -cp /usr/share/java/pdfbox2.jar $(find $t/src -name '*.java')
+cp -r $t/converter/xsl $t/bin/converter/ && cp $t/validator/scenarios.xml $t/bin/validator/ && cp $t/validator/scenarios.xml $t/bin/classes/
+printf 'Class-Path: /usr/share/java/pdfbox2.jar /usr/share/java/fontbox2.jar /usr/share/java/commons-logging.jar\n' > $t/bin/manifest
+jar -c -f $t/bin/converter/saxon-he-12.5.jar -C $t/bin/classes net
+jar -c -f $t/bin/validator/validationtool-1.5.0-standalone.jar -e erechnungtools.Validator -C $t/bin/classes erechnungtools
+jar -c -f $t/bin/ZUGFeRD/Mustang-CLI-2.15.1.jar -e erechnungtools.Mustang -m $t/bin/manifest -C $t/bin/classes erechnungtools -C $t/bin/classes scenarios.xml
 dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = "test" ] || exit 0
 

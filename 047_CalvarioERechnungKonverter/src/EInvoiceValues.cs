@@ -27,7 +27,13 @@ namespace Calvario.ERechnungKonverter
             ZUGFeRD_PDFNotValid,
             ZUGFeRD_XRechnung,
             ZUGFeRD_XRechnung_PDFNotValid,
-            ZUGFeRD_alteVersion
+            ZUGFeRD_alteVersion,
+            // names of ERechnungExport (151) for the formats that CheckPDFForZUGFeRD tells apart
+            ZUGFeRD1,
+            ZUGFeRD2,
+            Factur_X = ZUGFeRD,
+            ZUGFeRD21 = ZUGFeRD_XRechnung,
+            ZUGFeRD05 = ZUGFeRD_alteVersion
         }
 
         public ERechnungFormat Format { get; set; }

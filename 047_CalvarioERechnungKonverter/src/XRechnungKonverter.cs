@@ -253,7 +253,7 @@ namespace Calvario.ERechnungKonverter
                 // .Result blocks the worker thread until Saxon finishes. Output names come from
                 // the input name, so an earlier result with the same name is overwritten.
                 var jres = RunJava("-cp saxon-he-12.5.jar net.sf.saxon.Transform -s:\"" + returnValues.InputFile
-                    + "\" -xsl:xsl\\" + femuri + ".xsl -o:\"" + standardInvoice + "\"", AppDataPath.Value + "\\converter").Result;
+                    + "\" -xsl:" + Path.Combine("xsl", femuri + ".xsl") + " -o:\"" + standardInvoice + "\"", AppDataPath.Value + "\\converter").Result;
                 returnValues.OutputFiles.Add(standardInvoice);
                 XRechnungWorker.ReportProgress(50, returnValues.InputFile);
 
@@ -262,7 +262,7 @@ namespace Calvario.ERechnungKonverter
                 // The HTML is built from the standard XML, so this step must run after the first
                 // transformation.
                 jres = RunJava("-cp saxon-he-12.5.jar net.sf.saxon.Transform -s:\"" + standardInvoice +
-                               "\" -xsl:xsl\\calvario_xrechnung-html.xsl -o:\"" + HtmlFile + "\"", AppDataPath.Value + "\\converter").Result;
+                               "\" -xsl:" + Path.Combine("xsl", "calvario_xrechnung-html.xsl") + " -o:\"" + HtmlFile + "\"", AppDataPath.Value + "\\converter").Result;
                 returnValues.OutputFiles.Add(HtmlFile);
                 XRechnungWorker.ReportProgress(75, returnValues.InputFile);
 

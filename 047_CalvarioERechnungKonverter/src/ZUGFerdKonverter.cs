@@ -1,4 +1,3 @@
-using Calvario.ERechnungKonverter.ZUGFeRD;
 using Microsoft.Extensions.Logging;
 using Syncfusion.Pdf.Interactive;
 using Syncfusion.Pdf.Parsing;
@@ -21,7 +20,12 @@ namespace Calvario.ERechnungKonverter
         NotValid,
         PDFNotValid,
         Cancelled,
-        Error
+        Error,
+        // names of the viewer (037) and of ERechnungExport (151) for the same results
+        XmlInbedded,
+        SchematronError = NotValid,
+        InvalidSchema = NotValid,
+        Failed = Error
     }
 
 
@@ -209,7 +213,7 @@ namespace Calvario.ERechnungKonverter
                     string reportXmlFile = Path.Combine(GetZugferdTempPath(), Path.GetFileNameWithoutExtension(zugFeRDFilePath) + "-report.xml");
 
                     // https://github.com/itplr-kosit/validator
-                    string output = RunJava($"-jar validationtool-1.5.0-standalone.jar -r \"{AppDataPath.Value}\\validator\" -s scenarios.xml -h \"{zugFeRDFilePath}\" -o \"{GetZugferdTempPath()}", AppDataPath.Value + "\\validator").Result;
+                    string output = RunJava($"-jar validationtool-1.5.0-standalone.jar -r \"{AppDataPath.Value}\\validator\" -s scenarios.xml -h \"{zugFeRDFilePath}\" -o \"{GetZugferdTempPath().TrimEnd('\\')}\"", AppDataPath.Value + "\\validator").Result;
 
                     // ist die XRechnung valid?
                     if (!XRechnungKonverter.CheckValidationResult(zugFeRDFilePath, reportXmlFile, out XRechnungType xrechnungType))
@@ -243,7 +247,7 @@ namespace Calvario.ERechnungKonverter
                 // The transform runs whatever validation said in the ZUGFeRD branch, as long as
                 // the result was not NotValid. The output is an .stdxml file in OutputFolder named
                 // after the input PDF.
-                string output1 = RunJava($@"-cp saxon-he-12.5.jar net.sf.saxon.Transform -s:""{zugFeRDFilePath}"" -xsl:xsl\{outputType}.xsl -o:""{outputFile}""", AppDataPath.Value + "\\converter").Result;
+                string output1 = RunJava($@"-cp saxon-he-12.5.jar net.sf.saxon.Transform -s:""{zugFeRDFilePath}"" -xsl:{Path.Combine("xsl", outputType + ".xsl")} -o:""{outputFile}""", AppDataPath.Value + "\\converter").Result;
                 result.OutputFiles.Add(outputFile);
 
                 ZUGFeRDWorker.ReportProgress(90, result.InputFile);
