@@ -19,3 +19,14 @@ namespace System.Windows.Input
 
     public delegate void KeyEventHandler(object sender, KeyEventArgs e);
 }
+
+namespace System.Windows.Resources
+{
+    /// <summary>Names a content file of a WPF assembly (151's WebView2Loader.dll); Mono reads it when a friend assembly loads.</summary>
+    [AttributeUsage(AttributeTargets.Assembly, AllowMultiple = true)]
+    public sealed class AssemblyAssociatedContentFileAttribute : Attribute
+    {
+        public AssemblyAssociatedContentFileAttribute(string relativeContentFilePath) { RelativeContentFilePath = relativeContentFilePath; }
+        public string RelativeContentFilePath { get; }
+    }
+}

@@ -58,6 +58,11 @@ namespace Syncfusion.Windows.PdfViewer
         public event EventHandler<ZoomEventArgs> ZoomChanged;
         public event ScrollChangedEventHandler ScrollChanged;
 
+        public static readonly DependencyProperty ItemSourceProperty = DependencyProperty.Register(nameof(ItemSource), typeof(Stream), typeof(PdfDocumentView),
+            new PropertyMetadata(null, (d, e) => { var v = (PdfDocumentView)d; if (e.NewValue is Stream s && s.Length > 0) v.Load(s); else v.Unload(); }));
+        /// <summary>The document as a (bound) stream; an empty stream unloads it.</summary>
+        public Stream ItemSource { get => (Stream)GetValue(ItemSourceProperty); set => SetValue(ItemSourceProperty, value); }
+
         public void Load(string filePath) => Load(new PdfLoadedDocument(filePath));
         public void Load(Stream stream) => Load(new PdfLoadedDocument(stream));
         public void Load(PdfLoadedDocument document)
