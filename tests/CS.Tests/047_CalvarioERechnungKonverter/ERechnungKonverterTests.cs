@@ -95,7 +95,9 @@ namespace CS.Tests.ERechnungKonverter
         [Fact]
         public void XRechnung_CreateHTML_WritesTheViewWithoutValues()
         {
-            var k = new XRechnungKonverter(NullLogger.Instance, settings);
+            // as the viewer (037) sets it up: its result folders are not created beforehand
+            string path = Path.Combine(Path.GetTempPath(), "erk" + Guid.NewGuid().ToString("N"), "XRechnungViewer");
+            var k = new XRechnungKonverter(NullLogger.Instance, new KonverterSettings { OutputFolder = Path.Combine(path, "Results"), ReportFolder = Path.Combine(path, "ErrorReports") });
             var result = Run(h => k.Completed += h, () => k.CreateHTML(Sample));
 
             Assert.Equal(ConvertResult.Ok, result.ConvertResult);

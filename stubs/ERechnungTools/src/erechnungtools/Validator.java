@@ -2,7 +2,7 @@
 // 047 passes them: -r repository -s scenarios.xml [-h] -o outputFolder file…; for each file it writes <name>-report.xml (VARL: the
 // matched scenario or noScenarioMatched, each broken rule as a message, assessment accept/reject) and, with -h, <name>-report.html.
 // Spaces of the file name are written as %20, as the validator names its reports after the file's URI. Paths are read as on
-// Windows (backslash = folder separator).
+// Windows (backslash = folder separator); the output folder is created when missing.
 package erechnungtools;
 
 import java.io.File;
@@ -40,6 +40,7 @@ public class Validator {
         if (!scenarioFile.exists()) scenarioFile = new File(repository, scenarios);
         Rules rules;
         try (InputStream in = new FileInputStream(scenarioFile)) { rules = new Rules(in); }
+        new File(output).mkdirs();
         int rejected = 0;
         for (String f : files) {
             File input = new File(f);
