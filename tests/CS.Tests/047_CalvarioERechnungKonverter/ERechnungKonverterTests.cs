@@ -120,7 +120,7 @@ namespace CS.Tests.ERechnungKonverter
 
         [Theory]
         [InlineData("<rep:noScenarioMatched/><rep:assessment><rep:accept/></rep:assessment>", false, XRechnungType.None)]
-        [InlineData("<rep:scenarioMatched><s:scenario><s:name>XRechnung CII</s:name></s:scenario></rep:scenarioMatched><rep:assessment><rep:reject/></rep:assessment>", false, XRechnungType.CII)]
+        [InlineData("<rep:scenarioMatched><s:scenario><s:name>XRechnung CII</s:name></s:scenario></rep:scenarioMatched><rep:assessment><rep:reject/></rep:assessment>", false, XRechnungType.None)]
         [InlineData("<rep:scenarioMatched><s:scenario><s:name>XRechnung UBL Creditnote</s:name></s:scenario></rep:scenarioMatched><rep:assessment><rep:accept/></rep:assessment>", true, XRechnungType.UBL_Creditnote)]
         [InlineData("<rep:scenarioMatched><s:scenario><s:name>XRechnung UBL Invoice</s:name></s:scenario></rep:scenarioMatched><rep:assessment><rep:accept/></rep:assessment>", true, XRechnungType.UBL_Invoice)]
         public void CheckValidationResult_VerdictAndTypeFromTheReport(string body, bool valid, XRechnungType type)
@@ -129,7 +129,7 @@ namespace CS.Tests.ERechnungKonverter
             File.WriteAllText(report, "<rep:report xmlns:rep=\"http://www.xoev.de/de/validator/varl/1\" xmlns:s=\"http://www.xoev.de/de/validator/framework/1/scenarios\">" + body + "</rep:report>");
 
             Assert.Equal(valid, new XRechnungKonverter(NullLogger.Instance, settings).CheckValidationResult("r.xml", report, out var actual));
-            Assert.Equal(type, valid ? actual : type);
+            Assert.Equal(type, actual);
         }
 
         [Fact]
