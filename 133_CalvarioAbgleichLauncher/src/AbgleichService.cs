@@ -8,7 +8,7 @@ using Calvario.AbgleichLauncher.Contract;
 
 namespace Calvario.AbgleichLauncher
 {
-  internal class AbgleichService
+  public class AbgleichService
   {
     // wird im Konstruktor initialisiert
     private readonly LauncherSettings _launcherSettings;

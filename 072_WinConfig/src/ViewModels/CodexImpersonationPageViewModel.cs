@@ -7,6 +7,7 @@ using CommunityToolkit.Mvvm.ComponentModel;
 using CommunityToolkit.Mvvm.Input;
 
 using WinConfig.Contracts.Services;
+using CodexKunde = Calvario.AdminServiceClient.Contract.CalvarioKunde;
 
 namespace WinConfig.ViewModels;
 
@@ -39,7 +40,7 @@ public partial class CodexImpersonationPageViewModel : ObservableObject
             return;
         }
 
-        List<CodexKunde> kundenList = KundenData.Value.CodexKundes;
+        List<CodexKunde> kundenList = KundenData.Value.CalvarioKundes;
         string           mandatNr   = _customerService.GetKundeNr();
 
         foreach (CodexKunde kunde in kundenList)

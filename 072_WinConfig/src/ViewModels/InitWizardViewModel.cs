@@ -8,13 +8,13 @@ using CommunityToolkit.Mvvm.Input;
 using Syncfusion.Licensing;
 using System.Windows;
 using System.Windows.Controls;
-using WinConfig.Controls;
 using System.Runtime.CompilerServices;
 using System.Collections.ObjectModel;
 using Common.VB.Data.Entities;
 using Syncfusion.Data.Extensions;
 using WinConfig.Core.Contracts.Repositories;
 using Calvario.AdminServiceClient.Contract;
+using Registrierungsdaten = Calvario.AdminServiceClient.Contract.Registrierungsdaten;
 using BauAppServices.Client.Contract;
 using WinConfig.Core.Contracts.Services;
 using Microsoft.Extensions.DependencyInjection;
@@ -360,7 +360,7 @@ namespace WinConfig.ViewModels
         public async Task<bool> CreateRegCode()
         {
             // Falls vorhandene Regcodes per Kunde abgefragt werden sollen, können sie mit folgender Abfrage abgerufen werden
-            var previousRegCodes = await _administrationService.GetListRegistrierungsdatenByCodexKundeGuidAsync(_customerService.GetKundeGUID());
+            var previousRegCodes = await _administrationService.GetListRegistrierungsdatenByCalvarioKundeGuidAsync(_customerService.GetKundeGUID());
 
             if (!previousRegCodes.IsSuccess)
             {
@@ -375,7 +375,7 @@ namespace WinConfig.ViewModels
             var registrierungsdatenNeu = new Registrierungsdaten
             {
                 RegistierungsdatenGuid = Guid.NewGuid().ToString(),
-                CodexKundeGuid = _customerService.GetKundeGUID(),
+                CalvarioKundeGuid = _customerService.GetKundeGUID(),
                 FirmenNr = SelectedMitarbeiter.FirmenNr,
                 MitarbeiterGuid = SelectedMitarbeiter.MitarbeiterGUID,
                 MitarbeiterName = SelectedMitarbeiter.Name1,

@@ -8,7 +8,6 @@ using WinConfig.Helpers;
 using System.Windows.Interop;
 using Microsoft.Win32;
 using Calvario.AdminServiceClient;
-using WinConfig.Models.AppRegService;
 
 
 namespace WinConfig.Views

@@ -3,10 +3,8 @@ using Color = System.Windows.Media.Color;
 
 using WinConfig.ViewModels;
 using CommunityToolkit.Mvvm.Messaging;
-using WinConfig.Core.Messages;
 using Microsoft.Extensions.DependencyInjection;
 using System.Windows.Media;
-using MahApps.Metro;
 using Calvario.Configuration;
 
 

@@ -4,13 +4,9 @@ using WinConfig.Contracts.Views;
 using WinConfig.ViewModels;
 using WinConfig.Core.Contracts.Services;
 
-using WinConfig.Properties;
-using MahApps.Metro;
 using System.Windows.Controls.Primitives;
 using System.Windows;
-using MahApps.Metro.Behaviours;
 using CommunityToolkit.Mvvm.Messaging;
-using WinConfig.Core.Messages;
 using WinConfig.Core.Models;
 
 namespace WinConfig.Views;
