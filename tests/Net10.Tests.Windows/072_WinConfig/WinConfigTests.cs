@@ -151,6 +151,18 @@ namespace Net10.Tests.Windows.Part072
             Assert.Same(geraet, geraetePage.GeraeteSetVM.SelectedMobilGeraet);
         }
 
+        [Fact]
+        public void StaffPage_ASwitchOfCustomerRefusedByTheAdminServerKeepsTheOwnCustomer()
+        {
+            var staffPage = _world.Get<CodexImpersonationPageViewModel>();
+            Assert.Equal("Sie sind ein Kunde!", staffPage.GodModeText);
+
+            staffPage.SelectedCodexKunde = new CalvarioKunde { KundenNr = "0815" };
+
+            var customer = _world.Get<WinConfig.Contracts.Services.ICustomerService>();
+            Assert.Equal(("4711", "k-4711"), (customer.GetKundeNr(), customer.GetKundeGUID()));
+        }
+
         private static string RunConsole(int exitCode)
         {
             File.WriteAllText(Path.Combine(WinConfigWorld.ProgDir, "exitcode"), exitCode.ToString());

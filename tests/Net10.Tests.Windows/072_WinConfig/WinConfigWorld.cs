@@ -99,6 +99,7 @@ namespace Net10.Tests.Windows.Part072
             services.AddTransient<GeraeteSetViewModel>();
             services.AddTransient<GeraetePageViewModel>();
             services.AddTransient<MandantenPageViewModel>();
+            services.AddTransient<CodexImpersonationPageViewModel>();
             Services = services.BuildServiceProvider();
 
             Services.GetRequiredService<IVelvelorTransmitRepository>().Insert(new VelvelorTransmit { Kunde = "4711", GUID = "k-4711" });
