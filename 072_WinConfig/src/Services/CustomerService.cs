@@ -36,7 +36,8 @@ public class CustomerService(IVelvelorTransmitRepository transmitRepository, IAd
 
     public void SetKundeNr(string kundeNr)
     {
-        var kunde = adminServiceClient.GetKundeByKundeNrAsync(kundeNr).GetAwaiter().GetResult();
+        // run on the thread pool: waiting on the UI thread for a call that continues there would never end
+        var kunde = Task.Run(() => adminServiceClient.GetKundeByKundeNrAsync(kundeNr)).GetAwaiter().GetResult();
         if (!kunde.IsSuccess || kunde.Value?.CalvarioKunde == null)
             return;
         _kundeNr = kundeNr;
