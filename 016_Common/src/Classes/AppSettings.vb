@@ -9,8 +9,8 @@ Namespace Classes
         ''' This field backs WinArchivDMSLizenziert despite the shorter name.
         ''' </summary>
         Private _ArchivDMSLizenziert As Boolean
-        Private _DataAccess As Common.Classes.DataAccess
-        Private _Einstellungen As Common.Data.Entities.XTelefoniePlusGlobalEinstellungen
+        Private _DataAccess As Common.VB.Classes.DataAccess
+        Private _Einstellungen As Common.VB.Data.Entities.XTelefoniePlusGlobalEinstellungen
         Private _TelerikTheme As String
         Private _WinArchivDMSPath As String
         Private _WinArchivPath As String
@@ -20,12 +20,12 @@ Namespace Classes
         Private _VelvelorPathServer As String
         Private _WinLizenzierungPath As String
 
-        Public Property DataAccess As Common.Classes.DataAccess
+        Public Property DataAccess As Common.VB.Classes.DataAccess
             Get
                 Return _DataAccess
             End Get
 
-            Set(value As Common.Classes.DataAccess)
+            Set(value As Common.VB.Classes.DataAccess)
                 _DataAccess = value
             End Set
         End Property
@@ -33,12 +33,12 @@ Namespace Classes
         ''' <summary>
         ''' Stays Nothing until a caller assigns the loaded global settings.
         ''' </summary>
-        Public Property Einstellungen As Common.Data.Entities.XTelefoniePlusGlobalEinstellungen
+        Public Property Einstellungen As Common.VB.Data.Entities.XTelefoniePlusGlobalEinstellungen
             Get
                 Return _Einstellungen
             End Get
 
-            Set(value As Common.Data.Entities.XTelefoniePlusGlobalEinstellungen)
+            Set(value As Common.VB.Data.Entities.XTelefoniePlusGlobalEinstellungen)
                 _Einstellungen = value
             End Set
         End Property

@@ -1,5 +1,5 @@
-Imports Common.Data.Entities
-Imports Common.Data.Repositories
+Imports Common.VB.Data.Entities
+Imports Common.VB.Data.Repositories
 
 Namespace Classes
     ''' <summary>
@@ -7,14 +7,14 @@ Namespace Classes
     ''' DataAccess. Errors come back through the ByRef message; an empty message means success.
     ''' </summary>
     Public Class DataService
-        Private _DA As Common.Classes.DataAccess = Nothing
-        Private ReadOnly Property DA As Common.Classes.DataAccess
+        Private _DA As Common.VB.Classes.DataAccess = Nothing
+        Private ReadOnly Property DA As Common.VB.Classes.DataAccess
             Get
                 Return (_DA)
             End Get
         End Property
 
-        Public Sub New(ByVal pDA As Common.Classes.DataAccess)
+        Public Sub New(ByVal pDA As Common.VB.Classes.DataAccess)
             _DA = pDA
         End Sub
 
@@ -25,7 +25,7 @@ Namespace Classes
 
             ' The deletes run in one scope. Complete is reached only when every delete reported no
             ' error; the early Return leaves the Using block without it.
-            Using ts As Common.Classes.Transactions.ITransactionScope = Common.Classes. _
+            Using ts As Common.VB.Classes.Transactions.ITransactionScope = Common.VB.Classes. _
                          Transactions.TransactionScopeFactory.CreateScope()
 
                 ' The message is not cleared first. Callers must pass it empty, or the loop stops
@@ -107,7 +107,7 @@ Namespace Classes
             Dim repo As VelvelorPasswdRepository = New VelvelorPasswdRepository(DA)
 
             ' The lookup uses the encrypted form, so callers pass the plain password here.
-            Dim passwdEncrypted As String = Common.Classes.Cryptography.WDPasswdEncryption.EncryptPasswd(pstrPassword)
+            Dim passwdEncrypted As String = Common.VB.Classes.Cryptography.WDPasswdEncryption.EncryptPasswd(pstrPassword)
 
             Return (repo.GetByPasswd(passwdEncrypted, prefstrErrMsg))
 
@@ -153,7 +153,7 @@ Namespace Classes
 
             Catch ex As Exception
 
-                prefstrErrMsg = Common.Classes.ErrorHelper.GetErrMsg(ex, False)
+                prefstrErrMsg = Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False)
                 Return (New List(Of Adresse))
 
             End Try
@@ -210,8 +210,8 @@ Namespace Classes
 
             Try
 
-                Dim repoEinst As Common.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository = _
-                 New Common.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository(DA)
+                Dim repoEinst As Common.VB.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository = _
+                 New Common.VB.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository(DA)
 
                 ' The global settings are a single record under key 0.
                 Dim retEinst As XTelefoniePlusGlobalEinstellungen = repoEinst.Get(0, prefstrErrMsg)
@@ -229,7 +229,7 @@ Namespace Classes
 
             Catch ex As Exception
 
-                prefstrErrMsg = Common.Classes.ErrorHelper.GetErrMsg(ex, False)
+                prefstrErrMsg = Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False)
                 Return (Nothing)
 
             End Try
@@ -242,8 +242,8 @@ Namespace Classes
         ''' </summary>
         Public Sub InsertAdresse(ByVal pAdresse As Adresse, ByRef prefstrErrMsg As String)
 
-            Dim repoAdresse As Common.Data.Repositories.AdresseRepository = _
-                 New Common.Data.Repositories.AdresseRepository(DA, pAdresse.Adressgruppe)
+            Dim repoAdresse As Common.VB.Data.Repositories.AdresseRepository = _
+                 New Common.VB.Data.Repositories.AdresseRepository(DA, pAdresse.Adressgruppe)
 
             repoAdresse.Insert(pAdresse, prefstrErrMsg)
 
@@ -251,8 +251,8 @@ Namespace Classes
 
         Public Sub InsertAnruf(ByVal pAnruf As Anrufliste, ByRef prefstrErrMsg As String)
 
-            Dim repoAnruf As Common.Data.Repositories.AnruflisteRepository = _
-                 New Common.Data.Repositories.AnruflisteRepository(DA)
+            Dim repoAnruf As Common.VB.Data.Repositories.AnruflisteRepository = _
+                 New Common.VB.Data.Repositories.AnruflisteRepository(DA)
 
             repoAnruf.Insert(pAnruf, prefstrErrMsg)
 
@@ -264,14 +264,14 @@ Namespace Classes
 
             Try
 
-                Dim repoAnruf As Common.Data.Repositories.AnruflisteRepository = _
-                 New Common.Data.Repositories.AnruflisteRepository(DA)
+                Dim repoAnruf As Common.VB.Data.Repositories.AnruflisteRepository = _
+                 New Common.VB.Data.Repositories.AnruflisteRepository(DA)
 
                 repoAnruf.Update(pAnruf, prefstrErrMsg)
 
             Catch ex As Exception
 
-                prefstrErrMsg = Common.Classes.ErrorHelper.GetErrMsg(ex, False)
+                prefstrErrMsg = Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False)
 
             End Try
 
@@ -285,8 +285,8 @@ Namespace Classes
 
             Try
 
-                Dim repoEinst As Common.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository = _
-                 New Common.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository(DA)
+                Dim repoEinst As Common.VB.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository = _
+                 New Common.VB.Data.Repositories.XTelefoniePlusGlobalEinstellungenRepository(DA)
 
                 ' Property names are added to the repository's PropertiesFilter before the update.
                 ' With Nothing, the filter is left as the repository creates it.
@@ -303,7 +303,7 @@ Namespace Classes
 
             Catch ex As Exception
 
-                prefstrErrMsg = Common.Classes.ErrorHelper.GetErrMsg(ex, False)
+                prefstrErrMsg = Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False)
 
             End Try
 

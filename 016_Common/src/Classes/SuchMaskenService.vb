@@ -1,12 +1,12 @@
-Imports Common.Classes
-Imports Common.Data.Entities
-Imports Common.Data.Repositories
+Imports Common.VB.Classes
+Imports Common.VB.Data.Entities
+Imports Common.VB.Data.Repositories
 Imports SuchMasken
 
 
 Namespace Classes
     Public Class SuchMaskenService
-        Private _DA As Common.Classes.DataAccess
+        Private _DA As Common.VB.Classes.DataAccess
         Private _Einstellungen As SuchMasken.Classes.SuchMaskenEinstellungen
         ''' <summary>
         ''' The same settings object is reused, so TelerikTheme set in the constructor persists. The
@@ -32,7 +32,7 @@ Namespace Classes
             End Get
         End Property
 
-        Public Sub New(ByVal pDA As Common.Classes.DataAccess, ByVal pstrTelerikTheme As String)
+        Public Sub New(ByVal pDA As Common.VB.Classes.DataAccess, ByVal pstrTelerikTheme As String)
             _DA = pDA
             Einstellungen.TelerikTheme = pstrTelerikTheme
 
@@ -43,7 +43,7 @@ Namespace Classes
             Dim sucAdressen As SuchMasken.Classes.SuchMaskeAdressen = _
              New SuchMasken.Classes.SuchMaskeAdressen(Einstellungen)
 
-            Dim strErgebnis As String = sucAdressen.AdressSuche(EnumSettingsDB.Angebot, "SKUNDE;SLIEFE;SARCHI;SINTER;SADRES", "Adresse suchen", False, "", "", pintBenutzerNr, True, 0)
+            Dim strErgebnis As String = sucAdressen.AdressSuche(EnumSettingsDB.WinTelefonie, "SKUNDE;SLIEFE;SARCHI;SINTER;SADRES", "Adresse suchen", False, "", "", pintBenutzerNr, True, 0)
 
             ' LastError is copied whether or not a result came back.
             prefstrErrMsg = sucAdressen.LastError

@@ -1,7 +1,7 @@
 Imports System.Drawing
 
 
-Namespace Common.Classes
+Namespace Common.VB.Classes
 
 
 ''' <summary>

@@ -10,11 +10,11 @@ Public Class PhoneCallInfoControl
 
 #Region "Private Member"
 
-    Private _Address As Common.Data.Entities.Adresse = Nothing
+    Private _Address As Common.VB.Data.Entities.Adresse = Nothing
     Private _AppSettings As Classes.AppSettings = Nothing
-    Private _CallLog As Common.Data.Entities.Anrufliste
+    Private _CallLog As Common.VB.Data.Entities.Anrufliste
     Private _DataService As Classes.DataService = Nothing
-    Private _Users As List(Of Common.Data.Entities.VelvelorPasswd) = Nothing
+    Private _Users As List(Of Common.VB.Data.Entities.VelvelorPasswd) = Nothing
 
 #End Region
 
@@ -33,7 +33,7 @@ Public Class PhoneCallInfoControl
 
 #Region "Public Properties"
 
-    Public ReadOnly Property CallLog() As Common.Data.Entities.Anrufliste
+    Public ReadOnly Property CallLog() As Common.VB.Data.Entities.Anrufliste
         Get
             Return Me._CallLog
         End Get
@@ -53,15 +53,15 @@ Public Class PhoneCallInfoControl
 
             ' Only customers and prospects have an address number to pass on. Any other group
             ' opens the archive with an empty address.
-            If (Me._Address.Adressgruppe = Common.Data.Entities.EnumAdressgruppe.Kunde) OrElse _
-               (Me._Address.Adressgruppe = Common.Data.Entities.EnumAdressgruppe.Interessent) Then
+            If (Me._Address.Adressgruppe = Common.VB.Data.Entities.EnumAdressgruppe.Kunde) OrElse _
+               (Me._Address.Adressgruppe = Common.VB.Data.Entities.EnumAdressgruppe.Interessent) Then
                 pstrAdresse = Me._Address.AdressKuerzel & Me._Address.KundenNr
             End If
 
             ' Keep this condition in step with the constructor, which labels the button from the
             ' same test.
             If (Me._AppSettings.WinArchivDMSLizenziert = True) And
-               (Not Me._AppSettings.DataAccess.DBType = Common.Classes.DataAccess.EnumDBType.JET) Then
+               (Not Me._AppSettings.DataAccess.DBType = Common.VB.Classes.DataAccess.EnumDBType.JET) Then
                 Me.StartWinArchivDMSApplication(pstrAdresse)
             Else
                 ' WinArchiv takes the company number and address number separated by a space, e.g.
@@ -71,7 +71,7 @@ Public Class PhoneCallInfoControl
             End If
 
         Catch ex As Exception
-            Common.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -79,7 +79,7 @@ Public Class PhoneCallInfoControl
         Try
             Call Me.OpenAddress("P")
         Catch ex As Exception
-            Common.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -87,7 +87,7 @@ Public Class PhoneCallInfoControl
         Try
             Call Me.OpenAddress("R")
         Catch ex As Exception
-            Common.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -95,7 +95,7 @@ Public Class PhoneCallInfoControl
         Try
             Call Me.OpenAddress("")
         Catch ex As Exception
-            Common.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -103,7 +103,7 @@ Public Class PhoneCallInfoControl
         Try
             Call Me.Save()
         Catch ex As Exception
-            Common.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class PhoneCallInfoControl
                 Me.btnSave.Text = "Speichern"
             End If
         Catch ex As Exception
-            Common.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -125,7 +125,7 @@ Public Class PhoneCallInfoControl
 #Region "Constructor"
 
     Public Sub New(ByVal pAppSettings As Classes.AppSettings, _
-                   ByVal pBenutzer As Common.Data.Entities.VelvelorPasswd)
+                   ByVal pBenutzer As Common.VB.Data.Entities.VelvelorPasswd)
         MyBase.New()
 
         Me.InitializeComponent()
@@ -134,7 +134,7 @@ Public Class PhoneCallInfoControl
         Me._DataService = New Classes.DataService(Me._AppSettings.DataAccess)
         ' Same test as in the archive click, so the caption matches the program that gets started.
         If (Me._AppSettings.WinArchivDMSLizenziert = True) And _
-           (Not Me._AppSettings.DataAccess.DBType = Common.Classes.DataAccess.EnumDBType.JET) Then
+           (Not Me._AppSettings.DataAccess.DBType = Common.VB.Classes.DataAccess.EnumDBType.JET) Then
             Me.btnArchiv.Text = "ArchivDMS öffnen"
         Else
             Me.btnArchiv.Text = "Archiv öffnen"
@@ -145,8 +145,8 @@ Public Class PhoneCallInfoControl
 
 #Region "Public Functions"
 
-    Public Sub Initialize(ByRef poCallLog As Common.Data.Entities.Anrufliste, _
-                          ByVal pAddress As Common.Data.Entities.Adresse)
+    Public Sub Initialize(ByRef poCallLog As Common.VB.Data.Entities.Anrufliste, _
+                          ByVal pAddress As Common.VB.Data.Entities.Adresse)
         Me._Address = pAddress
 
         Me.txtNotice.Text = poCallLog.Notiz
@@ -169,16 +169,16 @@ Public Class PhoneCallInfoControl
                 Me.lblInfo.Text = ""
             End If
 
-            Me._Address = New Common.Data.Entities.Adresse
+            Me._Address = New Common.VB.Data.Entities.Adresse
             Me._Address.Telefon1 = poCallLog.TelefonNummer
         End If
 
         Dim pstrDBMSG As String = ""
-        Dim pUsers As List(Of Common.Data.Entities.VelvelorPasswd) = Me._DataService.GetListBenutzer(pstrDBMSG)
+        Dim pUsers As List(Of Common.VB.Data.Entities.VelvelorPasswd) = Me._DataService.GetListBenutzer(pstrDBMSG)
 
         If Not String.IsNullOrEmpty(pstrDBMSG) Then
             Dim pstrMSG As String = "Fehler beim Laden der Benutzer-Daten aus der Datenbank"
-            Common.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMSG), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
+            Common.VB.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMSG), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
             ' Returning here leaves _CallLog unassigned, because the assignment is the last step.
             Return
         Else
@@ -205,8 +205,8 @@ Public Class PhoneCallInfoControl
     Private Sub OpenAddress(ByVal pstrArgument As String)
         Dim pAdresseNr As String = ""
 
-        If (Me._Address.Adressgruppe = Common.Data.Entities.EnumAdressgruppe.Kunde) OrElse _
-           (Me._Address.Adressgruppe = Common.Data.Entities.EnumAdressgruppe.Interessent) Then
+        If (Me._Address.Adressgruppe = Common.VB.Data.Entities.EnumAdressgruppe.Kunde) OrElse _
+           (Me._Address.Adressgruppe = Common.VB.Data.Entities.EnumAdressgruppe.Interessent) Then
             pAdresseNr = Me._Address.AdressKuerzel & Me._Address.KundenNr
         End If
 
@@ -221,11 +221,11 @@ Public Class PhoneCallInfoControl
             If AnswerCreateAddress = DialogResult.Cancel Then Return
 
             Dim pstrDBMsg As String = ""
-            Me._Address.Adressgruppe = If(AnswerCreateAddress = DialogResult.No, Common.Data.Entities.EnumAdressgruppe.Interessent, Common.Data.Entities.EnumAdressgruppe.Kunde)
+            Me._Address.Adressgruppe = If(AnswerCreateAddress = DialogResult.No, Common.VB.Data.Entities.EnumAdressgruppe.Interessent, Common.VB.Data.Entities.EnumAdressgruppe.Kunde)
             Me._DataService.InsertAdresse(Me._Address, pstrDBMsg)
             If Not String.IsNullOrEmpty(pstrDBMsg) Then
                 Dim pstrMeldung As String = "Fehler beim Speichern der Adresse in der Datenbank."
-                Common.Dialogs.CdMsgBox.ShowMsg(pstrMeldung, _
+                Common.VB.Dialogs.CdMsgBox.ShowMsg(pstrMeldung, _
                                                 "Fehlermeldung", _
                                                 pstrMeldung & vbNewLine & vbNewLine & pstrDBMsg, _
                                                 "Details", _
@@ -258,11 +258,11 @@ Public Class PhoneCallInfoControl
         Dim pstrDBMsg As String = ""
         ' Reload the entry by RecordNr so the update applies to the stored row. If no row is
         ' found, the in-memory entry is kept and inserted below.
-        Dim pCall As Common.Data.Entities.Anrufliste = Me._DataService.GetAnrufByRecordNr(Me._CallLog.RecordNr, pstrDBMsg)
+        Dim pCall As Common.VB.Data.Entities.Anrufliste = Me._DataService.GetAnrufByRecordNr(Me._CallLog.RecordNr, pstrDBMsg)
 
         If Not String.IsNullOrEmpty(pstrDBMsg) Then
             Dim pstrMSG As String = "Fehler beim Laden der Anrufliste aus der Datenbank"
-            Common.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMsg), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
+            Common.VB.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMsg), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
             Return
         Else
             If pCall IsNot Nothing Then
@@ -272,7 +272,7 @@ Public Class PhoneCallInfoControl
 
         Me._CallLog.Notiz = Me.txtNotice.Text
 
-        Dim pUser As Common.Data.Entities.VelvelorPasswd = TryCast(Me.cmbRueckrufVon.SelectedItem, Common.Data.Entities.VelvelorPasswd)
+        Dim pUser As Common.VB.Data.Entities.VelvelorPasswd = TryCast(Me.cmbRueckrufVon.SelectedItem, Common.VB.Data.Entities.VelvelorPasswd)
         ' Takes the user number from the entry selected in the callback list.
         Me._CallLog.BenutzerNrRueckruf = pUser.Nummer
 
@@ -293,7 +293,7 @@ Public Class PhoneCallInfoControl
         ' the note.
         If Not String.IsNullOrEmpty(pstrDBMsg) Then
             Dim pstrMSG As String = "Fehler beim Speichern des Anruflisten-Eintrags in der Datenbank"
-            Common.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMsg), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
+            Common.VB.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMsg), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
             Return
         End If
 
@@ -318,7 +318,7 @@ Public Class PhoneCallInfoControl
 
     Private Sub StartWinArchivDMSApplication(ByVal pstrAdresse As String)
         If Not File.Exists(IO.Path.Combine(Me._AppSettings.WinArchivDMSPath, "WinArchivDMS.exe")) Then
-            Common.Dialogs.CdMsgBox.ShowMsg("Das Programm WinArchivDMS konnte auf Ihrem PC nicht gefunden werden." & vbNewLine & _
+            Common.VB.Dialogs.CdMsgBox.ShowMsg("Das Programm WinArchivDMS konnte auf Ihrem PC nicht gefunden werden." & vbNewLine & _
                                "Dateipfad: " & Me._AppSettings.WinArchivDMSPath, _
                                "WinArchivDMS starten", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.None, Windows.MessageBoxResult.None)
         Else
@@ -331,8 +331,8 @@ Public Class PhoneCallInfoControl
             ' WinArchivDMS takes space-separated key=value pairs. The user number comes from the
             ' loaded call log entry, so Initialize must have run.
             MyStartInfo.Arguments = "FirmenNr=" & Me._AppSettings.FirmenNr & _
-                ControlChars.Space & "BenutzerNr=" & Me._CallLog.BenutzerNummer & _
-                ControlChars.Space & "AdresseNr=" & pstrAdresse
+                " " & "BenutzerNr=" & Me._CallLog.BenutzerNummer & _
+                " " & "AdresseNr=" & pstrAdresse
 
             MyProc = New Process
             MyProc.StartInfo = MyStartInfo

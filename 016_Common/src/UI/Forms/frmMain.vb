@@ -1,11 +1,11 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows
-Imports Common.Classes
-Imports Common.Classes.Logging
-Imports Common.Data.Entities
-Imports Common.Data.Repositories
-Imports Common.Dialogs
+Imports Common.VB.Classes
+Imports Common.VB.Classes.Logging
+Imports Common.VB.Data.Entities
+Imports Common.VB.Data.Repositories
+Imports Common.VB.Dialogs
 Imports LIC_Check_Interfaces
 Imports Traysoft.AddTapi
 
@@ -246,7 +246,7 @@ Public Class frmMain
                 Windows.Forms.MessageBox.Show("Velvelor konnte nicht gefunden werden. Bitte überprüfen Sie die Einträge in der Registry.")
                 Exit Sub
             End If
-            Logger.WriteEntry("ProgrammStart", Diagnostics.TraceEventType.Verbose, "")
+            Logger.WriteEntry("ProgrammStart", TraceEventType.Verbose, "")
             Dim objLIC As ILizenzierung = Nothing
             ' If the licence check fails, the form closes before TAPI is initialized.
             If Not Lizenzierung.LizenzPruefung(Me, AS1.WinLizenzierungPath, AS1.DataAccess.DatabasePath, AS1.DataAccess.Server, AS1.DataAccess.Password, AS1.DataAccess.User, 1400, objLIC) Then
@@ -403,7 +403,7 @@ Public Class frmMain
     Private Sub Evt_gridAnrufliste_DataError(sender As Object, e As Windows.Forms.DataGridViewDataErrorEventArgs) Handles gridAnrufliste.DataError
         Try
             If Not IsNothing(e.Exception) Then
-                Logger.WriteEntry(ErrorHelper.GetErrMsg(e.Exception, False), Diagnostics.TraceEventType.Error, "")
+                Logger.WriteEntry(ErrorHelper.GetErrMsg(e.Exception, False), TraceEventType.Error, "")
             End If
             ' Format errors are logged and suppressed, while every other data error is rethrown by
             ' the grid.
@@ -476,12 +476,12 @@ Public Class frmMain
                 Else
                     strPhoneNumber = e.Call.CallerID
                     'Abhängig von Telefonanlage 
-                    Logger.WriteEntry("CallConnected: " & strPhoneNumber & " CallID: " & e.Call.CallID.ToString, Diagnostics.TraceEventType.Information, "")
+                    Logger.WriteEntry("CallConnected: " & strPhoneNumber & " CallID: " & e.Call.CallID.ToString, TraceEventType.Information, "")
                     IncomingCall(strPhoneNumber, True, e.Call.Guid, e.Call.CallID)
                 End If
             End If
         Catch ex As Exception
-            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Warning, "")
+            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), TraceEventType.Warning, "")
         End Try
     End Sub
 
@@ -495,13 +495,13 @@ Public Class frmMain
                 End If
                 _TapiCall = args.Call
                 strPhoneNumber = args.Call.CallerID
-                Logger.WriteEntry("Event Incoming Call " & args.Call.CallerID, Diagnostics.TraceEventType.Information, "")
+                Logger.WriteEntry("Event Incoming Call " & args.Call.CallerID, TraceEventType.Information, "")
                 'Abhängig von Telefonanlage 
                 IncomingCall(strPhoneNumber, False, args.Call.Guid, args.Call.CallID)
 
             End If
         Catch ex As Exception
-            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Warning, "")
+            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), TraceEventType.Warning, "")
         End Try
     End Sub
 
@@ -510,10 +510,10 @@ Public Class frmMain
             _TapiCall = e.Call
             Logger.WriteEntry("Event Outgoing Call" &
                               " TelNr: " & e.Call.CalledID &
-                              " CallID: " & e.Call.CallID.ToString, Diagnostics.TraceEventType.Information, "")
+                              " CallID: " & e.Call.CallID.ToString, TraceEventType.Information, "")
             OutgoingCall(e.Call.CalledID, e.Call.Guid, e.Call.CallID)
         Catch ex As Exception
-            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Warning, "")
+            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), TraceEventType.Warning, "")
         End Try
     End Sub
 
@@ -524,7 +524,7 @@ Public Class frmMain
         Dim strPhoneNumber As String = ""
         Try
             If _TapiCall.CallerID = e.Call.CallerID Then
-                Logger.WriteEntry("Call Disconnected: " & e.Call.CallerID & " CurrentCall: " & e.Call.CallID.ToString, Diagnostics.TraceEventType.Information, "")
+                Logger.WriteEntry("Call Disconnected: " & e.Call.CallerID & " CurrentCall: " & e.Call.CallID.ToString, TraceEventType.Information, "")
                 ' Only an incoming call whose log still has the status "Eingehend", meaning it was
                 ' never answered, is handled at disconnect. Answered calls were already switched
                 ' to "Eingehend Angenommen" in Evt_TapiApp_CallConnected.
@@ -533,7 +533,7 @@ Public Class frmMain
                 End If
             End If
         Catch ex As Exception
-            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Warning, "")
+            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), TraceEventType.Warning, "")
         End Try
     End Sub
 #End Region
@@ -817,7 +817,7 @@ Public Class frmMain
             _CurrentCallLog.KundenArt = ""
             _CurrentCallLog.KundenNameOrt = ""
         End If
-        Logger.WriteEntry(" _CurrentCallLog: " & _CurrentCallLog.AnrufID.ToString & " TelNr: " & pPhoneNumber, Diagnostics.TraceEventType.Information, "")
+        Logger.WriteEntry(" _CurrentCallLog: " & _CurrentCallLog.AnrufID.ToString & " TelNr: " & pPhoneNumber, TraceEventType.Information, "")
     End Sub
 
     Private Function GetAppSettings() As Classes.AppSettings
@@ -838,14 +838,14 @@ Public Class frmMain
                 .VelvelorDokuPath = .VelvelorPathServer & "\Dokumente"
             End If
             .TelerikTheme = IniFileHelper.ReadFromIni("Version", "TelerikTheme", "Vista", .VelvelorPathServer & "\calsavex.ini")
-            .DataAccess = New Common.Classes.DataAccess
+            .DataAccess = New Common.VB.Classes.DataAccess
             With .DataAccess
                 .DatabasePath = AS1.VelvelorPathServer & "\" & "Daten"
                 .Server = IniFileHelper.ReadFromIni("Version", "SQLServer", "", AS1.VelvelorPathServer & "\calsavex.ini")
                 .User = IniFileHelper.ReadFromIni("Version", "SQLUser", "", AS1.VelvelorPathServer & "\calsavex.ini")
                 .Password = IniFileHelper.ReadFromIni("Version", "SQLPasswort", "", AS1.VelvelorPathServer & "\calsavex.ini")
                 ' With no SQL server configured, the Access database is used.
-                .DBType = If(String.IsNullOrEmpty(.Server), Common.Classes.DataAccess.EnumDBType.Access, Common.Classes.DataAccess.EnumDBType.SQLServer)
+                .DBType = If(String.IsNullOrEmpty(.Server), Common.VB.Classes.DataAccess.EnumDBType.Access, Common.VB.Classes.DataAccess.EnumDBType.SQLServer)
             End With
 
             'LizenzprüfungDMS
@@ -1128,10 +1128,10 @@ Public Class frmMain
         ' updated. Otherwise it is inserted.
         If pCallLog.RecordNr > 0 Then
             _DataService.UpdateAnruf(pCallLog, errMsg)
-            Logger.WriteEntry("Update: " & pCallLog.AnrufID.ToString & " Status: " & pCallLog.Status, Diagnostics.TraceEventType.Information, "")
+            Logger.WriteEntry("Update: " & pCallLog.AnrufID.ToString & " Status: " & pCallLog.Status, TraceEventType.Information, "")
         Else
             _DataService.InsertAnruf(pCallLog, errMsg)
-            Logger.WriteEntry("Insert: " & pCallLog.AnrufID.ToString & " Status: " & pCallLog.Status, Diagnostics.TraceEventType.Information, "")
+            Logger.WriteEntry("Insert: " & pCallLog.AnrufID.ToString & " Status: " & pCallLog.Status, TraceEventType.Information, "")
         End If
         If Not String.IsNullOrEmpty(errMsg) Then
             Dim msg As String = "Fehler beim Speichern des Anruflisten-Eintrags in der Datenbank"

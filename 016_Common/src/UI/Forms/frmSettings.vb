@@ -1,4 +1,4 @@
-Imports Common.Dialogs
+Imports Common.VB.Dialogs
 Imports Traysoft.AddTapi
 
 Namespace UI.Forms

@@ -1,4 +1,4 @@
-Namespace Global.Common.Data.Entities
+Namespace Global.Common.VB.Data.Entities
 ''' <summary>
 ''' Bound views are notified only when a setter stores a value that really differs, so assigning the
 ''' same value again refreshes nothing.

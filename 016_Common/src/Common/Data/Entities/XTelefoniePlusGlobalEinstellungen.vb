@@ -1,6 +1,6 @@
-Imports Common.Classes
+Imports Common.VB.Classes
 
-Namespace Common.Data.Entities
+Namespace Common.VB.Data.Entities
 
 
     ''' <summary>

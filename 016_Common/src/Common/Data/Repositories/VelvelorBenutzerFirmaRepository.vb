@@ -1,4 +1,4 @@
-Namespace Common.Data.Repositories
+Namespace Common.VB.Data.Repositories
 
     Public Class VelvelorBenutzerFirmaRepository
 

@@ -1,7 +1,7 @@
-Imports Common.Data.Entities
-Imports Common.Classes
+Imports Common.VB.Data.Entities
+Imports Common.VB.Classes
 
-Namespace Common.Data.Repositories
+Namespace Common.VB.Data.Repositories
 ''' <summary>
 ''' Maps XTelefoniePlusGlobalEinstellungen onto individual named settings. Each property is its own
 ''' key, and a PropertiesFilter can restrict loading and saving to a subset of keys.

@@ -1,4 +1,4 @@
-Namespace Common.Classes.Cryptography
+Namespace Common.VB.Classes.Cryptography
 Public Class WDPasswdEncryption
     Private Const PASSWD_ENCRYPT_CODE As String = "YOUR_ENCRYPT_CODE"
 
