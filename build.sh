@@ -7,6 +7,8 @@ export MONO_IOMAP=all
 mkdir -p stubs/kernel32/bin && gcc -shared -fPIC -O2 -o stubs/kernel32/bin/libkernel32.so stubs/kernel32/kernel32.c
 # Tfd.dll phone-book stand-in for Mono (stubs/Tfd); 078 copies it beside the program
 mkdir -p stubs/Tfd/bin && gcc -shared -fPIC -O2 -o stubs/Tfd/bin/libTfd.so stubs/Tfd/tfd.c -lm
+# user32 hotkey stand-in for Mono (stubs/user32); 016 copies it beside the program
+mkdir -p stubs/user32/bin && gcc -shared -fPIC -O2 -o stubs/user32/bin/libUser32.so stubs/user32/user32.c
 dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = "test" ] || exit 0
 

@@ -272,3 +272,29 @@ CREATE TABLE XEVDAVELGlobal_ArtikelLeistungen (
     [LfdNr] int NULL,
     [Bezeichnung] nvarchar(80) NULL
 );
+
+-- 016 (WinTelefoniePlus; also 031): the Velvelor users (Velvelor_Passwd)
+CREATE TABLE Velvelor_Passwd (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Nummer] int NULL, [Passwd] nvarchar(100) NULL, [Name] nvarchar(100) NULL, [Tel] nvarchar(100) NULL,
+    [Fax] nvarchar(100) NULL, [Handy] nvarchar(100) NULL, [eMail] nvarchar(100) NULL, [Homepage] nvarchar(100) NULL,
+    [Abteilung1] nvarchar(100) NULL, [Abteilung2] nvarchar(100) NULL, [Abteilung3] nvarchar(100) NULL,
+    [Kurzzeichen] nvarchar(100) NULL, [FIBUKonto] nvarchar(100) NULL, [SQLUser] nvarchar(100) NULL,
+    [SQLPasswd] nvarchar(100) NULL, [BenutzEinf] bit NULL, [AndereBenutzÄndern] bit NULL, [FirmaEinf] bit NULL,
+    [FirmaLösch] bit NULL, [KonfigÄndern] bit NULL, [Login] bit NULL, [Lohndaten] bit NULL,
+    [ArtLeistÄndern] bit NULL, [AufrufFirmendaten] bit NULL, [AufrufKunden] bit NULL, [AufrufLieferanten] bit NULL,
+    [AufrufArchitekten] bit NULL, [AufrufInteressenten] bit NULL, [AufrufAdressen] bit NULL,
+    [AufrufArtikel] bit NULL, [AufrufLeistungen] bit NULL, [AufrufLV] bit NULL, [AufrufSVSatz] bit NULL,
+    [AufrufStammdaten] bit NULL, [AufrufProjekt] bit NULL, [AufrufReparatur] bit NULL, [AufrufNachkalk] bit NULL,
+    [AufrufStatistik] bit NULL, [AufrufLager] bit NULL, [AufrufInventur] bit NULL, [AufrufBestellung] bit NULL,
+    [AufrufText] bit NULL, [AufrufPlaner] bit NULL, [AufrufABI] bit NULL, [AufrufOP] bit NULL, [AufrufCAD] bit NULL,
+    [AufrufTätigkeiten] bit NULL, [AufrufKonfiguration] bit NULL, [AufrufMitarbeiter] bit NULL,
+    [AufrufMitarbeiterEinsehen] bit NULL, [AufrufFormulardesigner] bit NULL, [ZusatzRecht1] bit NULL,
+    [ZusatzRecht2] bit NULL, [ZusatzRecht3] bit NULL, [ZusatzRecht4] bit NULL, [ZusatzRecht5] bit NULL,
+    [ZusatzRecht6] bit NULL, [ZusatzRecht7] bit NULL, [ZusatzRecht8] bit NULL, [ZusatzRecht9] bit NULL,
+    [ZusatzRecht10] bit NULL, [AngelegtWer] nvarchar(100) NULL, [AngelegtWann] datetime NULL,
+    [GeändertWer] nvarchar(100) NULL, [GeändertWann] datetime NULL, [Projektgruppe] nvarchar(100) NULL,
+    [MareonPN] nvarchar(100) NULL, [TechnischerPlatz] bit NULL, [ArtLeistAusFirmen] bit NULL,
+    [AufrufChefInfoSystem] bit NULL, [AufrufGoBD] bit NULL, [AufrufWinArchivDMS] bit NULL,
+    [AufrufWinArchivDMSMitarbeiter] bit NULL, [MitarbeiterNr] nvarchar(100) NULL
+);
