@@ -862,10 +862,44 @@ CREATE TABLE Nachka_ZeitwertDownload (
     [ErstelltVon] nvarchar(50) NULL
 );
 
--- 031 (WinArchivDMSUpdate): the other address groups, the call list and the journal (Tat), picture notes
-CREATE TABLE SArchi_Adressen ([KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL);
-CREATE TABLE SInter_Adressen ([KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL);
-CREATE TABLE SAdres_Adressen ([KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL);
+-- 031 (WinArchivDMSUpdate) and 016 (WinTelefoniePlus: the caller is looked up in every group): the other address
+-- groups, the call list and the journal (Tat), picture notes
+CREATE TABLE SArchi_Adressen (
+    [KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL, [Straße] nvarchar(50) NULL,
+    [PLZ1] nvarchar(10) NULL, [Ort] nvarchar(50) NULL, [UStID] nvarchar(20) NULL, [RecordNr] int NULL,
+    [AdressAnrede] nvarchar(25) NULL, [BriefAnsprech] nvarchar(50) NULL, [Name2] nvarchar(40) NULL,
+    [Name3] nvarchar(40) NULL, [Name4] nvarchar(40) NULL, [Postfach] nvarchar(10) NULL, [NKZ] nvarchar(3) NULL,
+    [PLZ2] nvarchar(5) NULL, [Telefon1] nvarchar(20) NULL, [Telefon2] nvarchar(20) NULL, [Telefax] nvarchar(20) NULL,
+    [Branche] nvarchar(20) NULL, [Notizen] ntext NULL, [AnzahlBaustellen] int NULL, [AngelegtWann] datetime NULL,
+    [GeändertWann] datetime NULL, [AngelegtWer] nvarchar(50) NULL, [GeändertWer] nvarchar(50) NULL,
+    [EigenKundenNr] nvarchar(10) NULL, [DatanormKZ] nvarchar(5) NULL, [eMail] nvarchar(100) NULL,
+    [Homepage] nvarchar(100) NULL, [SAPKundenNr] nvarchar(15) NULL, [Stadtteil] nvarchar(40) NULL,
+    [Mobil1] nvarchar(20) NULL, [Mobil2] nvarchar(20) NULL
+);
+CREATE TABLE SInter_Adressen (
+    [KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL, [Straße] nvarchar(50) NULL,
+    [PLZ1] nvarchar(10) NULL, [Ort] nvarchar(50) NULL, [UStID] nvarchar(20) NULL, [RecordNr] int NULL,
+    [AdressAnrede] nvarchar(25) NULL, [BriefAnsprech] nvarchar(50) NULL, [Name2] nvarchar(40) NULL,
+    [Name3] nvarchar(40) NULL, [Name4] nvarchar(40) NULL, [Postfach] nvarchar(10) NULL, [NKZ] nvarchar(3) NULL,
+    [PLZ2] nvarchar(5) NULL, [Telefon1] nvarchar(20) NULL, [Telefon2] nvarchar(20) NULL, [Telefax] nvarchar(20) NULL,
+    [Branche] nvarchar(20) NULL, [Notizen] ntext NULL, [AnzahlBaustellen] int NULL, [AngelegtWann] datetime NULL,
+    [GeändertWann] datetime NULL, [AngelegtWer] nvarchar(50) NULL, [GeändertWer] nvarchar(50) NULL,
+    [EigenKundenNr] nvarchar(10) NULL, [DatanormKZ] nvarchar(5) NULL, [eMail] nvarchar(100) NULL,
+    [Homepage] nvarchar(100) NULL, [SAPKundenNr] nvarchar(15) NULL, [Stadtteil] nvarchar(40) NULL,
+    [Mobil1] nvarchar(20) NULL, [Mobil2] nvarchar(20) NULL
+);
+CREATE TABLE SAdres_Adressen (
+    [KundenNr] nvarchar(20) NOT NULL PRIMARY KEY, [Name1] nvarchar(50) NULL, [Straße] nvarchar(50) NULL,
+    [PLZ1] nvarchar(10) NULL, [Ort] nvarchar(50) NULL, [UStID] nvarchar(20) NULL, [RecordNr] int NULL,
+    [AdressAnrede] nvarchar(25) NULL, [BriefAnsprech] nvarchar(50) NULL, [Name2] nvarchar(40) NULL,
+    [Name3] nvarchar(40) NULL, [Name4] nvarchar(40) NULL, [Postfach] nvarchar(10) NULL, [NKZ] nvarchar(3) NULL,
+    [PLZ2] nvarchar(5) NULL, [Telefon1] nvarchar(20) NULL, [Telefon2] nvarchar(20) NULL, [Telefax] nvarchar(20) NULL,
+    [Branche] nvarchar(20) NULL, [Notizen] ntext NULL, [AnzahlBaustellen] int NULL, [AngelegtWann] datetime NULL,
+    [GeändertWann] datetime NULL, [AngelegtWer] nvarchar(50) NULL, [GeändertWer] nvarchar(50) NULL,
+    [EigenKundenNr] nvarchar(10) NULL, [DatanormKZ] nvarchar(5) NULL, [eMail] nvarchar(100) NULL,
+    [Homepage] nvarchar(100) NULL, [SAPKundenNr] nvarchar(15) NULL, [Stadtteil] nvarchar(40) NULL,
+    [Mobil1] nvarchar(20) NULL, [Mobil2] nvarchar(20) NULL
+);
 CREATE TABLE SKunde_Bilder ([Kundennr] nvarchar(20) NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL);
 CREATE TABLE Projek_Bilder ([PrjNr] nvarchar(20) NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL);
 CREATE TABLE Tat_Anrufliste (

@@ -52,6 +52,7 @@ namespace Traysoft.AddTapi
         public static void Initialize(string applicationName)
         {
             context = SynchronizationContext.Current;
+            timer?.Dispose();
             lines.Clear();
             foreach (var name in (Environment.GetEnvironmentVariable("ADDTAPI_LINES") ?? "Leitung 1").Split(';'))
                 lines.Add(new TapiLine(name));
