@@ -97,7 +97,7 @@ Public Class AppSettings
     Public Shared ReadOnly Property WinArchivPath As String
         Get
             If String.IsNullOrEmpty(_WinArchivPath) Then
-                _WinArchivPath = PathHelper.GetProgramDataDirectory & "\Codex\Client\WinArchiv\"
+                _WinArchivPath = Common.VB.Classes.PathHelper.GetProgramDataDirectory & "\Codex\Client\WinArchiv\"
             End If
 
             Return _WinArchivPath
@@ -136,7 +136,7 @@ Public Class AppSettings
     Public Shared ReadOnly Property VelvelorPathClient As String
         Get
             If String.IsNullOrEmpty(_VelvelorPathClient) Then
-                _VelvelorPathClient = PathHelper.GetProgramDataDirectory & "\Codex\Client\Velvelor\"
+                _VelvelorPathClient = Common.VB.Classes.PathHelper.GetProgramDataDirectory & "\Codex\Client\Velvelor\"
             End If
 
             Return _VelvelorPathClient
@@ -152,7 +152,7 @@ Public Class AppSettings
                     ' End stops the whole process here, because every other path in this class is
                     ' built on this value.
                     MessageBox.Show("Velvelor konnte nicht gefunden werden. Bitte überprüfen Sie die Einträge in der Registry.")
-                    End
+                    Environment.Exit(0)
                 End If
                 ' Callers append file names straight to this path, so it must end in exactly one
                 ' backslash. For example "C:\W\\" becomes "C:\W\".

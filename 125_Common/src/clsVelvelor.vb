@@ -466,7 +466,7 @@ Public Class clsVelvelor
                     Case "K"
                         pTable = LeseDatenAusDB_AlleFelder(cdDataBase.eDB.Kunden, "Adressen", strWhere, Editierbar:=False)
                     Case "I"
-                        pTable = LeseDatenAusDB_AlleFelder(cdDataBase.eDB.Kunden, "Adressen", strWhere, Editierbar:=False)
+                        pTable = LeseDatenAusDB_AlleFelder(cdDataBase.eDB.Interessenten, "Adressen", strWhere, Editierbar:=False)
                 End Select
                 If pTable.Rows.Count > 0 Then
                     pRow = pTable.Rows(0)

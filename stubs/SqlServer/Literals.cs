@@ -15,6 +15,7 @@ public static class Literals
     static readonly Regex LitOpCol = new($@"{Lit}\s*{Op}\s*{Col}", RegexOptions.Compiled);
     static readonly Regex Between = new($@"{Col}\s+BETWEEN\s+{Lit}\s+AND\s+{Lit}", RegexOptions.Compiled | RegexOptions.IgnoreCase);
     static readonly Regex ColOpParam = new($@"{Col}\s*{Op}\s*(@\w+)", RegexOptions.Compiled);
+    static readonly Regex ColOpNum = new($@"{Col}\s*{Op}\s*(-?\d+(?:\.\d+)?)(?![\w.\x01])", RegexOptions.Compiled);
     static readonly Regex InList = new($@"{Col}\s+(?:NOT\s+)?IN\s*\(([^()]*)\)", RegexOptions.Compiled | RegexOptions.IgnoreCase);
     static readonly Regex Insert = new(@"^\s*INSERT\s+INTO\s+((?:temp\.)?(?:""[^""]+""|\w+))\s*(?:\(([^()]*)\))?\s*VALUES\s*", RegexOptions.Compiled | RegexOptions.IgnoreCase);
 
@@ -38,6 +39,10 @@ public static class Literals
         }
         s = ColOpParam.Replace(s, m => Regex.IsMatch(TypeOf(m) ?? "", @"^(SMALL)?DATETIME", RegexOptions.IgnoreCase)
             ? $"{m.Groups[1].Value} {m.Groups[3].Value} TSQL_CONVERT('datetime', {m.Groups[4].Value})" : m.Value);
+        // A text column met by a number is compared as a number, as SQL Server converts by type precedence:
+        // KundenNr = 0005000 finds '0005000'.
+        s = ColOpNum.Replace(s, m => Regex.IsMatch(TypeOf(m) ?? "", @"^(N?(VAR)?CHAR|N?TEXT|SYSNAME)", RegexOptions.IgnoreCase)
+            ? $"CAST({m.Groups[1].Value} AS NUMERIC) {m.Groups[3].Value} {m.Groups[4].Value}" : m.Value);
         foreach (Match m in ColOpLit.Matches(s)) Fix(m.Groups[2].Value, m.Groups[4].Value);
         foreach (Match m in LitOpCol.Matches(s)) Fix(m.Groups[4].Value, m.Groups[1].Value);
         foreach (Match m in Between.Matches(s)) { Fix(m.Groups[2].Value, m.Groups[3].Value); Fix(m.Groups[2].Value, m.Groups[4].Value); }
