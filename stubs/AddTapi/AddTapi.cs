@@ -16,7 +16,7 @@ namespace Traysoft.AddTapi
 {
     public enum TapiCallDirection { Incoming, Outgoing }
 
-    public enum TapiMediaMode { Unknown, InteractiveVoice, AutomatedVoice, DataModem, G3Fax }
+    public enum TapiMediaMode { Unknown, InteractiveVoice }
 
     public class TapiEventArgs : EventArgs
     {
