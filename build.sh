@@ -17,6 +17,8 @@ printf 'Class-Path: /usr/share/java/pdfbox2.jar /usr/share/java/fontbox2.jar /us
 jar -c -f $t/bin/converter/saxon-he-12.5.jar -C $t/bin/classes net
 jar -c -f $t/bin/validator/validationtool-1.5.0-standalone.jar -e erechnungtools.Validator -C $t/bin/classes erechnungtools
 jar -c -f $t/bin/ZUGFeRD/Mustang-CLI-2.15.1.jar -e erechnungtools.Mustang -m $t/bin/manifest -C $t/bin/classes erechnungtools -C $t/bin/classes scenarios.xml
+# user32 hotkey stand-in for Mono (stubs/user32); 016 copies it beside the program
+mkdir -p stubs/user32/bin && gcc -shared -fPIC -O2 -o stubs/user32/bin/libUser32.so stubs/user32/user32.c
 dotnet build Enterprise.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = "test" ] || exit 0
 

@@ -6,3 +6,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Velvelor")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Geräteverwaltung")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinBarcode")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinTelefoniePlus")>
