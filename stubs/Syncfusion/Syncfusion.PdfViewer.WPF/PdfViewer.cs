@@ -34,7 +34,7 @@ namespace Syncfusion.Windows.PdfViewer
         public PdfDocumentView() { Content = _status; Background = Brushes.White; }
 
         public PdfLoadedDocument LoadedDocument => _doc;
-        /// <summary>Document to show: a loaded document, a file path or a stream; null unloads.</summary>
+        /// <summary>Document to show: a loaded document, a file path or a stream; null or an empty stream unloads.</summary>
         public object ItemSource { get => GetValue(ItemSourceProperty); set => SetValue(ItemSourceProperty, value); }
         public static readonly DependencyProperty ItemSourceProperty = DependencyProperty.Register(nameof(ItemSource), typeof(object), typeof(PdfDocumentView),
             new PropertyMetadata(null, (d, e) =>
@@ -42,7 +42,7 @@ namespace Syncfusion.Windows.PdfViewer
                 var view = (PdfDocumentView)d;
                 if (e.NewValue is PdfLoadedDocument doc) view.Load(doc);
                 else if (e.NewValue is string path) view.Load(path);
-                else if (e.NewValue is Stream stream) view.Load(stream);
+                else if (e.NewValue is Stream stream && stream.Length > 0) view.Load(stream);
                 else view.Unload();
             }));
         public int PageCount => _doc?.Pages.Count ?? 0;
@@ -69,10 +69,6 @@ namespace Syncfusion.Windows.PdfViewer
         public event EventHandler<ZoomEventArgs> ZoomChanged;
         public event ScrollChangedEventHandler ScrollChanged;
 
-        public static readonly DependencyProperty ItemSourceProperty = DependencyProperty.Register(nameof(ItemSource), typeof(Stream), typeof(PdfDocumentView),
-            new PropertyMetadata(null, (d, e) => { var v = (PdfDocumentView)d; if (e.NewValue is Stream s && s.Length > 0) v.Load(s); else v.Unload(); }));
-        /// <summary>The document as a (bound) stream; an empty stream unloads it.</summary>
-        public Stream ItemSource { get => (Stream)GetValue(ItemSourceProperty); set => SetValue(ItemSourceProperty, value); }
 
         public void Load(string filePath) => Load(new PdfLoadedDocument(filePath));
         public void Load(Stream stream) => Load(new PdfLoadedDocument(stream));

@@ -4,6 +4,7 @@
 // Classes.AppSettings have the names of other programs' classes.
 extern alias WinTelefoniePlus;
 using System;
+using System.Threading;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -67,6 +68,8 @@ namespace CS.Tests.WinTelefoniePlus
             _frm.Load -= _frm.Evt_frmMain_Load;
             _frm.Show();
             // Evt_frmMain_Load from its licence check on: TAPI, services, event handlers, settings, login and company
+            // (Load runs on the UI thread, whose context is the form's; xunit's own context would post the events elsewhere)
+            SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
             TapiApp.Initialize("WinTelefoniePlus");
             _settings.DataAccess = _da;
             Set("_AppSettings", _settings);
