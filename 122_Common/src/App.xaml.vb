@@ -27,7 +27,7 @@ Class Application
     Private Sub Evt_Application_Startup(sender As Object, e As StartupEventArgs) Handles Me.Startup
         ' The notify-icon window becomes the main window and starts minimized.
         MainWindow = New PhotoAppNotifyIcon()
-        MainWindow.WindowState = WindowState.Minimized
+        MainWindow.WindowState = System.Windows.WindowState.Minimized
         MainWindow.Show()
     End Sub
 

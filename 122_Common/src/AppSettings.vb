@@ -152,6 +152,8 @@ Public Class AppSettings
 
     Public Shared Property DataAccess As Common.VB.Classes.DataAccess
 
+    Public Shared Property DataAccessTMA As Common.VB.Classes.DataAccess
+
     Public Shared Property DeviceList As String
 
     Public Shared Property DokuMan As IDokumentenmanagement

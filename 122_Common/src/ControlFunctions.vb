@@ -122,7 +122,7 @@ endOfFunc:
 
         Catch ex As Exception
             prefstrErrMsg = ex.Message
-            Logger.WriteEntry("Arbeitsfortschritte-Download: " & ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error)
+            Logger.WriteEntry("Arbeitsfortschritte-Download: " & ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error)
         End Try
 
 endOfFunc:
@@ -164,7 +164,7 @@ endOfFunc:
                         blnConverted = True
 
                     Catch ex As Exception
-                        Logger.WriteEntry("Bild-Download / Bild-Konvertierung: " & ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Warning)
+                        Logger.WriteEntry("Bild-Download / Bild-Konvertierung: " & ErrorHelper.GetErrMsg(ex, False), TraceEventType.Warning)
                     End Try
                 End If
 
@@ -175,12 +175,12 @@ endOfFunc:
                     End Using
                 End If
             Else
-                Logger.WriteEntry(If(pbolSprachnotiz, "Sprachnotiz", "Bild") & "-Download: Anzahl der Datenbytes = 0", Diagnostics.TraceEventType.Warning)
+                Logger.WriteEntry(If(pbolSprachnotiz, "Sprachnotiz", "Bild") & "-Download: Anzahl der Datenbytes = 0", TraceEventType.Warning)
             End If
 
         Catch ex As Exception
             prefstrErrMsg = ex.Message
-            Logger.WriteEntry(If(pbolSprachnotiz, "Sprachnotiz", "Bild") & "-Download: " & ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error)
+            Logger.WriteEntry(If(pbolSprachnotiz, "Sprachnotiz", "Bild") & "-Download: " & ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error)
         End Try
 
 endOfFunc:
@@ -396,6 +396,19 @@ endOfFunc:
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Runs the pending database updates (Updater, behind its licence check) and shows the error they report.
+    ''' </summary>
+    Public Shared Async Function PerformUpdatesAsync() As Task
+        Try
+            Dim refErrMsg As New Ref(Of String)("")
+            Await New Updater(AppSettings.DataAccess, New ProgressViewModel).PerformUpdatesAsync(refErrMsg)
+            If Not String.IsNullOrEmpty(refErrMsg.Value) Then CdMsgBox.ShowErr(New Exception(refErrMsg.Value))
+        Catch ex As Exception
+            CdMsgBox.ShowErr(ex)
+        End Try
+    End Function
 
     ''' <summary>Ausführen der per Kommandozeile übergebenen Aktion.</summary>
     Public Shared Async Function Start() As Task
@@ -922,7 +935,7 @@ endOfSub:
                         If IsNothing(objVelveLorProjekt) Then
                             'fehlendes Projekt
                             Logger.WriteEntry(String.Format("Das Bild mit der ID {0} wurde nicht heruntergeladen", strBildID) & _
-                                              String.Format(", weil kein Projekt mit der zum Bild hinterlegten ProjektNr {0} in Firma {1} vorliegt.", strPrjNr, AppSettings.DataAccess.FirmenNr), Diagnostics.TraceEventType.Information)
+                                              String.Format(", weil kein Projekt mit der zum Bild hinterlegten ProjektNr {0} in Firma {1} vorliegt.", strPrjNr, AppSettings.DataAccess.FirmenNr), TraceEventType.Information)
                             ' A skipped picture is not added to lstBildID, so it is not deleted on
                             ' the server and is offered again on the next run.
                             Continue For
@@ -949,7 +962,7 @@ endOfSub:
                             End If
                         End If
                     Catch ex As Exception
-                        Logger.WriteEntry("Probleme bei der Aufbereitung der GPS-Daten aufgetreten:" & vbNewLine & ErrorHelper.GetErrMsg(ex), Diagnostics.TraceEventType.Warning)
+                        Logger.WriteEntry("Probleme bei der Aufbereitung der GPS-Daten aufgetreten:" & vbNewLine & ErrorHelper.GetErrMsg(ex), TraceEventType.Warning)
                     End Try
 
                     If Not IsNothing(objVelveLorProjekt) Then
@@ -1028,7 +1041,7 @@ endOfSub:
                                 Try
                                     File.Delete(strBildFullName)
                                 Catch ex As Exception
-                                    Logger.WriteEntry("Die defekte Datei " & strBildFullName & " konnte nicht gelöscht werden.", Diagnostics.TraceEventType.Warning)
+                                    Logger.WriteEntry("Die defekte Datei " & strBildFullName & " konnte nicht gelöscht werden.", TraceEventType.Warning)
                                 End Try
                             End If
 
@@ -1128,7 +1141,7 @@ endOfSub:
                                 Dim strPhoAppFile As String = String.Empty
                                 strPhoAppFile = strDownloadDir & strFileName & ".PHOAPP"
                                 If Not FileHelper.WriteAllText(strPhoAppFile, strZusatzinfo) Then
-                                    Logger.WriteEntry("Bild-Download: Speichern der PHOAPP-Datei fehlgeschlagen.", Diagnostics.TraceEventType.Warning)
+                                    Logger.WriteEntry("Bild-Download: Speichern der PHOAPP-Datei fehlgeschlagen.", TraceEventType.Warning)
                                 End If
                             End If
 
@@ -1142,7 +1155,7 @@ endOfSub:
                                 IniFileHelper.WriteToIni("Metadaten", "GPS", strGPSInfo, strMetaFile)
                             Else
                                 If Not FileHelper.WriteAllText(strDownloadDir & strFileName & ".GPS", strGPSInfo) Then
-                                    Logger.WriteEntry("Bild-Download: Speichern der GPS-Datei fehlgeschlagen.", Diagnostics.TraceEventType.Warning)
+                                    Logger.WriteEntry("Bild-Download: Speichern der GPS-Datei fehlgeschlagen.", TraceEventType.Warning)
                                 End If
                             End If
                         End If
@@ -1561,7 +1574,7 @@ endOfFunc:
                 'ClodeXDokuMan NICHT verfügbar
                 '------------------------------------------------
 
-                Dim lstDoku As List(Of Dokument) = SynchroData.GetDataDokumenteWebServer(, True)
+                Dim lstDoku As List(Of DataObjects.Dokument) = SynchroData.GetDataDokumenteWebServer(, True)
 
                 If lstDoku.Count = 0 Then
                     AppSettings.ApplicationExitCode = 6003 'Es liegen derzeit keine Dokumente vor
@@ -1584,7 +1597,7 @@ endOfFunc:
 
                 Dim intNumErrDownload As Integer = 0
 
-                For Each objDokument As Dokument In lstDoku
+                For Each objDokument As DataObjects.Dokument In lstDoku
 
                     ProgBar.Dispatcher.Invoke(New CrossAppDomainDelegate(AddressOf IncrementProgressbar), DispatcherPriority.Background)
 
@@ -1710,7 +1723,7 @@ endOfFunc:
                 AppSettings.ProjekteStamm = SynchroData.GetDataProjekte()
 
                 strSelectedTask = "Einlesen der Planer-/BZP-Projekte aus der Datenbank"
-                AppSettings.ProjektePlanBZPProjekte = SynchroData.GetDataProjekte_PlanBZPProjekte()
+                AppSettings.ProjektePlanBZPProjekte = SynchroData.GetDataProjekte_PlanBZPProjekte(False)
 
                 strSelectedTask = "Einlesen der Lohnarten aus der Datenbank"
                 AppSettings.LohnartenStamm = SynchroData.GetDataLohnarten(0)
@@ -2000,7 +2013,7 @@ endOfFunc:
             SetInfoText(strInfotext)
             pRefProtokollEintrag.Value &= vbNewLine & strInfotext & ": " & ErrorHelper.TruncateErrMsg(strErrMsg)
 
-            Logger.WriteEntry(strErrMsg, Diagnostics.TraceEventType.Error)
+            Logger.WriteEntry(strErrMsg, TraceEventType.Error)
             CdMsgBox.ShowErr(ex, , MessageBoxButton.OK)
 
         End Try
@@ -2018,7 +2031,7 @@ endOfFunc:
             'Schauen ob in dieser Installationen schon Dokumente für den aktuellen Kunden / Reparatur vorhanden sind.
             If Not IsNothing(AppSettings.PrjNr) And Not IsNothing(AppSettings.DokuTyp) Then
 
-                Dim lstDoku As List(Of Dokument) = SynchroData.GetDataDokumenteWebServer(AppSettings.PrjNr)
+                Dim lstDoku As List(Of DataObjects.Dokument) = SynchroData.GetDataDokumenteWebServer(AppSettings.PrjNr)
 
                 Dim i As Integer = 0
                 Dim strName As String = ""
@@ -2064,10 +2077,10 @@ endOfFunc:
             'Neuen Dokumentennamen erzeugen
             Dim _Dokumentname As String = Guid.NewGuid.ToString & ".PDF"
 
-            Dim lstDoku As List(Of Dokument) = SynchroData.GetDataDokumenteWebServerMusterProjekte
+            Dim lstDoku As List(Of DataObjects.Dokument) = SynchroData.GetDataDokumenteWebServerMusterProjekte
             ' Server documents whose Bezeichnung equals the given one are passed to the
             ' registration with the new file.
-            Dim lstdokufilterd As List(Of Dokument) = lstDoku.FindAll(Function(fc) fc.Bezeichnung = AppSettings.Bezeichnung)
+            Dim lstdokufilterd As List(Of DataObjects.Dokument) = lstDoku.FindAll(Function(fc) fc.Bezeichnung = AppSettings.Bezeichnung)
 
             If WebServerClient.UpLoadFile(AppSettings.UploadFile, "ftp://files.example/Dokumente/" & _Dokumentname, "ftp_user", "<FTP_PASSWORD>") Then
                 AppSettings.ApplicationExitCode = SynchroData.SetDataDokument(_Dokumentname, lstdokufilterd)

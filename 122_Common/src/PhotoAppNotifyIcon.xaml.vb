@@ -29,6 +29,7 @@ Imports Calvario.Configuration.Contract
 Imports Codex.INetConCheck
 Imports Codex.INetConCheck.Contract
 Imports Dokumentenmanagement.API
+Imports AppSettings
 
 Public Class PhotoAppNotifyIcon
 
@@ -77,7 +78,7 @@ Public Class PhotoAppNotifyIcon
             End If
 
             ' Runs before SetPhotoAppSynchroDBProvider, which copies FirmenNrFromCmdLine into
-            ' DataAccess.FirmenNr.
+            ' AppSettings.DataAccess.FirmenNr.
             ControlFunctions.GetCommandLineArgs()
 
             ' Must come before any use of DataAccess below. Server, user and password are read
@@ -89,8 +90,8 @@ Public Class PhotoAppNotifyIcon
             Protokoll.CheckProtokollFileSize()
 
             ' The database check runs only for SQL Server with a company number other than 0.
-            If DataAccess.DBType = DataAccess.EnumDBType.SQL AndAlso DataAccess.FirmenNr <> 0 Then
-                SQLDBInterface.ConnectionString = DataAccess.GetDBConString()
+            If AppSettings.DataAccess.DBType = Common.VB.Classes.DataAccess.EnumDBType.SQL AndAlso AppSettings.DataAccess.FirmenNr <> 0 Then
+                SQLDBInterface.ConnectionString = AppSettings.DataAccess.GetDBConString("")
 
                 Dim strDBName = ""
                 SQLDBInterface.CheckDatabase(strDBName)
@@ -107,13 +108,13 @@ Public Class PhotoAppNotifyIcon
                 Exit Sub
             End If
 
-            VSMSettings = New Common.VB.Classes.UserDBSettings(DataAccess, New XPASGlobalEinstellungenRepository(Nothing).DBName, Environment.MachineName & "\" & Environment.UserName)
+            VSMSettings = New Common.VB.Classes.UserDBSettings(AppSettings.DataAccess, New XPASGlobalEinstellungenRepository(Nothing).DBName, Environment.MachineName & "\" & Environment.UserName)
 
             Dim strLizenzDBPath = GetProgramDataDirectory() & "\Codex\Client\WinLizenzierung"
             Dim strDokuDBPath = VelvelorPathServer & "Daten"
             ' strErrMsg is still empty here, because any message from the previous call has
             ' already ended startup. The same holds for the WinArchivDMS call further down.
-            Dim LizenzControl = Common.VB.Classes.Lizenzierung.LizenzierungLaden(strLizenzDBPath, strDokuDBPath, DataAccess.Server, DataAccess.User, DataAccess.Password, strErrMsg)
+            Dim LizenzControl = Common.VB.Classes.Lizenzierung.LizenzierungLaden(strLizenzDBPath, strDokuDBPath, AppSettings.DataAccess.Server, AppSettings.DataAccess.User, AppSettings.DataAccess.Password, strErrMsg)
 
             ' A Nothing licence object also ends startup, which guards the LizenzenEinlesen call
             ' below.
@@ -146,7 +147,7 @@ Public Class PhotoAppNotifyIcon
                 End If
 
                 Dim objDoku = DokumentenmanagementFactory.Create()
-                objDoku.Init(DataAccess.Server, DataAccess.User, DataAccess.Password, Benutzer.Name, Benutzer.Nummer, "PhotoAppSynchro")
+                objDoku.Init(AppSettings.DataAccess.Server, AppSettings.DataAccess.User, AppSettings.DataAccess.Password, Benutzer.Name, Benutzer.Nummer, "PhotoAppSynchro")
 
                 If String.IsNullOrEmpty(objDoku.LastError) = False Then
                     Dim strCaption = "Die Schnittstelle zu WinArchivDMS konnte nicht initialisiert werden."
@@ -159,7 +160,7 @@ Public Class PhotoAppNotifyIcon
                 DokuMan = objDoku
             End If
 
-            Dim cs = New DbConnectionSettings With {.DbProvider = DbProvider.SqlServer, .Server = DataAccess.Server, .UserId = DataAccess.User, .Password = DataAccess.Password}
+            Dim cs = New DbConnectionSettings With {.DbProvider = DbProvider.SqlServer, .Server = AppSettings.DataAccess.Server, .UserId = AppSettings.DataAccess.User, .Password = AppSettings.DataAccess.Password}
 
             Dim codexSharedDbConnSettingsDocuments As New Calvario.Configuration.UserDbSettings(cs, 0, SettingsDb.Dokumentenmanagement, UserScope.UserLocalMachine)
             Dim codexSharedDbConnSettingsBusiness As New Calvario.Configuration.UserDbSettings(cs, 0, SettingsDb.Geschaeftsdaten, UserScope.UserLocalMachine)
@@ -174,7 +175,7 @@ Public Class PhotoAppNotifyIcon
                 Logger.WriteEntry("Fehler bei der CodexAppPro-Lizenz-Erkennung:" & vbNewLine & resultCodexAppPro.Message, TraceEventType.Warning)
             End If
 
-            CodexAppProLizenziert = resultCodexAppPro.Licensed
+            CalvarioAppProLizenziert = resultCodexAppPro.Licensed
 
             Dim resultAppLicenseCheck = Await AppLicenseChecker.CheckAppLicenseAsync(AppLicenseCheckMode.CheckAlteAppEinzeln, {"P", "F"})
 
@@ -230,7 +231,7 @@ Public Class PhotoAppNotifyIcon
                     ControlFunctions.SetInfoText("gültiger Registrierungsschlüssel, Schnittstelle wurde aktiviert.")
                 End If
 
-                If CodexAppProLizenziert = True Then
+                If CalvarioAppProLizenziert = True Then
                     Abgleich.StartAbgleich()
                 End If
             End If
@@ -239,7 +240,7 @@ Public Class PhotoAppNotifyIcon
             ' ============================================= Codex - WinMailPro
             If AppSettings.Lizenzierung.IstModulAktiviert(1201) = True Then
                 ' Launched whatever the internet connection or the key check returned.
-                WinMailPro.Launch()
+                WinMailPro.Launch(False)
             End If
 
             ' Reached only when the whole startup ran without an exception. An exception caught
@@ -585,21 +586,21 @@ Public Class PhotoAppNotifyIcon
     ''' </summary>
     Private Sub SetPhotoAppSynchroDBProvider()
         Try
-            If IsNothing(DataAccess) Then DataAccess = New DataAccess
-            DataAccess.FirmenNr = FirmenNrFromCmdLine
-            DataAccess.Server = ReadFromIni("Version", "SQLServer", "", VelvelorPathServer & "calsavex.ini")
+            If IsNothing(AppSettings.DataAccess) Then AppSettings.DataAccess = New Common.VB.Classes.DataAccess
+            AppSettings.DataAccess.FirmenNr = FirmenNrFromCmdLine
+            AppSettings.DataAccess.Server = ReadFromIni("Version", "SQLServer", "", VelvelorPathServer & "calsavex.ini")
 
-            If String.IsNullOrEmpty(DataAccess.Server) = False Then
-                DataAccess.DBType = DataAccess.EnumDBType.SQL
+            If String.IsNullOrEmpty(AppSettings.DataAccess.Server) = False Then
+                AppSettings.DataAccess.DBType = Common.VB.Classes.DataAccess.EnumDBType.SQL
             Else
-                DataAccess.DBType = DataAccess.EnumDBType.Access
+                AppSettings.DataAccess.DBType = Common.VB.Classes.DataAccess.EnumDBType.Access
             End If
 
-            If DataAccess.DBType = DataAccess.EnumDBType.SQL Then
-                DataAccess.User = ReadFromIni("Version", "SQLUser", "", VelvelorPathServer & "calsavex.ini")
-                DataAccess.Password = ReadFromIni("Version", "SQLPasswort", "", VelvelorPathServer & "calsavex.ini")
+            If AppSettings.DataAccess.DBType = Common.VB.Classes.DataAccess.EnumDBType.SQL Then
+                AppSettings.DataAccess.User = ReadFromIni("Version", "SQLUser", "", VelvelorPathServer & "calsavex.ini")
+                AppSettings.DataAccess.Password = ReadFromIni("Version", "SQLPasswort", "", VelvelorPathServer & "calsavex.ini")
             Else
-                DataAccess.DatabasePath = VelvelorPathServer & "Daten"
+                AppSettings.DataAccess.DatabasePath = VelvelorPathServer & "Daten"
             End If
 
         Catch ex As Exception
@@ -629,7 +630,7 @@ Public Class PhotoAppNotifyIcon
             End If
 
             ' Runs whether or not the reset was confirmed.
-            ControlFunctions.LockControls()
+            ControlFunctions.LockControls(True)
 
             Me.stpRegister.Visibility = Visibility.Collapsed
             Me.txbMessage.Visibility = Visibility.Visible
@@ -671,7 +672,7 @@ Public Class PhotoAppNotifyIcon
                     AltePhotoAppLizenziert = False
                     AlteDokuAppLizenziert = False
 
-                    ControlFunctions.LockControls()
+                    ControlFunctions.LockControls(True)
                     ControlFunctions.SetInfoText(result.Message)
                 Else
                     Dim resultAppLicenseCheck = Await AppLicenseChecker.CheckAppLicenseAsync(AppLicenseCheckMode.CheckAlteAppEinzeln, {"P", "F"})

@@ -89,7 +89,7 @@ Public Class PhotoAuflistung
         Dim mstrProtocol As String = mstrProtocolOld
         Dim DokuPath As String
         Try
-            DokuPath = GetSettingsString("KundenOrdner")
+            DokuPath = AppSettings.DokuPath
             For Each instPhoto In plisPhotos
                 If instPhoto.PrjNr <> "kein Projekt" Then
 
@@ -136,7 +136,7 @@ Public Class PhotoAuflistung
                                 IO.Directory.CreateDirectory(strDestFolder)
                             End If
 
-                            If AppSettings.Lizenzierung.IstModulAktiviert(ModulId.WinArchivDMS_SMS) Then
+                            If AppSettings.Lizenzierung.IstModulAktiviert(EnumModul.WinArchivDMS) Then
 
                                 ' For example, PrjNr "500" gives "R500" for a repair and "P500"
                                 ' for a project. Mid(strDokNr, 2) below gives "500" back.

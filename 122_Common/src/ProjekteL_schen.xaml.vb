@@ -121,7 +121,7 @@ Public Class ProjekteLöschen
             Dim projektenOld As New List(Of WebProjekt)
             Dim strTmp As String = ""
             If oldZeitAppLicensed Then
-                Dim refstrTmp As New Common.VB.Classes.Ref(Of String)
+                Dim refstrTmp As New Ref(Of String)
                 projektenOld.AddRange(Await SynchroData.GetDataProjekteWebServerAsync(False, refstrTmp))
                 strTmp = refstrTmp.Value
                 If Not String.IsNullOrEmpty(strTmp) Then
@@ -225,7 +225,7 @@ Public Class ProjekteLöschen
                                                                    "Nicht exportierte Bilder bzw. Zeiten gehen ansonsten verloren." & vbCrLf &
                                                                    "Wollen Sie die markierten Projekte jetzt löschen?", "Projekte löschen...", MessageBoxButton.YesNo, MessageBoxImage.Information)
                     If resp = MessageBoxResult.Yes Then
-                        Dim refstrTmp As New Common.VB.Classes.Ref(Of String)
+                        Dim refstrTmp As New Ref(Of String)
                         VM.IsBusy = True
                         Await SynchroData.DeleteProjekteWebServerAsync(VM.ProjekteDeleteList, VM.Progress, refstrTmp)
                         VM.IsBusy = False

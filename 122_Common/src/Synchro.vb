@@ -102,7 +102,7 @@ Public Class Synchro
             objCN = New System.Data.SqlClient.SqlConnection(SynchroData.ConnectionStringWebServer)
             objCN.Open()
             Dim strSQL As String = "SELECT Zusatzinfo," & " Image" & " FROM Bilder" & " WHERE BildID = @BildID"
-            Dim objCMD As New Data.SqlClient.SqlDataAdapter(strSQL, objCN)
+            Dim objCMD As New System.Data.SqlClient.SqlDataAdapter(strSQL, objCN)
             objCMD.SelectCommand.Parameters.AddWithValue("@BildID", If(pstrBildID, String.Empty))
             Dim dstSet As New DataSet
             Dim iResult As Integer = objCMD.Fill(dstSet)

@@ -379,7 +379,7 @@ Partial Public Class SynchroData
 
     End Function
 
-    Public Shared Function GetDataKolonneMitarbeiterWebServer(Optional plngKolonne As Long = 0) As List(Of Mitarbeiter)
+    Public Shared Function GetDataKolonneMitarbeiterWebServer(Optional plngKolonne As Long = 0) As List(Of DataObjects.Mitarbeiter)
 
         Try
 
@@ -387,7 +387,7 @@ Partial Public Class SynchroData
 
             objConn.Open()
 
-            Dim objMitarbeiter As New List(Of Mitarbeiter)
+            Dim objMitarbeiter As New List(Of DataObjects.Mitarbeiter)
 
             Dim strSql As String = "SELECT KolonneMitarbeiter.*, Mitarbeiter.Nummer, Mitarbeiter.Name FROM KolonneMitarbeiter " _
                 & "INNER JOIN Mitarbeiter ON KolonneMitarbeiter.ID_Mitarbeiter = Mitarbeiter.ID_Mitarbeiter"
@@ -408,7 +408,7 @@ Partial Public Class SynchroData
 
             For Each row As DataRow In dsMitarbeiter.Tables(0).Rows
                 objMitarbeiter.Add(
-                    New Mitarbeiter With {
+                    New DataObjects.Mitarbeiter With {
                         .Name1 = CStr(row("Name")),
                         .Nummer = CStr(row("Nummer")),
                         .ID_Mitarbeiter = CLng(row("ID_Mitarbeiter"))
@@ -418,7 +418,7 @@ Partial Public Class SynchroData
             GetDataKolonneMitarbeiterWebServer = objMitarbeiter
 
         Catch exp As System.Exception
-            GetDataKolonneMitarbeiterWebServer = New List(Of Mitarbeiter)
+            GetDataKolonneMitarbeiterWebServer = New List(Of DataObjects.Mitarbeiter)
         End Try
 
     End Function

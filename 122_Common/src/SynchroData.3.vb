@@ -21,7 +21,7 @@ Partial Public Class SynchroData
     ''' </summary>
     Public Shared Function GetDataKonfigurationWebServer(ByRef prefstrErrMsg As String) As TeltaLiaCloudArbeitszeitKonfig
 
-        Dim DBTMA As New MitarbeiterRepository(AppSettings.DataAccessTMA)
+        Dim DBTMA As New VelvelorMitarbeiterRepository(AppSettings.DataAccessTMA)
 
         Dim conn As SqlConnection = New SqlConnection(ConnectionStringWebServer)
 
@@ -208,7 +208,7 @@ Partial Public Class SynchroData
     ''' <returns></returns>
     Public Shared Function GetDataLohnartenWebServer() As List(Of DataObjects.Lohnart)
 
-        Dim DBTMA As New MitarbeiterRepository(AppSettings.DataAccessTMA)
+        Dim DBTMA As New VelvelorMitarbeiterRepository(AppSettings.DataAccessTMA)
 
         Dim conn As SqlConnection = New SqlConnection(ConnectionStringWebServer)
         conn.Open()
@@ -244,7 +244,7 @@ Partial Public Class SynchroData
 
     Public Shared Function GetDataMitarbeiterStammdaten() As List(Of Common.VB.Data.Entities.Mitarbeiter)
 
-        Dim MitarbeiterRepo = New MitarbeiterRepository(AppSettings.DataAccess)
+        Dim MitarbeiterRepo = New VelvelorMitarbeiterRepository(AppSettings.DataAccess)
         Dim strErrMsg As String = ""
         Dim lstEntMitarbeiter = MitarbeiterRepo.GetList(strErrMsg)
         If Not String.IsNullOrEmpty(strErrMsg) Then
@@ -259,7 +259,7 @@ Partial Public Class SynchroData
 
     Public Shared Function GetDataMitarbeiterWebServer() As List(Of DataObjects.Mitarbeiter)
 
-        Dim DBTMA As New MitarbeiterRepository(AppSettings.DataAccessTMA)
+        Dim DBTMA As New VelvelorMitarbeiterRepository(AppSettings.DataAccessTMA)
 
         ' Any failure, including a failed connection, returns an empty list. Callers cannot tell
         ' an error from a customer without employees.
@@ -401,7 +401,7 @@ Partial Public Class SynchroData
 #Region "Hilfsdaten"
 
     Public Shared Function GetDataPositionsarten() As List(Of Positionsart)
-        Dim DBTMA As New MitarbeiterRepository(AppSettings.DataAccessTMA)
+        Dim DBTMA As New VelvelorMitarbeiterRepository(AppSettings.DataAccessTMA)
 
         Dim conn As SqlConnection = New SqlConnection(ConnectionStringWebServer)
 

@@ -332,7 +332,6 @@ Partial Public Class SynchroData
 
       Try
 
-         Dim s As New es
          ' A separate DataAccess instance is used so the FirmenNr override below is set on it and
          ' not on AppSettings.DataAccess.
          Dim dataAccessSpecificMdf = New DataAccess
@@ -341,27 +340,27 @@ Partial Public Class SynchroData
          ' falls back to the FirmenNr of AppSettings.DataAccess.
          dataAccessSpecificMdf.FirmenNr = If(pintFirmenNr = Nothing, AppSettings.DataAccess.FirmenNr, pintFirmenNr)
 
-         s.ack = New TeltaLiaCloudArbeitszeitKonfigRepository(dataAccessSpecificMdf)
+         Dim repKonfig = New TeltaLiaCloudArbeitszeitKonfigRepository(dataAccessSpecificMdf)
 
          ' A read error returns before any write, and the message stays in prefstrErrMsg.
-         Dim dbKonfig = s.ack.Get(prefstrErrMsg)
+         Dim dbKonfig = repKonfig.Get(prefstrErrMsg)
          If Not String.IsNullOrEmpty(prefstrErrMsg) Then
             Return
          End If
 
          If Not IsNothing(plisPropFilter) Then
-            plisPropFilter.ForEach(Sub(x) s.acl(x))
+            plisPropFilter.ForEach(Sub(x) repKonfig.PropertiesFilter.Add(x))
          End If
 
          ' The write is an insert or an update depending on whether a record exists. On update the
          ' caller's pKonfig gets the stored RecordNr assigned.
          If IsNothing(dbKonfig) Then
             '' Insert
-            s.ack.Insert(pKonfig, prefstrErrMsg)
+            repKonfig.Insert(pKonfig, prefstrErrMsg)
          Else
             '' Update
             pKonfig.RecordNr = dbKonfig.RecordNr
-            s.ack.Update(pKonfig, prefstrErrMsg)
+            repKonfig.Update(pKonfig, prefstrErrMsg)
          End If
 
       Catch ex As Exception

@@ -513,7 +513,7 @@ Partial Public Class SynchroData
         Try
             Dim repo As New ZeitwertRepository(AppSettings.DataAccess, penuZeitwertTabelle)
 
-            ' RecordNr 0 marks an entry as new. Before inserting, such entries are matched by GUID
+            ' RecordNr 0 marks an entry as new. Before inserting, such entries are matched by ID_Zeitwert
             ' against the stored entries, so a re-sent entry gets the stored RecordNr and is
             ' updated rather than inserted again. This changes the objects in the caller's list.
             Dim lisNewZeitwerte As List(Of Zeitwert) = (From zw As Zeitwert In plisZeitwerte Where zw.RecordNr = 0).ToList
@@ -524,7 +524,7 @@ Partial Public Class SynchroData
                 End If
                 For Each objNewZeitwert As Zeitwert In lisNewZeitwerte
                     Dim objItem As Zeitwert = lisZeitwerte.FirstOrDefault(Function(zw)
-                                                                              Return zw.GUID = objNewZeitwert.GUID
+                                                                              Return zw.ID_Zeitwert = objNewZeitwert.ID_Zeitwert
                                                                           End Function)
                     If Not IsNothing(objItem) Then
                         objNewZeitwert.RecordNr = objItem.RecordNr

@@ -432,7 +432,7 @@ Public Class Updater
             '------------------------------
             strStep = "Einlesen der Lohnarten"
             pProgress.ProgressMsg2 = $"{strStep} ({pProgress.ProgressPercent:F0} %)"
-            Dim dicLohnartenLocal As New Dictionary(Of Integer, List(Of Lohnart))
+            Dim dicLohnartenLocal As New Dictionary(Of Integer, List(Of DataObjects.Lohnart))
             For Each sicht In lSichten
                 ' Every FirmenNr from the views gets an entry, so the lookup in the loop below
                 ' always finds one. A repeated FirmenNr just reloads the same list.

@@ -41,7 +41,7 @@ Partial Public Class Zeitwerte
                     ' At most 20 affected bookings are listed so the message box stays readable;
                     ' more are summarised as "und weitere...".
                     Dim strAuswahlFehler As List(Of String) = (From fc As ViewModels.ZeitwertViewModel In listFehler.Take(20)
-                                                               Select String.Format(vorlageArbVer, fc.ZeitwertId, fc.Arbeitstag, fc.MitarbeiterName, fc.ProjektNr)).ToList
+                                                               Select String.Format(vorlageArbVer, fc.ID_Zeitwert, fc.Datum, fc.MitarbeiterName, fc.PrjNr)).ToList
                     Dim strAuswahl As String = String.Join(vbNewLine, strAuswahlFehler)
                     If listFehler.Count > 20 Then strAuswahl &= vbNewLine & "und weitere..."
                     MessageBox.Show("Fehlerhafte Buchungen können nicht importiert werden." & vbNewLine &
@@ -61,7 +61,7 @@ Partial Public Class Zeitwerte
                 Dim listWarnung As List(Of ViewModels.ZeitwertViewModel) = (From zw In listWerte Where (zw.HatWarnungen Or zw.HatZeitüberschneidungen) = True And zw.Geprüft = False).ToList
                 If listWarnung.Count > 0 Then
                     Dim strAuswahlWarnungen As List(Of String) = (From fc As ViewModels.ZeitwertViewModel In listWarnung.Take(20)
-                                                                  Select String.Format(vorlageArbVer, fc.ZeitwertId, fc.Arbeitstag, fc.MitarbeiterName, fc.ProjektNr)).ToList
+                                                                  Select String.Format(vorlageArbVer, fc.ID_Zeitwert, fc.Datum, fc.MitarbeiterName, fc.PrjNr)).ToList
                     Dim strAuswahl As String = String.Join(vbNewLine, strAuswahlWarnungen)
                     If listWarnung.Count > 20 Then strAuswahl &= vbNewLine & "und weitere..."
                     ' The warning list goes in front of the normal question, so one Yes/No dialog

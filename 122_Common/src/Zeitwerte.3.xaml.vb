@@ -74,7 +74,7 @@ Partial Public Class Zeitwerte
                         ' The duration field holds a Date, and only its hour and minute are read,
                         ' so durations are limited to what fits in one clock day.
                         intDauerHr = DatePart(DateInterval.Hour, radmskStdHHMM.Value.Value)
-                        intDauerMin = DatePart(DateInterval.Minute, radmskStdHHMM.Value)
+                        intDauerMin = DatePart(DateInterval.Minute, radmskStdHHMM.Value.Value)
                         intDauerGesamtMin = intDauerHr * 60 + intDauerMin  ' DauerMin
                         Dim intEndeGesamtMin As Integer
                         ' The new end is begin clock time plus duration in minutes, e.g. 07:30
@@ -308,8 +308,8 @@ Partial Public Class Zeitwerte
                 If IsNothing(Lohnart) Then Lohnart = New DataObjects.Lohnart With {.Nummer = BuchungsfileZeile.LohnartNr}
 
                 ' No stub is made here; the working-time group stays Nothing when no group has the
-                ' employee's Dateiendung.
-                Dim AzGruppe As ArbeitszeitGruppe = AppSettings.ArbeitszeitGruppen.Find(Function(f) f.Dateiendung = Mitarbeiter.Dateiendung)
+                ' employee's working-time group.
+                Dim AzGruppe As ArbeitszeitGruppe = AppSettings.ArbeitszeitGruppen.Find(Function(f) f.ArbeitszeitGruppenGuid = Mitarbeiter.ArbeitszeitGruppenGuid)
 
                 Dim ZeitwertVM As New ViewModels.ZeitwertViewModel(
                     BuchungsfileZeile,

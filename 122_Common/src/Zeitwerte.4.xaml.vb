@@ -246,7 +246,7 @@ Partial Public Class Zeitwerte
                     For Each _item As ZeitwertViewModel In lstZeitwerte
                         ' Employees missing from the grid list are skipped. If a number occurs
                         ' twice, Find ticks only the first row.
-                        Dim _lstItem As MitarbeiterAuswahlViewModel = DirectCast(radgrdMitarbeiter.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).Find(Function(s) s.NUMMER = _item.MitarbeiterNr)
+                        Dim _lstItem As MitarbeiterAuswahlViewModel = DirectCast(radgrdMitarbeiter.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).Find(Function(s) s.Model.Nummer = _item.MitarbeiterNr)
                         If Not IsNothing(_lstItem) Then
                             _lstItem.IsSelected = True
                         End If

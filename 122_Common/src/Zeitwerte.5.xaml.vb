@@ -142,7 +142,7 @@ Partial Public Class Zeitwerte
             If Me.radgrdZeitwerte.SelectedItems.Count > 0 Then
                 ' The chosen wage type is applied as it stands to each listed booking, even when
                 ' the combo box has no selection.
-                Dim lohnartSelected As Lohnart = CType(Me.radcboLohnart.SelectedItem, Lohnart)
+                Dim lohnartSelected As DataObjects.Lohnart = CType(Me.radcboLohnart.SelectedItem, DataObjects.Lohnart)
                 For Each mitarbeiterEintrag As MitarbeiterAuswahlViewModel In pMitarbeiterList
                     Dim zeitwertZuordnung As ZeitwertViewModel = CType(CType(mitarbeiterEintrag, MitarbeiterAuswahlViewModel).Tag, ZeitwertViewModel)
                     ZeitwertAktualisieren(zeitwertZuordnung, Sub(z)
@@ -174,7 +174,7 @@ Partial Public Class Zeitwerte
                                                                                             And z.Reparatur = reparatur _
                                                                                             And z.Beginn = beginn _
                                                                                             And z.Ende = ende _
-                                                                                            And z.MitarbeiterNr = mitarbeiterEintrag.ModelKey)
+                                                                                            And z.MitarbeiterNr = mitarbeiterEintrag.Model.Nummer)
                         ' A checked employee gets a new booking only if none exists yet for the
                         ' same key. Checking an employee who already has one changes nothing.
                         If IsNothing(vorhandenerZeitwert) Then
@@ -182,11 +182,11 @@ Partial Public Class Zeitwerte
 
                             Dim selectedZeitwert As ZeitwertViewModel = CType(selectedItems(0), ZeitwertViewModel)
 
-                            Dim newMitarbeiter As Mitarbeiter = mitarbeiterEintrag.Model
+                            Dim newMitarbeiter As Common.VB.Data.Entities.Mitarbeiter = mitarbeiterEintrag.Model
                             ' FirstOrDefault returns Nothing when the employee's working-time
                             ' group is not in ArbeitszeitGruppen. The new booking is then built
                             ' without a group.
-                            Dim _arbeitszeitGruppe = AppSettings.ArbeitszeitGruppen.FirstOrDefault(Function(a) a.Nummer = newMitarbeiter.Arbeitszeitgruppe)
+                            Dim _arbeitszeitGruppe = AppSettings.ArbeitszeitGruppen.FirstOrDefault(Function(a) a.ArbeitszeitGruppenGuid = newMitarbeiter.ArbeitszeitGruppenGuid)
                             Dim zeitwertNew As New ZeitwertViewModel(New Zeitwert, selectedZeitwert.Projekt, newMitarbeiter, selectedZeitwert.Lohnart, _arbeitszeitGruppe, AppSettings.Benutzer.Name) With {
                                 .Beginn = selectedZeitwert.Beginn,
                                 .Ende = selectedZeitwert.Ende,
@@ -209,7 +209,7 @@ Partial Public Class Zeitwerte
                                                                                          And z.Reparatur = reparatur _
                                                                                          And z.Beginn = beginn _
                                                                                          And z.Ende = ende _
-                                                                                         And z.MitarbeiterNr = mitarbeiterEintrag.ModelKey)
+                                                                                         And z.MitarbeiterNr = mitarbeiterEintrag.Model.Nummer)
                         markItemsToDeleted.ForEach(Sub(z) zeitwerteToDelete.Add(z))
                     End If
                 Next

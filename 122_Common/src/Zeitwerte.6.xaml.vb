@@ -37,7 +37,7 @@ Partial Public Class Zeitwerte
                         ÄnderungenGeprüft = ZeitwerteSpeichern(_ProtokollEintrag)
                         ' The info text is set only when ZeitwerteSpeichern returns True.
                         If ÄnderungenGeprüft Then
-                            SetInfoText("Die aktuellen Änderungen der Arbeitszeiten wurden gespeichert.")
+                            ControlFunctions.SetInfoText("Die aktuellen Änderungen der Arbeitszeiten wurden gespeichert.")
                         End If
                     End If
                 End If

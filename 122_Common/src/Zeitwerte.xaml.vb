@@ -10,7 +10,6 @@ Imports Telerik.Windows
 Imports Telerik.Windows.Controls
 Imports Telerik.Windows.Data
 Imports ViewModels
-Imports Application = System.Windows.Application
 Imports SelectionChangedEventArgs = Telerik.Windows.Controls.SelectionChangedEventArgs
 
 ''' <summary>
@@ -19,80 +18,6 @@ Imports SelectionChangedEventArgs = Telerik.Windows.Controls.SelectionChangedEve
 Partial Public Class Zeitwerte
     Inherits System.Windows.Window
     Implements IViewStateManagerClient
-
-#Region "Controls"
-    Friend WithEvents borWait As System.Windows.Controls.Border
-    Friend WithEvents txbInfoText As System.Windows.Controls.TextBlock
-    Friend WithEvents radcboGruppierung As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radbtnGroupInfo As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radgrdZeitwerte As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radgrdcolProjekt As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolDatum As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolKommt As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolGeht As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolStundenHHMM As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolArbeitszeit As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radsumStdGesamt As Telerik.Windows.Data.SumFunction
-    Friend WithEvents radgrdcolNummer As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolMitarbeiter As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolLohnart As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolTätigkeit As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolBemerkung As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolQuelle As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolArbeitszeitGruppe As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolGeprüftVon As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolGeprüftAm As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolFehler As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolWarnung As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolZeit As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radgrdcolInfo As Telerik.Windows.Controls.GridViewDataColumn
-    Friend WithEvents radbtnDelete As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnSave As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnImport As Telerik.Windows.Controls.RadButton
-    Friend WithEvents chkMarkierung As System.Windows.Controls.CheckBox
-    Friend WithEvents radbtnReportZeitliste As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnKorrekturInfo As Telerik.Windows.Controls.RadButton
-    Friend WithEvents txbBuchungInfo As System.Windows.Controls.TextBlock
-    Friend WithEvents radoutNavigation As Telerik.Windows.Controls.RadOutlookBar
-    Friend WithEvents radobiMitarbeiter As Telerik.Windows.Controls.RadOutlookBarItem
-    Friend WithEvents grdMitarbeiter As System.Windows.Controls.Grid
-    Friend WithEvents stpSearch As System.Windows.Controls.StackPanel
-    Friend WithEvents txtSuchbegriff As System.Windows.Controls.TextBox
-    Friend WithEvents imgSuchbegriffLöschen As System.Windows.Controls.Image
-    Friend WithEvents radgrdMitarbeiter As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radbtnOKMitarbeiter As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnCancelMitarbeiter As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radobiZeiten As Telerik.Windows.Controls.RadOutlookBarItem
-    Friend WithEvents grdZeiten As System.Windows.Controls.Grid
-    Friend WithEvents radgrdZeiten As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents chkSelectAllMitarbeiterZeiten As System.Windows.Controls.CheckBox
-    Friend WithEvents radmskBeginn As Telerik.Windows.Controls.RadMaskedDateTimeInput
-    Friend WithEvents radmskEnde As Telerik.Windows.Controls.RadMaskedDateTimeInput
-    Friend WithEvents radmskStdHHMM As Telerik.Windows.Controls.RadMaskedDateTimeInput
-    Friend WithEvents radnumVerrechnet As Telerik.Windows.Controls.RadNumericUpDown
-    Friend WithEvents radbtnOKZeiten As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnCancelZeiten As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radobiLohnarten As Telerik.Windows.Controls.RadOutlookBarItem
-    Friend WithEvents grdLohnarten As System.Windows.Controls.Grid
-    Friend WithEvents radgrdLohnarten As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents chkSelectAllMitarbeiterLohnart As System.Windows.Controls.CheckBox
-    Friend WithEvents radcboLohnart As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radbtnOKLohnarten As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnCancelLohnarten As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radobiProjekt As Telerik.Windows.Controls.RadOutlookBarItem
-    Friend WithEvents grdProjekt As System.Windows.Controls.Grid
-    Friend WithEvents radgrdProjekt As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents chkSelectAllMitarbeiterProjekt As System.Windows.Controls.CheckBox
-    Friend WithEvents radbtnProjektAuswahl As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnOKProjekt As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnCancelProjekt As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radobiTätigkeit As Telerik.Windows.Controls.RadOutlookBarItem
-    Friend WithEvents grdTätigkeit As System.Windows.Controls.Grid
-    Friend WithEvents txtTätigkeit As System.Windows.Controls.TextBox
-    Friend WithEvents txtBemerkung As System.Windows.Controls.TextBox
-    Friend WithEvents radbtnOKTätigkeit As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnCancelTätigkeit As Telerik.Windows.Controls.RadButton
-#End Region
 
 #Region "Properties"
     Private _MitarbeiterAuswahlListe As List(Of MitarbeiterAuswahlViewModel)
@@ -184,11 +109,11 @@ Partial Public Class Zeitwerte
                 ' MitarbeiterAuswahlViewModel), or the cast or ForEach throws and the error dialog
                 ' is shown.
                 If CType(sender, CheckBox) Is Me.chkSelectAllMitarbeiterZeiten Then
-                    CType(Me.radgrdZeiten.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).ForEach(Sub(ma) ma.IsVerrechnet = bolCheck)
+                    CType(Me.radgrdZeiten.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).ForEach(Sub(ma) ma.IsSelected = bolCheck)
                 ElseIf CType(sender, CheckBox) Is Me.chkSelectAllMitarbeiterLohnart Then
-                    CType(Me.radgrdLohnarten.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).ForEach(Sub(ma) ma.IsVerrechnet = bolCheck)
+                    CType(Me.radgrdLohnarten.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).ForEach(Sub(ma) ma.IsSelected = bolCheck)
                 ElseIf CType(sender, CheckBox) Is Me.chkSelectAllMitarbeiterProjekt Then
-                    CType(Me.radgrdProjekt.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).ForEach(Sub(ma) ma.IsVerrechnet = bolCheck)
+                    CType(Me.radgrdProjekt.ItemsSource, List(Of MitarbeiterAuswahlViewModel)).ForEach(Sub(ma) ma.IsSelected = bolCheck)
                 End If
             End If
         Catch ex As Exception
@@ -266,7 +191,7 @@ Partial Public Class Zeitwerte
 #End Region
 
 #Region "Interface implementation"
-    Private ReadOnly Property VSM As ViewStateManager.ViewStateManager Implements Interfaces.IViewStateManagerClient.VSM
+    Private ReadOnly Property VSM As ViewStateManager.ViewStateManager Implements IViewStateManagerClient.VSM
         Get
             ' Looked up on every access and not cached. FindResource throws if no resource with
             ' the key "VSM" can be reached from this window.

@@ -4,3 +4,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchivDMSUpdate")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Setup")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Velvelor")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PhotoAppSynchro")>

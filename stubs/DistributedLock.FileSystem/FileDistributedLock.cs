@@ -22,8 +22,12 @@ namespace Medallion.Threading.FileSystem
     public sealed class FileDistributedLock : IDistributedLock
     {
         readonly DirectoryInfo _directory;
+        readonly string _path;
 
-        public FileDistributedLock(DirectoryInfo directory, string name) { _directory = directory; Name = name; }
+        public FileDistributedLock(DirectoryInfo directory, string name) { _directory = directory; Name = name; _path = Path.Combine(directory.FullName, name + ".lock"); }
+
+        /// <summary>A lock that is the given file itself.</summary>
+        public FileDistributedLock(FileInfo file) { _directory = file.Directory; Name = file.Name; _path = file.FullName; }
 
         public string Name { get; }
 
@@ -35,7 +39,7 @@ namespace Medallion.Threading.FileSystem
                 _directory.Create();
                 try
                 {
-                    return new Handle(new FileStream(Path.Combine(_directory.FullName, Name + ".lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None));
+                    return new Handle(new FileStream(_path, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None));
                 }
                 catch (IOException) when (watch.Elapsed < timeout || timeout == Timeout.InfiniteTimeSpan)
                 {

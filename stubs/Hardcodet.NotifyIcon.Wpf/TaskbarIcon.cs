@@ -4,6 +4,8 @@
 using System;
 using System.Windows;
 
+[assembly: System.Windows.Markup.XmlnsDefinition("http://www.hardcodet.net/taskbar", "Hardcodet.Wpf.TaskbarNotification")]
+
 namespace Hardcodet.Wpf.TaskbarNotification
 {
     public class TaskbarIcon : FrameworkElement, IDisposable
@@ -16,6 +18,9 @@ namespace Hardcodet.Wpf.TaskbarNotification
             get => (string)GetValue(ToolTipTextProperty);
             set => SetValue(ToolTipTextProperty, value);
         }
+
+        /// <summary>The popup shown when the icon is clicked.</summary>
+        public UIElement TrayPopup { get; set; }
 
         public void Dispose() { }
     }

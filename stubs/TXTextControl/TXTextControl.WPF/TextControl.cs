@@ -31,7 +31,7 @@ namespace TXTextControl
     public class Section { public SectionFormat Format { get; } = new SectionFormat(); }
     public class SectionCollection { private readonly Section _s = new Section(); public Section GetItem() => _s; public int Count => 1; }
 
-    public class Page { public int Number { get; internal set; } public int Start { get; internal set; } public int Length { get; internal set; } }
+    public class Page { public int Number { get; internal set; } public int Start { get; internal set; } public int Length { get; internal set; } public System.Drawing.Rectangle Bounds { get; internal set; } }
 
     /// <summary>The pages; the editor has no pagination, so the whole text is page 1 (indexing is 1-based).</summary>
     public class PageCollection
@@ -40,6 +40,8 @@ namespace TXTextControl
         internal PageCollection(List<Page> pages) { _pages = pages; }
         public int Count => _pages.Count;
         public Page this[int number] => _pages[number - 1];
+        /// <summary>The page of the input position (the editor has no pagination: page 1).</summary>
+        public Page GetItem() => _pages[0];
     }
 
     public class Line { public int Page { get; internal set; } = 1; public int Start { get; internal set; } }
@@ -214,9 +216,6 @@ namespace TXTextControl.WPF
 
     public class ButtonBar : ToolBar { }
     public class StatusBar : System.Windows.Controls.Primitives.StatusBar { public int ZoomValue { get; set; } }
-    /// <summary>Units of the ruler bar (the WPF controls' own enumeration).</summary>
-    public enum MeasuringUnit { Twips, CentiInch, Inch, Millimeter, Centimeter, Point }
-
     public class RulerBar : Control
     {
         public Orientation Orientation { get; set; }

@@ -36,6 +36,17 @@ namespace Telerik.Windows.Controls.Map
         public Location Northwest { get; set; }
         public Location Southeast { get; set; }
         public Location Center => new Location((Northwest.Latitude + Southeast.Latitude) / 2, (Northwest.Longitude + Southeast.Longitude) / 2);
+        /// <summary>The map the zoom level is meant for.</summary>
+        public RadMap MapControl { get; set; }
+        /// <summary>The zoom level at which the rectangle fills the map (as RadMap.SetView computes it).</summary>
+        public int ZoomLevel
+        {
+            get
+            {
+                var span = Math.Max(Math.Abs(Northwest.Longitude - Southeast.Longitude), Math.Abs(Northwest.Latitude - Southeast.Latitude));
+                return span <= 0 ? 18 : (int)Math.Floor(Math.Log(360.0 / span, 2));
+            }
+        }
         /// <summary>The smallest rectangle around the locations.</summary>
         public static LocationRect Create(IEnumerable<Location> locations)
         {
@@ -86,6 +97,31 @@ namespace Telerik.Windows.Controls.Map
 
         public void SearchLocationAsync(BingRestSearchLocationRequest request)
             => SearchLocationError?.Invoke(this, new BingRestSearchLocationErrorEventArgs(new InvalidOperationException("Der Kartendienst (Bing Maps) ist hier nicht verfügbar.")));
+
+        public event EventHandler<BingRestRoutingCompletedEventArgs> CalculateRouteCompleted;
+        public event EventHandler<BingRestCalculateRouteErrorEventArgs> CalculateRouteError;
+
+        public void CalculateRouteAsync(BingRestRouteRequest request)
+            => CalculateRouteError?.Invoke(this, new BingRestCalculateRouteErrorEventArgs(new InvalidOperationException("Der Kartendienst (Bing Maps) ist hier nicht verfügbar.")));
+    }
+
+    public enum BingRestRouteAttributes { ExcludeItinerary, RoutePath, All }
+    public enum BingRestRouteOptimization { Distance, Time, TimeWithTraffic }
+    public class BingRestRouteOptions { public BingRestRouteAttributes RouteAttributes { get; set; } public BingRestRouteOptimization Optimization { get; set; } }
+
+    public class BingRestRouteRequest
+    {
+        public List<string> Waypoints { get; } = new List<string>();
+        public BingRestRouteOptions Options { get; } = new BingRestRouteOptions();
+        public System.Globalization.CultureInfo Culture { get; set; }
+    }
+
+    public class BingRestRoutingCompletedEventArgs : EventArgs { public Telerik.Windows.Controls.DataVisualization.Map.BingRest.Route Route { get; set; } }
+
+    public class BingRestCalculateRouteErrorEventArgs : EventArgs
+    {
+        public BingRestCalculateRouteErrorEventArgs(Exception error) { Error = error; }
+        public Exception Error { get; }
     }
 
     public enum DataMember { Location, Latitude, Longitude, ZoomRange, ZoomLevel, BaseZoomLevel, MinScale, MaxScale }
@@ -101,7 +137,14 @@ namespace Telerik.Windows.Controls.Map
     public class DataMappingCollection : ObservableCollection<DataMapping> { }
 
     /// <summary>Layer of map items (each item may carry its Location as an attached value).</summary>
-    public class InformationLayer : ItemsControl { public DataMappingCollection DataMappings { get; } = new DataMappingCollection(); }
+    public class InformationLayer : ItemsControl
+    {
+        public DataMappingCollection DataMappings { get; } = new DataMappingCollection();
+
+        /// <summary>The smallest rectangle around the items (locations, or elements placed by MapLayer.Location).</summary>
+        public LocationRect GetBestView(IEnumerable<object> items) =>
+            LocationRect.Create(items.Select(i => i is Location l ? l : MapLayer.GetLocation((DependencyObject)i)));
+    }
     public class VisualizationLayer : ItemsControl { }
 
     public static class MapLayer
@@ -166,8 +209,7 @@ namespace Telerik.Windows.Controls
         public void SetView(LocationRect rect)
         {
             Center = rect.Center;
-            var span = Math.Max(Math.Abs(rect.Northwest.Longitude - rect.Southeast.Longitude), Math.Abs(rect.Northwest.Latitude - rect.Southeast.Latitude));
-            ZoomLevel = span <= 0 ? 18 : (int)Math.Floor(Math.Log(360.0 / span, 2));
+            ZoomLevel = rect.ZoomLevel;
         }
     }
 }
@@ -181,5 +223,14 @@ namespace Telerik.Windows.Controls.DataVisualization.Map.BingRest
         public string Name { get; set; }
     }
 
-    public class Route { public double TravelDistance { get; set; } public double TravelDuration { get; set; } }
+    public class Route
+    {
+        public double TravelDistance { get; set; }
+        public double TravelDuration { get; set; }
+        public RoutePath RoutePath { get; } = new RoutePath();
+        public double[] BoundingBox { get; set; }
+    }
+
+    public class RoutePath { public Line Line { get; } = new Line(); }
+    public class Line { public System.Collections.Generic.List<double[]> Coordinates { get; } = new System.Collections.Generic.List<double[]>(); }
 }

@@ -167,6 +167,13 @@ namespace Telerik.Windows.Controls.GridView
     public class GridViewFooterRow : GridViewRow { }
     public class GridViewNewRow : GridViewRow { }
 
+    /// <summary>Sort arrow of a column header (styled by InnerTemplate).</summary>
+    public class GridViewSortingIndicator : Control
+    {
+        public static readonly DependencyProperty InnerTemplateProperty = DependencyProperty.Register(nameof(InnerTemplate), typeof(ControlTemplate), typeof(GridViewSortingIndicator));
+        public ControlTemplate InnerTemplate { get => (ControlTemplate)GetValue(InnerTemplateProperty); set => SetValue(InnerTemplateProperty, value); }
+    }
+
     /// <summary>Cell of the grid (made by <see cref="GridViewCellsPresenter"/>, target type of CellStyle).</summary>
     public class GridViewCell : DataGridCell
     {
@@ -313,4 +320,14 @@ namespace Telerik.Windows.Controls
     public enum GridViewEditAction { Cancel, Commit }
 
     public enum GroupingEventAction { Place, Remove, Move, Sort }
+}
+
+namespace Telerik.Windows.Controls
+{
+    /// <summary>The editing members of the grid's item collection (its editable collection view).</summary>
+    public static class GridViewItemsExtensions
+    {
+        public static void EditItem(this ItemCollection items, object item) => ((IEditableCollectionView)items).EditItem(item);
+        public static void CommitEdit(this ItemCollection items) => ((IEditableCollectionView)items).CommitEdit();
+    }
 }

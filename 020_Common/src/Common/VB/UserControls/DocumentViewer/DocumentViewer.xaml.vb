@@ -311,9 +311,9 @@ Partial Public Class DocumentViewer
             ' A file with no matching viewer falls back to the single shared dummy instance.
             Me.CurrentDocViewer = If(IsNothing(dv_NewDocViewer), Me.DummyDocViewer, dv_NewDocViewer)
             ' With no preset selected, ScaleFactor is Nothing, so the comparison is Nothing and
-            ' counts as False. The new document then opens in Zoom mode with the carried-over
-            ' zoom; only the page-width entry (0) selects FitToWidth.
-            Dim enu_Zoom As EnumZoomMode = If(Me.ScaleFactor <= 0, EnumZoomMode.FitToWidth, EnumZoomMode.Zoom)
+            ' counts as False. The new document then opens in Custom mode with the carried-over
+            ' zoom; only the page-width entry (0) selects FitWidth.
+            Dim enu_Zoom As EnumZoomMode = If(Me.ScaleFactor <= 0, EnumZoomMode.FitWidth, EnumZoomMode.Custom)
             Me.CurrentDocViewer.LoadDoc(pstrDocFilePath, enu_Zoom, int_CurrentZoom)
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)

@@ -12,6 +12,8 @@ Namespace Common.VB.Data.Entities
         <Description("Manuelle Zuordnung")> Manuell
         <Description("Daten-Aufbereitung")> Aufbereitung
         <Description("Arbeitszeit-App")> Arbeitszeit
+        <Description("DachApp")> DachApp
+        <Description("Web-Portal")> WebPortal
     End Enum
 
 End Namespace
