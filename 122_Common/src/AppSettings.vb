@@ -38,7 +38,7 @@ Public Class AppSettings
     ''' </summary>
     Public Const PrjOrdnerKeinProjekt = "KEIN PROJEKT\"
     Public Const Protokoll_Trennlinie = "============================================================================================================================================"
-    Public Const VelveLorPathRegistryKey = "Software\Calvario\Pfade"
+    Public Const VelveLorPathRegistryKey = "Software\Codex\Pfade"
 
 #End Region
 

@@ -444,6 +444,7 @@ endOfFunc:
                 Case AppSettings.Aktion = "99"
                     AppSettings.ApplicationExitCode = 1005
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & Date.Today.ToString("dd.MM.yy") & " (" & Date.Now.ToString("HH:mm") & " Uhr)" & vbNewLine & "ungültiger Aufruf: Aktion: " & _AktionInvalid
+                    Protokoll.WriteProtokoll(strProtokollEintrag)
 
                 Case AppSettings.Aktion = "2"
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Upload Projekte."

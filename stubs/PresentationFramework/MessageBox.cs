@@ -64,6 +64,7 @@ namespace System.Windows
     public class Application
     {
         public static Application Current => null;
+        public Window MainWindow { get; set; }
         /// <summary>No XAML is loaded here: the window is never shown.</summary>
         public static void LoadComponent(object component, Uri resourceLocator) { }
         public WindowCollection Windows { get; } = new WindowCollection();
@@ -77,4 +78,16 @@ namespace System.Windows.Controls
     // the named elements of CdMsgBox (cmdOK, cmdYes, cmdNo, cmdCancel, lstOptions)
     public class Button { }
     public class ListBox { }
+    // types of fields of PhotoAppSynchro's ControlFunctions, of its tray window (whose info text the actions set) and of
+    // the window its actions open (the status bar, a Telerik RadProgressBar; menus, buttons, key fields; the wage-type
+    // combo boxes of LohnartenStandard)
+    public class ProgressBar { }
+    public class ComboBox { }
+    public class Menu { }
+    public class MenuItem { }
+    public class TextBox { }
+    public class Border { }
+    public class Image { }
+    public class StackPanel { }
+    public class TextBlock : FrameworkElement { public string Text { get; set; } }
 }

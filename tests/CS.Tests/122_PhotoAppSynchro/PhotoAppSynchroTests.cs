@@ -1,0 +1,111 @@
+// PhotoAppSynchro (122): its command-line actions (ControlFunctions.Start, as PhotoAppNotifyIcon starts it after reading
+// the command line) between company 1 (Velvelor001), the global database (Velvelor) and the cloud database
+// (EvdaVelCloud), on the SQL Server stand-in. 122 is referenced under an alias: its classes stand in the global namespace.
+extern alias PhotoAppSynchro;
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.IO;
+using System.Threading.Tasks;
+using Common.VB.Classes;
+using CS.Tests.Shared;
+using EvdaVel.ServiceClient.Classes;
+using Microsoft.Win32;
+using Xunit;
+using App = PhotoAppSynchro;
+
+namespace CS.Tests.PhotoAppSynchro
+{
+    public class Hosts : SqlServerStandIn
+    {
+        public readonly string Folder = Path.Combine(Path.GetTempPath(), "photoapp-" + Guid.NewGuid().ToString("N"));
+
+        public Hosts() : base("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql", "EvdaVelCloud=db/EvdaVelCloud.sql")
+        {
+            // the Velvelor folder with calsavex.ini, found through the registry (AppSettings.VelvelorPathServer)
+            Directory.CreateDirectory(Folder);
+            File.WriteAllText(Path.Combine(Folder, "calsavex.ini"), $"[Version]\r\nSQLServer={DataSource}\r\nSQLUser={User}\r\nSQLPasswort={Password}\r\n");
+            RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(App::AppSettings.VelveLorPathRegistryKey).SetValue("VelveLor", Folder);
+            // what PhotoAppNotifyIcon sets before ControlFunctions.Start (SetPhotoAppSynchroDBProvider, the cloud connection)
+            App::AppSettings.DataAccess = new DataAccess { DBType = DataAccess.EnumDBType.SQL, Server = DataSource, User = User, Password = Password, FirmenNr = 1 };
+            ConnectionSettings.WebServerConnectionString = ConnectionString("EvdaVelCloud");
+            App::SynchroData.ConnectionStringWebServer = ConnectionSettings.WebServerConnectionString;
+            App::AppSettings.KundeNr = "4711";
+        }
+
+        public void Execute(string db, string sql)
+        {
+            using (var con = new SqlConnection(ConnectionString(db)))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); cmd.ExecuteNonQuery(); }
+        }
+
+        public object Scalar(string db, string sql)
+        {
+            using (var con = new SqlConnection(ConnectionString(db)))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); return cmd.ExecuteScalar(); }
+        }
+    }
+
+    public class PhotoAppSynchroTests : IClassFixture<Hosts>
+    {
+        readonly Hosts _hosts;
+
+        public PhotoAppSynchroTests(Hosts hosts)
+        {
+            _hosts = hosts;
+            App::AppSettings.ApplicationExitCode = 0;
+        }
+
+        // the protocol file as Protokoll names it
+        static string ProtokollText => File.ReadAllText(App::AppSettings.PhotoAppSynchroPathServer + "Protokoll\\" + "\\SynchroProtokoll.txt");
+
+        /// <summary>An AKTION the program doesn't know ends with exit code 1005 and its protocol line.</summary>
+        [Fact]
+        public async Task UnknownAktion_Gives1005AndTheProtocolLine()
+        {
+            App::AppSettings.Aktion = "99";
+            await App::ControlFunctions.Start();
+            Assert.Equal(1005, App::AppSettings.ApplicationExitCode);
+            Assert.Contains("ungültiger Aufruf: Aktion: ", ProtokollText);
+        }
+
+        /// <summary>
+        /// AKTION=PerformUpdate UPDATENR=24.09.0: the done flag of that update in the global settings is reset, so the
+        /// updater runs it again; exit code 21000. Without update numbers: 9014.
+        /// </summary>
+        [Fact]
+        public async Task PerformUpdate_ResetsTheDoneFlagOfTheUpdate()
+        {
+            _hosts.Execute("Velvelor", "INSERT INTO XPASGLOBAL_Einstellungen (Einstellung, Wert, UserID) VALUES ('Update_24_09_0_Done', 'True', '')");
+            App::AppSettings.Aktion = "PerformUpdate";
+            App::AppSettings.FirmenNrFromCmdLine = 1;
+            App::AppSettings.BenutzerNr = 1;
+            App::AppSettings.UpdateNrListe = new List<string>();
+            await App::ControlFunctions.Start();
+            Assert.Equal(9014, App::AppSettings.ApplicationExitCode);
+
+            App::AppSettings.UpdateNrListe = new List<string> { "24.09.0" };
+            await App::ControlFunctions.Start();
+            Assert.Equal(21000, App::AppSettings.ApplicationExitCode);
+            Assert.Equal("False", _hosts.Scalar("Velvelor", "SELECT Wert FROM XPASGLOBAL_Einstellungen WHERE Einstellung = 'Update_24_09_0_Done'"));
+            Assert.Contains("Aktion: Perform Update 24.09.0.", ProtokollText);
+        }
+
+        /// <summary>
+        /// Upload of the wage types (AKTION=72, behind its app licence check): the company's wage types replace the
+        /// customer's rows in the cloud; exit code 6000 and a protocol line each.
+        /// </summary>
+        [Fact]
+        public void UploadLohnarten_WritesTheCompanysWageTypesToTheCloud()
+        {
+            _hosts.Execute("Velvelor001", "INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, LohnartTyp, IsDefault) VALUES ('10', 'Normalstunden', 0, 1), ('20', 'Überstunden', 0, 0)");
+            _hosts.Execute("EvdaVelCloud", "INSERT INTO Lohnarten (KundeNr, FirmenNr, Nummer, Bezeichnung) VALUES ('4711', 1, '99', 'alt')");
+            string protokoll = "";
+            App::AppSettings.LohnartenStamm = App::SynchroData.GetDataLohnarten();
+            Assert.Equal(6000, App::SynchroData.SetDataSynchronisierungLohnarten(App::AppSettings.LohnartenStamm, ref protokoll));
+            Assert.Equal(2, Convert.ToInt32(_hosts.Scalar("EvdaVelCloud", "SELECT COUNT(*) FROM Lohnarten WHERE KundeNr = '4711'")));
+            Assert.Equal("Normalstunden", _hosts.Scalar("EvdaVelCloud", "SELECT Bezeichnung FROM Lohnarten WHERE KundeNr = '4711' AND Nummer = '10'"));
+            Assert.Contains("Lohnart: Überstunden (20) wurde angelegt.", protokoll);
+        }
+    }
+}
