@@ -63,7 +63,10 @@ CREATE TABLE [Projekte] (
     [ErstelltVon] nvarchar(100) NULL,
     [ErstelltAm] datetime NULL,
     [BearbeitetVon] nvarchar(100) NULL,
-    [BearbeitetAm] datetime NULL
+    [BearbeitetAm] datetime NULL,
+    -- 122 PhotoAppSynchro: the DachApp status and the DachApp XML of the project upload
+    [DachAppStatus] nvarchar(1) NULL,
+    [XMLContent] nvarchar(max) NULL
 );
 
 CREATE TABLE [Positionen] (

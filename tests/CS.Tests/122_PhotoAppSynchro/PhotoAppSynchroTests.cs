@@ -92,6 +92,35 @@ namespace CS.Tests.PhotoAppSynchro
         }
 
         /// <summary>
+        /// AKTION=2 XML=…: the projects of the company's XML go to the cloud for the registered customer (exit code 2000,
+        /// a protocol line each); an unknown registration key writes nothing (3001).
+        /// </summary>
+        [Fact]
+        public async Task UploadProjekte_WritesTheProjectsOfTheXmlToTheCloud()
+        {
+            _hosts.Execute("Velvelor", "INSERT INTO XPASGLOBAL_Einstellungen (Einstellung, Wert, UserID) VALUES ('RegKeyCode', '123456', '')");
+            string err = "";
+            App::AppSettings.EinstellungenGlobal = App::SynchroData.GetXPASGlobalEinstellungen(ref err);
+            Assert.Equal("", err);
+            string xml = Path.Combine(_hosts.Folder, "Projekte.xml");
+            File.WriteAllText(xml, "<Projekte><Projekt><PrjNr>P1001</PrjNr><Suchbegriff>Dach Müller</Suchbegriff><KundeNr2>2001</KundeNr2><Typ>K</Typ>" +
+                "<Strasse>Hauptstr. 1</Strasse><PLZ>12345</PLZ><Ort>Berlin</Ort></Projekt><Projekt><PrjNr>R1002</PrjNr><Suchbegriff>Reparatur Meier</Suchbegriff>" +
+                "<KundeNr2>2002</KundeNr2><Typ>K</Typ><Strasse>Nebenweg 2</Strasse><PLZ>54321</PLZ><Ort>Hamburg</Ort></Projekt></Projekte>");
+            App::AppSettings.Aktion = "2";
+            App::AppSettings.XML = xml;
+            await App::ControlFunctions.Start();
+            Assert.Equal(3001, App::AppSettings.ApplicationExitCode);
+            Assert.Equal(0, Convert.ToInt32(_hosts.Scalar("EvdaVelCloud", "SELECT COUNT(*) FROM Projekte WHERE KundeNr = '4711'")));
+
+            _hosts.Execute("EvdaVelCloud", "INSERT INTO Registrierung (KundeNr, RegKeyCode) VALUES ('4711', '123456')");
+            await App::ControlFunctions.Start();
+            Assert.Equal(2000, App::AppSettings.ApplicationExitCode);
+            Assert.Equal("K2001", _hosts.Scalar("EvdaVelCloud", "SELECT KundeNr2 FROM Projekte WHERE KundeNr = '4711' AND PrjNr = '1001'"));
+            Assert.Equal(true, _hosts.Scalar("EvdaVelCloud", "SELECT Reparatur FROM Projekte WHERE KundeNr = '4711' AND PrjNr = '1002'"));
+            Assert.Contains("Projekt: 1002 (Reparatur Meier) wurde erfolgreich synchronisiert.", ProtokollText);
+        }
+
+        /// <summary>
         /// Upload of the wage types (AKTION=72, behind its app licence check): the company's wage types replace the
         /// customer's rows in the cloud; exit code 6000 and a protocol line each.
         /// </summary>
