@@ -22,10 +22,14 @@ namespace CS.Tests.PhotoAppSynchro
 
         public Hosts() : base("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql", "EvdaVelCloud=db/EvdaVelCloud.sql")
         {
-            // the Velvelor folder with calsavex.ini, found through the registry (AppSettings.VelvelorPathServer)
+            // the Velvelor folder with calsavex.ini, found through the registry (AppSettings.VelvelorPathServer reads the
+            // value as "VelveLor", Common.VB's helpers as "Velvelor": one value on Windows, two in Mono's registry); DTC=0:
+            // Mono's SqlClient takes part in no distributed transaction)
             Directory.CreateDirectory(Folder);
-            File.WriteAllText(Path.Combine(Folder, "calsavex.ini"), $"[Version]\r\nSQLServer={DataSource}\r\nSQLUser={User}\r\nSQLPasswort={Password}\r\n");
-            RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(App::AppSettings.VelveLorPathRegistryKey).SetValue("VelveLor", Folder);
+            File.WriteAllText(Path.Combine(Folder, "calsavex.ini"), $"[Version]\r\nSQLServer={DataSource}\r\nSQLUser={User}\r\nSQLPasswort={Password}\r\n[Sonstiges]\r\nDTC=0\r\n");
+            var pfade = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(App::AppSettings.VelveLorPathRegistryKey);
+            pfade.SetValue("VelveLor", Folder);
+            pfade.SetValue("Velvelor", Folder);
             // what PhotoAppNotifyIcon sets before ControlFunctions.Start (SetPhotoAppSynchroDBProvider, the cloud connection)
             App::AppSettings.DataAccess = new DataAccess { DBType = DataAccess.EnumDBType.SQL, Server = DataSource, User = User, Password = Password, FirmenNr = 1 };
             ConnectionSettings.WebServerConnectionString = ConnectionString("EvdaVelCloud");
@@ -118,6 +122,26 @@ namespace CS.Tests.PhotoAppSynchro
             Assert.Equal("K2001", _hosts.Scalar("EvdaVelCloud", "SELECT KundeNr2 FROM Projekte WHERE KundeNr = '4711' AND PrjNr = '1001'"));
             Assert.Equal(true, _hosts.Scalar("EvdaVelCloud", "SELECT Reparatur FROM Projekte WHERE KundeNr = '4711' AND PrjNr = '1002'"));
             Assert.Contains("Projekt: 1002 (Reparatur Meier) wurde erfolgreich synchronisiert.", ProtokollText);
+        }
+
+        /// <summary>
+        /// Download of the working times (AKTION=8, behind its app licence check): the customer's time values of company 1
+        /// come from the cloud into the company's download table and are then deleted in the cloud.
+        /// </summary>
+        [Fact]
+        public void DownloadZeitwerte_BringsTheCloudTimesIntoTheCompanyDatabase()
+        {
+            _hosts.Execute("EvdaVelCloud", "INSERT INTO Zeitwerte (KundenNr, FirmenNr, Beginn, Ende, MitarbeiterNr, PrjNr, LohnartNr, AppCode, Reparatur) " +
+                "VALUES ('4711', 1, '2026-03-02 07:00:00', '2026-03-02 15:30:00', '7', '1001', '10', 'Z', 0)");
+            string err = "";
+            var lst = App::SynchroData.GetDataZeitwerteWebServer(ref err);
+            Assert.Equal("", err);
+            App::SynchroData.SetDataZeitwerte(Common.VB.Data.Entities.EnumZeitwertTabelle.Download, lst, ref err);
+            Assert.Equal("", err);
+            App::SynchroData.DeleteZeitwerteWebServer(lst.ConvertAll(zw => zw.ID_Zeitwert), ref err);
+            Assert.Equal("", err);
+            Assert.Equal("7", _hosts.Scalar("Velvelor001", "SELECT MitarbeiterNr FROM Nachka_ZeitwertDownload WHERE PrjNr = '1001'"));
+            Assert.Equal(0, Convert.ToInt32(_hosts.Scalar("EvdaVelCloud", "SELECT COUNT(*) FROM Zeitwerte WHERE KundenNr = '4711'")));
         }
 
         /// <summary>
