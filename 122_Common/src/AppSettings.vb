@@ -38,7 +38,7 @@ Public Class AppSettings
     ''' </summary>
     Public Const PrjOrdnerKeinProjekt = "KEIN PROJEKT\"
     Public Const Protokoll_Trennlinie = "============================================================================================================================================"
-    Public Const VelveLorPathRegistryKey = "Software\Calvario\Pfade"
+    Public Const VelveLorPathRegistryKey = "Software\Codex\Pfade"
 
 #End Region
 
@@ -151,6 +151,8 @@ Public Class AppSettings
     Public Shared Property DachAppXML As String
 
     Public Shared Property DataAccess As Common.VB.Classes.DataAccess
+
+    Public Shared Property DataAccessTMA As Common.VB.Classes.DataAccess
 
     Public Shared Property DeviceList As String
 

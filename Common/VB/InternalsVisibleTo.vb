@@ -7,3 +7,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Geräteverwaltung")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinBarcode")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinTelefoniePlus")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PhotoAppSynchro")>
