@@ -216,6 +216,9 @@ namespace TXTextControl.WPF
 
     public class ButtonBar : ToolBar { }
     public class StatusBar : System.Windows.Controls.Primitives.StatusBar { public int ZoomValue { get; set; } }
+    /// <summary>Units of the ruler bar (the WPF controls' own enumeration).</summary>
+    public enum MeasuringUnit { Twips, CentiInch, Inch, Millimeter, Centimeter, Point }
+
     public class RulerBar : Control
     {
         public Orientation Orientation { get; set; }

@@ -30,6 +30,8 @@ namespace CS.Tests.PhotoAppSynchro
             var pfade = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(App::AppSettings.VelveLorPathRegistryKey);
             pfade.SetValue("VelveLor", Folder);
             pfade.SetValue("Velvelor", Folder);
+            // the factory reads DTC once a process; an earlier test class's calsavex.ini may have been read first
+            Common.VB.Classes.Transactions.TransactionScopeFactory.TransactionScopesEnabled = false;
             // what PhotoAppNotifyIcon sets before ControlFunctions.Start (SetPhotoAppSynchroDBProvider, the cloud connection)
             App::AppSettings.DataAccess = new DataAccess { DBType = DataAccess.EnumDBType.SQL, Server = DataSource, User = User, Password = Password, FirmenNr = 1 };
             ConnectionSettings.WebServerConnectionString = ConnectionString("EvdaVelCloud");

@@ -106,8 +106,8 @@ Namespace Common.VB.UserControls.DocumentViewer
                 If IsNothing(Me.TXControl.Sections) Then Exit Sub
                 ' The page unit is switched only for this calculation and restored after. Page
                 ' width is read in that unit.
-                Dim penuCurrentUnit As MeasuringUnit = Me.TXControl.PageUnit
-                Me.TXControl.PageUnit = CType(2, MeasuringUnit)
+                Dim penuCurrentUnit As TXTextControl.MeasuringUnit = Me.TXControl.PageUnit
+                Me.TXControl.PageUnit = CType(2, TXTextControl.MeasuringUnit)
                 Dim cfgDocSection As SectionFormat = Me.TXControl.Sections.GetItem().Format
                 ' The scrollbar width is subtracted and 100 is added to the page width as margin.
                 ' Example: width 817, scrollbar 17, page 700 gives 100 * 800 / 800 = zoom 100.
