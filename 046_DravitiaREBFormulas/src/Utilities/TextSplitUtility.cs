@@ -10,7 +10,7 @@ namespace Dravitia.REB.Formulas.Utilities
         /// Splits on CR, LF or CRLF, then word-wraps each line to maxLength, breaking at the last
         /// space within the limit. Null input yields nothing, and an empty line yields "".
         /// </summary>
-        public static IEnumerable<string> SplitIntoLenght(string stringToSplit, int maxLength)
+        public static IEnumerable<string> SplitIntoLenght(this string stringToSplit, int maxLength)
         {
             if (maxLength <= 0)
             {

@@ -100,7 +100,7 @@ namespace Dravitia.REB.FromAVA
                             Content = calculation.Result.ToString(CultureInfo.InvariantCulture) + "="
                         },
                         ItemNumber = position.ItemNumber.StringRepresentation,
-                        Mark = QuantityTakeoffRowMark.NoChange
+                        Mark = QuantityTakeoffRowMark.None
                     };
                     // Write short descriptions to the Bvbs explanation.
                     if (calculation.Description != null &&

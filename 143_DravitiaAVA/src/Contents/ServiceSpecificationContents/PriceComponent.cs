@@ -1,0 +1,14 @@
+using System.Collections.Generic;
+
+namespace Dravitia.AVA.Contents.ServiceSpecificationContents
+{
+    /// <summary>
+    /// One kind of price share of a position (wage, material, …) with its calculations.
+    /// </summary>
+    public class PriceComponent
+    {
+        public string Name { get; set; }
+
+        public List<Calculation> Values { get; } = new List<Calculation>();
+    }
+}

@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Interfaces
+{
+    /// <summary>
+    /// Any element of a service specification (group, position, note text, execution description).
+    /// </summary>
+    public interface IElement
+    {
+    }
+}
