@@ -37,13 +37,13 @@ namespace CodexGaebTool
         public string OutputFilePath { get; set; }
 
         /// <summary>
-        /// Default Unknown doubles as "not given": the validator rejects ConvertFile when Target is
-        /// still Unknown.
+        /// Default None doubles as "not given": the validator rejects ConvertFile when Target is
+        /// still None.
         /// </summary>
         [Option(
             "target",
             Required = false,
-            Default = FileFormat.Unknown,
+            Default = FileFormat.None,
             Separator = '=',
             HelpText = "The transformation target. Values: Gaeb90, Gaeb2000, GaebXml, RebDA11, RebX31 or Excel")]
         public FileFormat Target { get; set; }

@@ -36,7 +36,7 @@ namespace CodexGaebTool
                         errors.Add($"Required option 'output' is missing.");
                     }
 
-                    if (_cmdLineArgs.Target == Calvario.GAEB.Contract.FileFormat.Unknown)
+                    if (_cmdLineArgs.Target == Calvario.GAEB.Contract.FileFormat.None)
                     {
                         errors.Add($"Required option 'target' is missing.");
                     }
@@ -57,7 +57,7 @@ namespace CodexGaebTool
 
             if (errors.Count > 0)
             {
-                Error = $"{HeadingInfo.Default}\n{CopyrightInfo.Default}\n\nERROR(S):\n{string.Join('\n', errors)}";
+                Error = $"{HeadingInfo.Default}\n{CopyrightInfo.Default}\n\nERROR(S):\n{string.Join("\n", errors)}";
             }
 
             // Tests Error rather than the local list, so a value set on Error before this call

@@ -34,8 +34,8 @@ namespace Calvario.GAEB.Utils
             _projectTransformator.SetProject(projectFromInputGaebFile);
             switch (_options.TargetFormat)
             {
-                case FileFormat.Reb23003DA11:
-                case FileFormat.Reb23003X31:
+                case FileFormat.RebDA11:
+                case FileFormat.RebX31:
                     {
                         // A null provider means no takeoff XML was given, and it is treated the
                         // same as an empty list.

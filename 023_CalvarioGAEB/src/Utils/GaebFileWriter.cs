@@ -142,10 +142,10 @@ namespace Calvario.GAEB.Utils
                 default:
                     WriteOutputGaebFile(filePath, project, fileFormat, exchangePhase, programName, excludeBrandings);
                     break;
-                case FileFormat.Reb23003DA11:
+                case FileFormat.RebDA11:
                     WriteOutputRebDA11File(filePath, project, lastRebFileRowAddress);
                     break;
-                case FileFormat.Reb23003X31:
+                case FileFormat.RebX31:
                     WriteOutputRebX31File(filePath, project, lastRebFileRowAddress, programName, excludeBrandings);
                     break;
                 case FileFormat.Excel:

@@ -7,8 +7,6 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public class PriceComponent
     {
-        public string Name { get; set; }
-
         public List<Calculation> Values { get; } = new List<Calculation>();
     }
 }

@@ -9,18 +9,11 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     public class ServiceSpecificationGroup : ElementContainerBase, INumberedElement
     {
         private ItemNumber _itemNumber = new ItemNumber();
-        private string _shortText;
 
         public ItemNumber ItemNumber
         {
             get => _itemNumber;
             set => SetProperty(ref _itemNumber, value);
-        }
-
-        public string ShortText
-        {
-            get => _shortText;
-            set => SetProperty(ref _shortText, value);
         }
     }
 }
