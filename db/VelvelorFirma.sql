@@ -1141,3 +1141,31 @@ CREATE TABLE [Plan_GeräteVerwaltung] (
     [Alarm] datetime NULL,
     [Auftrag] nvarchar(15) NULL
 );
+
+-- 036 InfoDB (InfoDBGrid, 130's InfoDB reports): the configured info fields and the values entered per record
+CREATE TABLE InfoDB_Konfiguration (
+    RecordNr int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Bereich nvarchar(50) NULL,
+    Datenfeld nvarchar(100) NULL,
+    Druckfeld nvarchar(100) NULL,
+    Datentyp nvarchar(50) NULL,
+    Auswahlfelder nvarchar(max) NULL,
+    Pflichtfeld bit NULL,
+    Kopfzeilenfeld bit NULL,
+    ReihenfolgeNr int NULL,
+    TextzeilenAnzahl int NULL,
+    GeändertWer nvarchar(100) NULL,
+    GeändertWann datetime NULL,
+    Gelöscht bit NULL,
+    KonfigurationGUID nvarchar(32) NULL
+);
+
+CREATE TABLE InfoDB_EingabeWerte (
+    RecordNr int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    KonfigurationGUID nvarchar(32) NULL,
+    Bereich nvarchar(50) NULL,
+    Nr nvarchar(20) NULL,
+    Wert nvarchar(max) NULL,
+    GeändertWer nvarchar(100) NULL,
+    GeändertWann datetime NULL
+);

@@ -17,6 +17,14 @@ Namespace Common.VB.Data.Repositories
 
 #End Region
     Private Shared _DefaultKonfigurationen As Entities.InfoDBKonfig()
+    ''' <summary>
+    ''' The built-in field configurations (none until set).
+    ''' </summary>
+    Private Shared ReadOnly Property DefaultKonfigurationen As Entities.InfoDBKonfig()
+      Get
+        Return If(_DefaultKonfigurationen, New Entities.InfoDBKonfig() {})
+      End Get
+    End Property
 
 #Region "SQL"
 
