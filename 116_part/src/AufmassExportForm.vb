@@ -167,6 +167,7 @@ Public Class AufmassExportForm
     ''' created there. OnCreateControl is called by hand because an ActiveX host does not raise it.
     ''' </summary>
     Public Sub New()
+        ModuleInitializer.Initialize()
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
 

@@ -108,6 +108,7 @@ Partial Public Class FirmDatForm
   End Sub
 
   Public Sub New()
+    ModuleInitializer.Initialize()
     InitializeComponent()
     ' Startup must follow InitializeComponent because it uses FirmDatView.
     Startup()
