@@ -45,6 +45,15 @@ namespace CS.Tests.WinTelefoniePlus
 
     public class WinTelefoniePlusTests : IClassFixture<Datenbanken>, IDisposable
     {
+        /// <summary>The UI thread's message loop for posted work: queued here, run by Warten on the test thread.</summary>
+        sealed class MessageLoop : SynchronizationContext
+        {
+            readonly System.Collections.Concurrent.ConcurrentQueue<Action> _queue = new System.Collections.Concurrent.ConcurrentQueue<Action>();
+            public override void Post(SendOrPostCallback d, object state) => _queue.Enqueue(() => d(state));
+            public void Run() { while (_queue.TryDequeue(out var a)) a(); }
+        }
+        static readonly MessageLoop _loop = new MessageLoop();
+
         readonly DataAccess _da;
         readonly string _feed = Path.GetTempFileName();
         readonly AppSettings _settings = new AppSettings();
@@ -68,8 +77,9 @@ namespace CS.Tests.WinTelefoniePlus
             _frm.Load -= _frm.Evt_frmMain_Load;
             _frm.Show();
             // Evt_frmMain_Load from its licence check on: TAPI, services, event handlers, settings, login and company
-            // (Load runs on the UI thread, whose context is the form's; xunit's own context would post the events elsewhere)
-            SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+            // (Load runs on the UI thread, whose message loop gets the events; Mono marshals a WindowsFormsSynchronizationContext
+            // to the thread that first used one, so this thread's loop is stood in by a queue that Warten works off)
+            SynchronizationContext.SetSynchronizationContext(_loop);
             TapiApp.Initialize("WinTelefoniePlus");
             _settings.DataAccess = _da;
             Set("_AppSettings", _settings);
@@ -127,7 +137,7 @@ namespace CS.Tests.WinTelefoniePlus
         static void Warten(Func<bool> until)
         {
             var ende = DateTime.Now.AddSeconds(5);
-            while (!until() && DateTime.Now < ende) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+            while (!until() && DateTime.Now < ende) { _loop.Run(); Application.DoEvents(); System.Threading.Thread.Sleep(20); }
             Assert.True(until());
         }
 
