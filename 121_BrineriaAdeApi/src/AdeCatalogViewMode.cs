@@ -17,5 +17,9 @@ namespace Brineria.Ade.Api
         /// Baumansicht
         /// </summary>
         Tree,
+        /// <summary>
+        /// Artikelsuche
+        /// </summary>
+        SearchArticle,
     }
 }

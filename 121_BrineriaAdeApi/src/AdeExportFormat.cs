@@ -53,6 +53,10 @@ namespace Brineria.Ade.Api
         /// <summary>
         /// Textdatei
         /// </summary>
-        Text
+        Text,
+        /// <summary>
+        /// Zip-Archiv: GAEB-XML mit den Bildern der Positionen
+        /// </summary>
+        Zip
     }
 }

@@ -24,6 +24,7 @@ namespace Brineria.Ade.Api
         private const string mFormatValueWord = "word";
         private const string mFormatValueWord97 = "word97";
         private const string mFormatValueExcel = "excel";
+        private const string mFormatValueZip = "zip";
 
         [Obsolete("Altes XML-Format. Soll nicht mehr verwendet werden")]
         private const string mFormatValueXmlDb = "xmldb";
@@ -191,6 +192,11 @@ namespace Brineria.Ade.Api
                 case AdeExportFormat.Text:
                     {
                         paramList.Add(new System.Collections.Generic.KeyValuePair<string, string>(mFormatName, mFormatValueText));
+                        break;
+                    }
+                case AdeExportFormat.Zip:
+                    {
+                        paramList.Add(new System.Collections.Generic.KeyValuePair<string, string>(mFormatName, mFormatValueZip));
                         break;
                     }
                 default:

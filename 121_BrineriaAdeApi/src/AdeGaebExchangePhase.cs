@@ -25,5 +25,9 @@ namespace Brineria.Ade.Api
         /// X-83/G83 Stammdaten + Leistungsverzeichnis + Angebotsabgabe + Zuschlagserteilung
         /// </summary>
         D83,
+        /// <summary>
+        /// X-82, derselbe Wert wie D82
+        /// </summary>
+        X82 = D82,
     }
 }
