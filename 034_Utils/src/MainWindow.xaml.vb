@@ -267,7 +267,7 @@ Partial Public Class MainWindow
         End Try
     End Sub
 
-    Private Async Function DownloadDataAsync(source As Brineria.Ade.Api.AdeExportSource) As Threading.Tasks.Task
+    Private Async Function DownloadDataAsync(source As Brineria.Ade.Api.AdeExportSource) As System.Threading.Tasks.Task
         Try
             VM.DownloadLäuft = True
             ' A new GUID per download keeps parallel exports from overwriting each other's

@@ -22,7 +22,8 @@ Public Class AdeApiManager
 
     Sub New(logger As AdeApiLoggerBase)
         mLogger = logger
-        mAdeApi = New AdeApi(AdeApiUrl, SoftwareIdCodex, AdeApiVersion, mLogger)
+        ' The setting AdeApiUrl of the program's config file points the client at another server.
+        mAdeApi = New AdeApi(If(System.Configuration.ConfigurationManager.AppSettings("AdeApiUrl"), AdeApiUrl), SoftwareIdCodex, AdeApiVersion, mLogger)
     End Sub
 
     ''' <summary>

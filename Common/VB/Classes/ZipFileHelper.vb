@@ -32,5 +32,26 @@ Public Class ZipFileHelper
         End Try
     End Function
 
+    ''' <summary>
+    ''' Entpackt alle Einträge unter pstrPfadImZip ("" = alle) mit ihren Unterordnern nach pstrZielOrdner; Fehler in prefstrErrMsg
+    ''' </summary>
+    Public Shared Function ExtractToDirectory(pstrZipFile As String, pstrZielOrdner As String, penuOverwrite As Overwrite, pstrPfadImZip As String,
+                                              ByRef prefstrErrMsg As String, pProgress As ProgressViewModel) As Boolean
+        prefstrErrMsg = ""
+        Try
+            Using zip As ZipArchive = ZipFile.OpenRead(pstrZipFile)
+                For Each entry In zip.Entries.Where(Function(e) e.FullName.StartsWith(If(pstrPfadImZip, ""), StringComparison.InvariantCultureIgnoreCase) AndAlso e.Name <> "")
+                    Dim lstrZiel = Path.Combine(pstrZielOrdner, entry.FullName.Substring(If(pstrPfadImZip, "").Length).TrimStart("/"c))
+                    Directory.CreateDirectory(Path.GetDirectoryName(lstrZiel))
+                    entry.ExtractToFile(lstrZiel, penuOverwrite = Overwrite.Always)
+                Next
+            End Using
+            Return True
+        Catch ex As Exception
+            prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
+            Return False
+        End Try
+    End Function
+
 End Class
 End Namespace
