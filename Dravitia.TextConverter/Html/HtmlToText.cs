@@ -45,9 +45,22 @@ namespace Dravitia.TextConverter.Html
                 return;
             }
             var block = BlockElements.Contains(node.Name);
-            if (block && text.Length > 0 && text[text.Length - 1] != '\n') text.Append('\n');
+            if (block) EndLine(text);
             foreach (var child in node.ChildNodes) Append(child, text);
-            if (block && text.Length > 0 && text[text.Length - 1] != '\n') text.Append('\n');
+            if (block) EndLine(text);
+        }
+
+        /// <summary>Ends the current line unless it is empty; a line of blanks only (whitespace between blocks) is dropped.</summary>
+        private static void EndLine(StringBuilder text)
+        {
+            var end = text.Length;
+            while (end > 0 && (text[end - 1] == ' ' || text[end - 1] == '\t')) end--;
+            if (end == 0 || text[end - 1] == '\n')
+            {
+                text.Length = end;
+                return;
+            }
+            text.Append('\n');
         }
     }
 }
