@@ -531,9 +531,10 @@ namespace Dravitia.GAEB.Validation.GAEBXML
             var executingAssembly = System.Reflection.Assembly.GetExecutingAssembly();
             foreach (var resource in resourcePaths)
             {
-                // If the name does not match an embedded resource, this returns null and the read
-                // below fails.
+                // A schema that is not embedded (the standard's files are not shipped) is left out:
+                // the settings then validate against the schemas that are there.
                 var xsdStream = executingAssembly.GetManifestResourceStream(resource);
+                if (xsdStream == null) continue;
                 XmlSchema schema = XmlSchema.Read(xsdStream, (s, e) =>
                 {
                     // Ignore any validation errors which might appear due to missing settings in schema documents:
