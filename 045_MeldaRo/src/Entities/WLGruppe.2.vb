@@ -6,7 +6,7 @@ Namespace Entities
   ''' POCO-Entity-Class for WLGruppe
   ''' </summary>
   <Serializable>
-  Public Class WLGruppe
+  Partial Public Class WLGruppe
 
 #Region "Properties"
 
@@ -17,8 +17,6 @@ Namespace Entities
     Public Property Aufschlag As Decimal
 
     Public Property Beschreibung As String
-
-    Public Property Bezeichnung As String
 
     Public Property Bilanzkonto As String
 
@@ -34,15 +32,7 @@ Namespace Entities
 
     Public Property Funktionstexte As Boolean
 
-    ''' <summary>
-    ''' GetByGruppe matches on Gruppe. Zaehler, the record number below, is the key that GetById,
-    ''' Update and Delete use.
-    ''' </summary>
-    Public Property Gruppe As String
-
     Public Property Gutschrkonto As Decimal
-
-    Public Property Hauptgruppe As String
 
     Public Property Kommission As Decimal
 
@@ -83,11 +73,6 @@ Namespace Entities
     Public Property VKonto_ext As Decimal
 
     Public Property WertePruefen As Boolean
-
-    ''' <summary>
-    ''' RecordNr
-    ''' </summary>
-    Public Property Zaehler As Integer
 
 #End Region
 

@@ -6,7 +6,7 @@ Namespace Entities
     ''' Node of a group tree: HauptWLGruppe points to the parent and UnterWLGruppen holds the
     ''' children. GetRootWLGruppe treats a group with an empty Gruppe as the root.
     ''' </summary>
-    Public Class WLGruppe
+    Partial Public Class WLGruppe
         Inherits PropertyChangedBase
 
 #Region " Properties "

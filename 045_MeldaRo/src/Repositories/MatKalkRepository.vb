@@ -336,7 +336,7 @@ Namespace Repositories
             Dim intIndex As Integer = Me.AllEntities.FindIndex(Function(o) o.Nummer = pEntity.Nummer)
             ' An unknown number is ignored without any message.
             If intIndex >= 0 Then
-                Me.AllEntities(intIndex) = Common.ExtensionMethods.ObjectExtensions.Copy(Of Entities.MatKalk)(pEntity)
+                Me.AllEntities(intIndex) = Common.VB.ExtensionMethods.ObjectExtensions.Copy(Of Entities.MatKalk)(pEntity)
             End If
         End Sub
     End Class

@@ -943,6 +943,10 @@ Public Class DataAccess
         Undefined
         SQL
         JET
+        ' The same two providers under the names that 045's data layer uses.
+        SQLServer = SQL
+        MSSQL = SQL
+        Access = JET
     End Enum
 #End Region
 End Class
