@@ -130,7 +130,65 @@ CREATE TABLE SArtik_Lieferantendaten (
 
 CREATE TABLE SLeist_Stammdaten (
     LeistNr nvarchar(20) NOT NULL PRIMARY KEY,
-    AngelegtWer nvarchar(50) NULL
+    AngelegtWer nvarchar(50) NULL,
+    -- 045 MeldaRo LeistungRepository (the columns 066 reads)
+    RecordNr int NULL,
+    Kurztext nvarchar(255) NULL,
+    Langtext nvarchar(max) NULL,
+    Warengruppe nvarchar(50) NULL,
+    Mengeneinheit nvarchar(50) NULL,
+    Festpreis float NULL,
+    MatKosten float NULL,
+    Materialgruppe int NULL,
+    Lohnminuten float NULL,
+    Lohngruppe int NULL,
+    Fremdkosten float NULL,
+    Fremdgruppe int NULL
+);
+
+-- 045 MeldaRo: calculation groups that LeistungRepository hangs on each service (Lohn-, Mat-, FremdKalkRepository)
+CREATE TABLE Firmen_LohnKalk (
+    Nummer int NULL,
+    Bezeichnung nvarchar(50) NULL,
+    BezLohn float NULL,
+    Gemeinkosten float NULL,
+    FixeLGK float NULL,
+    Gewinn float NULL,
+    VerLohn float NULL,
+    DefaultLohngruppe bit NULL,
+    AuslTag float NULL
+);
+
+CREATE TABLE Firmen_MatKalk (
+    Nummer int NULL,
+    Bezeichnung nvarchar(50) NULL,
+    Gemeinkosten float NULL,
+    Gewinn float NULL,
+    DefaultMatgruppe bit NULL
+);
+
+CREATE TABLE Firmen_FremdKalk (
+    Nummer int NULL,
+    Bezeichnung nvarchar(50) NULL,
+    Gemeinkosten float NULL,
+    Gewinn float NULL,
+    DefaultFremdgruppe bit NULL
+);
+
+-- 045 MeldaRo: pictures of a service (LeistungBildRepository)
+CREATE TABLE SLeist_Bilder2 (
+    RecordNr int NULL,
+    LeistNr nvarchar(20) NULL,
+    BildPfad nvarchar(255) NULL,
+    Notizen nvarchar(max) NULL
+);
+
+-- 045 MeldaRo: the user's order of services (LeistungReihenfolgeRepository)
+CREATE TABLE SLeist_Reihenfolge (
+    RecordNr int NULL,
+    LeistNr nvarchar(20) NULL,
+    BenutzerNr int NULL,
+    ReihenfolgeNr int NULL
 );
 
 CREATE TABLE SLeist_Materialauflistung (

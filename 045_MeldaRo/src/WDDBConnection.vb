@@ -219,4 +219,8 @@ Public Enum DBType
   ''' </summary>
   JET = 2
 
+  ' the same two under the names that 066's start uses
+  MSSQL = SQL
+  JET_OLDB = JET
+
 End Enum
