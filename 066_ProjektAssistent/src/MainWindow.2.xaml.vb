@@ -10,7 +10,7 @@ Imports ProjektAssistent.Classes
 
 Partial Public Class MainWindow
 
-Private Async Sub Evt_MainWindow_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+Private Async Sub Evt_MainWindow_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
   Try
     ' A non-empty ProjektPosXMLText counts as already closed, so no prompts are shown and only the
     ' view state is stored.

@@ -51,10 +51,6 @@ Public Class MainWindow
 
 #Region "Window Events"
 
-    <DebuggerStepThrough> _
-    Private Async Sub Evt_MainWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
-    End Sub
-
     ''' <summary>
     ''' Order matters: the view states must be registered before RestoreViewState can apply them.
     ''' Errors are shown instead of breaking the load.
@@ -88,14 +84,14 @@ Public Class MainWindow
 
             If WindowState = WindowState.Minimized Then
                 'minimize
-                Global.Common.Classes.WindowHelper.EnableWindow(hwnd)
-                Global.Common.Classes.WindowHelper.MinimizeWindow(hwnd)
-                Global.Common.Classes.WindowHelper.DisableWindow(hwnd)
+                Global.Common.VB.Classes.WindowHelper.EnableWindow(hwnd)
+                Global.Common.VB.Classes.WindowHelper.MinimizeWindow(hwnd)
+                Global.Common.VB.Classes.WindowHelper.DisableWindow(hwnd)
             ElseIf _eStatePrev = WindowState.Minimized Then
                 'restore
-                Global.Common.Classes.WindowHelper.EnableWindow(hwnd)
-                Global.Common.Classes.WindowHelper.RestoreWindow(hwnd)
-                Global.Common.Classes.WindowHelper.DisableWindow(hwnd)
+                Global.Common.VB.Classes.WindowHelper.EnableWindow(hwnd)
+                Global.Common.VB.Classes.WindowHelper.RestoreWindow(hwnd)
+                Global.Common.VB.Classes.WindowHelper.DisableWindow(hwnd)
             End If
             _eStatePrev = Me.WindowState
 

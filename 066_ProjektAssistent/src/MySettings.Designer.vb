@@ -2,6 +2,8 @@ Option Strict On
 Option Explicit On
 
 
+Namespace My
+
 <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "11.0.0.0"), _
  Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
 Partial Friend NotInheritable Class MySettings
@@ -207,3 +209,13 @@ Partial Friend NotInheritable Class MySettings
         End Set
     End Property
 End Class
+
+<Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+Friend Module MySettingsProperty
+    Friend ReadOnly Property Settings() As Global.ProjektAssistent.My.MySettings
+        Get
+            Return Global.ProjektAssistent.My.MySettings.Default
+        End Get
+    End Property
+End Module
+End Namespace

@@ -15,7 +15,7 @@ Namespace Classes
         ''' with the sources, then the stack traces. With pbolLimitMsg only the last 15 trace lines
         ''' are kept. Errors while formatting are caught and reported in place of the text.
         ''' </summary>
-        Public Shared Function GetErrMsg(pEx As Exception, pbolLimitMsg As Boolean) As String
+        Public Shared Function GetErrMsg(pEx As Exception, Optional pbolLimitMsg As Boolean = False) As String
             Dim strErrMsg As String = ""
 
             'Liste der Stacktrace-Zeilen
@@ -300,6 +300,14 @@ Namespace Classes
         End Function
 
 #End Region
+
+        ''' <summary>
+        ''' Shows an error text in the message box on the UI thread; the task ends when it is closed.
+        ''' </summary>
+        Public Shared Function ShowErrAsync(pstrErrMsg As String) As System.Threading.Tasks.Task
+            Return System.Windows.Application.Current.Dispatcher.InvokeAsync(
+                Sub() Global.Common.Dialogs.CdMsgBox.ShowMsg(pstrErrMsg, "Fehlermeldung", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)).Task
+        End Function
 
     End Class
 

@@ -832,10 +832,14 @@ Namespace Entities
             End Set
         End Property
         Public Const PosArtEnumPropertyName As String = "PosArtEnum"
-        Public ReadOnly Property PosArtEnum As EnumPositionArt
+        Public Property PosArtEnum As EnumPositionArt
             Get
                 Return GetPosArtEnum(Me.PosArt)
             End Get
+            Set(value As EnumPositionArt)
+                ' the kind's letter; POSITION_LEER clears it
+                Me.PosArt = If(value = EnumPositionArt.POSITION_LEER, "", ChrW(value))
+            End Set
         End Property
 
         ''' <summary>
@@ -1381,6 +1385,27 @@ Namespace Entities
             POSITION_TITEL = Asc("T") '84
             POSITION_UMBRUCH = Asc("U")
             POSITION_ZUSCHLAG = Asc("Z")
+
+            ' the same kinds under the names that 066 uses
+            Artikel = POSITION_ARTIKEL
+            LVBaustein = POSITION_BAUSTEIN
+            Datum = POSITION_DATUM
+            Gewerk = POSITION_GEWERK
+            Hauptposition = POSITION_HAUPTPOSITION
+            Interna = POSITION_INFO
+            Kurztext = POSITION_KURZTEXT
+            Leistung = POSITION_LEISTUNG
+            ManuellePosition = POSITION_MANUELL
+            Nachtrag = POSITION_NACHTRAG
+            Los = POSITION_LOS
+            TechnPlatz = POSITION_PLATZ
+            Summe = POSITION_SUMME
+            Titel = POSITION_TITEL
+            Umbruch = POSITION_UMBRUCH
+            Zuschlag = POSITION_ZUSCHLAG
+            Untertitel = POSITION_TITEL
+            Baugruppe = POSITION_BAUSTEIN
+            Neu = POSITION_LEER
         End Enum
 
         ''' <summary>

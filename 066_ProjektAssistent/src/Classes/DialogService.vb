@@ -43,6 +43,17 @@ Public Class DialogService
     End Sub
 
     ''' <summary>
+    ''' Shows the view of pDataContext (DialogView's templates) modally; the view model closes it by setting its DialogResult.
+    ''' </summary>
+    Public Function ShowDlg(pDataContext As Object, pstrTitle As String, Optional pbolShowInTaskbar As Boolean = False) As Boolean Implements IDialogService.ShowDlg
+        Dim dlg As New Views.DialogView With {.Title = pstrTitle, .ShowInTaskbar = pbolShowInTaskbar, .DataContext = pDataContext, .Content = pDataContext}
+        SetTelerikTheme(dlg, AppSettings.Instance.TelerikTheme)
+        AddHandler CType(pDataContext, ComponentModel.INotifyPropertyChanged).PropertyChanged,
+            Sub(sender, e) If e.PropertyName = "DialogResult" AndAlso dlg.IsVisible Then dlg.DialogResult = pDataContext.DialogResult
+        Return dlg.ShowDialog().GetValueOrDefault()
+    End Function
+
+    ''' <summary>
     ''' Private, so instances come only from Instance or from the Friend setter.
     ''' </summary>
     Private Sub New()
@@ -64,10 +75,10 @@ Public Class DialogService
     End Function
 
 
-    Function ShowMsg(pstrMessageBoxText As String, pstrCaption As String, Optional penuButton As MsgButton = MsgButton.OK, Optional penuIcon As MsgImage = MsgImage.Information, Optional penuDefaultResult As MsgResult = MsgResult.OK) As MsgResult Implements IDialogService.ShowMsg
+    Function ShowMsg(pstrMessageBoxText As String, pstrCaption As String, Optional penuButton As MsgButton = MsgButton.OK, Optional penuIcon As MsgImage = MsgImage.None, Optional penuDefaultResult As MsgResult = MsgResult.None) As MsgResult Implements IDialogService.ShowMsg
         Dim enuResult As MsgResult = False
         Try
-            Dim res As MessageBoxResult = CdMsgBox.ShowMsg(pstrMessageBoxText, pstrCaption, penuButton, penuIcon, penuDefaultResult)
+            Dim res As MessageBoxResult = CdMsgBox.ShowMsg(pstrMessageBoxText, pstrCaption, CType(penuButton, MessageBoxButton), CType(penuIcon, MessageBoxImage), CType(penuDefaultResult, MessageBoxResult))
             enuResult = res
         Catch ex As Exception
             MessageBox.Show(Common.Classes.ErrorHelper.GetErrMsg(ex, True), "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
@@ -75,7 +86,7 @@ Public Class DialogService
         Return enuResult
     End Function
 
-    Public Function ShowMsg(pstrMessageBoxText As String, pstrCaption As String, pstrDetails As String, pstrDetailsCaption As String, Optional penuButton As MsgButton = MsgButton.OK, Optional penuIcon As MsgImage = MsgImage.Information, Optional penuDefaultResult As MsgResult = MsgResult.OK) As MsgResult Implements IDialogService.ShowMsg
+    Public Function ShowMsg(pstrMessageBoxText As String, pstrCaption As String, pstrDetails As String, pstrDetailsCaption As String, Optional penuButton As MsgButton = MsgButton.OK, Optional penuIcon As MsgImage = MsgImage.None, Optional penuDefaultResult As MsgResult = MsgResult.None) As MsgResult Implements IDialogService.ShowMsg
         Dim enuResult As MsgResult = False
         Try
             Dim res As MessageBoxResult = CdMsgBox.ShowMsg(pstrMessageBoxText, pstrCaption, pstrDetails, pstrDetailsCaption, penuButton, penuIcon, penuDefaultResult)
@@ -86,7 +97,7 @@ Public Class DialogService
         Return enuResult
     End Function
 
-    Public Function ShowOpt(pstrMessageBoxText As String, pstrCaption As String, plisOptions As IEnumerable(Of String), pintDefaultOption As Integer, Optional penuIcon As MsgImage = MsgImage.Information) As Integer Implements IDialogService.ShowOpt
+    Public Function ShowOpt(pstrMessageBoxText As String, pstrCaption As String, plisOptions As IEnumerable(Of String), pintDefaultOption As Integer, Optional penuIcon As MsgImage = MsgImage.None) As Integer Implements IDialogService.ShowOpt
         ' -1 is returned when the dialog throws, so it cannot be read as a chosen option index.
         Dim intRes As Integer = -1
         Try

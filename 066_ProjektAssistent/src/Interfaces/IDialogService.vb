@@ -9,7 +9,7 @@ Namespace Interfaces
 Public Interface IDialogService
   Inherits IDialogServiceBase
 
-  Function ShowDlg(ByVal pDataContext As Object, ByVal pstrTitle As String, ByVal pbolShowInTaskbar As Boolean) As Boolean
+  Function ShowDlg(ByVal pDataContext As Object, ByVal pstrTitle As String, Optional ByVal pbolShowInTaskbar As Boolean = False) As Boolean
   Sub SetTelerikTheme(ByVal pDlg As Window, ByVal pstrTelerikTheme As String)
 End Interface
 End Namespace

@@ -15,5 +15,8 @@ Public Class SaveMessage
         Me.Tag = pTag
     End Sub
     Public Property Tag As Object
+    ' set by the receiver that saved: whether it succeeded, and whether the sender should stop
+    Public Property Success As Boolean
+    Public Property Cancel As Boolean
 End Class
 End Namespace

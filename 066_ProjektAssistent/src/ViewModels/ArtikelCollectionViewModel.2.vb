@@ -122,6 +122,9 @@ Namespace ViewModels
 
 #Region " Artikel [Property Region]"
 
+        ' the running load's cancellation (set by MainWindowViewModel.ArtikelAktualisierenAsync)
+        Public Property CancellationTokenSource As System.Threading.CancellationTokenSource
+
         Public Const ArtikelPropertyName As String = "Artikel"
 
         Private _Artikel As New ObservableCollection(Of ArtikelViewModel)

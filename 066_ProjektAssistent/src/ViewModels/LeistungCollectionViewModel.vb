@@ -135,6 +135,9 @@ Public Class LeistungCollectionViewModel
         End Get
     End Property
 
+    ' the running load's cancellation (set by MainWindowViewModel.LeistungenAktualisierenAsync)
+    Public Property CancellationTokenSource As System.Threading.CancellationTokenSource
+
     Public Const LeistungenPropertyName As String = "Leistungen"
     Private _Leistungen As New ObservableCollection(Of LeistungViewModel)
     Public Property Leistungen As ObservableCollection(Of LeistungViewModel)
@@ -567,7 +570,7 @@ Public Class LeistungCollectionViewModel
                 intIndex = Math.Max(0, Math.Min(Leistungen.Count, pintIndex + 1))
             End If
             ' Objecte in der Source-Liste klonen, da die Vorlagen-PosVMs nicht in die Datenbank gespeichert werden sollen
-            Dim lisVMsClone As List(Of LeistungViewModel) = Common.ExtensionMethods.ObjectExtensions.Copy(plisLeistungenVMs)
+            Dim lisVMsClone As List(Of LeistungViewModel) = Common.VB.ExtensionMethods.ObjectExtensions.Copy(plisLeistungenVMs)
             ' Inserting backwards at a fixed index keeps the copies in their original order. A,B,C
             ' at index 4: C goes in, then B before it, then A, giving A,B,C at 4..6.
             For I As Integer = lisVMsClone.Count - 1 To 0 Step -1

@@ -42,59 +42,6 @@ Partial Public Class MainWindowViewModel
   ''' Liste mit Artikeln laden
   ''' </summary>
   ''' <param name="force">Auswahl nach dem Laden wiederherstellen</param>
-  Private Async Function ArtikelAktualisierenAsync(wlGruppeModel As WLGruppe, force As Boolean) As Task
-
-    Try
-      ArtikelListVM.IsBusyLoading = True
-      ' The token source is shared with the Leistungen load, so starting either load cancels
-      ' whichever load is still running. A cancelled load ends in the empty
-      ' OperationCanceledException catch.
-      If Not IsNothing(CancellationTokenSource) Then
-        CancellationTokenSource.Cancel()
-      End If
-      CancellationTokenSource = New Threading.CancellationTokenSource()
-
-      ' Record numbers are captured before ClearSelection, which would otherwise lose them. They
-      ' are captured only when force is True.
-      Dim selektierteArtikel As List(Of Integer) = Nothing
-      If force Then
-        selektierteArtikel = (From vm In ArtikelListVM.SelektierteArtikel
-                              Select vm.Model.RecordNr).ToList
-      End If
-      ArtikelListVM.ClearSelection(False)
-
-      Dim error1 As New Ref(Of String)
-      Dim artikelListe As List(Of Artikel)
-      artikelListe = Await ArtikelLadenAsync(wlGruppeModel.Gruppe, Konfig.ReihenfolgeBenutzerSpez,
-                                             BenutzerNr, error1, CancellationTokenSource.Token)
-
-      ArtikelListVM.ArtikelAktualisieren(artikelListe)
-      ' The first item is selected by default. If selection numbers were captured, the next step
-      ' replaces this default; an empty list leaves nothing selected.
-      If ArtikelListVM.Artikel.Count > 0 Then
-        ArtikelListVM.SetSelectedItem(ArtikelListVM.Artikel(0), True)
-      End If
-
-      If Not IsNothing(selektierteArtikel) AndAlso selektierteArtikel.Count > 0 Then
-        ArtikelListVM.SelectByLINQ(Function(vm) selektierteArtikel.Contains(vm.Model.RecordNr))
-      End If
-
-      ' Load errors come back through error1 instead of as an exception. The busy flag is cleared
-      ' before the message is shown.
-      ArtikelListVM.IsBusyLoading = False
-      Dim errorText As String = error1.Value
-      If Not String.IsNullOrEmpty(errorText) Then
-        Dim msg As String = "Fehler beim Laden der Artikel aus der Datenbank"
-        DialogService.Instance.ShowMsg(msg, "Fehlermeldung", $"{msg}{vbNewLine}{vbNewLine}{errorText}", "Details", MsgButton.OK, MsgImage.Error)
-      End If
-
-    Catch ex As OperationCanceledException
-    Catch ex As Exception
-      ArtikelListVM.IsBusyLoading = False
-      DialogService.Instance.ShowErr(ex, "", MsgButton.OK)
-    End Try
-
-  End Function
 
 #End Region 'Aufgaben
 
@@ -118,59 +65,6 @@ Partial Public Class MainWindowViewModel
   ''' Liste mit Leistungen laden
   ''' </summary>
   ''' <param name="force">Auswahl nach dem Laden wiederherstellen</param>
-  Private Async Function LeistungenAktualisierenAsync(wlGruppeModel As WLGruppe, force As Boolean) As Task
-
-    Try
-      LeistungenVM.IsBusyLoading = True
-      If Not IsNothing(CancellationTokenSource) Then
-        CancellationTokenSource.Cancel()
-      End If
-      CancellationTokenSource = New Threading.CancellationTokenSource()
-
-      Dim selektierteLeistungen As List(Of Integer) = Nothing
-      If force Then
-        selektierteLeistungen = (From vm In LeistungenVM.SelektierteLeistungen
-                                 Select vm.Model.RecordNr).ToList
-      End If
-      LeistungenVM.ClearSelection(False)
-
-      Dim error1 As New Ref(Of String)
-      Dim leistungen As List(Of Leistung)
-      leistungen = Await LeistungenLadenAsync(wlGruppeModel.Gruppe, Konfig.ReihenfolgeBenutzerSpez,
-                                              BenutzerNr, error1, CancellationTokenSource.Token)
-
-      LeistungenVM.LeistungenAktualisieren(leistungen)
-      If LeistungenVM.Leistungen.Count > 0 Then
-        LeistungenVM.SetSelectedItem(LeistungenVM.Leistungen(0), True)
-      End If
-
-      If Not IsNothing(selektierteLeistungen) AndAlso selektierteLeistungen.Count > 0 Then
-        LeistungenVM.SelectByLINQ(Function(vm) selektierteLeistungen.Contains(vm.Model.RecordNr))
-      End If
-
-      ' The watermark appears only when the group has no Leistungen and no subgroups; otherwise it
-      ' is empty.
-      LeistungenVM.WatermarkText =
-        If(leistungen.Count <= 0 And wlGruppeModel.UnterWLGruppen.Count <= 0,
-                                            "Diese Leistungen sind nicht im " &
-                                            "Standard-Leistungspaket enthalten." & vbNewLine &
-                                            "Bitte fragen Sie bei Ihrem Softwarelieferanten nach.", "")
-
-      LeistungenVM.IsBusyLoading = False
-      Dim errorText As String = error1.Value
-      If Not String.IsNullOrEmpty(errorText) Then
-        Dim msg As String = "Fehler beim Laden der Leistungen aus der Datenbank"
-        DialogService.Instance.ShowMsg(msg, "Fehlermeldung", $"{msg}{vbNewLine}{vbNewLine}{errorText}",
-                                       "Details", MsgButton.OK, MsgImage.Error)
-      End If
-
-    Catch ex As OperationCanceledException
-    Catch ex As Exception
-      LeistungenVM.IsBusyLoading = False
-      DialogService.Instance.ShowErr(ex, "", MsgButton.OK)
-    End Try
-
-  End Function
 
 #End Region 'Leistungen
 
@@ -223,6 +117,10 @@ Partial Public Class MainWindowViewModel
 
   End Sub
 
+  Private Sub Cmd_TabIndexChanging(e As RoutedEventArgs)
+    TabControl_PreviewSelectionChangedAsync(Me, e)
+  End Sub
+
   Private Async Sub WLGruppeVM_GruppeChangingAsync(sender As Object, e As WLGruppeChangingEventArgs)
 
     Try
@@ -248,7 +146,7 @@ Partial Public Class MainWindowViewModel
   ''' <summary>
   ''' Reihenfolge des aktuellen Tabs speichern
   ''' </summary>
-  Private Async Function ReihenfolgeSpeichernAsync() As Task(Of Boolean)
+  Public Async Function ReihenfolgeSpeichernAsync() As Task(Of Boolean)
 
     Try
       ' Tab 0 is Leistungen, 1 is Artikel and 2 is Titel. Any other index saves nothing and
@@ -270,17 +168,6 @@ Partial Public Class MainWindowViewModel
 
   End Function
 
-  ''' <summary>
-  ''' Bestätigungsfenster anzeigen, wenn der Benutzer das Reihenfolge-Tab verlassen oder die Anwendung
-  ''' beenden will, aber noch nicht gespeicherte Änderungen vorliegen
-  ''' </summary>
-  Private Function ReihenfolgeSpeichernBestaetigen() As Boolean
-    Dim dsr = DialogService.Instance.ShowMsg("Die Reihenfolgedaten wurden geändert und nicht gespeichert." & vbNewLine &
-                                             "Sollen die Änderungen jetzt gespeichert werden?", "Reihenfolgedaten",
-                                             MsgButton.YesNo, MsgImage.Question)
-    ' Only Yes counts as consent; any other result means do not save.
-    Return dsr = MsgResult.Yes
-  End Function
 
 #End Region 'Option Benutzerproject.bezogen
 

@@ -542,7 +542,7 @@ Partial Public Class MainWindowViewModel
 
       ' Reloads only the active tab for the newly chosen group. The Titel tab ignores the group.
       Try
-         mwlGruppe = pMsg.Value
+         mwlGruppe = pMsg.NewItems.FirstOrDefault()
          'Leistungen, Artikel oder Titel neu einlesen:
          Select Case Me.TabIndex
             Case TabIndexLeistungen
@@ -741,6 +741,8 @@ Partial Public Class MainWindowViewModel
    Private Sub Cmd_Confirm(ByVal pbolCloseDlg As Boolean)
 
       Try
+         ' die neuen Positionen als XML-Text für den Aufrufer (App schreibt ihn nach XMLDateiPfad)
+         _ProjektPosXMLText = ProjektAssistentXML.CreateXMLText(Me.NeueProjektPosVM.ProjektPositionen.Select(Me.AlleProjektPosVM.PosDictFunc).ToList)
          'Fenster selbst schliessen: Notwendig, solange kein dialogähnliches Fenster-Service vorhanden ist
          If pbolCloseDlg Then Me.CloseDlg(False)
 
@@ -792,7 +794,7 @@ Partial Public Class MainWindowViewModel
       Dim strErrMsgAsynchValue As Common.Classes.Ref(Of String)
 
       Try
-         lstCancellationTokenSource = New Threading.CancellationTokenSource()
+         lstCancellationTokenSource = New System.Threading.CancellationTokenSource()
          If pbolRestoreSelection Then
             lisLeistungIds = (From l As LeistungViewModel In Me.LeistungenVM.SelektierteLeistungen
                               Select l.Model.RecordNr).ToList
@@ -826,7 +828,7 @@ Partial Public Class MainWindowViewModel
             DialogService.Instance.ShowMsg("Fehler beim Zugriff auf die Leistungen in der Datenbank", "Fehlermeldung",
                                            String.Concat("Fehler beim Zugriff auf die Leistungen in der Datenbank", vbNewLine, vbNewLine, mstrErrMsg), "Details",
                                            MsgButton.OK, MsgImage.Error)
-            Me.LeistungenVM.LeistungsListe.Clear()
+            Me.LeistungenVM.Leistungen.Clear()
          End If
 
          lstCancellationTokenSource.Dispose()
@@ -952,7 +954,7 @@ Partial Public Class MainWindowViewModel
       Dim strErrMsgAsynchValue As Common.Classes.Ref(Of String)
 
       Try
-         lstCancellationTokenSource = New Threading.CancellationTokenSource()
+         lstCancellationTokenSource = New System.Threading.CancellationTokenSource()
          If pbolRestoreSelection Then
             lisArtikelIds = (From o As ArtikelViewModel In Me.ArtikelListVM.SelektierteArtikel
                              Select o.Model.RecordNr).ToList
@@ -1203,16 +1205,16 @@ Partial Public Class MainWindowViewModel
             ' Each position is projected to PosArt, Nr, Bez, SollMenge and IstMenge for the
             ' collection's update. The binding flags restrict the reflection to the anonymous
             ' object's own public instance properties.
-            Await .ProjektPositionenAktualisierenAsync(lisProjektPos, Function(vm As ProjektPositionViewModel) Common.ExtensionMethods.ObjectExtensions.AsDictionary(
+            Await .ProjektPositionenAktualisierenAsync(lisProjektPos, Function(vm As ProjektPositionViewModel) Common.VB.ExtensionMethods.ObjectExtensions.AsDictionary(
                                                                          New With {.PosArt = vm.Model.PosArt,
                                                                                    .Nr = vm.Model.Nr,
                                                                                    .Bez = vm.Model.Bezeichnung,
                                                                                    .SollMenge = vm.Model.SollMenge,
                                                                                    .IstMenge = vm.Model.IstMenge},
                                                                          BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.Public))
-            If .ProjektPos.Count > 0 Then
+            If .ProjektPositionen.Count > 0 Then
                ' After loading, the last position in the list is selected.
-               .SetSelectedItem(.ProjektPos(.ProjektPos.Count - 1))
+               .SetSelectedItem(.ProjektPositionen(.ProjektPositionen.Count - 1))
             End If
          End With
       End If

@@ -227,7 +227,7 @@ Public Class ProjektPositionCollectionViewModel
     Private Sub Cmd_Delete()
         Try
             If SelektierteProjektPositionen.Count = 0 Then
-                DialogService.Instance.ShowMsg("Sie haben keine Projekt-Position ausgewählt.", "Projekt-Position löschen", MsgButton.OK, Common.Interfaces.MsgImage.Warning,
+                DialogService.Instance.ShowMsg("Sie haben keine Projekt-Position ausgewählt.", "Projekt-Position löschen", MsgButton.OK, MsgImage.Warning,
                                                MsgResult.OK)
                 Exit Sub
             End If
@@ -242,7 +242,7 @@ Public Class ProjektPositionCollectionViewModel
             strMsg = strMsg & vbCrLf & vbCrLf & SelektierteProjektPositionenText
 
             ' Any answer other than Yes, including closing the dialog, cancels the deletion.
-            objRes = DialogService.Instance.ShowMsg(strMsg, " Projekt-Position löschen", MsgButton.YesNo, Common.Interfaces.MsgImage.Information, MsgResult.OK)
+            objRes = DialogService.Instance.ShowMsg(strMsg, " Projekt-Position löschen", MsgButton.YesNo, MsgImage.Information, MsgResult.OK)
             If objRes <> MsgResult.Yes Then Exit Sub
 
             ' Positions are only flagged IsDeleted, not removed from the collection. The selection
@@ -409,6 +409,17 @@ Public Class ProjektPositionCollectionViewModel
         OnPropertyChanged(SelektierteProjektPositionenTextPropertyName)
     End Sub
 
+    ''' <summary>
+    ''' The fields of a position for the caller's XML (PosArt, Nr, Bez, SollMenge, IstMenge).
+    ''' </summary>
+    Public Property PosDictFunc As Func(Of ProjektPositionViewModel, Dictionary(Of String, Object))
+
+    Public Function ProjektPositionenAktualisierenAsync(plisProjektPositionen As List(Of ProjektPosition), pfctPosDict As Func(Of ProjektPositionViewModel, Dictionary(Of String, Object))) As Task
+        PosDictFunc = pfctPosDict
+        ProjektPositionenAktualisieren(plisProjektPositionen)
+        Return Task.FromResult(0)
+    End Function
+
     Public Sub ProjektPositionenAktualisieren(plisProjektPositionen As List(Of ProjektPosition))
         Try
             ' Nothing is treated as an empty list, giving an empty collection.
@@ -426,27 +437,15 @@ Public Class ProjektPositionCollectionViewModel
     ''' Being an Async Sub, it returns to the caller at the first Await. Callers cannot wait for the
     ''' renumbering and refresh below.
     ''' </summary>
-    Public Async Sub ProjektPositionenVMsEinfuegen(plisProjektPosVMs As List(Of ProjektPositionViewModel), pintIndex As Integer, pbolDuplikatsAbfrage As Boolean)
+    Public Async Sub ProjektPositionenVMsEinfuegen(plisProjektPosVMs As List(Of ProjektPositionViewModel), pintIndex As Integer, Optional pbolDuplikatsAbfrage As Boolean = False)
         Dim intAnzAbrlPos As Integer = -1
 
-        ' Abrechnungspositionen einfügen
-        Dim lisSammelRechnungsPosModelle As List(Of ProjektPosition) = New List(Of ProjektPosition)
-        ' The models to insert from all view models are collected into one list and passed in a
-        ' single call.
-        For Each ProjektPosition As ProjektPositionViewModel In plisProjektPosVMs
-            lisSammelRechnungsPosModelle.AddRange(ProjektPosition.ModelsToInsert)
+        ' Die Positionen am Ziel einfügen (ohne Ziel, Index -1, am Ende), in ihrer Reihenfolge
+        If pintIndex < 0 OrElse pintIndex > ProjektPositionen.Count Then pintIndex = ProjektPositionen.Count
+        For Each ppvm As ProjektPositionViewModel In plisProjektPosVMs
+            ProjektPositionen.Insert(pintIndex, ppvm)
+            pintIndex += 1
         Next
-        intAnzAbrlPos = Await ViewModelLocator.LeistungsPositionenEinfuegen(lisSammelRechnungsPosModelle)
-
-        ' The dialog appears only when at least one position was added. Yes asks for the billing
-        ' to be shown.
-        If intAnzAbrlPos > 0 Then
-            Dim msgRes As MsgResult = DialogService.Instance.ShowMsg("In die Abrechnung wurden " & intAnzAbrlPos & " Positionen aufgenommen.", "Positionen in Abrechnung eingefügt.",
-                                                                     MsgButton.YesNo, Common.Interfaces.MsgImage.Question)
-            If msgRes = MsgResult.Yes Then
-                Messenger.Default.Send(Of InAbrechnungAnzeigenMessage)(New InAbrechnungAnzeigenMessage(True))
-            End If
-        End If
 
         ' Titel umbennenen, die die Nummer "Titel" aus MultiEdit bekommen haben
         TitelNummernAnpassen()
@@ -480,7 +479,7 @@ Public Class ProjektPositionCollectionViewModel
         End Try
     End Sub
 
-    Public Sub SetSelectedItem(pItemVM As ProjektPositionViewModel, pbolScrollIntoView As Boolean)
+    Public Sub SetSelectedItem(pItemVM As ProjektPositionViewModel, Optional pbolScrollIntoView As Boolean = True)
         Try
             Dim msgNotify As SetSelectedItemMessage = New SetSelectedItemMessage(Me, pItemVM, pbolScrollIntoView, Nothing)
             Messenger.Default.Send(Of SetSelectedItemMessage)(msgNotify, ViewModelId)

@@ -19,8 +19,6 @@ Namespace Views
         Public Shared ReadOnly ViewId As String = Guid.NewGuid.ToString.ToUpper
         Private Property DragOverOccured As Boolean = False
 
-        Friend WithEvents radgrdTitel As RadGridView
-
         Public Sub New()
             ' This call is required by the designer.
             InitializeComponent()

@@ -6,8 +6,6 @@ Namespace Views
     Public Class TitelEditView
         Inherits ViewBase
 
-        Friend WithEvents txtNr As TextBox
-
         Public Sub New()
             ' This call is required by the designer.
             InitializeComponent()

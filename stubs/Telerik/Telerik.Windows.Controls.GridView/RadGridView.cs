@@ -21,6 +21,16 @@ namespace Telerik.Windows.Controls
     /// <summary>Telerik data grid: a plain WPF <see cref="DataGrid"/> with the Telerik names for its settings.</summary>
     public class RadGridView : GridViewDataControl
     {
+        /// <summary>Grid commands queued for ExecutePendingCommand.</summary>
+        public Collection<ICommand> PendingCommands { get; } = new Collection<ICommand>();
+
+        /// <summary>Runs the queued commands on this grid, in order, and empties the queue.</summary>
+        public void ExecutePendingCommand()
+        {
+            foreach (var command in PendingCommands.ToList())
+                if (command is RoutedCommand routed) routed.Execute(null, this); else command.Execute(null);
+            PendingCommands.Clear();
+        }
     }
 }
 

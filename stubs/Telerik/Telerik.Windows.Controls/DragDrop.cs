@@ -232,5 +232,10 @@ namespace Telerik.Windows.DragDrop.Behaviors
                 return dataObject.GetDataPresent(format.FullName) ? dataObject.GetData(format.FullName) : dataObject.GetData(format);
             return format.IsInstanceOfType(data) ? data : null;
         }
+
+        public static bool GetDataPresent(object data, string format, bool autoConvert) => GetData(data, format, autoConvert) != null;
+
+        public static object GetData(object data, string format, bool autoConvert)
+            => data is IDataObject dataObject && dataObject.GetDataPresent(format) ? dataObject.GetData(format) : null;
     }
 }
