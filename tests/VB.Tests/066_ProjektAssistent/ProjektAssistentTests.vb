@@ -1,0 +1,36 @@
+Imports MeldaRo.Entities
+Imports ProjektAssistent.Classes
+Imports ProjektAssistent.ViewModels
+Imports Xunit
+
+Namespace ProjektAssistentPositionen
+
+    ''' <summary>
+    ''' 066's job without its window: positions dropped into the list of new positions (at the drop target, or at the
+    ''' end without one), then the confirm's XML for the caller (ProjektAssistentXML, the fields of MainWindowViewModel's
+    ''' projection).
+    ''' </summary>
+    Public Class ProjektAssistentTests
+
+        Private Shared Function PosVM(pstrNr As String, pstrBez As String, pdblSoll As Double) As ProjektPositionViewModel
+            Return New ProjektPositionViewModel(New ProjektPosition With {.PosArtEnum = ProjektPosition.EnumPositionArt.Leistung, .Nr = pstrNr, .Bezeichnung = pstrBez, .SollMenge = pdblSoll})
+        End Function
+
+        <Fact>
+        Public Sub GewaehltePositionen_AlsXMLFuerDenAufrufer()
+            Dim vmNeu As New ProjektPositionCollectionViewModel(False, Nothing, True)
+            vmNeu.ProjektPositionenVMsEinfuegen(New List(Of ProjektPositionViewModel) From {PosVM("L-100", "Dachrinne", 12.5), PosVM("L-300", "Schneefang", 4)}, -1)
+            vmNeu.ProjektPositionenVMsEinfuegen(New List(Of ProjektPositionViewModel) From {PosVM("L-200", "Fallrohr", 3)}, 1)
+
+            Dim strXML = ProjektAssistentXML.CreateXMLText(vmNeu.ProjektPositionen.Select(
+                Function(vm) New Dictionary(Of String, Object) From {{"PosArt", vm.Model.PosArt}, {"Nr", vm.Model.Nr}, {"Bez", vm.Model.Bezeichnung},
+                                                                     {"SollMenge", vm.Model.SollMenge}, {"IstMenge", vm.Model.IstMenge}}).ToList)
+
+            Dim lisPos = XDocument.Parse(strXML).Root.Elements("Pos").ToList
+            Assert.Equal({"L-100", "L-200", "L-300"}, lisPos.Select(Function(p) p.Element("Nr").Value))
+            Assert.Equal("L", lisPos(1).Element("PosArt").Value)
+            Assert.Equal("Fallrohr", lisPos(1).Element("Bez").Value)
+            Assert.Equal(12.5, Double.Parse(lisPos(0).Element("SollMenge").Value, Globalization.CultureInfo.InvariantCulture))
+        End Sub
+    End Class
+End Namespace
