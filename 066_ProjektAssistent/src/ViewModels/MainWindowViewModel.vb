@@ -741,7 +741,9 @@ Partial Public Class MainWindowViewModel
    Private Sub Cmd_Confirm(ByVal pbolCloseDlg As Boolean)
 
       Try
-         ' die neuen Positionen als XML-Text für den Aufrufer (App schreibt ihn nach XMLDateiPfad)
+         ' die noch ausgewählten Einträge übernehmen, dann die neuen Positionen als XML-Text für den Aufrufer
+         ' (App schreibt ihn nach XMLDateiPfad)
+         Me.SelektierteEintraegeUebernehmen()
          _ProjektPosXMLText = ProjektAssistentXML.CreateXMLText(Me.NeueProjektPosVM.ProjektPositionen.Select(Me.AlleProjektPosVM.PosDictFunc).ToList)
          'Fenster selbst schliessen: Notwendig, solange kein dialogähnliches Fenster-Service vorhanden ist
          If pbolCloseDlg Then Me.CloseDlg(False)

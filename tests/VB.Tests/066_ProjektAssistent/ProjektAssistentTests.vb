@@ -12,8 +12,13 @@ Namespace ProjektAssistentPositionen
     ''' </summary>
     Public Class ProjektAssistentTests
 
+        ' a service picked from the list, made a position as the drop's converter does (IValueConverter can't load under Mono)
         Private Shared Function PosVM(pstrNr As String, pstrBez As String, pdblSoll As Double) As ProjektPositionViewModel
-            Return New ProjektPositionViewModel(New ProjektPosition With {.PosArtEnum = ProjektPosition.EnumPositionArt.Leistung, .Nr = pstrNr, .Bezeichnung = pstrBez, .SollMenge = pdblSoll})
+            Dim vmPos As New ProjektPositionViewModel(New ProjektPosition)
+            vmPos.Model.LeistungZuweisen(New Leistung With {.LeistNr = pstrNr, .Kurztext = pstrBez, .Mengeneinheit = "m",
+                                         .MatKalk = New MatKalk, .FremdKalk = New FremdKalk, .LohnKalk = New LohnKalk})
+            vmPos.Model.SollMenge = pdblSoll
+            Return vmPos
         End Function
 
         <Fact>
