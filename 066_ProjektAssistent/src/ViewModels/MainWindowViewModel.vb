@@ -744,7 +744,7 @@ Partial Public Class MainWindowViewModel
          ' die noch ausgewählten Einträge übernehmen, dann die neuen Positionen als XML-Text für den Aufrufer
          ' (App schreibt ihn nach XMLDateiPfad)
          Me.SelektierteEintraegeUebernehmen()
-         _ProjektPosXMLText = ProjektAssistentXML.CreateXMLText(Me.NeueProjektPosVM.ProjektPositionen.Select(Me.AlleProjektPosVM.PosDictFunc).ToList)
+         _ProjektPosXMLText = ProjektAssistentXML.CreateXMLText(Me.NeueProjektPosVM.ProjektPositionen.Where(Function(vm) Not vm.IsDropTarget).Select(Me.AlleProjektPosVM.PosDictFunc).ToList)
          'Fenster selbst schliessen: Notwendig, solange kein dialogähnliches Fenster-Service vorhanden ist
          If pbolCloseDlg Then Me.CloseDlg(False)
 
@@ -1219,6 +1219,8 @@ Partial Public Class MainWindowViewModel
                .SetSelectedItem(.ProjektPositionen(.ProjektPositionen.Count - 1))
             End If
          End With
+         ' das Ziel für die gewählten Positionen (vor der Position LfdNr des Aufrufers)
+         Me.NeueProjektPosVM.DropTargetEinfuegen(pintLfdNr)
       End If
 
    End Function

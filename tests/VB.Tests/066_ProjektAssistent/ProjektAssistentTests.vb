@@ -24,10 +24,12 @@ Namespace ProjektAssistentPositionen
         <Fact>
         Public Sub GewaehltePositionen_AlsXMLFuerDenAufrufer()
             Dim vmNeu As New ProjektPositionCollectionViewModel(False, Nothing, True)
-            vmNeu.ProjektPositionenVMsEinfuegen(New List(Of ProjektPositionViewModel) From {PosVM("L-100", "Dachrinne", 12.5), PosVM("L-300", "Schneefang", 4)}, -1)
+            vmNeu.DropTargetEinfuegen(7)
+            ' dropped on the target (as the view finds it), then one more before the second
+            vmNeu.ProjektPositionenVMsEinfuegen(New List(Of ProjektPositionViewModel) From {PosVM("L-100", "Dachrinne", 12.5), PosVM("L-300", "Schneefang", 4)}, vmNeu.ProjektPositionen.IndexOf(vmNeu.DropTarget))
             vmNeu.ProjektPositionenVMsEinfuegen(New List(Of ProjektPositionViewModel) From {PosVM("L-200", "Fallrohr", 3)}, 1)
 
-            Dim strXML = ProjektAssistentXML.CreateXMLText(vmNeu.ProjektPositionen.Select(
+            Dim strXML = ProjektAssistentXML.CreateXMLText(vmNeu.ProjektPositionen.Where(Function(vm) Not vm.IsDropTarget).Select(
                 Function(vm) New Dictionary(Of String, Object) From {{"PosArt", vm.Model.PosArt}, {"Nr", vm.Model.Nr}, {"Bez", vm.Model.Bezeichnung},
                                                                      {"SollMenge", vm.Model.SollMenge}, {"IstMenge", vm.Model.IstMenge}}).ToList)
 
