@@ -175,6 +175,17 @@ CREATE TABLE Firmen_FremdKalk (
     DefaultFremdgruppe bit NULL
 );
 
+-- 045 MeldaRo: commodity groups (WLGruppeRepository; 066 starts on the root group "")
+CREATE TABLE Waren_WLGruppe (
+    Zaehler int NULL,
+    Gruppe nvarchar(30) NULL,
+    Bezeichnung nvarchar(255) NULL,
+    Hauptgruppe nvarchar(30) NULL,
+    LieferantNr nvarchar(50) NULL,
+    Untergruppen bit NULL,
+    Bild nvarchar(255) NULL
+);
+
 -- 045 MeldaRo: pictures of a service (LeistungBildRepository)
 CREATE TABLE SLeist_Bilder2 (
     RecordNr int NULL,

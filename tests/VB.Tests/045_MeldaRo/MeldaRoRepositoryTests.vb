@@ -41,6 +41,11 @@ Namespace MeldaRoRepositories
                 repoLeistung.PropertiesFilter.Add(strSpalte)
             Next
 
+            ' the group the assistant starts on, then the services of the group picked below it
+            Dim repoGruppe As New WLGruppeRepository(Verbindung([Shared].SqlServerStandIn.Password))
+            repoGruppe.Insert(New WLGruppe With {.Zaehler = 1, .Gruppe = "DACH", .Bezeichnung = "Dacharbeiten", .Hauptgruppe = ""}, strErr)
+            Assert.True(strErr = "", strErr)
+            Assert.Equal("Dacharbeiten", repoGruppe.GetByGruppe("dach", strErr).Bezeichnung)
             Dim lisLeistungen = repoLeistung.GetListByWarengruppe("DACH", True, 104, strErr)
 
             Assert.True(strErr = "", strErr)
