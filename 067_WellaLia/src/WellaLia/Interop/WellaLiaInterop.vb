@@ -7,6 +7,7 @@ Imports WellaLia.Classes
 Imports WellaLia.Interop.Classes
 Imports WellaLia.Interop.Lists
 Imports WellaLia.Interop.Mapping
+Imports Mapper = WellaLia.Interop.Mapping.Mapper
 
 Namespace WellaLia.Interop
 

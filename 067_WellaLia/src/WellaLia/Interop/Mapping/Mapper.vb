@@ -50,6 +50,7 @@ Namespace WellaLia.Interop.Mapping
 			' Each type pair is registered in both directions; the list mappings in
 			' WellaLiaInterop depend on these element maps.
 			CreateMap(Of Date, Date?).ConvertUsing(New DateTimeConverter())
+            CreateMap(Of Global.WellaLia.Classes.Artikel, Classes.Artikel)()
             CreateMap(Of Global.WellaLia.Classes.ArtikelMenge, Classes.ArtikelMenge)()
             CreateMap(Of Classes.ArtikelMenge, Global.WellaLia.Classes.ArtikelMenge)()
             CreateMap(Of Global.WellaLia.Classes.ArtikelPreis, Classes.ArtikelPreis)()
