@@ -1141,3 +1141,34 @@ CREATE TABLE [Plan_GeräteVerwaltung] (
     [Alarm] datetime NULL,
     [Auftrag] nvarchar(15) NULL
 );
+
+-- 127 (Preis-Upload: order positions and their supplier rows, BestellPositionRepository / BestellLieferantRepository)
+CREATE TABLE Bestell_Positionen (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BestellNr] nvarchar(8) NULL,
+    [PosNr] int NULL,
+    [PosArt] nvarchar(1) NULL,
+    [Nr] nvarchar(20) NULL,
+    [Kurztext] nvarchar(80) NULL,
+    [Langtext] ntext NULL,
+    [Menge] float NULL,
+    [Einheit] nvarchar(6) NULL,
+    [Preiseinheit] int NULL,
+    [LieferDatum] datetime NULL
+);
+CREATE TABLE Bestell_Lieferanten (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BestellPosNr] int NULL,
+    [PosNr] int NULL,
+    [LieferantNr] nvarchar(7) NULL,
+    [LieferNr] nvarchar(20) NULL,
+    [PreisProEinheit] float NULL,
+    [LieferantName] nvarchar(50) NULL,
+    [LieferDatum] datetime NULL,
+    [Bevorzugt] bit NULL,
+    [Menge] float NULL,
+    [Angefragt] bit NULL,
+    [Bestellt] bit NULL,
+    [Teilmengen] bit NULL,
+    [Preiseinheit] int NULL
+);

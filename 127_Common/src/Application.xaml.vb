@@ -208,7 +208,7 @@ Partial Public Class Application
             ' Any exception, including a duplicate argument, is shown and logged, and the function
             ' returns False.
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
-            Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+            Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
         End Try
 
     End Function

@@ -62,6 +62,33 @@ Public Class BestellPosLieferViewModel : Inherits PropertyChangedBase
         End Set
     End Property
 
+    ''' <summary>
+    ''' The grid's columns: supplier article number, quantity, old price (the supplier row's) and name of the position.
+    ''' </summary>
+    Public ReadOnly Property LieferNr As String
+        Get
+            Return _BestellLieferantenModel.LieferNr
+        End Get
+    End Property
+
+    Public ReadOnly Property Menge As Double
+        Get
+            Return _BestellPositionenModel.Menge
+        End Get
+    End Property
+
+    Public ReadOnly Property LieferPreis As Double
+        Get
+            Return _BestellLieferantenModel.PreisProEinheit
+        End Get
+    End Property
+
+    Public ReadOnly Property LieferName As String
+        Get
+            Return _BestellPositionenModel.Kurztext
+        End Get
+    End Property
+
     Private Sub Evt_BestellLieferanten_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
         Dim Bla As String = e.PropertyName
 
