@@ -102,7 +102,7 @@ static class Program
 
                 // The typed client gets an HttpClient from the factory, and user, password and
                 // shop URL are passed from the parsed arguments.
-                services.AddHttpClient<IDSClient>((httpClient, sp) =>
+                services.AddHttpClient<IDSClient, IDSClient>((httpClient, sp) =>
                 {
                     var appSettings = sp.GetRequiredService<IOptions<AppSettings>>().Value;
                     var clientargs = sp.GetRequiredService<CommandLineArguments>();
