@@ -37,6 +37,12 @@ namespace MvvmDialogs
             var window = (Window)Activator.CreateInstance(_dialogTypeLocator.Locate(viewModel));
             window.DataContext = viewModel;
             window.Owner = WindowOf(ownerViewModel);
+            // a DialogResult set by the view model closes the window with it
+            viewModel.PropertyChanged += (s, e) =>
+            {
+                if (e.PropertyName == nameof(IModalDialogViewModel.DialogResult) && viewModel.DialogResult != null && window.IsVisible)
+                    window.DialogResult = viewModel.DialogResult;
+            };
             window.ShowDialog();
             return viewModel.DialogResult;
         }

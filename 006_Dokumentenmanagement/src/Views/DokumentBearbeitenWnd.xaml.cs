@@ -28,6 +28,9 @@ namespace Dokumentenmanagement.Views
 
         private void DokumentBearbeitenWnd_Closing(object sender, CancelEventArgs e)
         {
+            // The view model applies and saves the pending changes (and may cancel this close).
+            (DataContext as Viewmodels.DokumentBearbeitenVM)?.WindowClosingCommand.Execute(e);
+
             // A cancelled close leaves the window open, so its layout is not stored yet.
             if (e.Cancel)
                 return;
