@@ -32,14 +32,15 @@ namespace CS.Tests.WinArchivDMSSettings
             andere.Update(new XWinArchivDMSGlobalEinstellungen { DokuInDBSpeichern = true }, 999, ref err);
 
             vm.OcrAktivierungEnum = VM.EnumOcrAktivierung.OcrToolAutoStart;
-            Assert.Equal(new[] { "OCRTextErkennung", "OCRToolAutoStart" }, vm.GeaenderteEinstellungen);
+            vm.Einstellungen.Tesseract_Dir = @"C:\Tesseract";    // a field of the window
+            Assert.Equal(new[] { "OCRTextErkennung", "OCRToolAutoStart", "Tesseract_Dir" }, vm.GeaenderteEinstellungen);
             var repo = new XWinArchivDMSGlobalEinstellungenRepository(DA);
             vm.GeaenderteEinstellungen.ForEach(repo.PropertiesFilter.Add);
             repo.Update(vm.Einstellungen, 999, ref err);
             Assert.Equal("", err);
 
             var gelesen = new XWinArchivDMSGlobalEinstellungenRepository(DA).Get(999, ref err);
-            Assert.Equal((false, true, true), (gelesen.OCRTextErkennung, gelesen.OCRToolAutoStart, gelesen.DokuInDBSpeichern));
+            Assert.Equal((false, true, true, @"C:\Tesseract"), (gelesen.OCRTextErkennung, gelesen.OCRToolAutoStart, gelesen.DokuInDBSpeichern, gelesen.Tesseract_Dir));
         }
 
         [Fact]

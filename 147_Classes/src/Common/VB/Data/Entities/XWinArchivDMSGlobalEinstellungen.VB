@@ -373,6 +373,86 @@ Public Class XWinArchivDMSGlobalEinstellungen
 #End Region 'Allgemein
 #End Region 'Eigenschaften
 
+#Region "Globale Einstellungen (Fenster von WinArchivDMSSettings)"
+    Private _Default_DB_Name As String = ""
+    Public Property Default_DB_Name As String
+        Get
+            Return _Default_DB_Name
+        End Get
+        Set(value As String)
+            If Not String.Equals(value, _Default_DB_Name) Then
+                _Default_DB_Name = value
+                OnPropertyChanged(NameOf(Default_DB_Name))
+            End If
+        End Set
+    End Property
+
+    Private _Default_Mandant As String = ""
+    Public Property Default_Mandant As String
+        Get
+            Return _Default_Mandant
+        End Get
+        Set(value As String)
+            If Not String.Equals(value, _Default_Mandant) Then
+                _Default_Mandant = value
+                OnPropertyChanged(NameOf(Default_Mandant))
+            End If
+        End Set
+    End Property
+
+    Private _Tesseract_Dir As String = ""
+    Public Property Tesseract_Dir As String
+        Get
+            Return _Tesseract_Dir
+        End Get
+        Set(value As String)
+            If Not String.Equals(value, _Tesseract_Dir) Then
+                _Tesseract_Dir = value
+                OnPropertyChanged(NameOf(Tesseract_Dir))
+            End If
+        End Set
+    End Property
+
+    Private _Default_Ansichten_global As Boolean = False
+    Public Property Default_Ansichten_global As Boolean
+        Get
+            Return _Default_Ansichten_global
+        End Get
+        Set(value As Boolean)
+            If value <> _Default_Ansichten_global Then
+                _Default_Ansichten_global = value
+                OnPropertyChanged(NameOf(Default_Ansichten_global))
+            End If
+        End Set
+    End Property
+
+    Private _Default_Einstellungen_Ansichten_global As Boolean = False
+    Public Property Default_Einstellungen_Ansichten_global As Boolean
+        Get
+            Return _Default_Einstellungen_Ansichten_global
+        End Get
+        Set(value As Boolean)
+            If value <> _Default_Einstellungen_Ansichten_global Then
+                _Default_Einstellungen_Ansichten_global = value
+                OnPropertyChanged(NameOf(Default_Einstellungen_Ansichten_global))
+            End If
+        End Set
+    End Property
+
+    Private _Default_Verknuepfte_Formulare_global As Boolean = False
+    Public Property Default_Verknuepfte_Formulare_global As Boolean
+        Get
+            Return _Default_Verknuepfte_Formulare_global
+        End Get
+        Set(value As Boolean)
+            If value <> _Default_Verknuepfte_Formulare_global Then
+                _Default_Verknuepfte_Formulare_global = value
+                OnPropertyChanged(NameOf(Default_Verknuepfte_Formulare_global))
+            End If
+        End Set
+    End Property
+#End Region
+
 #Region "Enums"
     Public Enum EnumDokumentHinzufuegeAktion As Integer
         <Description("jedes Mal nachfragen, ob das ursprüngliche Dokument gelöscht werden soll")>

@@ -209,6 +209,14 @@ Public Class XWinArchivDMSGlobalEinstellungenRepository
                 End If
             End If
 
+            ' the settings of the WinArchivDMSSettings window, stored for all users under their property names
+            For Each strName In FensterEinstellungen
+                If PropertiesFilter.Count = 0 OrElse PropertiesFilter.Contains(strName) Then
+                    EinstRepo.EinstellungSpeichern(strName, CStr(CallByName(pEntity, strName, CallType.Get)), String.Empty, prefstrErrMsg)
+                    If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Sub
+                End If
+            Next
+
         Catch ex As Exception
             ' Any exception ends up here, for example the one Select raises when
             ' DokumentenAnsichten is Nothing. Settings written before it stay written as far as
@@ -221,6 +229,8 @@ Public Class XWinArchivDMSGlobalEinstellungenRepository
     ''' Liest einen Datenbankeintrag und liefert ihn als Objekt <see cref="XWinArchivDMSGlobalEinstellungen"/> zurück
     ''' </summary>
     ''' <param name="prefstrErrMsg">Out-Parameter für Fehlermeldung</param>
+    Private Shared ReadOnly FensterEinstellungen As String() = {"Default_DB_Name", "Default_Mandant", "Tesseract_Dir", "Default_Ansichten_global", "Default_Einstellungen_Ansichten_global", "Default_Verknuepfte_Formulare_global"}
+
     Public Overrides Function [Get](ByVal pintBenuzterNr As Integer,
                                     ByRef prefstrErrMsg As String) As XWinArchivDMSGlobalEinstellungen
         ' The result object is created only when the first setting is found. With no stored
@@ -539,6 +549,18 @@ Public Class XWinArchivDMSGlobalEinstellungenRepository
                     End If
                 End If
             End If
+
+            For Each strName In FensterEinstellungen
+                If PropertiesFilter.Count = 0 OrElse PropertiesFilter.Contains(strName) Then
+                    Dim einst As Entities.Einstellung = EinstRepo.EinstellungLaden(drGruppenEinstellungen, strName, pintBenuzterNr, prefstrErrMsg)
+                    If Not String.IsNullOrEmpty(prefstrErrMsg) Then Return Nothing
+                    If Not IsNothing(einst) Then
+                        If IsNothing(l) Then l = New XWinArchivDMSGlobalEinstellungen
+                        l.OriginalEinstellungen.Add(einst)
+                        CallByName(l, strName, CallType.Set, einst.Wert)
+                    End If
+                End If
+            Next
 
             ' This line is reached only when no lookup reported an error. It can still be Nothing
             ' if no setting was found.
