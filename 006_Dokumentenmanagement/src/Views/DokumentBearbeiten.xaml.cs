@@ -51,6 +51,12 @@ namespace Dokumentenmanagement.Views
             }
         }
 
+        // The selected documents are the ones the edit panel (MultiDokEdit) shows and changes.
+        private void radgrdDokumente_SelectionChanged(object sender, Telerik.Windows.Controls.SelectionChangeEventArgs e)
+        {
+            VM?.DokumentSelectedCommand.Execute(e);
+        }
+
         private void ParentWindow_Closing(object sender, CancelEventArgs e)
         {
             // Another handler has already cancelled the close, so the window stays open and state
