@@ -243,9 +243,9 @@ Public Class AppSettings
     End Property
     Private Shared _Adresse As FirmenAdresse
 
-    Public Shared Property Projektauswertung As List(Of Projektauswertung)
+    Public Shared Property Projektauswertung As List(Of DataClasses.Projektauswertung)
 
-    Public Shared Property Projektartenauswertung As List(Of Projektauswertung)
+    Public Shared Property Projektartenauswertung As List(Of DataClasses.Projektauswertung)
         Get
             ' Until a value is assigned, this returns the demo list from
             ' DummyDataProjektartenauswertung.
@@ -254,14 +254,14 @@ Public Class AppSettings
             End If
             Return _Projektartenauswertung
         End Get
-        Set(value As List(Of Projektauswertung))
+        Set(value As List(Of DataClasses.Projektauswertung))
             _Projektartenauswertung = value
         End Set
     End Property
-    Private Shared _Projektartenauswertung As List(Of Projektauswertung)
-    Public Shared Property ProjekteAkt As List(Of Projektauswertung)
+    Private Shared _Projektartenauswertung As List(Of DataClasses.Projektauswertung)
+    Public Shared Property ProjekteAkt As List(Of DataClasses.Projektauswertung)
 
-    Public Shared Property AuftragBestand As List(Of AuftragBestand)
+    Public Shared Property AuftragBestand As List(Of DataClasses.AuftragBestand)
 
 
     ''' <summary>
@@ -606,13 +606,13 @@ Public Class AppSettings
 
     Public Shared Property FehlzeitenKalenderjahr As List(Of Plan_Projektdaten)
 
-    Public Shared Property ProjekteAktuell As List(Of PrjVormaske)
+    Public Shared Property ProjekteAktuell As List(Of DataClasses.PrjVormaske)
 
     Public Shared Property BauleiterVelvelor As List(Of String)
         Get
             If IsNothing(_BauleiterVelvelor) Then
                 Dim msg As String = String.Empty
-                Dim repo As New PrjVormaskeRepository(Application.DataAccess)
+                Dim repo As New DataClasses.PrjVormaskeRepository(Application.DataAccess)
                 _BauleiterVelvelor = repo.GetVormaskeDistinctField("Sachbearbeiter", msg)
                 ' Index 0 is the "all" entry, so real values start at index 1.
                 _BauleiterVelvelor.Insert(0, "alle Bauleiter...")
@@ -630,7 +630,7 @@ Public Class AppSettings
         Get
             If IsNothing(_ProjektartVelvelor) Then
                 Dim msg As String = String.Empty
-                Dim repo As New PrjVormaskeRepository(Application.DataAccess)
+                Dim repo As New DataClasses.PrjVormaskeRepository(Application.DataAccess)
                 _ProjektartVelvelor = repo.GetVormaskeDistinctField("Projektart", msg)
                 ' Index 0 is the "all" entry, so real values start at index 1.
                 _ProjektartVelvelor.Insert(0, "alle Projektarten...")
@@ -653,38 +653,38 @@ Public Class AppSettings
 
 #Region "Dummydata"
 
-    Public Shared Function DummyDataProjektauswertung() As List(Of Projektauswertung)
-        Dim list As New List(Of Projektauswertung)
+    Public Shared Function DummyDataProjektauswertung() As List(Of DataClasses.Projektauswertung)
+        Dim list As New List(Of DataClasses.Projektauswertung)
         With list
-            .Add(New Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller, Sanierung Flachdach, Schillerstr. 12", .StundenPlan = 5230, .StundenIst = 5869, .KostenKalk = 55255, .NachKaErbracht = 42386, .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.PrjNr = "17120041", .Suchbegriff = "Schneider Neubau, Horstring 14", .StundenPlan = 3984, .StundenIst = 3799, .KostenKalk = 165346, .NachKaErbracht = 195244, .Bemerkung = "zunächst falsche Solarpanles montiert"})
-            .Add(New Projektauswertung With {.PrjNr = "18010008", .Suchbegriff = "Schmidt Sanierung Fassade, Goethestr. 122a", .StundenPlan = 5230, .StundenIst = 5869, .KostenKalk = 55255, .NachKaErbracht = 42386, .Bemerkung = String.Empty})
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller, Sanierung Flachdach, Schillerstr. 12", .StundenPlan = 5230, .StundenIst = 5869, .KostenKalk = 55255, .NachKaErbracht = 42386, .Bemerkung = String.Empty})
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "17120041", .Suchbegriff = "Schneider Neubau, Horstring 14", .StundenPlan = 3984, .StundenIst = 3799, .KostenKalk = 165346, .NachKaErbracht = 195244, .Bemerkung = "zunächst falsche Solarpanles montiert"})
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "18010008", .Suchbegriff = "Schmidt Sanierung Fassade, Goethestr. 122a", .StundenPlan = 5230, .StundenIst = 5869, .KostenKalk = 55255, .NachKaErbracht = 42386, .Bemerkung = String.Empty})
             ' Demo data: project number 17120038 occurs twice, so consumers cannot assume unique
             ' numbers.
-            .Add(New Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller Sanierung Flachdach, Schillerstr. 12", .StundenPlan = 4722, .StundenIst = 4815, .KostenKalk = 29345, .NachKaErbracht = 23154, .Bemerkung = "Unterbrechung wg. Eisbildung"})
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller Sanierung Flachdach, Schillerstr. 12", .StundenPlan = 4722, .StundenIst = 4815, .KostenKalk = 29345, .NachKaErbracht = 23154, .Bemerkung = "Unterbrechung wg. Eisbildung"})
         End With
         Return list
     End Function
 
-    Public Shared Function DummyDataProjektartenauswertung() As List(Of Projektauswertung)
-        Dim list As New List(Of Projektauswertung)
+    Public Shared Function DummyDataProjektartenauswertung() As List(Of DataClasses.Projektauswertung)
+        Dim list As New List(Of DataClasses.Projektauswertung)
         With list
-            .Add(New Projektauswertung With {.Projektart = "Flachdach Flüssig",
+            .Add(New DataClasses.Projektauswertung With {.Projektart = "Flachdach Flüssig",
                              .StundenPlan = 420, .StundenIst = 345,
                              .KostenKalk = 55255, .Erbracht = 42386,
                              .Berechnet = 32235, .Bezahlt = 30114, .RechnungLetzte = New Date(2017, 12, 4),
                              .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.Projektart = "Flachdach Bitumen",
+            .Add(New DataClasses.Projektauswertung With {.Projektart = "Flachdach Bitumen",
              .StundenPlan = 430, .StundenIst = 511,
              .KostenKalk = 115742, .Erbracht = 136671,
              .Berechnet = 31164, .Bezahlt = 28163, .RechnungLetzte = New Date(2017, 11, 14),
              .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.Projektart = "Steildach",
+            .Add(New DataClasses.Projektauswertung With {.Projektart = "Steildach",
              .StundenPlan = 276, .StundenIst = 0,
              .KostenKalk = 29345, .Erbracht = 23154,
              .Berechnet = 0, .Bezahlt = 0, .RechnungLetzte = New Date(2018, 1, 16),
              .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.Projektart = "Reparaturen",
+            .Add(New DataClasses.Projektauswertung With {.Projektart = "Reparaturen",
              .StundenPlan = 404, .StundenIst = 114,
              .KostenKalk = 12145, .Erbracht = 10599,
              .Berechnet = 0, .Bezahlt = 0, .RechnungLetzte = New Date(2018, 2, 6),
@@ -693,26 +693,26 @@ Public Class AppSettings
         Return list
     End Function
 
-    Public Shared Function DummyDataProjekteAktuell() As List(Of Projektauswertung)
+    Public Shared Function DummyDataProjekteAktuell() As List(Of DataClasses.Projektauswertung)
 
-        Dim list As New List(Of Projektauswertung)
+        Dim list As New List(Of DataClasses.Projektauswertung)
         With list
-            .Add(New Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller, Sanierung Flachdach, Schillerstr. 12",
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller, Sanierung Flachdach, Schillerstr. 12",
                                              .StundenPlan = 420, .StundenIst = 345,
                                              .KostenKalk = 55255, .Erbracht = 42386,
                                              .Berechnet = 32235, .Bezahlt = 30114, .RechnungLetzte = New Date(2017, 12, 4),
                                              .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.PrjNr = "17120041", .Suchbegriff = "Schneider Neubau, Horstring 14",
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "17120041", .Suchbegriff = "Schneider Neubau, Horstring 14",
                                              .StundenPlan = 430, .StundenIst = 511,
                                              .KostenKalk = 115742, .Erbracht = 136671,
                                              .Berechnet = 31164, .Bezahlt = 28163, .RechnungLetzte = New Date(2017, 11, 14),
                                              .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.PrjNr = "18010008", .Suchbegriff = "Schmidt Sanierung Fassade, Goethestr. 122a",
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "18010008", .Suchbegriff = "Schmidt Sanierung Fassade, Goethestr. 122a",
                                              .StundenPlan = 276, .StundenIst = 0,
                                              .KostenKalk = 29345, .Erbracht = 23154,
                                              .Berechnet = 0, .Bezahlt = 0, .RechnungLetzte = New Date(2018, 1, 16),
                                              .Bemerkung = String.Empty})
-            .Add(New Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller Sanierung Flachdach, Schillerstr. 12",
+            .Add(New DataClasses.Projektauswertung With {.PrjNr = "17120038", .Suchbegriff = "Müller Sanierung Flachdach, Schillerstr. 12",
                                              .StundenPlan = 404, .StundenIst = 114,
                                              .KostenKalk = 12145, .Erbracht = 10599,
                                              .Berechnet = 0, .Bezahlt = 0, .RechnungLetzte = New Date(2018, 2, 6),
@@ -721,15 +721,15 @@ Public Class AppSettings
         Return list
     End Function
 
-    Public Shared Function DummyDataAuftragBestand() As List(Of AuftragBestand)
+    Public Shared Function DummyDataAuftragBestand() As List(Of DataClasses.AuftragBestand)
 
-        Dim list As New List(Of AuftragBestand)
+        Dim list As New List(Of DataClasses.AuftragBestand)
         With list
-            .Add(New AuftragBestand With {.PrjNr = "18010031", .Suchbegriff = "Eduard Spranger Gymnasium LD",
+            .Add(New DataClasses.AuftragBestand With {.PrjNr = "18010031", .Suchbegriff = "Eduard Spranger Gymnasium LD",
                                              .SummeAuftrag = 200967, .StundenSoll = 2800})
-            .Add(New AuftragBestand With {.PrjNr = "18010033", .Suchbegriff = "Technologie-Zentrum LU",
+            .Add(New DataClasses.AuftragBestand With {.PrjNr = "18010033", .Suchbegriff = "Technologie-Zentrum LU",
                                              .SummeAuftrag = 92235, .StundenSoll = 1640})
-            .Add(New AuftragBestand With {.PrjNr = "18010041", .Suchbegriff = "Postbank LU",
+            .Add(New DataClasses.AuftragBestand With {.PrjNr = "18010041", .Suchbegriff = "Postbank LU",
                                              .SummeAuftrag = 29589, .StundenSoll = 930})
         End With
         Return list

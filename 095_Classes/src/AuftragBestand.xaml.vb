@@ -3,7 +3,7 @@ Imports System.Xaml
 Imports Classes.DataClasses
 Imports Common.VB.Dialogs
 Imports System.Windows
-Imports telerik = Telerik.Windows.Controls
+Imports Telerik.Windows.Controls
 
 Public Class AuftragBestand
 
@@ -32,7 +32,7 @@ Public Class AuftragBestand
    Private Sub Event_radbtnExport_Click(sender As Object, e As RoutedEventArgs)
       Try
          ' Leaves the list unchecked for any sender other than a RadButton.
-         If TypeOf sender Is telerik.RadButton Then
+         If TypeOf sender Is RadButton Then
             ' prüfen, ob eine Datenbasis vorliegt
             If IsNothing(radgrdAuftragBestand.ItemsSource) OrElse
                CType(radgrdAuftragBestand.ItemsSource, List(Of Classes.DataClasses.AuftragBestand)).Count = 0 Then

@@ -108,9 +108,9 @@ Public Class ProjekteAktuell
 
             If Not TypeOf sender Is RadButton Then Exit Sub
 
-            ' The cast assumes ItemsSource is a List(Of Projektauswertung). SetItemSource only
+            ' The cast assumes ItemsSource is a List(Of DataClasses.Projektauswertung). SetItemSource only
             ' ever assigns AppSettings.ProjekteAkt or Nothing.
-            If IsNothing(radgrdProjekteAktuell.ItemsSource) OrElse CType(radgrdProjekteAktuell.ItemsSource, List(Of Projektauswertung)).Count = 0 Then
+            If IsNothing(radgrdProjekteAktuell.ItemsSource) OrElse CType(radgrdProjekteAktuell.ItemsSource, List(Of DataClasses.Projektauswertung)).Count = 0 Then
                 CdMsgBox.ShowMsg("Es liegen keine Daten für den (Excel-)Datenexport vor." & vbNewLine & "Bitte rufen Sie zunächst die gewünschten Daten ab und versuchen es anschließend erneut.", "keine Daten für den Export...", MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.None)
                 Exit Sub
             End If
@@ -164,7 +164,7 @@ Public Class ProjekteAktuell
 
             Dim bolBuch As Boolean = sender Is radlstitmDruckenAktPrjBuch
 
-            Dim retAuswList As List(Of Projektauswertung)
+            Dim retAuswList As List(Of DataClasses.Projektauswertung)
 
             Dim rgrdSortCol As SortDescriptorCollection = radgrdProjekteAktuell.SortDescriptors
 
@@ -198,7 +198,7 @@ Public Class ProjekteAktuell
     ''' Returns a new list sorted by the named field, and only for the fields listed below. Other
     ''' columns (the three erbracht details, WertSchoepfung) fall through to Return Nothing.
     ''' </summary>
-    Public Function SortProjAktList(ByVal pstrFieldName As String, ByVal pSortDir As System.ComponentModel.ListSortDirection) As List(Of Projektauswertung)
+    Public Function SortProjAktList(ByVal pstrFieldName As String, ByVal pSortDir As System.ComponentModel.ListSortDirection) As List(Of DataClasses.Projektauswertung)
         Try
             Select Case pstrFieldName.ToUpper
 
@@ -338,7 +338,7 @@ Public Class ProjekteAktuell
 
             If IsNothing(radgrdProjekteAktuell.SelectedItem) Then Exit Sub
 
-            Dim clsPrjAusw As Projektauswertung = CType(radgrdProjekteAktuell.SelectedItem, Projektauswertung)
+            Dim clsPrjAusw As DataClasses.Projektauswertung = CType(radgrdProjekteAktuell.SelectedItem, DataClasses.Projektauswertung)
 
             Dim intStatusId As Integer
             ' The Tag is parsed to an Integer and compared against PrjStatus. A Tag that does not
@@ -445,7 +445,7 @@ Public Class ProjekteAktuell
 
             Next
 
-            Dim clsPrjAusw As Projektauswertung = CType(radgrdProjekteAktuell.SelectedItem, Projektauswertung)
+            Dim clsPrjAusw As DataClasses.Projektauswertung = CType(radgrdProjekteAktuell.SelectedItem, DataClasses.Projektauswertung)
 
             Dim prjVormaskeRepository As New PrjVormaskeRepository(Application.DataAccess)
             Dim strMessage = String.Empty
@@ -556,7 +556,7 @@ Public Class ProjekteAktuell
         Try
 
             '// Liste leeren, um Neufüllung vornehmen zu können!
-            AppSettings.ProjekteAkt = New List(Of Projektauswertung)
+            AppSettings.ProjekteAkt = New List(Of DataClasses.Projektauswertung)
 
             ' Demo mode skips the database and both filters.
             If AppSettings.DemoModus Then
@@ -590,7 +590,7 @@ Public Class ProjekteAktuell
             ' On a load error the list is left empty and no filtering or evaluation runs.
             If Not String.IsNullOrEmpty(mErrMsg) Then
                 MessageBox.Show("Fehler beim Laden der Projekt-Daten." & vbNewLine & mErrMsg, "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
-                AppSettings.ProjekteAkt = New List(Of Projektauswertung)
+                AppSettings.ProjekteAkt = New List(Of DataClasses.Projektauswertung)
                 Exit Sub
             End If
 
@@ -610,7 +610,7 @@ Public Class ProjekteAktuell
                         End If
                     End If
 
-                    AppSettings.ProjekteAkt.Add(New Projektauswertung() With {.PrjNr = A.PrjRepNr, .Suchbegriff = A.Suchbegriff, .Status = strStatus, .Bauleiter = A.Sachbearbeiter, .Projektart = A.Projektart})
+                    AppSettings.ProjekteAkt.Add(New DataClasses.Projektauswertung() With {.PrjNr = A.PrjRepNr, .Suchbegriff = A.Suchbegriff, .Status = strStatus, .Bauleiter = A.Sachbearbeiter, .Projektart = A.Projektart})
 
                 Next
 
@@ -657,7 +657,7 @@ Public Class ProjekteAktuell
     Private Sub GetDataDemo()
         Try
             '// Liste leeren, um Neufüllung vornehmen zu können!
-            AppSettings.ProjekteAkt = New List(Of Projektauswertung)
+            AppSettings.ProjekteAkt = New List(Of DataClasses.Projektauswertung)
 
             For i As Integer = 1 To 15
 
@@ -688,7 +688,7 @@ Public Class ProjekteAktuell
                 Dim intNeg As Integer = DummyData.GetRandom(0, 100)
 
                 With AppSettings.ProjekteAkt
-                    .Add(New Projektauswertung With {.StundenPlan = DummyData.GetRandom(300, 400),
+                    .Add(New DataClasses.Projektauswertung With {.StundenPlan = DummyData.GetRandom(300, 400),
                                                     .StundenIst = DummyData.GetRandom(300, 400),
                                                     .KostenKalk = DummyData.GetRandom(40000, 60000)})
 

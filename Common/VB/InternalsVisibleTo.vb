@@ -8,3 +8,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinBarcode")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinTelefoniePlus")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PhotoAppSynchro")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ChefInfoSystem")>

@@ -10,4 +10,14 @@ Namespace DataClasses
         Fahrzeit = 4
     End Enum
 
+    ''' <summary>
+    ''' Category of a wage type (column LohnartTyp of Nachka_Lohnarten): 4 Fremdleistung, 2 produktiv, 3 sonstige.
+    ''' </summary>
+    Public Enum enClsNachkLohnart
+        UNDEFINED = 0
+        Produktiv = 2
+        Sonstige = 3
+        Fremdleistung = 4
+    End Enum
+
 End Namespace

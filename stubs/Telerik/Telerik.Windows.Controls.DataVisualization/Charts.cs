@@ -67,6 +67,7 @@ namespace Telerik.Windows.Controls
         public static ChartPalette VisualStudio2013 { get; } = new ChartPalette { Name = "VisualStudio2013" };
         public static ChartPalette Windows8 { get; } = new ChartPalette { Name = "Windows8" };
         public static ChartPalette Office2016 { get; } = new ChartPalette { Name = "Office2016" };
+        public static ChartPalette Summer { get; } = new ChartPalette { Name = "Summer" };
     }
 
     public class LegendItem { public string Title { get; set; } public Brush MarkerFill { get; set; } }

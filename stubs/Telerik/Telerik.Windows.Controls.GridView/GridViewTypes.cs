@@ -324,6 +324,14 @@ namespace Telerik.Windows.Controls
 
 namespace Telerik.Windows.Controls
 {
+    public class GridViewDocumentExportOptions
+    {
+        public bool AutoFitColumnsWidth { get; set; }
+        public bool ShowColumnFooters { get; set; }
+        public bool ShowColumnHeaders { get; set; }
+        public bool ShowGroupFooters { get; set; }
+    }
+
     /// <summary>The editing members of the grid's item collection (its editable collection view).</summary>
     public static class GridViewItemsExtensions
     {

@@ -337,6 +337,10 @@ namespace Telerik.Windows.Controls.GridView
         public void ScrollIndexIntoView(int index) { if (index >= 0 && index < Items.Count) ScrollIntoView(Items[index]); }
         public void BringIndexIntoView(int index) => ScrollIndexIntoView(index);
 
+        /// <summary>Excel export: Telerik's document processing is not here.</summary>
+        public void ExportToXlsx(System.IO.Stream stream, GridViewDocumentExportOptions options)
+            => throw new NotSupportedException("Excel export is not available (Telerik stand-in).");
+
         /// <summary>Puts the group, sort and filter descriptors onto the grid's collection view.</summary>
         private void ApplyDescriptors()
         {
