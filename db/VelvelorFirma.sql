@@ -1141,3 +1141,119 @@ CREATE TABLE [Plan_GeräteVerwaltung] (
     [Alarm] datetime NULL,
     [Auftrag] nvarchar(15) NULL
 );
+
+-- 095 (Chef-Info-System: project evaluation) and 119 (Infocenter): project results, invoices, wages, the project's
+-- wage/material calculation groups, the booked wage, material and subcontractor values
+CREATE TABLE Projek_Projektergebnis (
+    [PrjNr] nvarchar(9) NOT NULL PRIMARY KEY,
+    [Soll_StdProjekt] float NULL, [Soll_TageProjekt] float NULL, [Soll_KostenLohn] float NULL, [Soll_KostenMaterial] float NULL,
+    [Soll_KostenFremd] float NULL, [Soll_KostenGesamt] float NULL, [Soll_GewinnLohn] float NULL, [Soll_GewinnMaterial] float NULL,
+    [Soll_GewinnFremd] float NULL, [Soll_GewinnGesamt] float NULL, [Soll_LohnGemeinkosten] float NULL,
+    [Soll_MaterialGemeinkosten] float NULL, [Soll_FremdGemeinkosten] float NULL,
+    [Ist_StdProjekt] float NULL, [Ist_TageProjekt] float NULL, [Ist_KostenLohn] float NULL, [Ist_KostenMaterial] float NULL,
+    [Ist_KostenFremd] float NULL, [Ist_KostenGesamt] float NULL, [Ist_GewinnLohn] float NULL, [Ist_GewinnMaterial] float NULL,
+    [Ist_GewinnFremd] float NULL, [Ist_GewinnGesamt] float NULL, [Ist_LohnGemeinkosten] float NULL,
+    [Ist_MaterialGemeinkosten] float NULL, [Ist_FremdGemeinkosten] float NULL,
+    [HauptLVWert] float NULL, [NachtragsWert] float NULL, [Ausloese] float NULL, [PauschPreis] float NULL, [KalkPreis] float NULL,
+    [Ist_Ausloese] float NULL, [Soll_Ausloese] float NULL, [Lohnanteil] float NULL, [Mitarbeiter] int NULL
+);
+CREATE TABLE Rechaus_Rechnungen (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [KundenNr] nvarchar(7) NULL,
+    [KundenName] nvarchar(50) NULL,
+    [KundenOrt] nvarchar(50) NULL,
+    [RechAdr] nvarchar(255) NULL,
+    [RepPrj] nvarchar(1) NULL,
+    [RepPrjNr] nvarchar(9) NULL,
+    [RechnungsNr] nvarchar(8) NULL,
+    [Rechnungsart] nvarchar(50) NULL,
+    [Nettobetrag] float NULL,
+    [MWSt] float NULL,
+    [LoeschMarker] int NULL
+);
+CREATE TABLE SMitarb_Lohndaten (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Nummer] nvarchar(4) NULL,
+    [StdLohnAkt] float NULL,
+    [StdLohnBisher] float NULL,
+    [StdLohnBisherGueltigBis] datetime NULL,
+    [StdLohnNeu] float NULL,
+    [StdLohnNeuGueltigAb] datetime NULL,
+    [Praemienlohn] int NULL,
+    [Gehalt] float NULL
+);
+CREATE TABLE Projek_LohnKalkProjekt (
+    [PrjNr] nvarchar(9) NULL,
+    [Nummer] int NULL,
+    [Bezeichnung] nvarchar(50) NULL,
+    [BezLohn] float NULL,
+    [DefaultLohngruppe] bit NULL,
+    [FixeLGK] float NULL,
+    [Gemeinkosten] float NULL,
+    [Gewinn] float NULL
+);
+CREATE TABLE Projek_MatKalkProjekt (
+    [PrjNr] nvarchar(9) NULL,
+    [Nummer] int NULL,
+    [Bezeichnung] nvarchar(50) NULL,
+    [Gemeinkosten] float NULL,
+    [Gewinn] float NULL,
+    [DefaultMatgruppe] bit NULL,
+    [FixeMGK] float NULL
+);
+CREATE TABLE Nachka_Lohnwerte (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(9) NULL,
+    [MitarbeiterRecNr] int NULL,
+    [Reparatur] bit NULL,
+    [ZeitKommt] datetime NULL,
+    [ZeitGeht] datetime NULL,
+    [Taetigkeit] nvarchar(255) NULL,
+    [Taetigkeit2] nvarchar(255) NULL,
+    [ImpoZeitApp] bit NULL,
+    [LohnartRecNr_1] int NULL, [LohnartRecNr_2] int NULL, [LohnartRecNr_3] int NULL, [LohnartRecNr_4] int NULL,
+    [LohnartRecNr_5] int NULL, [LohnartRecNr_6] int NULL, [LohnartRecNr_7] int NULL, [LohnartRecNr_8] int NULL,
+    [LohnartRecNr_9] int NULL, [LohnartRecNr_10] int NULL,
+    [Stunden_1] float NULL, [Stunden_2] float NULL, [Stunden_3] float NULL, [Stunden_4] float NULL, [Stunden_5] float NULL,
+    [Stunden_6] float NULL, [Stunden_7] float NULL, [Stunden_8] float NULL, [Stunden_9] float NULL, [Stunden_10] float NULL
+);
+CREATE TABLE Nachka_Materialwerte (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(9) NULL,
+    [Nr] nvarchar(20) NULL,
+    [Reparatur] bit NULL,
+    [PosArt] nvarchar(1) NULL,
+    [Langtext] nvarchar(max) NULL,
+    [VK] float NULL,
+    [Rabatt] float NULL,
+    [EK] float NULL,
+    [Menge] float NULL,
+    [MengenEinheit] nvarchar(10) NULL,
+    [Summe] float NULL,
+    [ImpoFibu] bit NULL,
+    [Titel] nvarchar(20) NULL,
+    [PosNr] nvarchar(20) NULL,
+    [PrjRecNr] int NULL,
+    [ImportDatum] nvarchar(20) NULL,
+    [ImportFirma] int NULL,
+    [Preiseinheit] int NULL,
+    [Rapport] bit NULL
+);
+CREATE TABLE Nachka_Fremdleistung (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(9) NULL,
+    [Subunternehmer] nvarchar(50) NULL,
+    [RechnungNr] nvarchar(20) NULL,
+    [RechnungBetrag] float NULL,
+    [Notizen] nvarchar(max) NULL,
+    [Titel] nvarchar(20) NULL,
+    [PosNr] nvarchar(20) NULL,
+    [PrjRecNr] int NULL,
+    [Reparatur] bit NULL,
+    [ImpoFIBU] bit NULL,
+    [ArchivDMSGUID] nvarchar(40) NULL
+);

@@ -1,0 +1,81 @@
+// Chef-Info-System (095): the project evaluation as the tab Projektauswertung runs it (ProjektAuswerter.ProjekteAuswerten),
+// behind the start's licence check: the settings as GetAppSettings sets them for DBType=sql, then SetDataAccess, on the
+// SQL Server stand-in with rows of one project. 095's Classes namespace stands beside other programs': alias.
+extern alias ChefInfo;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using Common.VB.Classes;
+using CS.Tests.Shared;
+using Xunit;
+using ChefInfo::Classes;
+using Auswertung = ChefInfo::Classes.DataClasses.Projektauswertung;
+
+namespace CS.Tests.ChefInfoSystemTests
+{
+    public class ProjektAuswerterTests : System.IDisposable
+    {
+        readonly SqlServerStandIn _sql = new SqlServerStandIn("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql");
+
+        public ProjektAuswerterTests()
+        {
+            AppSettings.FirmenNr = 1;
+            AppSettings.DBType = DataAccess.EnumDBType.SQL;
+            AppSettings.SQLServer = _sql.DataSource;
+            AppSettings.SQLUser = SqlServerStandIn.User;
+            AppSettings.SQLPassword = SqlServerStandIn.Password;
+            Application.SetDataAccess();
+            AppSettings.Mitarbeiter = null;
+            AppSettings.Lohndaten = null;
+            AppSettings.Lohnarten = null;
+        }
+
+        public void Dispose() => _sql.Dispose();
+
+        void Execute(string sql)
+        {
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor001")))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); cmd.ExecuteNonQuery(); }
+        }
+
+        [Fact]
+        public void Evaluation_sums_wages_material_subcontracts_invoices_and_payments_of_a_project()
+        {
+            // employee 104: 20.00 an hour, 22.00 from June; wage type 1 at 150 %, wage type 2 (break) not charged
+            Execute("INSERT INTO SMitarb_Stammdaten (RecordNr, Nummer, Name1, Aktiv) VALUES (1, '104', 'Huber', 1)");
+            Execute("INSERT INTO SMitarb_Lohndaten (Nummer, StdLohnAkt, StdLohnNeu, StdLohnNeuGueltigAb) VALUES ('104', 20, 22, '2026-06-01')");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Faktor, Festbetrag, StundenNichtRechnen) VALUES ('1', 'Normal', 150, 0, 0)");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Faktor, Festbetrag, StundenNichtRechnen) VALUES ('2', 'Pause', 100, 0, 1)");
+            // 10 h + 1 h break in May (30.00/h), 5 h in July (33.00/h); a repair's hours don't count
+            Execute("INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, Reparatur, LohnartRecNr_1, Stunden_1, LohnartRecNr_2, Stunden_2) VALUES ('2026-05-10', '1001', 1, 0, 1, 10, 2, 1)");
+            Execute("INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1) VALUES ('2026-07-01', '1001', 1, 1, 5)");
+            Execute("INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, Reparatur, LohnartRecNr_1, Stunden_1) VALUES ('2026-07-02', '1001', 1, 1, 1, 8)");
+            // result: 40 h planned, 15 h done; wage overhead 100 on 1000 = 10 %; no material overhead: the project's default group (20 %)
+            Execute("INSERT INTO Projek_Projektergebnis (PrjNr, Soll_StdProjekt, Ist_StdProjekt, Soll_KostenGesamt, Ist_KostenGesamt, Ist_KostenLohn, Ist_LohnGemeinkosten) VALUES ('1001', 40, 15, 5000, 1200, 1100, 100)");
+            Execute("INSERT INTO Projek_MatKalkProjekt (PrjNr, Nummer, Gemeinkosten, DefaultMatgruppe) VALUES ('1001', 1, 20, 1)");
+            Execute("INSERT INTO Projek_MatKalkProjekt (PrjNr, Nummer, Gemeinkosten, DefaultMatgruppe) VALUES ('1001', 2, 50, 0)");
+            // material: 250 pieces at 8.00 per 100 + 2 at 15.00 = 50.00; subcontract 100.00
+            Execute("INSERT INTO Nachka_Materialwerte (Datum, PrjNr, Menge, Preiseinheit, EK) VALUES ('2026-05-11', '1001', 250, 100, 8)");
+            Execute("INSERT INTO Nachka_Materialwerte (Datum, PrjNr, Menge, Preiseinheit, EK) VALUES ('2026-05-12', '1001', 2, 1, 15)");
+            Execute("INSERT INTO Nachka_Fremdleistung (Datum, PrjNr, RechnungBetrag) VALUES ('2026-05-13', '1001', 100)");
+            // invoices (the latest counts) and bookings (payments only, net)
+            Execute("INSERT INTO Rechaus_Rechnungen (Datum, RepPrj, RepPrjNr, Nettobetrag) VALUES ('2026-05-31', 'P', '1001', 1500)");
+            Execute("INSERT INTO Rechaus_Rechnungen (Datum, RepPrj, RepPrjNr, Nettobetrag) VALUES ('2026-07-31', 'P', '1001', 2000)");
+            Execute("INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, Betrag, MWST, Buchungsart) VALUES (1, 'P1001', 1190, 19, 'Zahlung')");
+            Execute("INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, Betrag, MWST, Buchungsart) VALUES (2, 'P1001', 2380, 19, 'Rechnung')");
+
+            var projekt = new Auswertung { PrjNr = "1001" };
+            ProjektAuswerter.ProjekteAuswerten(new List<Auswertung> { projekt }, true);
+
+            Assert.Equal(40, projekt.StundenPlan);
+            Assert.Equal(15, projekt.StundenIst);
+            Assert.Equal(15, projekt.Lohnwerte);
+            Assert.Equal(511.5, projekt.NachKaErbrachtLohn);     // (10 × 30 + 5 × 33) + 10 %
+            Assert.Equal(60, projekt.NachKaErbrachtMaterial);     // 50 + 20 %
+            Assert.Equal(100, projekt.NachKaErbrachtFremdleistung);
+            Assert.Equal(671.5, projekt.NachKaErbracht);
+            Assert.Equal(2000, projekt.Berechnet);
+            Assert.Equal(1000, projekt.Bezahlt, 6);
+            Assert.Equal(122.67, projekt.WertSchoepfung);         // (2000 - 60 - 100) / 15 h
+        }
+    }
+}
