@@ -12,7 +12,9 @@ CREATE TABLE Projek_Druckparameter2 (
 );
 
 CREATE TABLE Projek_Aufgaben (
-    PrjNr nvarchar(20) NULL
+    PrjNr nvarchar(20) NULL,
+    -- 085 (project search: the project's notes)
+    [Notizen] nvarchar(max) NULL
 );
 
 CREATE TABLE PLeist_Materialauflistung (
