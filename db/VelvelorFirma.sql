@@ -1259,3 +1259,44 @@ CREATE TABLE Nachka_Fremdleistung (
     [ImpoFIBU] bit NULL,
     [ArchivDMSGUID] nvarchar(40) NULL
 );
+-- 095: the monthly business figures (BWA) and the planner's projects that the weekly plan joins (columns as 002's
+-- TableDefinitions)
+CREATE TABLE Projek_BWA (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [Monat] int NULL,
+    [Jahr] int NULL,
+    [Erloese] float NULL,
+    [Material] float NULL,
+    [Fremdleistung] float NULL,
+    [Maschinenkosten] float NULL,
+    [Gesamtkosten] float NULL,
+    [NeutralAufwand] float NULL,
+    [NeutralErtrag] float NULL,
+    [SonstigeErloese] float NULL,
+    [KalkKosten] float NULL,
+    [ProduktivStunden] float NULL
+);
+CREATE TABLE Plan_BZP_Projekte (
+    [PrjNr] varchar(8) NOT NULL,
+    [PrjBezeichnung] varchar(255) NOT NULL,
+    [PrjBeginn] datetime NULL,
+    [PrjEndeKalk] datetime NULL,
+    [PrjEndeFix] datetime NULL,
+    [Kunde] varchar(50) NULL,
+    [KundenNr] varchar(10) NULL,
+    [Suchbegriff] varchar(50) NULL,
+    [Telefon] varchar(50) NULL,
+    [Aktiviert] bit NOT NULL,
+    [Reparatur] bit NOT NULL,
+    [BauleiterPersNr] varchar(8) NULL,
+    [LKZ] varchar(5) NULL,
+    [PLZ] varchar(5) NULL,
+    [Synchronisierung] bit NULL,
+    [Sonderfall] int NULL,
+    [InAktivGültigAb] datetime NULL,
+    [NachtragSchlüssel] ntext NULL,
+    [StundenImport] float NULL,
+    [Pinned] bit NULL,
+    [Arbeitsauftrag] bit NULL
+);
