@@ -1190,6 +1190,7 @@ CREATE TABLE Projek_LohnKalkProjekt (
     [Nummer] int NULL,
     [Bezeichnung] nvarchar(50) NULL,
     [BezLohn] float NULL,
+    [VerLohn] float NULL,
     [DefaultLohngruppe] bit NULL,
     [FixeLGK] float NULL,
     [Gemeinkosten] float NULL,

@@ -27,6 +27,7 @@ namespace CS.Tests.ChefInfoSystemTests
             AppSettings.Mitarbeiter = null;
             AppSettings.Lohndaten = null;
             AppSettings.Lohnarten = null;
+            AppSettings.BWA = null;
         }
 
         public void Dispose() => _sql.Dispose();
@@ -76,6 +77,31 @@ namespace CS.Tests.ChefInfoSystemTests
             Assert.Equal(2000, projekt.Berechnet);
             Assert.Equal(1000, projekt.Bezahlt, 6);
             Assert.Equal(122.67, projekt.WertSchoepfung);         // (2000 - 60 - 100) / 15 h
+        }
+
+        [Fact]
+        public void BWA_keeps_twelve_months_with_the_hours_and_mean_rate_of_the_current_one()
+        {
+            string monat = System.DateTime.Today.ToString("yyyy-MM-01");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Faktor, StundenNichtRechnen) VALUES ('1', 'Normal', 100, 0)");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Faktor, StundenNichtRechnen) VALUES ('2', 'Pause', 100, 1)");
+            // 6 h (+1 h break) on 1001, 4 h on 1002, 8 h on the standard project (not counted)
+            Execute($"INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1, LohnartRecNr_2, Stunden_2) VALUES ('{monat}', '1001', 1, 1, 6, 2, 1)");
+            Execute($"INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1) VALUES ('{monat}', '1002', 1, 1, 4)");
+            Execute($"INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1) VALUES ('{monat}', '99999999', 1, 1, 8)");
+            // charged wage of the default wage groups: 40 + 10 % overhead = 44.00; 50 + 10 % profit = 55.00
+            Execute("INSERT INTO Projek_LohnKalkProjekt (PrjNr, Nummer, BezLohn, Gemeinkosten, Gewinn, DefaultLohngruppe) VALUES ('1001', 1, 40, 10, 0, 1)");
+            Execute("INSERT INTO Projek_LohnKalkProjekt (PrjNr, Nummer, BezLohn, Gemeinkosten, Gewinn, DefaultLohngruppe) VALUES ('1002', 1, 50, 0, 10, 1)");
+            Execute("INSERT INTO Projek_Projektergebnis (PrjNr, Ist_StdProjekt) VALUES ('1001', 6)");
+
+            var bwa = AppSettings.BWA;
+
+            Assert.Equal(12, bwa.Count);
+            var aktuell = bwa[0];
+            Assert.Equal(System.DateTime.Today.Month, aktuell.Monat);
+            Assert.Equal(10, aktuell.Lohnwerte);
+            Assert.Equal(48.4, aktuell.StundenVerrechnungssatzMittel);  // (6 × 44 + 4 × 55) / 10 h
+            Assert.Equal(0, bwa[1].Lohnwerte);
         }
     }
 }
