@@ -12,7 +12,9 @@ CREATE TABLE Projek_Druckparameter2 (
 );
 
 CREATE TABLE Projek_Aufgaben (
-    PrjNr nvarchar(20) NULL
+    PrjNr nvarchar(20) NULL,
+    -- 085 (project search: the project's notes)
+    [Notizen] nvarchar(max) NULL
 );
 
 CREATE TABLE PLeist_Materialauflistung (
@@ -1268,4 +1270,162 @@ CREATE TABLE Bestell_Lieferanten (
     [Bestellt] bit NULL,
     [Teilmengen] bit NULL,
     [Preiseinheit] int NULL
+);
+
+-- 095 (Chef-Info-System: project evaluation) and 119 (Infocenter): project results, invoices, wages, the project's
+-- wage/material calculation groups, the booked wage, material and subcontractor values
+CREATE TABLE Projek_Projektergebnis (
+    [PrjNr] nvarchar(9) NOT NULL PRIMARY KEY,
+    [Soll_StdProjekt] float NULL, [Soll_TageProjekt] float NULL, [Soll_KostenLohn] float NULL, [Soll_KostenMaterial] float NULL,
+    [Soll_KostenFremd] float NULL, [Soll_KostenGesamt] float NULL, [Soll_GewinnLohn] float NULL, [Soll_GewinnMaterial] float NULL,
+    [Soll_GewinnFremd] float NULL, [Soll_GewinnGesamt] float NULL, [Soll_LohnGemeinkosten] float NULL,
+    [Soll_MaterialGemeinkosten] float NULL, [Soll_FremdGemeinkosten] float NULL,
+    [Ist_StdProjekt] float NULL, [Ist_TageProjekt] float NULL, [Ist_KostenLohn] float NULL, [Ist_KostenMaterial] float NULL,
+    [Ist_KostenFremd] float NULL, [Ist_KostenGesamt] float NULL, [Ist_GewinnLohn] float NULL, [Ist_GewinnMaterial] float NULL,
+    [Ist_GewinnFremd] float NULL, [Ist_GewinnGesamt] float NULL, [Ist_LohnGemeinkosten] float NULL,
+    [Ist_MaterialGemeinkosten] float NULL, [Ist_FremdGemeinkosten] float NULL,
+    [HauptLVWert] float NULL, [NachtragsWert] float NULL, [Ausloese] float NULL, [PauschPreis] float NULL, [KalkPreis] float NULL,
+    [Ist_Ausloese] float NULL, [Soll_Ausloese] float NULL, [Lohnanteil] float NULL, [Mitarbeiter] int NULL
+);
+CREATE TABLE Rechaus_Rechnungen (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [KundenNr] nvarchar(7) NULL,
+    [KundenName] nvarchar(50) NULL,
+    [KundenOrt] nvarchar(50) NULL,
+    [RechAdr] nvarchar(255) NULL,
+    [RepPrj] nvarchar(1) NULL,
+    [RepPrjNr] nvarchar(9) NULL,
+    [RechnungsNr] nvarchar(8) NULL,
+    [Rechnungsart] nvarchar(50) NULL,
+    [Nettobetrag] float NULL,
+    [MWSt] float NULL,
+    [LoeschMarker] int NULL
+);
+CREATE TABLE SMitarb_Lohndaten (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Nummer] nvarchar(4) NULL,
+    [StdLohnAkt] float NULL,
+    [StdLohnBisher] float NULL,
+    [StdLohnBisherGueltigBis] datetime NULL,
+    [StdLohnNeu] float NULL,
+    [StdLohnNeuGueltigAb] datetime NULL,
+    [Praemienlohn] int NULL,
+    [Gehalt] float NULL
+);
+CREATE TABLE Projek_LohnKalkProjekt (
+    [PrjNr] nvarchar(9) NULL,
+    [Nummer] int NULL,
+    [Bezeichnung] nvarchar(50) NULL,
+    [BezLohn] float NULL,
+    [VerLohn] float NULL,
+    [DefaultLohngruppe] bit NULL,
+    [FixeLGK] float NULL,
+    [Gemeinkosten] float NULL,
+    [Gewinn] float NULL
+);
+CREATE TABLE Projek_MatKalkProjekt (
+    [PrjNr] nvarchar(9) NULL,
+    [Nummer] int NULL,
+    [Bezeichnung] nvarchar(50) NULL,
+    [Gemeinkosten] float NULL,
+    [Gewinn] float NULL,
+    [DefaultMatgruppe] bit NULL,
+    [FixeMGK] float NULL
+);
+CREATE TABLE Nachka_Lohnwerte (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(9) NULL,
+    [MitarbeiterRecNr] int NULL,
+    [Reparatur] bit NULL,
+    [ZeitKommt] datetime NULL,
+    [ZeitGeht] datetime NULL,
+    [Taetigkeit] nvarchar(255) NULL,
+    [Taetigkeit2] nvarchar(255) NULL,
+    [ImpoZeitApp] bit NULL,
+    [LohnartRecNr_1] int NULL, [LohnartRecNr_2] int NULL, [LohnartRecNr_3] int NULL, [LohnartRecNr_4] int NULL,
+    [LohnartRecNr_5] int NULL, [LohnartRecNr_6] int NULL, [LohnartRecNr_7] int NULL, [LohnartRecNr_8] int NULL,
+    [LohnartRecNr_9] int NULL, [LohnartRecNr_10] int NULL,
+    [Stunden_1] float NULL, [Stunden_2] float NULL, [Stunden_3] float NULL, [Stunden_4] float NULL, [Stunden_5] float NULL,
+    [Stunden_6] float NULL, [Stunden_7] float NULL, [Stunden_8] float NULL, [Stunden_9] float NULL, [Stunden_10] float NULL
+);
+CREATE TABLE Nachka_Materialwerte (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(9) NULL,
+    [Nr] nvarchar(20) NULL,
+    [Reparatur] bit NULL,
+    [PosArt] nvarchar(1) NULL,
+    [Langtext] nvarchar(max) NULL,
+    [VK] float NULL,
+    [Rabatt] float NULL,
+    [EK] float NULL,
+    [Menge] float NULL,
+    [MengenEinheit] nvarchar(10) NULL,
+    [Summe] float NULL,
+    [ImpoFibu] bit NULL,
+    [Titel] nvarchar(20) NULL,
+    [PosNr] nvarchar(20) NULL,
+    [PrjRecNr] int NULL,
+    [ImportDatum] nvarchar(20) NULL,
+    [ImportFirma] int NULL,
+    [Preiseinheit] int NULL,
+    [Rapport] bit NULL
+);
+CREATE TABLE Nachka_Fremdleistung (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(9) NULL,
+    [Subunternehmer] nvarchar(50) NULL,
+    [RechnungNr] nvarchar(20) NULL,
+    [RechnungBetrag] float NULL,
+    [Notizen] nvarchar(max) NULL,
+    [Titel] nvarchar(20) NULL,
+    [PosNr] nvarchar(20) NULL,
+    [PrjRecNr] int NULL,
+    [Reparatur] bit NULL,
+    [ImpoFIBU] bit NULL,
+    [ArchivDMSGUID] nvarchar(40) NULL
+);
+-- 095: the monthly business figures (BWA) and the planner's projects that the weekly plan joins (columns as 002's
+-- TableDefinitions)
+CREATE TABLE Projek_BWA (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [Monat] int NULL,
+    [Jahr] int NULL,
+    [Erloese] float NULL,
+    [Material] float NULL,
+    [Fremdleistung] float NULL,
+    [Maschinenkosten] float NULL,
+    [Gesamtkosten] float NULL,
+    [NeutralAufwand] float NULL,
+    [NeutralErtrag] float NULL,
+    [SonstigeErloese] float NULL,
+    [KalkKosten] float NULL,
+    [ProduktivStunden] float NULL
+);
+CREATE TABLE Plan_BZP_Projekte (
+    [PrjNr] varchar(8) NOT NULL,
+    [PrjBezeichnung] varchar(255) NOT NULL,
+    [PrjBeginn] datetime NULL,
+    [PrjEndeKalk] datetime NULL,
+    [PrjEndeFix] datetime NULL,
+    [Kunde] varchar(50) NULL,
+    [KundenNr] varchar(10) NULL,
+    [Suchbegriff] varchar(50) NULL,
+    [Telefon] varchar(50) NULL,
+    [Aktiviert] bit NOT NULL,
+    [Reparatur] bit NOT NULL,
+    [BauleiterPersNr] varchar(8) NULL,
+    [LKZ] varchar(5) NULL,
+    [PLZ] varchar(5) NULL,
+    [Synchronisierung] bit NULL,
+    [Sonderfall] int NULL,
+    [InAktivGültigAb] datetime NULL,
+    [NachtragSchlüssel] ntext NULL,
+    [StundenImport] float NULL,
+    [Pinned] bit NULL,
+    [Arbeitsauftrag] bit NULL
 );
