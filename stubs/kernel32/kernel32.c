@@ -10,6 +10,9 @@
  * WritePrivateProfileSectionA gets the first entry only) and throws after the call where an argument is Nothing.
  * GetVersionExA (OSVersionHelper of the setup 086) answers the version of the running kernel (uname), on the NT
  * platform id that every Windows the programs support reports.
+ * GetCPInfoExW: once a program registers System.Text.Encoding.CodePages (069), .NET asks kernel32 for the ANSI code
+ * page; as this library stands in for kernel32 beside the programs, it answers that there is none (FALSE), as the
+ * provider expects where Windows' code page tables are missing.
  * Build (build.sh): gcc -shared -fPIC -O2 -o bin/libkernel32.so kernel32.c */
 #include <stdio.h>
 #include <stdlib.h>
@@ -360,4 +363,9 @@ int GetVersionExA(OsVersionInfoEx *info) {
     info->platform = 2;
     info->product = 1;
     return 1;
+}
+
+int GetCPInfoExW(unsigned codePage, unsigned flags, void *info) {
+    (void)codePage; (void)flags; (void)info;
+    return 0;
 }

@@ -53,6 +53,7 @@ namespace CS.Tests.WinTelefoniePlus
             public void Run() { while (_queue.TryDequeue(out var a)) a(); }
         }
         static readonly MessageLoop _loop = new MessageLoop();
+        readonly SynchronizationContext _context;
 
         readonly DataAccess _da;
         readonly string _feed = Path.GetTempFileName();
@@ -79,6 +80,7 @@ namespace CS.Tests.WinTelefoniePlus
             // Evt_frmMain_Load from its licence check on: TAPI, services, event handlers, settings, login and company
             // (Load runs on the UI thread, whose message loop gets the events; Mono marshals a WindowsFormsSynchronizationContext
             // to the thread that first used one, so this thread's loop is stood in by a queue that Warten works off)
+            _context = SynchronizationContext.Current;
             SynchronizationContext.SetSynchronizationContext(_loop);
             TapiApp.Initialize("WinTelefoniePlus");
             _settings.DataAccess = _da;
@@ -112,6 +114,7 @@ namespace CS.Tests.WinTelefoniePlus
                 typeof(TapiApp).GetField(evt, BindingFlags.Static | BindingFlags.NonPublic).SetValue(null, null);
             _frm.Dispose();
             File.Delete(_feed);
+            SynchronizationContext.SetSynchronizationContext(_context);
         }
 
         void Set(string field, object value) =>

@@ -53,6 +53,7 @@ namespace CS.Tests.WinArchivDmsOcrTool
             // a scanned PDF (no text) stored without OCR
             var dms = DokumentenmanagementFactory.Create();
             dms.Init(_sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, "scanner", 0, "Scan");
+            dms.SharedOCRTextErkennung = false; // the scanner stores without OCR (the global setting's default is on)
             dms.HauptkategorieSpeichern("I56", "Brief", false, "", true, false);
             string scan = Path.Combine(_velvelor, "scan.pdf");
             File.WriteAllText(scan, "%PDF-1.4 (Scan ohne Textebene)");
