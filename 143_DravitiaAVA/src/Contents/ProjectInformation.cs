@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using Dravitia.AVA.Abstracts;
 
 namespace Dravitia.AVA.Contents
@@ -29,23 +30,16 @@ namespace Dravitia.AVA.Contents
             set => SetProperty(ref _itemNumberSchema, value);
         }
 
+        /// <summary>
+        /// Labels of the price components (wage, material, ...) that positions of the project use.
+        /// </summary>
+        public List<string> PriceComponents { get; set; } = new List<string>();
+
+        public Dictionary<string, PriceComponentType> PriceComponentTypes { get; } = new Dictionary<string, PriceComponentType>();
+
         public ProjectInformation Copy()
         {
             return new ProjectInformation { Name = Name, DescriptionShort = DescriptionShort, ItemNumberSchema = ItemNumberSchema?.Copy() };
         }
-    }
-
-    public enum PriceRoundingMode
-    {
-        Normal
-    }
-
-    /// <summary>
-    /// The kind of file a service specification was read from.
-    /// </summary>
-    public enum Origin
-    {
-        Unknown,
-        Reb
     }
 }

@@ -1,4 +1,5 @@
 using Dravitia.AVA.Abstracts;
+using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
 using Dravitia.AVA.Interfaces;
 

@@ -1,3 +1,4 @@
+using System.Collections.ObjectModel;
 using Dravitia.AVA.Abstracts;
 using System;
 using System.Globalization;
@@ -47,6 +48,10 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
             get => _valid;
             private set => SetProperty(ref _valid, value);
         }
+
+        public ObservableCollection<Catalogue> ProjectCatalogues { get; } = new ObservableCollection<Catalogue>();
+
+        public ObservableCollection<CatalogueReference> CatalogueReferences { get; } = new ObservableCollection<CatalogueReference>();
 
         private void Recalculate()
         {

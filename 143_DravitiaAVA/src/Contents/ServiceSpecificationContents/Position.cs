@@ -1,6 +1,8 @@
 using Dravitia.AVA.Abstracts;
 using Dravitia.AVA.Interfaces;
+using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Collections.ObjectModel;
 
 namespace Dravitia.AVA.Contents.ServiceSpecificationContents
@@ -12,6 +14,8 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     {
         private ItemNumber _itemNumber;
         private string _longText;
+        private decimal? _quantityOverride;
+        private decimal? _unitPriceOverride;
 
         public Position()
         {
@@ -36,13 +40,44 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
             set => SetProperty(ref _longText, value);
         }
 
+        public string ShortText { get; set; }
+
+        public string HtmlLongText { get; set; }
+
+        public PriceType PriceType { get; set; }
+
+        public bool UseDifferentTaxRate { get; set; }
+
+        /// <summary>
+        /// 0 to 100, used instead of the tax rate of the service specification when UseDifferentTaxRate is set.
+        /// </summary>
+        public decimal TaxRate { get; set; }
+
+        /// <summary>
+        /// The sum of the quantity calculations, unless a quantity was set.
+        /// </summary>
+        public decimal Quantity => _quantityOverride ?? QuantityComponents.Where(c => c.Valid).Sum(c => c.Result);
+
+        /// <summary>
+        /// The sum of the price component prices, unless a unit price was set.
+        /// </summary>
+        public decimal UnitPrice => _unitPriceOverride ?? PriceComponents.Sum(c => c.Price);
+
+        public decimal TotalPrice => Math.Round(Quantity * UnitPrice, 2, MidpointRounding.AwayFromZero);
+
+        public decimal DeductedPrice => TotalPrice;
+
+        public void SetQuantity(decimal quantity) => _quantityOverride = quantity;
+
+        public void SetUnitPrice(decimal unitPrice) => _unitPriceOverride = unitPrice;
+
         public ObservableCollection<Calculation> QuantityComponents { get; } = new ObservableCollection<Calculation>();
 
         public ObservableCollection<PriceComponent> PriceComponents { get; } = new ObservableCollection<PriceComponent>();
 
         /// <summary>
-        /// Labour calculations by their key (e.g. the wage group).
+        /// Labour calculations of the position.
         /// </summary>
-        public Dictionary<string, Calculation> LabourComponents { get; } = new Dictionary<string, Calculation>();
+        public LabourPriceComponent LabourComponents { get; } = new LabourPriceComponent();
     }
 }

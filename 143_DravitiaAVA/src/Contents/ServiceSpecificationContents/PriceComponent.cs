@@ -7,6 +7,10 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public class PriceComponent
     {
+        public string Label { get; set; }
+
+        public decimal Price { get; set; }
+
         public List<Calculation> Values { get; } = new List<Calculation>();
     }
 }

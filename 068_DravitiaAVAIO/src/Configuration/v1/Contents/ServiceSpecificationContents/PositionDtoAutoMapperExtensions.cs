@@ -33,7 +33,7 @@ namespace Dravitia.AVA.IO.Configuration.v1.Contents.ServiceSpecificationContents
                     // field become Optional; any other value keeps the mapped PriceType.
                     if (dto.V1CompatibilityPriceType == "1" || dto.V1CompatibilityPriceType == "Alternative")
                     {
-                        dest.PriceType = Interfaces.PriceType.Optional;
+                        dest.PriceType = AVA.Interfaces.PriceType.Optional;
                     }
                     // Null or empty component lists add nothing, so the destination keeps whatever
                     // collection it was created with.

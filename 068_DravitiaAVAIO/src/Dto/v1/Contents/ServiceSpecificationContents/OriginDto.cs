@@ -1,8 +1,14 @@
 using AutoMapper;
 using Newtonsoft.Json;
-using Dravitia.AVA.IO.Enums;
-using Dravitia.AVA.IO.Dto.v1.Enums;
 
 namespace Dravitia.AVA.IO.Dto.v1.Contents.ServiceSpecificationContents
 {
+    /// <summary>
+    /// Transfer form of the AVA model's Origin, member for member.
+    /// </summary>
+    public enum OriginDto
+    {
+        Unknown,
+        Reb
+    }
 }

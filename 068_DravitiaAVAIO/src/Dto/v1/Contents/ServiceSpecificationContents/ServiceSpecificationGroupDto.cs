@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System;
 using Newtonsoft.Json;
-using Dravitia.AVA.IO.Enums;
-using Dravitia.AVA.IO.Dto.v1.Enums;
 using Dravitia.AVA.IO.Dto.Internal;
 using System.ComponentModel;
 

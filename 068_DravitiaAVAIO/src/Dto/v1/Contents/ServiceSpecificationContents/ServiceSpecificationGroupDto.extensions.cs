@@ -1,8 +1,6 @@
 using AutoMapper;
 using System.Collections.Generic;
 using Newtonsoft.Json;
-using Dravitia.AVA.IO.Enums;
-using Dravitia.AVA.IO.Dto.v1.Enums;
 using Dravitia.AVA.IO.Dto.Internal;
 
 namespace Dravitia.AVA.IO.Dto.v1.Contents.ServiceSpecificationContents

@@ -2,10 +2,7 @@ using AutoMapper;
 using System.Collections.Generic;
 using System;
 using Newtonsoft.Json;
-using Dravitia.AVA.IO.Enums;
-using Dravitia.AVA.IO.Dto.v1.Enums;
 using System.ComponentModel;
-using Dravitia.AVA.IO.Dto.v1.Contents.HelperContents;
 
 namespace Dravitia.AVA.IO.Dto.v1.Contents.ServiceSpecificationContents
 {

@@ -1,0 +1,10 @@
+namespace Dravitia.AVA.IO.Dto.v1.Contents
+{
+    /// <summary>
+    /// Transfer form of the AVA model's AddendumStatus, member for member, so the mapper converts them by name.
+    /// </summary>
+    public enum AddendumStatusDto
+    {
+
+    }
+}

@@ -1,0 +1,13 @@
+namespace Dravitia.AVA.IO.Dto.v1.Contents
+{
+    /// <summary>
+    /// Transfer form of the AVA model's ItemNumberSchemaTierType, member for member, so the mapper converts them by name.
+    /// </summary>
+    public enum ItemNumberSchemaTierTypeDto
+    {
+        Group,
+        Lot,
+        Position,
+        Index
+    }
+}

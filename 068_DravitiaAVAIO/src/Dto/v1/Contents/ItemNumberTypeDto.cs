@@ -1,0 +1,12 @@
+namespace Dravitia.AVA.IO.Dto.v1.Contents
+{
+    /// <summary>
+    /// Transfer form of the AVA model's ItemNumberType, member for member, so the mapper converts them by name.
+    /// </summary>
+    public enum ItemNumberTypeDto
+    {
+        Numeric,
+        NumericPositive,
+        Alphanumeric
+    }
+}

@@ -1,0 +1,10 @@
+namespace Dravitia.AVA.IO.Dto.v1.Contents.ServiceSpecificationContents
+{
+    /// <summary>
+    /// Transfer form of the AVA model's AdditionType, member for member, so the mapper converts them by name.
+    /// </summary>
+    public enum AdditionTypeDto
+    {
+
+    }
+}

@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// The addendum state of a service specification.
+    /// </summary>
+    public enum AddendumStatus
+    {
+    }
+}

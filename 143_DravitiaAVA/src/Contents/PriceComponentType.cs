@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// The kind of a price component (wage, material, ...).
+    /// </summary>
+    public enum PriceComponentType
+    {
+    }
+}

@@ -1,0 +1,6 @@
+namespace Dravitia.AVA.Contents
+{
+    public class STLBReference
+    {
+    }
+}

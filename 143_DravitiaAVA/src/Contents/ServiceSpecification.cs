@@ -1,0 +1,81 @@
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.Linq;
+using Dravitia.AVA.Abstracts;
+using Dravitia.AVA.Contents.ServiceSpecificationContents;
+
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// One bill of quantities (Leistungsverzeichnis): the element tree below the project.
+    /// </summary>
+    public class ServiceSpecification : ElementContainerBase
+    {
+        private ProjectInformation _projectInformation;
+        private string _contractIdentifier;
+        private Origin _origin;
+        private PartyInformation _bidder;
+
+        public ProjectInformation ProjectInformation
+        {
+            get => _projectInformation;
+            set => SetProperty(ref _projectInformation, value);
+        }
+
+        /// <summary>
+        /// Shared with the project, so price accuracy and rounding are the same in all bills.
+        /// </summary>
+        internal PriceAccuracyMessenger PriceAccuracyMessenger { get; set; }
+
+        public ItemNumberSchema ProjectItemNumberSchema => ProjectInformation?.ItemNumberSchema;
+
+        public string ContractIdentifier
+        {
+            get => _contractIdentifier;
+            set => SetProperty(ref _contractIdentifier, value);
+        }
+
+        public Origin Origin
+        {
+            get => _origin;
+            set => SetProperty(ref _origin, value);
+        }
+
+        public PartyInformation Bidder
+        {
+            get => _bidder;
+            set => SetProperty(ref _bidder, value);
+        }
+
+        public PriceInformation PriceInformation { get; set; } = new PriceInformation();
+
+        public decimal ProjectTaxRate
+        {
+            get => PriceInformation.TaxRate;
+            set => PriceInformation.TaxRate = value;
+        }
+
+        public decimal ProjectHourlyWage => PriceInformation.HourlyWage;
+
+        public List<string> ProjectPriceComponents => ProjectInformation?.PriceComponents;
+
+        public ObservableCollection<Catalogue> ProjectCatalogues { get; } = new ObservableCollection<Catalogue>();
+
+        /// <summary>
+        /// Gross totals of the positions, one entry per tax rate.
+        /// </summary>
+        public List<GrossPriceComponent> TotalPriceGrossByTaxRate => RecursiveElements().OfType<Position>()
+            .GroupBy(p => p.UseDifferentTaxRate ? p.TaxRate : ProjectTaxRate)
+            .Select(g => new GrossPriceComponent { TaxRate = g.Key, TotalNet = g.Sum(p => p.TotalPrice), TotalGross = g.Sum(p => p.TotalPrice) * (1 + g.Key / 100m) })
+            .ToList();
+
+        /// <summary>
+        /// Set while a whole tree is read in, so elements are added without per-element checks.
+        /// </summary>
+        public bool IgnoreChildPriceUpdates { get; set; }
+
+        public bool IgnoreDuplicateElementIds { get; set; }
+
+        public bool IgnoreDuplicateItemNumbers { get; set; }
+    }
+}

@@ -1,0 +1,6 @@
+namespace Dravitia.AVA.Contents.ServiceSpecificationContents
+{
+    public class OenormNoteTextProperties
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents.ServiceSpecificationContents
+{
+    /// <summary>
+    /// A trade discount of a service specification.
+    /// </summary>
+    public class TradeDiscount
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// A special kind of award.
+    /// </summary>
+    public enum SpecialAwardKind
+    {
+    }
+}
