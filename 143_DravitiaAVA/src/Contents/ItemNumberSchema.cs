@@ -80,6 +80,11 @@ namespace Dravitia.AVA.Contents
         private ItemNumberType _type;
         private ItemNumberSchemaTierType _tierType;
 
+        /// <summary>
+        /// For readers that set the tier member by member (the JSON mapper).
+        /// </summary>
+        public ItemNumberSchemaTier() { }
+
         public ItemNumberSchemaTier(int length, ItemNumberType numberType, ItemNumberSchemaTierType tierType)
         {
             _length = length;
