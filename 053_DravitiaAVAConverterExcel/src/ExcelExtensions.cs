@@ -167,8 +167,15 @@ namespace Dravitia.AVA.Converter.Excel
             return Regex.Replace(cellValue, @"\r\n?|\n", Environment.NewLine).TrimStart('\ufeff');
         }
 
-        public static decimal GetCellValueAsDecimal(this IXLWorksheet worksheet, int row, int column, bool evaluateFormula = true)
+        public static decimal GetCellValueAsDecimal(this IXLWorksheet worksheet, int row, int column, bool evaluateFormula = true, bool abortIfErrorOrMissing = false)
         {
+            // An empty cell reads as 0 at once, without evaluating anything.
+            if (abortIfErrorOrMissing && worksheet.Cell(row, column).IsEmpty())
+            {
+                return 0m;
+            }
+
+
             // When evaluating, a formula is calculated by ClosedXML; otherwise the value stored in
             // the file is used, which works without evaluating formulas.
             if (evaluateFormula)
@@ -200,6 +207,16 @@ namespace Dravitia.AVA.Converter.Excel
         {
             worksheet.Column(column).Style.NumberFormat.Format = format;
         }
+
+        /// <summary>
+        /// The data validation of the range (named SetDataValidation in this ClosedXML version).
+        /// </summary>
+        public static IXLDataValidation CreateDataValidation(this IXLRange range) => range.SetDataValidation();
+
+        /// <summary>
+        /// The comment of the cell, created when missing (the Comment property in this ClosedXML version).
+        /// </summary>
+        public static IXLComment CreateComment(this IXLCell cell) => cell.Comment;
 
         private static T GetCellValue<T>(this IXLWorksheet worksheet, int row, int column)
         {

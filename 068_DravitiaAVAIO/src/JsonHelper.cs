@@ -27,7 +27,7 @@ namespace Dravitia.AVA.IO
             return SerializeToJson(project);
         }
 
-        public static string SerializeToJson(Project project)
+        public static string SerializeToJson(this Project project)
         {
             if (project == null)
             {

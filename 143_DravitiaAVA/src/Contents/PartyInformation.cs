@@ -7,11 +7,23 @@ namespace Dravitia.AVA.Contents
     {
         public string Name { get; set; }
 
+        public string Street { get; set; }
+
         public string ZipCode { get; set; }
+
+        public string City { get; set; }
+
+        public string Country { get; set; }
+
+        public string ContactPersonName { get; set; }
+
+        public string Email { get; set; }
+
+        public string Phone { get; set; }
 
         public PartyInformation Copy()
         {
-            return new PartyInformation { Name = Name, ZipCode = ZipCode };
+            return (PartyInformation)MemberwiseClone();
         }
     }
 }

@@ -35,6 +35,15 @@ namespace Dravitia.AVA.Contents
         /// </summary>
         public List<string> PriceComponents { get; set; } = new List<string>();
 
+        public PartyInformation Buyer { get; set; }
+
+        /// <summary>
+        /// Currency sign for price formats, e.g. "€"; empty for none.
+        /// </summary>
+        public string CurrencyShort { get; set; }
+
+        public string LabourTimeLabel { get; set; }
+
         public Dictionary<string, PriceComponentType> PriceComponentTypes { get; } = new Dictionary<string, PriceComponentType>();
 
         public ProjectInformation Copy()

@@ -1,3 +1,5 @@
+using Dravitia.AVA.Interfaces;
+using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
@@ -45,6 +47,34 @@ namespace Dravitia.AVA.Contents
         {
             get => _bidder;
             set => SetProperty(ref _bidder, value);
+        }
+
+        public string Name { get; set; }
+
+        public string Description { get; set; }
+
+        public string OriginDetail { get; set; }
+
+        public DateTime CreationDate { get; set; } = DateTime.Now;
+
+        /// <summary>
+        /// 0 to 100: the share taken off the total price.
+        /// </summary>
+        public decimal DeductionFactor { get; set; }
+
+        /// <summary>
+        /// The lump sum when one is set, else the deducted prices of the base positions (optional and
+        /// alternative positions and amounts shown for information don't count).
+        /// </summary>
+        public decimal TotalPrice => PriceInformation.FlatSum != 0m ? PriceInformation.FlatSum
+            : RecursiveElements().OfType<Position>().Where(p => p.PriceType == PriceType.GrundPreis).Sum(p => p.DeductedPrice);
+
+        public void ClearPricesAndQuantities()
+        {
+            foreach (var position in RecursiveElements().OfType<Position>())
+            {
+                position.ClearPricesAndQuantities();
+            }
         }
 
         public PriceInformation PriceInformation { get; set; } = new PriceInformation();

@@ -1,3 +1,4 @@
+using System;
 namespace Dravitia.AVA.Interfaces
 {
     /// <summary>
@@ -5,5 +6,6 @@ namespace Dravitia.AVA.Interfaces
     /// </summary>
     public interface IElement
     {
+        Guid Id { get; }
     }
 }

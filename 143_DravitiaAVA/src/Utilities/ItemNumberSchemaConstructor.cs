@@ -13,7 +13,7 @@ namespace Dravitia.AVA.Utilities
         /// the project has none: one group tier per group level, then the position tier, each as
         /// long as its longest identifier. Item numbers are then attached to the schema.
         /// </summary>
-        public static void ConstructItemNumberSchemaIfNonePresent(Project project, bool skipNonExistingLevelsInPositionItemNumbers)
+        public static void ConstructItemNumberSchemaIfNonePresent(this Project project, bool skipNonExistingLevelsInPositionItemNumbers = false)
         {
             if (project.ProjectInformation.ItemNumberSchema != null)
             {

@@ -1,5 +1,5 @@
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
-using Dravitia.StringExtensions;
+using Dravitia.Common;
 using ClosedXML.Excel;
 using System;
 using System.Globalization;

@@ -1,9 +1,9 @@
 using Dravitia.AVA.Abstracts;
 using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
-using Dravitia.AVA.Extensions;
+//using Dravitia.AVA.Extensions;
 using Dravitia.AVA.Utilities;
-using Dravitia.StringExtensions;
+using Dravitia.Common;
 using ClosedXML.Excel;
 using System;
 using System.Linq;

@@ -2,7 +2,7 @@ using ClosedXML.Excel;
 using Dravitia.AVA.Abstracts;
 using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
-using Dravitia.AVA.Converter.Excel.Version01.Shared;
+//using Dravitia.AVA.Converter.Excel.Version01.Shared;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -341,7 +341,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                             var flatTaxCalc = new Calculation { Formula = flatTaxResult };
                             // Results within 0.01 of zero count as no lump sum, which keeps
                             // rounding noise from setting a flat sum.
-                            if (flatTaxCalc.Valid && Math.Abs(flatTaxCalc.Result) > 0.01)
+                            if (flatTaxCalc.Valid && Math.Abs(flatTaxCalc.Result) > 0.01m)
                             {
                                 flatTaxValue = Convert.ToDecimal(flatTaxCalc.Result);
                             }

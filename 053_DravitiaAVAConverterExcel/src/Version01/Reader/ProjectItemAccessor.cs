@@ -37,7 +37,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
         /// Indexes one service specification of the project, chosen by servSpecIndex. A negative
         /// index passes the count check and fails on the list access instead.
         /// </summary>
-        public ProjectItemAccessor(Project project, int servSpecIndex)
+        public ProjectItemAccessor(Project project, int servSpecIndex = 0)
         {
             if (project == null)
             {

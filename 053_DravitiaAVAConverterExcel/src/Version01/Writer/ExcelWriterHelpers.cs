@@ -5,7 +5,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Writer
 {
     public static class ExcelWriterHelpers
     {
-        public static void WriteHeaderAndFooterTextToCurrentWorksheet_Landscape(IXLWorksheet worksheet, string headerText, string brandingUrl)
+        public static void WriteHeaderAndFooterTextToCurrentWorksheet_Landscape(this IXLWorksheet worksheet, string headerText, string brandingUrl)
         {
             worksheet.PageSetup.PageOrientation = XLPageOrientation.Landscape;
             worksheet.PageSetup.PaperSize = XLPaperSize.A4Paper;
@@ -25,7 +25,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Writer
             worksheet.PageSetup.Footer.Right.AddText(XLHFPredefinedText.NumberOfPages, XLHFOccurrence.AllPages);
         }
 
-        public static void WriteHeaderAndFooterTextToCurrentWorksheet_Portrait(IXLWorksheet worksheet, string headerText, string brandingUrl)
+        public static void WriteHeaderAndFooterTextToCurrentWorksheet_Portrait(this IXLWorksheet worksheet, string headerText, string brandingUrl)
         {
             worksheet.PageSetup.PageOrientation = XLPageOrientation.Portrait;
             worksheet.PageSetup.PaperSize = XLPaperSize.A4Paper;

@@ -9,6 +9,8 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     {
         public string Label { get; set; }
 
+        public decimal HourlyWage { get; set; }
+
         public ObservableCollection<Calculation> Values { get; } = new ObservableCollection<Calculation>();
 
         public ObservableCollection<Catalogue> ProjectCatalogues { get; } = new ObservableCollection<Catalogue>();

@@ -65,11 +65,34 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 
         public decimal TotalPrice => Math.Round(Quantity * UnitPrice, 2, MidpointRounding.AwayFromZero);
 
-        public decimal DeductedPrice => TotalPrice;
+        /// <summary>
+        /// 0 to 100: the share taken off the total price.
+        /// </summary>
+        public decimal DeductionFactor { get; set; }
+
+        public decimal DeductedPrice => Math.Round(TotalPrice * (1 - DeductionFactor / 100m), 2, MidpointRounding.AwayFromZero);
+
+        public string UnitTag { get; set; }
+
+        public bool AmountToBeEnteredByBidder { get; set; }
+
+        public ObservableCollection<SubDescription> SubDescriptions { get; } = new ObservableCollection<SubDescription>();
 
         public void SetQuantity(decimal quantity) => _quantityOverride = quantity;
 
         public void SetUnitPrice(decimal unitPrice) => _unitPriceOverride = unitPrice;
+
+        /// <summary>
+        /// Drops the quantity and price calculations and any set quantity or unit price.
+        /// </summary>
+        public void ClearPricesAndQuantities()
+        {
+            QuantityComponents.Clear();
+            PriceComponents.Clear();
+            LabourComponents.Values.Clear();
+            _quantityOverride = null;
+            _unitPriceOverride = null;
+        }
 
         public ObservableCollection<Calculation> QuantityComponents { get; } = new ObservableCollection<Calculation>();
 

@@ -11,6 +11,11 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 
         public decimal TaxRate { get; set; }
 
+        /// <summary>
+        /// A lump sum for the whole service specification; zero when none is set.
+        /// </summary>
+        public decimal FlatSum { get; set; }
+
         public ObservableCollection<TradeDiscount> TradeDiscounts { get; } = new ObservableCollection<TradeDiscount>();
     }
 }

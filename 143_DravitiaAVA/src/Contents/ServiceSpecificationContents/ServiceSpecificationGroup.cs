@@ -10,6 +10,15 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     {
         private ItemNumber _itemNumber = new ItemNumber();
 
+        public string ShortText { get; set; }
+
+        public PriceType PriceType { get; set; }
+
+        /// <summary>
+        /// 0 to 100: the deduction the overview sheet shows for the group.
+        /// </summary>
+        public decimal DeductionFactor { get; set; }
+
         public ItemNumber ItemNumber
         {
             get => _itemNumber;
