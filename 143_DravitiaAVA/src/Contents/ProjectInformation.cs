@@ -48,7 +48,22 @@ namespace Dravitia.AVA.Contents
 
         public ProjectInformation Copy()
         {
-            return new ProjectInformation { Name = Name, DescriptionShort = DescriptionShort, ItemNumberSchema = ItemNumberSchema?.Copy() };
+            var copy = new ProjectInformation
+            {
+                Name = Name,
+                DescriptionShort = DescriptionShort,
+                ItemNumberSchema = ItemNumberSchema?.Copy(),
+                Buyer = Buyer?.Copy(),
+                CurrencyShort = CurrencyShort,
+                LabourTimeLabel = LabourTimeLabel,
+                PriceComponents = new List<string>(PriceComponents)
+            };
+            foreach (var type in PriceComponentTypes)
+            {
+                copy.PriceComponentTypes.Add(type.Key, type.Value);
+            }
+
+            return copy;
         }
     }
 }

@@ -2,6 +2,7 @@ using Dravitia.AVA.Abstracts;
 using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
 using Dravitia.AVA.Interfaces;
+using System.Linq;
 
 namespace Dravitia.AVA.Internal
 {
@@ -30,7 +31,16 @@ namespace Dravitia.AVA.Internal
                 {
                     ContractIdentifier = serviceSpecification.ContractIdentifier,
                     Origin = serviceSpecification.Origin,
-                    Bidder = serviceSpecification.Bidder?.Copy()
+                    Bidder = serviceSpecification.Bidder?.Copy(),
+                    Name = serviceSpecification.Name,
+                    Description = serviceSpecification.Description,
+                    DeductionFactor = serviceSpecification.DeductionFactor,
+                    PriceInformation = new PriceInformation
+                    {
+                        HourlyWage = serviceSpecification.PriceInformation.HourlyWage,
+                        TaxRate = serviceSpecification.PriceInformation.TaxRate,
+                        FlatSum = serviceSpecification.PriceInformation.FlatSum
+                    }
                 };
                 if (keepId)
                 {
@@ -51,13 +61,44 @@ namespace Dravitia.AVA.Internal
                 switch (element)
                 {
                     case ServiceSpecificationGroup group:
-                        var groupCopy = new ServiceSpecificationGroup { ItemNumber = group.ItemNumber.Copy(keepId) };
+                        var groupCopy = new ServiceSpecificationGroup
+                        {
+                            ItemNumber = group.ItemNumber.Copy(keepId),
+                            ShortText = group.ShortText,
+                            PriceType = group.PriceType,
+                            DeductionFactor = group.DeductionFactor
+                        };
                         groupCopy.ItemNumber.ItemNumberSchema = schema;
                         CopyElements(group, groupCopy, targetProject, keepId);
                         elementCopy = groupCopy;
                         break;
                     case Position position:
-                        var positionCopy = new Position { ItemNumber = position.ItemNumber.Copy(keepId), LongText = position.LongText };
+                        var positionCopy = new Position
+                        {
+                            ItemNumber = position.ItemNumber.Copy(keepId),
+                            ShortText = position.ShortText,
+                            LongText = position.LongText,
+                            HtmlLongText = position.HtmlLongText,
+                            UnitTag = position.UnitTag,
+                            PriceType = position.PriceType,
+                            UseDifferentTaxRate = position.UseDifferentTaxRate,
+                            TaxRate = position.TaxRate,
+                            DeductionFactor = position.DeductionFactor,
+                            AmountToBeEnteredByBidder = position.AmountToBeEnteredByBidder
+                        };
+                        position.CopyPriceStateTo(positionCopy);
+                        positionCopy.LabourComponents.Label = position.LabourComponents.Label;
+                        positionCopy.LabourComponents.HourlyWage = position.LabourComponents.HourlyWage;
+                        foreach (var calculation in position.LabourComponents.Values)
+                        {
+                            positionCopy.LabourComponents.Values.Add(calculation.Copy(keepId));
+                        }
+                        foreach (var priceComponent in position.PriceComponents)
+                        {
+                            var priceComponentCopy = new PriceComponent { Label = priceComponent.Label, Price = priceComponent.Price };
+                            priceComponentCopy.Values.AddRange(priceComponent.Values.Select(c => c.Copy(keepId)));
+                            positionCopy.PriceComponents.Add(priceComponentCopy);
+                        }
                         positionCopy.ItemNumber.ItemNumberSchema = schema;
                         foreach (var calculation in position.QuantityComponents)
                         {

@@ -58,8 +58,8 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Writer
             excelDocument.Properties.Keywords = Resource.ExcelExport_DocumentProperty_Keywords;
             excelDocument.Properties.LastModifiedBy = Converter.GetBrandingProgName(brandingUrl);
             excelDocument.Properties.Created = DateTime.UtcNow;
-            excelDocument.Properties.Subject = string.Format(Resource.ExcelExport_DocumentProperty_Subject, overviewWorksheetName);
-            excelDocument.Properties.Title = string.Format(Resource.ExcelExport_DocumentProperty_Subject, overviewWorksheetName);
+            excelDocument.Properties.Subject = string.Format(Resource.ExcelExport_DocumentProperty_Subject, project.ProjectInformation?.Name, overviewWorksheetName);
+            excelDocument.Properties.Title = string.Format(Resource.ExcelExport_DocumentProperty_Subject, project.ProjectInformation?.Name, overviewWorksheetName);
 
             var overviewSheetWriter = new OverviewSheetWriter(excelDocument, project, project.ServiceSpecifications[servSpecIndex], writePrices, writeLongText);
             var lastLineUsedInOverview = overviewSheetWriter.WriteOverviewSheet(overviewWorksheetName, brandingUrl);

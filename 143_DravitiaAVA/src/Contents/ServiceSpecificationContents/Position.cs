@@ -82,6 +82,12 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 
         public void SetUnitPrice(decimal unitPrice) => _unitPriceOverride = unitPrice;
 
+        internal void CopyPriceStateTo(Position target)
+        {
+            target._quantityOverride = _quantityOverride;
+            target._unitPriceOverride = _unitPriceOverride;
+        }
+
         /// <summary>
         /// Drops the quantity and price calculations and any set quantity or unit price.
         /// </summary>
