@@ -1,5 +1,8 @@
 namespace Dravitia.AVA.Contents
 {
+    /// <summary>
+    /// Bank details of a party.
+    /// </summary>
     public class BankingInformation
     {
     }

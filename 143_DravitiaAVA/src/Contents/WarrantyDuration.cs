@@ -1,5 +1,8 @@
 namespace Dravitia.AVA.Contents
 {
+    /// <summary>
+    /// The warranty duration of a service specification.
+    /// </summary>
     public class WarrantyDuration
     {
     }

@@ -1,5 +1,8 @@
 namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 {
+    /// <summary>
+    /// The quantity with which a position complements another.
+    /// </summary>
     public class ComplementedByQuantity
     {
     }
