@@ -1,7 +1,6 @@
 using Dravitia.AVA.Abstracts;
 using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
-//using Dravitia.AVA.Extensions;
 using Dravitia.AVA.Utilities;
 using Dravitia.Common;
 using ClosedXML.Excel;

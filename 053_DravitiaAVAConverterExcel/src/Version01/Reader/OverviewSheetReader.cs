@@ -2,7 +2,6 @@ using ClosedXML.Excel;
 using Dravitia.AVA.Abstracts;
 using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
-//using Dravitia.AVA.Converter.Excel.Version01.Shared;
 using System;
 using System.Collections.Generic;
 using System.IO;

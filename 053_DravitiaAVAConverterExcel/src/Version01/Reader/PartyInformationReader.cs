@@ -1,6 +1,5 @@
 using ClosedXML.Excel;
 using Dravitia.AVA.Contents;
-//using Dravitia.AVA.Converter.Excel.Version01.Shared;
 using Dravitia.AVA.Converter.Shared;
 using System;
 using System.IO;
