@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using Dravitia.AVA.Abstracts;
 
 namespace Dravitia.AVA.Contents
@@ -29,23 +30,40 @@ namespace Dravitia.AVA.Contents
             set => SetProperty(ref _itemNumberSchema, value);
         }
 
+        /// <summary>
+        /// Labels of the price components (wage, material, ...) that positions of the project use.
+        /// </summary>
+        public List<string> PriceComponents { get; set; } = new List<string>();
+
+        public PartyInformation Buyer { get; set; }
+
+        /// <summary>
+        /// Currency sign for price formats, e.g. "€"; empty for none.
+        /// </summary>
+        public string CurrencyShort { get; set; }
+
+        public string LabourTimeLabel { get; set; }
+
+        public Dictionary<string, PriceComponentType> PriceComponentTypes { get; } = new Dictionary<string, PriceComponentType>();
+
         public ProjectInformation Copy()
         {
-            return new ProjectInformation { Name = Name, DescriptionShort = DescriptionShort, ItemNumberSchema = ItemNumberSchema?.Copy() };
+            var copy = new ProjectInformation
+            {
+                Name = Name,
+                DescriptionShort = DescriptionShort,
+                ItemNumberSchema = ItemNumberSchema?.Copy(),
+                Buyer = Buyer?.Copy(),
+                CurrencyShort = CurrencyShort,
+                LabourTimeLabel = LabourTimeLabel,
+                PriceComponents = new List<string>(PriceComponents)
+            };
+            foreach (var type in PriceComponentTypes)
+            {
+                copy.PriceComponentTypes.Add(type.Key, type.Value);
+            }
+
+            return copy;
         }
-    }
-
-    public enum PriceRoundingMode
-    {
-        Normal
-    }
-
-    /// <summary>
-    /// The kind of file a service specification was read from.
-    /// </summary>
-    public enum Origin
-    {
-        Unknown,
-        Reb
     }
 }

@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// Bank details of a party.
+    /// </summary>
+    public class BankingInformation
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// A reference into the standard service book (STLB).
+    /// </summary>
+    public class STLBReference
+    {
+    }
+}

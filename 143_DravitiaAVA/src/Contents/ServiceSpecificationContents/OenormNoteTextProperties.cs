@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents.ServiceSpecificationContents
+{
+    /// <summary>
+    /// ÖNORM properties of a note text.
+    /// </summary>
+    public class OenormNoteTextProperties
+    {
+    }
+}

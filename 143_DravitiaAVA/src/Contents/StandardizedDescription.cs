@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// A reference to a standardized text (STLB) of an element.
+    /// </summary>
+    public class StandardizedDescription
+    {
+    }
+}

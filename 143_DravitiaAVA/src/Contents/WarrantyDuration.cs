@@ -1,0 +1,9 @@
+namespace Dravitia.AVA.Contents
+{
+    /// <summary>
+    /// The warranty duration of a service specification.
+    /// </summary>
+    public class WarrantyDuration
+    {
+    }
+}
