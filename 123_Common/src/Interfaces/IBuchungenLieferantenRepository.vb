@@ -10,15 +10,15 @@ Public Interface IBuchungenLieferantenRepository
 	'-------------
 	' GetList...
 	'-------------
-	Function GetListOpenOnly(pintUserID As Integer, ByRef prefstrErrMsg As String) As List(Of Common.VB.Data.Entities.BuchungenLieferanten)
-	Function GetList(ByRef prefstrErrMsg As String) As List(Of Common.VB.Data.Entities.BuchungenLieferanten)
-	Function GetByBuchungsNr(pintBuchungsNr As Integer, ByRef prefstrErrMsg As String) As Common.VB.Data.Entities.BuchungenLieferanten
+	Function GetListOpenOnly(pintUserID As Integer, ByRef prefstrErrMsg As String) As List(Of Entities.BuchungenLieferanten)
+	Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.BuchungenLieferanten)
+	Function GetByBuchungsNr(pintBuchungsNr As Integer, ByRef prefstrErrMsg As String) As Entities.BuchungenLieferanten
 
 	'-----------
 	' CRUD
 	'-----------
-	Sub Insert(pEntity As Common.VB.Data.Entities.BuchungenLieferanten, ByRef prefstrErrMsg As String)
-	Sub Update(pEntity As Common.VB.Data.Entities.BuchungenLieferanten, ByRef prefstrErrMsg As String)
+	Sub Insert(pEntity As Entities.BuchungenLieferanten, ByRef prefstrErrMsg As String)
+	Sub Update(pEntity As Entities.BuchungenLieferanten, ByRef prefstrErrMsg As String)
 	Sub Delete(pintBuchungsNr As Integer, ByRef prefstrErrMsg As String)
 
 End Interface

@@ -884,6 +884,8 @@ Namespace Classes.Data.Entities
             End Get
         End Property
 
+        Public Property StatusExportRechnung As Integer
+
         Public Property StatusRechnung As String
             Set(value As String)
                 Dim newVal As String = Left(value & "", StatusRechnungMaxLen)
