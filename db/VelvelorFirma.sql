@@ -1141,3 +1141,50 @@ CREATE TABLE [Plan_GeräteVerwaltung] (
     [Alarm] datetime NULL,
     [Auftrag] nvarchar(15) NULL
 );
+
+-- 123 (OPVerbuchenTempLib, booking of 090 ProfiBuchen): post-calculation rows of a supplier invoice, material values
+-- and third-party services per project (Nachka_Materialwerte, Nachka_Fremdleistung; RecordNr is given by the database)
+CREATE TABLE Nachka_Materialwerte (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(20) NULL,
+    [Nr] nvarchar(50) NULL,
+    [PosArt] nvarchar(1) NULL,
+    [Langtext] nvarchar(max) NULL,
+    [VK] float NULL,
+    [Rabatt] float NULL,
+    [EK] float NULL,
+    [Menge] float NULL,
+    [MengenEinheit] nvarchar(20) NULL,
+    [Summe] float NULL,
+    [ImpoFIBU] bit NULL,
+    [Titel] nvarchar(50) NULL,
+    [PosNr] nvarchar(50) NULL,
+    [PrjRecNr] int NULL,
+    [ImportDatum] nvarchar(50) NULL,
+    [ImportFirma] int NULL,
+    [Reparatur] bit NULL,
+    [Preiseinheit] int NULL,
+    [Rapport] bit NULL,
+    [ArchivDMSGUID] nvarchar(40) NULL,
+    [PosNrNeu] nvarchar(50) NULL,
+    [OPLieferantenBuchungsNr] int NULL
+);
+
+CREATE TABLE Nachka_Fremdleistung (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Datum] datetime NULL,
+    [PrjNr] nvarchar(20) NULL,
+    [Subunternehmer] nvarchar(50) NULL,
+    [RechnungNr] nvarchar(50) NULL,
+    [RechnungBetrag] float NULL,
+    [Notizen] nvarchar(max) NULL,
+    [Titel] nvarchar(50) NULL,
+    [PosNr] nvarchar(50) NULL,
+    [PrjRecNr] int NULL,
+    [Reparatur] bit NULL,
+    [ImpoFIBU] bit NULL,
+    [ArchivDMSGUID] nvarchar(40) NULL,
+    [PosNrNeu] nvarchar(50) NULL,
+    [OPLieferantenBuchungsNr] int NULL
+);

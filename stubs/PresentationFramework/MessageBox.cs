@@ -1,6 +1,7 @@
 // Stand-in for WPF (not the real product): PresentationFramework for runs where WPF can't run (Mono; .NET 10 on Linux).
 // Only what the program code running there touches: the message box (no window: the text goes to standard error and the
-// box answers with its default, else as a user who clicks OK/Yes), and the window types a dialog class is declared with
+// box answers with its default, else with the answer named in the environment variable MESSAGEBOX_ANSWER (Yes, No,
+// OK, Cancel), else as a user who clicks OK/Yes), and the window types a dialog class is declared with
 // (Common.VB.Dialogs.CdMsgBox), whose ShowDialog writes the dialog's text to standard error the same way. No window is
 // ever shown.
 using System;
@@ -24,6 +25,7 @@ namespace System.Windows
         {
             Console.Error.WriteLine($"[{icon}] {caption}: {messageBoxText}");
             if (defaultResult != MessageBoxResult.None) return defaultResult;
+            if (Enum.TryParse(Environment.GetEnvironmentVariable("MESSAGEBOX_ANSWER"), out MessageBoxResult answer)) return answer;
             return button == MessageBoxButton.YesNo || button == MessageBoxButton.YesNoCancel ? MessageBoxResult.Yes : MessageBoxResult.OK;
         }
     }
