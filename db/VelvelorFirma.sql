@@ -1350,44 +1350,53 @@ CREATE TABLE Nachka_Lohnwerte (
     [Stunden_1] float NULL, [Stunden_2] float NULL, [Stunden_3] float NULL, [Stunden_4] float NULL, [Stunden_5] float NULL,
     [Stunden_6] float NULL, [Stunden_7] float NULL, [Stunden_8] float NULL, [Stunden_9] float NULL, [Stunden_10] float NULL
 );
+-- 123 (OPVerbuchenTempLib, booking of 090 ProfiBuchen): post-calculation rows of a supplier invoice, material values
+-- and third-party services per project (Nachka_Materialwerte, Nachka_Fremdleistung; RecordNr is given by the database)
 CREATE TABLE Nachka_Materialwerte (
     [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Datum] datetime NULL,
-    [PrjNr] nvarchar(9) NULL,
-    [Nr] nvarchar(20) NULL,
-    [Reparatur] bit NULL,
+    [PrjNr] nvarchar(20) NULL,
+    [Nr] nvarchar(50) NULL,
     [PosArt] nvarchar(1) NULL,
     [Langtext] nvarchar(max) NULL,
     [VK] float NULL,
     [Rabatt] float NULL,
     [EK] float NULL,
     [Menge] float NULL,
-    [MengenEinheit] nvarchar(10) NULL,
+    [MengenEinheit] nvarchar(20) NULL,
     [Summe] float NULL,
-    [ImpoFibu] bit NULL,
-    [Titel] nvarchar(20) NULL,
-    [PosNr] nvarchar(20) NULL,
+    [ImpoFIBU] bit NULL,
+    [Titel] nvarchar(50) NULL,
+    [PosNr] nvarchar(50) NULL,
     [PrjRecNr] int NULL,
-    [ImportDatum] nvarchar(20) NULL,
+    [ImportDatum] nvarchar(50) NULL,
     [ImportFirma] int NULL,
+    [Reparatur] bit NULL,
     [Preiseinheit] int NULL,
-    [Rapport] bit NULL
+    [Rapport] bit NULL,
+    [ArchivDMSGUID] nvarchar(40) NULL,
+    [PosNrNeu] nvarchar(50) NULL,
+    [OPLieferantenBuchungsNr] int NULL
 );
+
 CREATE TABLE Nachka_Fremdleistung (
     [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Datum] datetime NULL,
-    [PrjNr] nvarchar(9) NULL,
+    [PrjNr] nvarchar(20) NULL,
     [Subunternehmer] nvarchar(50) NULL,
-    [RechnungNr] nvarchar(20) NULL,
+    [RechnungNr] nvarchar(50) NULL,
     [RechnungBetrag] float NULL,
     [Notizen] nvarchar(max) NULL,
-    [Titel] nvarchar(20) NULL,
-    [PosNr] nvarchar(20) NULL,
+    [Titel] nvarchar(50) NULL,
+    [PosNr] nvarchar(50) NULL,
     [PrjRecNr] int NULL,
     [Reparatur] bit NULL,
     [ImpoFIBU] bit NULL,
-    [ArchivDMSGUID] nvarchar(40) NULL
+    [ArchivDMSGUID] nvarchar(40) NULL,
+    [PosNrNeu] nvarchar(50) NULL,
+    [OPLieferantenBuchungsNr] int NULL
 );
+
 -- 095: the monthly business figures (BWA) and the planner's projects that the weekly plan joins (columns as 002's
 -- TableDefinitions)
 CREATE TABLE Projek_BWA (
