@@ -422,7 +422,7 @@ Namespace IxtaRex
                 End If
 
                 '--------------- Wetterdienst
-                AppSettings.WeatherService = New WeatherForecast.WeatherForecastService(New WeatherForecast.OpenWeatherForecastProvider(AppSettings.FirmenAdresse.NKZ, 5, Codex.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Colored))
+                AppSettings.WeatherService = New WeatherForecast.WeatherForecastService(New WeatherForecast.OpenWeatherForecastProvider(AppSettings.FirmenAdresse.NKZ, 5, Calvario.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Colored))
 
                 '--------------- AppLicenseChecker
                 Dim connectionSettings = New Calvario.Configuration.DbConnectionSettings() With {

@@ -27,7 +27,7 @@ Public Class ucGeburtstage
         End Get
     End Property
 
-    Public ReadOnly Property StorageKey As String Implements IViewStateManagerClient.StorageKey
+    Public ReadOnly Property StorageKey As String
         Get
             ' Gives "InfoCenter_ucGeburtstage", so renaming the class loses the saved layout.
             Return "InfoCenter_" & Me.GetType.Name

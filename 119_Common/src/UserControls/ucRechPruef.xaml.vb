@@ -23,8 +23,7 @@ Public Class ucRechPruef
 #Region " Deklarationen "
 
   Private _VSM As ViewStateManager
-  Public ReadOnly Property StorageKey As String _
-  Implements IViewStateManagerClient.StorageKey
+  Public ReadOnly Property StorageKey As String
     Get
       ' The key depends only on the type name. All instances therefore share one stored grid
       ' layout, and renaming the class orphans the saved layout.

@@ -53,7 +53,7 @@ Partial Public Class ucSelreVex
         End Get
     End Property
 
-    Public ReadOnly Property StorageKey As String Implements IViewStateManagerClient.StorageKey
+    Public ReadOnly Property StorageKey As String
         Get
             ' Gives "InfoCenter_ucSelreVex". Renaming the class changes the key and loses the
             ' saved grid layouts.

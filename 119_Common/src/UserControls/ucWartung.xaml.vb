@@ -3,7 +3,6 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports Common.VB.Interfaces
 Imports Common.VB.Classes
-Imports Common.VB.Classes.ViewStateManager
 Imports Classes
 Imports Events
 
@@ -37,7 +36,7 @@ Public Class ucWartung
             Return _VSM
         End Get
     End Property
-    Public ReadOnly Property StorageKey As String Implements IViewStateManagerClient.StorageKey
+    Public ReadOnly Property StorageKey As String
         Get
             ' Built from the runtime type name, e.g. "InfoCenter_ucWartung", so renaming the class
             ' stops saved grid layouts from being found.

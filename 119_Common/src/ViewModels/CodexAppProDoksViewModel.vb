@@ -9,7 +9,7 @@ Namespace ViewModels
 ''' Lists the documents created in a chosen period, the orders they belong to, and the documents,
 ''' header and SQL filter for the selected order.
 ''' </summary>
-Public Class CodexAppProDoksViewModel
+Public Class CalvarioAppProDoksViewModel
     Inherits PropertyChangedBase
 #Region "Declarations"
     Private ReadOnly _LoadAuftraegeByAuftragKeysCallback As LoadAuftraegeByAuftragKeysDelegate

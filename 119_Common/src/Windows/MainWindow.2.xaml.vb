@@ -202,7 +202,7 @@ Namespace Windows
             End Try
         End Sub
 
-        Public Sub DatenAktualisieren() Implements Common.VB.Interfaces.IViewStateManagerClient.DatenAktualisieren
+        Public Sub DatenAktualisieren()
             DatenAktualisierenAsync()
         End Sub
 

@@ -204,11 +204,11 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private ReadOnly Property CodexAppProDoksVM As ViewModels.CodexAppProDoksViewModel
+    Private ReadOnly Property CodexAppProDoksVM As ViewModels.CalvarioAppProDoksViewModel
 
     Private Sub UIAktualisierenCodexAppProBilder()
 
-        Me.CodexAppProDoksVM.Refresh()
+        Me.CalvarioAppProDoksVM.Refresh()
 
         Me.ucSelreVex.radtabAppPhoto.IsSelected = True
 

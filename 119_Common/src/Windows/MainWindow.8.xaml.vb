@@ -11,7 +11,6 @@ Imports Common.VB.Extensions
 Imports Common.VB.Dialogs
 Imports Common.VB.Classes.Animations
 Imports Common.VB.Classes.Reporting
-Imports CodeX = Calvario.Configuration
 Imports Codex.INetConCheck
 Imports Calvario.AppLicenseCheck
 Imports Classes

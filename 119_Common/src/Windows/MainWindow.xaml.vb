@@ -18,74 +18,6 @@ Namespace Windows
 		Inherits Global.System.Windows.Window
 		Implements IViewStateManagerClient
 
-#Region "Controls"
-
-		Friend WithEvents radbsyMain As Global.Telerik.Windows.Controls.RadBusyIndicator
-		Friend WithEvents rowHeaderInfoCenter As Global.System.Windows.Controls.RowDefinition
-		Friend WithEvents MyNotifyIcon As Global.Hardcodet.Wpf.TaskbarNotification.TaskbarIcon
-		Friend WithEvents mnuitmICOpen As Global.System.Windows.Controls.MenuItem
-		Friend WithEvents mnuitmExit As Global.System.Windows.Controls.MenuItem
-		Friend WithEvents borWait As Global.System.Windows.Controls.Border
-		Friend WithEvents txbInfoText As Global.System.Windows.Controls.TextBlock
-		Friend WithEvents imgLogo As Global.System.Windows.Controls.Image
-		Friend WithEvents grdGreeting As Global.System.Windows.Controls.Grid
-		Friend WithEvents lblGreeting As Global.System.Windows.Controls.Label
-		Friend WithEvents lblUsername As Global.System.Windows.Controls.Label
-		Friend WithEvents lblMandant As Global.System.Windows.Controls.Label
-		Friend WithEvents lblDatum As Global.System.Windows.Controls.Label
-		Friend WithEvents colWetter As Global.System.Windows.Controls.Grid
-		Friend WithEvents stpWeather As Global.System.Windows.Controls.StackPanel
-		Friend WithEvents radmnuMain As Global.Telerik.Windows.Controls.RadMenu
-		Friend WithEvents radmnuitmNewsInfo As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radmnuitmDrucken As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radmnuitmDruck As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radcboListen As Global.Telerik.Windows.Controls.RadComboBox
-		Friend WithEvents radmnuitmDesign As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radmnuitmAktualisieren As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radmnuitmKonfiguration As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radmnuitmBeenden As Global.Telerik.Windows.Controls.RadMenuItem
-		Friend WithEvents radtivInfoCenter As Global.Telerik.Windows.Controls.RadTileView
-		Friend WithEvents radtivitmPrjRep As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblPrjRep As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstPrjRep As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucProjekte As Global.UserControls.ucProjekte
-		Friend WithEvents radtivitmWartung As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblWartung As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstWartung As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucWartungen As Global.UserControls.ucWartung
-		Friend WithEvents radtivitmApps As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents hypPhotoApp As Global.System.Windows.Documents.Hyperlink
-		Friend WithEvents hypZeitApp As Global.System.Windows.Documents.Hyperlink
-		Friend WithEvents hypDachApp As Global.System.Windows.Documents.Hyperlink
-		Friend WithEvents hypDokuApp As Global.System.Windows.Documents.Hyperlink
-		Friend WithEvents ucSelreVex As Global.UserControls.ucSelreVex
-		Friend WithEvents radtivitmOP As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblOP As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstOP As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucOP As Global.UserControls.ucOP
-		Friend WithEvents radtivitmMitarbeiter As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblGebTage As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstMitarbeiter As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucGeburtstage As Global.UserControls.ucGeburtstage
-		Friend WithEvents radtivitmTermine As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblTermine As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstTermine As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucTermine As Global.UserControls.ucTermine
-		Friend WithEvents radtivitmAbwesenheit As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblAbwesenheit As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstAbwesenheit As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucAbwesenheit As Global.UserControls.ucAbwesenheit
-		Friend WithEvents radtivitmArchiv As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblArchiv As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstArchiv As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucArchiv As Global.UserControls.ucArchiv
-		Friend WithEvents radtivitmRechPruef As Global.Telerik.Windows.Controls.RadTileViewItem
-		Friend WithEvents lblRechPruef As Global.System.Windows.Controls.Label
-		Friend WithEvents radlstRechPruef As Global.Telerik.Windows.Controls.RadListBox
-		Friend WithEvents ucRechPruef As Global.UserControls.ucRechPruef
-
-#End Region ' Controls
-
 #Region "Private Fields"
 
 		Private _VSM As ViewStateManager.ViewStateManager
@@ -102,7 +34,7 @@ Namespace Windows
 		''' <value>Enthält einen Zeichenfolgeschlüssel, der eindeutig diesem Client zugeordnet ist.</value>
 		''' <returns>Der Zeichenfolgeschlüssel, der eindeutig diesem Client zugeordnet ist.</returns>
 		''' <remarks></remarks>
-		Public ReadOnly Property StorageKey As String Implements IViewStateManagerClient.StorageKey
+		Public ReadOnly Property StorageKey As String
 			Get
 				' This key ties the window to its saved layout, so renaming the class changes the
 				' key and earlier saved window settings are no longer found.
