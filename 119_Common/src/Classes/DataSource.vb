@@ -833,7 +833,7 @@ Public Class DataSource
 
 #Region "Kundeninformationen für Photoapp und Export Codex-Kunden"
 
-    Public Function CodexAppProBilderLaden(pdatErstellDatumVon As Date, pdatErstellDatumBis As Date) As List(Of Dokumentenmanagement.API.Dokument)
+    Public Function CalvarioAppProBilderLaden(pdatErstellDatumVon As Date, pdatErstellDatumBis As Date) As List(Of Dokumentenmanagement.API.Dokument)
 
         ' {0} to {5} are filled in order by the arguments of the call below. The end date is
         ' exclusive one day later, so pdatErstellDatumBis counts as a full day.
@@ -2123,8 +2123,8 @@ Public Class DataSource
         ' gives "123"). Empty keys and keys with any other first letter are ignored.
         Dim listRepKeys = plisAuftragKeys.Where(Function(x) Not String.IsNullOrEmpty(x) AndAlso x.StartsWith("R")).Select(Function(x) x.Substring(1)).ToList
         Dim listPrjKeys = plisAuftragKeys.Where(Function(x) Not String.IsNullOrEmpty(x) AndAlso x.StartsWith("P")).Select(Function(x) x.Substring(1)).ToList
-        Dim listRepVormaskeList = repoRepVormaske.GetListByRepNrList(listRepKeys)
-        Dim listPrjVormaskeList = repoPrjVormaske.GetListByPrjNrList(listPrjKeys)
+        Dim listRepVormaskeList = repoRepVormaske.GetListByRepNrList(listRepKeys, "")
+        Dim listPrjVormaskeList = repoPrjVormaske.GetListByPrjNrList(listPrjKeys, "")
         ' A Nothing result is treated as an empty list. Repairs come first, each group sorted by
         ' number descending.
         listRepVormaskeList = If(listRepVormaskeList, New List(Of RepVormaske)).OrderByDescending(Function(x) x.PrjRepNr).ToList

@@ -19,12 +19,12 @@ Namespace My
         ''' Returns information about the current application.
         ''' </summary>
         <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-        Friend ReadOnly Property Application() As Application
+        Friend ReadOnly Property Application() As Global.IxtaRex.Application
             Get
                 ' Application.Current is Nothing when no WPF Application is running. The cast
                 ' fails if the current application object is not of the Application type named
                 ' here.
-                Return CType(Global.System.Windows.Application.Current, Application)
+                Return CType(Global.System.Windows.Application.Current, Global.IxtaRex.Application)
             End Get
         End Property
         ''' <summary>

@@ -360,7 +360,7 @@ Public Class ucRechPruef
     Dim PfadRechDatei As String = ""
     Dim ArchivDMSGUID As String = ""
     ' With document management licensed only the DMS GUID is used, and Dokument is ignored.
-    If AppSettings.Lizenzierung.IstModulAktiviert(AppLic_Calvario.VelveLorModule.DokuManagement) Then
+    If AppSettings.Lizenzierung.IstModulAktiviert(EnumModul.WinArchivDMS) Then
       ArchivDMSGUID = Rechnung.ArchivDMSGUID
     Else
       ' Verzeichnis&Dateinamen der Rechnung zusammenstellen

@@ -47,7 +47,7 @@ Partial Public Class MainWindow
             'aktualisieren die UI
             Dim lobjPrjs2 = Await Task.Run(Of Projekte)(
                    Function()
-                       Return lobjDataSource.WartungenLadenAsync(strError)
+                       Return lobjDataSource.ProjekteLaden(True, strError)
                    End Function)
 
             ' The UI is updated before the error check, so whatever came back is shown even when

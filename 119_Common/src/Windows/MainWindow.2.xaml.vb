@@ -428,10 +428,10 @@ Namespace Windows
             End Try
         End Sub
 
-        Private Sub OpenCodexNewsletter()
+        Private Sub OpenCalvarioNewsletter()
             Try
 
-                Dim Viewer As New CodexNews
+                Dim Viewer As New CalvarioNews
                 ' The dialog is sized from the main window, for example 1000 x 800 gives 700 wide
                 ' and 720 high.
                 Viewer.Height = Me.Height * 0.9

@@ -166,7 +166,6 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Property VelveLorClosedTimer As DispatcherTimer
 
     ''' <summary>
     ''' Stores all absences in the shared context. The tile list and label show only those whose

@@ -28,7 +28,7 @@ Partial Public Class MainWindow
             Dim odaten As New DataSource()
 
             'Daten laden
-            pResult = Await Task.Run(Function() odaten.ImportDokumenteLaden(errMsg))
+            pResult = Await Task.Run(Function() odaten.ImportDokusLaden(errMsg))
 
             'User Interface aktualisieren
             UIAktualisierenAppDokus(pResult)

@@ -145,7 +145,7 @@ Namespace Windows
 				Logger.WriteEntry("> Evt_MainWindow_Closing", TraceEventType.Verbose, "")
 				' "And" evaluates every operand, so the tile and tab are read even when the photo
 				' app is not licensed.
-				If AppSettings.CalvarioAppProPhotoAppLizenziert And _
+				If AppSettings.CodexAppProPhotoAppLizenziert And _
 				   radtivitmApps.TileState = TileViewItemState.Maximized And _
 				   ucSelreVex.radtabAppPhoto.IsSelected = True Then
 					' While the photo tab fills the apps tile, closing only leaves that view: the

@@ -213,6 +213,10 @@ namespace Telerik.Windows.Controls
                 (d, e) => ((RadTileViewItem)d).RaiseEvent(new RadRoutedEventArgs(TileStateChangedEvent, d))));
         public TileViewItemState TileState { get => (TileViewItemState)GetValue(TileStateProperty); set => SetValue(TileStateProperty, value); }
 
+        /// <summary>The tile's place in the tile view (0 = first).</summary>
+        public static readonly DependencyProperty PositionProperty = DependencyProperty.Register(nameof(Position), typeof(int), typeof(RadTileViewItem));
+        public int Position { get => (int)GetValue(PositionProperty); set => SetValue(PositionProperty, value); }
+
         public static readonly DependencyProperty HeaderProperty = DependencyProperty.Register(nameof(Header), typeof(object), typeof(RadTileViewItem));
         public object Header { get => GetValue(HeaderProperty); set => SetValue(HeaderProperty, value); }
     }

@@ -54,7 +54,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
 
         Private Sub Evt_FrameworkElement_Loaded(sender As Object, e As RoutedEventArgs)
             Try
-                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_FrameworkElement_Loaded", Diagnostics.TraceEventType.Verbose, "")
+                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_FrameworkElement_Loaded", System.Diagnostics.TraceEventType.Verbose, "")
                 ' Loaded can fire again when the element re-enters the tree, so restoring is
                 ' limited to the first load. Removing before adding keeps Closing subscribed only
                 ' once.
@@ -65,12 +65,12 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                 AddHandler winParent.Closing, AddressOf Evt_Window_Closing
                 CType(AssociatedObject, Interfaces.IViewStateManagerClient).VSM.RestoreViewState(AssociatedObject)
             Catch ex As Exception
-                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), System.Diagnostics.TraceEventType.Error, "")
             End Try
         End Sub
         Private Sub Evt_Window_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs)
             Try
-                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_Closing", Diagnostics.TraceEventType.Verbose, "")
+                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_Closing", System.Diagnostics.TraceEventType.Verbose, "")
                 ' A cancelled close keeps the handlers and the helper, and stores nothing. Only
                 ' cancellation by handlers that ran before this one is seen here.
                 If e.Cancel Then Return
@@ -92,7 +92,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                     .VSM.StoreViewState(AssociatedObject)
                 End With
             Catch ex As Exception
-                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), System.Diagnostics.TraceEventType.Error, "")
             Finally
                 ' The helper is dropped even if storing failed, but not when closing was
                 ' cancelled.
@@ -103,7 +103,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
         End Sub
         Private Sub Evt_Window_ContentRendered(sender As Object, e As EventArgs)
             Try
-                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_ContentRendered", Diagnostics.TraceEventType.Verbose, "")
+                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_ContentRendered", System.Diagnostics.TraceEventType.Verbose, "")
                 Dim window As Window = CType(sender, Window)
                 CType(window, Interfaces.IViewStateManagerClient).VSM.RestoreViewState(window)
                 ' The window stays minimized from SourceInitialized until the stored layout has
@@ -111,19 +111,19 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                 ' state.
                 If window.WindowState = WindowState.Minimized Then window.WindowState = _WindowStateBeforeMinimize
             Catch ex As Exception
-                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), System.Diagnostics.TraceEventType.Error, "")
             End Try
         End Sub
         Private Sub Evt_Window_SourceInitialized(sender As Object, e As EventArgs)
             Try
-                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_SourceInitialized", Diagnostics.TraceEventType.Verbose, "")
+                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_SourceInitialized", System.Diagnostics.TraceEventType.Verbose, "")
                 Dim window As Window = CType(sender, Window)
                 ' The state from XAML or code is remembered before the window is minimized, so
                 ' ContentRendered can return to it.
                 _WindowStateBeforeMinimize = window.WindowState
                 window.WindowState = WindowState.Minimized
             Catch ex As Exception
-                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), System.Diagnostics.TraceEventType.Error, "")
             End Try
         End Sub
         Private Sub Evt_Window_StateChanged(sender As Object, e As EventArgs)
@@ -132,11 +132,11 @@ Public NotInheritable Class ViewStateManagerClientBehavior
             Static _wsBefore As WindowState = WindowState.Normal
             Try
                 Dim window As Window = CType(sender, Window)
-                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_StateChanged: " & window.WindowState.ToString, Diagnostics.TraceEventType.Verbose, "")
+                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_StateChanged: " & window.WindowState.ToString, System.Diagnostics.TraceEventType.Verbose, "")
                 If window.WindowState = WindowState.Minimized Then _WindowStateBeforeMinimize = _wsBefore
                 _wsBefore = window.WindowState
             Catch ex As Exception
-                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), System.Diagnostics.TraceEventType.Error, "")
             End Try
         End Sub
         ''' <summary>
@@ -146,7 +146,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
         ''' </summary>
         Public Sub Attach(pAssociatedObject As FrameworkElement)
             Try
-                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & pAssociatedObject.GetType.Name & ".Attach", Diagnostics.TraceEventType.Verbose, "")
+                Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & pAssociatedObject.GetType.Name & ".Attach", System.Diagnostics.TraceEventType.Verbose, "")
                 _AssociatedObject = pAssociatedObject
                 If TypeOf (AssociatedObject) Is Window Then
                     Dim win As Window = CType(AssociatedObject, Window)
@@ -163,7 +163,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                     AddHandler AssociatedObject.Loaded, AddressOf Evt_FrameworkElement_Loaded
                 End If
             Catch ex As Exception
-                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), System.Diagnostics.TraceEventType.Error, "")
             End Try
         End Sub
     End Class
