@@ -69,6 +69,20 @@ namespace Microsoft.Office.Interop.Outlook
 
         public Recipient CreateRecipient(string recipientName) => new Recipient(recipientName);
 
+        /// <summary>
+        /// The first folder of the store (depth first) that holds the item type of the default folder asked for
+        /// (calendar: appointments, contacts, tasks); the mail folders are not told apart here.
+        /// </summary>
+        public MAPIFolder GetDefaultFolder(OlDefaultFolders folderType)
+        {
+            var itemType = folderType == OlDefaultFolders.olFolderCalendar ? OlItemType.olAppointmentItem
+                : folderType == OlDefaultFolders.olFolderContacts ? OlItemType.olContactItem
+                : folderType == OlDefaultFolders.olFolderTasks ? OlItemType.olTaskItem : OlItemType.olMailItem;
+            var dir = Directory.Exists(Store.Root) ? Directory.GetDirectories(Store.Root, "*", SearchOption.AllDirectories).OrderBy(d => d)
+                .FirstOrDefault(d => new Folder(d).DefaultItemType == itemType) : null;
+            return dir != null ? new Folder(dir) : throw Store.NotFound(folderType.ToString());
+        }
+
         // A local store has no Exchange mailboxes of other users.
         public MAPIFolder GetSharedDefaultFolder(Recipient recipient, OlDefaultFolders folderType) => throw Store.NotFound(recipient.Address);
     }

@@ -177,6 +177,9 @@ namespace Telerik.Windows.Controls.GridView
     /// <summary>Cell of the grid (made by <see cref="GridViewCellsPresenter"/>, target type of CellStyle).</summary>
     public class GridViewCell : DataGridCell
     {
+        /// <summary>The cell element at a cell position (Nothing while it is not shown).</summary>
+        public static implicit operator GridViewCell(DataGridCellInfo info) => info.Column?.GetCellContent(info.Item)?.Parent as GridViewCell;
+
         public GridViewRow ParentRow => this.ParentOfType<GridViewRow>();
 
         /// <summary>Value of the column's bound member for this row.</summary>

@@ -282,8 +282,9 @@ namespace Telerik.Windows.Controls
             }
         }
 
-        public TimeSpan FirstVisibleTime { get; private set; }
-        public void ScrollTimeRuler(TimeSpan time, bool alignToTop, bool animate) => FirstVisibleTime = time;
+        /// <summary>The date and time at the top of the time ruler (the current date at the time scrolled to).</summary>
+        public DateTime FirstVisibleTime { get; private set; }
+        public void ScrollTimeRuler(TimeSpan time, bool alignToTop, bool animate) => FirstVisibleTime = CurrentDate.Date + time;
 
         // settings that only change the look of the real schedule
         public TimeSpan DayStartTime { get; set; }
