@@ -471,7 +471,9 @@ CREATE TABLE Repara_Vormaske (
     [HOrt] nvarchar(100) NULL,
     [HTelefon] nvarchar(50) NULL,
     [HFax] nvarchar(50) NULL,
-    [BAdresse] nvarchar(255) NULL
+    [BAdresse] nvarchar(255) NULL,
+    [Endwert] float NULL,
+    [Bestellzeichen] nvarchar(255) NULL
 );
 
 -- 009 (DATANORM/DATPREIS import: long texts, supplier discount groups)
@@ -1437,4 +1439,16 @@ CREATE TABLE Plan_BZP_Projekte (
     [StundenImport] float NULL,
     [Pinned] bit NULL,
     [Arbeitsauftrag] bit NULL
+);
+
+-- 119 IxtaRex (Infocenter): the reminders of activities, calls (kind 6) and projects/repairs (kinds 1-5)
+CREATE TABLE Tat_Erinnerungen (
+    [TatNr] int IDENTITY(1,1) PRIMARY KEY,
+    [Datum] datetime NULL,
+    [Erinnerungsart] int NULL,
+    [Mitarbeiter] nvarchar(50) NULL,
+    [ProjektNr] nvarchar(20) NULL,
+    [Reparatur] bit NULL,
+    [RecNrTaetigkeiten] int NULL,
+    [AnruflisteGUID] nvarchar(36) NULL
 );

@@ -1,0 +1,150 @@
+// Infocenter IxtaRex (119): the reminders of the tiles Archiv and Projekte (load, move, delete, cancel a project) and
+// the supplier-invoice check of the tile RechPruef (load with balance, approve and store), through 119's DataSource
+// as the main window calls it, on the SQL Server stand-in; the data access set as the start sets it (SQL server,
+// company 1) and behind the start's module licence check (LIC_Check.dll, no DMS licence). 119's Classes namespace
+// stands beside other programs': alias.
+extern alias IxtaRex;
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Linq;
+using System.Reflection;
+using Common.VB.Classes;
+using CS.Tests.Shared;
+using LIC_Check_Interfaces;
+using Xunit;
+using IxtaRex::Classes;
+
+namespace CS.Tests.IxtaRexTests
+{
+    public class InfocenterTests : IDisposable
+    {
+        readonly SqlServerStandIn _sql = new SqlServerStandIn("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql");
+        readonly DataSource _ds = new DataSource();
+
+        public InfocenterTests()
+        {
+            var da = new DataAccess { FirmenNr = 1, Server = _sql.DataSource, User = SqlServerStandIn.User, Password = SqlServerStandIn.Password, DBType = DataAccess.EnumDBType.SQL };
+            AppSettings.DataAccess = da;
+            AppSettings.UserNr = 7;
+            AppSettings.WDUserName = "Huber";
+            // the start: Lizenzierung.LizenzierungLaden (Friend in Common.VB, opened to IxtaRex only: by reflection)
+            var loader = typeof(DataAccess).Assembly.GetType("Common.VB.Classes.Lizenzierung", true);
+            var args = new object[] { System.IO.Path.GetDirectoryName(typeof(InfocenterTests).Assembly.Location), "", da.Server, da.User, da.Password, "" };
+            AppSettings.Lizenzierung = (ILizenzierung)loader.GetMethod("LizenzierungLaden", BindingFlags.Public | BindingFlags.Static).Invoke(null, args);
+            Assert.Equal("", (string)args[5]);
+        }
+
+        public void Dispose() => _sql.Dispose();
+
+        void Execute(string sql)
+        {
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor001")))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); cmd.ExecuteNonQuery(); }
+        }
+
+        object Scalar(string sql)
+        {
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor001")))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); return cmd.ExecuteScalar(); }
+        }
+
+        static string Day(int days) => DateTime.Today.AddDays(days).ToString("yyyy-MM-dd");
+
+        [Fact]
+        public void Reminders_are_listed_for_the_user_moved_and_deleted_by_period_and_employee()
+        {
+            Execute("INSERT INTO [Tat_Tätigkeiten] (Titel, [Tätigkeit], KundenArt) VALUES ('Angebot nachfassen', 'Anrufen wegen Dach', 'X')");
+            Execute($"INSERT INTO Tat_Erinnerungen (Datum, Erinnerungsart, Mitarbeiter, RecNrTaetigkeiten) VALUES ('{Day(-2)}', 6, 'Huber', 1)");
+            Execute($"INSERT INTO Tat_Erinnerungen (Datum, Erinnerungsart, Mitarbeiter, RecNrTaetigkeiten) VALUES ('{Day(-1)}', 6, NULL, 1)");
+            Execute($"INSERT INTO Tat_Erinnerungen (Datum, Erinnerungsart, Mitarbeiter, RecNrTaetigkeiten) VALUES ('{Day(-1)}', 6, 'Maier', 1)");
+            Execute($"INSERT INTO Tat_Erinnerungen (Datum, Erinnerungsart, Mitarbeiter, RecNrTaetigkeiten) VALUES ('{Day(3)}', 6, 'Huber', 1)");
+
+            string err = null;
+            var erinnerungen = _ds.ErinnerungenLaden(ref err);
+            Assert.Equal("", err);
+            // due today or earlier, own or unassigned: the first two
+            Assert.Equal(new long[] { 1, 2 }, erinnerungen.Liste.Select(e => e.TatNr).OrderBy(n => n).ToArray());
+            Assert.All(erinnerungen.Liste, e => Assert.Equal("Angebot nachfassen", e.Titel));
+
+            // moved to tomorrow: no longer due
+            _ds.ErinnerungVerschieben(erinnerungen.Liste.Single(e => e.TatNr == 1), DateTime.Today.AddDays(1), ref err);
+            Assert.Equal("", err);
+            Assert.Equal(new long[] { 2 }, _ds.ErinnerungenLaden(ref err).Liste.Select(e => e.TatNr).ToArray());
+
+            // deleting "only mine" in the period up to today: Huber's due reminder is gone, the others stay
+            Execute($"UPDATE Tat_Erinnerungen SET Datum = '{Day(-1)}' WHERE TatNr = 1");
+            _ds.ErinnerungenLoeschen(DateTime.Today.AddDays(-10), DateTime.Today, "Huber", ref err);
+            Assert.Equal("", err);
+            Assert.Equal(3, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen")));
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen WHERE TatNr = 1")));
+            // "all users" without a period (an empty string is the unassigned one): only the unassigned reminder
+            _ds.ErinnerungenLoeschen(null, null, "", ref err);
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen WHERE TatNr = 2")));
+            Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen")));
+        }
+
+        [Fact]
+        public void A_cancelled_project_loses_its_reminders_and_is_marked_Absage()
+        {
+            Execute("INSERT INTO Projek_Vormaske (RecordNr, PrjNr, PrjSuchbegriff, Status) VALUES (1, '1001', 'Dach Huber', 'Auftrag')");
+            Execute("INSERT INTO Repara_Vormaske (RecordNr, RepNr, RepSuchbegriff) VALUES (1, '1001', 'Rinne')");
+            Execute($"INSERT INTO Tat_Erinnerungen (Datum, Erinnerungsart, ProjektNr, Reparatur) VALUES ('{Day(-1)}', 1, '1001', 0)");
+            Execute($"INSERT INTO Tat_Erinnerungen (Datum, Erinnerungsart, ProjektNr, Reparatur) VALUES ('{Day(-1)}', 1, '1001', 1)");
+
+            string err = null;
+            var projekt = new Projekt { PrjNr = "1001", Kennzeichen = Projekt.PrjKennzeichen.Projekt, Erinnerungsart = Projekt.ePrjErinnerungsart.Wiedervorlage };
+            _ds.ProjektVerschieben(projekt, DateTime.Today.AddDays(5), ref err);
+            Assert.Equal("", err);
+            Assert.Equal(DateTime.Today.AddDays(5), Convert.ToDateTime(Scalar("SELECT Datum FROM Tat_Erinnerungen WHERE TatNr = 1")));
+            Assert.Equal(DateTime.Today.AddDays(-1), Convert.ToDateTime(Scalar("SELECT Datum FROM Tat_Erinnerungen WHERE TatNr = 2")));   // the repair's
+
+            _ds.ProjektAbsagen(projekt, ref err);
+            Assert.Equal("", err);
+            Assert.Equal("Absage", Scalar("SELECT Status FROM Projek_Vormaske WHERE PrjNr = '1001'"));
+            Assert.Equal(new[] { 2 }, new[] { Convert.ToInt32(Scalar("SELECT TatNr FROM Tat_Erinnerungen")) });
+        }
+
+        [Fact]
+        public void Invoice_check_lists_open_invoices_of_the_user_and_stores_the_approval()
+        {
+            // invoice 4711: -1000 booked, 400 paid, balance -600; invoice 4712 settled; 4713 another user's
+            Execute("INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, RechnungsNr, Betrag, Buchungsart, StatusRechnung, BenutzerNummer, Bemerkung) VALUES (1, '70001', '4711', -1000, 'Rechnung', 'ungeprüft', 7, 'Dachziegel')");
+            Execute("INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, RechnungsNr, Betrag, Buchungsart) VALUES (2, '70001', '4711', 400, 'Zahlung')");
+            Execute("INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, RechnungsNr, Betrag, Buchungsart, StatusRechnung, BenutzerNummer) VALUES (3, '70001', '4712', -500, 'Rechnung', 'ungeprüft', 7)");
+            Execute("INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, RechnungsNr, Betrag, Buchungsart) VALUES (4, '70001', '4712', 500, 'Zahlung')");
+            Execute("INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, RechnungsNr, Betrag, Buchungsart, StatusRechnung, BenutzerNummer) VALUES (5, '70002', '4713', -300, 'Rechnung', 'ungeprüft', 8)");
+
+            string err = null;
+            var benutzer = new Common.VB.Data.Entities.VelvelorPasswd { Nummer = 7, Name = "Huber" };
+            var liste = _ds.LieferantenBuchungenLaden(benutzer, ref err);
+            Assert.Equal("", err);
+            var buchung = Assert.Single(liste.Liste).Model;
+            Assert.Equal(1, buchung.BuchungsNr);
+            Assert.Equal(-600, buchung.Saldo);
+
+            // approval as ucRechPruef stores it: status, user, editor and time only
+            buchung.StatusRechnung = LieferantenBuchung.StatusRechnungGeprüft;
+            buchung.BearbeitetWer = 7;
+            buchung.BearbeitetWann = new DateTime(2026, 12, 14, 10, 30, 0);
+            buchung.Bemerkung = "not stored";
+            _ds.LieferantenBuchungSpeichern(buchung, ref err, new List<string> { "StatusRechnung", "BenutzerNummer", "BearbeitetWer", "BearbeitetWann" });
+            Assert.Equal("", err);
+            Assert.Equal("geprüft", Scalar("SELECT StatusRechnung FROM OP_BuchungenLieferanten WHERE BuchungsNr = 1"));
+            Assert.Equal(7, Convert.ToInt32(Scalar("SELECT BearbeitetWer FROM OP_BuchungenLieferanten WHERE BuchungsNr = 1")));
+            Assert.Equal("Dachziegel", Scalar("SELECT Bemerkung FROM OP_BuchungenLieferanten WHERE BuchungsNr = 1"));
+            // still listed (checked invoices stay with the user) and read back with its new state
+            Assert.True(Assert.Single(_ds.LieferantenBuchungenLaden(benutzer, ref err).Liste).Model.IstGeprüft);
+        }
+
+        [Fact]
+        public void Invoice_check_reports_a_database_error_and_lists_nothing()
+        {
+            Execute("DROP TABLE OP_BuchungenLieferanten");
+            string err = null;
+            var liste = _ds.LieferantenBuchungenLaden(new Common.VB.Data.Entities.VelvelorPasswd { Nummer = 7, Name = "Huber" }, ref err);
+            Assert.NotEqual("", err);
+            Assert.Empty(liste.Liste);
+        }
+    }
+}
