@@ -68,7 +68,8 @@ namespace Calvario.OpenWeatherMap
             _apiKey = apiKey; _language = language; _units = units;
         }
 
-        public static string BaseUrl =>
+        /// <summary>The web API's address (ending in "/"): the appSetting OpenWeatherMapBaseUrl, else the public service.</summary>
+        public static string BaseUrl { get; set; } =
             (ConfigurationManager.AppSettings["OpenWeatherMapBaseUrl"] ?? "https://api.openweathermap.org/").TrimEnd('/') + "/";
 
         private static DateTime FromUnix(JToken t) => DateTimeOffset.FromUnixTimeSeconds((long?)t ?? 0).UtcDateTime;

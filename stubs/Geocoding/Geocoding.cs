@@ -60,6 +60,9 @@ namespace Geocoding.Google
     public class GoogleGeocoder : IGeocoder
     {
         private static readonly HttpClient Http = new HttpClient();
+        /// <summary>The web API's address (ending in "/"): the appSetting GoogleGeocodingBaseUrl, else the public service.</summary>
+        public static string BaseUrl { get; set; } =
+            (ConfigurationManager.AppSettings["GoogleGeocodingBaseUrl"] ?? "https://maps.googleapis.com/").TrimEnd('/') + "/";
         public string ApiKey { get; set; }
         public string Language { get; set; }
         public IList<GoogleComponentFilter> ComponentFilters { get; set; }
@@ -69,9 +72,8 @@ namespace Geocoding.Google
 
         public async Task<IEnumerable<Address>> GeocodeAsync(string street, string city, string state, string postalCode, string country)
         {
-            string baseUrl = (ConfigurationManager.AppSettings["GoogleGeocodingBaseUrl"] ?? "https://maps.googleapis.com/").TrimEnd('/') + "/";
             string address = string.Join(" ", new[] { street, city, state, postalCode, country }.Where(s => !string.IsNullOrEmpty(s)));
-            string url = baseUrl + "maps/api/geocode/json?address=" + Uri.EscapeDataString(address) + "&key=" + Uri.EscapeDataString(ApiKey ?? "");
+            string url = BaseUrl + "maps/api/geocode/json?address=" + Uri.EscapeDataString(address) + "&key=" + Uri.EscapeDataString(ApiKey ?? "");
             if (!string.IsNullOrEmpty(Language)) url += "&language=" + Uri.EscapeDataString(Language);
             if (ComponentFilters != null && ComponentFilters.Count > 0) url += "&components=" + Uri.EscapeDataString(string.Join("|", ComponentFilters.Select(f => f.ComponentFilter)));
             var json = JObject.Parse(await Http.GetStringAsync(url).ConfigureAwait(false));

@@ -14,6 +14,7 @@ using CS.Tests.Shared;
 using LIC_Check_Interfaces;
 using Xunit;
 using IxtaRex::Classes;
+using Common.VB.Classes.WeatherForecast;
 
 namespace CS.Tests.IxtaRexTests
 {
@@ -78,10 +79,10 @@ namespace CS.Tests.IxtaRexTests
             Assert.Equal("", err);
             Assert.Equal(3, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen")));
             Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen WHERE TatNr = 1")));
-            // "all users" without a period (an empty string is the unassigned one): only the unassigned reminder
-            _ds.ErinnerungenLoeschen(null, null, "", ref err);
-            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen WHERE TatNr = 2")));
-            Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Tat_Erinnerungen")));
+            // "all users" (no employee) up to today: the unassigned and Maier's go, the future one stays
+            _ds.ErinnerungenLoeschen(null, DateTime.Today, null, ref err);
+            Assert.Equal("", err);
+            Assert.Equal(4, Convert.ToInt32(Scalar("SELECT TatNr FROM Tat_Erinnerungen")));
         }
 
         [Fact]
@@ -135,6 +136,50 @@ namespace CS.Tests.IxtaRexTests
             Assert.Equal("Dachziegel", Scalar("SELECT Bemerkung FROM OP_BuchungenLieferanten WHERE BuchungsNr = 1"));
             // still listed (checked invoices stay with the user) and read back with its new state
             Assert.True(Assert.Single(_ds.LieferantenBuchungenLaden(benutzer, ref err).Liste).Model.IstGeprüft);
+        }
+
+        [Fact]
+        public void Weather_tile_geocodes_the_company_postcode_and_maps_the_forecast_of_the_web_services()
+        {
+            // the two web services on their stand-in: a postcode in Munich, three days (the second with an icon it lacks)
+            string dir = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "weather-" + Guid.NewGuid().ToString("N"));
+            System.IO.Directory.CreateDirectory(System.IO.Path.Combine(dir, "icons"));
+            System.IO.File.WriteAllBytes(System.IO.Path.Combine(dir, "icons", "10d.png"), new byte[] { 1, 2, 3 });
+            System.IO.File.WriteAllBytes(System.IO.Path.Combine(dir, "icons", "na.png"), new byte[] { 9 });
+            long day0 = new DateTimeOffset(2026, 12, 14, 11, 0, 0, TimeSpan.Zero).ToUnixTimeSeconds();
+            string Tag(int i, double min, double max, double pop, string icon) =>
+                $"{{\"dt\":{day0 + i * 86400},\"sunrise\":{day0 + i * 86400 - 14400},\"sunset\":{day0 + i * 86400 + 14400},\"temp\":{{\"min\":{min.ToString(System.Globalization.CultureInfo.InvariantCulture)},\"max\":{max.ToString(System.Globalization.CultureInfo.InvariantCulture)}}},\"pop\":{pop.ToString(System.Globalization.CultureInfo.InvariantCulture)},\"weather\":[{{\"description\":\"Regen\",\"icon\":\"{icon}\"}}]}}";
+            System.IO.File.WriteAllText(System.IO.Path.Combine(dir, "data.json"),
+                "{\"icons\":\"icons\",\"places\":[{\"postal_code\":\"80331\",\"country\":\"DE\",\"name\":\"München\",\"lat\":48.137,\"lon\":11.575}]," +
+                "\"forecasts\":[{\"lat\":48.14,\"lon\":11.58,\"city\":{\"name\":\"München\",\"timezone\":3600},\"list\":[" +
+                Tag(0, 2.5, 7.4, 0.37, "10d") + "," + Tag(1, -2.5, 1, 0, "13d") + "," + Tag(2, 0, 3, 1, "10d") + "]}]}");
+            var server = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("dotnet",
+                $"\"{System.IO.Path.Combine(SqlServerStandIn.RepoRoot, "stubs", "WeatherWebServices", "bin", "Debug", "net10.0", "WeatherWebServices.dll")}\" --port 0 --data \"{System.IO.Path.Combine(dir, "data.json")}\"")
+                { UseShellExecute = false, RedirectStandardOutput = true });
+            try
+            {
+                string url = server.StandardOutput.ReadLine().Split(' ').Last();
+                Calvario.OpenWeatherMap.OpenWeatherMapClient.BaseUrl = url;
+                Geocoding.Google.GoogleGeocoder.BaseUrl = url;
+                Execute("INSERT INTO Firmen_Adressen (PLZ, NKZ) VALUES ('80331', 'D')");
+                // the start: the forecast of 5 days in colour for the company's country
+                AppSettings.WeatherService = new WeatherForecastService(new OpenWeatherForecastProvider("D", 5, Calvario.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Colored));
+
+                var err = new Common.Classes.Ref<string>();
+                var wetter = _ds.WetterLadenAsync(err).GetAwaiter().GetResult();
+                Assert.Equal("", err.Value);
+                Assert.Equal(3, wetter.Liste.Count);
+                var heute = wetter.Liste[0];
+                Assert.Equal(new DateTime(2026, 12, 14), heute.WetterDate);
+                Assert.Equal(3, heute.WetterLow);          // 2.5 rounded away from zero
+                Assert.Equal(7, heute.WetterHigh);
+                Assert.Equal(37, heute.WetterNiederschlag);
+                Assert.Equal("Regen", heute.WetterText);
+                Assert.Equal(new byte[] { 1, 2, 3 }, heute.WetterIconData);
+                Assert.Equal(-3, wetter.Liste[1].WetterLow);
+                Assert.Equal(new byte[] { 9 }, wetter.Liste[1].WetterIconData);   // icon missing: "na"
+            }
+            finally { server.Kill(); System.IO.Directory.Delete(dir, true); }
         }
 
         [Fact]
