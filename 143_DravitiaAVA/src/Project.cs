@@ -159,7 +159,7 @@ namespace Dravitia.AVA
             base.OnDispose();
         }
 
-        public Project Copy(bool keepId)
+        public Project Copy(bool keepId = true)
         {
             return this.CopyProject(keepId);
         }

@@ -7,7 +7,7 @@ namespace Calvario.GAEB.Contract
         /// <summary>
         /// The error is stored as given; a null error marks success.
         /// </summary>
-        public GaebServiceResult(Exception error)
+        public GaebServiceResult(Exception error = null)
         {
             Error = error;
         }
@@ -20,7 +20,7 @@ namespace Calvario.GAEB.Contract
     /// </summary>
     public class GaebServiceResult<T> : GaebServiceResult
     {
-        public GaebServiceResult(T data, Exception error)
+        public GaebServiceResult(T data, Exception error = null)
             : base(error)
         {
             Data = data;

@@ -24,10 +24,6 @@ namespace Calvario.GAEB.Mapping
             return UpdateModel(new GaebFileConverterOptions(), dto);
         }
 
-        /// <summary>
-        /// QuantityTakeoffsXml is always reset to null, because the model has no takeoff field and
-        /// the value cannot round-trip.
-        /// </summary>
         public ConvertGaebOptions UpdateDto(ConvertGaebOptions dto, GaebFileConverterOptions model)
         {
             if (dto == default)
@@ -48,13 +44,13 @@ namespace Calvario.GAEB.Mapping
             dto.ProgramName = model.ProgramName;
             dto.ProjectDescription = model.ProjectDescription;
             dto.TargetFormat = model.TargetFormat;
-            dto.QuantityTakeoffsXml = default;
+            dto.QuantityTakeoffsXml = model.QuantityTakeoffXmlPath;
             return dto;
         }
 
         /// <summary>
-        /// QuantityTakeoffPath and FirstRebFileRowAddress are not copied, so they stay at whatever
-        /// the model held before.
+        /// FirstRebFileRowAddress has no counterpart in the contract and stays at whatever the model
+        /// held before.
         /// </summary>
         public GaebFileConverterOptions UpdateModel(GaebFileConverterOptions model, ConvertGaebOptions dto)
         {
@@ -76,6 +72,7 @@ namespace Calvario.GAEB.Mapping
             model.ProgramName = dto.ProgramName;
             model.ProjectDescription = dto.ProjectDescription;
             model.TargetFormat = dto.TargetFormat;
+            model.QuantityTakeoffXmlPath = dto.QuantityTakeoffsXml;
             return model;
         }
     }

@@ -115,11 +115,11 @@ namespace Calvario.GAEB.Utils
             {
                 // An empty branding text is how the Excel writer suppresses branding, since it has
                 // no withBranding flag here.
-                streamRetrievalFunction = () => Dravitia.AVA.Converter.Excel.Writer.GetStream(project, brandingText: "");
+                streamRetrievalFunction = () => Dravitia.AVA.Converter.Excel.Writer.GetStream(project, brandingUrl: "");
             }
             else
             {
-                streamRetrievalFunction = () => Dravitia.AVA.Converter.Excel.Writer.GetStream(project, brandingText: "www.dravitia-it.com");
+                streamRetrievalFunction = () => Dravitia.AVA.Converter.Excel.Writer.GetStream(project, brandingUrl: "www.dravitia-it.com");
             }
 
             using (var stream = streamRetrievalFunction.Invoke())

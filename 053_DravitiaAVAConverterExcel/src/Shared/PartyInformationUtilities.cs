@@ -3,7 +3,7 @@ using System.Linq;
 
 namespace Dravitia.AVA.Converter.Shared
 {
-    internal static class PartyInformationUtilities
+    public static class PartyInformationUtilities
     {
         /// <summary>
         /// A party whose every field is blank is no party: null, so an empty sheet block adds none.

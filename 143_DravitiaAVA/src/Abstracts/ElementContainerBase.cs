@@ -10,6 +10,8 @@ namespace Dravitia.AVA.Abstracts
     /// </summary>
     public abstract class ElementContainerBase : IdElement, IElement
     {
+        public string GaebXmlId { get; set; }
+
         public ObservableCollection<IElement> Elements { get; } = new ObservableCollection<IElement>();
 
         /// <summary>

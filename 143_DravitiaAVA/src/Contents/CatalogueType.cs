@@ -5,5 +5,10 @@ namespace Dravitia.AVA.Contents
     /// </summary>
     public enum CatalogueType
     {
+        UNDEFINED,
+        CALL_OFF_CATALOGUE,
+        PROJECT_DATA_BANK,
+        PROJECT_TEMPLATE,
+        SUPPLIER_CATALOGUE,
     }
 }

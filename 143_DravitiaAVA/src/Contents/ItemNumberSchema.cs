@@ -118,7 +118,8 @@ namespace Dravitia.AVA.Contents
         Group,
         Lot,
         Position,
-        Index
+        Index,
+        Unknown
     }
 
     public enum ItemNumberType

@@ -24,6 +24,8 @@ namespace Dravitia.AVA.Contents
             set => SetProperty(ref _descriptionShort, value);
         }
 
+        public string Description { get; set; }
+
         public ItemNumberSchema ItemNumberSchema
         {
             get => _itemNumberSchema;
@@ -52,6 +54,7 @@ namespace Dravitia.AVA.Contents
             {
                 Name = Name,
                 DescriptionShort = DescriptionShort,
+                Description = Description,
                 ItemNumberSchema = ItemNumberSchema?.Copy(),
                 Buyer = Buyer?.Copy(),
                 CurrencyShort = CurrencyShort,

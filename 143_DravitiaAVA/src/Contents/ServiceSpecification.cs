@@ -29,7 +29,11 @@ namespace Dravitia.AVA.Contents
         /// </summary>
         internal PriceAccuracyMessenger PriceAccuracyMessenger { get; set; }
 
-        public ItemNumberSchema ProjectItemNumberSchema => ProjectInformation?.ItemNumberSchema;
+        public ItemNumberSchema ProjectItemNumberSchema
+        {
+            get => ProjectInformation?.ItemNumberSchema;
+            set => ProjectInformation.ItemNumberSchema = value;
+        }
 
         public string ContractIdentifier
         {
@@ -54,6 +58,10 @@ namespace Dravitia.AVA.Contents
         public string Description { get; set; }
 
         public string OriginDetail { get; set; }
+
+        public DateTime? PlannedExecutionStart { get; set; }
+
+        public DateTime? PlannedExecutionEnd { get; set; }
 
         public DateTime CreationDate { get; set; } = DateTime.Now;
 

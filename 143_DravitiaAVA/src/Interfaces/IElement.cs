@@ -7,5 +7,10 @@ namespace Dravitia.AVA.Interfaces
     public interface IElement
     {
         Guid Id { get; }
+
+        /// <summary>
+        /// The element's ID in the GAEB XML file it came from.
+        /// </summary>
+        string GaebXmlId { get; set; }
     }
 }

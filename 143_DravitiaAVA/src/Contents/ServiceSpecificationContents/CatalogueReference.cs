@@ -7,6 +7,10 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public class CatalogueReference
     {
+        public string CatalogueReferenceKey { get; set; }
+
+        public System.Guid CatalogueReferenceId { get; set; }
+
         public ObservableCollection<Catalogue> ProjectCatalogues { get; } = new ObservableCollection<Catalogue>();
     }
 }

@@ -9,6 +9,8 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public class ExecutionDescription : IdElement, IElement
     {
+        public string GaebXmlId { get; set; }
+
         public string Label { get; set; }
 
         public string Identifier { get; set; }

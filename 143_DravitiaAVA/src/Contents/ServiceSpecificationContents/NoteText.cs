@@ -8,6 +8,8 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public class NoteText : IdElement, IElement
     {
+        public string GaebXmlId { get; set; }
+
         public string ShortText { get; set; }
 
         public string LongText { get; set; }

@@ -40,6 +40,8 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
             set => SetProperty(ref _longText, value);
         }
 
+        public string GaebXmlId { get; set; }
+
         public string ShortText { get; set; }
 
         public string HtmlLongText { get; set; }

@@ -12,6 +12,10 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 
         public string ShortText { get; set; }
 
+        public bool IsLot => ItemNumber?.IsLot == true;
+
+        public System.Collections.ObjectModel.ObservableCollection<CatalogueReference> CatalogueReferences { get; } = new System.Collections.ObjectModel.ObservableCollection<CatalogueReference>();
+
         public PriceType PriceType { get; set; }
 
         /// <summary>
