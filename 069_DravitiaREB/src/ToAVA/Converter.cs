@@ -143,8 +143,8 @@ namespace Dravitia.REB.ToAVA
             {
                 // Get the elements containing the current item number, and the remaining position identifier
                 var itemNumberIdentifiers = position.ItemNumber.Identifiers;
-                // No subgroup needed
-                var groupLevel = itemNumberIdentifiers.Count - 1;
+                // No subgroup needed; an index identifier belongs to the position, not to a group
+                var groupLevel = itemNumberIdentifiers.Count - (_servSpec.ProjectItemNumberSchema?.Tiers.Any(t => t.TierType == ItemNumberSchemaTierType.Index) == true ? 2 : 1);
                 // A single identifier means no group level, so the position goes directly under
                 // the service specification.
                 if (groupLevel <= 0)
