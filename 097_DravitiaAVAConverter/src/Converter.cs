@@ -1,4 +1,5 @@
 using System;
+using Dravitia.AVA.Converter.ToGAEB;
 using Dravitia.AVA.Converter.ToGaebAva;
 using Dravitia.GAEB;
 using Dravitia.GAEB.GAEBXML;
@@ -41,7 +42,36 @@ namespace Dravitia.AVA.Converter
             {
                 throw new ArgumentNullException(nameof(gaebFile));
             }
-            throw new NotSupportedException($"{gaebFile.GetType().Name} ({gaebFile.ExchangePhase}) can't be converted: the GAEB XML award import isn't there.");
+            // FromGAEBXML (the importer of all GAEB XML versions) can't be built: the readers of 2.x to 3.1 aren't there.
+            var project = new Project();
+            var serviceSpecification = new Contents.ServiceSpecification();
+            project.ServiceSpecifications.Add(serviceSpecification);
+            importPlugin?.HandleConversionStart(project, gaebFile);
+            var finalizer = new FromGAEB.ConversionFinalizer.Finalizer(project, serviceSpecification);
+            switch (gaebFile)
+            {
+                case GAEB.GAEBXML.Schemas.V3_3.tgGAEB gaeb3_3:
+                    new FromGAEB.GAEBXML.From_3_3.FromGAEBXML_3_3(gaeb3_3, project, finalizer, true).Create(importPlugin);
+                    break;
+                case GAEB.GAEBXML.Schemas.V3_2_3.tgGAEB gaeb3_2_3:
+                    new FromGAEB.GAEBXML.From_3_2_3.FromGAEBXML_3_2_3(gaeb3_2_3, project, finalizer, true).Create(importPlugin);
+                    break;
+                case GAEB.GAEBXML.Schemas.V3_2.Y2013.tgGAEB gaeb2013:
+                    new FromGAEB.GAEBXML.From_3_2_2013.FromGAEBXML_3_2_2013(gaeb2013, project, finalizer, true).Create(importPlugin);
+                    break;
+                default:
+                    throw new NotSupportedException($"{gaebFile.GetType().Name} can't be converted, only GAEB XML 3.2 and 3.3 files.");
+            }
+            finalizer.Finish();
+            if (serviceSpecification.ShouldRebuildItemNumberSchema())
+            {
+                importPlugin?.HandleRebuildItemNumberSchemaStart(project);
+                serviceSpecification.RebuildItemNumberSchema();
+                importPlugin?.HandleRebuildItemNumberSchemaEnd(project);
+            }
+            serviceSpecification.OriginDetail = ((GAEB_File_XML)gaebFile).DetailedVersion;
+            importPlugin?.HandleConversionEnd(project, gaebFile);
+            return project;
         }
 
         public static GAEB_File ConvertToGaeb(Project project, GAEBTargetExchangePhase targetExchangePhase = GAEBTargetExchangePhase.Base, DestinationGAEBType destinationGAEBType = DestinationGAEBType.GAEBXML_V3_3)

@@ -7,6 +7,8 @@ namespace Dravitia.AVA.Contents
     {
         public string Name { get; set; }
 
+        public string Identifier { get; set; }
+
         public string Street { get; set; }
 
         public string ZipCode { get; set; }

@@ -5,5 +5,6 @@ namespace Dravitia.AVA.Contents
     /// </summary>
     public class StandardizedDescription
     {
+        public string StandardReference { get; set; }
     }
 }

@@ -5,6 +5,7 @@ using System;
 using System.Collections.Generic;
 using System.Xml;
 using System.Xml.Serialization;
+using Dravitia.GAEB.Extensions;
 using Dravitia.GAEB.GAEBXML;
 
 namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
@@ -180,7 +181,71 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
 
     public class tgDescription
     {
+        [XmlAttribute]
+        public string ID { get; set; }
         public tgCompleteText CompleteText { get; set; }
+        /// <summary>
+        /// Number of the standard text (StLB) the description is taken from.
+        /// </summary>
+        public string StLNo { get; set; }
+
+        public bool ShouldSerializeStLNo() => !string.IsNullOrEmpty(StLNo);
+
+        /// <summary>
+        /// The description as XML (element Description, no namespace), as the text readers take it.
+        /// </summary>
+        public string Serialize() => this.SerializeToXml("Description");
+    }
+
+    public class tgRemark
+    {
+        [XmlAttribute]
+        public string ID { get; set; }
+        public string GUID { get; set; }
+        public string CONo { get; set; }
+        public tgDescription Description { get; set; }
+
+        public bool ShouldSerializeID() => !string.IsNullOrEmpty(ID);
+        public bool ShouldSerializeGUID() => !string.IsNullOrEmpty(GUID);
+        public bool ShouldSerializeDescription() => Description != null;
+    }
+
+    public class tgPerfDescr
+    {
+        [XmlAttribute]
+        public string ID { get; set; }
+        public string GUID { get; set; }
+        public string CONo { get; set; }
+        public string PerfNo { get; set; }
+        public string PerfLbl { get; set; }
+        [XmlElement("Description")]
+        public List<tgDescription> Description { get; set; } = new List<tgDescription>();
+
+        public bool ShouldSerializeID() => !string.IsNullOrEmpty(ID);
+        public bool ShouldSerializeGUID() => !string.IsNullOrEmpty(GUID);
+    }
+
+    /// <summary>
+    /// An article of a trade order (DA 93-97): article number, quantity, unit, price and description.
+    /// </summary>
+    public class tgOrderItem
+    {
+        [XmlAttribute]
+        public string ID { get; set; }
+        public string ArtNo { get; set; }
+        public decimal Qty { get; set; }
+        public string QU { get; set; }
+        public decimal UP { get; set; }
+        public tgDescription Description { get; set; }
+    }
+
+    /// <summary>
+    /// Reference of a repetition item to the item whose description it repeats.
+    /// </summary>
+    public class tgRefRNo
+    {
+        [XmlAttribute]
+        public string IDRef { get; set; }
     }
 
     public class tgAward
@@ -244,6 +309,9 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
     {
         [XmlElement("Item", typeof(tgItem))]
         [XmlElement("MarkupItem", typeof(tgMarkupItem))]
+        [XmlElement("Remark", typeof(tgRemark))]
+        [XmlElement("PerfDescr", typeof(tgPerfDescr))]
+        [XmlElement("OrderItem", typeof(tgOrderItem))]
         public List<object> Items { get; set; } = new List<object>();
 
         public bool ShouldSerializeItems() => Items != null && Items.Count > 0;
@@ -261,6 +329,9 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
         public string QU { get; set; }
         public decimal UP { get; set; }
         public decimal IT { get; set; }
+        public string GUID { get; set; }
+        public string CONo { get; set; }
+        public tgRefRNo RefRNo { get; set; }
         public tgDescription Description { get; set; }
 
         [XmlIgnore]
@@ -279,6 +350,8 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
         public string RNoPart { get; set; }
         [XmlAttribute]
         public string RNoIndex { get; set; }
+        public decimal Qty { get; set; }
+        public string QU { get; set; }
         public tgDescription Description { get; set; }
 
         public bool ShouldSerializeRNoIndex() => !string.IsNullOrEmpty(RNoIndex);

@@ -5,5 +5,9 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public enum AdditionType
     {
+        Unspecified,
+        None = Unspecified,
+        Owner,
+        Bidder,
     }
 }

@@ -13,6 +13,8 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 
         public string Label { get; set; }
 
+        public string AddendumNumber { get; set; }
+
         public string Identifier { get; set; }
 
         public ObservableCollection<NoteText> Blocks { get; } = new ObservableCollection<NoteText>();

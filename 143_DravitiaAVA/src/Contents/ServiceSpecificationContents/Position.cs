@@ -44,6 +44,13 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 
         public string ShortText { get; set; }
 
+        public string AddendumNumber { get; set; }
+
+        /// <summary>
+        /// The position whose description this repetition position repeats.
+        /// </summary>
+        public Guid? RepetitionTo { get; set; }
+
         public string HtmlLongText { get; set; }
 
         public PriceType PriceType { get; set; }

@@ -1,0 +1,34 @@
+using System;
+using Dravitia.AVA.Contents.ServiceSpecificationContents;
+using Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013;
+
+namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML.From_3_2_2013.ServiceSpecification.Elements
+{
+    /// <summary>
+    /// Reads an article of a trade order (OrderItem) as a position: quantity, unit, unit price and texts.
+    /// </summary>
+    internal class GetPositionFromOrderItem
+    {
+        private readonly tgOrderItem _orderItem;
+
+        internal GetPositionFromOrderItem(Project parentProject, tgOrderItem orderItem)
+        {
+            _orderItem = orderItem ?? throw new ArgumentNullException(nameof(orderItem));
+        }
+
+        internal Position Get(IConverterPlugin importPlugin)
+        {
+            var position = new Position();
+            importPlugin?.HandlePositionStart(position, _orderItem);
+            position.GaebXmlId = _orderItem.ID;
+            position.SetQuantity(_orderItem.Qty);
+            position.SetUnitPrice(_orderItem.UP);
+            position.UnitTag = _orderItem.QU;
+            var texts = GAEBHtmlReader.DeserializeDescription(_orderItem.Description?.Serialize());
+            position.ShortText = string.IsNullOrWhiteSpace(texts.ShortText) ? _orderItem.ArtNo : texts.ShortText;
+            position.HtmlLongText = texts.HtmlLongText;
+            importPlugin?.HandlePositionEnd(position, _orderItem);
+            return position;
+        }
+    }
+}
