@@ -63,8 +63,18 @@ namespace CS.Tests.CalvarioGAEB
         }
 
         [Fact]
-        public void TakeoffsGoThroughX31AndExcelAndBack()
+        public void TakeoffsGoThroughGaebXmlX31AndExcelAndBack()
         {
+            Assert.Null(Convert("in.d11", "out.d11", FileFormat.RebDA11, "0002C0", "takeoffs.xml").Error);
+            // GAEB XML 3.3 offer (DA 84) and back: the bill keeps its positions, the takeoffs go in again.
+            Assert.Null(Convert("in.d11", "out.x84", FileFormat.GaebXml, exchangePhase: 84).Error);
+            var x84 = File.ReadAllText(FilePath("out.x84"));
+            Assert.Contains("http://www.gaeb.de/GAEB_DA_XML/DA84/3.3", x84);
+            Assert.Contains("RNoPart=\"0001\" RNoIndex=\"0\"", x84);
+            Assert.Contains("<Qty>18</Qty>", x84);
+            Assert.Null(Convert("out.x84", "fromx84.d11", FileFormat.RebDA11, "0002C0", "takeoffs.xml").Error);
+            Assert.Equal(File.ReadAllLines(FilePath("out.d11")).Skip(1), File.ReadAllLines(FilePath("fromx84.d11")).Skip(1));
+
             // X31: the rows are written into the GAEB XML quantity determination and read back from it.
             Assert.Null(Convert("in.d11", "out.x31", FileFormat.RebX31, "0002C0", "takeoffs.xml").Error);
             Assert.Contains("http://www.gaeb.de/GAEB_DA_XML/DA31/3.2", File.ReadAllText(FilePath("out.x31")));
@@ -84,8 +94,10 @@ namespace CS.Tests.CalvarioGAEB
         [Fact]
         public void ErrorsComeBackInTheResult()
         {
-            // GAEB 90 / 2000 have no writer.
+            // GAEB 90 / 2000 have no writer, GAEB 2000 no reader.
             Assert.IsType<NotSupportedException>(Convert("in.d11", "out.d83", FileFormat.Gaeb90).Error);
+            File.WriteAllText(FilePath("in.p83"), "#begin[GAEB]\r\n#begin[GAEBInfo]\r\n");
+            Assert.IsType<NotSupportedException>(Convert("in.p83", "out.d11", FileFormat.RebDA11).Error);
             // A last row address needs page, row and index.
             Assert.IsType<FormatException>(Convert("in.d11", "out.d11", FileFormat.RebDA11, "0002").Error);
             var missing = new GaebService().GetLastRebFileRowAddress(FilePath("missing.d11"));
