@@ -110,6 +110,22 @@ namespace Dravitia.AVA.Converter.ToGaebAva
                         }
                         itemList.Items.Add(GetItem(position, depth));
                         break;
+                    case NoteText noteText:
+                        if (itemList == null)
+                        {
+                            itemList = new tgItemlist();
+                            body.Items.Add(itemList);
+                        }
+                        itemList.Items.Add(GetRemark(noteText));
+                        break;
+                    case ExecutionDescription executionDescription:
+                        if (itemList == null)
+                        {
+                            itemList = new tgItemlist();
+                            body.Items.Add(itemList);
+                        }
+                        itemList.Items.Add(GetPerformanceDescription(executionDescription));
+                        break;
                 }
             }
             return body;
@@ -150,16 +166,62 @@ namespace Dravitia.AVA.Converter.ToGaebAva
                 item.IT = position.TotalPrice;
                 item.UPSpecified = item.ITSpecified = true;
             }
-            item.Description = new tgDescription
+            item.CONo = position.AddendumNumber;
+            item.Description = GetDescription(position.ShortText, position.LongText, position.HtmlLongText);
+            _plugin?.HandlePositionEnd(position, item);
+            return item;
+        }
+
+        private tgRemark GetRemark(NoteText noteText)
+        {
+            var remark = new tgRemark { ID = noteText.GetGaebXmlId(), CONo = noteText.AddendumNumber };
+            _plugin?.HandleNoteTextStart(noteText, remark);
+            remark.Description = GetDescription(noteText.ShortText, noteText.LongText, noteText.HtmlLongText);
+            _plugin?.HandleNoteTextEnd(noteText, remark);
+            return remark;
+        }
+
+        private tgPerfDescr GetPerformanceDescription(ExecutionDescription executionDescription)
+        {
+            var performanceDescription = new tgPerfDescr { ID = executionDescription.GetGaebXmlId(), PerfNo = executionDescription.Identifier, PerfLbl = executionDescription.Label, CONo = executionDescription.AddendumNumber };
+            _plugin?.HandleExecutionDescriptionStart(executionDescription, performanceDescription);
+            performanceDescription.Description = executionDescription.Blocks.Select(block => GetDescription(block.ShortText, block.LongText, block.HtmlLongText)).ToList();
+            _plugin?.HandleExecutionDescriptionEnd(executionDescription, performanceDescription);
+            return performanceDescription;
+        }
+
+        /// <summary>
+        /// Short text as outline text; the HTML long text (paragraphs as the import reads them), else the plain long
+        /// text, as detail text.
+        /// </summary>
+        private static tgDescription GetDescription(string shortText, string longText, string htmlLongText)
+        {
+            tgFText detail = null;
+            if (!string.IsNullOrWhiteSpace(htmlLongText))
+            {
+                try
+                {
+                    var html = new XmlDocument();
+                    html.LoadXml("<Text>" + htmlLongText + "</Text>");
+                    detail = new tgFText { Any = html.DocumentElement.ChildNodes.OfType<XmlElement>().ToArray() };
+                }
+                catch (XmlException)
+                {
+                    detail = null;
+                }
+            }
+            if (detail == null && !string.IsNullOrWhiteSpace(longText))
+            {
+                detail = GetText(longText);
+            }
+            return new tgDescription
             {
                 CompleteText = new tgCompleteText
                 {
-                    OutlineText = new tgOutlineText { OutlTxt = new tgOutlTxt { TextOutlTxt = GetText(position.ShortText) } },
-                    DetailTxt = string.IsNullOrWhiteSpace(position.LongText) ? null : new tgDetailTxt { Text = GetText(position.LongText) },
+                    OutlineText = new tgOutlineText { OutlTxt = new tgOutlTxt { TextOutlTxt = GetText(shortText) } },
+                    DetailTxt = detail == null ? null : new tgDetailTxt { Text = detail },
                 }
             };
-            _plugin?.HandlePositionEnd(position, item);
-            return item;
         }
 
         /// <summary>

@@ -34,6 +34,8 @@ namespace Dravitia.AVA.Internal
                     Bidder = serviceSpecification.Bidder?.Copy(),
                     Name = serviceSpecification.Name,
                     Description = serviceSpecification.Description,
+                    GaebXmlId = serviceSpecification.GaebXmlId,
+                    OriginDetail = serviceSpecification.OriginDetail,
                     DeductionFactor = serviceSpecification.DeductionFactor,
                     PriceInformation = new PriceInformation
                     {
@@ -45,6 +47,10 @@ namespace Dravitia.AVA.Internal
                 if (keepId)
                 {
                     servSpecCopy.Id = serviceSpecification.Id;
+                }
+                foreach (var catalogue in serviceSpecification.ProjectCatalogues)
+                {
+                    servSpecCopy.ProjectCatalogues.Add(catalogue);
                 }
                 CopyElements(serviceSpecification, servSpecCopy, copy, keepId);
                 copy.ServiceSpecifications.Add(servSpecCopy);
@@ -65,10 +71,15 @@ namespace Dravitia.AVA.Internal
                         {
                             ItemNumber = group.ItemNumber.Copy(keepId),
                             ShortText = group.ShortText,
+                            GaebXmlId = group.GaebXmlId,
                             PriceType = group.PriceType,
                             DeductionFactor = group.DeductionFactor
                         };
                         groupCopy.ItemNumber.ItemNumberSchema = schema;
+                        foreach (var reference in group.CatalogueReferences)
+                        {
+                            groupCopy.CatalogueReferences.Add(reference);
+                        }
                         CopyElements(group, groupCopy, targetProject, keepId);
                         elementCopy = groupCopy;
                         break;
@@ -77,6 +88,9 @@ namespace Dravitia.AVA.Internal
                         {
                             ItemNumber = position.ItemNumber.Copy(keepId),
                             ShortText = position.ShortText,
+                            GaebXmlId = position.GaebXmlId,
+                            AddendumNumber = position.AddendumNumber,
+                            RepetitionTo = position.RepetitionTo,
                             LongText = position.LongText,
                             HtmlLongText = position.HtmlLongText,
                             UnitTag = position.UnitTag,

@@ -92,6 +92,23 @@ namespace CS.Tests.CalvarioGAEB
         }
 
         [Fact]
+        public void X31OfGaebXml323And33IsReadByItsReader()
+        {
+            Assert.Null(Convert("in.d11", "out.x31", FileFormat.RebX31, "0002C0", "takeoffs.xml").Error);
+            var x31 = File.ReadAllText(FilePath("out.x31"));
+            File.WriteAllText(FilePath("v323.x31"), x31.Replace("<VersDate>2013-10</VersDate>", "<VersDate>2012-01</VersDate>"));
+            File.WriteAllText(FilePath("v33.x31"), x31.Replace("DA31/3.2", "DA31/3.3").Replace("<Version>3.2</Version>", "<Version>3.3</Version>"));
+            foreach (var file in new[] { "v323.x31", "v33.x31" })
+            {
+                Assert.Equal("0002D0", new GaebService().GetFirstRebFileRowAddress(FilePath(file)).Data);
+                Assert.Equal("0002I0", new GaebService().GetLastRebFileRowAddress(FilePath(file)).Data);
+            }
+            // GAEB XML 3.2 of 2014-03 has no reader.
+            File.WriteAllText(FilePath("v2014.x31"), x31.Replace("<VersDate>2013-10</VersDate>", "<VersDate>2014-03</VersDate>"));
+            Assert.IsType<NotSupportedException>(new GaebService().GetLastRebFileRowAddress(FilePath("v2014.x31")).Error);
+        }
+
+        [Fact]
         public void ErrorsComeBackInTheResult()
         {
             // GAEB 90 / 2000 have no writer, GAEB 2000 no reader.
