@@ -1,3 +1,4 @@
+// Dravitia.GAEB, the GAEB file library the Dravitia parts (023, 069, 097) build on; not in the repository, written from its callers.
 using System.IO;
 using System.Xml.Serialization;
 
