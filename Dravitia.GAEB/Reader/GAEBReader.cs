@@ -19,16 +19,19 @@ namespace Dravitia.GAEB.Reader
 
         public static GAEB_File ReadGaeb(Stream stream)
         {
-            var reader = new StreamReader(stream);
-            var text = reader.ReadToEnd();
-            if (text.TrimStart().StartsWith("#begin[", StringComparison.OrdinalIgnoreCase))
+            var content = new MemoryStream();
+            stream.CopyTo(content);
+            var head = System.Text.Encoding.ASCII.GetString(content.GetBuffer(), 0, (int)Math.Min(content.Length, 64));
+            if (head.TrimStart().StartsWith("#begin[", StringComparison.OrdinalIgnoreCase))
             {
                 throw new NotSupportedException("GAEB 2000 files can't be read, only GAEB XML 3.2 and 3.3.");
             }
             XDocument document;
+            content.Position = 0;
             try
             {
-                document = XDocument.Parse(text);
+                // Loaded from the bytes, so the encoding the XML declaration names (UTF-8, ISO-8859-1) is used.
+                document = XDocument.Load(content);
             }
             catch (XmlException)
             {
