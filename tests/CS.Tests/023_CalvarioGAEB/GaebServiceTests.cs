@@ -91,6 +91,54 @@ namespace CS.Tests.CalvarioGAEB
             Assert.Equal(6, rows.Count);
         }
 
+        internal const string TenderX83 = @"<?xml version=""1.0"" encoding=""utf-8""?>
+<GAEB xmlns=""http://www.gaeb.de/GAEB_DA_XML/DA83/3.3"">
+  <GAEBInfo><Version>3.3</Version><VersDate>2019-05</VersDate><Date>2026-12-01</Date><Time>10:00:00</Time><ProgSystem>Planer</ProgSystem></GAEBInfo>
+  <PrjInfo><NamePrj>Kita Sonnenschein</NamePrj><LblPrj>Neubau Kita</LblPrj></PrjInfo>
+  <Award>
+    <DP>83</DP>
+    <OWN><Address><Name1>Stadt Hannover</Name1><PCode>30159</PCode><City>Hannover</City></Address></OWN>
+    <BoQ ID=""LV1"">
+      <BoQInfo><Name>Rohbau</Name><LblTx>Rohbauarbeiten</LblTx>
+        <BoQBkdn><Type>BoQLevel</Type><Length>2</Length><Num>Yes</Num></BoQBkdn>
+        <BoQBkdn><Type>Item</Type><Length>4</Length><Num>Yes</Num></BoQBkdn>
+      </BoQInfo>
+      <BoQBody>
+        <BoQCtgy ID=""G01"" RNoPart=""01""><LblTx>Erdarbeiten</LblTx>
+          <BoQBody><Itemlist>
+            <Remark ID=""R1""><Description><CompleteText><DetailTxt><Text><p><span>Baugrundgutachten beachten.</span></p></Text></DetailTxt><OutlineText><OutlTxt><TextOutlTxt><p><span>Vorbemerkung</span></p></TextOutlTxt></OutlTxt></OutlineText></CompleteText></Description></Remark>
+            <Item ID=""P1"" RNoPart=""0010""><Qty>120.5</Qty><QU>m3</QU><Description><CompleteText><DetailTxt><Text><p><span>Boden BK 3-5 loesen,</span></p><p><span>laden und abfahren.</span></p></Text></DetailTxt><OutlineText><OutlTxt><TextOutlTxt><p><span>Baugrubenaushub</span></p></TextOutlTxt></OutlTxt></OutlineText></CompleteText></Description></Item>
+            <Item ID=""P2"" RNoPart=""0020""><Qty>40</Qty><QU>m3</QU><RefRNo IDRef=""P1""/></Item>
+          </Itemlist></BoQBody>
+        </BoQCtgy>
+      </BoQBody>
+    </BoQ>
+  </Award>
+</GAEB>";
+
+        [Fact]
+        public void GaebXmlTenderKeepsRemarksAndRepetitions()
+        {
+            File.WriteAllText(FilePath("lv.x83"), TenderX83);
+            Assert.Null(Convert("lv.x83", "lv.x84", FileFormat.GaebXml, exchangePhase: 84).Error);
+            var x84 = System.Xml.Linq.XDocument.Load(FilePath("lv.x84"));
+            System.Xml.Linq.XNamespace ns = "http://www.gaeb.de/GAEB_DA_XML/DA84/3.3";
+            Assert.Equal("84", x84.Root.Element(ns + "Award").Element(ns + "DP").Value);
+            Assert.Equal(new[] { "R1", "P1", "P2" }, x84.Descendants(ns + "Itemlist").Single().Elements().Select(e => e.Attribute("ID").Value));
+            // The repetition item P2 takes the texts of P1, its own quantity stays.
+            var items = x84.Descendants(ns + "Item").ToList();
+            Assert.Equal("40", items[1].Element(ns + "Qty").Value);
+            Assert.Equal(items[0].Element(ns + "Description").ToString(), items[1].Element(ns + "Description").ToString());
+            Assert.Contains("Baugrundgutachten beachten.", x84.Descendants(ns + "Remark").Single().Value);
+            Assert.Equal("Stadt Hannover", x84.Descendants(ns + "Name1").Single().Value);
+
+            File.WriteAllText(FilePath("takeoffs2.xml"), "<QuantityTakeoffs><QuantityTakeoff><PosItemNumber>01.0010</PosItemNumber><Description>Baugrube</Description><Formula>12*8*1.25</Formula><Quantity>120</Quantity></QuantityTakeoff></QuantityTakeoffs>");
+            Assert.Null(Convert("lv.x83", "lv.d11", FileFormat.RebDA11, null, "takeoffs2.xml").Error);
+            var rows = File.ReadAllLines(FilePath("lv.d11")).Where(l => l.StartsWith("11")).ToList();
+            Assert.Equal(new[] { "0001A0", "0001B0", "0001C0" }, rows.Select(r => r.Substring(69, 6)));
+            Assert.Contains("91120=", rows[2]);
+        }
+
         [Fact]
         public void X31OfGaebXml323And33IsReadByItsReader()
         {
