@@ -42,9 +42,6 @@ namespace Dravitia.GAEB.GAEBXML
         [XmlIgnore]
         public abstract string DetailedVersion { get; }
 
-        [XmlIgnore]
-        public virtual bool IsCommerceExchangePhase => false;
-
         /// <summary>
         /// The version part of the phase namespace, http://www.gaeb.de/GAEB_DA_XML/DA{phase}/{version}.
         /// </summary>

@@ -45,8 +45,6 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2_3
     {
         public string NamePrj { get; set; }
         public string LblPrj { get; set; }
-        public string Cur { get; set; }
-        public string CurLbl { get; set; }
     }
 
     public class tgAddText
@@ -75,7 +73,6 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2_3
     public class tgAddress
     {
         public string Name1 { get; set; }
-        public string Name2 { get; set; }
         public string Street { get; set; }
         public string PCode { get; set; }
         public string City { get; set; }

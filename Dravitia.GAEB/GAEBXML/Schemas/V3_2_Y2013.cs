@@ -46,8 +46,6 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
     {
         public string NamePrj { get; set; }
         public string LblPrj { get; set; }
-        public string Cur { get; set; }
-        public string CurLbl { get; set; }
     }
 
     public class tgAddText
@@ -76,7 +74,6 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
     public class tgAddress
     {
         public string Name1 { get; set; }
-        public string Name2 { get; set; }
         public string Street { get; set; }
         public string PCode { get; set; }
         public string City { get; set; }
