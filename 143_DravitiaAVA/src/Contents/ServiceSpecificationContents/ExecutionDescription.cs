@@ -9,7 +9,11 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     /// </summary>
     public class ExecutionDescription : IdElement, IElement
     {
+        public string GaebXmlId { get; set; }
+
         public string Label { get; set; }
+
+        public string AddendumNumber { get; set; }
 
         public string Identifier { get; set; }
 
