@@ -1,7 +1,6 @@
 using System.Runtime.Remoting.Messaging;
 using System.Windows;
 using Dokumentenmanagement.API;
-using MvvmDialogs.FrameworkDialogs.FolderBrowser;
 using NLog;
 using Syncfusion.Licensing;
 
@@ -17,6 +16,5 @@ namespace ProfiBuchen
         /// until something assigns it.
         /// </summary>
         public static VerbuchenSettings VerbuchenSettings;
-        private static readonly Logger Logger = LogManager.GetCurrentClassLogger();
     }
 }

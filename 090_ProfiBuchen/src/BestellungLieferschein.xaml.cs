@@ -1,5 +1,3 @@
-using Common.Language;
-using ERechnungKonverter;
 using System;
 using System.Windows;
 using System.Windows.Controls;

@@ -1,6 +1,5 @@
 using Aspose.Pdf;
 using NLog;
-using ProfiBuchen.LineItemExtraction;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -410,7 +410,7 @@ namespace ProfiBuchen
                     else if (Path.GetExtension(fileName).ToUpper() == ".XML")
                     {
                         this.ShowHtml = true;
-                        this.RechnungFormat = EInvoiceValues.ERechnungFormat.xRechnung;
+                        this.RechnungFormat = EInvoiceValues.ERechnungFormat.XRechnung;
                         string htmlName = this.GetHTMLFileNameFromFileName(fileName);
                         var htmlBuildDate = DateTime.MinValue;
                         if (File.Exists(htmlName))
@@ -441,10 +441,10 @@ namespace ProfiBuchen
                             switch (this.RechnungFormat)
                             {
                                 case EInvoiceValues.ERechnungFormat.ZUGFeRD:
-                                case EInvoiceValues.ERechnungFormat.zugferdPDF:
+                                case EInvoiceValues.ERechnungFormat.ZUGFeRD_XRechnung:
                                     useZUGFeRD = true;
                                     break;
-                                case EInvoiceValues.ERechnungFormat.ZUGFeRDVeraltet:
+                                case EInvoiceValues.ERechnungFormat.ZUGFeRD_alteVersion:
                                     System.Windows.Forms.MessageBox.Show("Die Rechnung ist ein veraltetes Format von ZUGFeRD und kann daher nur als PDF eigelesen werden.", "Rechnung anzeigen", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
                                     break;
                             }
@@ -481,7 +481,7 @@ namespace ProfiBuchen
                         else if (this.Rechnungsübersicht)
                         {
                             this.DocumentStream = new FileStream(Path.Combine(this.FolderPath, this.InvoiceFileName), FileMode.Open);
-                            this.RechnungFormat = EInvoiceValues.ERechnungFormat.Normal;
+                            this.RechnungFormat = EInvoiceValues.ERechnungFormat.None;
                         }
                         else
                         {
@@ -693,7 +693,7 @@ namespace ProfiBuchen
 
                 switch (e.ConvertResult)
                 {
-                    case ConvertResult.Completed:
+                    case ConvertResult.Ok:
                         if (isXRechnung)
                         {
                             string html = e.OutputFiles.FirstOrDefault(x => x.EndsWith(".html", StringComparison.OrdinalIgnoreCase));
@@ -705,13 +705,13 @@ namespace ProfiBuchen
                         this.ShowERechnungValues(e.InvoiceValues);
                         this.ShowERechnungInfoValues();
                         break;
-                    case ConvertResult.Error:
+                    case ConvertResult.PDFNotValid:
                         if (isXRechnung)
                         {
                             // On a conversion error, any values that could be read are still
                             // shown, and the format is set to the state that shows the file as a
                             // PDF whose e-invoice data is not valid.
-                            this.RechnungFormat = EInvoiceValues.ERechnungFormat.XRechnungPDF;
+                            this.RechnungFormat = EInvoiceValues.ERechnungFormat.ZUGFeRD_XRechnung_PDFNotValid;
 
                             string html = e.OutputFiles.FirstOrDefault(x => x.EndsWith(".html", StringComparison.OrdinalIgnoreCase));
                             if (File.Exists(html))
@@ -721,15 +721,15 @@ namespace ProfiBuchen
                         }
                         else
                         {
-                            this.RechnungFormat = EInvoiceValues.ERechnungFormat.ZUGFeRDPDF;
+                            this.RechnungFormat = EInvoiceValues.ERechnungFormat.ZUGFeRD_PDFNotValid;
                         }
                         this.ShowERechnungValues(e.InvoiceValues);
                         this.ShowERechnungInfoValues();
                         break;
-                    case ConvertResult.Invalid:
+                    case ConvertResult.NotValid:
                         // An invoice that does not match the schema is treated as an ordinary
                         // document. Info-file values are still loaded, but no e-invoice values.
-                        this.RechnungFormat = EInvoiceValues.ERechnungFormat.Normal;
+                        this.RechnungFormat = EInvoiceValues.ERechnungFormat.None;
                         this.ShowERechnungInfoValues();
                         string report = this.GetReportFileNameFromPDFFileName(e.InputFile);
                         string info = isXRechnung ? "Die Rechnung kann nicht angezeigt werden, da sie nicht dem Schema entspricht." : "Die Werte der Rechnung können nicht ausgelesen werden, da sie nicht dem Schema entspricht.";
@@ -745,8 +745,8 @@ namespace ProfiBuchen
                             System.Windows.Forms.MessageBox.Show(info, docType + " anzeigen", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error);
                         }
                         break;
-                    case ConvertResult.TerminatedWithError:
-                        this.RechnungFormat = EInvoiceValues.ERechnungFormat.Normal;
+                    case ConvertResult.Error:
+                        this.RechnungFormat = EInvoiceValues.ERechnungFormat.None;
                         System.Windows.Forms.MessageBox.Show("Rechnung kann nicht angezeigt werden. " + e.ErrorException?.Message, docType + " anzeigen", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error);
                         Logger.Error(e.ErrorException, "Rechnung kann nicht angezeigt werden. " + e.ErrorException?.Message);
                         break;
@@ -909,7 +909,7 @@ namespace ProfiBuchen
                 this.DocumentStream.Close();
             }
             this.DocumentStream = new MemoryStream();
-            this.RechnungFormat = EInvoiceValues.ERechnungFormat.Normal;
+            this.RechnungFormat = EInvoiceValues.ERechnungFormat.None;
 
             // Eigene Felder
             this.ArtDerBuchung = "";
@@ -2344,7 +2344,7 @@ namespace ProfiBuchen
         {
             get
             {
-                return (!this.ShowProgress && this.RechnungFormat == EInvoiceValues.ERechnungFormat.xRechnung);
+                return (!this.ShowProgress && this.RechnungFormat == EInvoiceValues.ERechnungFormat.XRechnung);
             }
         }
 
@@ -2352,7 +2352,7 @@ namespace ProfiBuchen
         {
             get
             {
-                return (!this.ShowProgress && (this.RechnungFormat == EInvoiceValues.ERechnungFormat.ZUGFeRD || this.RechnungFormat == EInvoiceValues.ERechnungFormat.zugferdPDF));
+                return (!this.ShowProgress && (this.RechnungFormat == EInvoiceValues.ERechnungFormat.ZUGFeRD || this.RechnungFormat == EInvoiceValues.ERechnungFormat.ZUGFeRD_XRechnung));
             }
         }
 
@@ -2360,7 +2360,7 @@ namespace ProfiBuchen
         {
             get
             {
-                return (!this.ShowProgress && (this.RechnungFormat == EInvoiceValues.ERechnungFormat.ZUGFeRDPDF || this.RechnungFormat == EInvoiceValues.ERechnungFormat.XRechnungPDF));
+                return (!this.ShowProgress && (this.RechnungFormat == EInvoiceValues.ERechnungFormat.ZUGFeRD_PDFNotValid || this.RechnungFormat == EInvoiceValues.ERechnungFormat.ZUGFeRD_XRechnung_PDFNotValid));
             }
         }
 
@@ -2368,7 +2368,7 @@ namespace ProfiBuchen
         {
             get
             {
-                return (this.Rechnungsübersicht && this.RechnungFormat == EInvoiceValues.ERechnungFormat.Normal && !string.IsNullOrEmpty(this.InvoiceFileName));
+                return (this.Rechnungsübersicht && this.RechnungFormat == EInvoiceValues.ERechnungFormat.None && !string.IsNullOrEmpty(this.InvoiceFileName));
             }
         }
 
@@ -3135,7 +3135,7 @@ namespace ProfiBuchen
         /// </summary>
         private void OpenPDFInEditor()
         {
-            if (!string.IsNullOrEmpty(this.InvoiceFileName) && (Path.GetExtension(this.InvoiceFileName).ToLower() == ".pdf") && (this.RechnungFormat != EInvoiceValues.ERechnungFormat.ZUGFeRD) && (this.RechnungFormat != EInvoiceValues.ERechnungFormat.zugferdPDF))
+            if (!string.IsNullOrEmpty(this.InvoiceFileName) && (Path.GetExtension(this.InvoiceFileName).ToLower() == ".pdf") && (this.RechnungFormat != EInvoiceValues.ERechnungFormat.ZUGFeRD) && (this.RechnungFormat != EInvoiceValues.ERechnungFormat.ZUGFeRD_XRechnung))
             {
                 PDFEditorHelper.OpenEditor(Path.Combine(this.FolderPath, this.InvoiceFileName));
             }
@@ -3426,7 +3426,7 @@ namespace ProfiBuchen
         /// <summary>
         /// Format of the current invoice
         /// </summary>
-        private EInvoiceValues.ERechnungFormat _rechnungsFormat = EInvoiceValues.ERechnungFormat.Normal;
+        private EInvoiceValues.ERechnungFormat _rechnungsFormat = EInvoiceValues.ERechnungFormat.None;
 
         /// <summary>
         /// Information for Non-Standard PDF

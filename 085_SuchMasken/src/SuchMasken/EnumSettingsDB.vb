@@ -31,6 +31,8 @@ Namespace SuchMasken
         WinTelefonie = 6
         OP = 7
         WinArchivDMS = 8
+        ' the name ProfiBuchen (090) uses for the OP settings database
+        OpenProdBasic = OP
     End Enum
 
 #End Region ' Enumerations

@@ -358,6 +358,7 @@ namespace Syncfusion.Pdf.Parsing
         public PdfLoadedDocument(string filePath) : this(File.ReadAllBytes(filePath)) { }
         public PdfLoadedDocument(string filePath, bool openAndRepair) : this(filePath) { }
         public PdfLoadedDocument(Stream stream) : this(ReadAll(stream)) { }
+        public PdfLoadedDocument(Stream stream, bool openAndRepair) : this(stream) { }
         public PdfLoadedDocument(byte[] data)
         {
             Bytes = data;
@@ -375,10 +376,19 @@ namespace Syncfusion.Pdf.Parsing
         public PdfAttachmentCollection Attachments { get; private set; }
         public PdfLoadedForm Form { get; private set; }
 
+        /// <summary>RemoveMetadata drops the XMP metadata and the document information when saving.</summary>
+        public PdfCompressionOptions CompressionOptions { get; set; }
+
         public void CreateAttachment() { if (Attachments == null) Attachments = new PdfAttachmentCollection(); }
 
         public override void Save(string fileName) { Attachments?.WriteTo(_inner); Form?.WriteTo(_inner); base.Save(fileName); }
-        public override void Save(Stream stream) { Attachments?.WriteTo(_inner); Form?.WriteTo(_inner); base.Save(stream); }
+        public override void Save(Stream stream)
+        {
+            if (CompressionOptions?.RemoveMetadata == true) { _inner.Internals.Catalog.Elements.Remove("/Metadata"); _inner.Info.Elements.Clear(); }
+            Attachments?.WriteTo(_inner);
+            Form?.WriteTo(_inner);
+            base.Save(stream);
+        }
 
         private static byte[] ReadAll(Stream s)
         {

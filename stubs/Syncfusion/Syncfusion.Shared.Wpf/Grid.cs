@@ -148,12 +148,6 @@ namespace Syncfusion.UI.Xaml.Grid
         protected internal virtual void ProcessKeyDown(KeyEventArgs args) { }
     }
 
-    /// <summary>Combo box cell renderer (the edit element loaded hook).</summary>
-    public class GridCellComboBoxRenderer
-    {
-        protected virtual void OnEditElementLoaded(object sender, RoutedEventArgs e) { }
-    }
-
     /// <summary>Row indices of the grid: row 0 is the header row.</summary>
     public static class GridIndexResolver
     {
@@ -264,6 +258,15 @@ namespace Syncfusion.UI.Xaml.Grid
         public event EventHandler<CurrentCellActivatedEventArgs> CurrentCellActivated;
 
         internal void RaiseResizing(GridColumn column, double width) => ResizingColumns?.Invoke(this, new ResizingColumnsEventArgs { ColumnIndex = Columns.IndexOf(column), Width = width });
+    }
+}
+
+namespace Syncfusion.UI.Xaml.Grid.Cells
+{
+    /// <summary>Combo box cell renderer (the edit element loaded hook).</summary>
+    public class GridCellComboBoxRenderer
+    {
+        protected virtual void OnEditElementLoaded(object sender, System.Windows.RoutedEventArgs e) { }
     }
 }
 
