@@ -596,7 +596,10 @@ CREATE TABLE SLiefe_Adressen (
     [SAPKundenNr] nvarchar(15) NULL,
     [Stadtteil] nvarchar(40) NULL,
     [Mobil1] nvarchar(20) NULL,
-    [Mobil2] nvarchar(20) NULL
+    [Mobil2] nvarchar(20) NULL,
+    -- 090 (ProfiBuchen: supplier found by the customer number the invoice names; the address shown)
+    [EigenKundenNrNeu] nvarchar(20) NULL,
+    [Strasse] nvarchar(50) NULL
 );
 
 CREATE TABLE Rechaus_Buchungen (
@@ -1437,4 +1440,13 @@ CREATE TABLE Plan_BZP_Projekte (
     [StundenImport] float NULL,
     [Pinned] bit NULL,
     [Arbeitsauftrag] bit NULL
+);
+
+-- 090 (ProfiBuchen): the DATEV accounts a supplier invoice is booked to (Skontokonto: the cash-discount accounts)
+CREATE TABLE OP_DatevKonten2 (
+    [KontoNr] nvarchar(20) NOT NULL PRIMARY KEY,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Buchungsschlüssel] nvarchar(10) NULL,
+    [MWSt] float NULL,
+    [Skontokonto] bit NULL
 );

@@ -1,6 +1,6 @@
 // Stand-in for the commercial Aspose.PDF library (not the original): text search and extraction (namespace Aspose.Pdf.Text)
-// on PdfPig's letters. A page's letters are joined into lines (same baseline), a gap wider than a third of the font size
-// being one space; a search matches within one line and gives one fragment per match, with one segment per word.
+// on PdfPig's letters. A page's letters are joined into lines (same baseline), a space glyph or a gap wider than a sixth of
+// the font size being one space; a search matches within one line and gives one fragment per match, with one segment per word.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -20,8 +20,7 @@ namespace Aspose.Pdf.Text
         internal static List<TextLine> Read(Page page, UglyToad.PdfPig.Content.Page pig)
         {
             var lines = new List<TextLine>();
-            var letters = pig.Letters.Where(l => !string.IsNullOrWhiteSpace(l.Value))
-                .OrderByDescending(l => Math.Round(l.StartBaseLine.Y, 1)).ThenBy(l => l.StartBaseLine.X).ToList();
+            var letters = pig.Letters.OrderByDescending(l => Math.Round(l.StartBaseLine.Y, 1)).ThenBy(l => l.StartBaseLine.X).ToList();
             TextLine line = null;
             StringBuilder text = null;
             UglyToad.PdfPig.Content.Letter last = null;
@@ -35,10 +34,16 @@ namespace Aspose.Pdf.Text
                     text = new StringBuilder();
                     last = null;
                 }
-                else if (last != null && letter.StartBaseLine.X - last.EndBaseLine.X > size / 3)
+                else if (last != null && text.Length > 0 && letter.StartBaseLine.X - last.EndBaseLine.X > size / 6 && text[text.Length - 1] != ' ')
                 {
                     text.Append(' ');
                     line.Boxes.Add(null);
+                }
+                if (string.IsNullOrWhiteSpace(letter.Value))
+                {
+                    if (text.Length > 0 && text[text.Length - 1] != ' ') { text.Append(' '); line.Boxes.Add(null); }
+                    last = letter;
+                    continue;
                 }
                 var r = letter.GlyphRectangle;
                 var box = new Rectangle(r.Left, Math.Min(r.Bottom, letter.StartBaseLine.Y), Math.Max(r.Right, letter.EndBaseLine.X), Math.Max(r.Top, letter.StartBaseLine.Y + size * 0.7));
