@@ -10,6 +10,7 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Windows.Forms;
 using Calvario.Configuration.Contract;
@@ -53,6 +54,7 @@ namespace CS.Tests.ProfiBuchenTests
             if (f.Dms.GetKategorie("I65") == null) f.Dms.HauptkategorieSpeichern("I65", "Eingangsrechnungen", false, "", false, false);
             if (Convert.ToInt32(f.Scalar("Velvelor001", "SELECT COUNT(*) FROM SLiefe_Adressen WHERE KundenNr = '0070090'")) > 0) return;
             f.Execute("Velvelor001", "INSERT INTO SLiefe_Adressen (KundenNr, Name1, Straße, Strasse, PLZ1, Ort, UStID) VALUES ('0070090', 'Baustoffe Nord GmbH', 'Hafenweg 5', 'Hafenweg 5', '20457', 'Hamburg', 'DE811122233')");
+            f.Execute("Velvelor001", "INSERT INTO SLiefe_Adressen (KundenNr, Name1, UStID) VALUES ('0070091', 'Spenglerei Maier GmbH', 'DE123456789')");
             f.Execute("Velvelor001", "INSERT INTO SLiefe_FIBU (KundenNr, ZBedSkontoZeit, ZBedSkonto, ZBedFrist, ZBedText) VALUES ('0070090', 10, 2, 30, '10 Tage 2 %')");
             f.Execute("Velvelor001", "INSERT INTO Projek_Vormaske (PrjNr, HNr, PrjSuchbegriff) VALUES ('4790', 'K10001', 'Umbau Halle')");
             f.Execute("Velvelor001", "INSERT INTO OP_DatevKonten2 (KontoNr, Bezeichnung, Buchungsschlüssel, MWSt, Skontokonto) VALUES ('3400', 'Wareneingang 19 %', '', 19, 0)");
@@ -107,7 +109,7 @@ namespace CS.Tests.ProfiBuchenTests
         }
 
         /// <summary>The view model as App.Application_Startup joins it.</summary>
-        MainVM Vm(List<string> meldungen)
+        MainVM Vm(List<string> meldungen, bool eRechPaket = false)
         {
             var settings = new Settings();
             settings.Values["LieferantenRechnung_DokumenteAuswahlPfad"] = ordner;
@@ -117,7 +119,7 @@ namespace CS.Tests.ProfiBuchenTests
                 new IniDateien(f.VelvelorPfad), settings, new Settings(), false, new VerbuchenClass(lib), f.Dms,
                 new PDFEditorHelper(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1, f.VelvelorPfad),
                 new MailImportHelper("Buchhaltung", f.VelvelorPfad, "pdf"), new MvvmDialogs.DialogService(null, new MvvmDialogTypeLocator(), null),
-                new OutlookHelper(), false, false)));
+                new OutlookHelper(), false, eRechPaket)));
             return vm;
         }
 
@@ -155,6 +157,23 @@ namespace CS.Tests.ProfiBuchenTests
             // job costing as material (the default), net amount of the project named on the invoice
             Assert.Equal(1000.0, Convert.ToDouble(f.Scalar("Velvelor001", "SELECT EK FROM Nachka_Materialwerte WHERE PrjNr = '4790' AND OPLieferantenBuchungsNr = @p0", buchungsNr)));
             Assert.False(File.Exists(Path.Combine(ordner, "RE-0815.pdf")));
+        }
+
+        [Fact]
+        public void Verbuchen_XRechnung_WerteAusDerERechnung()
+        {
+            RuntimeHelpers.RunClassConstructor(typeof(CS.Tests.ERechnungKonverter.ERechnungKonverterTests).TypeHandle); // installs 047's Java tools
+            File.Copy(Path.Combine(Path.GetDirectoryName(GetType().Assembly.Location), "047_CalvarioERechnungKonverter", "xrechnung.xml"), Path.Combine(ordner, "Maier.xml"));
+            var vm = Vm(new List<string>(), true);
+            var meldungen = Meldungen(() => Auswaehlen(vm, "Maier.xml"));
+            // the supplier is found by the seller's VAT id, offered with the hint to check it
+            Assert.StartsWith("Der Lieferant konnte nicht eindeutig ermittelt werden.", Assert.Single(meldungen));
+            Assert.Equal(("RE-2026-0815", "0070091", 1190.0, 19.0, new DateTime(2026, 11, 30)), (vm.RechnungsNr, vm.LieferantNr, vm.Betrag, vm.Mwst, vm.Belegdatum));
+
+            vm.Konto = "3400";
+            Assert.Contains("Buchung erfolgreich verbucht.", Meldungen(() => vm.VerbuchenCommand.Execute(null)));
+            Assert.Equal(-1190.0, Convert.ToDouble(f.Scalar("Velvelor001", "SELECT Betrag FROM OP_BuchungenLieferanten WHERE RechnungsNr = 'RE-2026-0815' AND LieferantNr = '0070091'")));
+            Assert.False(File.Exists(Path.Combine(ordner, "Maier.xml")));
         }
 
         [Fact]
