@@ -160,6 +160,29 @@ namespace CS.Tests.ProfiBuchenTests
         }
 
         [Fact]
+        public void Verbuchen_OhneBuchungsartAbgelehnt_GutschriftAufgeteiltPositivJeZeile()
+        {
+            Rechnung("GS-0817.pdf", "GS-2026-0817");
+            var vm = Vm(new List<string>());
+            Meldungen(() => Auswaehlen(vm, "GS-0817.pdf"));
+            vm.VerbuchenNachka = false;
+            vm.ArtDerBuchung = "";
+            Assert.Contains("Buchungsart wurde nicht gewählt oder konnte nicht erkannt werden", Meldungen(() => vm.VerbuchenCommand.Execute(null)));
+            Assert.Equal(0, Anzahl("GS-2026-0817"));
+
+            // a credit note split into two lines (Splitten: the new line takes what the first leaves)
+            vm.ArtDerBuchung = "Gutschrift";
+            vm.SplitBeträge.Beträge[0].Bruttobetrag = 714;
+            vm.SplitCommand.Execute(null);
+            Assert.Contains("Buchung erfolgreich verbucht.", Meldungen(() => vm.VerbuchenCommand.Execute(null)));
+            var betraege = new List<double>();
+            foreach (var b in new[] { 714.0, 476.0 })
+                betraege.Add(Convert.ToDouble(f.Scalar("Velvelor001", "SELECT Betrag FROM OP_BuchungenLieferanten WHERE RechnungsNr = 'GS-2026-0817' AND Betrag = @p0", b)));
+            Assert.Equal(new[] { 714.0, 476.0 }, betraege);
+            Assert.Equal(2, Anzahl("GS-2026-0817"));
+        }
+
+        [Fact]
         public void Verbuchen_XRechnung_WerteAusDerERechnung()
         {
             RuntimeHelpers.RunClassConstructor(typeof(CS.Tests.ERechnungKonverter.ERechnungKonverterTests).TypeHandle); // installs 047's Java tools
