@@ -193,7 +193,7 @@ namespace ProfiBuchen
                 // ProfiBuchen Klasse initialisieren
                 VerbuchenClass verbuchenClass = new VerbuchenClass(new OPVerbuchenTempLib(Dokumentenmanagement, cmdLineArgs.SQLServer, cmdLineArgs.SQLUser, cmdLineArgs.SQLPassword, cmdLineArgs.FirmenNr));
 
-                PDFEditorHelper pdfEditorHelper = new PDFEditorHelper(cmdLineArgs.SQLServer, cmdLineArgs.SQLUser, cmdLineArgs.SQLPassword, cmdLineArgs.FirmenNr, cmdLineArgs.VelvelorServerPfad);
+                PDFEditorHelper pdfEditorHelper = new PDFEditorHelper(cmdLineArgs.SQLServer, cmdLineArgs.SQLUser, cmdLineArgs.SQLPassword, cmdLineArgs.VelvelorUserID, cmdLineArgs.VelvelorServerPfad);
                 string filterMail = "pdf";
                 // With ERechPaket, mail import also takes xml files.
                 if (cmdLineArgs.ERechPaket)
