@@ -9,11 +9,9 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Windows.Forms;
-using Calvario.Configuration.Contract;
 using CS.Tests.DMS;
 using CS.Tests.Shared;
 using ProfiBuchen;
@@ -29,15 +27,6 @@ namespace CS.Tests.ProfiBuchenTests
     [Collection("Outlook stand-in")]
     public class ProfiBuchenTests : IClassFixture<DmsFixture>, IDisposable
     {
-        class Settings : ISettings
-        {
-            public readonly Dictionary<string, object> Values = new Dictionary<string, object>();
-            public bool TryReadSetting<TValue>(string key, out TValue value) { var ok = Values.TryGetValue(key, out var v); value = ok ? (TValue)v : default; return ok; }
-            public bool TryReadSetting<TValue>(string category, string key, out TValue value) => TryReadSetting(key, out value);
-            public void WriteSetting<TValue>(string key, TValue value, UserScope userScope) => Values[key] = value;
-            public void WriteSetting<TValue>(string category, string key, TValue value, UserScope userScope) => Values[key] = value;
-        }
-
         readonly DmsFixture f;
         readonly string ordner = Path.Combine(Path.GetTempPath(), "profibuchen" + Guid.NewGuid().ToString("N"));
         readonly CultureInfo kultur = CultureInfo.CurrentCulture;
@@ -90,33 +79,15 @@ namespace CS.Tests.ProfiBuchenTests
             File.WriteAllBytes(Path.Combine(ordner, name), builder.Build());
         }
 
-        /// <summary>Runs the action; every WinForms message box it shows is closed and its text returned.</summary>
-        static List<string> Meldungen(Action action)
-        {
-            var texts = new List<string>();
-            var timer = new System.Windows.Forms.Timer { Interval = 50 };
-            timer.Tick += (s, e) =>
-            {
-                foreach (var box in Application.OpenForms.Cast<Form>().Where(x => x.GetType().Name == "MessageBoxForm").ToList())
-                {
-                    texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
-                    box.Close();
-                }
-            };
-            timer.Start();
-            try { action(); } finally { timer.Dispose(); }
-            return texts;
-        }
-
         /// <summary>The view model as App.Application_Startup joins it.</summary>
         MainVM Vm(List<string> meldungen, bool eRechPaket = false)
         {
-            var settings = new Settings();
+            var settings = new MemorySettings();
             settings.Values["LieferantenRechnung_DokumenteAuswahlPfad"] = ordner;
             var lib = new Lib(f.Dms, f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1);
             MainVM vm = null;
-            meldungen.AddRange(Meldungen(() => vm = new MainVM(new DatabaseFunction(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1), 1,
-                new IniDateien(f.VelvelorPfad), settings, new Settings(), false, new VerbuchenClass(lib), f.Dms,
+            meldungen.AddRange(MessageBoxes.Of(() => vm = new MainVM(new DatabaseFunction(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1), 1,
+                new IniDateien(f.VelvelorPfad), settings, new MemorySettings(), false, new VerbuchenClass(lib), f.Dms,
                 new PDFEditorHelper(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1, f.VelvelorPfad),
                 new MailImportHelper("Buchhaltung", f.VelvelorPfad, "pdf"), new MvvmDialogs.DialogService(null, new MvvmDialogTypeLocator(), null),
                 new OutlookHelper(), false, eRechPaket)));
@@ -142,12 +113,12 @@ namespace CS.Tests.ProfiBuchenTests
             // the licence check stays in force: its key is not in the build (AsposeLicenseHelper finds no resource)
             Assert.Equal(new[] { new InvalidOperationException().Message }, meldungen);
 
-            meldungen.AddRange(Meldungen(() => Auswaehlen(vm, "RE-0815.pdf")));
+            meldungen.AddRange(MessageBoxes.Of(() => Auswaehlen(vm, "RE-0815.pdf")));
             Assert.Equal(("RE-2026-0815", "0070090", 1190.0, new DateTime(2026, 12, 1), "Rechnung"), (vm.RechnungsNr, vm.LieferantNr, vm.Betrag, vm.Belegdatum, vm.ArtDerBuchung));
 
             Assert.Equal(("4790", 1000.0), (vm.Nachkabeträge.Beträge[0].ProjektNr, vm.Nachkabeträge.Beträge[0].Betrag)); // the order number names the project
             vm.Konto = "3400";
-            meldungen = Meldungen(() => vm.VerbuchenCommand.Execute(null));
+            meldungen = MessageBoxes.Of(() => vm.VerbuchenCommand.Execute(null));
             Assert.Contains("Buchung erfolgreich verbucht.", meldungen);
 
             var guid = (string)f.Scalar("Velvelor001", "SELECT ArchivDMSGUID FROM OP_BuchungenLieferanten WHERE RechnungsNr = 'RE-2026-0815' AND LieferantNr = '0070090' AND Betrag = -1190");
@@ -164,17 +135,17 @@ namespace CS.Tests.ProfiBuchenTests
         {
             Rechnung("GS-0817.pdf", "GS-2026-0817");
             var vm = Vm(new List<string>());
-            Meldungen(() => Auswaehlen(vm, "GS-0817.pdf"));
+            MessageBoxes.Of(() => Auswaehlen(vm, "GS-0817.pdf"));
             vm.VerbuchenNachka = false;
             vm.ArtDerBuchung = "";
-            Assert.Contains("Buchungsart wurde nicht gewählt oder konnte nicht erkannt werden", Meldungen(() => vm.VerbuchenCommand.Execute(null)));
+            Assert.Contains("Buchungsart wurde nicht gewählt oder konnte nicht erkannt werden", MessageBoxes.Of(() => vm.VerbuchenCommand.Execute(null)));
             Assert.Equal(0, Anzahl("GS-2026-0817"));
 
             // a credit note split into two lines (Splitten: the new line takes what the first leaves)
             vm.ArtDerBuchung = "Gutschrift";
             vm.SplitBeträge.Beträge[0].Bruttobetrag = 714;
             vm.SplitCommand.Execute(null);
-            Assert.Contains("Buchung erfolgreich verbucht.", Meldungen(() => vm.VerbuchenCommand.Execute(null)));
+            Assert.Contains("Buchung erfolgreich verbucht.", MessageBoxes.Of(() => vm.VerbuchenCommand.Execute(null)));
             var betraege = new List<double>();
             foreach (var b in new[] { 714.0, 476.0 })
                 betraege.Add(Convert.ToDouble(f.Scalar("Velvelor001", "SELECT Betrag FROM OP_BuchungenLieferanten WHERE RechnungsNr = 'GS-2026-0817' AND Betrag = @p0", b)));
@@ -188,13 +159,13 @@ namespace CS.Tests.ProfiBuchenTests
             RuntimeHelpers.RunClassConstructor(typeof(CS.Tests.ERechnungKonverter.ERechnungKonverterTests).TypeHandle); // installs 047's Java tools
             File.Copy(Path.Combine(Path.GetDirectoryName(GetType().Assembly.Location), "047_CalvarioERechnungKonverter", "xrechnung.xml"), Path.Combine(ordner, "Maier.xml"));
             var vm = Vm(new List<string>(), true);
-            var meldungen = Meldungen(() => Auswaehlen(vm, "Maier.xml"));
+            var meldungen = MessageBoxes.Of(() => Auswaehlen(vm, "Maier.xml"));
             // the supplier is found by the seller's VAT id, offered with the hint to check it
             Assert.StartsWith("Der Lieferant konnte nicht eindeutig ermittelt werden.", Assert.Single(meldungen));
             Assert.Equal(("RE-2026-0815", "0070091", 1190.0, 19.0, new DateTime(2026, 11, 30)), (vm.RechnungsNr, vm.LieferantNr, vm.Betrag, vm.Mwst, vm.Belegdatum));
 
             vm.Konto = "3400";
-            Assert.Contains("Buchung erfolgreich verbucht.", Meldungen(() => vm.VerbuchenCommand.Execute(null)));
+            Assert.Contains("Buchung erfolgreich verbucht.", MessageBoxes.Of(() => vm.VerbuchenCommand.Execute(null)));
             Assert.Equal(-1190.0, Convert.ToDouble(f.Scalar("Velvelor001", "SELECT Betrag FROM OP_BuchungenLieferanten WHERE RechnungsNr = 'RE-2026-0815' AND LieferantNr = '0070091'")));
             Assert.False(File.Exists(Path.Combine(ordner, "Maier.xml")));
         }
@@ -204,16 +175,16 @@ namespace CS.Tests.ProfiBuchenTests
         {
             Rechnung("RE-0816.pdf", "RE-2026-0816");
             var vm = Vm(new List<string>());
-            Meldungen(() => Auswaehlen(vm, "RE-0816.pdf"));
-            Meldungen(() => vm.VerbuchenCommand.Execute(null));
+            MessageBoxes.Of(() => Auswaehlen(vm, "RE-0816.pdf"));
+            MessageBoxes.Of(() => vm.VerbuchenCommand.Execute(null));
             Assert.Equal(1, Anzahl("RE-2026-0816"));
 
             Rechnung("RE-0816-Kopie.pdf", "RE-2026-0816");
-            Meldungen(() => vm.ActualizeFolderCommand.Execute(null));
-            Meldungen(() => Auswaehlen(vm, "RE-0816-Kopie.pdf"));
+            MessageBoxes.Of(() => vm.ActualizeFolderCommand.Execute(null));
+            MessageBoxes.Of(() => Auswaehlen(vm, "RE-0816-Kopie.pdf"));
             Environment.SetEnvironmentVariable("MESSAGEBOX_ANSWER", "No");
             List<string> meldungen;
-            try { meldungen = Meldungen(() => vm.VerbuchenCommand.Execute(null)); }
+            try { meldungen = MessageBoxes.Of(() => vm.VerbuchenCommand.Execute(null)); }
             finally { Environment.SetEnvironmentVariable("MESSAGEBOX_ANSWER", null); }
 
             Assert.Contains(meldungen, m => m.StartsWith("Duplikat gefunden mit RNr.: RE-2026-0816 und LiefNr.: 0070090"));

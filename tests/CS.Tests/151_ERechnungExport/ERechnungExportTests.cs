@@ -2,9 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
-using System.Windows.Forms;
-using Calvario.Configuration.Contract;
 using CS.Tests.DMS;
 using CS.Tests.Shared;
 using ERechnungExport;
@@ -20,15 +17,6 @@ namespace CS.Tests.ERechnungExportTests
     [Collection("Outlook stand-in")]
     public class ERechnungExportTests : IClassFixture<DmsFixture>
     {
-        class Settings : ISettings
-        {
-            public readonly Dictionary<string, object> Values = new Dictionary<string, object>();
-            public bool TryReadSetting<TValue>(string key, out TValue value) { var ok = Values.TryGetValue(key, out var v); value = ok ? (TValue)v : default; return ok; }
-            public bool TryReadSetting<TValue>(string category, string key, out TValue value) => TryReadSetting(key, out value);
-            public void WriteSetting<TValue>(string key, TValue value, UserScope userScope) => Values[key] = value;
-            public void WriteSetting<TValue>(string category, string key, TValue value, UserScope userScope) => Values[key] = value;
-        }
-
         readonly DmsFixture f;
         readonly string folder = Path.Combine(Path.GetTempPath(), "erexport" + Guid.NewGuid().ToString("N"));
 
@@ -44,25 +32,7 @@ namespace CS.Tests.ERechnungExportTests
         }
 
         MainVM Vm(bool ausgang) => new MainVM(new DatabaseFunction(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1), 1, 1,
-            new IniDateien(f.VelvelorPfad), new Settings(), new Settings(), f.Dms, null, ausgang);
-
-        /// <summary>Runs the action; every message box it shows is closed (no answer) and its text returned.</summary>
-        static List<string> Messages(Action action)
-        {
-            var texts = new List<string>();
-            var timer = new Timer { Interval = 50 };
-            timer.Tick += (s, e) =>
-            {
-                foreach (var box in Application.OpenForms.Cast<Form>().Where(x => x.GetType().Name == "MessageBoxForm").ToList())
-                {
-                    texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
-                    box.Close();
-                }
-            };
-            timer.Start();
-            try { action(); } finally { timer.Dispose(); }
-            return texts;
-        }
+            new IniDateien(f.VelvelorPfad), new MemorySettings(), new MemorySettings(), f.Dms, null, ausgang);
 
         [Fact]
         public void Actualize_ListsTheOutgoingInvoices_ExportMovesTheSelectedToTheFolder()
@@ -77,7 +47,7 @@ namespace CS.Tests.ERechnungExportTests
             File.WriteAllText(Path.Combine(folder, "RE-1.xml"), "alt");
             vm.FolderPath = folder;
             foreach (var i in vm.Invoices) vm.SelectedInvoices.Add(i);
-            var messages = Messages(() => vm.ExportCommand.Execute(null));
+            var messages = MessageBoxes.Of(() => vm.ExportCommand.Execute(null));
 
             Assert.Equal(new[] { "Der Ausgabeordner enthält bereits Dateien. Sollen diese gelöscht werden?", "Die Rechnungen wurden erfolgreich exportiert." }, messages);
             Assert.Equal(new[] { "GS-1.pdf", "RE-1 1.xml", "RE-1.xml" }, Directory.GetFiles(folder).Select(Path.GetFileName).OrderBy(n => n));
@@ -105,7 +75,7 @@ namespace CS.Tests.ERechnungExportTests
             vm.FolderPath = path ?? folder;
             if (selected) vm.SelectedInvoices.Add(vm.Invoices[0]);
 
-            Assert.Equal(new[] { message }, Messages(() => vm.ExportCommand.Execute(null)));
+            Assert.Equal(new[] { message }, MessageBoxes.Of(() => vm.ExportCommand.Execute(null)));
             Assert.Empty(Directory.GetFiles(folder));
         }
     }
