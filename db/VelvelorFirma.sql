@@ -1438,3 +1438,26 @@ CREATE TABLE Plan_BZP_Projekte (
     [Pinned] bit NULL,
     [Arbeitsauftrag] bit NULL
 );
+
+-- 091 PlanerVorplanung (and the planner): staff, planner projects (PR_INDEX from 2000; 1000-1999 absences) and the
+-- planned employee days (MA_INDEX 3998: pre-planning)
+CREATE TABLE Plan_Mitarbeiter (
+    [MA_INDEX] int NOT NULL PRIMARY KEY,
+    [MA_NUMMER] nvarchar(10) NULL,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Anzeigen] bit NULL
+);
+
+CREATE TABLE Plan_Projekte (
+    [PR_INDEX] int NOT NULL PRIMARY KEY,
+    [PR_NUMMER] nvarchar(20) NULL,
+    [BEZEICHNUNG] nvarchar(100) NULL,
+    [Anzeigen] bit NULL,
+    [Reparatur] bit NULL
+);
+
+CREATE TABLE Plan_Planung_Mitarbeiter (
+    [PR_INDEX] int NOT NULL,
+    [MA_INDEX] int NOT NULL,
+    [DATUM] datetime NOT NULL
+);

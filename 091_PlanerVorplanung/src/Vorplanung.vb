@@ -127,6 +127,9 @@ Public Class Vorplanung
             .XAxis.MajorTic.Size = 1
             '---------------------------------------------------------------------------------------------------------------------------
         End With
+        ' SortedOverlay draws as many days as AxisChange counted; the chart is then drawn anew.
+        zedGraph.AxisChange()
+        zedGraph.Invalidate()
         Me.Cursor = Cursors.Default
     End Sub
 
