@@ -114,7 +114,7 @@ namespace evrilix.ReportServer.ClientApi.Objects
         /// <summary>
         /// The 'email' action type.
         /// </summary>
-        protected override string ActionType => ACTION_TYPE;
+        [JsonProperty] protected override string ActionType => ACTION_TYPE;
 
         /// <summary>
         /// A list of recipients, added to the 'To' field in the email, separated by semicolons.
@@ -159,7 +159,7 @@ namespace evrilix.ReportServer.ClientApi.Objects
         {
         }
 
-        protected override string ActionType => ACTION_TYPE;
+        [JsonProperty] protected override string ActionType => ACTION_TYPE;
 
         public string FtpUrl { get; set; }
 
@@ -182,7 +182,7 @@ namespace evrilix.ReportServer.ClientApi.Objects
         {
         }
 
-        protected override string ActionType => ACTION_TYPE;
+        [JsonProperty] protected override string ActionType => ACTION_TYPE;
 
         public string Location { get; set; }
 
@@ -205,7 +205,7 @@ namespace evrilix.ReportServer.ClientApi.Objects
         {
         }
 
-        protected override string ActionType => ACTION_TYPE;
+        [JsonProperty] protected override string ActionType => ACTION_TYPE;
 
         public string ServerUrl { get; set; }
 
@@ -245,7 +245,7 @@ namespace evrilix.ReportServer.ClientApi.Objects
         {
         }
 
-        protected override string ActionType => ACTION_TYPE;
+        [JsonProperty] protected override string ActionType => ACTION_TYPE;
 
         /// <summary>
         /// The url to request

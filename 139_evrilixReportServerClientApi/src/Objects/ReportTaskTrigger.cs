@@ -112,7 +112,7 @@ namespace evrilix.ReportServer.ClientApi.Objects
         /// <summary>
         /// The 'TimeTrigger' type, a special kind of trigger that is derived from other classes.
         /// </summary>
-        protected override string TriggerType => "TimeTrigger";
+        [JsonProperty] protected override string TriggerType => "TimeTrigger";
 
         /// <summary>
         /// Internal but serialized, so the interval kind reaches the JSON while callers set it only

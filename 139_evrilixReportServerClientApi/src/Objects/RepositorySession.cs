@@ -1,5 +1,5 @@
 using evrilix.ReportServer.ClientApi.Services;
-using evrilix.ReportServer.ClientApi.Services.RepositoryService;
+using static evrilix.ReportServer.ClientApi.Services.RepositoryService;
 using System;
 using System.Collections.Generic;
 using System.IO;

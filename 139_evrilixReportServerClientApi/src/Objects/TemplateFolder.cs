@@ -1,4 +1,4 @@
-using evrilix.ReportServer.ClientApi.Services.ManagementService;
+using static evrilix.ReportServer.ClientApi.Services.ManagementService;
 
 namespace evrilix.ReportServer.ClientApi.Objects
 {
@@ -11,5 +11,9 @@ namespace evrilix.ReportServer.ClientApi.Objects
 		/// The ID of the root folder.
 		/// </summary>
 		public const string RootFolderId = "85AB7DEF-09F1-49D5-84E2-97188294425A";
+
+		internal TemplateFolder(TemplateFolderItem item) : base(item.Id, item.Name, item.SubItems?.ConvertAll(i => new TemplateFolder(i)))
+		{
+		}
 	}
 }
