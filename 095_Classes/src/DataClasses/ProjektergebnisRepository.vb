@@ -317,6 +317,14 @@ Namespace DataClasses
         ''' list needs at least one entry, because the trim below assumes a trailing " or " to
         ''' remove.
         ''' </summary>
+        ''' <summary>
+        ''' The result of one project (WinReport's PDF forms), Nothing if it has none.
+        ''' </summary>
+        Public Function GetByPrjNr(pstrPrjNr As String, ByRef prefstrErrMsg As String) As Projektergebnis
+            Dim lst = GetByPrjNrList(New List(Of String) From {pstrPrjNr}, prefstrErrMsg)
+            Return If(lst Is Nothing, Nothing, lst.FirstOrDefault())
+        End Function
+
         Public Function GetByPrjNrList(pstrPrjNrList As List(Of String), ByRef prefstrErrMsg As String) As List(Of Projektergebnis)
             Dim lst As List(Of Projektergebnis) = Nothing
             prefstrErrMsg = ""

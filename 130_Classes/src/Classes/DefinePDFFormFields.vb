@@ -5,6 +5,9 @@ Imports Common.VB.Data.Entities
 Imports Common.VB.Data.Repositories
 Imports Common.VB.Dialogs
 Imports PdfLib
+Imports Adresse = Common.VB.Data.Entities.Adresse
+Imports PrjVormaske = Common.VB.Data.Entities.PrjVormaske
+Imports PrjVormaskeRepository = Common.VB.Data.Repositories.PrjVormaskeRepository
 
 Namespace Classes
     Public Class DefinePDFFormFields

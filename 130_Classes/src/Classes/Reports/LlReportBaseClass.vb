@@ -160,7 +160,7 @@ Namespace Classes.Reports
                 'Fields zurückgeben
                 Fields = ds
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
             Return Fields
         End Function
@@ -233,7 +233,7 @@ Namespace Classes.Reports
 
                 functionReturnValue = True
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
 
             Return functionReturnValue
@@ -265,7 +265,7 @@ Namespace Classes.Reports
                 Next
                 Variables = dctVariablen
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
             Return Variables
         End Function
@@ -281,7 +281,7 @@ Namespace Classes.Reports
             Try
                 MyBase.Init(pParamsDict)
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
         End Sub
         ''' <summary>
@@ -378,7 +378,7 @@ Namespace Classes.Reports
                         MessageBox.Show("Der Modus """ & Modus & """ wird von List&Label-Reports nicht unterstützt.", "Parameter-Prüfung", MessageBoxButton.OK, MessageBoxImage.Error)
                 End Select
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             Finally
                 ' Runs on every path, including errors and aborts, so the next Print starts with a
                 ' new instance.
@@ -412,7 +412,7 @@ Namespace Classes.Reports
                 End If
 
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
             Return strError
         End Function

@@ -60,7 +60,7 @@ Namespace Classes.Reports
             Try
                 MyBase.Init(pParamsDict)
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
         End Sub
         ''' <summary>
@@ -89,7 +89,7 @@ Namespace Classes.Reports
                 FileHelper.DeleteObsoleteFilesInDir(strLLViewTempDir, New TimeSpan(1, 0, 0, 0), "*.*", strError)
                 If Not String.IsNullOrEmpty(strError) Then
                     Dim strMsg As String = "Fehler beim Löschen temporärer Dateien in Modul LLViewBaseClass.Print"
-                    ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                    CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
                 End If
 
                 '-------------------------------------------------------------------------------
@@ -139,7 +139,7 @@ Namespace Classes.Reports
                         Dim strCmd As String
                         Dim intExitCode As Integer
 
-                        strExe = IO.Path.Combine(My.Application.Info.DirectoryPath, LLVIEWEXE)
+                        strExe = IO.Path.Combine(Global.My.Application.Info.DirectoryPath, LLVIEWEXE)
                         ' Quoted so that paths with spaces reach the viewer as one argument.
                         strCmd = """" & ReportFile & """"
                         ProcessHelper.StartProcess(strExe, strCmd, True, intExitCode, strError, ProcessWindowStyle.Normal, 0, False)
@@ -188,7 +188,7 @@ Namespace Classes.Reports
                 End Select
 
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             Finally
                 If Not IsNothing(PreviewFile) Then PreviewFile.Dispose()
                 If Not IsNothing(filesToPrint) Then
@@ -216,7 +216,7 @@ Namespace Classes.Reports
                 If Not String.IsNullOrEmpty(strError) Then Exit Try
 
             Catch ex As Exception
-                ShowErr(ex, "", MessageBoxButton.OK)
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End Try
             Return strError
         End Function

@@ -159,7 +159,7 @@ Public MustInherit Class ReportBaseClass
         Get
             ' The folder name reuses the value of ParaXML, so it is "XML" below the application
             ' directory.
-            Dim strPath = IO.Path.Combine(My.Application.Info.DirectoryPath, ParaXML)
+            Dim strPath = IO.Path.Combine(Global.My.Application.Info.DirectoryPath, ParaXML)
             Return strPath
         End Get
     End Property

@@ -13,7 +13,7 @@ Namespace Classes.Reports
 
 #Region "Properties"
 
-        Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
         Public Overrides ReadOnly Property FormulaSection As String
             Get
@@ -23,11 +23,11 @@ Namespace Classes.Reports
             End Get
         End Property
 
-        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
             Get
                 If IsNothing(Me._FormulaDefaultEntries) Then
-                    Me._FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-                    Me._FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\Tagesplanung.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_Tagesplanung, Me.FormulaSection))
+                    Me._FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+                    Me._FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\Tagesplanung.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_Tagesplanung, Me.FormulaSection))
                 End If
 
                 Return Me._FormulaDefaultEntries

@@ -23,16 +23,16 @@ Namespace Classes.Reports.VelveLor
 		''' <summary>
 		''' 	''' Returns (Create if not exists) the default-entries of the formulas
 		''' </summary>
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
-		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
 					' Built once and cached. The form template is resolved under
 					' DefaultReportFilePath.
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\KundenDaten.pdf"), True, ModulCollection.ModulVelveLor_KundenDaten, FormulaSection))
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\KundenDaten.pdf"), True, ModulCollection.ModulVelveLor_KundenDaten, FormulaSection))
 				End If
 
 				Return _FormulaDefaultEntries

@@ -12,7 +12,7 @@ Namespace Classes.Reports.WinPlaner
 
 #Region "Properties"
 
-        Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
         Public Overrides ReadOnly Property FormulaSection As String
             Get
@@ -23,13 +23,13 @@ Namespace Classes.Reports.WinPlaner
             End Get
         End Property
 
-        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
             Get
                 ' Created on first access and reused afterwards. It holds a single "Standard"
                 ' entry with id 1.
                 If IsNothing(Me._FormulaDefaultEntries) Then
-                    Me._FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-                    Me._FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\FehlzeitenJahresuebersicht.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_FehlzeitenJahresuebersicht, Me.FormulaSection))
+                    Me._FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+                    Me._FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\FehlzeitenJahresuebersicht.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_FehlzeitenJahresuebersicht, Me.FormulaSection))
                 End If
 
                 Return Me._FormulaDefaultEntries

@@ -15,7 +15,7 @@ Namespace Classes.Reports.WinPlaner
 #Region "Properties"
 
 
-        Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
         ''' <summary>
         ''' The section name pairs the fixed label with this report's module constant, so each

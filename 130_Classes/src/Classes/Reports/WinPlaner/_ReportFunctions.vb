@@ -100,7 +100,7 @@ Namespace Classes.Reports.WinPlaner
 
                 retval = ds
             Catch ex As Exception
-                Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+                Global.Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             End Try
 
             Return retval
@@ -225,7 +225,7 @@ Namespace Classes.Reports.WinPlaner
 
                 Retval = variablen
             Catch ex As Exception
-                Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+                Global.Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             End Try
 
             Return Retval
@@ -275,7 +275,7 @@ Namespace Classes.Reports.WinPlaner
 
                 retval = ds
             Catch ex As Exception
-                Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+                Global.Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             End Try
 
             Return retval

@@ -5,6 +5,7 @@ Namespace Common.VB.Data.Entities
     ''' reads.
     ''' </summary>
     Public Enum EnumAdressgruppe As Integer
+        Unbekannt = -1
         Manuell = 0
         Kunde = 1
         Lieferant = 2

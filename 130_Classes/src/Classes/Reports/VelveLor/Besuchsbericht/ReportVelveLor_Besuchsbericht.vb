@@ -110,24 +110,24 @@ Namespace Classes.Reports.VelveLor.Besuchsbericht
   Public Class ReportVelveLor_PrjBesuchsbericht
     Inherits ReportVelvelor_BesuchsberichtBaseClass
 
-    Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+    Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
     ''' <summary>
     ''' Built once per instance. Entries 1 to 8 are the 2- and 5-employee forms, each plain, with
     ''' Info, with Notizen, or both.
     ''' </summary>
-    Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+    Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
       Get
         If IsNothing(_FormulaDefaultEntries) Then
-          _FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_2Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(2, "Standard (Info)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_2Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(3, "Standard (Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_2Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(4, "Standard (Info Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_2Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(5, "Standard (5 Mitarbeiter)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_5Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(6, "Standard (5 Mitarbeiter Info)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_5Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(7, "Standard (5 Mitarbeiter Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_5Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
-          _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(8, "Standard (5 Mitarbeiter Info Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_5Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_2Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(2, "Standard (Info)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_2Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(3, "Standard (Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_2Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(4, "Standard (Info Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_2Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(5, "Standard (5 Mitarbeiter)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_5Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(6, "Standard (5 Mitarbeiter Info)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_5Mitarbeiter.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(7, "Standard (5 Mitarbeiter Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_5Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
+          _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(8, "Standard (5 Mitarbeiter Info Notizen)", IO.Path.Combine(DefaultReportFilePath, "VelveLor\PrjBesuchsbericht_Info_5Mitarbeiter_Notizen.pdf"), True, ModulCollection.ModulVelveLor_PrjBesuchsbericht, FormulaSection))
         End If
         Return _FormulaDefaultEntries
       End Get

@@ -49,7 +49,7 @@ Public Class InfoDBPdfFormCreator
   ''' All sizes are PDF points. Header fields repeat on every page; input fields flow on across
   ''' columns and pages.
   ''' </summary>
-  Public Sub CreatePdfForm(pstrPdfFilePath As String, pDA As Common.VB.Classes.DataAccess, penuBereich As Common.VB.Data.Entities.EnumInfoDBBereich, pstrNr As String,
+  Public Sub CreatePdfForm(pstrPdfFilePath As String, pDA As Global.Common.VB.Classes.DataAccess, penuBereich As Global.Common.VB.Data.Entities.EnumInfoDBBereich, pstrNr As String,
                            pintLeftMargin As Integer, pintRightMargin As Integer, pintTopMargin As Integer, pintBottomMargin As Integer,
                            pintColumnCount As Integer, pintColumnSpacing As Integer, pintRowSpacing As Integer, pintCaptionWidth As Integer,
                            pbolLandscape As Boolean, pintFontSize As Integer, pstrPrintFieldPrefix As String, pintHeaderHeight As Integer, pintHeaderColumnCount As Integer,
@@ -60,19 +60,19 @@ Public Class InfoDBPdfFormCreator
     Dim intPageHeight As Integer = If(pbolLandscape, 595, 842)
 
     Dim errmsg As String = ""
-    Dim objIBSWRepository As New Common.VB.Data.Repositories.InfoDBEingabeWertRepository(pDA)
-    Dim objIBSW As List(Of Common.VB.Data.Entities.InfoDBEingabeWert) = objIBSWRepository.GetListByBereichNr(penuBereich.ToString, pstrNr, True, errmsg)
+    Dim objIBSWRepository As New Global.Common.VB.Data.Repositories.InfoDBEingabeWertRepository(pDA)
+    Dim objIBSW As List(Of Global.Common.VB.Data.Entities.InfoDBEingabeWert) = objIBSWRepository.GetListByBereichNr(penuBereich.ToString, pstrNr, True, errmsg)
     If Not String.IsNullOrEmpty(errmsg) Then
-      Throw New Exception(Common.VB.Classes.ErrorHelper.TruncateErrMsg(errmsg))
+      Throw New Exception(Global.Common.VB.Classes.ErrorHelper.TruncateErrMsg(errmsg))
     End If
     ' Fields come in ReihenfolgeNr order. An empty list still gives one page, because the page
     ' loop runs at least once.
-    Dim lisKonfig As List(Of Common.VB.Data.Entities.InfoDBKonfig) = (From ew In objIBSW Select ew.Konfig).OrderBy(Function(k) k.ReihenfolgeNr).ToList
+    Dim lisKonfig As List(Of Global.Common.VB.Data.Entities.InfoDBKonfig) = (From ew In objIBSW Select ew.Konfig).OrderBy(Function(k) k.ReihenfolgeNr).ToList
 
-    Dim objIBRepository As New Common.VB.Data.Repositories.InfoDBKonfigRepository(pDA)
-    Dim lisHeaderFields As List(Of Common.VB.Data.Entities.InfoDBKonfig) = objIBRepository.GetList(penuBereich.ToString, Nothing, True, False, errmsg)
+    Dim objIBRepository As New Global.Common.VB.Data.Repositories.InfoDBKonfigRepository(pDA)
+    Dim lisHeaderFields As List(Of Global.Common.VB.Data.Entities.InfoDBKonfig) = objIBRepository.GetList(penuBereich.ToString, Nothing, True, False, errmsg)
     If Not String.IsNullOrEmpty(errmsg) Then
-      Throw New Exception(Common.VB.Classes.ErrorHelper.TruncateErrMsg(errmsg))
+      Throw New Exception(Global.Common.VB.Classes.ErrorHelper.TruncateErrMsg(errmsg))
     End If
     lisHeaderFields = (From h In lisHeaderFields Order By h.ReihenfolgeNr).ToList
 
@@ -135,7 +135,7 @@ Public Class InfoDBPdfFormCreator
   ''' Places fields top-down and column by column between pintTop and pintBottom. Returns the fields
   ''' that did not fit; an empty list means all were placed.
   ''' </summary>
-  Private Function PrintPdfFormFieldsOnPage(pPage As PdfPage, pFont As PdfStandardFont, plisKonfig As List(Of Common.VB.Data.Entities.InfoDBKonfig), pintLeftMargin As Integer, pintRightMargin As Integer, pintTop As Integer, pintBottom As Integer, pintColumnCount As Integer, pintColumnSpacing As Integer, pintRowSpacing As Integer, pintCaptionWidth As Integer, pstrPrintFieldPrefix As String) As List(Of Common.VB.Data.Entities.InfoDBKonfig)
+  Private Function PrintPdfFormFieldsOnPage(pPage As PdfPage, pFont As PdfStandardFont, plisKonfig As List(Of Global.Common.VB.Data.Entities.InfoDBKonfig), pintLeftMargin As Integer, pintRightMargin As Integer, pintTop As Integer, pintBottom As Integer, pintColumnCount As Integer, pintColumnSpacing As Integer, pintRowSpacing As Integer, pintCaptionWidth As Integer, pstrPrintFieldPrefix As String) As List(Of Global.Common.VB.Data.Entities.InfoDBKonfig)
 
     Dim bolMultiColumn As Boolean = pintColumnCount > 1
     Dim dblVSpace As Double = pFont.Size / 4
@@ -154,7 +154,7 @@ Public Class InfoDBPdfFormCreator
     Dim intCurrentColumnNr As Integer = 0
     Dim dblTop As Double = pintTop
     For intIdx As Integer = 0 To plisKonfig.Count - 1
-      Dim objKonfig As Common.VB.Data.Entities.InfoDBKonfig = plisKonfig(intIdx)
+      Dim objKonfig As Global.Common.VB.Data.Entities.InfoDBKonfig = plisKonfig(intIdx)
 
       ' Example: 3 text lines at font 10 need (10 + 2.5) * 3 = 37.5.
       Dim dblWithoutCaptionHeight As Double = If(objKonfig.TextzeilenAnzahl > 1, (pFont.Size + dblVSpace) * objKonfig.TextzeilenAnzahl, dblLabelHeight)
@@ -211,26 +211,26 @@ Public Class InfoDBPdfFormCreator
       Dim objPdfField As PdfField = Nothing
 
       Select Case objKonfig.DatentypEnum
-        Case Common.VB.Data.Entities.EnumInfoDBDatentyp.Text
+        Case Global.Common.VB.Data.Entities.EnumInfoDBDatentyp.Text
           objPdfField = New PdfTextBoxField(strPdfFormFieldName) With {
                 .Multiline = objKonfig.TextzeilenAnzahl > 1
               }
           objPdfField.Widgets(0).VisualRectangle = objVisualRectangle
-        Case Common.VB.Data.Entities.EnumInfoDBDatentyp.Auswahl
+        Case Global.Common.VB.Data.Entities.EnumInfoDBDatentyp.Auswahl
           objPdfField = New PdfComboBoxField(strPdfFormFieldName)
           objPdfField.Widgets(0).VisualRectangle = objVisualRectangle
-        Case Common.VB.Data.Entities.EnumInfoDBDatentyp.Checkbox
+        Case Global.Common.VB.Data.Entities.EnumInfoDBDatentyp.Checkbox
           objPdfField = New PdfCheckBoxField(strPdfFormFieldName)
           ' A square as tall as the field.
           objPdfField.Widgets(0).VisualRectangle = New PdfVisualRectangle(objVisualRectangle.Left, objVisualRectangle.Top, objVisualRectangle.Height, objVisualRectangle.Height)
           CType(objPdfField.Widgets(0), PdfCheckWidget).ExportValue = "Ja"
           CType(objPdfField.Widgets(0), PdfCheckWidget).CheckStyle = PdfCheckStyle.Circle
-        Case Common.VB.Data.Entities.EnumInfoDBDatentyp.Datum
+        Case Global.Common.VB.Data.Entities.EnumInfoDBDatentyp.Datum
           objPdfField = New PdfTextBoxField(strPdfFormFieldName)
           ' Dates and numbers are narrowed to 6 times the font size, but never wider than the
           ' column.
           objPdfField.Widgets(0).VisualRectangle = New PdfVisualRectangle(objVisualRectangle.Left, objVisualRectangle.Top, Math.Min(dblCharWidth6, objVisualRectangle.Width), objVisualRectangle.Height)
-        Case Common.VB.Data.Entities.EnumInfoDBDatentyp.Nummer
+        Case Global.Common.VB.Data.Entities.EnumInfoDBDatentyp.Nummer
           objPdfField = New PdfTextBoxField(strPdfFormFieldName)
           objPdfField.Widgets(0).VisualRectangle = New PdfVisualRectangle(objVisualRectangle.Left, objVisualRectangle.Top, Math.Min(dblMaxNumberFieldWidth, objVisualRectangle.Width), objVisualRectangle.Height)
       End Select
@@ -251,7 +251,7 @@ Public Class InfoDBPdfFormCreator
       dblTop += dblSpace
     Next
 
-    Return New List(Of Common.VB.Data.Entities.InfoDBKonfig)
+    Return New List(Of Global.Common.VB.Data.Entities.InfoDBKonfig)
   End Function
 
 End Class

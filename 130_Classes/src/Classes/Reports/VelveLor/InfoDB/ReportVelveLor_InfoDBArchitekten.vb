@@ -8,19 +8,19 @@ Namespace Classes.Reports.VelveLor.InfoDB
 Public Class ReportVelveLor_InfoDBArchitekten
   Inherits ReportVelvelor_InfoDBBaseClass
 
-  Public Overrides ReadOnly Property Bereich As Common.VB.Data.Entities.EnumInfoDBBereich
+  Public Overrides ReadOnly Property Bereich As Global.Common.VB.Data.Entities.EnumInfoDBBereich
     Get
-      Return Common.VB.Data.Entities.EnumInfoDBBereich.Architekten
+      Return Global.Common.VB.Data.Entities.EnumInfoDBBereich.Architekten
     End Get
   End Property
 
-  Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+  Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
-  Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+  Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
     Get
       If IsNothing(_FormulaDefaultEntries) Then
-        _FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-        _FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", "", True, ModulCollection.ModulVelveLor_InfoDBArchitekten, FormulaSection))
+        _FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+        _FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", "", True, ModulCollection.ModulVelveLor_InfoDBArchitekten, FormulaSection))
       End If
       Return _FormulaDefaultEntries
     End Get

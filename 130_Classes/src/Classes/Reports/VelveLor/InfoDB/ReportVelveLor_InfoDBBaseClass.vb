@@ -32,7 +32,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 			End Set
 		End Property
 
-		Public Property DataAccess As Common.VB.Classes.DataAccess
+		Public Property DataAccess As Global.Common.VB.Classes.DataAccess
 
 		Public Property Druckdatum() As Boolean
 			Get
@@ -44,7 +44,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 			End Set
 		End Property
 
-		Public MustOverride ReadOnly Property Bereich() As Common.VB.Data.Entities.EnumInfoDBBereich
+		Public MustOverride ReadOnly Property Bereich() As Global.Common.VB.Data.Entities.EnumInfoDBBereich
 
 		''' <summary>
 		''' Init copies FirmenNr into DataAccess, so it must be given.
@@ -247,7 +247,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 				' Base parameters are read first; FirmenNr is copied only after this call.
 				MyBase.Init(pParamsDict)
 
-				DataAccess = New Common.VB.Classes.DataAccess()
+				DataAccess = New Global.Common.VB.Classes.DataAccess()
 				DataAccess.FirmenNr = Me.FirmenNr
 
 				' Server
@@ -393,10 +393,10 @@ Namespace Classes.Reports.VelveLor.InfoDB
 
 
 				' Je nach Parameter übergebener Daten Art der Datenbank festlegen
-				DataAccess.DBType = If(Not String.IsNullOrEmpty(DataAccess.Server), Common.VB.Classes.DataAccess.EnumDBType.Server, Common.VB.Classes.DataAccess.EnumDBType.FileSystem)
+				DataAccess.DBType = If(Not String.IsNullOrEmpty(DataAccess.Server), Global.Common.VB.Classes.DataAccess.EnumDBType.Server, Global.Common.VB.Classes.DataAccess.EnumDBType.FileSystem)
 
 			Catch objException As Exception
-				Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
+				Global.Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
 			End Try
 
 		End Sub
@@ -413,20 +413,20 @@ Namespace Classes.Reports.VelveLor.InfoDB
 			Dim strTempXMLFilePath As String = ""
 
 			Try
-				Dim strTempPath As String = IO.Path.Combine(Common.VB.Classes.PathHelper.GetTempPath(), "ReportVelveLor_InfoDB")
+				Dim strTempPath As String = IO.Path.Combine(Global.Common.VB.Classes.PathHelper.GetTempPath(), "ReportVelveLor_InfoDB")
 				System.IO.Directory.CreateDirectory(strTempPath)
 				Dim strErrMsg = ""
 				' Removes files older than one day (TimeSpan 1,0,0,0) left by earlier runs. A
 				' failure here is reported, but printing continues.
-				Common.VB.Classes.FileHelper.DeleteObsoleteFilesInDir(strTempPath, New TimeSpan(1, 0, 0, 0), "*.*", strErrMsg)
+				Global.Common.VB.Classes.FileHelper.DeleteObsoleteFilesInDir(strTempPath, New TimeSpan(1, 0, 0, 0), "*.*", strErrMsg)
 				If Not String.IsNullOrEmpty(strErrMsg) Then
 					Dim strMsg = "Fehler beim Löschen temporärer Dateien in Modul ReportVelveLor_InfoDBBaseClass.Print"
-					Common.VB.Dialogs.CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbNewLine & vbNewLine & strErrMsg, "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+					Global.Common.VB.Dialogs.CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbNewLine & vbNewLine & strErrMsg, "Details", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
 				End If
 
 				' Pdf-Form erstellen
 				If String.IsNullOrEmpty(ReportFile) Then
-					strTempPdfFilePath = Common.VB.Classes.PathHelper.CreateUniqueFilePath(IO.Path.Combine(strTempPath, "ReportVelveLor_InfoDB.pdf"))
+					strTempPdfFilePath = Global.Common.VB.Classes.PathHelper.CreateUniqueFilePath(IO.Path.Combine(strTempPath, "ReportVelveLor_InfoDB.pdf"))
 					' Uses the same "_" field prefix as the XML written below.
 					InfoDBPdfFormCreator.Instance.CreatePdfForm(strTempPdfFilePath, Me.DataAccess, Bereich, Nr, Me.LinkerRand, Me.RechterRand, Me.ObererRand, Me.UntererRand, Me.SpaltenAnzahl, Me.SpaltenAbstand, Me.ZeilenAbstand, Me.BeschriftungsBreite,
 							Me.Querformat, Me.Schriftgroesse, "_", Me.KopfzeilenHoehe, Me.KopfzeilenSpaltenAnzahl, Ueberschrift, Seitenzaehler, Druckdatum)
@@ -435,7 +435,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 
 				' XML-Datei erstellen
 				If String.IsNullOrEmpty(XML) Then
-					strTempXMLFilePath = Common.VB.Classes.PathHelper.CreateUniqueFilePath(IO.Path.Combine(strTempPath, "ReportVelveLor_InfoDB.xml"))
+					strTempXMLFilePath = Global.Common.VB.Classes.PathHelper.CreateUniqueFilePath(IO.Path.Combine(strTempPath, "ReportVelveLor_InfoDB.xml"))
 					WriteXMLFile_InfoDB(strTempXMLFilePath, Me.DataAccess, Bereich, Nr, "_")
 					Me.XML = strTempXMLFilePath
 				End If
@@ -445,7 +445,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 				enuResult = MyBase.Print()
 
 			Catch objException As Exception
-				Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
+				Global.Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
 			Finally
 				' ReportFile and XML are reset only when this call filled them. Caller-supplied
 				' paths are kept, and the next Print generates fresh files.
@@ -558,7 +558,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 			Catch objException As Exception
 				' On an exception, the message reached so far is returned, or an empty string if
 				' none.
-				Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
+				Global.Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
 			End Try
 
 			Return strReturn
@@ -571,7 +571,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 		''' <summary>
 		''' Builds the form field contents for the given area and Nr and writes them as XML text.
 		''' </summary>
-		Private Sub WriteXMLFile_InfoDB(ByVal pstrXMLFile As String, ByVal pDA As Common.VB.Classes.DataAccess, ByVal penuBereich As Common.VB.Data.Entities.EnumInfoDBBereich, ByVal pstrNr As String, ByVal pstrDruckfeldPrefix As String)
+		Private Sub WriteXMLFile_InfoDB(ByVal pstrXMLFile As String, ByVal pDA As Global.Common.VB.Classes.DataAccess, ByVal penuBereich As Global.Common.VB.Data.Entities.EnumInfoDBBereich, ByVal pstrNr As String, ByVal pstrDruckfeldPrefix As String)
 			Dim lFormFields As List(Of PdfLib.FormFieldContent) = DefinePDFFormFields.DefinePDFFormFieldsInfoDB(pDA, penuBereich, pstrNr, pstrDruckfeldPrefix)
 			Dim objPdfFileContent As New PdfLib.PdfFileContent With {
 				.FormFields = lFormFields
@@ -579,7 +579,7 @@ Namespace Classes.Reports.VelveLor.InfoDB
 			Dim strXmlContent As String = objPdfFileContent.WriteXmlText()
 			' Clears the read-only flag first, because File.WriteAllText throws on a read-only
 			' file.
-			Common.VB.Classes.FileHelper.SetFileAttributeReadOnly(pstrXMLFile, False)
+			Global.Common.VB.Classes.FileHelper.SetFileAttributeReadOnly(pstrXMLFile, False)
 			IO.File.WriteAllText(pstrXMLFile, strXmlContent)
 		End Sub
 

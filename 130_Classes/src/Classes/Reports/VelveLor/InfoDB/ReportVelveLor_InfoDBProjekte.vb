@@ -11,9 +11,9 @@ Namespace Classes.Reports.VelveLor.InfoDB
 
 		#Region "Public Properties"
 
-		Public Overrides ReadOnly Property Bereich() As Common.VB.Data.Entities.EnumInfoDBBereich
+		Public Overrides ReadOnly Property Bereich() As Global.Common.VB.Data.Entities.EnumInfoDBBereich
 			Get
-				Return Common.VB.Data.Entities.EnumInfoDBBereich.Projekte
+				Return Global.Common.VB.Data.Entities.EnumInfoDBBereich.Projekte
 			End Get
 		End Property
 
@@ -22,18 +22,18 @@ Namespace Classes.Reports.VelveLor.InfoDB
 		''' <summary>
 		''' 	''' Returns (Create if not exists) the default-entries of the formulas
 		''' </summary>
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 		''' <summary>
 		''' Lazily built and cached. Id 1 "Standard" has no report file, since Print builds the PDF
 		''' form itself.
 		''' </summary>
-		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", "", True, ModulCollection.ModulVelveLor_InfoDBProjekte, FormulaSection))
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", "", True, ModulCollection.ModulVelveLor_InfoDBProjekte, FormulaSection))
 				End If
 
 				Return _FormulaDefaultEntries

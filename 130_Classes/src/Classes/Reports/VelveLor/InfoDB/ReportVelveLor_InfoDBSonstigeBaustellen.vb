@@ -11,9 +11,9 @@ Namespace Classes.Reports.VelveLor.InfoDB
 
 		#Region "Public Properties"
 
-		Public Overrides ReadOnly Property Bereich() As Common.VB.Data.Entities.EnumInfoDBBereich
+		Public Overrides ReadOnly Property Bereich() As Global.Common.VB.Data.Entities.EnumInfoDBBereich
 			Get
-				Return Common.VB.Data.Entities.EnumInfoDBBereich.SonstigeBaustellen
+				Return Global.Common.VB.Data.Entities.EnumInfoDBBereich.SonstigeBaustellen
 			End Get
 		End Property
 
@@ -22,17 +22,17 @@ Namespace Classes.Reports.VelveLor.InfoDB
 		''' <summary>
 		''' 	''' Returns (Create if not exists) the default-entries of the formulas
 		''' </summary>
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 		''' <summary>
 		''' Lazily created and cached. The empty report file makes Print generate the PDF form.
 		''' </summary>
-		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", "", True, ModulCollection.ModulVelveLor_InfoDBSonstigeBaustellen, FormulaSection))
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", "", True, ModulCollection.ModulVelveLor_InfoDBSonstigeBaustellen, FormulaSection))
 				End If
 
 				Return _FormulaDefaultEntries

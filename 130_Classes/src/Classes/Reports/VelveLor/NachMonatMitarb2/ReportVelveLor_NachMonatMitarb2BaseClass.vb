@@ -22,7 +22,7 @@ Namespace Classes.Reports.VelveLor.NachMonatMitarb2
 
 				dsReturn = ds
 			Catch objException As Exception
-				Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
+				Global.Common.VB.Dialogs.CdMsgBox.ShowErr(objException)
 			End Try
 
 			Return dsReturn

@@ -15,16 +15,16 @@ Namespace Classes.Reports.VelveLor.NachMonatMitarb2
 		''' <summary>
 		''' 	''' Returns (Create if not exists) the default-entries of the formulas
 		''' </summary>
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
-		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
 					' Built once and cached. The layout file is resolved under
 					' DefaultReportFilePath.
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\NachMonatMitarb2.lst"), True, ModulCollection.ModulVelveLor_NachMonatMitarb2_Projekte, FormulaSection))
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\NachMonatMitarb2.lst"), True, ModulCollection.ModulVelveLor_NachMonatMitarb2_Projekte, FormulaSection))
 				End If
 
 				Return _FormulaDefaultEntries

@@ -15,16 +15,16 @@ Namespace Classes.Reports.VelveLor.NachMonatMitarb2
 		''' <summary>
 		''' 	''' Returns (Create if not exists) the default-entries of the formulas
 		''' </summary>
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
-		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries() As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
 					' Created on first read and reused. The layout is shared with the Projekte
 					' variant.
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\NachMonatMitarb2.lst"), True, ModulCollection.ModulVelveLor_NachMonatMitarb2_Ueber, FormulaSection))
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "VelveLor\NachMonatMitarb2.lst"), True, ModulCollection.ModulVelveLor_NachMonatMitarb2_Ueber, FormulaSection))
 				End If
 
 				Return _FormulaDefaultEntries

@@ -175,7 +175,7 @@ Namespace Classes.Reports.WinPlaner.Arbeitseinteilung
 
                 returnValue = ds
             Catch ex As Exception
-                Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+                Global.Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             End Try
             Return returnValue
         End Function

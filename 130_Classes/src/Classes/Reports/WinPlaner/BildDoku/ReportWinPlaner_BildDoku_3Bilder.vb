@@ -7,7 +7,7 @@ Namespace Classes.Reports.WinPlaner.BildDoku
         Inherits ReportWinPlaner_BildDokuBaseClass
 
 #Region "Properties"
-        Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
         Public Overrides ReadOnly Property FormulaSection As String
             Get
@@ -18,13 +18,13 @@ Namespace Classes.Reports.WinPlaner.BildDoku
             End Get
         End Property
 
-        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
             Get
                 ' Created on first access and reused afterwards. It holds a single "Standard"
                 ' entry with id 1.
                 If IsNothing(Me._FormulaDefaultEntries) Then
-                    Me._FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-                    Me._FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\BildDoku_3Bilder.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_BildDoku_3Bilder, Me.FormulaSection))
+                    Me._FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+                    Me._FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\BildDoku_3Bilder.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_BildDoku_3Bilder, Me.FormulaSection))
                 End If
 
                 Return Me._FormulaDefaultEntries

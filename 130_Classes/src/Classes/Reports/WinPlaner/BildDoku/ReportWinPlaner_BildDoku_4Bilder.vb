@@ -7,7 +7,7 @@ Namespace Classes.Reports.WinPlaner.BildDoku
         Inherits ReportWinPlaner_BildDokuBaseClass
 
 #Region "Properties"
-        Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 
         ''' <summary>
         ''' The section name combines the label with this report's module constant.
@@ -24,11 +24,11 @@ Namespace Classes.Reports.WinPlaner.BildDoku
         ''' Created on first access and reused afterwards. It holds a single "Standard" entry with
         ''' id 1.
         ''' </summary>
-        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+        Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
             Get
                 If IsNothing(Me._FormulaDefaultEntries) Then
-                    Me._FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-                    Me._FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\BildDoku_4Bilder.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_BildDoku_4Bilder, Me.FormulaSection))
+                    Me._FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+                    Me._FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(Me.DefaultReportFilePath, "WinPlaner\BildDoku_4Bilder.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_BildDoku_4Bilder, Me.FormulaSection))
                 End If
 
                 Return Me._FormulaDefaultEntries

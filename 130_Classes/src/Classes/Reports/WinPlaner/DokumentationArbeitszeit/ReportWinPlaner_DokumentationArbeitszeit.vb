@@ -16,7 +16,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 
 #Region "Properties"
 
-		Public Property DataAccess As Common.VB.Classes.DataAccess
+		Public Property DataAccess As Global.Common.VB.Classes.DataAccess
 
 		Public Overrides ReadOnly Property FirmenNrRequired As Boolean
 			Get
@@ -37,14 +37,14 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 			End Get
 		End Property
 
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
-		Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
 
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "WinPlaner\DokumentationArbeitszeit.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_DokumentationArbeitszeit, FormulaSection))
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "WinPlaner\DokumentationArbeitszeit.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_DokumentationArbeitszeit, FormulaSection))
 				End If
 				Return _FormulaDefaultEntries
 			End Get
@@ -152,7 +152,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 					MitarbNummern = strValue.Split(";"c)
 				End If
 
-				DataAccess = New Common.VB.Classes.DataAccess
+				DataAccess = New Global.Common.VB.Classes.DataAccess
 				DataAccess.FirmenNr = FirmenNr
 				If pParamsDict.TryGetValue("SQLServer", strValue) Then
 					DataAccess.Server = strValue
@@ -168,7 +168,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 				End If
 
 				' With no server name Access is used, otherwise SQL Server.
-				DataAccess.DBType = If(String.IsNullOrEmpty(DataAccess.Server), Common.VB.Classes.DataAccess.EnumDBType.Access, Common.VB.Classes.DataAccess.EnumDBType.SQLServer)
+				DataAccess.DBType = If(String.IsNullOrEmpty(DataAccess.Server), Global.Common.VB.Classes.DataAccess.EnumDBType.Access, Global.Common.VB.Classes.DataAccess.EnumDBType.SQLServer)
 
 			Catch ex As Exception
 				CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -183,14 +183,14 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 
 			Try
 
-				Dim strTempPath As String = IO.Path.Combine(Common.VB.Classes.PathHelper.GetTempPath(), "ReportWinPlaner_DokumentationArbeitszeit")
+				Dim strTempPath As String = IO.Path.Combine(Global.Common.VB.Classes.PathHelper.GetTempPath(), "ReportWinPlaner_DokumentationArbeitszeit")
 
 				IO.Directory.CreateDirectory(strTempPath)
 
 				Dim strErrMsg As String = ""
 				' Temporary files older than one day are removed. A failure is only reported and
 				' printing goes on.
-				Common.VB.Classes.FileHelper.DeleteObsoleteFilesInDir(strTempPath, New TimeSpan(1, 0, 0, 0), "*.*", strErrMsg)
+				Global.Common.VB.Classes.FileHelper.DeleteObsoleteFilesInDir(strTempPath, New TimeSpan(1, 0, 0, 0), "*.*", strErrMsg)
 				If Not String.IsNullOrEmpty(strErrMsg) Then
 					Dim strMsg = "Fehler beim Löschen temporärer Dateien in Modul ReportWinPlaner_DokumentationArbeitszeit.Print"
 					CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbNewLine & vbNewLine & strErrMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
@@ -201,7 +201,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 				If String.IsNullOrEmpty(XML) Then
 
 					' A unique name keeps parallel runs from writing to the same file.
-					strXMLFile = Common.VB.Classes.PathHelper.CreateUniqueFilePath(IO.Path.Combine(strTempPath, "ReportWinPlaner_DokumentationArbeitszeit.xml"))
+					strXMLFile = Global.Common.VB.Classes.PathHelper.CreateUniqueFilePath(IO.Path.Combine(strTempPath, "ReportWinPlaner_DokumentationArbeitszeit.xml"))
 
 					Dim blnDataFound As Boolean = False
 					WriteXMLFile_DokumentationArbeitzszeit(strXMLFile, DataAccess, Jahr, Monat, MitarbNummern, blnDataFound)
@@ -234,7 +234,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 			Return actionResult
 		End Function
 
-		Private Sub WriteXMLFile_DokumentationArbeitzszeit(pstrXMLFile As String, pDA As Common.VB.Classes.DataAccess, pintJahr As Integer, pintMonat As Integer, parrSelMitarbNummern As String(),
+		Private Sub WriteXMLFile_DokumentationArbeitzszeit(pstrXMLFile As String, pDA As Global.Common.VB.Classes.DataAccess, pintJahr As Integer, pintMonat As Integer, parrSelMitarbNummern As String(),
 																											 ByRef prefbolDataFound As Boolean)
 
 			prefbolDataFound = False
@@ -266,7 +266,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 				workspace.Encoding = System.Text.Encoding.UTF8     ' Zeichensatz festlegen
 
 				' neues Dokument anlegen
-				Using writer As Xml.XmlWriter = Xml.XmlWriter.Create(pstrXMLFile, workspace)
+				Using writer As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(pstrXMLFile, workspace)
 
 					' Kopfdaten in XML-Datei
 					writer.WriteStartDocument()
@@ -278,9 +278,9 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 					' Beginn Variablen
 					writer.WriteStartElement("Variablen")
 
-					Dim rh = New Common.VB.Data.Repositories.VelvelorFirmaRepository(pDA)
+					Dim rh = New Global.Common.VB.Data.Repositories.VelvelorFirmaRepository(pDA)
 					Dim strErrMsg As String = ""
-					Dim firma As Common.VB.Data.Entities.VelvelorFirma = rh.GetByRecordNr(pDA.FirmenNr, strErrMsg)
+					Dim firma As Global.Common.VB.Data.Entities.VelvelorFirma = rh.GetByRecordNr(pDA.FirmenNr, strErrMsg)
 					If Not String.IsNullOrEmpty(strErrMsg) Then
 						Dim strMsg = "Fehler beim Laden der Firmen-Daten"
 						CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbNewLine & vbNewLine & strErrMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)

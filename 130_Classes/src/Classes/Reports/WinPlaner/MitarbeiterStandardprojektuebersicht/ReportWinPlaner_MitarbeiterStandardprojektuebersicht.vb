@@ -18,14 +18,14 @@ Namespace Classes.Reports.WinPlaner.MitarbeiterStandardprojektuebersicht
 			End Get
 		End Property
 
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
-		Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
 
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "WinPlaner\MitarbeiterStandardprojektuebersicht_A3.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_MitarbeiterStandardprojektuebersicht_A3, FormulaSection))
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "WinPlaner\MitarbeiterStandardprojektuebersicht_A3.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_MitarbeiterStandardprojektuebersicht_A3, FormulaSection))
 				End If
 				Return _FormulaDefaultEntries
 			End Get
@@ -73,14 +73,14 @@ Namespace Classes.Reports.WinPlaner.MitarbeiterStandardprojektuebersicht
 			End Get
 		End Property
 
-		Private _FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
-		Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Common.VB.Classes.Reporting.ReportFile)
+		Private _FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+		Public Overrides ReadOnly Property FormulaDefaultEntries As List(Of Global.Common.VB.Classes.Reporting.ReportFile)
 			Get
 
 				If IsNothing(_FormulaDefaultEntries) Then
 
-					_FormulaDefaultEntries = New List(Of Common.VB.Classes.Reporting.ReportFile)
-					_FormulaDefaultEntries.Add(New Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "WinPlaner\MitarbeiterStandardprojektuebersicht_A4.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_MitarbeiterStandardprojektuebersicht_A4, FormulaSection))
+					_FormulaDefaultEntries = New List(Of Global.Common.VB.Classes.Reporting.ReportFile)
+					_FormulaDefaultEntries.Add(New Global.Common.VB.Classes.Reporting.ReportFile(1, "Standard", IO.Path.Combine(DefaultReportFilePath, "WinPlaner\MitarbeiterStandardprojektuebersicht_A4.lst"), True, ReportBaseClass.ModulCollection.ModulWinPlaner_MitarbeiterStandardprojektuebersicht_A4, FormulaSection))
 				End If
 				Return _FormulaDefaultEntries
 			End Get

@@ -90,7 +90,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
         ''' Returns one row per employee and day of the month. On a load error or exception a dialog
         ''' is shown and an empty list is returned; no partial list is ever returned.
         ''' </summary>
-        Public Shared Function GetDataReportZollListe(ByVal pDA As Common.VB.Classes.DataAccess,
+        Public Shared Function GetDataReportZollListe(ByVal pDA As Global.Common.VB.Classes.DataAccess,
                                                       ByVal pintJahr As Integer, ByVal pintMonat As Integer, ByVal parrSelMitarbNummern() As String) As List(Of DataObjectZollListe)
             Dim sMsg As String = ""
             Dim result As New List(Of DataObjectZollListe)
@@ -110,13 +110,13 @@ Namespace Classes.Reports.WinPlaner.ZollListe
                 Dim lstLohnarten As List(Of DataClasses.Nachka_Lohnart) = DataClasses.Nachka_Lohnart.GetLohnarten(pDA)
 
                 ' --- Firmen-Adresse laden und danach Feiertage des Jahres
-                Dim firmaAdrRepo As New Common.VB.Data.Repositories.FirmenAdresseRepository(pDA)
-                Dim firmaAdr As Common.VB.Data.Entities.FirmenAdresse = firmaAdrRepo.Get(sMsg)
+                Dim firmaAdrRepo As New Global.Common.VB.Data.Repositories.FirmenAdresseRepository(pDA)
+                Dim firmaAdr As Global.Common.VB.Data.Entities.FirmenAdresse = firmaAdrRepo.Get(sMsg)
                 If Not String.IsNullOrEmpty(sMsg) Then
                     Dim sMsgTitle As String = "Fehler beim Laden der Firmen-Adresse aus der Datenbank" : CdMsgBox.ShowMsg(sMsgTitle, "Fehlermeldung", sMsgTitle & vbNewLine & vbNewLine & sMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
                     Exit Try
                 End If
-                Dim Feiertage As List(Of Common.VB.Classes.Feiertag) = Common.VB.Classes.Feiertag.GetFeiertage(firmaAdr.NKZ, firmaAdr.Bundesland, firmaAdr.PLZ, pintJahr)
+                Dim Feiertage As List(Of Global.Common.VB.Classes.Feiertag) = Global.Common.VB.Classes.Feiertag.GetFeiertage(firmaAdr.NKZ, firmaAdr.Bundesland, firmaAdr.PLZ, pintJahr)
 
                 ' --- SqlWhere für Lohnwerte zusammensetzen
                 Dim DBParameters As New Dictionary(Of String, Object)
@@ -168,7 +168,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
                         Dim ZListe As New DataObjectZollListe With {.Nummer = MA.Nummer, .TagNr = i, .Name1 = MA.Name1, .Dauer = 0, .Pause = 0, .Beginn = #1/1/1900#, .Ende = #1/1/1900#}
                         ' The holiday remark is added before any activity remark, so it comes
                         ' first in Bemerkungen.
-                        Dim Feiertag As Common.VB.Classes.Feiertag = Feiertage.FirstOrDefault(Function(ft) ft.Datum.Date = ZollDatum.Date)
+                        Dim Feiertag As Global.Common.VB.Classes.Feiertag = Feiertage.FirstOrDefault(Function(ft) ft.Datum.Date = ZollDatum.Date)
                         If Not IsNothing(Feiertag) Then
                             If Not ZListe.Bemerkungen.Contains(Feiertag.Bezeichnung) Then ZListe.Bemerkungen.Add(Feiertag.Bezeichnung)
                         End If
@@ -200,12 +200,12 @@ Namespace Classes.Reports.WinPlaner.ZollListe
                                     StdDef += LW.StundenListe(li)
                                     ' - Stunden zählen, wenn Lohnart nicht StundenNichtRechnen ist, oder wenn LohnartTyp=Pause ist
                                     ' - Wenn LohnartTyp=Pause ist, dann die Stunden zusätzlich als Pause zählen
-                                    If Not LArt.StundenNichtRechnen Or LArt.LohnartTyp = DataClasses.Nachka_Lohnart.EnumLohnartTyp.Pause Then StdDefZaehlen += LW.StundenListe(li)
+                                    If Not LArt.StundenNichtRechnen Or LArt.LohnartTyp = DataClasses.LohnartTyp.Pausenzeit Then StdDefZaehlen += LW.StundenListe(li)
                                     ' Pause hours are added to StdDefZaehlen above and to
                                     ' StdDefPauseAbziehen here, so Dauer includes the pause.
                                     ' Example: 8 counted hours plus 0.5 pause hours give Dauer 8.5
                                     ' and Pause 0.5.
-                                    If LArt.LohnartTyp = DataClasses.Nachka_Lohnart.EnumLohnartTyp.Pause Then StdDefPauseAbziehen += LW.StundenListe(li)
+                                    If LArt.LohnartTyp = DataClasses.LohnartTyp.Pausenzeit Then StdDefPauseAbziehen += LW.StundenListe(li)
                                 End If
                             Next
                             ' Entries whose counted hours sum to 0 add no hours and do not widen
@@ -245,7 +245,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
 
 
                 ' D) Projekte aus der DB-Tabelle "Plan.Projektdaten" abfragen und aufbereiten
-                If pDA.DBType = Common.VB.Classes.DataAccess.EnumDBType.SQL AndAlso pDA.GetTableExists("Plan", "Projektdaten") AndAlso pDA.GetTableExists("Plan_BZP", "ProjekteStandard") Then
+                If pDA.DBType = Global.Common.VB.Classes.DataAccess.EnumDBType.SQL AndAlso pDA.GetTableExists("Plan", "Projektdaten") AndAlso pDA.GetTableExists("Plan_BZP", "ProjekteStandard") Then
 
                     ' D.1) Std-Projekt-Nummern ermitteln
                     Dim lstPrjStd As List(Of DataClasses.Plan_BZP_ProjekteStandard) = DataClasses.Plan_BZP_ProjekteStandard.GetStandardProjekte(pDA)
@@ -293,7 +293,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
                             Dim ZListe As DataObjectZollListe = lstZollListe.FirstOrDefault(Function(zl) zl.TagNr = i And zl.Nummer = NummerMitarb)
                             If IsNothing(ZListe) Then
                                 ZListe = New DataObjectZollListe With {.Nummer = MA.Nummer, .TagNr = i, .Name1 = MA.Name1, .Dauer = 0, .Pause = 0, .Beginn = #1/1/1900#, .Ende = #1/1/1900#}
-                                Dim Feiertag As Common.VB.Classes.Feiertag = Feiertage.FirstOrDefault(Function(ft) ft.Datum.Date = ZollDatum.Date)
+                                Dim Feiertag As Global.Common.VB.Classes.Feiertag = Feiertage.FirstOrDefault(Function(ft) ft.Datum.Date = ZollDatum.Date)
                                 If Not IsNothing(Feiertag) Then
                                     If Not ZListe.Bemerkungen.Contains(Feiertag.Bezeichnung) Then ZListe.Bemerkungen.Add(Feiertag.Bezeichnung)
                                 End If

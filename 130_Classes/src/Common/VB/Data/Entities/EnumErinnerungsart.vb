@@ -11,5 +11,10 @@ Public Enum EnumErinnerungsart
     Auftragsende
     Archiv
     Wartung
+    ' The same kinds under the names that Erinnerung reads.
+    Zuschlagsfrist = Zuschlag
+    Abgabedatum = Abgabe
+    WinArchivWiedervorlage = Archiv
+    Wartungstermin = Wartung
 End Enum
 End Namespace
