@@ -92,4 +92,10 @@ namespace System.Windows.Controls
     public class Image { }
     public class StackPanel { }
     public class TextBlock : FrameworkElement { public string Text { get; set; } }
+    // types of fields of WinReport's PDF form window (its PDF view, zoom slider, export check box, bottom grid)
+    public class Control : FrameworkElement { }
+    public class ContentControl : Control { }
+    public class CheckBox : ContentControl { }
+    public class Slider : Control { }
+    public class Grid : FrameworkElement { }
 }

@@ -5,13 +5,14 @@ Namespace Common.VB.Data.Entities
     ''' reads.
     ''' </summary>
     Public Enum EnumAdressgruppe As Integer
-        Unbekannt = -1
         Manuell = 0
         Kunde = 1
         Lieferant = 2
         Architekt = 3
         Interessent = 4
         Sonstige = 5
+        ' a manual address: no master data of a group (WinReport's PDF forms skip it)
+        Unbekannt = Manuell
     End Enum
 
     Public Enum EnumBereich As Integer
