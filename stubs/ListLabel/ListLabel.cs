@@ -108,7 +108,7 @@ namespace evrilix.Reporting
         {
             CheckProject();
             DefinePrintOptions?.Invoke(this, EventArgs.Empty);
-            if (AutoDestination == LlPrintMode.Normal || AutoDestination.HasFlag(LlPrintMode.Printer))
+            if (AutoDestination == LlPrintMode.Normal || AutoDestination == LlPrintMode.Printer)
                 Trace("printed " + AutoProjectFile + " on the default printer, " + Lines().Count + " lines of data");
             if (AutoDestination.HasFlag(LlPrintMode.Preview) || AutoDestination.HasFlag(LlPrintMode.Export))
             {
