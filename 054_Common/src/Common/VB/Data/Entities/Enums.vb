@@ -11,6 +11,8 @@ Namespace Common.VB.Data.Entities
         Architekt = 3
         Interessent = 4
         Sonstige = 5
+        ' a manual address: no master data of a group (WinReport's PDF forms skip it)
+        Unbekannt = Manuell
     End Enum
 
     Public Enum EnumBereich As Integer
