@@ -1438,3 +1438,19 @@ CREATE TABLE Plan_BZP_Projekte (
     [Pinned] bit NULL,
     [Arbeitsauftrag] bit NULL
 );
+
+-- 059 WinPlaner and 099 Infoboard: the start time of a project's day and the day's notes per project (columns as
+-- 002's TableDefinitions)
+CREATE TABLE Plan_ProjektStart (
+    [DatumZeit] datetime NOT NULL,
+    [PrjNr] varchar(8) NOT NULL,
+    [Reparatur] bit NOT NULL
+);
+CREATE TABLE Plan_Zusatz_Info (
+    [Datum] datetime NOT NULL,
+    [PrjNr] varchar(8) NOT NULL,
+    [Wetter] ntext NULL,
+    [Notizen] ntext NULL,
+    [ZusatzInfoboard] varchar(100) NULL,
+    [ArbeitsNotizen] ntext NULL
+);

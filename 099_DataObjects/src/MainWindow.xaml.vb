@@ -244,8 +244,8 @@ Public Class MainWindow
             End If
 
             Dim strDateTime = String.Empty
-            Dim intHour As Integer = DatePart(DateInterval.Hour, objPrj.PrjStart)
-            Dim intMinute As Integer = DatePart(DateInterval.Minute, objPrj.PrjStart)
+            Dim intHour As Integer = DatePart(DateInterval.Hour, objPrj.PrjStart.GetValueOrDefault)
+            Dim intMinute As Integer = DatePart(DateInterval.Minute, objPrj.PrjStart.GetValueOrDefault)
 
             ' A start of exactly midnight is treated as "no time set" and shows no time. For
             ' example, 07:30 shows as " 07:30 ".

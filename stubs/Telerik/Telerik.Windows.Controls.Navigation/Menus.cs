@@ -85,6 +85,6 @@ namespace Telerik.Windows.Controls
 
     public class RadToolBar : ToolBar
     {
-        public object OverflowContent { get; set; }
+        public System.Collections.ObjectModel.Collection<object> OverflowContent { get; } = new System.Collections.ObjectModel.Collection<object>();
     }
 }
