@@ -13,7 +13,7 @@ Imports ViewModels
 ''' All state is Shared. The lazy getters load on first read and keep the result until a setter
 ''' assigns Nothing, so the next read reloads it.
 ''' </summary>
-Public Class AppSettings
+Partial Public Class AppSettings
 
 
   Public Shared Property AppLicenseChecker() As IAppLicenseChecker
@@ -150,11 +150,11 @@ Public Class AppSettings
           End If
           'Abrufen der Device-List
           Dim intDeviceListReturn As Integer = InterfacePhotoApp.GetDeviceListApp(If(EvdaVelInterface.Instance.AlteNeueDokuAppRegistriert, "O", "K"), strDeviceListFile)
-          If (intDeviceListReturn = InterfacePhotoApp.ReturnValue.App_RetOK) Then
+          If (intDeviceListReturn = InterfacePhotoApp.ReturnValues.XMLCreated) Then
             If IO.File.Exists(strDeviceListFile) Then
               XML.ReadXMLDeviceList(strDeviceListFile, _DeviceList)
             End If
-          ElseIf (intDeviceListReturn = InterfacePhotoApp.ReturnValue.App_RetNoDevice) Then
+          ElseIf (intDeviceListReturn = InterfacePhotoApp.ReturnValues.DeviceListEmpty) Then
             'No Device -> kein Fehler!
           Else
             ' The message appears only on the first read. After that the cached empty list is

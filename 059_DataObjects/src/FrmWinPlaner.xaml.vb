@@ -26,7 +26,6 @@ Partial Class Main
     ''' <summary>
     ''' This is the base tile width. The column count and the tile width are both derived from it.
     ''' </summary>
-    Private Const _dblDefaultWidthWinPlanerProjekt As Double = 320
 
     ''' <summary>
     ''' Handler für die Selektion von Einträgen des Navigationsmenüs (Outlook Bar).

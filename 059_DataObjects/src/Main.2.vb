@@ -27,10 +27,6 @@ Partial Public Class Main
 #Region "Drag/Drop Handling"
 
     'Bei diesen Proeprties Drag and drop Auswertung zum Knoten erzeugen
-    Shared Property DropProjekt As DataObjects.DataObjectProjekt
-    Shared Property DropStandardProjekt As DataObjects.DataObjectProjektStandard
-    Shared Property DropMitarbeiter As DataObjects.DataObjectMitarbeiter
-    Shared Property DropFahrzeugMaschine As DataObjects.DataObjectFahrzeugMaschine
 
     ''' <summary>
     ''' Starts a drag from a grid row: packs the row's data into the payload, sets the matching

@@ -63,7 +63,6 @@ Partial Public Class Main
     Public Shared Property DropMitarbeiter As DataObjects.DataObjectMitarbeiter
     Public Shared Property DropFahrzeugMaschine As DataObjects.DataObjectFahrzeugMaschine
 
-    Public Shared Property DroppedArbAuftrag As String
 
     Private Sub Event_btnEnde_Click(sender As Object, e As RoutedEventArgs)
         Try

@@ -22,7 +22,6 @@ Partial Public Class Main
     ' Projektdaten gemäß Auswahl darstellen
     '####################################################################################################################################################
 
-    Private Const _dblColWidthBezeichnungMax As Double = 400
 
     ''' <summary>
     ''' With pstrPrjNr Nothing, all tiles are rebuilt and the layout is recomputed. Otherwise only

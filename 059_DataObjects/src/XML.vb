@@ -378,7 +378,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -527,7 +526,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -1111,7 +1109,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
             End Using
 
@@ -1234,7 +1231,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -1385,7 +1381,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -1508,7 +1503,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -1564,7 +1558,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -2055,7 +2048,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
 
             End Using
@@ -2319,7 +2311,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
             End Using
 
@@ -2456,7 +2447,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
             End Using
 
@@ -2707,7 +2697,6 @@ Public Class XML
                     .Flush()
                     ' final close
                     .Close()
-                    xmlwrt = Nothing
                 End With
             End Using
 

@@ -4,7 +4,6 @@ Imports CommonPlanBZP
 Imports LIC_Check_Interfaces
 Imports System.Windows
 
-Namespace DataObjects
 
     Partial Public Class AppSettings
 
@@ -46,4 +45,3 @@ Namespace DataObjects
 
     End Module
 
-End Namespace

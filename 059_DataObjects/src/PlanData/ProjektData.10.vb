@@ -58,12 +58,12 @@ Public Class ProjektData
                             resourceStr = ma.Name1
                         End If
                     Case ResourceTyp.Fahrzeug
-                        Dim vhcl As DataObjectFahrzeugMaschine = AppSettings.Fahrzeuge.Find(Function(fz) fz.RecNr = dr("FM_Index"))
+                        Dim vhcl As DataObjectFahrzeugMaschine = AppSettings.Fahrzeuge.Find(Function(fz) fz.FM_Index = dr("FM_Index"))
                         If Not IsNothing(vhcl) Then
                             resourceStr = vhcl.Bezeichnung
                         End If
                     Case ResourceTyp.Maschine
-                        Dim mach As DataObjectFahrzeugMaschine = AppSettings.Maschinen.Find(Function(m) m.RecNr = dr("FM_Index"))
+                        Dim mach As DataObjectFahrzeugMaschine = AppSettings.Maschinen.Find(Function(m) m.FM_Index = dr("FM_Index"))
                         If Not IsNothing(mach) Then
                             resourceStr = mach.Bezeichnung
                         End If
@@ -168,7 +168,7 @@ Public Class ProjektData
 
                         Dim LohnartRecNr As Integer = dr("LohnartRecNr_" & z.ToString())
                         Dim Lohnart As String = String.Empty
-                        Dim LohnartObj As DataObjectLohnart = AppSettings.Lohnarten.FirstOrDefault(Function(o) o.RecNr = LohnartRecNr)
+                        Dim LohnartObj As DataObjectLohnart = AppSettings.Lohnarten.FirstOrDefault(Function(o) o.RecordNr = LohnartRecNr)
                         If Not IsNothing(LohnartObj) Then Lohnart = LohnartObj.Bezeichnung
                         Taetigkeit = IIf(IsDBNull(dr("Taetigkeit")), String.Empty, dr("Taetigkeit").ToString)
                         Taetigkeit2 = IIf(IsDBNull(dr("Taetigkeit2")), String.Empty, dr("Taetigkeit2").ToString)

@@ -116,7 +116,7 @@ Namespace PlanData
                     '   ohne
                     '   ----
                     If strProjektNr = "99999999" Then
-                        Dim stdPrjIndex = AppSettings.ProjektListStandard.Find(Function(fc) fc.Index = CInt(row.Item("StdPrjIndex")))
+                        Dim stdPrjIndex = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = CInt(row.Item("StdPrjIndex")))
                         Projekt = If(IsNothing(stdPrjIndex), "", stdPrjIndex.Bezeichnung)
 
                     Else
@@ -209,7 +209,7 @@ Namespace PlanData
 
                 ' Removal runs in its own loop after the appending, because removing from
                 ' objResult inside its For Each would throw.
-                For Each int In lstIndexDelete
+                For Each int As Integer In lstIndexDelete
                     Dim itmFind As DataObjects.DataObjectKolonnenübersichtWoche = objResult.Find(Function(fc) fc.Index = int)
                     If Not IsNothing(itmFind) Then
                         objResult.Remove(itmFind)
@@ -277,7 +277,7 @@ Namespace PlanData
                     ' ProjektListStandard leaves the code empty.
                     If row.Item("PrjNr") = "99999999" Then
                         If Not IsDBNull(row.Item("StdPrjIndex")) Then
-                            Dim stdPrjIndex = AppSettings.ProjektListStandard.Find(Function(fc) fc.Index = CInt(row.Item("StdPrjIndex")))
+                            Dim stdPrjIndex = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = CInt(row.Item("StdPrjIndex")))
                             If Not IsNothing(stdPrjIndex) Then
                                 strT = stdPrjIndex.KurzBezeichnung
                             End If

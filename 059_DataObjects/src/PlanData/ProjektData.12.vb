@@ -178,7 +178,7 @@ Partial Public Class ProjektData
                 Dim intStdPrjIndex As Integer = CInt(dsRow.Item("StdPrjIndex"))
 
                 '### Hole den eindeutigen "KurzBezeichnung" aus der Liste der Projekt-Standards
-                Dim objPzrStandard As DataObjects.DataObjectProjektStandard = AppSettings.ProjektListStandard.Find(Function(objStandard As DataObjects.DataObjectProjektStandard) objStandard.Index = intStdPrjIndex)
+                Dim objPzrStandard As DataObjects.DataObjectProjektStandard = AppSettings.ProjektListStandard.Find(Function(objStandard As DataObjects.DataObjectProjektStandard) objStandard.StdPrjIndex = intStdPrjIndex)
                 ' A StdPrjIndex with no matching entry in ProjektListStandard is skipped. The cell
                 ' then stays at "None", or keeps a code written by another row for the same day.
                 ' Find returns the first standard with that Index, so the short code shown depends

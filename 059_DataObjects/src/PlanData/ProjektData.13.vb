@@ -494,10 +494,10 @@ Partial Public Class ProjektData
         Try
             ' The vehicle range is checked first. An index outside both ranges is stored with Typ
             ' 0.
-            If (plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Vehicle) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Vehicle)) Then
+            If (plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug)) Then
                 intTyp = 1
-            ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Resource) _
-                   And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Resource) Then
+            ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) _
+                   And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine) Then
                 intTyp = 2
             End If
 

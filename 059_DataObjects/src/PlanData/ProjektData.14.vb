@@ -43,7 +43,7 @@ Partial Public Class ProjektData
             myDa.SelectCommand = myCmd
             myDa.Fill(myDaSet)
 
-            myProjekt = AppSettings.Projekte.Find(Function(x) x.Nummer = pstrPrjNr)
+            myProjekt = AppSettings.Projekte.Find(Function(x) x.PrjNr = pstrPrjNr)
 
             ' If the project is not in the loaded list, nothing is deleted or inserted.
             If Not IsNothing(myProjekt) Then
@@ -52,7 +52,7 @@ Partial Public Class ProjektData
                 Dim strSQLdelete As String
                 Dim lngMitarbeRecNr As Integer
                 For Each mitarb As DataObjectProjektPosition In myProjekt.ItemsSource
-                    If mitarb.Typ = PositionType.Mitarbeiter Then
+                    If mitarb.Typ = ResourceTyp.Mitarbeiter Then
                         Dim mitarbeFound As DataObjectMitarbeiter
                         mitarbeFound = AppSettings.MitarbeiterAll.Find(Function(x) x.Nummer = mitarb.Nummer)
                         If Not IsNothing(mitarbeFound) Then
@@ -72,7 +72,7 @@ Partial Public Class ProjektData
                 Next
 
                 For Each itemMitarb As DataObjectProjektPosition In myProjekt.ItemsSource
-                    If itemMitarb.Typ = PositionType.Mitarbeiter Then
+                    If itemMitarb.Typ = ResourceTyp.Mitarbeiter Then
                         Dim strMa As String = itemMitarb.Stunden
                         Dim strMa_S As String = itemMitarb.Name
                         Dim mitarbeiter As DataObjectMitarbeiter
@@ -152,7 +152,7 @@ Partial Public Class ProjektData
                             If intLoop > 0 And Not bolImpoZeitApp Then
                                 lngNewRecNr = lngNewRecNr + 1
 
-                                Dim myRows1() As Data.DataRow
+                                Dim myRows1() As System.Data.DataRow
                                 ' Only the first matching row supplies the times, so an employee
                                 ' with several old rows keeps those of the first.
                                 myRows1 = myDaSet.Tables(0).Select("PrjNr = '" & pstrPrjNr & "' AND MitarbeiterRecNr = " & mitarbeiter.RecordNr.ToString)
@@ -258,7 +258,7 @@ Partial Public Class ProjektData
             ' Collects the distinct employees in query order, that is, by ascending
             ' MitarbeiterRecNr.
             Dim lstDuplicateMitarb As New List(Of Long)
-            For Each myRow1 As Data.DataRow In myDaSet.Tables(0).Rows
+            For Each myRow1 As System.Data.DataRow In myDaSet.Tables(0).Rows
                 lngMitarbeiter = myRow1.Item("MitarbeiterRecNr")
                 If lstDuplicateMitarb.IndexOf(lngMitarbeiter) < 0 Then
                     lstDuplicateMitarb.Add(lngMitarbeiter)
@@ -267,11 +267,11 @@ Partial Public Class ProjektData
 
             Dim strSQL_Delete As String
             Dim strSQL_Insert As String
-            Dim myRows1 As Data.DataRow()
+            Dim myRows1 As System.Data.DataRow()
             For Each itemDuplicateMitarb As Long In lstDuplicateMitarb
                 myRows1 = myDaSet.Tables(0).Select("MitarbeiterRecNr = " & itemDuplicateMitarb.ToString)
                 lstNachKalkDuplicates = New List(Of DataObjectNachKalkDuplicates)
-                For Each rowMitarb As Data.DataRow In myRows1
+                For Each rowMitarb As System.Data.DataRow In myRows1
                     For i As Integer = 1 To 10
                         ' A slot counts only when it has a wage type record and nonzero hours. The
                         ' hours value is read as a Boolean here, so 0 is false and any other

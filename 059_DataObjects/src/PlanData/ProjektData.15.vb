@@ -482,7 +482,7 @@ Partial Public Class ProjektData
             ' Nothing, none are added.
             If Not IsNothing(plisPropFilter) Then
                 plisPropFilter.ForEach(Sub(f)
-                                           Call repo.AddPropertyNameToFilter(f)
+                                           Call repo.PropertiesFilter.Add(f)
                                        End Sub)
             End If
             repo.Update(pEinst, 0, prefstrErrMsg)
@@ -503,7 +503,7 @@ Partial Public Class ProjektData
             ' Nothing, none are added.
             If Not IsNothing(plisPropFilter) Then
                 plisPropFilter.ForEach(Sub(f)
-                                           Call repo.AddPropertyNameToFilter(f)
+                                           Call repo.PropertiesFilter.Add(f)
                                        End Sub)
             End If
             repo.Update(pEinst, 0, prefstrErrMsg)

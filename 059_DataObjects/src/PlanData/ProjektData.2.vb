@@ -51,7 +51,7 @@ Partial Public Class ProjektData
 
                 ' A row whose MitarbeiterRecNr has no match in AppSettings.Mitarbeiter is dropped
                 ' completely.
-                Dim ds As DataObjects.DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(c) c.bzpRecNr = bzpMitarbeiterRecNr)
+                Dim ds As DataObjects.DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(c) c.RecordNr = bzpMitarbeiterRecNr)
                 If Not IsNothing(ds) Then
                     Dim strProjNr As String = DataAccess.CStr(dtr("PrjNr"))
                     ' A new GUID is made on every load, so it does not identify the record across
@@ -94,7 +94,7 @@ Partial Public Class ProjektData
                         ' StundenLohnartVerbucht.
                         intCounter += 1
                         Dim intLnRecNr As Integer = DataAccess.CInt(dtr("LohnartRecNr_" & intStd.ToString))
-                        Dim objLohnart = myLN.StundenLohnartVerbucht.Find(Function(c) c.bzpRecNr = intLnRecNr)
+                        Dim objLohnart = myLN.StundenLohnartVerbucht.Find(Function(c) c.RecordNr = intLnRecNr)
                         If Not IsNothing(objLohnart) Then
 
                             ' Slots with the same wage type add up. With 4.5 and 3.0 hours,

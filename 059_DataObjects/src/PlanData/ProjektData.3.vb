@@ -71,7 +71,7 @@ Partial Public Class ProjektData
 
     Public Shared Function GetDataRechausRechnungen(Optional ByVal plisPropFilter As List(Of String) = Nothing) As List(Of RechausRechnung)
 
-        Dim repository = New RechausRechnungRepository(DataAccess)
+        Dim repository = New RechausRechnungRepository(AppSettings.DataAccess)
         If Not IsNothing(plisPropFilter) Then
             plisPropFilter.ForEach(Sub(p) repository.PropFilterIn.Add(p))
         End If
@@ -105,7 +105,7 @@ Partial Public Class ProjektData
             dic.Add("DatumMin", New Date(pintJahr, 1, 1))
             ' Both bounds are inclusive: a year of 2024 selects 1 Jan 2024 to 31 Dec 2024.
             dic.Add("DatumMax", New Date(pintJahr, 12, 31))
-            ds = DataAccess.DBSelectDS("Plan", strSQL, dic)
+            ds = AppSettings.DataAccess.DBSelectDS("Plan", strSQL, dic)
             For Each row As DataRow In ds.Tables(0).Rows
                 Dim pDP As New DataObjects.DataObjectProjektdaten
                 pDP.PrjNr = DataAccess.CStr(row("PrjNr"))
@@ -145,7 +145,7 @@ Partial Public Class ProjektData
             Dim strBZPGUID As String = DataAccess.CStr(row("BZPGUID"))
             Dim intTyp As Integer = DataAccess.CInt(row("Typ"))
             Dim bolAnzeigen As Boolean = True
-            Dim bauphase = AppSettings.Bauphasen.Find(Function(b) b.GUID = strBZPGUID)
+            Dim bauphase = AppSettings.Bauphasen.Find(Function(b) b.BZPGUID = strBZPGUID)
             ' Positions of scaffolding phases are never shown.
             If Not IsNothing(bauphase) AndAlso bauphase.Gerüst Then bolAnzeigen = False
 
@@ -180,7 +180,7 @@ Partial Public Class ProjektData
                 .TL = DataAccess.CBool(row("TL")) : .Typ = intTyp
                 .VM = DataAccess.CBool(row("VM"))
                 Select Case intTyp
-                    Case PlanBZPData.BauphasenTyp.Mitarbeiter
+                    Case ResourceTyp.Mitarbeiter
                         .IsBLTLVisible = (strPrjNr <> "99999999")
                         .BLVisibility = Visibility.Visible : .TLVisibility = Visibility.Visible
                         Dim strNummer As String = DataAccess.CStr(row("Nummer"))
@@ -212,7 +212,7 @@ Partial Public Class ProjektData
                                 .Image = "/WinPlaner;component/Graphics/worker_16.png"
                             End If
                         End If
-                    Case PlanBZPData.BauphasenTyp.Fahrzeug
+                    Case ResourceTyp.Fahrzeug
                         .IsBLTLVisible = False : .BLVisibility = Visibility.Collapsed : .TLVisibility = Visibility.Collapsed
                         .StdProjektVisibility = Visibility.Collapsed
                         Dim intFMIndex As Integer = DataAccess.CInt(row("FM_Index"))
@@ -225,7 +225,7 @@ Partial Public Class ProjektData
                             bolAnzeigen = False
                         End If
                         .Image = "/WinPlaner;component/Graphics/truck_16.png"
-                    Case PlanBZPData.BauphasenTyp.Maschine
+                    Case ResourceTyp.Maschine
                         .IsBLTLVisible = False : .BLVisibility = Visibility.Collapsed : .TLVisibility = Visibility.Collapsed
                         .StdProjektVisibility = Visibility.Collapsed
                         Dim intFMIndex As Integer = DataAccess.CInt(row("FM_Index"))
@@ -322,7 +322,7 @@ Partial Public Class ProjektData
             ' Cuts the trailing " OR " (four characters) and closes the bracket.
             strSQL = strSQL.Substring(0, strSQL.Length - 4) & ")"
 
-            SqlConn = New SqlConnection(ConnectionString_SQLClient)
+            SqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             SqlConn.Open()
             Dim sqlcmd = New SqlCommand(strSQL, SqlConn)
             ' Only the date part is stored, and all listed rows get the same date.
@@ -380,14 +380,14 @@ Partial Public Class ProjektData
     Public Shared Sub SetDataBauphaseVerlängern(ByVal pstrPrjNr As String, ByVal pbolReparatur As Boolean, ByVal pintAnzahlVorplanung As Integer, ByVal pdatStichtag As Date)
 
         Try
-            Dim SqlConn As New SqlConnection(ConnectionString_SQLClient)
+            Dim SqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
             SqlConn.Open()
             ' Adds pintAnzahlVorplanung pre-planning rows, all on the same date. Zero or a
             ' negative count inserts nothing.
             For i = 1 To pintAnzahlVorplanung
 
                 Dim strGUID = Guid.NewGuid.ToString
-                Dim str As String = GetBZPGuidBezeichnung()
+                Dim str As String = AppSettings.GetBZPGuidBezeichnung()
 
                 Dim strSQL As String = "INSERT INTO Plan_Projektdaten (GUID, PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, Bezeichnung, Reparatur) VALUES (@GUID, @PrjNr, @Datum, 0, '9999', 3, 'FALSE', 'FALSE', 'TRUE', 'TRUE', 0, @Bezeichnung, @Reparatur)"
 

@@ -418,7 +418,7 @@ Partial Public Class ProjektData
                 If listPositionen.Count > 1 Then
                     For Each objDataObjectProjektPosition As DataObjectProjektPosition In listPositionen
                         Dim objDataObjectProjektStandard As DataObjectProjektStandard _
-                            = AppSettings.ProjektListStandard.Find(Function(x) x.Id = objDataObjectProjektPosition.ProjektStandardId)
+                            = AppSettings.ProjektListStandard.Find(Function(x) x.StdPrjIndex = objDataObjectProjektPosition.StdPrjIndex)
 
                         If Not IsNothing(objDataObjectProjektStandard) Then
                             If listLohnartenCheck.IndexOf(objDataObjectProjektStandard.LA_Nummer) < 0 Then

@@ -21,7 +21,7 @@ Partial Public Class ProjektData
 
         ' All statements run one by one on this connection without a transaction. If one fails,
         ' the deletes and inserts that already ran stay in place and the function returns False.
-        Dim conn As New SqlClient.SqlConnection(ConnectionString_SQLClient)
+        Dim conn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
         Try
             conn.Open()
 
@@ -186,12 +186,12 @@ Partial Public Class ProjektData
                                                 strMessage = strMessage & obj.Name1 & vbNewLine
                                             End If
                                         ElseIf row("Typ") = ResourceTyp.Fahrzeug Then
-                                            Dim obj As DataObjectFahrzeugMaschine = AppSettings.Fahrzeuge.Find(Function(x) x.RecordNr = row("Nummer"))
+                                            Dim obj As DataObjectFahrzeugMaschine = AppSettings.Fahrzeuge.Find(Function(x) x.FM_Index = row("FM_Index"))
                                             If IsNothing(obj) = False Then
                                                 strMessage = strMessage & obj.Bezeichnung & vbNewLine
                                             End If
                                         ElseIf row("Typ") = ResourceTyp.Maschine Then
-                                            Dim obj As DataObjectFahrzeugMaschine = AppSettings.Maschinen.Find(Function(x) x.RecordNr = row("Nummer"))
+                                            Dim obj As DataObjectFahrzeugMaschine = AppSettings.Maschinen.Find(Function(x) x.FM_Index = row("FM_Index"))
                                             If IsNothing(obj) = False Then
                                                 strMessage = strMessage & obj.Bezeichnung & vbNewLine
                                             End If
@@ -232,7 +232,7 @@ Partial Public Class ProjektData
                                 End If
                                 lstBZPGuids.Add(New DataObjectProjektBZPGUID With {.PrjNr = row("PrjNr").ToString, .BZPGUID = strBZPGuid})
 
-                                BZPInterface.BZPGUID_Add(strBZPGuid, row("PrjNr").ToString, row("Reparatur"), GetBZPGuidBezeichnung())
+                                BZPInterface.BZPGUID_Add(strBZPGuid, row("PrjNr").ToString, row("Reparatur"), AppSettings.GetBZPGuidBezeichnung())
 
                             Else
                                 strBZPGuid = objBZPGuid.BZPGUID
@@ -372,7 +372,7 @@ Partial Public Class ProjektData
     ''' </summary>
     Public Shared Sub DeleteFahrzeugMaschine(ByVal pintFMIndex As Integer)
         Try
-            Dim conn As New SqlClient.SqlConnection(ConnectionString_SQLClient)
+            Dim conn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             conn.Open()
 
             Dim sql As String = "DELETE FROM Plan_Fahrzeuge_Maschinen WHERE FM_Index = " & pintFMIndex.ToString
@@ -396,7 +396,7 @@ Partial Public Class ProjektData
     ''' </summary>
     Public Shared Sub DeleteKolonne(ByVal pintKOIndex As Integer)
         Try
-            Dim conn As New SqlClient.SqlConnection(ConnectionString_SQLClient)
+            Dim conn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             conn.Open()
 
             Dim sql As String = "DELETE FROM Plan_Kolonne WHERE KO_Index = " & pintKOIndex.ToString
@@ -422,7 +422,7 @@ Partial Public Class ProjektData
     Public Shared Function DeleteLohnart(ByVal pintRecNr As Integer, ByVal pstrLohnartBezeichnung As String) As Boolean
         Dim blnDelete As Boolean = True
         Try
-            Dim conn As New SqlClient.SqlConnection(ConnectionString_SQLClient)
+            Dim conn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             conn.Open()
 
             Dim ProjektDataSet As DataSet = New DataSet()

@@ -480,7 +480,7 @@ Partial Public Class ProjektData
 
     Public Shared Function GetDataFahrzeugeMaschinen(ByVal pbolFahrzeuge As Boolean, Optional pbolAktiv As Boolean = True) As List(Of DataObjectFahrzeugMaschine)
         Try
-            Dim ResType As ResourceTyp = If(pbolFahrzeuge, ResourceTyp.Fahrzeuge, ResourceTyp.Maschinen)
+            Dim ResType As ResourceTyp = If(pbolFahrzeuge, ResourceTyp.Fahrzeug, ResourceTyp.Maschine)
             ' Vehicles and machines share Plan_Fahrzeuge_Maschinen and are told apart only by
             ' their FM_Index range.
             Dim intMinFMIndex As Integer = CommonPlanBZP.Classes.PlanBZPData.GetMinFMIndex(ResType)

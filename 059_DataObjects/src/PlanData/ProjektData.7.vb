@@ -360,7 +360,7 @@ Partial Public Class ProjektData
                             If rowsLW.Count > 0 Then
                                 ' Machine hours are loaded only when the position's standard
                                 ' project index exists in ProjektListStandard.
-                                Dim tmpLWart = AppSettings.ProjektListStandard.Find(Function(x) x.StdPrj = tmpStdPrjIndex)
+                                Dim tmpLWart = AppSettings.ProjektListStandard.Find(Function(x) x.StdPrjIndex = tmpStdPrjIndex)
                                 If Not IsNothing(tmpLWart) Then
                                     ' The machine-hour wage type is found by its exact name. If no
                                     ' wage type has that name, no hours are loaded for this

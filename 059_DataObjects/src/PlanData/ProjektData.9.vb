@@ -109,7 +109,7 @@ Partial Public Class ProjektData
 				For Each dicZeile As Dictionary(Of String, Object) In lstDaTemp
 					For i = 1 To 10
 						Dim intLohnartRecnr As Integer = CInt(dicZeile.Item("LohnartRecNr_" & i.ToString))
-						Dim q As DataObjects.DataObjectLohnart = lstLohnarten.FirstOrDefault(Function(lw) lw.RecNo = intLohnartRecnr)
+						Dim q As DataObjects.DataObjectLohnart = lstLohnarten.FirstOrDefault(Function(lw) lw.RecordNr = intLohnartRecnr)
 						' Slots whose wage type is not in the cached list, or is marked
 						' StundenNichtRechnen, add nothing to the day.
 						If Not IsNothing(q) AndAlso q.StundenNichtRechnen = False Then
@@ -374,7 +374,7 @@ Partial Public Class ProjektData
 
 					Select Case rowDaten.Item("Typ")
 
-						Case ResourceTyp.MA
+						Case ResourceTyp.Mitarbeiter
 
 							Dim ma As DataObjects.DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(lw) lw.Nummer = rowDaten.Item("Nummer"))
 
@@ -387,14 +387,14 @@ Partial Public Class ProjektData
 
 						Case ResourceTyp.Fahrzeug
 
-							Dim fw As DataObjects.DataObjectFahrzeugMaschine = AppSettings.Fahrzeuge.Find(Function(lw) lw.Fahrzeug_Nummer = rowDaten.Item("FM_Index"))
+							Dim fw As DataObjects.DataObjectFahrzeugMaschine = AppSettings.Fahrzeuge.Find(Function(lw) lw.FM_Index = rowDaten.Item("FM_Index"))
 							If Not IsNothing(fw) Then
 								strResource = fw.Bezeichnung
 							End If
 
 						Case ResourceTyp.Maschine
 
-							Dim mas As DataObjects.DataObjectFahrzeugMaschine = AppSettings.Maschinen.Find(Function(lw) lw.Fahrzeug_Nummer = rowDaten.Item("FM_Index"))
+							Dim mas As DataObjects.DataObjectFahrzeugMaschine = AppSettings.Maschinen.Find(Function(lw) lw.FM_Index = rowDaten.Item("FM_Index"))
 							If Not IsNothing(mas) Then
 								strResource = mas.Bezeichnung
 							End If

@@ -20,9 +20,9 @@ Partial Public Class ProjektData
 
             ' lngTypeFM is 1 for the vehicle index range, 2 for the employee range, and stays 0 if
             ' the index lies in neither; that value is written as Typ.
-            If plngFMIndex >= PlanBZPData.GetMinFMIndex(CommonPlanBZP.Classes.ResourceTyp.Fahrzeug) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(CommonPlanBZP.Classes.ResourceTyp.Fahrzeug) Then
+            If plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug) Then
                 lngTypeFM = 1
-            ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(CommonPlanBZP.Classes.ResourceTyp.Mitarbeiter) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(CommonPlanBZP.Classes.ResourceTyp.Mitarbeiter) Then
+            ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Mitarbeiter) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Mitarbeiter) Then
                 lngTypeFM = 2
             End If
 

@@ -94,7 +94,7 @@ Namespace ViewModels
             For Each prj As DataObjectProjekt In AppSettings.Projekte
                 For Each pos As DataObjectProjektPosition In prj.ItemsSource
                     ' Einsätze suchen
-                    If pos.Typ = ProjektPositionType.Mandantenmitarbeiter Then
+                    If pos.Typ = ResourceTyp.Mitarbeiter Then
 
                         ' Einsatz gefunden, Termin anlegen
                         Dim App As New Appointment

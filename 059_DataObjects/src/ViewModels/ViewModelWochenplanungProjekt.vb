@@ -445,8 +445,8 @@ Namespace ViewModels
                         arbAuftragTerminEntry.Url = arb.AuftragKey
                         arbAuftragTerminEntry.IsAllDayEvent = False
 
-                        arbAuftragTermin.Start = New Date(DatePart(DateInterval.Year, arb.Datum), DatePart(DateInterval.Month, arb.Datum), DatePart(DateInterval.Day, arb.Datum), 0, 0, 0)
-                        arbAuftragTermin.End = New Date(DatePart(DateInterval.Year, arb.Datum), DatePart(DateInterval.Month, arb.Datum), DatePart(DateInterval.Day, arb.Datum), 23, 59, 0)
+                        arbAuftragTermin.Start = New Date(DatePart(DateInterval.Year, arb.Datum.Value), DatePart(DateInterval.Month, arb.Datum.Value), DatePart(DateInterval.Day, arb.Datum.Value), 0, 0, 0)
+                        arbAuftragTermin.End = New Date(DatePart(DateInterval.Year, arb.Datum.Value), DatePart(DateInterval.Month, arb.Datum.Value), DatePart(DateInterval.Day, arb.Datum.Value), 23, 59, 0)
 
                         arbAuftragTerminEntry.Category = New Telerik.Windows.Controls.Category With {.CategoryBrush = brushArbeitsauftrag}
                         arbAuftragTerminEntry.TimeMarker = Telerik.Windows.Controls.TimeMarker.Tentative
