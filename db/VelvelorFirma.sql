@@ -1439,8 +1439,47 @@ CREATE TABLE Plan_BZP_Projekte (
     [Arbeitsauftrag] bit NULL
 );
 
--- 059 WinPlaner and 099 Infoboard: the start time of a project's day and the day's notes per project (columns as
--- 002's TableDefinitions)
+-- 059 WinPlaner and 099 Infoboard: the start time of a project's day, the day's notes per project and of the day,
+-- the construction phases of the projects, the crews (Kolonnen) and their members (columns as 002's TableDefinitions)
+CREATE TABLE Plan_Kolonne (
+    [KO_Index] bigint NOT NULL,
+    [Bezeichnung] nvarchar(40) NOT NULL,
+    [Kurzbezeichnung] nvarchar(3) NOT NULL,
+    [Farbe] nvarchar(20) NULL
+);
+CREATE TABLE Plan_Kolonne_Mitarbeiter (
+    [KO_Index] bigint NOT NULL,
+    [Nummer] varchar(10) NULL,
+    [Bau_Leiter] bit NOT NULL,
+    [Techn_Leiter] bit NOT NULL
+);
+CREATE TABLE Plan_Notizen (
+    [Datum] datetime NOT NULL,
+    [Notizen] ntext NULL
+);
+CREATE TABLE Plan_BZP_Bauphasen (
+    [PrjNr] varchar(8) NOT NULL,
+    [Bauphase] bigint NOT NULL,
+    [Bezeichnung] varchar(100) NULL,
+    [Dauer] bigint NOT NULL,
+    [MitarbeiterAnzahl] bigint NOT NULL,
+    [Aufwand] bigint NOT NULL,
+    [Beginn] datetime NOT NULL,
+    [VorgängerBauphase] bigint NULL,
+    [Verzug] smallint NULL,
+    [MitarbeiterNachkalk] varchar(300) NULL,
+    [FahrzeugeMaschinen] varchar(100) NULL,
+    [Bemerkung] varchar(255) NULL,
+    [UnterbrechungGUID] varchar(50) NULL,
+    [SamstagArbeit] bit NULL,
+    [Fremdleistung] bit NULL,
+    [Reparatur] bit NULL,
+    [BZPGUID] varchar(50) NULL,
+    [PA_Index] bigint NULL,
+    [KO_Index] bigint NULL,
+    [Gerüst] bit NULL,
+    [ArbeitsStd] float NULL
+);
 CREATE TABLE Plan_ProjektStart (
     [DatumZeit] datetime NOT NULL,
     [PrjNr] varchar(8) NOT NULL,

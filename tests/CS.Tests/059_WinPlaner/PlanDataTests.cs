@@ -1,0 +1,98 @@
+// WinPlaner (059): the day planning as the planner's views save and load it (SetDataProjekt after a drop onto a
+// project, GetDataProjekteTagesplanung when a day is shown, the day's notes), through PlanData.ProjektData with the
+// settings the start sets (DataAccess of company 1, the selected day, the loaded employees and vehicles), on the SQL
+// Server stand-in. 059 is referenced under an alias: its classes stand in the global namespace.
+extern alias WinPlaner;
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Linq;
+using Common.VB.Classes;
+using CS.Tests.Shared;
+using Xunit;
+using WinPlaner::DataObjects;
+using Planer = WinPlaner::AppSettings;
+using WinPlaner::PlanData;
+
+namespace CS.Tests.WinPlanerTests
+{
+    public class PlanDataTests : IDisposable
+    {
+        readonly SqlServerStandIn _sql = new SqlServerStandIn("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql");
+        readonly System.Globalization.CultureInfo _culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+        static readonly DateTime Tag = new DateTime(2026, 3, 10);
+
+        public PlanDataTests()
+        {
+            // the planner turns days into text "dd.MM.yyyy" for its queries, as on its German desktops
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            Planer.DataAccess = new DataAccess
+            {
+                DBType = DataAccess.EnumDBType.SQL, Server = _sql.DataSource,
+                User = SqlServerStandIn.User, Password = SqlServerStandIn.Password, FirmenNr = 1
+            };
+            Planer.AppName = "WinPlaner";
+            Planer.SelectedDate = Tag;
+            Planer.BauleiterNummer = "";
+            Execute("INSERT INTO SMitarb_Stammdaten (RecordNr, Nummer, Name1, Aktiv) VALUES (1, '104', 'Huber', 1)");
+            Execute("INSERT INTO Plan_Fahrzeuge_Maschinen (FM_Index, Bezeichnung, Anzeigen, Nummer) VALUES (5000, 'Pritsche M-AB 12', 1, 1)");
+            Execute("INSERT INTO Plan_BZP_Projekte (PrjNr, PrjBezeichnung, Suchbegriff, Aktiviert, Reparatur) VALUES ('1001', 'Neubau Meier', 'MEIER', 1, 0)");
+            Planer.MitarbeiterAll = ProjektData.GetDataMitarbeiter(false, false);
+            Planer.Mitarbeiter = ProjektData.GetDataMitarbeiter(true, true);
+            Planer.Fahrzeuge = ProjektData.GetDataFahrzeugeMaschinen(true, true);
+            Planer.Maschinen = ProjektData.GetDataFahrzeugeMaschinen(false, true);
+        }
+
+        public void Dispose()
+        {
+            System.Threading.Thread.CurrentThread.CurrentCulture = _culture;
+            _sql.Dispose();
+        }
+
+        void Execute(string sql)
+        {
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor001")))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); cmd.ExecuteNonQuery(); }
+        }
+
+        object Scalar(string sql)
+        {
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor001")))
+            using (var cmd = new SqlCommand(sql, con)) { con.Open(); return cmd.ExecuteScalar(); }
+        }
+
+        [Fact]
+        public void A_crew_dropped_onto_a_project_is_saved_and_shown_again_on_that_day()
+        {
+            // the board's project after the drop: the site manager Huber and the truck
+            var projekt = new DataObjectProjekt { PrjNr = "1001", Reparatur = false, ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", BL = true, VM = true, NM = true },
+                new DataObjectProjektPosition { Typ = 1, FM_Index = 5000, Nummer = "1", VM = true } } };
+            Planer.Projekte = new List<DataObjectProjekt> { projekt };
+            ProjektData.SetDataProjekt("1001", false, Tag, null, "BZP-1", true);
+            Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '1001' AND BZPGUID = 'BZP-1' AND PlanerEdit IS NOT NULL")));
+
+            // saved again after the truck was taken off: the day holds the employee only
+            projekt.ItemsSource.RemoveAt(1);
+            ProjektData.SetDataProjekt("1001", false, Tag);
+
+            var tag = ProjektData.GetDataProjekteTagesplanung();
+            var prj = Assert.Single(tag);
+            Assert.Equal("Neubau Meier", prj.PrjBezeichnung);
+            var pos = Assert.Single(prj.ItemsSource);
+            Assert.Equal("Huber", pos.Name);
+            Assert.True(pos.BL);
+            Assert.Empty(ProjektData.GetDataProjekteTagesplanung(Tag.AddDays(1), true));
+        }
+
+        [Fact]
+        public void The_notes_of_a_day_are_copied_to_another_day()
+        {
+            ProjektData.SetDataNotizen(Tag, "Kran ab 9 Uhr");
+            ProjektData.CopyNotizen(Tag, Tag.AddDays(1));
+            Assert.Equal("Kran ab 9 Uhr", ProjektData.GetDataNotizen(Tag.AddDays(1)));
+            ProjektData.SetDataNotizen(Tag, "Kran ab 10 Uhr");
+            Assert.Equal("Kran ab 10 Uhr", ProjektData.GetDataNotizen(Tag));
+        }
+    }
+}
