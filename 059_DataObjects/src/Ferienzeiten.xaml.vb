@@ -92,7 +92,7 @@ Public Class Ferienzeiten
     Private Sub SetTermineFeiertage()
         Try
             'Feiertage eintragen
-            Dim lstFeiertage As List(Of DataObjectFeiertag) = Classes.FeiertageXML.GetDataFeiertage(AppSettings.FirmenAdresse.NKZ, AppSettings.FirmenAdresse.Bundesland, radcboJahr.SelectedItem.tag)
+            Dim lstFeiertage As List(Of DataObjectFeiertag) = CommonPlanBZP.Classes.FeiertageXML.GetDataFeiertage(AppSettings.FirmenAdresse.NKZ, AppSettings.FirmenAdresse.Bundesland, radcboJahr.SelectedItem.tag)
             For Each objFeiertag As DataObjectFeiertag In lstFeiertage
                 radcalFerien.SelectedDates.Add(objFeiertag.Datum)
             Next

@@ -164,11 +164,11 @@ Public Class ProjektTileViewItem
                     Dim Position As DataObjectProjektPosition = CType(Me.radgrdProjekt.SelectedItem, DataObjectProjektPosition)
                     Dim strMessage As String = String.Empty
                     Select Case Position.Typ
-                        Case DataObjectProjektPosition.TypEnum.Mitarbeiter
+                        Case ResourceTyp.Mitarbeiter
                             strMessage = "Mitarbeiter: " & Position.Name & " aus dem Projekt löschen?"
-                        Case DataObjectProjektPosition.TypEnum.Fahrzeug
+                        Case ResourceTyp.Fahrzeug
                             strMessage = "Fahrzeug: " & Position.Name & " aus dem Projekt löschen?"
-                        Case DataObjectProjektPosition.TypEnum.Geraet
+                        Case ResourceTyp.Maschine
                             strMessage = "Gerät: " & Position.Name & " aus dem Projekt löschen?"
                     End Select
 

@@ -126,6 +126,8 @@ namespace Telerik.Windows.Controls
         public DateTime PeriodEnd { get; set; }
         public DateTime VisiblePeriodStart { get; set; }
         public DateTime VisiblePeriodEnd { get; set; }
+        public object SelectedItem { get; set; }
+        public System.Collections.IEnumerable AnnotationsSource { get; set; }
         public DataTemplate TimelineItemTemplate { get => ItemTemplate; set => ItemTemplate = value; }
         public DataTemplate GroupTemplate { get; set; }
         public ObservableCollection<IntervalBase> Intervals { get; } = new ObservableCollection<IntervalBase>();

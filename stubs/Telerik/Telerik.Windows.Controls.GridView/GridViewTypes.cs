@@ -56,6 +56,7 @@ namespace Telerik.Windows.Controls
     public class GridViewCellInfo
     {
         public GridViewCellInfo(object item, GridViewColumn column) { Item = item; Column = column; }
+        public GridViewCellInfo(object item, GridViewColumn column, GridViewDataControl dataControl) : this(item, column) { }
         public GridViewCellInfo(GridViewCell cell) : this(cell.DataContext, cell.Column as GridViewColumn) { }
         public object Item { get; }
         public GridViewColumn Column { get; }
