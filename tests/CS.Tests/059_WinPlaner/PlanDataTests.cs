@@ -94,5 +94,17 @@ namespace CS.Tests.WinPlanerTests
             ProjektData.SetDataNotizen(Tag, "Kran ab 10 Uhr");
             Assert.Equal("Kran ab 10 Uhr", ProjektData.GetDataNotizen(Tag));
         }
+
+        [Fact]
+        public void A_new_crew_is_stored_with_its_checked_members()
+        {
+            var huber = Planer.Mitarbeiter.Single();
+            huber.Checked = true;
+            var maier = new DataObjectMitarbeiter { Nummer = "105", Checked = false };
+            ProjektData.InsertKolonne(new DataObjectKolonne { KO_Index = 3, Bezeichnung = "Kolonne Huber", Kurzbezeichnung = "KH",
+                Mitarbeiter = new List<DataObjectMitarbeiter> { huber, maier } });
+            Assert.Equal("KH", Scalar("SELECT Kurzbezeichnung FROM Plan_Kolonne WHERE KO_Index = 3"));
+            Assert.Equal(new List<int> { 3 }, ProjektData.GetDataMitarbeiter(true, true).Single().KO_Indices);
+        }
     }
 }
