@@ -108,5 +108,19 @@ namespace CS.Tests.InfoboardTests
             // without a start entry the project starts at midnight of the day
             Assert.Equal(Tag.AddDays(1), Assert.Single(Board.Projekte).PrjStart);
         }
+
+        [Fact]
+        public void The_board_opens_the_company_last_chosen_in_the_planner()
+        {
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor")))
+            using (var cmd = new SqlCommand("INSERT INTO XPLANERGLOBAL_Einstellungen (Einstellung, Wert, UserID) VALUES ('Letzte_Firma', '2', @u)", con))
+            {
+                cmd.Parameters.AddWithValue("@u", Environment.MachineName + "\\" + Environment.UserName);
+                con.Open(); cmd.ExecuteNonQuery();
+            }
+            string err = "";
+            Assert.Equal(2, Plan.GetXPlanerGlobalEinstellungen(ref err).Letzte_Firma);
+            Assert.Equal("", err);
+        }
     }
 }
