@@ -106,5 +106,19 @@ namespace CS.Tests.WinPlanerTests
             Assert.Equal("KH", Scalar("SELECT Kurzbezeichnung FROM Plan_Kolonne WHERE KO_Index = 3"));
             Assert.Equal(new List<int> { 3 }, ProjektData.GetDataMitarbeiter(true, true).Single().KO_Indices);
         }
+
+        [Fact]
+        public void A_vehicle_absence_books_working_days_only_and_replaces_its_planning()
+        {
+            // Friday 13.03. to Tuesday 17.03.2026, Monday a holiday; the truck was planned on the Friday
+            Planer.Feiertage = new List<CommonPlanBZP.DataObjects.DataObjectFeiertag> { new CommonPlanBZP.DataObjects.DataObjectFeiertag { Datum = new DateTime(2026, 3, 16), Bezeichnung = "Feiertag" } };
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 1, FM_Index = 5000, VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, new DateTime(2026, 3, 13));
+            ProjektData.InsertFehlzeitFahrzeugMaschine(new DataObjectProjektStandard { StdPrjIndex = 1000 }, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17), 5000);
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '1001'")));
+            Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '99999999' AND FM_Index = 5000 AND StdPrjIndex = 1000 AND Typ = '1'")));
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE Datum = '16.03.2026'")));
+        }
     }
 }
