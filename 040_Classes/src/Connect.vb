@@ -470,7 +470,7 @@ Partial Public Class Connect
       End If
 
       ' WinArchivDMS
-      If AppSettings.Lizenzierung.IstModulAktiviert(Modul.GetID(Modul.EnumCodexModule.WinArchiv)) Then
+      If AppSettings.Lizenzierung.IstModulAktiviert(EnumModul.WinArchiv) Then
 
         Dim strDokuName As String = Path.GetFileName(strFileName)
         Dim strDokuTitel = "Brief " & Path.GetFileNameWithoutExtension(strDokuName)
@@ -750,6 +750,57 @@ Partial Public Class Connect
       objFormField.Name = strName
       objFormField.Result = strResult
       wordSel.TypeParagraph()
+
+    Catch ex As Exception
+      MessageBox.Show(ErrorHelper.GetErrMsg(ex, True), "PelbeRel - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+    End Try
+
+  End Sub
+
+  ''' <summary>
+  ''' Refreshes the address fields that AdresseEinfuegen put into the document with the chosen address.
+  ''' </summary>
+  Private Sub AdresseAktualisieren(pDataFieldsRep As DataFieldsRepository)
+
+    DatenfelderAktualisieren(pDataFieldsRep, DataFieldsRepository.EnumDataField.Adressanrede, DataFieldsRepository.EnumDataField.Name1,
+                             DataFieldsRepository.EnumDataField.Telefon1, DataFieldsRepository.EnumDataField.Name2,
+                             DataFieldsRepository.EnumDataField.Ansprech, DataFieldsRepository.EnumDataField.StraßeOderPostfach,
+                             DataFieldsRepository.EnumDataField.Telefax, DataFieldsRepository.EnumDataField.NKZ,
+                             DataFieldsRepository.EnumDataField.PLZ, DataFieldsRepository.EnumDataField.Ort,
+                             DataFieldsRepository.EnumDataField.Briefansprech)
+
+  End Sub
+
+  ''' <summary>
+  ''' Refreshes the user fields in the document with the newly logged-in user.
+  ''' </summary>
+  Private Sub BenutzerAktualisieren(pDataFieldsRep As DataFieldsRepository)
+
+    DatenfelderAktualisieren(pDataFieldsRep, DataFieldsRepository.EnumDataField.BenutzerName, DataFieldsRepository.EnumDataField.BenutzerTel,
+                             DataFieldsRepository.EnumDataField.BenutzerFax, DataFieldsRepository.EnumDataField.BenutzerHandy,
+                             DataFieldsRepository.EnumDataField.BenutzereMail, DataFieldsRepository.EnumDataField.BenutzerHomepage,
+                             DataFieldsRepository.EnumDataField.BenutzerAbteilung1, DataFieldsRepository.EnumDataField.BenutzerAbteilung2,
+                             DataFieldsRepository.EnumDataField.BenutzerAbteilung3, DataFieldsRepository.EnumDataField.BenutzerKurzzeichen)
+
+  End Sub
+
+  ''' <summary>
+  ''' Every form field of the document named as one of the given fields gets that field's result, with
+  ''' the phone and fax prefixes that AdresseEinfuegen writes.
+  ''' </summary>
+  Private Sub DatenfelderAktualisieren(pDataFieldsRep As DataFieldsRepository, ParamArray penuDataFields() As DataFieldsRepository.EnumDataField)
+
+    Try
+
+      For Each enuDataField As DataFieldsRepository.EnumDataField In penuDataFields
+        Dim objField As DataField = pDataFieldsRep(enuDataField)
+        Dim strResult As String = If(objField.Result, "").Replace(vbLf, "")
+        If strResult <> "" And enuDataField = DataFieldsRepository.EnumDataField.Telefon1 Then strResult = "Tel.: " & strResult
+        If strResult <> "" And enuDataField = DataFieldsRepository.EnumDataField.Telefax Then strResult = "Fax.: " & strResult
+        For Each objFormField As Word.FormField In AppSettings.WordApp.ActiveDocument.FormFields
+          If objFormField.Name = objField.Name Then objFormField.Result = strResult
+        Next
+      Next
 
     Catch ex As Exception
       MessageBox.Show(ErrorHelper.GetErrMsg(ex, True), "PelbeRel - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1037,7 +1088,7 @@ Partial Public Class Connect
         strVelvelorPfadServer = RegistryHelper.GetRegString32(RegistryHive.LocalMachine, "Software\Codex\Pfade", "Velvelor", False)
         If String.IsNullOrEmpty(strVelvelorPfadServer) OrElse Not File.Exists(Path.Combine(strVelvelorPfadServer, "calsavex.ini")) Then
 
-          strVelvelorPfadServer = PathHelper.OpenFolderBrowser(Nothing, "C:\Codex\Programme", False, "Velvelor wurde nicht gefunden." & vbNewLine & "Bitte wählen Sie den Velvelor-Ordner aus.")
+          strVelvelorPfadServer = PathHelper.OpenFolderBrowser(CType(Nothing, IWin32Window), "C:\Codex\Programme", False, "Velvelor wurde nicht gefunden." & vbNewLine & "Bitte wählen Sie den Velvelor-Ordner aus.")
           If String.IsNullOrEmpty(strVelvelorPfadServer) Then Exit Function
           If Not File.Exists(Path.Combine(strVelvelorPfadServer, "calsavex.ini")) Then
             MessageBox.Show("Fehler: Ungültiger Velvelor-Pfad." & vbNewLine & "Die folgende Datei wurde nicht gefunden:" & vbNewLine & Path.Combine(strVelvelorPfadServer, "calsavex.ini"), "PelbeRel - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -46,7 +46,7 @@ Public Class Connect
     Public Function btnKundenBildEinfuegen_GetVisible(ByVal control As IRibbonControl) As Boolean
         ' The customer picture button needs both a customer number and an address type other than
         ' Keine. Both come from the parameter file.
-        Return Not String.IsNullOrEmpty(AppSettings.KundenNr) And AppSettings.AdressArt <> Classes.DataClasses.Adresse.EnumAdressArt.Keine
+        Return Not String.IsNullOrEmpty(AppSettings.KundenNr) And AppSettings.AdressArt <> Classes.DataClasses.Adresse.EnumAdressArt.Manuell
     End Function
 
     Public Function btnProjektBildEinfuegen_GetVisible(ByVal control As IRibbonControl) As Boolean
@@ -710,7 +710,7 @@ Public Class Connect
                 If String.IsNullOrEmpty(strVelvelorPfad) OrElse Not File.Exists(Path.Combine(strVelvelorPfad, "calsavex.ini")) Then
                     ' The folder dialog needs an STA thread. Join makes the rest of GetAppSettings
                     ' wait for the user's choice.
-                    Dim thr As Thread = New Thread(Sub() strVelvelorPfad = PathHelper.OpenFolderBrowser(Nothing,
+                    Dim thr As Thread = New Thread(Sub() strVelvelorPfad = PathHelper.OpenFolderBrowser(CType(Nothing, IWin32Window),
                                                                                                        "C:\Calvario\Programme",
                                                                                                        False,
                                                                                                        "Velvelor wurde nicht gefunden." & vbNewLine & "Bitte wählen Sie den Velvelor-Ordner aus."))

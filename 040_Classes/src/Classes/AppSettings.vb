@@ -366,6 +366,22 @@ Namespace Classes
             Return intFirmenNr
         End Function
 
+        ''' <summary>Writes a document variable (the counterpart of GetDocVar): an existing variable of that name
+        ''' gets the value, else it is added. Without a document nothing is written.
+        ''' </summary>
+        Private Shared Sub SetDocVar(ByVal pstrVarName As String, ByVal pstrVarValue As String)
+            If IsNothing(WordApp) OrElse IsNothing(WordApp.ActiveDocument) OrElse IsNothing(WordApp.ActiveDocument.Variables) Then Return
+
+            For Each objVariable As Word.Variable In WordApp.ActiveDocument.Variables
+                If String.Equals(objVariable.Name, pstrVarName, StringComparison.InvariantCultureIgnoreCase) Then
+                    objVariable.Value = pstrVarValue
+                    Return
+                End If
+            Next
+
+            WordApp.ActiveDocument.Variables.Add(pstrVarName, pstrVarValue)
+        End Sub
+
         Public Shared Sub SetBenutzerNr(ByVal pintBenutzerNr As Integer)
             SetDocVar(DOCVAR_BENUTZERNR, pintBenutzerNr.ToString)
 

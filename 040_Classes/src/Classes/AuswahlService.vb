@@ -166,7 +166,7 @@ Public Class AuswahlService
             Dim kurzzeichen As String = suchErgebnis
             Dim fehler As String = ""
 
-            Dim ret = New Common.VB.Data.Repositories.MitarbeiterRepository(pDA).GetByNummer(kurzzeichen, fehler)
+            Dim ret = New Common.VB.Data.Repositories.VelvelorMitarbeiterRepository(pDA).GetByNummer(kurzzeichen, fehler)
             If Not String.IsNullOrEmpty(fehler) Then
                 System.Windows.MessageBox.Show($"Fehler beim Einlesen des Mitarbeiters mit der Nr {kurzzeichen}" & vbNewLine & fehler, "CodexWordAddIn - Fehler", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
                 Return Nothing

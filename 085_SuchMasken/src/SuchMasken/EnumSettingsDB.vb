@@ -31,6 +31,7 @@ Namespace SuchMasken
         WinTelefonie = 6
         OP = 7
         WinArchivDMS = 8
+        SASIEXT = 9
     End Enum
 
 #End Region ' Enumerations

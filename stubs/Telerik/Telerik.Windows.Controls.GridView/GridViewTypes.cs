@@ -145,14 +145,18 @@ namespace Telerik.Windows.Controls.GridView
             => value is GridViewLength l && destinationType == typeof(string) ? Inner.ConvertTo(context, culture, (DataGridLength)l, destinationType) : base.ConvertTo(context, culture, value, destinationType);
     }
 
+    /// <summary>Base of the grid's rows: their cells.</summary>
+    public abstract class GridViewRowItem : DataGridRow
+    {
+        /// <summary>The row's cells.</summary>
+        public IList<GridViewCell> Cells => this.ChildrenOfType<GridViewCell>().ToList();
+    }
+
     /// <summary>Row of the grid (the DataGrid's row container).</summary>
-    public class GridViewRow : DataGridRow
+    public class GridViewRow : GridViewRowItem
     {
         /// <summary>Position of the row's item in the grid.</summary>
         public int Index => GetIndex();
-
-        /// <summary>The row's cells.</summary>
-        public IList<GridViewCell> Cells => this.ChildrenOfType<GridViewCell>().ToList();
 
         public GridViewDataControl GridViewDataControl => this.ParentOfType<GridViewDataControl>();
 

@@ -750,7 +750,7 @@ Namespace Classes.ViewModels
 
                 ' For employees, the KundenNr value is used as the employee number.
                 If pbolIstMitarbeiterAdresse Then
-                    Dim lrepMa As New MitarbeiterRepository(DA)
+                    Dim lrepMa As New VelvelorMitarbeiterRepository(DA)
                     Dim lobjMa = lrepMa.GetByNummer(pstrKundenNr, lstrErrMsg)
                     If Not IsNothing(lobjMa) Then
                         lobjAdresse = New Adresse
