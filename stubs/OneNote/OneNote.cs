@@ -41,8 +41,8 @@ namespace Microsoft.Office.Interop.OneNote
         public string CurrentNotebookId { get; internal set; } = "";
         public string CurrentSectionId { get; internal set; } = "";
         public string CurrentPageId { get; internal set; } = "";
-        /// <summary>No window exists here.</summary>
-        public ulong WindowHandle => 0;
+        /// <summary>The host's main window (set by the host program; 0 without one).</summary>
+        public ulong WindowHandle { get; set; }
     }
 
     [ComVisible(true), ProgId("OneNote.Application")]
