@@ -79,7 +79,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
         Private Sub Evt_FrameworkElement_Loaded(sender As Object,
                                                 e As RoutedEventArgs)
             Try
-                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_FrameworkElement_Loaded", Diagnostics.TraceEventType.Verbose, "")
+                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_FrameworkElement_Loaded", TraceEventType.Verbose, "")
 
                 ' Loaded can fire again when the element re-enters the tree; unsubscribing here
                 ' makes the restore happen once.
@@ -98,14 +98,14 @@ Public NotInheritable Class ViewStateManagerClientBehavior
 
 
             Catch ex As Exception
-                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             End Try
         End Sub
 
         Private Sub Evt_Window_Closing(sender As Object,
                                         e As CancelEventArgs)
             Try
-                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_Closing", Diagnostics.TraceEventType.Verbose, "")
+                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_Closing", TraceEventType.Verbose, "")
 
                 ' An earlier handler cancelled the close: nothing is stored and the Closing
                 ' handler stays subscribed. Finally still runs, so the helper still leaves the
@@ -136,7 +136,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                 oVSMC.VSM.StoreViewState(AssociatedObject)
 
             Catch ex As Exception
-                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             Finally
                 ' Runs on success, error and cancel alike.
                 _VSMCBHelpers.Remove(Me)
@@ -154,7 +154,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
         Private Sub Evt_Window_ContentRendered(sender As Object,
                                                e As EventArgs)
             Try
-                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_ContentRendered", Diagnostics.TraceEventType.Verbose, "")
+                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_ContentRendered", TraceEventType.Verbose, "")
 
                 Dim oWindow As Window = sender
                 Dim oVSMC As IViewStateManagerClient = oWindow
@@ -166,14 +166,14 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                 End If
 
             Catch ex As Exception
-                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             End Try
         End Sub
 
         Private Sub Evt_Window_SourceInitialized(sender As Object,
                                                  e As EventArgs)
             Try
-                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_SourceInitialized", Diagnostics.TraceEventType.Verbose, "")
+                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_SourceInitialized", TraceEventType.Verbose, "")
 
                 With DirectCast(sender, Window)
                     ' Keeps the requested initial state, e.g. Maximized, so ContentRendered can
@@ -182,7 +182,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                     .WindowState = WindowState.Minimized
                 End With
             Catch ex As Exception
-                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             End Try
         End Sub
 
@@ -193,14 +193,14 @@ Public NotInheritable Class ViewStateManagerClientBehavior
             Static eCurrentWindowState As WindowState = WindowState.Normal
             Try
                 Dim oWindow As Window = DirectCast(sender, Window)
-                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_StateChanged: " & oWindow.WindowState.ToString, Diagnostics.TraceEventType.Verbose, "")
+                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_StateChanged: " & oWindow.WindowState.ToString, TraceEventType.Verbose, "")
 
                 If oWindow.WindowState = WindowState.Minimized Then
                     _WindowStateBeforeMinimize = eCurrentWindowState
                 End If
                 eCurrentWindowState = oWindow.WindowState
             Catch ex As Exception
-                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             End Try
         End Sub
 
@@ -219,7 +219,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
         ''' </summary>
         Public Sub Attach(pAssociatedObject As FrameworkElement)
             Try
-                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & pAssociatedObject.GetType().Name & ".Attach", Diagnostics.TraceEventType.Verbose, "")
+                Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & pAssociatedObject.GetType().Name & ".Attach", TraceEventType.Verbose, "")
 
                 '---------------------------------------------------------
                 ' assign the FrameworkElement to the internal property
@@ -254,7 +254,7 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                 End If
             Catch ex As Exception
                 ' Errors are only logged; the element is then left without view-state handling.
-                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
+                Common.Classes.Logging.Logger.WriteEntry(Common.Classes.ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             End Try
 
         End Sub

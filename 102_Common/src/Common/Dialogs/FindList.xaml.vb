@@ -161,7 +161,7 @@ Namespace Common.Dialogs
 
 #End Region
 
-    Public Shared Function ShowFindList(plisItemsSource As List(Of Object), plisFieldInfos As List(Of FieldInfo), pstrTitle As String, penuSelectionMode As System.Windows.Controls.SelectionMode, pbolDisplayGrouping As Boolean, pstrSuchbegriff As String, Optional pstrInfotext As String = "", Optional pintWidth As Integer = 0, Optional pintHeight As Integer = 0, Optional pbolSynchronizeParentWindowState As Boolean = False, Optional pbolDisplayHighlighting As Boolean = False, Optional pstrStorageKey As String = "", Optional pSettings As ISettings = Nothing, Optional pbolShowWindowIcon As Boolean = False) As List(Of Object)
+    Public Shared Function ShowFindList(plisItemsSource As List(Of Object), plisFieldInfos As List(Of UserControls.FindListUserControl.FieldInfo), pstrTitle As String, penuSelectionMode As System.Windows.Controls.SelectionMode, pbolDisplayGrouping As Boolean, pstrSuchbegriff As String, Optional pstrInfotext As String = "", Optional pintWidth As Integer = 0, Optional pintHeight As Integer = 0, Optional pbolSynchronizeParentWindowState As Boolean = False, Optional pbolDisplayHighlighting As Boolean = False, Optional pstrStorageKey As String = "", Optional pSettings As ISettings = Nothing, Optional pbolShowWindowIcon As Boolean = False) As List(Of Object)
       ' Passes 0 as the parent window handle.
       Return ShowFindList(0, plisItemsSource, plisFieldInfos, pstrTitle, penuSelectionMode, pbolDisplayGrouping, pstrSuchbegriff, pstrInfotext, pintWidth, pintHeight, pbolSynchronizeParentWindowState, pbolDisplayHighlighting, pstrStorageKey, pSettings, pbolShowWindowIcon)
     End Function
@@ -218,7 +218,7 @@ Namespace Common.Dialogs
 
     End Function
 
-    Public Shared Function ShowFindList(pintHwndParent As Integer, plisItemsSource As List(Of Object), plisFieldInfos As List(Of FieldInfo), pstrTitle As String, penuSelectionMode As System.Windows.Controls.SelectionMode, pbolDisplayGrouping As Boolean, pstrSuchbegriff As String, Optional pstrInfotext As String = "", Optional pintWidth As Integer = 0, Optional pintHeight As Integer = 0, Optional pbolSynchronizeParentWindowState As Boolean = False, Optional pbolDisplayHighlighting As Boolean = False, Optional pstrStorageKey As String = "", Optional pSettings As ISettings = Nothing, Optional pbolShowWindowIcon As Boolean = False) As List(Of Object)
+    Public Shared Function ShowFindList(pintHwndParent As Integer, plisItemsSource As List(Of Object), plisFieldInfos As List(Of UserControls.FindListUserControl.FieldInfo), pstrTitle As String, penuSelectionMode As System.Windows.Controls.SelectionMode, pbolDisplayGrouping As Boolean, pstrSuchbegriff As String, Optional pstrInfotext As String = "", Optional pintWidth As Integer = 0, Optional pintHeight As Integer = 0, Optional pbolSynchronizeParentWindowState As Boolean = False, Optional pbolDisplayHighlighting As Boolean = False, Optional pstrStorageKey As String = "", Optional pSettings As ISettings = Nothing, Optional pbolShowWindowIcon As Boolean = False) As List(Of Object)
       Dim objViewModel As UserControls.FindListUserControl.FindListUserControlViewModel
 
       '-- find list dialog viewmodel erstellen
