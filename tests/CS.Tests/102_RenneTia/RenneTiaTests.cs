@@ -111,6 +111,19 @@ namespace CS.Tests.RenneTia
         }
 
         [Fact]
+        public void Adressen_FuerDieSuchlisteMitAnschrift()
+        {
+            // the list the address search shows, and the address text that goes onto the page: name in reading order,
+            // the post box (with its postcode) before the street
+            _f.Execute("Velvelor001", "INSERT INTO SKunde_Adressen (KundenNr, AdressAnrede, Name1, [Straße], Postfach, NKZ, PLZ1, PLZ2, Ort) " +
+                                      "VALUES ('20001', 'Herr', 'Muster, Max', 'Hauptstr. 1', '1234', 'D', '30159', '30001', 'Hannover')");
+            string msg = "";
+            var adresse = Adresse.GetAdressenListe(AppSettings.DataAccess, Adresse.EnumAdressArt.Kunde, ref msg).Single(a => a.KundenNr == "20001");
+            Assert.Equal("", msg);
+            Assert.Equal("Herr\r\nMax Muster\r\nPostfach 1234\r\nD-30001 Hannover\r\n", adresse.GetAnschrift());
+        }
+
+        [Fact]
         public void Ribbon_NenntNurVorhandeneRueckrufeUndBilder()
         {
             var ribbon = XElement.Parse(_connect.GetCustomUI("Microsoft.OneNote"));
