@@ -1,6 +1,6 @@
 // Stand-in for office.dll (Microsoft.Office.Core) and Extensibility.dll: not Office. The interfaces a COM add-in
 // implements (IDTExtensibility2, IRibbonExtensibility) and the ones its host hands it (IRibbonControl, IRibbonUI,
-// COMAddIn); a host (stubs/Word/Host, stubs/OneNote/Host) implements the latter.
+// COMAddIn); the host (stubs/OfficeHost) implements the latter.
 namespace Microsoft.Office.Core
 {
     /// <summary>The add-in's ribbon: the host asks it for the ribbon XML.</summary>
