@@ -11,3 +11,5 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ChefInfoSystem")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("IxtaRex")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinPlaner")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PelbeRel")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenneTia")>

@@ -33,6 +33,7 @@ Namespace SuchMasken
         WinArchivDMS = 8
         ' the name ProfiBuchen (090) uses for the OP settings database
         OpenProdBasic = OP
+        SASIEXT = 9
     End Enum
 
 #End Region ' Enumerations
