@@ -9,14 +9,14 @@ Public Class OutlookHelper
     ''' The logger receives the warnings from folder traversal, item lookup, mail retrieval and
     ''' shared-folder access.
     ''' </summary>
-    Public Sub New(pLogger As ILogger(Of OutlookHelper))
+    Public Sub New(pLogger As ILogger)
         _Logger = pLogger
     End Sub
 
 
 #Region "Felder"
 
-    Private ReadOnly _Logger As ILogger(Of OutlookHelper)
+    Private ReadOnly _Logger As ILogger
 #End Region
 
 

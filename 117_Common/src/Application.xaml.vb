@@ -88,7 +88,7 @@ Class Application
             viewmodel.ZwischenablageErlaubt = AppSettings.Instance.ZwischenablageErlaubt
             viewmodel.DateiformatFilter = AppSettings.Instance.DateiformatFilter
 
-            viewmodel.ERechPaketLizenziert = AppSettings.Instance.Lizenzierung.IstModulAktiviert(CodexLib.Lizenzierung.EnumProgramm.ERchPaket)
+            viewmodel.ERechPaketLizenziert = AppSettings.Instance.Lizenzierung.IstModulAktiviert(Common.VB.Classes.EnumModul.ERechPaket)
 
             Dim view = New MainWindow() With {
                 .DataContext = viewmodel
@@ -132,7 +132,7 @@ Class Application
         Dokumentenmanagement.Utils.Message.Instance = New Classes.CdMsgBoxService()
 
         'ConnectionString
-        Dim connectionStringBuilder = New Data.SqlClient.SqlConnectionStringBuilder With {
+        Dim connectionStringBuilder = New System.Data.SqlClient.SqlConnectionStringBuilder With {
             .DataSource = AppSettings.Instance.DataAccess.Server,
             .UserID = AppSettings.Instance.DataAccess.User,
             .Password = AppSettings.Instance.DataAccess.Password,
@@ -152,7 +152,7 @@ Class Application
         ' stripped of a trailing backslash earlier.
         Dokumentenmanagement.Utils.CodexSSt.ZielverzeichnisDokumente = AppSettings.Instance.VelvelorDokuPath & "\WinArchivDMS"
         Dokumentenmanagement.Utils.CodexSSt.VorlagenVerzeichnis = AppSettings.Instance.VelvelorDokuPath & "\Vorlagen\DruckDokumente\Projekt"
-        Dokumentenmanagement.Utils.CodexSSt.CodexKundenNr = AppSettings.Instance.CodexKundenNr
+        Dokumentenmanagement.Utils.CodexSSt.CodexKundenNr = AppSettings.Instance.CalvarioKundenNr
         Dokumentenmanagement.Utils.CodexSSt.DokuAppWebServiceBaseUrl = AppSettings.Instance.DokuAppWebServiceBaseUrl
         Dokumentenmanagement.Utils.CodexSSt.OnlineUnterschriftWebServiceBaseUrl = AppSettings.Instance.OnlineUnterschriftWebServiceBaseUrl
 
@@ -461,7 +461,7 @@ Class Application
                 MessageBox.Show("Sie haben keine Berechtigung WinArchivDMS zu starten, bitte führen Sie das Setup aus" & vbCrLf & "oder wenden Sie sich an den Codex-Support", "KundenNr nicht vorhanden", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                 Return False
             End If
-            .CodexKundenNr = transmit.Kunde
+            .CalvarioKundenNr = transmit.Kunde
 
             'Einstellungen einlesen
             '----------------------
@@ -526,7 +526,7 @@ Class Application
                                                                                 0,
                                                                                 Calvario.Configuration.Contract.SettingsDb.Codex,
                                                                                 Calvario.Configuration.Contract.UserScope.AppSpecific)
-            Dim internetChecker As Codex.INetConCheck.INetConChecker = New Codex.INetConCheck.INetConChecker()
+            Dim internetChecker As Calvario.INetConCheck.INetConChecker = New Calvario.INetConCheck.INetConChecker()
             .AppLicenseChecker = New Calvario.AppLicenseCheck.AppLicenseChecker(internetChecker, userDbSettings, codexSettingDbSettings, transmit.GUID, transmit.Kunde)
 
         End With
@@ -590,7 +590,7 @@ Class Application
                     Dim mailImportService = New Calvario.WinMail.MailImporter()
                     Dim result = mailImportService.Start(AppSettings.Instance.FirmenNr, AppSettings.Instance.AdresseNr, AppSettings.Instance.AuftragNr, AppSettings.Instance.MailUeberwachungBenutzerSpez)
 
-                    If result.ErrorCode = Calvario.WinMail.Contract.EnumErrorCode.NoError Then
+                    If result.ErrorCode = Calvario.WinMail.Contract.EnumErrorCode.Success Then
                         ' Success returns the number of imported mails; failure returns the
                         ' numeric error code.
                         Return result.ImportedMailEntryIds.Count()

@@ -54,7 +54,7 @@ Public Class Data
 
         prefstrErrMsg = ""
 
-        Dim objRepo As New MitarbeiterRepository(pDA)
+        Dim objRepo As New VelvelorMitarbeiterRepository(pDA)
 
         Dim strErrMsg As String = ""
         Dim objResult As Mitarbeiter = objRepo.GetByNummer(pstrMitarbeiterNr, strErrMsg)

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows
-Imports Codex.INetConCheck
+Imports Calvario.INetConCheck
 Imports Calvario.WinMail
 Imports Calvario.WinMail.Contract
 Imports EvdaVel.Shared.Models
@@ -215,7 +215,8 @@ Public Class MainWindow
             Dim strError = ""
             ' Only DokumentenAnsichten is written, so other settings in the same record stay as
             ' they are.
-            Dim _settingsRepo = New XWinArchivDMSGlobalEinstellungenRepository(Classes.AppSettings.Instance.DataAccess) With {.PropertiesFilter = {"DokumentenAnsichten"}}
+            Dim _settingsRepo = New XWinArchivDMSGlobalEinstellungenRepository(Classes.AppSettings.Instance.DataAccess)
+            _settingsRepo.PropertiesFilter.Add("DokumentenAnsichten")
             _settingsRepo.Update(VM.Einstellungen, Classes.AppSettings.Instance.BenutzerNr, strError)
             If Not String.IsNullOrEmpty(strError) Then
                 Dim strInfoText As String = "Fehler beim Speichern der Dokumenten-Ansicht."
@@ -329,7 +330,7 @@ Public Class MainWindow
                 End If
             End If
 
-            Dim aRegistrierungen As List(Of WebRegistrierung) = Classes.AppSettings.Instance.EvdaVelService.RegistrierungGetListByAktivAppCodes(Classes.AppSettings.Instance.CodexKundenNr, True, New List(Of String) From {"O"})
+            Dim aRegistrierungen As List(Of WebRegistrierung) = Classes.AppSettings.Instance.EvdaVelService.RegistrierungGetListByAktivAppCodes(Classes.AppSettings.Instance.CalvarioKundenNr, True, New List(Of String) From {"O"})
 
             ' Local devices are removed first when their CodexID matches no GeräteID in the active
             ' cloud registrations. An empty cloud list therefore removes every local device.
@@ -534,7 +535,8 @@ Public Class MainWindow
                 Dim strError = ""
                 ' Only the changed property is written, so other settings in the same record are
                 ' not overwritten by this save.
-                Dim _repo = New XWinArchivDMSGlobalEinstellungenRepository(Classes.AppSettings.Instance.DataAccess) With {.PropertiesFilter = {e.PropertyName}}
+                Dim _repo = New XWinArchivDMSGlobalEinstellungenRepository(Classes.AppSettings.Instance.DataAccess)
+                _repo.PropertiesFilter.Add(e.PropertyName)
                 _repo.Update(einst, Classes.AppSettings.Instance.BenutzerNr, strError)
                 If Not String.IsNullOrEmpty(strError) Then
                     Dim strInfoText As String = "Fehler beim Speichern der Firmen-übergreifenden Einstellungen."
@@ -573,7 +575,7 @@ Public Class MainWindow
             Dim pAdresse As Adresse = Nothing
             If Not String.IsNullOrEmpty(pstrKundenNr) Then
                 If pbolMitarbeiterAdresse Then
-                    Dim mitarbeiterRepo = New MitarbeiterRepository(Classes.AppSettings.Instance.DataAccess)
+                    Dim mitarbeiterRepo = New VelvelorMitarbeiterRepository(Classes.AppSettings.Instance.DataAccess)
                     Dim pMitarbeiter = mitarbeiterRepo.GetByNummer(pstrKundenNr, strError)
                     If Not String.IsNullOrEmpty(strError) Then
                         strInfoText = "Fehler beim Laden der Mitarbeiter-Adresse aus der Datenbank"
@@ -1016,7 +1018,7 @@ Public Class MainWindow
             For Each pResult In importResults
                 If Not String.IsNullOrEmpty(pResult.Message) Then
                     VM.AddToInfoAnzeige(pResult.Message)
-                    If pResult.ErrorCode = EnumMailImportResultErrorCode.InputError Or pResult.ErrorCode = EnumMailImportResultErrorCode.UnexpectedError Then
+                    If pResult.ErrorCode = Calvario.WinMail.Contract.EnumErrorCode.ImportFolderNotFound Or pResult.ErrorCode = Calvario.WinMail.Contract.EnumErrorCode.CriticalError Then
                         Dim strDetails As String = pResult.Details
                         If Not String.IsNullOrEmpty(pResult.Details) And Not String.Equals(pResult.Message, pResult.Details) Then
                             strDetails = $"{pResult.Message}{vbCrLf}{vbCrLf}{pResult.Details}"
@@ -1044,7 +1046,7 @@ Public Class MainWindow
     ''' The category must be the mail category I55, or one without CodexID that is not a template.
     ''' </summary>
     Private Function MailAutoImportBedingungErfüllt() As Boolean
-        If Not Classes.AppSettings.Instance.Lizenzierung.IstModulAktiviert(EnumModulIDs.EMAILIMPORT) Then
+        If Not Classes.AppSettings.Instance.Lizenzierung.IstModulAktiviert(EnumModul.WinMail) Then
             Return False
         ElseIf Classes.AppSettings.Instance.MailAutoImportDeaktiviert Then
             Return False
@@ -1061,7 +1063,7 @@ Public Class MainWindow
 
     Private Sub MailOrdnerAuswaehlen()
         ' The folder dialog opens only when the mail module is licensed and Outlook is installed.
-        If Not Classes.AppSettings.Instance.Lizenzierung.IstModulAktiviert(EnumModulIDs.EMAILIMPORT) Then
+        If Not Classes.AppSettings.Instance.Lizenzierung.IstModulAktiviert(EnumModul.WinMail) Then
             MessageBox.Show("WinMail ist nicht lizenziert.", "WinArchivDMS - Hinweis", MessageBoxButton.OK, MessageBoxImage.Information)
             Exit Sub
         End If

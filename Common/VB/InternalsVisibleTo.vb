@@ -9,3 +9,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinTelefoniePlus")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PhotoAppSynchro")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ChefInfoSystem")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchivDMS")>

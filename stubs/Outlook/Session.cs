@@ -69,6 +69,15 @@ namespace Microsoft.Office.Interop.Outlook
 
         public Recipient CreateRecipient(string recipientName) => new Recipient(recipientName);
 
+        /// <summary>A default folder is the folder of the first store named after its kind ("Inbox", "Calendar", …), created on first use.</summary>
+        public MAPIFolder GetDefaultFolder(OlDefaultFolders folderType)
+        {
+            var store = Directory.GetDirectories(Store.Root).OrderBy(d => d).FirstOrDefault() ?? Path.Combine(Store.Root, "Postfach");
+            var dir = Path.Combine(store, folderType.ToString().Substring("olFolder".Length));
+            Directory.CreateDirectory(dir);
+            return new Folder(dir);
+        }
+
         // A local store has no Exchange mailboxes of other users.
         public MAPIFolder GetSharedDefaultFolder(Recipient recipient, OlDefaultFolders folderType) => throw Store.NotFound(recipient.Address);
     }

@@ -57,7 +57,7 @@ Namespace Classes
     ''' The result is the option index chosen in the dialog, or -1 if the dialog failed.
     ''' </summary>
     Public Function ShowOpt(pstrMessageBoxText As String, pstrCaption As String, plisOptions As IEnumerable(Of String),
-                            pintDefaultOption As Integer, Optional ByVal penuIcon As MsgImage = MsgImage.None) _
+                            Optional pintDefaultOption As Integer = 0, Optional ByVal penuIcon As MsgImage = MsgImage.None) _
       As Integer Implements IMsgBoxService.ShowOpt
       Dim lenuMsgResult As Integer
       Application.UISyncContext.Send(

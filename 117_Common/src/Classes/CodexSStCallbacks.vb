@@ -69,7 +69,7 @@ Namespace Classes
       ' Employees are not addresses. Their fields are mapped into an Adresse so both paths end in
       ' the same conversion below, with the employee Nummer as KundenNr.
       If lstrAdressgruppe = "MA" Then
-        Dim lMa As Mitarbeiter = Data.GetMitarbeiterByNr(lobjDataAccess, lstrNr, prefstrErrMsg)
+        Dim lMa As Mitarbeiter = Global.Data.GetMitarbeiterByNr(lobjDataAccess, lstrNr, prefstrErrMsg)
         If Not IsNothing(lMa) Then
           lobjAdresse = New Common.VB.Data.Entities.Adresse With {
                                              .KundenNr = lMa.Nummer,
@@ -81,7 +81,7 @@ Namespace Classes
                                              .Straße = lMa.Strasse}
         End If
       Else
-        lobjAdresse = Data.GetAdresseByNr(lobjDataAccess, lstrNr, lenuAdressgruppe, prefstrErrMsg)
+        lobjAdresse = Global.Data.GetAdresseByNr(lobjDataAccess, lstrNr, lenuAdressgruppe, prefstrErrMsg)
       End If
 
       Dim lobjAdresse_CS As CodexSSt.Adresse
@@ -139,7 +139,7 @@ Namespace Classes
       'Ordner,Preise,Dokumente und Text sind nicht notwendig, daher wird nur eine Kopie der DB-Verbindung erzeugt.
       lobjDataAccess.Copy(AppSettings.Instance.DataAccess)
       lobjDataAccess.FirmenNr = pintFirmenNr
-      Dim lobjAuftrag As IVormaske = Data.GetProjektByNr(lobjDataAccess, lstrNr, lblnIstRepararur, prefstrErrMsg)
+      Dim lobjAuftrag As IVormaske = Global.Data.GetProjektByNr(lobjDataAccess, lstrNr, lblnIstRepararur, prefstrErrMsg)
 
       Dim lobjAuftrag_CS As CodexSSt.Auftrag
       If Not String.IsNullOrEmpty(prefstrErrMsg) Then

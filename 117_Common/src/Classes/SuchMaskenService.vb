@@ -12,7 +12,7 @@ Namespace Classes
 
         ''' <summary>
         ''' BenutzerNr and SettingsDB must be set before any search, because ValidateProperties
-        ''' rejects 0 and EnumSettingsDB.Default. Unlike AppSettings, these setters raise no change
+        ''' rejects 0 and EnumSettingsDB.None. Unlike AppSettings, these setters raise no change
         ''' notification.
         ''' </summary>
         Private _BenutzerNr As Integer
@@ -159,10 +159,10 @@ Namespace Classes
 
             Dim objSuchMaskeProjektReparatur As New SuchMasken.Classes.SuchMaskeProjekteReparaturen(Me._Einstellungen)
             Dim bolKeineDatensatzVorhanden As Boolean = False
-            ' mussenGefundenWerden is True only when pstrKundenNr is non-empty.
+            ' pbolNurFürAktKunde is True only when pstrKundenNr is non-empty.
             Dim strResult As String = objSuchMaskeProjektReparatur.ProjektReparaturSuche(SettingsDB, "Projekt-/Reparatur-Suche", pbolMutliSelection, "",
              If(pbolMutliSelection, "Bei gehaltener STRG-Taste können mehrere Einträge ausgewählt werden.", ""), True, True, True, bolKeineDatensatzVorhanden, BenutzerNr,
-                pstrAdressgruppeKuerzel, pstrKundenNr, usePrjNr:=False, mussenGefundenWerden:=Not String.IsNullOrEmpty(pstrKundenNr))
+                pstrAdressgruppeKuerzel, pstrKundenNr, pbolNurFürAktKunde:=Not String.IsNullOrEmpty(pstrKundenNr), pbolDirektAnzeigen:=False)
 
             If Not String.IsNullOrEmpty(objSuchMaskeProjektReparatur.LastError) Then
                 Dim strErrorMsg As String = "Fehler bei der Projekt-/Reparatur-Suche"
@@ -184,7 +184,7 @@ Namespace Classes
         Private Sub ValidateProperties()
             ' The checks run in this order, so when both are unset the SettingsDB message is the
             ' one thrown.
-            If (Me.SettingsDB = SuchMasken.EnumSettingsDB.[Default]) Then Throw New InvalidOperationException("Die SettingsDB-Property wurde nicht eingestellt.")
+            If (Me.SettingsDB = SuchMasken.EnumSettingsDB.None) Then Throw New InvalidOperationException("Die SettingsDB-Property wurde nicht eingestellt.")
             If (BenutzerNr = 0) Then Throw New InvalidOperationException("Die BenutzerNr-Property wurde nicht eingestellt.")
         End Sub
 

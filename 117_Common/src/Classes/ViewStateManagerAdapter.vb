@@ -32,7 +32,7 @@ Namespace Classes
       _VSM.StoreViewState(pView)
     End Sub
 
-    Public Sub RegisterControl(pstrViewName As String, pControl As System.Windows.FrameworkElement)
+    Public Sub RegisterControl(pstrViewName As String, pControl As System.Windows.FrameworkElement) Implements Dokumentenmanagement.Interfaces.IViewStateManager.RegisterControl
       If String.IsNullOrEmpty(pstrViewName) Then
         Throw New ArgumentException("pstrViewName darf nicht leer sein.", "pstrViewName")
       End If

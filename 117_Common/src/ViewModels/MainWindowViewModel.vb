@@ -29,7 +29,7 @@ Public Class MainWindowViewModel
   Public Const VisibleProjektPropertyName As String = "VisibleProjekt"
   Public Const ZwischenablageErlaubtPropertyName As String = "ZwischenablageErlaubt"
 
-  Private _Adresse As New Adresse
+  Private _Adresse As New Common.VB.Data.Entities.Adresse
   Private _AdresseIstMitarbeiter As Boolean = False
   Private _DateiformatFilter As String = ""
   Private _DebugBereichAnzeigen As Boolean = False
@@ -86,11 +86,11 @@ Public Class MainWindowViewModel
     End Get
   End Property
 
-  Public Property Adresse As Adresse
+  Public Property Adresse As Common.VB.Data.Entities.Adresse
     Get
       Return _Adresse
     End Get
-    Set(value As Adresse)
+    Set(value As Common.VB.Data.Entities.Adresse)
       ' AdressBezeichnung depends on the address, so it is raised as well. Assigning the same
       ' address still notifies.
       _Adresse = value

@@ -10,14 +10,17 @@ Public Class MailOrdnerService
     Private _ComputerUser As String
     Private _DA As Common.VB.Classes.DataAccess
     Private _MailUeberwachungBenutzerSpez As Boolean
+    Private _OutlookHelper As OutlookHelper
 
     Public Sub New(ByVal pDA As Common.VB.Classes.DataAccess,
                    ByVal pstrComputerUser As String,
-                   ByVal pbolMailUeberwachungBenutzerSpez As Boolean)
+                   ByVal pbolMailUeberwachungBenutzerSpez As Boolean,
+                   Optional ByVal pOutlookHelper As OutlookHelper = Nothing)
 
         _DA = pDA
         _ComputerUser = pstrComputerUser
         _MailUeberwachungBenutzerSpez = pbolMailUeberwachungBenutzerSpez
+        _OutlookHelper = If(pOutlookHelper, New OutlookHelper(Microsoft.Extensions.Logging.Abstractions.NullLogger.Instance))
     End Sub
 
     ''' <summary>
@@ -41,7 +44,7 @@ Public Class MailOrdnerService
             End If
 
             strAktion = "Einlesen der Mail-Ordner aus Outlook"
-            Dim endListOrdner As List(Of Microsoft.Office.Interop.Outlook.Folder) = OutlookHelper.GetAllFolders()
+            Dim endListOrdner As List(Of Microsoft.Office.Interop.Outlook.Folder) = _OutlookHelper.GetAllFolders().ToList()
             Dim listOrdnerPfade As New List(Of String)
             Dim listMessages As New List(Of String)
 

@@ -45,7 +45,7 @@ Public Class DruckParamBildDokuViewModel
         End Get
     End Property
 
-    Public ReadOnly Property Model() As DruckParamBildDoku
+    Public ReadOnly Property Model() As DruckParamBildDoku Implements IDruckParamViewModel(Of DruckParamBildDoku).Model
         Get
             Return _Model
         End Get
@@ -61,7 +61,7 @@ Public Class DruckParamBildDokuViewModel
         End Set
     End Property
 
-    Public ReadOnly Property ValidationErrors As String
+    Public ReadOnly Property ValidationErrors As String Implements IDruckParamViewModel(Of DruckParamBildDoku).ValidationErrors
         Get
             Return Me.Error
         End Get

@@ -48,7 +48,7 @@ Public Class MailPreview
     Try
 
       Using message As MsgReader.Outlook.Storage.Message = New MsgReader.Outlook.Storage.Message(pstrMsgFilePath, FileAccess.Read)
-        strFolder = GetMailPreviewFolderPath(message.Subject, message.SentOn, message.ReceivedOn)
+        strFolder = GetMailPreviewFolderPath(message.Subject, message.SentOn?.LocalDateTime, message.ReceivedOn?.LocalDateTime)
       End Using
     Catch exMsg As Exception
       ' If the .msg cannot be read, nothing is deleted and no error is raised.
@@ -81,7 +81,7 @@ Public Class MailPreview
     Try
 
       Using message As MsgReader.Outlook.Storage.Message = New MsgReader.Outlook.Storage.Message(pstrMsgFilePath, FileAccess.Read)
-        strMsgPreviewFolder = GetMailPreviewFolderPath(message.Subject, message.SentOn, message.ReceivedOn)
+        strMsgPreviewFolder = GetMailPreviewFolderPath(message.Subject, message.SentOn?.LocalDateTime, message.ReceivedOn?.LocalDateTime)
       End Using
     Catch exMsg As Exception
       Return String.Empty
