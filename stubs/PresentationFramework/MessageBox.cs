@@ -92,4 +92,7 @@ namespace System.Windows.Controls
     public class Image { }
     public class StackPanel { }
     public class TextBlock : FrameworkElement { public string Text { get; set; } }
+    // the named elements of 117's Outlook folder dialog (CommonWinArchiv.Views.OutlookPostfächer)
+    public class DataGrid { }
+    public class DataGridCheckBoxColumn { }
 }
