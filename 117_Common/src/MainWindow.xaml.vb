@@ -818,6 +818,22 @@ Public Class MainWindow
         End If
     End Sub
 
+    Private Sub Evt_docviewerVorschau_NextDocument(sender As Object, e As EventArgs) Handles docviewerVorschau.NextDocument
+        VM.DokumentVorschauVM.DocumentViewerNextDocumentCommand.Execute(Nothing)
+    End Sub
+
+    Private Sub Evt_docviewerVorschau_PrevDocument(sender As Object, e As EventArgs) Handles docviewerVorschau.PrevDocument
+        VM.DokumentVorschauVM.DocumentViewerPrevDocumentCommand.Execute(Nothing)
+    End Sub
+
+    Private Sub Evt_docviewerVorschau_TargetUpdated(sender As Object, e As System.Windows.Data.DataTransferEventArgs)
+        VM.DokumentVorschauVM.DocumentViewerTargetUpdatedCommand.Execute(e)
+    End Sub
+
+    Private Sub Evt_docviewerVorschau_Unloaded(sender As Object, e As RoutedEventArgs) Handles docviewerVorschau.Unloaded
+        VM.DokumentVorschauVM.DokumentVorschauUnloadedCommand.Execute(Nothing)
+    End Sub
+
     Private Sub DokumentListeAufbauen()
         ' Handlers are detached from the old list before it is replaced, so the discarded instance
         ' no longer calls into this window.
@@ -899,6 +915,13 @@ Public Class MainWindow
     Private Sub DokumentVorschauAufbauen()
         VM.DokumentVorschauVM.CanGoToPrevDoc = True
         VM.DokumentVorschauVM.CanGoToNextDoc = True
+        ' The viewers of the preview; the e-invoice viewer only with the e-invoice package.
+        docviewerVorschau.DocViewers.Clear()
+        If VM.DokumentVorschauVM.IsXRechDocViewerEnabled Then docviewerVorschau.DocViewers.Add(New Common.VB.UserControls.DocumentViewer.XRechDocViewer)
+        docviewerVorschau.DocViewers.Add(New Common.VB.UserControls.DocumentViewer.SyncfusionPDFDocViewer With {.PdfRendering = VM.DokumentVorschauVM.PdfRendering})
+        docviewerVorschau.DocViewers.Add(New Common.VB.UserControls.DocumentViewer.TXDocViewer)
+        docviewerVorschau.DocViewers.Add(New Common.VB.UserControls.DocumentViewer.RadImageEditorDocViewer)
+        docviewerVorschau.DocViewers.Add(New Common.VB.UserControls.DocumentViewer.RadRichTextBoxDocViewer)
         ' Remove before add so repeated calls never leave the preview with two handlers that each
         ' move the selection.
         RemoveHandler VM.DokumentVorschauVM.PrevDocument, AddressOf Evt_DokumentVorschauVM_PrevDocument
