@@ -1,9 +1,12 @@
 // 117 WinArchivDMS: its start action MailAutoImport (Application.StartAktionAusfuehren → 012's MailImporter over the pipe
-// "WinMail" → the host's importer on the Outlook stand-in → DMS) and the callbacks through which the DMS reads the
-// Velvelor addresses and employees (Classes.CodexSStCallbacks → Data). The window and the start (licence check) are WPF.
+// "WinMail" → the host's importer on the Outlook stand-in → DMS), the choice of the Outlook folders (StartAktion
+// MailOrdnerAuswahl: 020's OutlookPostfächerViewModel on MailOrdnerService) and the callbacks through which the DMS reads
+// the Velvelor addresses and employees (Classes.CodexSStCallbacks → Data). The windows and the start (licence check) are WPF.
 extern alias WinArchivDMS;
 using System;
+using System.Collections.ObjectModel;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
 using Calvario.WinMail.Contract;
@@ -67,6 +70,38 @@ namespace CS.Tests.Part117
             Assert.Equal(1, StartAktionAusfuehren());
             Assert.Equal(0, StartAktionAusfuehren());
             Assert.Equal(1L, Convert.ToInt64(_dms.Scalar("Dokumentenmanagement", "SELECT COUNT(*) FROM Dokumente WHERE Filename = 'Angebot.msg'")));
+        }
+
+        [Fact]
+        public void MailOrdnerAuswahl_MergesOutlookFoldersWithTheStoredChoice_SavesOnlyFlaggedFolders()
+        {
+            const string user = @"PC\huber";
+            Directory.CreateDirectory(Path.Combine(_store, "Postfach", "Projekte"));
+            Directory.CreateDirectory(Path.Combine(_store, "Postfach", "Inbox"));
+            _dms.Execute("Velvelor001", "DELETE FROM Archiv_MailOrdner");
+            _dms.Execute("Velvelor001", "INSERT INTO Archiv_MailOrdner (OrdnerName, ComputerUser, Anzeigen) VALUES ('Postfach\\Alt', @p0, 1)", user);
+            var helper = new Common.VB.Classes.OutlookHelper(Microsoft.Extensions.Logging.Abstractions.NullLogger.Instance);
+            var service = new CommonWinArchiv.Classes.MailOrdnerService(AppSettings.Instance.DataAccess, user, false, helper);
+            string msg = "";
+
+            var ordner = service.GetDataMailOrdner(ref msg);
+            Assert.Equal("", msg);
+            Assert.Equal(new[] { "Postfach\\Alt", "Postfach\\Inbox", "Postfach\\Projekte" }, ordner.Select(o => o.OrdnerName));
+            Assert.Equal(new[] { true, false, false }, ordner.Select(o => o.Anzeigen));
+            Assert.Equal(new[] { false, true, false }, ordner.Select(o => o.DefaultOrdner));
+
+            var vm = new CommonWinArchiv.ViewModels.OutlookPostfächerViewModel(service) { MailFolders = new ObservableCollection<Common.VB.Data.Entities.MailOrdner>(ordner) };
+            ordner[0].UeberwachungsOrdner = true;
+            ordner[2].UeberwachungsOrdner = true;
+            Assert.False(vm.SaveMailFolders());   // two monitored folders: refused, nothing written
+            Assert.Equal(1L, Convert.ToInt64(_dms.Scalar("Velvelor001", "SELECT COUNT(*) FROM Archiv_MailOrdner")));
+
+            ordner[0].UeberwachungsOrdner = false;
+            ordner[0].Anzeigen = false;
+            Assert.True(vm.SaveMailFolders());
+            // the monitored folder is shared (ComputerUser empty) unless monitoring is per user; unflagged folders are not stored
+            Assert.Equal("", _dms.Scalar("Velvelor001", "SELECT ComputerUser FROM Archiv_MailOrdner WHERE OrdnerName = 'Postfach\\Projekte' AND UeberwachungsOrdner = 1"));
+            Assert.Equal(1L, Convert.ToInt64(_dms.Scalar("Velvelor001", "SELECT COUNT(*) FROM Archiv_MailOrdner")));
         }
 
         [Fact]
