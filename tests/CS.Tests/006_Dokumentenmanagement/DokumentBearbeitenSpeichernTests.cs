@@ -1,6 +1,6 @@
 // 006: the save path of the edit dialog (DokumentBearbeitenVM.SaveDocumentsAsync, run when DokumentBearbeitenWnd closes
 // after "Speichern und schließen") for a changed, existing document: DokumentDA.SaveDokument and MoveDokument in one
-// context, then SaveChanges. The view model itself is WPF (out of the build off Windows); these are the calls it makes.
+// context, then SaveChanges. The view model itself is WPF (Dokumentenmanagement.Views, not loadable under Mono); these are the calls it makes.
 using System.Linq;
 using CS.Tests.DMS;
 using Dokumentenmanagement.DB;
