@@ -13,3 +13,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinPlaner")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PelbeRel")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenneTia")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchivDMS")>

@@ -70,14 +70,21 @@ namespace Microsoft.Office.Interop.Outlook
         public Recipient CreateRecipient(string recipientName) => new Recipient(recipientName);
 
         /// <summary>
-        /// The first folder of the store (depth first) that holds the item type of the default folder asked for
-        /// (calendar: appointments, contacts, tasks); the mail folders are not told apart here.
+        /// A mail folder is the folder of the first store named after its kind ("Inbox", "SentMail", …), created on first use;
+        /// the calendar, contacts and tasks are the first folder of the store (depth first) that holds their item type.
         /// </summary>
         public MAPIFolder GetDefaultFolder(OlDefaultFolders folderType)
         {
             var itemType = folderType == OlDefaultFolders.olFolderCalendar ? OlItemType.olAppointmentItem
                 : folderType == OlDefaultFolders.olFolderContacts ? OlItemType.olContactItem
                 : folderType == OlDefaultFolders.olFolderTasks ? OlItemType.olTaskItem : OlItemType.olMailItem;
+            if (itemType == OlItemType.olMailItem)
+            {
+                var store = Directory.GetDirectories(Store.Root).OrderBy(d => d).FirstOrDefault() ?? Path.Combine(Store.Root, "Postfach");
+                var mailDir = Path.Combine(store, folderType.ToString().Substring("olFolder".Length));
+                Directory.CreateDirectory(mailDir);
+                return new Folder(mailDir);
+            }
             var dir = Directory.Exists(Store.Root) ? Directory.GetDirectories(Store.Root, "*", SearchOption.AllDirectories).OrderBy(d => d)
                 .FirstOrDefault(d => new Folder(d).DefaultItemType == itemType) : null;
             return dir != null ? new Folder(dir) : throw Store.NotFound(folderType.ToString());

@@ -51,7 +51,7 @@ namespace System.Windows.Media
         public override string ToString() => $"#{A:X2}{R:X2}{G:X2}{B:X2}";
     }
 
-    /// <summary>The named colours that the planner's data objects use.</summary>
+    /// <summary>The named colours that the planner's data objects and 090's view model use.</summary>
     public static class Colors
     {
         public static Color Transparent => Color.FromArgb(0, 255, 255, 255);
@@ -64,6 +64,8 @@ namespace System.Windows.Media
         public static Color DarkRed => Color.FromRgb(139, 0, 0);
         public static Color LightCoral => Color.FromRgb(240, 128, 128);
         public static Color LightGreen => Color.FromRgb(144, 238, 144);
+        public static Color LightPink => Color.FromRgb(255, 182, 193);
+        public static Color LightGoldenrodYellow => Color.FromRgb(250, 250, 210);
     }
 
     public abstract class Brush { }

@@ -98,4 +98,7 @@ namespace System.Windows.Controls
     public class CheckBox : ContentControl { }
     public class Slider : Control { }
     public class Grid : FrameworkElement { }
+    // the named elements of 117's Outlook folder dialog (CommonWinArchiv.Views.OutlookPostfächer)
+    public class DataGrid { }
+    public class DataGridCheckBoxColumn { }
 }
