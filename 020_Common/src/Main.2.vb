@@ -34,9 +34,6 @@ Partial Public Class Main
 
     Private _KategorieSelectedTreeViewItem As RadTreeViewItem
 
-    Friend WithEvents borWait As Border
-    Friend WithEvents radtreitmBilder As RadTreeViewItem
-    Friend WithEvents radtreitmBriefe As RadTreeViewItem
 
 #Region "Drag und Drop TreeView"
 

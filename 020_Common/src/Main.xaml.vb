@@ -80,44 +80,7 @@ Partial Public Class Main
 #End Region 'Fields
 
 #Region "Controls"
-
-    ''' <summary>
-    ''' Because these fields are WithEvents, assigning a new object removes the Handles-clause
-    ''' handlers from the old object and attaches them to the new one.
-    ''' </summary>
-    Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
-    Friend WithEvents colNavigation As System.Windows.Controls.ColumnDefinition
-    Friend WithEvents colContent As System.Windows.Controls.ColumnDefinition
-    Friend WithEvents rowContent As System.Windows.Controls.RowDefinition
-    Friend WithEvents txbInfoText As System.Windows.Controls.TextBlock
-    Friend WithEvents radmnuMain As RadMenu
-    Friend WithEvents radmnuitmHeadline As RadMenuItem
-    Friend WithEvents radmnuitmZuordnen As RadMenuItem
-    Friend WithEvents radmnuitmNeu As RadMenuItem
-    Friend WithEvents radmnuitmLöschen As RadMenuItem
-    Friend WithEvents radmnuitmÄndern As RadMenuItem
-    Friend WithEvents radmnuitmExplorer As RadMenuItem
-    Friend WithEvents radmnuitmSelectAll As RadMenuItem
-    Friend WithEvents radmnuitmPrint As RadMenuItem
-    Friend WithEvents chkNurAnrufeNotizAnzeigen As System.Windows.Controls.CheckBox
-    Friend WithEvents radmnuExit As RadMenu
-    Friend WithEvents radmnuitmVersionInfo As RadMenuItem
-    Friend WithEvents radmnuitmRefresh As RadMenuItem
-    Friend WithEvents radmnuitmDokuSuchen As RadMenuItem
-    Friend WithEvents txbMasterBilder As System.Windows.Controls.TextBlock
-    Friend WithEvents radtreitmMail As RadTreeViewItem
-    Friend WithEvents txbMasterMails As System.Windows.Controls.TextBlock
-    Friend WithEvents txbMasterBriefe As System.Windows.Controls.TextBlock
-    Friend WithEvents radtreitmBautagebücher As RadTreeViewItem
-    Friend WithEvents txbMasterBautagebücher As System.Windows.Controls.TextBlock
-    Friend WithEvents radtreitmBesuche As RadTreeViewItem
-    Friend WithEvents txbMasterBesuche As System.Windows.Controls.TextBlock
-    Friend WithEvents radtreitmCAD As RadTreeViewItem
-    Friend WithEvents txbMasterCAD As System.Windows.Controls.TextBlock
-    Friend WithEvents radtreitmDokuApp As RadTreeViewItem
-    Friend WithEvents txbMasterDokuApp As System.Windows.Controls.TextBlock
-    Friend WithEvents radtreitmVerlauf As RadTreeViewItem
-
+    ' The controls (WithEvents, tied to the Handles clauses) are declared by Main.xaml.
 #End Region ' Controls
 
 #End Region ' Declarations

@@ -25,7 +25,7 @@ Namespace UserControls
 
     Private Const _MaxImportMails As Integer = 20
     Private _ArchivMember As ArchivMember
-    Private _ViewStateManager As New ViewStateManager.ViewStateManager
+    Private _ViewStateManager As New Global.Common.VB.Classes.ViewStateManager.ViewStateManager
 
     Public WriteOnly Property ArchivMember As ArchivMember
       Set
@@ -33,7 +33,7 @@ Namespace UserControls
       End Set
     End Property
 
-    Public ReadOnly Property ViewStateManager As ViewStateManager.ViewStateManager
+    Public ReadOnly Property ViewStateManager As Global.Common.VB.Classes.ViewStateManager.ViewStateManager
       Get
         Return _ViewStateManager
       End Get
@@ -467,7 +467,7 @@ Namespace UserControls
         lstrInfo &= vbNewLine & "Verbindug zu Outlook wird aufgebaut..."
         InfoPanel(lstrInfo)
 
-        Dim oFolder As Outlook.Folder = OutlookHelper.GetFolderByPath(pstrOutlookFolderPath)
+        Dim oFolder As Outlook.Folder = New OutlookHelper(Microsoft.Extensions.Logging.Abstractions.NullLogger.Instance).GetFolderByPath(pstrOutlookFolderPath)
 
         If IsNothing(oFolder) Then
           MessageBox.Show("Das Postfach " & pstrOutlookFolderPath & " wurde nicht gefunden.", "WinArchiv - Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Exclamation)

@@ -203,6 +203,11 @@ namespace Telerik.Windows.Controls
         protected override bool IsItemItsOwnContainerOverride(object item) => item is RadTileViewItem;
     }
 
+    /// <summary>Header of a group of tiles (styled by RadTileView.GroupHeaderStyle).</summary>
+    public class RadTileViewItemGroupHeader : HeaderedContentControl { }
+    /// <summary>Header of one tile (styled by RadTileView.ItemHeaderStyle).</summary>
+    public class RadTileViewItemHeader : ContentControl { }
+
     public class RadTileViewItem : ListBoxItem
     {
         public static readonly RoutedEvent TileStateChangedEvent = RadTileView.TileStateChangedEvent.AddOwner(typeof(RadTileViewItem));

@@ -30,6 +30,8 @@ Namespace CommonWinArchiv.Classes
 #End Region
 
 #Region "Properties"
+    Private Shared ReadOnly _OutlookHelper As New OutlookHelper(Microsoft.Extensions.Logging.Abstractions.NullLogger.Instance)
+
     Private Shared _ComputerUser As String = ""
     Private Shared ReadOnly Property ComputerUser As String
       Get
@@ -104,13 +106,13 @@ Namespace CommonWinArchiv.Classes
         ' Subfolder name is the full number with its prefix plus the search term, e.g. "R123
         ' Pumpe", with characters invalid in folder names removed.
         Dim lstrSubfolder As String = $"{pstrPrjRepNr} {pstrPrjRepSuchbegriff}"
-        lstrSubfolder = OutlookHelper.ReplaceInvalidFolderNameChars(lstrSubfolder, "")
+        lstrSubfolder = _OutlookHelper.ReplaceInvalidFolderNameChars(lstrSubfolder, "")
 
-        If IsNothing(OutlookHelper.GetFolderByPath(pstrImportFolderPath)) Then
+        If IsNothing(_OutlookHelper.GetFolderByPath(pstrImportFolderPath)) Then
           Return New MailImportResult With {.ErrorCode = EnumErrorCode.ImportFolderNotFound, .Message = $"Überwachungsordner {pstrImportFolderPath} nicht gefunden."}
         End If
 
-        Dim fldProject As Outlook.Folder = OutlookHelper.GetFolderByPath($"{pstrImportFolderPath}\{lstrSubfolder}")
+        Dim fldProject As Outlook.Folder = _OutlookHelper.GetFolderByPath($"{pstrImportFolderPath}\{lstrSubfolder}")
 
         If IsNothing(fldProject) Then
           ' "R123" reads as "Reparatur-Projekt 123" in the message.
