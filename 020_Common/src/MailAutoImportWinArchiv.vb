@@ -45,7 +45,7 @@ Public Class MailAutoImportWinArchiv
             'das Datum der vorhandenen Mail ermitteln
             Try
                 Using vorMail As New Storage.Message(strMailFilePath, IO.FileAccess.Read)
-                    dbf_Datum = If(vorMail.SentOn, vorMail.ReceivedOn)
+                    dbf_Datum = If(vorMail.SentOn, vorMail.ReceivedOn)?.DateTime
                 End Using
             Catch ex As Exception
             End Try

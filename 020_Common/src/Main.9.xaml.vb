@@ -446,8 +446,8 @@ Partial Public Class Main
 			' Only the file-based areas get here. The phone, visit and activity branches always
 			' leave with Exit Sub, and so do early exits on an empty selection or a database
 			' error, so none of them recounts from the file system.
-			Dim treeViewItemMember = GetTreeViewItemFromArchivMember(AppSettings.ActiveMember)
-			RefreshAnzahlObjekteFromFileSystem(treeViewItemMember)
+			Dim treeViewItemActiveMember = GetTreeViewItemFromArchivMember(AppSettings.ActiveMember)
+			RefreshAnzahlObjekteFromFileSystem(treeViewItemActiveMember)
 
 		Catch ex As Exception
 			CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)

@@ -76,6 +76,7 @@ Partial Public Class Main
     ''' </summary>
     Private _TreeViewItemsKategorien As List(Of RadTreeViewItem)
     Private _VerlaufUserCtrl As VerlaufUserCtrl
+    Private listTreeViewItemsKategorienHelper As List(Of TreeViewItemsKategorienHelper)
 
 #End Region 'Fields
 

@@ -27,7 +27,7 @@ Public Class TelefonatUserCtrl
             EditAnrufliste(pAnrufliste)
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -60,7 +60,7 @@ Public Class TelefonatUserCtrl
             End If
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -72,7 +72,7 @@ Public Class TelefonatUserCtrl
             EditAnrufliste(pAnrufliste)
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -131,7 +131,7 @@ Public Class TelefonatUserCtrl
             End If
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub

@@ -69,7 +69,7 @@ Public Class VerlaufUserCtrl
         Catch ex As Exception
             ' Any failure, including a selected item that is not a VerlaufViewModel, is reported
             ' through ShowErr.
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub

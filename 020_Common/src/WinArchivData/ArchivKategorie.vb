@@ -28,6 +28,11 @@ Public Class Tätigkeit
     Public Sub New()
     End Sub
 
+    ' Read and set by 020's activity dialogs and the history view: description, category name, area.
+    Public Property wr As String = ""
+    Public Property Kategorie As String = ""
+    Public Property BereichDetail As Integer
+
     Public Sub New(ByVal penuKategorie As ArchivKategorie.EnumInterneKategorie)
         ' The first prefix becomes the activity text, so Rechnung gives "Projekt-Rechnung". For
         ' Keine the list is empty, FirstOrDefault returns Nothing, and the setter stores "".
@@ -305,6 +310,9 @@ Public Class ArchivKategorie
         Taetigkeit = 2
         Alle = Dokument Or Taetigkeit    'Dokument und Taetigkeit zusammen
     End Enum
+
+    ''' <summary>Tag of the tree item that shows this category (020 Main).</summary>
+    Public Property TreeViewItemGUID As String = ""
 
     Public Const KategorieNrMaxLen As Integer = 3
     Public Const TypMaxLen As Integer = 1

@@ -227,12 +227,12 @@ Public Class DocuInfo
                             objDocuInfo.Name = objOutlookMsg.Subject
                             objDocuInfo.Author = objOutlookMsg.Sender.Email
                             If objOutlookMsg.ReceivedOn.HasValue Then
-                                objDocuInfo.CreationTime = objOutlookMsg.ReceivedOn.Value
+                                objDocuInfo.CreationTime = objOutlookMsg.ReceivedOn.Value.DateTime
                             End If
                             ' SentOn is assigned after ReceivedOn, so the sent date wins when both
                             ' exist.
                             If objOutlookMsg.SentOn.HasValue Then
-                                objDocuInfo.CreationTime = objOutlookMsg.SentOn.Value
+                                objDocuInfo.CreationTime = objOutlookMsg.SentOn.Value.DateTime
                             End If
                             If objOutlookMsg.Attachments.Count > 0 Then
                                 ' The attachment marker replaces the image chosen from the file

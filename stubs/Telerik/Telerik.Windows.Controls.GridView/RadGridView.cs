@@ -149,6 +149,7 @@ namespace Telerik.Windows.Controls.GridView
         public new ObservableCollection<object> SelectedItems { get; }
         public new GridViewColumnCollection Columns { get; }
         public GroupDescriptorCollection GroupDescriptors { get; } = new GroupDescriptorCollection();
+        public int GroupCount => GroupDescriptors.Count;
         public SortDescriptorCollection SortDescriptors { get; } = new SortDescriptorCollection();
         public FilterDescriptorCollection FilterDescriptors { get; } = new FilterDescriptorCollection();
         public ObservableCollection<GridViewColumnGroup> ColumnGroups { get; } = new ObservableCollection<GridViewColumnGroup>();

@@ -131,6 +131,8 @@ namespace Telerik.Windows.Controls
 
         public string DefaultImageSrc { get; set; }
         public string SelectedImageSrc { get; set; }
+        /// <summary>True for an item directly under the tree (not nested in another item).</summary>
+        public bool IsRootItem => ItemsControl.ItemsControlFromItemContainer(this) is TreeView;
 
         protected override void OnSelected(RoutedEventArgs e) { base.OnSelected(e); RaiseEvent(new RadRoutedEventArgs(SelectedEvent, this)); }
         protected override void OnExpanded(RoutedEventArgs e) { base.OnExpanded(e); RaiseEvent(new RadRoutedEventArgs(ExpandedEvent, this)); }
@@ -159,6 +161,7 @@ namespace Telerik.Windows.Controls
 
         public TileViewMaximizeMode MaximizeMode { get; set; } = TileViewMaximizeMode.ZeroOrOne;
         public bool IsItemSwappingEnabled { get; set; }
+        public bool IsSelectionEnabled { get; set; } = true;
         public int ColumnsCount { get; set; }
         public GridLength RowHeight { get; set; }
         public GridLength ColumnWidth { get; set; }

@@ -15,6 +15,13 @@ Partial Public Class OutlookPostfächer
     End Get
   End Property
 
+  ''' <summary>True unless the choice was saved (020's MailUserCtrl reloads its folder list only then).</summary>
+  Public ReadOnly Property Cancel As Boolean
+    Get
+      Return DialogResult.GetValueOrDefault() = False
+    End Get
+  End Property
+
   Private Sub Evt_Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
     Try
       colAnzeigen.Visibility = If(VM.AnzeigenSpalteAnzeigen, Visibility.Visible, Visibility.Collapsed)
