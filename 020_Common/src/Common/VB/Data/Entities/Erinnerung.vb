@@ -206,7 +206,7 @@ Namespace Common.VB.Data.Entities
         Public ReadOnly Property Zuschlagsfrist As Nullable(Of Date)
             Get
                 ' Also returns Nothing when the type matches but Datum is Nothing.
-                If Erinnerungsart = EnumErinnerungsart.Zuschlagsfrist Then
+                If Erinnerungsart = EnumErinnerungsart.Zuschlag Then
                     Return Datum
                 Else
                     Return Nothing
@@ -217,7 +217,7 @@ Namespace Common.VB.Data.Entities
         ''' <summary>Abgabedatum. Gibt nur dann ein Datum zurück, wenn in der Datenbank ein Datum hinterlegt ist und es sich um eine Abgabedatum Erinnerung handelt.</summary>
         Public ReadOnly Property Abgabedatum As Nullable(Of Date)
             Get
-                If Erinnerungsart = EnumErinnerungsart.Abgabedatum Then
+                If Erinnerungsart = EnumErinnerungsart.Abgabe Then
                     Return Datum
                 Else
                     Return Nothing
@@ -250,7 +250,7 @@ Namespace Common.VB.Data.Entities
         ''' <summary>WinArchivWiedervorlage. Gibt nur dann ein Datum zurück, wenn in der Datenbank ein Datum hinterlegt ist und es sich um eine WinArchiv-Wiedervorlage Erinnerung handelt.</summary>
         Public ReadOnly Property WinArchivWiedervorlagedatum As Nullable(Of Date)
             Get
-                If Erinnerungsart = EnumErinnerungsart.WinArchivWiedervorlage Then
+                If Erinnerungsart = EnumErinnerungsart.Wiedervorlage Then
                     Return Datum
                 Else
                     Return Nothing
@@ -261,7 +261,7 @@ Namespace Common.VB.Data.Entities
         ''' <summary>Wartungstermin. Gibt nur dann ein Datum zurück, wenn in der Datenbank ein Datum hinterlegt ist und es sich um eine Wartungstermin Erinnerung handelt.</summary>
         Public ReadOnly Property Wartungstermin As Nullable(Of Date)
             Get
-                If Erinnerungsart = EnumErinnerungsart.Wartungstermin Then
+                If Erinnerungsart = EnumErinnerungsart.Wartung Then
                     Return Datum
                 Else
                     Return Nothing
