@@ -73,9 +73,4 @@ Public Class ArchivMember
     Public Property PrjRepNr As String
     Public Property Projekt As Boolean
     Public Property Reparatur As Boolean
-    ' Read by Main (tree lookups): the member's key, its language/comparison values and its tree item.
-    Public Property MemberID As String
-    Public Property Language As String
-    Public Property Vergleichsgröße As String
-    Public Property RadTreeViewItem As Telerik.Windows.Controls.RadTreeViewItem
 End Class

@@ -362,8 +362,8 @@ Public Class Kategorien
             End If
             Dim strBezeichnungKategorie As String = pstrBezeichnungKategorie.Trim.ToUpper
             ' A name is reserved if it matches, ignoring case, the Dateiordner of any document
-            ' category of kind Verbraucht.
-            Dim Kategorie As ArchivKategorie = ProjektData.GetArchivKategorien(EnumKategorieArt.Verbraucht, String.Empty).Where(Function(k) k.KategorieTyp = EnumKategorieTyp.Dokument).ToList.FirstOrDefault(Function(k) k.Dateiordner.ToUpper = strBezeichnungKategorie)
+            ' category.
+            Dim Kategorie As ArchivKategorie = ProjektData.GetArchivKategorien(EnumKategorieArt.Alle, String.Empty).Where(Function(k) k.KategorieTyp = EnumKategorieTyp.Dokument).ToList.FirstOrDefault(Function(k) k.Dateiordner.ToUpper = strBezeichnungKategorie)
             If Not IsNothing(Kategorie) Then
                 Return True
             End If

@@ -65,7 +65,7 @@ Partial Public Class Main
 
             ' Only the first member with a matching key is used.
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -144,7 +144,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -215,7 +215,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -316,7 +316,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -394,7 +394,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -485,7 +485,7 @@ Partial Public Class Main
                 If Not String.IsNullOrEmpty(vgrSelected) Then
 
                     Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                            FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelected)
+                            FirstOrDefault(Function(am) am.GUID = vgrSelected)
 
                     If IsNothing(selectedArchivMember) OrElse String.IsNullOrEmpty(selectedArchivMember.FullPath) Then Return
                     Dim objectsCount As Integer? = GetTreeViewItemObjectsCount(pradtviSelected)
@@ -554,7 +554,7 @@ Partial Public Class Main
 
             Dim vgrSelected As String = CStr(radtviChild.Tag)
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                                        FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelected)
+                                        FirstOrDefault(Function(am) am.GUID = vgrSelected)
             AppSettings.ArchivMembers.Remove(selectedArchivMember)
 
             Call RemoveArchivMembersFromTreeViewItem(radtviChild)

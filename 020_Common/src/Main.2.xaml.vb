@@ -437,7 +437,7 @@ Partial Public Class Main
             Dim lng As String = CStr(tvItem.Tag)
 
             If Not String.IsNullOrEmpty(lng) Then
-                Dim t = (From ms In AppSettings.ArchivMembers Where ms.Language = lng).FirstOrDefault
+                Dim t = (From ms In AppSettings.ArchivMembers Where ms.GUID = lng).FirstOrDefault
 
                 If Not IsNothing(t) Then
                     ' The path is quoted so that folders with spaces open as one argument.
@@ -470,7 +470,7 @@ Partial Public Class Main
                 Dim lng As String = CStr(tvItem.Tag)
 
                 If Not String.IsNullOrEmpty(lng) Then
-                    Dim archMember = (From ms In AppSettings.ArchivMembers Where ms.Language = lng).FirstOrDefault
+                    Dim archMember = (From ms In AppSettings.ArchivMembers Where ms.GUID = lng).FirstOrDefault
 
 
                     If Not IsNothing(archMember) Then
@@ -644,7 +644,7 @@ Partial Public Class Main
                 Dim pfad As String = CStr(tvItem.Tag)
 
                 ' If no member matches the Tag, t is Nothing and is still passed on.
-                Dim t = (From ms In AppSettings.ArchivMembers Where ms.Language = pfad).FirstOrDefault
+                Dim t = (From ms In AppSettings.ArchivMembers Where ms.GUID = pfad).FirstOrDefault
 
                 ActionPrjRepDokumente(t, Nothing)
                 SetToolbar(GlobalSettings.BereichDetail.PrjRepDokumente)

@@ -100,7 +100,7 @@ Partial Public Class Main
             'Anzeige zuweisen
             Me.borContent.Child = Me._MailUserCtrl
             'Mails aus dem Überwachungsordner importieren
-            If Not AppSettings.MailAutoImportDeaktiviert And Not String.IsNullOrEmpty(pArchivMember.PrjRepNr) And AppSettings.Lizenzierung.IstModulAktiviert(GlobalSettings.EnumModulDetail.MailAutoImport) Then
+            If Not AppSettings.MailAutoImportDeaktiviert And Not String.IsNullOrEmpty(pArchivMember.PrjRepNr) And AppSettings.Lizenzierung.IstModulAktiviert(EnumModul.WinMail) Then
                 Me.InfoPanel("Bitte etwas Geduld, Überwachungsordner werden geprüft...", True)
                 'Mail-Autoimport-Klasse starten
                 AppSettings.MailAutoImport.Start(AppSettings.DataAccess,

@@ -226,15 +226,11 @@ Partial Public Class Main
 
     Private Function GetTreeViewItemFromArchivMember(pArchivMember As ArchivMember) As RadTreeViewItem
         If Not IsNothing(pArchivMember) Then
-            ' ChildrenOfType searches the visual tree, so only realised items can match. Only
-            ' items whose Tag is a member/contents pair are compared, by MemberID.
+            ' ChildrenOfType searches the visual tree, so only realised items can match. A member's
+            ' item carries the member's GUID as its Tag.
             Return radtreDetails.ChildrenOfType(Of RadTreeViewItem)().ToList.FirstOrDefault(
                 Function(itmTree)
-                    If TypeOf itmTree.Tag Is KeyValuePair(Of ArchivMember, List(Of Archivinhalte)) Then
-                        Dim itmTreeTag = DirectCast(itmTree.Tag, KeyValuePair(Of ArchivMember, List(Of Archivinhalte)))
-                        Return itmTreeTag.Key.MemberID = pArchivMember.MemberID
-                    End If
-                    Return False
+                    Return TypeOf itmTree.Tag Is String AndAlso CStr(itmTree.Tag) = pArchivMember.GUID
                 End Function)
         End If
 

@@ -54,7 +54,7 @@ Partial Public Class Main
             _TreeViewItemsKategorien = New List(Of RadTreeViewItem)
 
             Dim i As Int32 = 0
-            Dim ArchivKategorien As List(Of ArchivKategorie) = ProjektData.GetArchivKategorien(ArchivKategorie.EnumKategorieArt.Standard, "")
+            Dim ArchivKategorien As List(Of ArchivKategorie) = ProjektData.GetArchivKategorien(ArchivKategorie.EnumKategorieArt.Eigene, "")
             For Each ArchivKategorie In ArchivKategorien
                 i += 1
                 ' The index gives unique names, e.g. the third category is "Kategorie_03". From

@@ -45,8 +45,8 @@ Partial Public Class Main
             End If
 
             Dim lintKategorieArt As Integer
-            ' Only categories of kind Archiv are read.
-            lintKategorieArt = ArchivKategorie.EnumKategorieArt.Archiv
+            ' All categories are read; the Preview\ filter below picks the ones that count.
+            lintKategorieArt = ArchivKategorie.EnumKategorieArt.Alle
 
             Dim lstrSortierung As String = ""
             Dim llstArchivKategorien As List(Of ArchivKategorie) = ProjektData.GetArchivKategorien(lintKategorieArt, lstrSortierung)

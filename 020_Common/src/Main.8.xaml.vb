@@ -369,15 +369,8 @@ Partial Public Class Main
             Dim moblVerlaufViewModel = New ObservableCollection(Of VerlaufViewModel)
             mlstTätigkeiten.ForEach(Sub(tätig)
 
-                                        Dim verlaufVM = New VerlaufViewModel()
-                                        ' Position is 1-based and follows the sorted order: the
-                                        ' count taken before Add gives 1, 2, 3 …
-                                        verlaufVM.Position = moblVerlaufViewModel.Count + 1
-                                        verlaufVM.Titel = tätig.Titel
-                                        verlaufVM.Datum = tätig.Datum
-                                        verlaufVM.Mitarbeiter = tätig.Mitarbeiter
-                                        verlaufVM.DateiPfadName = tätig.DateiName
-                                        verlaufVM.BereichDetail = tätig.BereichDetail
+                                        ' The view model shows the activity itself (title, file, date, employee).
+                                        Dim verlaufVM = New VerlaufViewModel(tätig)
                                         moblVerlaufViewModel.Add(verlaufVM)
 
                                     End Sub)

@@ -118,7 +118,7 @@ Partial Public Class Main
 
             'alle TreeViewItemsKategorien nach Dateien mit diesem Bereichdetail durchsuchen
             'TreeView definiert: Query, oder /Query|Subn/ oder /Query/subn
-            Dim eKategorieArt = ArchivKategorie.EnumKategorieArt.ProjekteRepGutachten ' Liste der Projektkategorien laden
+            Dim eKategorieArt = ArchivKategorie.EnumKategorieArt.Alle ' Liste der Projektkategorien laden
             ' Loaded once. Every lookup below searches this list, by InterneKategorie for built-in
             ' categories or by TreeViewItemGUID for custom ones.
             Dim listArchivKategorien As List(Of ArchivKategorie) = ProjektData.GetArchivKategorien(eKategorieArt, "")

@@ -160,7 +160,7 @@ Public Class Tätigkeiten
                 If Me._Tätigkeit.InterneKategorie = ArchivKategorie.EnumInterneKategorie.Besuch Then
                     .SelectedIndex = .Items.Count - 1
                 End If
-                Dim Kategorien As List(Of ArchivKategorie) = ProjektData.GetArchivKategorien(ArchivKategorie.EnumKategorieArt.Tätigkeit, "")
+                Dim Kategorien As List(Of ArchivKategorie) = ProjektData.GetArchivKategorien(ArchivKategorie.EnumKategorieArt.Alle, "")
                 For Each Kat As ArchivKategorie In Kategorien
                     If Kat.KategorieTyp = ArchivKategorie.EnumKategorieTyp.Taetigkeit Then
                         .Items.Add(New RadComboBoxItem() With {.Content = Kat.Bezeichnung, .Tag = Kat.Bezeichnung})

@@ -185,7 +185,7 @@ Partial Public Class Main
                 ' The member is matched by comparing the Tag strings of the tree items, and the
                 ' first match wins. Tags therefore need to be unique across ArchivMembers.
                 Dim ArchivMember As ArchivMember = AppSettings.ArchivMembers.FirstOrDefault(Function(tvi2)
-                                                                                                Return CType(tvi2.RadTreeViewItem.Tag, String) = tmp
+                                                                                                Return tvi2.GUID = tmp
                                                                                             End Function)
 
                 ' The overview helper is updated before SetTreeViewData runs, so everything it

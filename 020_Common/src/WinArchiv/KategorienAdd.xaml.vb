@@ -227,7 +227,7 @@ Public Class KategorienAdd
 
       'Kategorien laden
       strBereich = ""
-      arrKategorien = ProjektData.GetArchivKategorien(ArchivKategorie.EnumKategorieArt.System, strBereich)
+      arrKategorien = ProjektData.GetArchivKategorien(ArchivKategorie.EnumKategorieArt.Alle, strBereich)
 
       rccb = Me.radcboKategorien
       rccb.ItemsSource = arrKategorien

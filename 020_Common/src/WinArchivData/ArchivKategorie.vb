@@ -28,10 +28,9 @@ Public Class Tätigkeit
     Public Sub New()
     End Sub
 
-    ' Read and set by 020's activity dialogs and the history view: description, category name, area.
+    ' Read and set by 020's activity dialogs and category counts: description, category name.
     Public Property wr As String = ""
     Public Property Kategorie As String = ""
-    Public Property BereichDetail As Integer
 
     Public Sub New(ByVal penuKategorie As ArchivKategorie.EnumInterneKategorie)
         ' The first prefix becomes the activity text, so Rechnung gives "Projekt-Rechnung". For
