@@ -1438,3 +1438,10 @@ CREATE TABLE Plan_BZP_Projekte (
     [Pinned] bit NULL,
     [Arbeitsauftrag] bit NULL
 );
+
+-- 020 WinArchiv: reminders (Wiedervorlage) of calls and activities (ErinnerungRepository)
+CREATE TABLE Tat_Erinnerungen (
+    [TatNr] int IDENTITY(1,1) PRIMARY KEY,
+    [Datum] datetime NULL, [Mitarbeiter] nvarchar(50) NULL, [ProjektNr] nvarchar(20) NULL, [Erinnerungsart] int NULL,
+    [RecNrTaetigkeiten] int NULL, [Reparatur] bit NULL, [AnruflisteGUID] nvarchar(36) NULL
+);
