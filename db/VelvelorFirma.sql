@@ -1444,7 +1444,7 @@ CREATE TABLE Plan_BZP_Projekte (
     [Arbeitsauftrag] bit NULL
 );
 
--- 119 IxtaRex (Infocenter) and 130 WinReport (PDF forms of a project): the reminders of activities, calls (kind 6) and projects/repairs (kinds 1-5)
+-- 119 IxtaRex (Infocenter), 130 WinReport (PDF forms of a project) and 020 WinArchiv (Wiedervorlage): the reminders of activities, calls (kind 6) and projects/repairs (kinds 1-5)
 CREATE TABLE Tat_Erinnerungen (
     [TatNr] int IDENTITY(1,1) PRIMARY KEY,
     [Datum] datetime NULL,

@@ -14,3 +14,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PelbeRel")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenneTia")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchivDMS")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchiv")>
