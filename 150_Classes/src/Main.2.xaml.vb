@@ -32,7 +32,6 @@ Partial Public Class Main
 
 #Region "Declarations"
 
-    Public Shared Property DropDokuments As ObservableCollection(Of Object)
 
 #End Region
 

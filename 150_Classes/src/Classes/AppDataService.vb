@@ -58,7 +58,7 @@ Public Class AppDataService
             ' Two GUIDs A and B give "FirmenNr=n AND (d.DokumentGUID='A' OR d.DokumentGUID='B')".
             ' The parentheses keep the OR chain under the FirmenNr restriction.
             Dim strSql As String = $"FirmenNr={AppSettings.FirmenNr} AND (d.DokumentGUID='{String.Join("' OR d.DokumentGUID='", plisEscapedGUIDs)}')"
-            plisResult = AppSettings.DokuMan.GetDokumenteBySQL(strSql)
+            plisResult = AppSettings.DokuMan.GetDokumenteBySQL(strSql, False, False)
             ' The DMS interface reports errors through LastError rather than by throwing, so it is
             ' read right after the call.
             If Not String.IsNullOrEmpty(AppSettings.DokuMan.LastError) Then
@@ -97,7 +97,7 @@ Public Class AppDataService
     End Function
 
     Public Shared Function GetMitarbeiter() As List(Of Mitarbeiter)
-        Dim oRepository As New MitarbeiterRepository(AppSettings.DataAccess)
+        Dim oRepository As New VelvelorMitarbeiterRepository(AppSettings.DataAccess)
         Dim strError As String = ""
         Dim plisResult = oRepository.GetList(strError)
         If Not String.IsNullOrEmpty(strError) Then

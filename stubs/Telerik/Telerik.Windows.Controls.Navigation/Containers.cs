@@ -29,7 +29,23 @@ namespace Telerik.Windows.Controls
 
     public class RadPanelBar : TreeView { }
 
-    public class RadPanelBarItem : TreeViewItem { }
+    /// <summary>Panel bar item whose Collapsed/PreviewCollapsed events carry RadRoutedEventArgs; a handled preview keeps it open.</summary>
+    public class RadPanelBarItem : TreeViewItem
+    {
+        public static readonly new RoutedEvent CollapsedEvent = EventManager.RegisterRoutedEvent("Collapsed", RoutingStrategy.Bubble, typeof(RadRoutedEventHandler), typeof(RadPanelBarItem));
+        public static readonly RoutedEvent PreviewCollapsedEvent = EventManager.RegisterRoutedEvent("PreviewCollapsed", RoutingStrategy.Tunnel, typeof(RadRoutedEventHandler), typeof(RadPanelBarItem));
+        public new event RadRoutedEventHandler Collapsed { add => AddHandler(CollapsedEvent, value); remove => RemoveHandler(CollapsedEvent, value); }
+        public event RadRoutedEventHandler PreviewCollapsed { add => AddHandler(PreviewCollapsedEvent, value); remove => RemoveHandler(PreviewCollapsedEvent, value); }
+
+        protected override void OnCollapsed(RoutedEventArgs e)
+        {
+            var preview = new RadRoutedEventArgs(PreviewCollapsedEvent, this);
+            RaiseEvent(preview);
+            if (preview.Handled) { IsExpanded = true; return; }
+            base.OnCollapsed(e);
+            RaiseEvent(new RadRoutedEventArgs(CollapsedEvent, this));
+        }
+    }
 
     /// <summary>Tree view with a multi-selection list and a SelectionChanged event.</summary>
     public class RadTreeView : TreeView
@@ -43,6 +59,10 @@ namespace Telerik.Windows.Controls
         /// <summary>A single click on an item opens or closes it.</summary>
         public bool AutoChangeExpandAndCollapseOnSingleClick { get; set; }
         public bool AutoScrollToCurrentItem { get; set; }
+
+        /// <summary>Style of the items' check boxes (kept; the plain tree shows none).</summary>
+        public static readonly DependencyProperty CheckBoxStyleProperty = DependencyProperty.Register(nameof(CheckBoxStyle), typeof(Style), typeof(RadTreeView));
+        public Style CheckBoxStyle { get => (Style)GetValue(CheckBoxStyleProperty); set => SetValue(CheckBoxStyleProperty, value); }
 
         protected override void OnPreviewMouseLeftButtonUp(System.Windows.Input.MouseButtonEventArgs e)
         {

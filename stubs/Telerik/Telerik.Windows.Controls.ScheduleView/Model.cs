@@ -139,7 +139,8 @@ namespace Telerik.Windows.Controls.ScheduleView
         public virtual void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; RecurrencePattern = other.RecurrencePattern; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
     }
 
-    public class DragDropSlot : Slot { }
+    /// <summary>Destination slot of a drag: the slot and the appointment moved into it.</summary>
+    public class DragDropSlot : Slot { public IOccurrence Appointment { get; set; } }
 
     /// <summary>Payload of an appointment drag: the source collection and the dragged occurrences.</summary>
     public class ScheduleViewDragDropPayload

@@ -10,6 +10,9 @@ namespace Telerik.Windows.Controls
     /// <summary>Telerik toggle button: a plain WPF <see cref="ToggleButton"/>.</summary>
     public class RadToggleButton : ToggleButton { }
 
+    /// <summary>Telerik check box: a plain WPF <see cref="CheckBox"/>.</summary>
+    public class RadCheckBox : CheckBox { }
+
     public enum ButtonSizeVariant { Mini, Small, Normal, Large }
 
     /// <summary>Round button: a plain WPF <see cref="Button"/>.</summary>
