@@ -1542,3 +1542,28 @@ CREATE TABLE Plan_Zusatz_Info (
     [ZusatzInfoboard] varchar(100) NULL,
     [ArbeitsNotizen] ntext NULL
 );
+
+-- 150 WinGALLENEX (and 062 WinBZP): work orders, their categories and their dates on the planning board
+CREATE TABLE ArbAuf_Rubriken (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArbAufRubrikGUID] nvarchar(40) NULL,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Farbe] nvarchar(20) NULL,
+    [KurzBezeichnung] nvarchar(20) NULL
+);
+
+CREATE TABLE ArbAuf_Arbeitsauftraege (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArbeitsauftragGUID] nvarchar(40) NULL,
+    [DokumentGUID] nvarchar(40) NULL,
+    [ArbAufRubrikGUID] nvarchar(40) NULL,
+    [AdresseKey] nvarchar(50) NULL,
+    [AuftragKey] nvarchar(50) NULL
+);
+
+CREATE TABLE ArbAuf_Termine (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArbAufTerminGUID] nvarchar(40) NULL,
+    [ArbeitsauftragGUID] nvarchar(40) NULL,
+    [DatumZeit] datetime NULL
+);
