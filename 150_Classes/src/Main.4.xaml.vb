@@ -148,7 +148,7 @@ Partial Public Class Main
     ''' Geographische Karte anzeigen
     ''' </summary>
     ''' <remarks>opens the map with the address positions</remarks>
-    Private Async Function OpenAdressenKarteAsync() As Threading.Tasks.Task
+    Private Async Function OpenAdressenKarteAsync() As Task
         ' Only one map window may exist at a time.
         If IsNothing(_KarteWnd) = False Then
             Throw New InvalidOperationException(String.Format("Ungültiger Zustand: {0} ist nicht NULL.", NameOf(_KarteWnd)))

@@ -6,7 +6,7 @@ Imports System.Collections.Concurrent
 Imports Telerik.Windows.Controls
 Imports Telerik.Windows.Controls.Map
 Imports Common.VB.Dialogs
-Imports Geocoding
+Imports Address = Geocoding.Address
 
 Namespace Classes
   Public Class MapToolSet
