@@ -16,6 +16,7 @@ namespace Calvobex.GoogleMap.Features
 		/// </summary>
 		BubblePin = 0xA,
 		FoamPin = 0xB,
+		FillPin = FoamPin,
 		BallPin = 0xC,
 		AdvancedPin = 0xD,
 		SvgPin = 0xE,

@@ -13,6 +13,13 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
         /// <summary>
         /// Text is outside the marker.
         /// </summary>
-        Outside
+        Outside,
+
+        /// <summary>Left top, right top, left bottom, centre, right bottom.</summary>
+        LT,
+        RT,
+        LB,
+        CM,
+        RB
     }
 }

@@ -166,7 +166,7 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
             var tempFullName = Path.Combine(TempFolderPath, CommonConst.GetMarkerFileName(drawType, text, displaySettings.GetHashCode()));
             var canDispose = ImageDrawer.UseSynchronized<DrawableMarkerDisplaySettings>((gp, settings, convertText) =>
             {
-                var outerPathKey = "", innerPathkey = "";
+                string outerPathKey = "", innerPathkey = "";
                 var anchor = new Point(0, 0);
                 var bounds = new Rectangle();
 
