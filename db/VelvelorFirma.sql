@@ -973,7 +973,8 @@ CREATE TABLE SAdres_Adressen (
     [Homepage] nvarchar(100) NULL, [SAPKundenNr] nvarchar(15) NULL, [Stadtteil] nvarchar(40) NULL,
     [Mobil1] nvarchar(20) NULL, [Mobil2] nvarchar(20) NULL
 );
-CREATE TABLE SKunde_Bilder ([Kundennr] nvarchar(20) NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL);
+CREATE TABLE SKunde_Bilder ([RecordNr] int IDENTITY(1,1) PRIMARY KEY, [Kundennr] nvarchar(20) NULL, [Baustellennr] int NULL,
+    [Ansprechnr] int NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL, [Datum] nvarchar(10) NULL);
 CREATE TABLE Projek_Bilder ([PrjNr] nvarchar(20) NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL);
 CREATE TABLE Tat_Anrufliste (
     [RecordNr] int IDENTITY(1,1) PRIMARY KEY,
@@ -1452,3 +1453,43 @@ CREATE TABLE Tat_Erinnerungen (
     [RecNrTaetigkeiten] int NULL,
     [AnruflisteGUID] nvarchar(36) NULL
 );
+
+-- 129 GoogleMapsBemassung: measured lines and pictures of an address, per address group (SKunde_Bilder above)
+CREATE TABLE SKunde_BemassungsLinien (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY, [KundenNr] nvarchar(20) NULL, [BaustellenNr] int NULL,
+    [Bezeichnung] nvarchar(100) NULL, [Laenge] float NULL, [NeigungsWinkel] float NULL,
+    [StartpunktBreitengrad] float NULL, [StartpunktIndex] int NULL, [StartpunktLaengengrad] float NULL,
+    [EndpunktBreitengrad] float NULL, [EndpunktIndex] int NULL, [EndpunktLaengengrad] float NULL, [Auswahl] bit NULL
+);
+CREATE TABLE SInter_BemassungsLinien (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY, [KundenNr] nvarchar(20) NULL, [BaustellenNr] int NULL,
+    [Bezeichnung] nvarchar(100) NULL, [Laenge] float NULL, [NeigungsWinkel] float NULL,
+    [StartpunktBreitengrad] float NULL, [StartpunktIndex] int NULL, [StartpunktLaengengrad] float NULL,
+    [EndpunktBreitengrad] float NULL, [EndpunktIndex] int NULL, [EndpunktLaengengrad] float NULL, [Auswahl] bit NULL
+);
+CREATE TABLE SLiefe_BemassungsLinien (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY, [KundenNr] nvarchar(20) NULL, [BaustellenNr] int NULL,
+    [Bezeichnung] nvarchar(100) NULL, [Laenge] float NULL, [NeigungsWinkel] float NULL,
+    [StartpunktBreitengrad] float NULL, [StartpunktIndex] int NULL, [StartpunktLaengengrad] float NULL,
+    [EndpunktBreitengrad] float NULL, [EndpunktIndex] int NULL, [EndpunktLaengengrad] float NULL, [Auswahl] bit NULL
+);
+CREATE TABLE SArchi_BemassungsLinien (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY, [KundenNr] nvarchar(20) NULL, [BaustellenNr] int NULL,
+    [Bezeichnung] nvarchar(100) NULL, [Laenge] float NULL, [NeigungsWinkel] float NULL,
+    [StartpunktBreitengrad] float NULL, [StartpunktIndex] int NULL, [StartpunktLaengengrad] float NULL,
+    [EndpunktBreitengrad] float NULL, [EndpunktIndex] int NULL, [EndpunktLaengengrad] float NULL, [Auswahl] bit NULL
+);
+CREATE TABLE SAdres_BemassungsLinien (
+    [RecordNr] int IDENTITY(1,1) PRIMARY KEY, [KundenNr] nvarchar(20) NULL, [BaustellenNr] int NULL,
+    [Bezeichnung] nvarchar(100) NULL, [Laenge] float NULL, [NeigungsWinkel] float NULL,
+    [StartpunktBreitengrad] float NULL, [StartpunktIndex] int NULL, [StartpunktLaengengrad] float NULL,
+    [EndpunktBreitengrad] float NULL, [EndpunktIndex] int NULL, [EndpunktLaengengrad] float NULL, [Auswahl] bit NULL
+);
+CREATE TABLE SInter_Bilder ([RecordNr] int IDENTITY(1,1) PRIMARY KEY, [Kundennr] nvarchar(20) NULL, [Baustellennr] int NULL,
+    [Ansprechnr] int NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL, [Datum] nvarchar(10) NULL);
+CREATE TABLE SLiefe_Bilder ([RecordNr] int IDENTITY(1,1) PRIMARY KEY, [Kundennr] nvarchar(20) NULL, [Baustellennr] int NULL,
+    [Ansprechnr] int NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL, [Datum] nvarchar(10) NULL);
+CREATE TABLE SArchi_Bilder ([RecordNr] int IDENTITY(1,1) PRIMARY KEY, [Kundennr] nvarchar(20) NULL, [Baustellennr] int NULL,
+    [Ansprechnr] int NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL, [Datum] nvarchar(10) NULL);
+CREATE TABLE SAdres_Bilder ([RecordNr] int IDENTITY(1,1) PRIMARY KEY, [Kundennr] nvarchar(20) NULL, [Baustellennr] int NULL,
+    [Ansprechnr] int NULL, [Dateiname] nvarchar(255) NULL, [Notizen] nvarchar(max) NULL, [Datum] nvarchar(10) NULL);
