@@ -91,11 +91,11 @@ Public Class SQLDBInterface
             If CheckTables() Then
                 'zusätzlich auf Strukturen prüfen
                 If CheckStructures() Then
-                    ' These two are queued on every successful call. _UpdateAktionen is shared and
-                    ' never cleared, so actions queued by earlier calls run again.
+                    ' These two are queued on every successful call; the queue is emptied once it ran.
                     _UpdateAktionen.Add(UpdateAktion.ProjekteAktiviert)
                     _UpdateAktionen.Add(UpdateAktion.ProjekteBeginnEnde)
                     If _UpdateAktionen.Count > 0 Then UpdateDatabaseTables(_UpdateAktionen)
+                    _UpdateAktionen.Clear()
                 Else
                     bolReturn = False
                 End If

@@ -1,38 +1,8 @@
 // Stand-in for WPF (not the real product): the brushes, colours, image source and mouse cursor that 090 ProfiBuchen's view
-// model sets while it works (field colours, wait cursor). Nothing is drawn here: they only hold their values.
+// model sets while it works (field colours, wait cursor; Color, Brush, Cursor stand in PresentationCore.cs). Nothing is
+// drawn here: they only hold their values.
 namespace System.Windows.Media
 {
-    public struct Color
-    {
-        public byte A { get; set; }
-        public byte R { get; set; }
-        public byte G { get; set; }
-        public byte B { get; set; }
-
-        public static Color FromArgb(byte a, byte r, byte g, byte b) => new Color { A = a, R = r, G = g, B = b };
-
-        public static Color FromRgb(byte r, byte g, byte b) => FromArgb(255, r, g, b);
-    }
-
-    public static class Colors
-    {
-        public static Color White => Color.FromRgb(0xFF, 0xFF, 0xFF);
-        public static Color LightGreen => Color.FromRgb(0x90, 0xEE, 0x90);
-        public static Color LightPink => Color.FromRgb(0xFF, 0xB6, 0xC1);
-        public static Color LightGoldenrodYellow => Color.FromRgb(0xFA, 0xFA, 0xD2);
-    }
-
-    public abstract class Brush { }
-
-    public sealed class SolidColorBrush : Brush
-    {
-        public SolidColorBrush() { }
-
-        public SolidColorBrush(Color color) { Color = color; }
-
-        public Color Color { get; set; }
-    }
-
     public static class Brushes
     {
         public static SolidColorBrush White => new SolidColorBrush(Colors.White);
@@ -53,8 +23,6 @@ namespace System.Windows.Media.Imaging
 
 namespace System.Windows.Input
 {
-    public sealed class Cursor { }
-
     public static class Cursors
     {
         public static Cursor Wait { get; } = new Cursor();

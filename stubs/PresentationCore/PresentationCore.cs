@@ -64,6 +64,8 @@ namespace System.Windows.Media
         public static Color DarkRed => Color.FromRgb(139, 0, 0);
         public static Color LightCoral => Color.FromRgb(240, 128, 128);
         public static Color LightGreen => Color.FromRgb(144, 238, 144);
+        public static Color LightPink => Color.FromRgb(0xFF, 0xB6, 0xC1);
+        public static Color LightGoldenrodYellow => Color.FromRgb(0xFA, 0xFA, 0xD2);
     }
 
     public abstract class Brush { }
