@@ -2,102 +2,10 @@ Imports System.Windows
 Imports DataObjects
 Imports Telerik.Windows.Controls
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class DruckAuswahl
     Inherits System.Windows.Controls.UserControl
 
-    Friend WithEvents scrDruckAuswahl As System.Windows.Controls.ScrollViewer
-    Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
-    Friend WithEvents radcboDruckListen As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents stpExpanders As System.Windows.Controls.StackPanel
-    Friend WithEvents radexpDruckArbeitseinteilungTag As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintArbeitseinteilungTag As System.Windows.Controls.Button
-    Friend WithEvents radArbeitseinteilungTagFormatQuer As System.Windows.Controls.RadioButton
-    Friend WithEvents radArbeitseinteilungTagFormatHoch As System.Windows.Controls.RadioButton
-    Friend WithEvents radArbeitseinteilungTagFormatA4 As System.Windows.Controls.RadioButton
-    Friend WithEvents radArbeitseinteilungTagFormatA3 As System.Windows.Controls.RadioButton
-    Friend WithEvents radnumArbeitseinteilungTagAnzSpalten As Telerik.Windows.Controls.RadNumericUpDown
-    Friend WithEvents chkArbeitseinteilungTagBemerkSpalten As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckArbeitseinteilungWoche As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintArbeitseinteilungWoche As System.Windows.Controls.Button
-    Friend WithEvents radcboArbeiteinteilungWocheKW As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radArbeitseinteilungWocheFormatA4 As System.Windows.Controls.RadioButton
-    Friend WithEvents radArbeitseinteilungWocheFormatA3 As System.Windows.Controls.RadioButton
-    Friend WithEvents chkArbeitseinteilungWocheInklSamstag As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckTagesplanungProjektbezogen As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintTagesplanungProjektbezogen As System.Windows.Controls.Button
-    Friend WithEvents radgrdTagesPlanungProjektbezogen As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radgrdcolSelectProjekt As Telerik.Windows.Controls.GridViewColumn
-    Friend WithEvents radexpDruckKolonnenÜbersichtWoche As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintKolonnenübersichtWoche As System.Windows.Controls.Button
-    Friend WithEvents radcboKolonnenübersichtWocheKalenderwoche As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radKolonnenübersichtWocheFormatA4 As System.Windows.Controls.RadioButton
-    Friend WithEvents radKolonnenübersichtWocheFormatA3 As System.Windows.Controls.RadioButton
-    Friend WithEvents chkKolonnenübersichtWocheInklSamstag As System.Windows.Controls.CheckBox
-    Friend WithEvents chkKolonnenübersichtWocheSeitenumbruchKolonne As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckMitarbeiterÜbersichtMonat As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintMitarbeiterübersichtMonat As System.Windows.Controls.Button
-    Friend WithEvents radcboMitarbeiterübersichtMonat As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radexpDruckMitarbeiterÜbersichtJahr As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintMitarbeiterübersichtJahr As System.Windows.Controls.Button
-    Friend WithEvents radcboMitarbeiterÜbersichtJahr As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents chkMitarbeiterÜbersichtJahrQ1 As System.Windows.Controls.CheckBox
-    Friend WithEvents chkMitarbeiterÜbersichtJahrQ2 As System.Windows.Controls.CheckBox
-    Friend WithEvents chkMitarbeiterÜbersichtJahrQ3 As System.Windows.Controls.CheckBox
-    Friend WithEvents chkMitarbeiterÜbersichtJahrQ4 As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckAbwesenheitJahresübersicht As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintAbwesenheitJahresübersicht As System.Windows.Controls.Button
-    Friend WithEvents radcboStdProjekte As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboMitarbeiter As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboKalenderjahr As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents chkAbwesenheitJahresübersichtInklFeiertage As System.Windows.Controls.CheckBox
-    Friend WithEvents chkAbwesenheitJahresübersichtNurAktiveMA As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckDokumenationArbeitszeit As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintDokumentationArbeitszeit As System.Windows.Controls.Button
-    Friend WithEvents radcboMitarbeiterDokumentationArbeitszeit As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboMonatDokumentationArbeitszeit As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents chkNurAktiveMADokumentationArbeitszeit As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckZollListe As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintZollListe As System.Windows.Controls.Button
-    Friend WithEvents radcboMitarbeiterZollListe As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboMonatZollListe As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents chkNurAktiveMAZollListe As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckBilddoku As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintBildDoku As System.Windows.Controls.Button
-    Friend WithEvents radcboFormatBildDoku As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboProjektAuswahl As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radBildDokuKopftextRTF As System.Windows.Controls.RadioButton
-    Friend WithEvents radBildDokuKopftextNotizen As System.Windows.Controls.RadioButton
-    Friend WithEvents radBildDokuKopftextOhne As System.Windows.Controls.RadioButton
-    Friend WithEvents btnBildDokuKopftextRTF As System.Windows.Controls.Button
-    Friend WithEvents chkBildDokuBilderKomprimieren As System.Windows.Controls.CheckBox
-    Friend WithEvents hypBildDokuProjekteAktualisieren As System.Windows.Documents.Hyperlink
-    Friend WithEvents radexpDruckBautagebuchProjekt As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintBautagebuchProjekt As System.Windows.Controls.Button
-    Friend WithEvents radbtnBautagebuchProjektSuchen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents txbBautagebuchProjekt As System.Windows.Controls.TextBlock
-    Friend WithEvents hypBautagebücherProjekteSuchenMarkieren As System.Windows.Documents.Hyperlink
-    Friend WithEvents hypBautagebuchProjektSuchen As System.Windows.Documents.Hyperlink
-    Friend WithEvents radgrdBautagebuchÜbersicht As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radgrdcolSelect As Telerik.Windows.Controls.GridViewColumn
-    Friend WithEvents radexpDruckBautagebuchTagesplanung As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintBautagebuchTagesplanung As System.Windows.Controls.Button
-    Friend WithEvents radcboBTBVariante As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents chkBTBTätigkeiten As System.Windows.Controls.CheckBox
-    Friend WithEvents chkBTBProjektnotizen As System.Windows.Controls.CheckBox
-    Friend WithEvents chkBTBArbeitsnotizen As System.Windows.Controls.CheckBox
-    Friend WithEvents chkBTBArbeitsfortschritte As System.Windows.Controls.CheckBox
-    Friend WithEvents hypBautagebücherTagesplanungProjekteAktualisieren As System.Windows.Documents.Hyperlink
-    Friend WithEvents hypBautagebücherTagesplanungProjekteMarkieren As System.Windows.Documents.Hyperlink
-    Friend WithEvents radgrdBautagebuchTagesplanung As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radgrdcolSelectTagesplanung As Telerik.Windows.Controls.GridViewColumn
-    Friend WithEvents chkBTBDokuApp As System.Windows.Controls.CheckBox
-    Friend WithEvents radexpDruckProjektStundenNachweis As Telerik.Windows.Controls.RadExpander
-    Friend WithEvents btnPrintProjektStundenNachweis As System.Windows.Controls.Button
-    Friend WithEvents raddtpProjektStundenNachweisDatumVon As Telerik.Windows.Controls.RadDatePicker
-    Friend WithEvents raddtpProjektStundenNachweisDatumBis As Telerik.Windows.Controls.RadDatePicker
 
-    Private _contentLoaded As Boolean
 
     Public Sub New()
         InitializeComponent()

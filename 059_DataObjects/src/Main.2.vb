@@ -10,13 +10,6 @@ Imports SQL_DB_Interface
 Partial Public Class Main
     Inherits System.Windows.Window
 
-    Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
-    Friend WithEvents radcboKolonne As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboModus As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radcboitmModusMitarbeiter As Telerik.Windows.Controls.RadComboBoxItem
-    Friend WithEvents radgrdMitarbeiter As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radgrdFahrzeuge As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radgrdMaschinen As Telerik.Windows.Controls.RadGridView
 
     '#########################################################################################################################################
     '#########################################################################################################################################

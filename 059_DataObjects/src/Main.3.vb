@@ -13,17 +13,6 @@ Imports CheckBox = System.Windows.Controls.CheckBox
 Partial Public Class Main
     Inherits Window
 
-    Friend WithEvents rowÜbersicht As System.Windows.Controls.RowDefinition
-    Friend WithEvents radmnuitmVelvelorImportProjekt As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmTagMinus As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radtivProjekte As Telerik.Windows.Controls.RadTileView
-    Friend WithEvents ProjektAnsicht As ProjektAnsicht
-    Friend WithEvents ucWochenplanungProjekt As WochenplanungProjekt
-    Friend WithEvents ucWochenplanungMitarbeiter As WochenplanungMitarbeiter
-    Friend WithEvents chkÜbersichtAnzeigen As System.Windows.Controls.CheckBox
-    Friend WithEvents Jahresübersicht2 As Jahresübersicht
-    Friend WithEvents radpanFunktionsleiste As Telerik.Windows.Controls.RadPane
-    Friend WithEvents chkAlleProjekte As System.Windows.Controls.CheckBox
 
     ''' <summary>
     ''' Klick auf Button "Heute"

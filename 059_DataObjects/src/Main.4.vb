@@ -264,24 +264,6 @@ Handles btnDeleteNotizen.Click
 
 #Region "Fields - Controls"
 
-    Friend WithEvents radpanMain As Telerik.Windows.Controls.RadPaneGroup
-    Friend WithEvents rowNotizen As System.Windows.Controls.RowDefinition
-    Friend WithEvents radmnuMain As Telerik.Windows.Controls.RadMenu
-    Friend WithEvents radmnuitmProjektBearbeiten As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmProjektLöschen As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmUrlaubPlan As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmTagesplanKopieren As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmFehlzeiten As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmStdProjekteLohnart As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmVorbelegung As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmProjektImport As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmVelvelorImportReparatur As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmSchule As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmUnterricht As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmFerien As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmHeute As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmTagPlus As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmRefresh As Telerik.Windows.Controls.RadMenuItem
 
 #End Region
 

@@ -38,18 +38,6 @@ Partial Public Class Main
     ''' Main window. Startup checks and initialization run in ContentRendered, and the save and
     ''' upload steps run once in Closing.
     ''' </summary>
-    Friend WithEvents borWait As System.Windows.Controls.Border
-    Friend WithEvents txbInfoText As System.Windows.Controls.TextBlock
-    Friend WithEvents txtNotizen As System.Windows.Controls.TextBox
-    Friend WithEvents radtabPlanung As Telerik.Windows.Controls.RadTabControl
-    Friend WithEvents radtabitmPlanungDetail As Telerik.Windows.Controls.RadTabItem
-    Friend WithEvents radtabitmPlanungKomfort As Telerik.Windows.Controls.RadTabItem
-    Friend WithEvents radtabitmStundenerfassung As Telerik.Windows.Controls.RadTabItem
-    Friend WithEvents Stundenerfassung As Stundenerfassung
-    Friend WithEvents MitarbeiterJahresübersicht As MitarbeiterJahresübersicht
-    Friend WithEvents radcboBauleiter As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radgrdProjekte As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents ucDruckAuswahl As DruckAuswahl
 
     Private WithEvents BringProjektIntoVisibleViewTimer As DispatcherTimer
 

@@ -49,10 +49,9 @@ Partial Public Class Main
 #Region "Sonstige Sub's"
 
     ''' <summary>
-    ''' Only the NewWindow event of the Mitarbeiterplanung view triggers this refresh. A new window
-    ''' opened from any other view leaves the planning layout as it is.
+    ''' No view raises a NewWindow event; nothing calls this refresh.
     ''' </summary>
-    Private Sub NewWindowProjekte(sender As Object, e As EventArgs) Handles Mitarbeiterplanung.NewWindow
+    Private Sub NewWindowProjekte(sender As Object, e As EventArgs)
         UpdateLayoutPlanung()
     End Sub
 
@@ -71,11 +70,10 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
-    ''' One handler serves the delete requests of all six embedded views. The raising view is passed
-    ''' on unchanged as sender, so ProjektDelete receives that view and not this window. A view
-    ''' added later only takes part once it is listed in this Handles clause.
+    ''' The views' delete requests (ProjektDeleteWithFeedback) reach ProjektDelete through the
+    ''' AddHandler calls in New; no view raises a ProjektDeleteRequest event.
     ''' </summary>
-    Private Sub Projekt_DeleteRequest(sender As Object, e As EventArgs) Handles Stundenerfassung.ProjektDeleteRequest, ucMitarbeiterplanung.ProjektDeleteRequest, ucTagesplanung.ProjektDeleteRequest, ucWochenplanungProjekt.ProjektDeleteRequest, ucWochenplanungMitarbeiter.ProjektDeleteRequest, ProjektAnsicht.ProjektDeleteRequest
+    Private Sub Projekt_DeleteRequest(sender As Object, e As EventArgs)
         ProjektDelete(sender, e)
     End Sub
 
