@@ -185,7 +185,7 @@ Public Class Bautagebuch
 
                     Dim res = AppSettings.DokuManSrv.DokumentAuschecken(pBTB.DMSDokumentGUID, False)
 
-                    If res.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+                    If res.Result <> DokuManServiceResult.ResultCode.OK Then
                         res.ShowMsg(AppSettings.AppName)
                         Return False
                     End If
@@ -230,7 +230,7 @@ Public Class Bautagebuch
                     bolDokumentAusgecheckt = False
                     Dim resEinchecken = AppSettings.DokuManSrv.DokumentEinchecken(pBTB.DMSDokumentGUID)
 
-                    If resEinchecken.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+                    If resEinchecken.Result <> DokuManServiceResult.ResultCode.OK Then
                         resEinchecken.ShowMsg(AppSettings.AppName)
                         Return False
                     End If
@@ -246,7 +246,7 @@ Public Class Bautagebuch
                 ' without storing anything.
                 If bolDokumentAusgecheckt Then
                     Dim res = AppSettings.DokuManSrv.DokumentZuruecksetzen(pBTB.DMSDokumentGUID)
-                    If res.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+                    If res.Result <> DokuManServiceResult.ResultCode.OK Then
                         res.ShowMsg(AppSettings.AppName)
                     End If
                 End If
@@ -440,7 +440,7 @@ Public Class Bautagebuch
             ' Waits at most six rounds of 500 ms (about 3 s) for the PDF to appear. The loop exits
             ' once zähler reaches 6.
             Do While (Not File.Exists(strBtbFilePath))
-                Threading.Thread.Sleep(500)
+                System.Threading.Thread.Sleep(500)
                 zähler += 1
                 If zähler > 5 Then
                     Exit Do
@@ -491,7 +491,7 @@ Public Class Bautagebuch
 
                 Dim res As DokuManServiceResult = AppSettings.DokuManSrv.DokumentDateiAustauschen(pBTB.DMSDokumentGUID, strBtbFilePath, "")
 
-                If res.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+                If res.Result <> DokuManServiceResult.ResultCode.OK Then
                     res.ShowMsg(AppSettings.AppName)
                     Return False
                 End If
@@ -512,7 +512,7 @@ Public Class Bautagebuch
                     }
 
                 Dim res = AppSettings.DokuManSrv.DokumentHinzufuegen(dmsDokumentNew, strBtbFilePath)
-                If res.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+                If res.Result <> DokuManServiceResult.ResultCode.OK Then
                     res.ShowMsg(AppSettings.AppName)
                     Return False
                 End If
@@ -545,7 +545,7 @@ Public Class Bautagebuch
         Dim strCloudServerError = String.Empty
         Dim bolDokuAppFreigabe As Boolean = True 'ab 2023-05-15: nur die neue DokuApp unterstützen...
 
-        EvdaVelInterface.Instance.ProjektSynchroAktivierenUndSynchronisieren(pBTB.Projekt.PrjNr, pBTB.Projekt.Reparatur, strCloudServerError, bolDokuAppFreigabe)
+        EvdaVelInterface.Instance.ProjektSynchroAktivierenUndSynchronisieren(pBTB.Projekt.PrjNr, pBTB.Projekt.Reparatur, strCloudServerError)
 
         ' A non-empty error text after the call means synchronisation failed, and no upload is
         ' attempted. Text starting with "Fehler" is shown with the error icon, any other text as a
@@ -576,7 +576,7 @@ Public Class Bautagebuch
 
                 Dim res = AppSettings.DokuManSrv.DokumentUploaden(AppSettings.FirmenNr, pBTB.DMSDokumentGUID, stramDeviceID, strKundenNr, strOrdnerName, "I57", pBTB.Datum.ToString("dd.MM.yy"))
 
-                If res.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+                If res.Result <> DokuManServiceResult.ResultCode.OK Then
                     res.ShowMsg(AppSettings.AppName)
                     Return False
                 End If
@@ -812,7 +812,7 @@ Public Class Bautagebuch
 
         ' On failure the message is shown and an empty list is returned, so callers see the
         ' project as having no diaries.
-        If res.Result <> DokuManServiceResult.ResultTypes.JobOk Then
+        If res.Result <> DokuManServiceResult.ResultCode.OK Then
             res.ShowMsg(AppSettings.AppName)
             Return New List(Of Dokument)()
         End If

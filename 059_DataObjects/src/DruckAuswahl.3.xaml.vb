@@ -398,7 +398,7 @@ Partial Public Class DruckAuswahl
     If IsNothing(objCurrentMA) = False Then
       ' If the employee is not in the new list, for example after switching to active employees
       ' only, the selection becomes empty.
-      pradcboMAAuswahl.SelectedItem = lstMitarbeiter.FirstOrDefault(Function(fc) fc.MANr = objCurrentMA.MANr)
+      pradcboMAAuswahl.SelectedItem = lstMitarbeiter.FirstOrDefault(Function(fc) fc.Nummer = objCurrentMA.Nummer)
     End If
 
     ' When "alle Mitarbeiter" exists, an empty selection falls back to it.

@@ -100,7 +100,7 @@ Partial Public Class DruckAuswahl
         If IsNothing(AppSettings.Lizenzierung) Then
             StundNachweisChecked = False
         Else
-            StundNachweisChecked = AppSettings.Lizenzierung.IstModulAktiviert(EnumModuls.Mod301_ProjektStundenNachweis)
+            StundNachweisChecked = AppSettings.Lizenzierung.IstModulAktiviert(Common.VB.Classes.EnumModul.ProjektStundenNachweis)
         End If
         ' Collapsed also frees the layout space of the hours-report section, so the other
         ' expanders close up.

@@ -224,8 +224,8 @@ Partial Public Class Main
             AddHandler WinPlanerProjekt.ProjektAddNew, AddressOf ProjektAddNew
             AddHandler WinPlanerProjekt.ProjektDeleteWithFeedback, AddressOf ProjektDelete
 
-            AddHandler WochenplanungProjekt.ProjektDeleteWithFeedback, AddressOf ProjektDeleteWochenplanProjektArgs
-            AddHandler WochenplanungMitarbeiter.ProjektDeleteWithFeedback, AddressOf ProjektDeleteWochenplanMitarbeiterArgs
+            AddHandler WochenplanungProjekt.ProjektDeleteWithFeedback, AddressOf ProjektDelete
+            AddHandler WochenplanungMitarbeiter.ProjektDeleteWithFeedback, AddressOf ProjektDelete
 
             CheckUpgrade()
 
@@ -349,7 +349,7 @@ Partial Public Class Main
                                                 If Weekday(datDatumMaxNeu, FirstDayOfWeek.Sunday) = 1 Then
                                                     Continue Do
                                                 End If
-                                                If CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(datDatumMaxNeu) = True Then
+                                                If CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(datDatumMaxNeu, "") = True Then
                                                     Continue Do
                                                 End If
 

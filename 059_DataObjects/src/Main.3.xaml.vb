@@ -154,7 +154,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -177,7 +177,7 @@ Partial Public Class Main
         .MajorTickLength = New FixedTickProvider(New DateTimeInterval(0, 5, 0, 0, 0))
       End With
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -212,7 +212,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -231,7 +231,7 @@ Partial Public Class Main
       radmnuMain.IsEnabled = pbolIsEnabled
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -241,7 +241,7 @@ Partial Public Class Main
       Dim setColor As String = (DirectCast(sender, RadColorPicker).SelectedColor).ToString
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -256,7 +256,7 @@ Partial Public Class Main
       radobiProjekte.IsSelected = True 'Sicherstellen, dass Userkontrol auf TabItem2 ist
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -277,7 +277,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -294,7 +294,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -302,7 +302,7 @@ Partial Public Class Main
     Try
       radcboOutlookKalender.SelectedItem = Nothing
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -325,7 +325,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -390,7 +390,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -447,7 +447,7 @@ Partial Public Class Main
       SetProjektDataIntoView(Nothing, False)
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -483,7 +483,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 
@@ -498,7 +498,7 @@ Partial Public Class Main
         End If
       End If
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Function
 
@@ -529,7 +529,7 @@ Partial Public Class Main
       End If
 
     Catch ex As Exception
-      ShowErr(ex)
+      CdMsgBox.ShowErr(ex)
     End Try
   End Sub
 

@@ -294,8 +294,8 @@ Partial Public Class Main
                     .UserId = AppSettings.DataAccess.User,
                     .Password = AppSettings.DataAccess.Password
                     }
-            Dim mobjUserDbSettingsApp = New UserDbSettings(mobjDbConSettings, 0, SettingsDb.WinPlaner, UserScope.System)
-            Dim mobjUserDbSettingsClient = New UserDbSettings(mobjDbConSettings, 0, SettingsDb.Default, UserScope.System)
+            Dim mobjUserDbSettingsApp = New Calvario.Configuration.UserDbSettings(mobjDbConSettings, 0, SettingsDb.WinPlaner, UserScope.System)
+            Dim mobjUserDbSettingsClient = New Calvario.Configuration.UserDbSettings(mobjDbConSettings, 0, SettingsDb.Default, UserScope.System)
             AppSettings.AppLicenseChecker = New AppLicenseChecker(New INetConChecker,
                                                     mobjUserDbSettingsApp,
                                                     mobjUserDbSettingsClient,

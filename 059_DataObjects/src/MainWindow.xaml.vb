@@ -288,7 +288,7 @@ Partial Public Class Main
                     End If
 
                     ' Only hour and minute go to the picker. Seconds and the date are dropped.
-                    Dim pt1d As TimeSpan = New TimeSpan(DatePart(DateInterval.Hour, dtoPrjData.PrjStart), DatePart(DateInterval.Minute, dtoPrjData.PrjStart), 0)
+                    Dim pt1d As TimeSpan = New TimeSpan(DatePart(DateInterval.Hour, dtoPrjData.PrjStart.Value), DatePart(DateInterval.Minute, dtoPrjData.PrjStart.Value), 0)
                     uscPrjDetails.raddtpPrjBeginn.SelectedTime = pt1d
                     uscPrjDetails.txtNotizen.Text = dtoPrjData.Notizen
 

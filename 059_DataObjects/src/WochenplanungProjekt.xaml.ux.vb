@@ -475,11 +475,11 @@ Partial Public Class WochenplanungProjekt
                             ' and keeps the source planning. Move checks wage values on the source
                             ' day, deletes it, and then writes the target day.
                             Select Case xprj.DialogResult
-                                Case CopyOrMove.neither
+                                Case WochenplanCopyOrMove.DialogResultValue.Cancel
                                     Exit Sub
-                                Case CopyOrMove.copy
+                                Case WochenplanCopyOrMove.DialogResultValue.PlanungCopy
                                     'kopieren...
-                                Case CopyOrMove.move
+                                Case WochenplanCopyOrMove.DialogResultValue.PlanungMove
                                     ' The wage check only runs when the source day is in
                                     ' WochenplanungList. If it is not found, the delete below
                                     ' still runs.

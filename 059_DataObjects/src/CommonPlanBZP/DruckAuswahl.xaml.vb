@@ -11,7 +11,6 @@ Imports CommonPlanBZP.DataObjects
 Imports Telerik.Windows.Controls
 
 
-Namespace CommonPlanBZP
 Partial Public Class DruckAuswahl
     Inherits System.Windows.Controls.UserControl
 
@@ -363,4 +362,3 @@ Partial Public Class DruckAuswahl
 #End Region
 
 End Class
-End Namespace

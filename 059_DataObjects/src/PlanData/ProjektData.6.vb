@@ -122,7 +122,7 @@ Partial Public Class ProjektData
     ''' Deletes a whole project when pdatStichtag is Nothing, or only that one day otherwise. It
     ''' returns False without deleting anything while wage postings exist for that scope.
     ''' </summary>
-    Public Shared Function DeleteProjekt(ByVal pstrPrjNr As String, ByVal pbolReparatur As Boolean, ByVal pdatStichtag As Date?) As Boolean
+    Public Shared Function DeleteProjekt(ByVal pstrPrjNr As String, ByVal pbolReparatur As Boolean, Optional ByVal pdatStichtag As Date? = Nothing) As Boolean
         Try
             Dim strError As String = ""
             Dim dataLohnwerteZeitraum As DataSet = PlanBZPData.GetDataLohnwerteZeitraum(pdatStichtag, pdatStichtag, strError, pstrPrjNr, pbolReparatur, Nothing)

@@ -267,7 +267,7 @@ namespace Telerik.Windows.Controls
         public GridViewCell NewCell { get; }
     }
 
-    public class GridViewCellEditEndedEventArgs : EventArgs
+    public class GridViewCellEditEndedEventArgs : Telerik.Windows.RadRoutedEventArgs
     {
         public GridViewCell Cell { get; internal set; }
         public GridViewEditAction EditAction { get; internal set; }

@@ -233,7 +233,10 @@ namespace Telerik.Windows.Controls.GridView
             set { if (value != null) CurrentCell = new DataGridCellInfo(value.Item, value.Column); }
         }
 
-        public GridViewColumn CurrentColumnInfo => CurrentColumn as GridViewColumn;
+        public GridViewColumn CurrentColumnInfo => CurrentColumn;
+
+        /// <summary>The column of the current cell.</summary>
+        public new GridViewColumn CurrentColumn { get => base.CurrentColumn as GridViewColumn; set => base.CurrentColumn = value; }
 
         private GridViewCell CellOf(DataGridCellInfo info)
         {
@@ -388,7 +391,7 @@ namespace Telerik.Windows.Controls.GridView
             var action = e.EditAction == DataGridEditAction.Commit ? GridViewEditAction.Commit : GridViewEditAction.Cancel;
             Dispatcher.BeginInvoke(new Action(() => CellEditEnded?.Invoke(this, new GridViewCellEditEndedEventArgs
             {
-                Cell = cell, EditAction = action, EditingElement = e.EditingElement, OldData = old, NewData = cell?.Value
+                Source = this, Cell = cell, EditAction = action, EditingElement = e.EditingElement, OldData = old, NewData = cell?.Value
             })));
         }
 

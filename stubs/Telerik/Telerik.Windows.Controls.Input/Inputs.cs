@@ -15,6 +15,9 @@ namespace Telerik.Windows.Controls
     {
         [TypeConverter(typeof(LengthConverter))]
         public double DropDownHeight { get => MaxDropDownHeight; set => MaxDropDownHeight = double.IsNaN(value) ? SystemParameters.PrimaryScreenHeight / 3 : value; }
+
+        /// <summary>Text shown while nothing is selected (kept only).</summary>
+        public string EmptyText { get; set; }
     }
 
     public class RadComboBoxItem : ComboBoxItem { }

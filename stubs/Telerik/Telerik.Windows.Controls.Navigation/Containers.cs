@@ -158,6 +158,13 @@ namespace Telerik.Windows.Controls
         }
 
         public TileViewMaximizeMode MaximizeMode { get; set; } = TileViewMaximizeMode.ZeroOrOne;
+
+        /// <summary>Scrolls the tile of the item (or the tile itself) into view.</summary>
+        public void BringIntoView(object item)
+        {
+            var tile = item as FrameworkElement ?? ItemContainerGenerator.ContainerFromItem(item) as FrameworkElement;
+            tile?.BringIntoView();
+        }
         public bool IsItemSwappingEnabled { get; set; }
         public int ColumnsCount { get; set; }
         public GridLength RowHeight { get; set; }
@@ -205,6 +212,9 @@ namespace Telerik.Windows.Controls
 
     public class RadTileViewItem : ListBoxItem
     {
+        /// <summary>Template of the tile's header.</summary>
+        public DataTemplate HeaderTemplate { get; set; }
+
         public static readonly RoutedEvent TileStateChangedEvent = RadTileView.TileStateChangedEvent.AddOwner(typeof(RadTileViewItem));
         public event RadRoutedEventHandler TileStateChanged { add => AddHandler(TileStateChangedEvent, value); remove => RemoveHandler(TileStateChangedEvent, value); }
 

@@ -139,7 +139,11 @@ namespace Telerik.Windows.Controls.ScheduleView
         public virtual void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; RecurrencePattern = other.RecurrencePattern; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
     }
 
-    public class DragDropSlot : Slot { }
+    public class DragDropSlot : Slot
+    {
+        /// <summary>The appointment dragged over the slot, if any.</summary>
+        public IOccurrence Appointment { get; set; }
+    }
 
     /// <summary>Payload of an appointment drag: the source collection and the dragged occurrences.</summary>
     public class ScheduleViewDragDropPayload
@@ -189,7 +193,7 @@ namespace Telerik.Windows.Controls
         public override int GetHashCode() => (ResourceName ?? "").GetHashCode() ^ (ResourceType ?? "").GetHashCode();
     }
 
-    public class ResourceCollection : ObservableCollection<IResource> { }
+    public class ResourceCollection : ObservableCollection<object> { }
 
     public class TimeMarker
     {
@@ -253,7 +257,7 @@ namespace Telerik.Windows.Controls
             foreach (var a in dragged.Select(o => o.Appointment))
             {
                 a.Start += offset; a.End += offset;
-                if (slot.Resources.Count > 0) { a.Resources.Clear(); foreach (var r in slot.Resources) a.Resources.Add(r); }
+                if (slot.Resources.Count > 0) { a.Resources.Clear(); foreach (IResource r in slot.Resources) a.Resources.Add(r); }
             }
         }
 

@@ -146,6 +146,25 @@ namespace Telerik.Windows.Controls
     {
         public TimelineViewDefinition() { VisibleDays = 7; }
         public TimeSpan VisibleRange { get => TimeSpan.FromDays(VisibleDays); set => VisibleDays = Math.Max(1, (int)value.TotalDays); }
+        /// <summary>Spacing of the small and large ticks of the time ruler (kept only: the list shows no ruler).</summary>
+        public FixedTickProvider MinorTickLength { get; set; }
+        public FixedTickProvider MajorTickLength { get; set; }
+    }
+    /// <summary>A tick spacing of one fixed interval.</summary>
+    public class FixedTickProvider
+    {
+        public FixedTickProvider(DateTimeInterval interval) { Interval = interval; }
+        public DateTimeInterval Interval { get; }
+    }
+    /// <summary>An interval of minutes, hours, days, weeks and months.</summary>
+    public struct DateTimeInterval
+    {
+        public DateTimeInterval(int minutes, int hours, int days, int weeks, int months) { Minutes = minutes; Hours = hours; Days = days; Weeks = weeks; Months = months; }
+        public int Minutes { get; }
+        public int Hours { get; }
+        public int Days { get; }
+        public int Weeks { get; }
+        public int Months { get; }
     }
     public class AgendaViewDefinition : ViewDefinitionBase { }
 

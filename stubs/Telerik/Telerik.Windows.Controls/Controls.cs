@@ -138,14 +138,14 @@ namespace Telerik.Windows.Controls
     }
 
     public enum FluidContentControlState { Small, Normal, Large }
-    public enum FluidContentControlContentChangeMode { OnSizeChanged, Manual }
+    public enum ContentChangeMode { OnSizeChanged, Manual }
 
     /// <summary>Shows SmallContent, Content or LargeContent by <see cref="State"/>.</summary>
     public class RadFluidContentControl : ContentControl
     {
         public object SmallContent { get; set; }
         public object LargeContent { get; set; }
-        public FluidContentControlContentChangeMode ContentChangeMode { get; set; }
+        public ContentChangeMode ContentChangeMode { get; set; }
 
         public static readonly DependencyProperty StateProperty = DependencyProperty.Register(nameof(State), typeof(FluidContentControlState), typeof(RadFluidContentControl),
             new PropertyMetadata(FluidContentControlState.Normal));

@@ -47,3 +47,18 @@ namespace Telerik.Windows.Input.Touch
         public static bool IsTouchEnabled { get; set; } = true;
     }
 }
+
+namespace Telerik.Windows.Media.Imaging
+{
+    /// <summary>Saves an element as a picture file (a WPF render of its current size).</summary>
+    public static class ExportExtensions
+    {
+        public static void ExportToImage(this System.Windows.FrameworkElement element, string fileName, System.Windows.Media.Imaging.BitmapEncoder encoder)
+        {
+            var bitmap = new System.Windows.Media.Imaging.RenderTargetBitmap(System.Math.Max(1, (int)element.ActualWidth), System.Math.Max(1, (int)element.ActualHeight), 96, 96, System.Windows.Media.PixelFormats.Pbgra32);
+            bitmap.Render(element);
+            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(bitmap));
+            using (var file = System.IO.File.Create(fileName)) encoder.Save(file);
+        }
+    }
+}
