@@ -348,7 +348,7 @@ Partial Public Class Main
                         ' Collects each phase name once, in position order. Positions whose
                         ' BZPGUID matches no known phase are skipped.
                         If String.IsNullOrEmpty(dtoPrjPosData.BZPGUID) = False Then
-                            Dim dtoBaupahsen As DataObjectBauphase = AppSettings.Bauphasen.Find(Function(f) f.PrimKey = dtoPrjPosData.BZPGUID)
+                            Dim dtoBaupahsen As DataObjectBauphase = AppSettings.Bauphasen.Find(Function(f) f.BZPGUID = dtoPrjPosData.BZPGUID)
                             If Not IsNothing(dtoBaupahsen) Then
                                 If lstBauphasen.IndexOf(dtoBaupahsen.Bezeichnung) < 0 Then
                                     lstBauphasen.Add(dtoBaupahsen.Bezeichnung)

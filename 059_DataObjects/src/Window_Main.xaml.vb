@@ -173,7 +173,7 @@ Partial Public Class Main
                                 ' Only the first Leistung position with a non-empty BZPGUID is
                                 ' removed from BZP. This happens only after DeleteProjekt returned
                                 ' True, so a failed delete leaves the BZP entry in place.
-                                Dim objBZP As DataObjectProjektPosition = objProjektSelected.ItemsSource.Find(Function(fc As DataObjectProjektPosition) fc.BZPGUID <> String.Empty And fc.Typ = E_Positionstyp.Leistung)
+                                Dim objBZP As DataObjectProjektPosition = objProjektSelected.ItemsSource.Find(Function(fc As DataObjectProjektPosition) fc.BZPGUID <> String.Empty And fc.Typ = DataObjectProjektPosition.DataObjectProjektPositionTypen.Mitarb)
                                 If Not IsNothing(objBZP) Then
                                     BZPInterface.BZPGUID_Delete(objBZP.BZPGUID)
                                 End If
@@ -327,7 +327,7 @@ Partial Public Class Main
 
     Private Sub Event_radmnuitmFehlzeiten_Click(sender As Object, e As Telerik.Windows.RadRoutedEventArgs) Handles radmnuitmFehlzeiten.Click
         Try
-            Dim objFehlzeiten As New Fehlzeiten
+            Dim objFehlzeiten As New FehlzeitLöschen
             objFehlzeiten.ShowDialog()
             ' Absences only affect the day plan, so only that part is reloaded.
             SetDataTagesplanung()

@@ -43,7 +43,28 @@ namespace Microsoft.Office.Interop.Outlook
     public class PropertyAccessor { }
     public class RecurrencePattern { }
     public class TimeZone { }
-    public class UserProperties { }
+    public enum OlUserPropertyType { olText = 1 }
+
+    /// <summary>A named value the user put on an item.</summary>
+    public class UserProperty
+    {
+        public string Name { get; set; }
+        public object Value { get; set; }
+    }
+
+    /// <summary>The user's own named values of an item (kept in memory).</summary>
+    public class UserProperties
+    {
+        readonly System.Collections.Generic.Dictionary<string, UserProperty> _properties = new System.Collections.Generic.Dictionary<string, UserProperty>(StringComparer.OrdinalIgnoreCase);
+
+        public UserProperty Add(string name, OlUserPropertyType type)
+        {
+            if (!_properties.TryGetValue(name, out var property)) _properties[name] = property = new UserProperty { Name = name };
+            return property;
+        }
+
+        public UserProperty this[object index] => _properties.TryGetValue(index.ToString(), out var property) ? property : null;
+    }
 
     public partial class MailItem
     {
@@ -129,7 +150,7 @@ namespace Microsoft.Office.Interop.Outlook
         public string TaskSubject { get => Get(); set => Set(value); }
         public DateTime ToDoTaskOrdinal { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; }
+        public UserProperties UserProperties { get; set; } = new UserProperties();
         public string VotingOptions { get => Get(); set => Set(value); }
         public string VotingResponse { get => Get(); set => Set(value); }
         /// <summary>User interface or server action: does nothing here.</summary>
@@ -221,7 +242,7 @@ namespace Microsoft.Office.Interop.Outlook
         public TimeZone StartTimeZone { get; set; }
         public DateTime StartUTC { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; }
+        public UserProperties UserProperties { get; set; } = new UserProperties();
         /// <summary>User interface or server action: does nothing here.</summary>
         public void ClearRecurrencePattern() { }
         /// <summary>User interface or server action: does nothing here.</summary>
@@ -372,7 +393,7 @@ namespace Microsoft.Office.Interop.Outlook
         public string TTYTDDTelephoneNumber { get => Get(); set => Set(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
         public string UserCertificate { get => Get(); set => Set(value); }
-        public UserProperties UserProperties { get; set; }
+        public UserProperties UserProperties { get; set; } = new UserProperties();
         public string YomiCompanyName { get => Get(); set => Set(value); }
         public string YomiFirstName { get => Get(); set => Set(value); }
         public string YomiLastName { get => Get(); set => Set(value); }
@@ -453,7 +474,7 @@ namespace Microsoft.Office.Interop.Outlook
         public NameSpace Session { get; set; }
         public DateTime ToDoTaskOrdinal { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; }
+        public UserProperties UserProperties { get; set; } = new UserProperties();
         public int ActualWork { get => (int)GetInt(); set => Set(value.ToString()); }
         public string CardData { get => Get(); set => Set(value); }
         public bool Complete { get => Get() == "True"; set => Set(value.ToString()); }
@@ -557,7 +578,7 @@ namespace Microsoft.Office.Interop.Outlook
         public string TaskSubject { get => Get(); set => Set(value); }
         public DateTime ToDoTaskOrdinal { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; }
+        public UserProperties UserProperties { get; set; } = new UserProperties();
         /// <summary>User interface or server action: does nothing here.</summary>
         public void ClearConversationIndex() { }
         /// <summary>User interface or server action: does nothing here.</summary>
@@ -610,7 +631,7 @@ namespace Microsoft.Office.Interop.Outlook
         public OlSensitivity Sensitivity { get => (OlSensitivity)GetInt(); set => Set(((int)value).ToString()); }
         public NameSpace Session { get; set; }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; }
+        public UserProperties UserProperties { get; set; } = new UserProperties();
         /// <summary>User interface or server action: does nothing here.</summary>
         public void Display(object Modal = null) { }
         /// <summary>User interface or server action: does nothing here.</summary>
