@@ -208,7 +208,7 @@ Partial Public Class Main
                             If Not IsNothing(projekt.ItemsSource) Then
                                 ' Only the first position of type Projekteigenschaften that has a
                                 ' non-empty BZPGUID is looked up, and its BZP entry is deleted.
-                                Dim bzpProjekteigenschaften As DataObjects.DataObjectProjektPosition = projekt.ItemsSource.Find(Function(fc) fc.BZPGUID <> String.Empty And fc.Typ = DataObjectProjektPosition.DataObjectProjektPositionTypen.Mitarb)
+                                Dim bzpProjekteigenschaften As DataObjects.DataObjectProjektPosition = projekt.ItemsSource.Find(Function(fc) fc.BZPGUID <> String.Empty And fc.Typ = Settings.PositionTyp.Mitarbeiter)
                                 If Not IsNothing(bzpProjekteigenschaften) Then
                                     BZPInterface.BZPGUID_Delete(bzpProjekteigenschaften.BZPGUID)
                                 End If

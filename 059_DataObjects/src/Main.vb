@@ -396,6 +396,33 @@ Partial Public Class Main
         End Try
     End Function
 
+    ''' <summary>
+    ''' Komponenten initialisieren: fills the side lists (employees, vehicles, machines, crews, standard projects, site
+    ''' managers, print lists) from the company's data, as the master data window reloads them. False on an error.
+    ''' </summary>
+    Private Function InitControls() As Boolean
+        Try
+            AppSettings.Mitarbeiter = PlanData.ProjektData.GetDataMitarbeiter(False, True)
+            AppSettings.Fahrzeuge = PlanData.ProjektData.GetDataFahrzeugeMaschinen(True, True)
+            AppSettings.Maschinen = PlanData.ProjektData.GetDataFahrzeugeMaschinen(False, True)
+            radgrdMitarbeiter.ItemsSource = AppSettings.Mitarbeiter
+            radgrdFahrzeuge.ItemsSource = AppSettings.Fahrzeuge
+            radgrdMaschinen.ItemsSource = AppSettings.Maschinen
+            AppSettings.Kolonnen = PlanData.ProjektData.GetDataKolonnen(True)
+            radcboKolonne.ItemsSource = AppSettings.Kolonnen
+            If AppSettings.Kolonnen.Count > 0 Then radcboKolonne.SelectedIndex = 0
+            Dim strMsg As String = ""
+            AppSettings.ProjektListStandard = PlanData.ProjektData.GetDataProjektAuswahlStandard(strMsg)
+            radgrdProjekteStandard.ItemsSource = AppSettings.ProjektListStandard
+            SetAuswahlBauleiter()
+            DruckListenEinlesen()
+            Return True
+        Catch ex As Exception
+            CdMsgBox.ShowErr(ex)
+            Return False
+        End Try
+    End Function
+
     Private Sub InitLogging()
     End Sub
 

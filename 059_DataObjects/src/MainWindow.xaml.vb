@@ -465,7 +465,7 @@ Partial Public Class Main
 
                         ' FindAll returns a list even when nothing matches, so a project without
                         ' staff shows "0 Mitarb." and a tooltip of just "Mitarbeiter:".
-                        Dim mitarbs As List(Of DataObjectProjektPosition) = dtoPrj.ItemsSource.FindAll(Function(f) f.Typ = DataObjectProjektPosition.DataObjectProjektPositionTypen.Mitarb)
+                        Dim mitarbs As List(Of DataObjectProjektPosition) = dtoPrj.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter)
                         Dim zähler As Integer
                         If Not IsNothing(mitarbs) Then
                             pthTooltipText = "Mitarbeiter:"

@@ -173,7 +173,7 @@ Partial Public Class Main
                                 ' Only the first Leistung position with a non-empty BZPGUID is
                                 ' removed from BZP. This happens only after DeleteProjekt returned
                                 ' True, so a failed delete leaves the BZP entry in place.
-                                Dim objBZP As DataObjectProjektPosition = objProjektSelected.ItemsSource.Find(Function(fc As DataObjectProjektPosition) fc.BZPGUID <> String.Empty And fc.Typ = DataObjectProjektPosition.DataObjectProjektPositionTypen.Mitarb)
+                                Dim objBZP As DataObjectProjektPosition = objProjektSelected.ItemsSource.Find(Function(fc As DataObjectProjektPosition) fc.BZPGUID <> String.Empty And fc.Typ = Settings.PositionTyp.Mitarbeiter)
                                 If Not IsNothing(objBZP) Then
                                     BZPInterface.BZPGUID_Delete(objBZP.BZPGUID)
                                 End If

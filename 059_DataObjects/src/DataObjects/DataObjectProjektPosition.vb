@@ -182,11 +182,6 @@ Namespace DataObjects
 
         Public Property TLString As String
 
-        ''' <summary>Typ of a position: 0 a staff row (also the row that carries the BZP phase), 1 a vehicle.</summary>
-        Public Enum DataObjectProjektPositionTypen
-            Mitarb = 0
-        End Enum
-
         Public Property Typ As Int32
             Set(value As Int32)
                 Me._Typ = value
