@@ -20,9 +20,10 @@ namespace Telerik.Windows.Controls.ScheduleView
 
     public class DateSpan : IDateSpan
     {
+        protected DateSpan() { }
         public DateSpan(DateTime start, DateTime end) { Start = start; End = end; }
-        public DateTime Start { get; }
-        public DateTime End { get; }
+        public DateTime Start { get; set; }
+        public DateTime End { get; set; }
     }
 
     public interface IOccurrence : IDateSpan
@@ -124,14 +125,12 @@ namespace Telerik.Windows.Controls.ScheduleView
     }
 
     /// <summary>A span of time on some resources (a cell of the schedule).</summary>
-    public class Slot : IDateSpan
+    public class Slot : DateSpan
     {
         public Slot() { }
-        public Slot(DateTime start, DateTime end) { Start = start; End = end; }
+        public Slot(DateTime start, DateTime end) : base(start, end) { }
         public Slot(DateTime start, DateTime end, IEnumerable<IResource> resources) : this(start, end) { foreach (var r in resources) Resources.Add(r); }
         public Slot(IDateSpan span) : this(span.Start, span.End) { }
-        public DateTime Start { get; set; }
-        public DateTime End { get; set; }
         public bool IsReadOnly { get; set; }
         public ResourceCollection Resources { get; } = new ResourceCollection();
         public RecurrencePattern RecurrencePattern { get; set; }
