@@ -13,17 +13,6 @@ Imports CheckBox = System.Windows.Controls.CheckBox
 Partial Public Class Main
     Inherits Window
 
-    Friend WithEvents rowÜbersicht As System.Windows.Controls.RowDefinition
-    Friend WithEvents radmnuitmVelvelorImportProjekt As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmTagMinus As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radtivProjekte As Telerik.Windows.Controls.RadTileView
-    Friend WithEvents ProjektAnsicht As ProjektAnsicht
-    Friend WithEvents ucWochenplanungProjekt As WochenplanungProjekt
-    Friend WithEvents ucWochenplanungMitarbeiter As WochenplanungMitarbeiter
-    Friend WithEvents chkÜbersichtAnzeigen As System.Windows.Controls.CheckBox
-    Friend WithEvents Jahresübersicht2 As Jahresübersicht
-    Friend WithEvents radpanFunktionsleiste As Telerik.Windows.Controls.RadPane
-    Friend WithEvents chkAlleProjekte As System.Windows.Controls.CheckBox
 
     ''' <summary>
     ''' Klick auf Button "Heute"
@@ -219,7 +208,7 @@ Partial Public Class Main
                             If Not IsNothing(projekt.ItemsSource) Then
                                 ' Only the first position of type Projekteigenschaften that has a
                                 ' non-empty BZPGUID is looked up, and its BZP entry is deleted.
-                                Dim bzpProjekteigenschaften As DataObjects.DataObjectProjektPosition = projekt.ItemsSource.Find(Function(fc) fc.BZPGUID <> String.Empty And fc.Typ = PlanArtElement.Projekteigenschaften)
+                                Dim bzpProjekteigenschaften As DataObjects.DataObjectProjektPosition = projekt.ItemsSource.Find(Function(fc) fc.BZPGUID <> String.Empty And fc.Typ = Settings.PositionTyp.Mitarbeiter)
                                 If Not IsNothing(bzpProjekteigenschaften) Then
                                     BZPInterface.BZPGUID_Delete(bzpProjekteigenschaften.BZPGUID)
                                 End If

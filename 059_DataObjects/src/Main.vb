@@ -38,18 +38,6 @@ Partial Public Class Main
     ''' Main window. Startup checks and initialization run in ContentRendered, and the save and
     ''' upload steps run once in Closing.
     ''' </summary>
-    Friend WithEvents borWait As System.Windows.Controls.Border
-    Friend WithEvents txbInfoText As System.Windows.Controls.TextBlock
-    Friend WithEvents txtNotizen As System.Windows.Controls.TextBox
-    Friend WithEvents radtabPlanung As Telerik.Windows.Controls.RadTabControl
-    Friend WithEvents radtabitmPlanungDetail As Telerik.Windows.Controls.RadTabItem
-    Friend WithEvents radtabitmPlanungKomfort As Telerik.Windows.Controls.RadTabItem
-    Friend WithEvents radtabitmStundenerfassung As Telerik.Windows.Controls.RadTabItem
-    Friend WithEvents Stundenerfassung As Stundenerfassung
-    Friend WithEvents MitarbeiterJahresübersicht As MitarbeiterJahresübersicht
-    Friend WithEvents radcboBauleiter As Telerik.Windows.Controls.RadComboBox
-    Friend WithEvents radgrdProjekte As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents ucDruckAuswahl As DruckAuswahl
 
     Private WithEvents BringProjektIntoVisibleViewTimer As DispatcherTimer
 
@@ -306,8 +294,8 @@ Partial Public Class Main
                     .UserId = AppSettings.DataAccess.User,
                     .Password = AppSettings.DataAccess.Password
                     }
-            Dim mobjUserDbSettingsApp = New UserDbSettings(mobjDbConSettings, 0, SettingsDb.WinPlaner, UserScope.System)
-            Dim mobjUserDbSettingsClient = New UserDbSettings(mobjDbConSettings, 0, SettingsDb.Default, UserScope.System)
+            Dim mobjUserDbSettingsApp = New Calvario.Configuration.UserDbSettings(mobjDbConSettings, 0, SettingsDb.WinPlaner, UserScope.System)
+            Dim mobjUserDbSettingsClient = New Calvario.Configuration.UserDbSettings(mobjDbConSettings, 0, SettingsDb.Default, UserScope.System)
             AppSettings.AppLicenseChecker = New AppLicenseChecker(New INetConChecker,
                                                     mobjUserDbSettingsApp,
                                                     mobjUserDbSettingsClient,
@@ -404,6 +392,33 @@ Partial Public Class Main
         Catch ex As Exception
             Dim mstrErr As String = ""
             CdMsgBox.ShowErr(ex, mstrErr, MessageBoxButton.OK)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Komponenten initialisieren: fills the side lists (employees, vehicles, machines, crews, standard projects, site
+    ''' managers, print lists) from the company's data, as the master data window reloads them. False on an error.
+    ''' </summary>
+    Private Function InitControls() As Boolean
+        Try
+            AppSettings.Mitarbeiter = PlanData.ProjektData.GetDataMitarbeiter(False, True)
+            AppSettings.Fahrzeuge = PlanData.ProjektData.GetDataFahrzeugeMaschinen(True, True)
+            AppSettings.Maschinen = PlanData.ProjektData.GetDataFahrzeugeMaschinen(False, True)
+            radgrdMitarbeiter.ItemsSource = AppSettings.Mitarbeiter
+            radgrdFahrzeuge.ItemsSource = AppSettings.Fahrzeuge
+            radgrdMaschinen.ItemsSource = AppSettings.Maschinen
+            AppSettings.Kolonnen = PlanData.ProjektData.GetDataKolonnen(True)
+            radcboKolonne.ItemsSource = AppSettings.Kolonnen
+            If AppSettings.Kolonnen.Count > 0 Then radcboKolonne.SelectedIndex = 0
+            Dim strMsg As String = ""
+            AppSettings.ProjektListStandard = PlanData.ProjektData.GetDataProjektAuswahlStandard(strMsg)
+            radgrdProjekteStandard.ItemsSource = AppSettings.ProjektListStandard
+            SetAuswahlBauleiter()
+            DruckListenEinlesen()
+            Return True
+        Catch ex As Exception
+            CdMsgBox.ShowErr(ex)
             Return False
         End Try
     End Function

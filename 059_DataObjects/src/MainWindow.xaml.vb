@@ -288,7 +288,7 @@ Partial Public Class Main
                     End If
 
                     ' Only hour and minute go to the picker. Seconds and the date are dropped.
-                    Dim pt1d As TimeSpan = New TimeSpan(DatePart(DateInterval.Hour, dtoPrjData.PrjStart), DatePart(DateInterval.Minute, dtoPrjData.PrjStart), 0)
+                    Dim pt1d As TimeSpan = New TimeSpan(DatePart(DateInterval.Hour, dtoPrjData.PrjStart.Value), DatePart(DateInterval.Minute, dtoPrjData.PrjStart.Value), 0)
                     uscPrjDetails.raddtpPrjBeginn.SelectedTime = pt1d
                     uscPrjDetails.txtNotizen.Text = dtoPrjData.Notizen
 
@@ -348,7 +348,7 @@ Partial Public Class Main
                         ' Collects each phase name once, in position order. Positions whose
                         ' BZPGUID matches no known phase are skipped.
                         If String.IsNullOrEmpty(dtoPrjPosData.BZPGUID) = False Then
-                            Dim dtoBaupahsen As DataObjectBauphase = AppSettings.Bauphasen.Find(Function(f) f.PrimKey = dtoPrjPosData.BZPGUID)
+                            Dim dtoBaupahsen As DataObjectBauphase = AppSettings.Bauphasen.Find(Function(f) f.BZPGUID = dtoPrjPosData.BZPGUID)
                             If Not IsNothing(dtoBaupahsen) Then
                                 If lstBauphasen.IndexOf(dtoBaupahsen.Bezeichnung) < 0 Then
                                     lstBauphasen.Add(dtoBaupahsen.Bezeichnung)
@@ -465,7 +465,7 @@ Partial Public Class Main
 
                         ' FindAll returns a list even when nothing matches, so a project without
                         ' staff shows "0 Mitarb." and a tooltip of just "Mitarbeiter:".
-                        Dim mitarbs As List(Of DataObjectProjektPosition) = dtoPrj.ItemsSource.FindAll(Function(f) f.Typ = DataObjectProjektPosition.DataObjectProjektPositionTypen.Mitarb)
+                        Dim mitarbs As List(Of DataObjectProjektPosition) = dtoPrj.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter)
                         Dim zähler As Integer
                         If Not IsNothing(mitarbs) Then
                             pthTooltipText = "Mitarbeiter:"

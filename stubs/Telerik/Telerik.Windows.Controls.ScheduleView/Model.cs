@@ -20,9 +20,10 @@ namespace Telerik.Windows.Controls.ScheduleView
 
     public class DateSpan : IDateSpan
     {
+        protected DateSpan() { }
         public DateSpan(DateTime start, DateTime end) { Start = start; End = end; }
-        public DateTime Start { get; }
-        public DateTime End { get; }
+        public DateTime Start { get; set; }
+        public DateTime End { get; set; }
     }
 
     public interface IOccurrence : IDateSpan
@@ -124,14 +125,12 @@ namespace Telerik.Windows.Controls.ScheduleView
     }
 
     /// <summary>A span of time on some resources (a cell of the schedule).</summary>
-    public class Slot : IDateSpan
+    public class Slot : DateSpan
     {
         public Slot() { }
-        public Slot(DateTime start, DateTime end) { Start = start; End = end; }
+        public Slot(DateTime start, DateTime end) : base(start, end) { }
         public Slot(DateTime start, DateTime end, IEnumerable<IResource> resources) : this(start, end) { foreach (var r in resources) Resources.Add(r); }
         public Slot(IDateSpan span) : this(span.Start, span.End) { }
-        public DateTime Start { get; set; }
-        public DateTime End { get; set; }
         public bool IsReadOnly { get; set; }
         public ResourceCollection Resources { get; } = new ResourceCollection();
         public RecurrencePattern RecurrencePattern { get; set; }
@@ -190,7 +189,7 @@ namespace Telerik.Windows.Controls
         public override int GetHashCode() => (ResourceName ?? "").GetHashCode() ^ (ResourceType ?? "").GetHashCode();
     }
 
-    public class ResourceCollection : ObservableCollection<IResource> { }
+    public class ResourceCollection : ObservableCollection<object> { }
 
     public class TimeMarker
     {
@@ -254,7 +253,7 @@ namespace Telerik.Windows.Controls
             foreach (var a in dragged.Select(o => o.Appointment))
             {
                 a.Start += offset; a.End += offset;
-                if (slot.Resources.Count > 0) { a.Resources.Clear(); foreach (var r in slot.Resources) a.Resources.Add(r); }
+                if (slot.Resources.Count > 0) { a.Resources.Clear(); foreach (IResource r in slot.Resources) a.Resources.Add(r); }
             }
         }
 
