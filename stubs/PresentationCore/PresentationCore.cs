@@ -45,7 +45,10 @@ namespace System.Windows.Media
     /// <summary>An ARGB colour (the planner's colour settings and highlight brushes); written as "#AARRGGBB".</summary>
     public struct Color
     {
-        public byte A, R, G, B;
+        public byte A { get; set; }
+        public byte R { get; set; }
+        public byte G { get; set; }
+        public byte B { get; set; }
         public static Color FromArgb(byte a, byte r, byte g, byte b) => new Color { A = a, R = r, G = g, B = b };
         public static Color FromRgb(byte r, byte g, byte b) => FromArgb(255, r, g, b);
         public override string ToString() => $"#{A:X2}{R:X2}{G:X2}{B:X2}";
