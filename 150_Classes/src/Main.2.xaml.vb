@@ -292,7 +292,7 @@ Partial Public Class Main
             Dim termDate As New DateTime(DatePart(DateInterval.Year, termin.Start), DatePart(DateInterval.Month, termin.Start), DatePart(DateInterval.Day, termin.Start))
 
             Dim termGUID As String = termin.UniqueId
-            Dim selectedTermin As Common.VB.Data.Entities.ArbAufTermin = Classes.AppData.Termine.Find(Function(f) f.GUID = termGUID)
+            Dim selectedTermin As Common.VB.Data.Entities.ArbAufTermin = Classes.AppData.Termine.Find(Function(f) f.ArbAufTerminGUID = termGUID)
             If IsNothing(selectedTermin) Then Exit Sub
 
             Dim strPrjNr As String = String.Empty
@@ -382,7 +382,7 @@ Partial Public Class Main
 
             Dim selectedAppointment As Appointment = CType(Me.radschedTerminPlaner.SelectedAppointment, Appointment)
             Dim termGUID As String = selectedAppointment.Url
-            Dim selectedTermin As Common.VB.Data.Entities.ArbAufTermin = Classes.AppData.Termine.Find(Function(f) f.GUID = termGUID)
+            Dim selectedTermin As Common.VB.Data.Entities.ArbAufTermin = Classes.AppData.Termine.Find(Function(f) f.ArbAufTerminGUID = termGUID)
             If Not IsNothing(selectedTermin) Then
                 Dim t As TimeSpan = Me.raddtpPrjBeginn.SelectedTime.Value
                 ' The date is kept and only the time changes, with seconds set to zero. A date at
@@ -467,7 +467,7 @@ Partial Public Class Main
                 Dim selectedAppointment As Appointment = CType(Me.radschedTerminPlaner.SelectedAppointment, Appointment)
                 If IsNothing(selectedAppointment) Then Exit Sub
                 Dim termGUID As String = selectedAppointment.Url
-                Dim selectedTermin As Common.VB.Data.Entities.ArbAufTermin = Classes.AppData.Termine.Find(Function(f) f.GUID = termGUID)
+                Dim selectedTermin As Common.VB.Data.Entities.ArbAufTermin = Classes.AppData.Termine.Find(Function(f) f.ArbAufTerminGUID = termGUID)
                 If Not IsNothing(selectedTermin) Then
                     ' Prefills the picker with the appointment's current start, without seconds.
                     Dim t As TimeSpan = New TimeSpan(DatePart(DateInterval.Hour, selectedTermin.DatumZeit), DatePart(DateInterval.Minute, selectedTermin.DatumZeit), 0)

@@ -37,7 +37,7 @@ Partial Public Class Main
             Dim NewDesktopAlertManager As New RadDesktopAlertManager(pPosition)
             NewDesktopAlertManager.ShowAlert(NewAlert, True)
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
         End Try
 
     End Sub
@@ -48,14 +48,14 @@ Partial Public Class Main
             ' on the planner filling Url with that record number.
             Dim gudtApp = pApp.Url
 
-            Dim lenTerm As ArbAufTermin = AppData.Termine.Find(Function(fc) fc.RecordNr = gudtApp)
+            Dim lenTerm As ArbAufTermin = AppData.Termine.Find(Function(fc) fc.ArbAufTerminGUID = gudtApp)
             If IsNothing(lenTerm) Then Exit Sub
 
             Dim viwAA As ViewModels.ArbeitsauftragViewModel = AppData.Arbeitsauftraege.Find(Function(fc) fc.ArbeitsauftragGUID = lenTerm.ArbeitsauftragGUID)
             If IsNothing(viwAA) Then Exit Sub
 
             ' Any answer other than Yes aborts without touching the database.
-            If ShowMsg("Arbeitsauftrag: " & viwAA.AuftragKey & " (" & viwAA.Dokument?.Schlagworte & ") am: " & pApp.Start.ToString("dd.MM.yyy") & " löschen?",
+            If CdMsgBox.ShowMsg("Arbeitsauftrag: " & viwAA.AuftragKey & " (" & viwAA.Dokument?.Schlagworte & ") am: " & pApp.Start.ToString("dd.MM.yyy") & " löschen?",
                        "Sicherheitsabfrage...",
                        MessageBoxButton.YesNo, MessageBoxImage.Exclamation, MessageBoxResult.None) <> MessageBoxResult.Yes Then Exit Sub
 
@@ -66,7 +66,7 @@ Partial Public Class Main
             daoAT.Delete(lenTerm.RecordNr, stderror)
 
             If Not String.IsNullOrEmpty(stderror) Then
-                ShowMsg(stderror, "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                CdMsgBox.ShowMsg(stderror, "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
             Else
                 ' The cache entry is removed only after the database delete reported no error.
                 AppData.Termine.Remove(lenTerm)
@@ -81,7 +81,7 @@ Partial Public Class Main
                     ' success, so the grid does not show a status the document system does not
                     ' hold.
                     If Not AppSettings.DokuMan.DokumentDatenAktualisieren(viwAA.DokumentGUID, "ungeplant") Then
-                        ShowMsg("Status zurücksetzen fehlgeschlagen!", "Statusänderung...", AppSettings.DokuMan.LastError, "Details:", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                        CdMsgBox.ShowMsg("Status zurücksetzen fehlgeschlagen!", "Statusänderung...", AppSettings.DokuMan.LastError, "Details:", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
                     Else
                         If Not IsNothing(viwAA.Dokument) Then
                             viwAA.Dokument.BearbStatus = "ungeplant"
@@ -96,7 +96,7 @@ Partial Public Class Main
             Refresh()
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
         End Try
 
     End Sub
@@ -196,7 +196,7 @@ Partial Public Class Main
                                 Dim statusName As String = statusList(sitem.BearbStatusSelectedIndex)
                                 If statusName <> "geplant" Then
                                     If Not AppSettings.DokuMan.DokumentDatenAktualisieren(sitem.DokumentGUID, statusName) Then
-                                        ShowMsg("Statusänderung für Auftrag: " & sitem.AuftragKey & " fehlgeschlagen!", "Statusänderung...", AppSettings.DokuMan.LastError, "Details:", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                                        CdMsgBox.ShowMsg("Statusänderung für Auftrag: " & sitem.AuftragKey & " fehlgeschlagen!", "Statusänderung...", AppSettings.DokuMan.LastError, "Details:", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
                                     Else
                                         Dim chk1 As ViewModels.ArbeitsauftragViewModel = AppData.Arbeitsauftraege.Find(Function(q) q.ArbeitsauftragGUID = sitem.ArbeitsauftragGUID)
                                         If Not IsNothing(chk1) AndAlso Not IsNothing(chk1.Dokument) Then
@@ -246,7 +246,7 @@ Partial Public Class Main
             Return chklist.Count > 0
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
             Return False
         End Try
 
@@ -420,7 +420,7 @@ Partial Public Class Main
 
             Return Nothing
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
             Return Nothing
         End Try
 
@@ -449,7 +449,7 @@ Partial Public Class Main
 
                 Dim msg1 As String = "Die Schnittstelle zu WinArchivDMS konnte nicht initialisiert werden."
 
-                ShowMsg(msg1,
+                CdMsgBox.ShowMsg(msg1,
                         "Fehlermeldung",
                         msg1 & vbCrLf & vbCrLf & AppSettings.DokuMan.LastError,
                         "Details",
@@ -463,7 +463,7 @@ Partial Public Class Main
             Return True
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
             Return False
         End Try
 
@@ -479,9 +479,9 @@ Partial Public Class Main
         Try
             If IsNothing(radschedTerminPlaner.SelectedAppointment) Then Exit Sub
             Dim adp As Appointment = DirectCast(radschedTerminPlaner.SelectedAppointment, Appointment)
-            Dim gudtApp As Guid = adp.UniqueId
+            Dim gudtApp As String = adp.UniqueId
 
-            Dim lenTerm As ArbAufTermin = AppData.Termine.Find(Function(fc) fc.RecordNr = gudtApp)
+            Dim lenTerm As ArbAufTermin = AppData.Termine.Find(Function(fc) fc.ArbAufTerminGUID = gudtApp)
             If IsNothing(lenTerm) Then
 
                 Exit Sub
@@ -503,7 +503,7 @@ Partial Public Class Main
             pstrSchlagworte = viwAA.Dokument?.Schlagworte
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
         End Try
 
     End Sub
@@ -521,7 +521,7 @@ Partial Public Class Main
         If Not String.IsNullOrEmpty(daoLize.LastError) Then
 
             Dim msg1 As String = "Fehler beim Einlesen der Lizenz-Informationen"
-            ShowMsg(msg1,
+            CdMsgBox.ShowMsg(msg1,
                         "Fehlermeldung",
                         msg1 & vbCrLf & vbCrLf & daoLize.LastError,
                         "Details",
@@ -566,7 +566,7 @@ Partial Public Class Main
             RefreshAdressenKarteAsync()
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
         Finally
             ' Restores the cursor on the error path as well.
             Cursor = Nothing
@@ -617,7 +617,7 @@ Partial Public Class Main
 
 
         Catch ex As Exception
-            ShowErr(ex)
+            CdMsgBox.ShowErr(ex)
         End Try
 
     End Sub

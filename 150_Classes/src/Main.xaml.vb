@@ -26,69 +26,13 @@ Partial Public Class Main
     Inherits System.Windows.Window
     Implements IViewStateManagerClient
 
-    Dim _AuswahlDokuFilter As List(Of String)
-    Dim _BearbStatusFilter As List(Of String)
+    Dim _AuswahlDokuFilter As New List(Of String)
+    Dim _BearbStatusFilter As New List(Of String)
     Public Shared Property DropDokuments As ObjectModel.ObservableCollection(Of Object)
     Dim _KarteWnd As Views.KarteArbAufListWnd
     Dim _RubrikFilter As List(Of String)
     Dim _RubrikSelectionVM As ViewModels.RubrikSelectionViewModel
     Dim _BufferSearchString As String
-
-    Friend WithEvents grdLayoutRoot As System.Windows.Controls.Grid
-    Friend WithEvents colFunktionsleiste As System.Windows.Controls.ColumnDefinition
-    Friend WithEvents grdcolSchedule As System.Windows.Controls.ColumnDefinition
-    Friend WithEvents borHideProvideAppointmentsSoure As System.Windows.Controls.Border
-    Friend WithEvents lblLoadingInfo As System.Windows.Controls.Label
-    Friend WithEvents grdAuswahlAuftraege As System.Windows.Controls.Grid
-    Friend WithEvents radexpAuswahlArbAufBesBericht As Telerik.Windows.Controls.RadPanelBarItem
-    Friend WithEvents txbAuswahlArbAufBesBerichtHeader As System.Windows.Controls.TextBlock
-    Friend WithEvents radbtnAuswahlArbAufBesBerichtAlleAuswaehlen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnAuswahlArbAufBesBerichtUebernehmen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents lstAuswahlArbAufBesBericht As System.Windows.Controls.ListBox
-    Friend WithEvents radexpBearbStatus As Telerik.Windows.Controls.RadPanelBarItem
-    Friend WithEvents txbBearbStatusHeader As System.Windows.Controls.TextBlock
-    Friend WithEvents radbtnBearbStatusAlleAuswaehlen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnBearbStatusUebernehmen As Telerik.Windows.Controls.RadButton
-    Friend WithEvents lstBearbStatus As System.Windows.Controls.ListBox
-    Friend WithEvents radexpRubrik As Telerik.Windows.Controls.RadPanelBarItem
-    Friend WithEvents txbRubrikHeader As System.Windows.Controls.TextBlock
-    Friend WithEvents ucRubrikSelection As Views.RubrikSelection
-    Friend WithEvents radgrdArbeitsauftraege As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents radconmnuArbAuf As Telerik.Windows.Controls.RadContextMenu
-    Friend WithEvents grdSchedule As System.Windows.Controls.Grid
-    Friend WithEvents rowMenu As System.Windows.Controls.RowDefinition
-    Friend WithEvents rowArbAuf As System.Windows.Controls.RowDefinition
-    Friend WithEvents rowSplitter1 As System.Windows.Controls.RowDefinition
-    Friend WithEvents rowMitarbeiter As System.Windows.Controls.RowDefinition
-    Friend WithEvents rowSplitter2 As System.Windows.Controls.RowDefinition
-    Friend WithEvents rowFooter As System.Windows.Controls.RowDefinition
-    Friend WithEvents radmnuMain As Telerik.Windows.Controls.RadMenu
-    Friend WithEvents radmnuitmRefresh As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmToday As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmCheckStatus As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmKonfig As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuitmMap As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents colSchedule As System.Windows.Controls.ColumnDefinition
-    Friend WithEvents radschedTerminPlaner As Telerik.Windows.Controls.RadScheduleView
-    Friend WithEvents radschedViewTimeLineArbAuf As Telerik.Windows.Controls.TimelineViewDefinition
-    Friend WithEvents radctmElements As Telerik.Windows.Controls.RadContextMenu
-    Friend WithEvents radmnuElement_Delete As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuElement_StartTime As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents raddtpPrjBeginn As Telerik.Windows.Controls.RadDateTimePicker
-    Friend WithEvents radbtnPrjBeginnClose As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radmnuElement_Rubrik As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radmnuElement_Mitarbeiter As Telerik.Windows.Controls.RadMenuItem
-    Friend WithEvents radgrdMitarbeiterZuordnung As Telerik.Windows.Controls.RadGridView
-    Friend WithEvents txbInfoMitarbeiterZuordnung As System.Windows.Controls.TextBlock
-    Friend WithEvents radbtnMitarbeiterZuordnungOK As Telerik.Windows.Controls.RadButton
-    Friend WithEvents radbtnMitarbeiterZuordnungCancel As Telerik.Windows.Controls.RadButton
-    Friend WithEvents colScheduleMitarbeiter As System.Windows.Controls.ColumnDefinition
-    Friend WithEvents radschedMitarbeiter As Telerik.Windows.Controls.RadScheduleView
-    Friend WithEvents radschedViewTimeLineMitarbeiter As Telerik.Windows.Controls.TimelineViewDefinition
-    Friend WithEvents chkFunktionsleiste As System.Windows.Controls.CheckBox
-    Friend WithEvents radsldAnsicht As Telerik.Windows.Controls.RadSlider
-    Friend WithEvents ucWetterVorhersage As Views.WetterVorhersage
-    Private _contentLoaded As Boolean
 
 #Region "Public Properties"
     Public ReadOnly Property VSM() As Common.VB.Classes.ViewStateManager.ViewStateManager Implements IViewStateManagerClient.VSM
@@ -136,8 +80,8 @@ Partial Public Class Main
             Dim oArbAufRepo = New ArbeitsauftragRepository(AppSettings.DataAccess)
             ' Only RecordNr and ArbAufRubrikGUID are listed, and only these two are set on the
             ' entity passed to Update below.
-            oArbAufRepo.PropertiesFilter.Add(NameOf(ArbeitsauftragRepository.ArbeitsauftragProps.RecordNr))
-            oArbAufRepo.PropertiesFilter.Add(NameOf(ArbeitsauftragRepository.ArbeitsauftragProps.ArbAufRubrikGUID))
+            oArbAufRepo.PropertiesFilter.Add(NameOf(Arbeitsauftrag.RecordNr))
+            oArbAufRepo.PropertiesFilter.Add(NameOf(Arbeitsauftrag.ArbAufRubrikGUID))
             ' Each selected Object is cast to ArbeitsauftragViewModel. Any other row type throws
             ' InvalidCastException, which the Catch below shows.
             For Each oArbAuf As ViewModels.ArbeitsauftragViewModel In oArbAufList
@@ -182,14 +126,14 @@ Partial Public Class Main
                 Dim strSelTerminGUID = oSelAppoint.Url
                 Dim oSelTermin = AppData.Termine.Find(Function(a) a.ArbAufTerminGUID = strSelTerminGUID)
                 If Not IsNothing(oSelTermin) Then
-                    Dim oArbAuf = AppData.Arbeitsauftraege.Find(Function(o) o.RecordNr = oSelTermin.ArbAufRecNr)
+                    Dim oArbAuf = AppData.Arbeitsauftraege.Find(Function(o) o.ArbeitsauftragGUID = oSelTermin.ArbeitsauftragGUID)
                     If Not IsNothing(oArbAuf) Then
 
                         'Änderung in der Datebank durchführen
                         Dim strErr As String = ""
                         Dim oArbAufRepo = New ArbeitsauftragRepository(AppSettings.DataAccess)
-                        oArbAufRepo.PropertiesFilter.Add(NameOf(ArbeitsauftragRepository.ArbeitsauftragProps.RecordNr))
-                        oArbAufRepo.PropertiesFilter.Add(NameOf(ArbeitsauftragRepository.ArbeitsauftragProps.ArbAufRubrikGUID))
+                        oArbAufRepo.PropertiesFilter.Add(NameOf(Arbeitsauftrag.RecordNr))
+                        oArbAufRepo.PropertiesFilter.Add(NameOf(Arbeitsauftrag.ArbAufRubrikGUID))
                         With oArbAufRepo
                             ' Only one order is affected here, so there is no loop to leave.
                             ' Refresh runs even after the error message.
@@ -299,7 +243,7 @@ Partial Public Class Main
                     Dim lstBereitsEingeplanteTermine As List(Of ArbAufTermin)
                     ' Appointments are matched by ArbAufGUID against the order's DokumentGUID,
                     ' taken from the AppData.Termine list.
-                    lstBereitsEingeplanteTermine = AppData.Termine.FindAll(Function(v) v.ArbAufGUID = oArbAuf.DokumentGUID)
+                    lstBereitsEingeplanteTermine = AppData.Termine.FindAll(Function(v) v.ArbeitsauftragGUID = oArbAuf.ArbeitsauftragGUID)
                     If lstBereitsEingeplanteTermine.Count > 0 Then
                         If CdMsgBox.ShowMsg("Für diesen " & If(oArbAuf.IstArbeitsauftrag, "Arbeitsauftrag ", "Besuchsbericht ") & "wurden bereits Termine (Planungen) vorgenommen." & vbCrLf _
                                             & "Sollen diese gelöscht werden?",
@@ -409,7 +353,7 @@ Partial Public Class Main
                 ' The checkbox Tag must hold the ArbeitnehmerGUID, and ItemsSource must be a
                 ' List(Of MitarbeiterSelection). Otherwise the exception is caught and shown.
                 Dim strMitarbSelGUID As String = CType(sender, CheckBox).Tag.ToString
-                Dim oMitarbSelection As MitarbeiterSelection = CType(radgrdMitarbeiterZuordnung.ItemsSource, List(Of MitarbeiterSelection)).Find(Function(m) m.ArbeitnehmerGUID = strMitarbSelGUID)
+                Dim oMitarbSelection As MitarbeiterSelection = CType(radgrdMitarbeiterZuordnung.ItemsSource, List(Of MitarbeiterSelection)).Find(Function(m) m.Mitarbeiter.MitarbeiterGUID = strMitarbSelGUID)
                 If Not IsNothing(oMitarbSelection) Then
                     ' This only flags the entry as changed and saves nothing here. An unknown GUID
                     ' is ignored.

@@ -140,7 +140,7 @@ Partial Public Class Main
         Try
             ' An order may be booked only once per calendar day. Only the date part is compared,
             ' so a second booking at another time on the same day is rejected too.
-            If Not IsNothing(AppData.Termine.Find(Function(x) x.SchluesselArbAuf = pArbAuf.AuftragKey AndAlso x.DatumZeit.Date = pdatTermin.Date)) Then
+            If Not IsNothing(AppData.Termine.Find(Function(x) x.ArbeitsauftragGUID = pArbAuf.ArbeitsauftragGUID AndAlso x.DatumZeit.Date = pdatTermin.Date)) Then
                 ' The message needs the order's key and keywords. If the order is not in
                 ' AppData.Arbeitsauftraege, the duplicate is refused without a message.
                 Dim ArbAuf As ViewModels.ArbeitsauftragViewModel = AppData.Arbeitsauftraege.Find(Function(x) x.ArbeitsauftragGUID = pArbAuf.ArbeitsauftragGUID)
@@ -226,5 +226,84 @@ Partial Public Class Main
 
         Return Ret
     End Function
+
+    Public Sub New()
+        InitializeComponent()
+        _RubrikSelectionVM = New ViewModels.RubrikSelectionViewModel
+        AddHandler _RubrikSelectionVM.SelectionConfirmed, Sub() radexpRubrik.CollapseAll()
+        ucRubrikSelection.DataContext = _RubrikSelectionVM
+    End Sub
+
+    ''' <summary>
+    ''' Joins the drag source (order grid), the drop target (planner) and DragDropDataConverter's events to this window;
+    ''' False detaches what True attached.
+    ''' </summary>
+    Private Sub AddRemoveEventHandler(pbolAddEventHandler As Boolean)
+        If pbolAddEventHandler Then
+            Telerik.Windows.DragDrop.DragDropManager.AddDragInitializeHandler(radgrdArbeitsauftraege, AddressOf Evt_OnDragInitialize)
+            Telerik.Windows.DragDrop.DragDropManager.AddGiveFeedbackHandler(radgrdArbeitsauftraege, AddressOf Evt_OnGiveFeedback)
+            Telerik.Windows.DragDrop.DragDropManager.AddDragDropCompletedHandler(radgrdArbeitsauftraege, AddressOf Evt_OnDragCompleted)
+            Telerik.Windows.DragDrop.DragDropManager.AddDropHandler(radschedTerminPlaner, AddressOf Evt_OnDrop)
+            AddHandler DragDropDataConverter.UpdateAfterDragDrop, AddressOf Evt_UpdateAfterDropEvent
+            AddHandler DragDropDataConverter.RefreshAfterDragDrop, AddressOf Evt_RefreshAfterDropEvent
+            AddHandler chkFunktionsleiste.Checked, AddressOf Evt_chkFunktionsleiste_CheckedChanged
+            AddHandler chkFunktionsleiste.Unchecked, AddressOf Evt_chkFunktionsleiste_CheckedChanged
+            AddHandler radsldAnsicht.ValueChanged, AddressOf Evt_radsldAnsicht_ValueChanged
+        Else
+            Telerik.Windows.DragDrop.DragDropManager.RemoveDragInitializeHandler(radgrdArbeitsauftraege, AddressOf Evt_OnDragInitialize)
+            Telerik.Windows.DragDrop.DragDropManager.RemoveGiveFeedbackHandler(radgrdArbeitsauftraege, AddressOf Evt_OnGiveFeedback)
+            Telerik.Windows.DragDrop.DragDropManager.RemoveDragDropCompletedHandler(radgrdArbeitsauftraege, AddressOf Evt_OnDragCompleted)
+            Telerik.Windows.DragDrop.DragDropManager.RemoveDropHandler(radschedTerminPlaner, AddressOf Evt_OnDrop)
+            RemoveHandler DragDropDataConverter.UpdateAfterDragDrop, AddressOf Evt_UpdateAfterDropEvent
+            RemoveHandler DragDropDataConverter.RefreshAfterDragDrop, AddressOf Evt_RefreshAfterDropEvent
+            RemoveHandler chkFunktionsleiste.Checked, AddressOf Evt_chkFunktionsleiste_CheckedChanged
+            RemoveHandler chkFunktionsleiste.Unchecked, AddressOf Evt_chkFunktionsleiste_CheckedChanged
+            RemoveHandler radsldAnsicht.ValueChanged, AddressOf Evt_radsldAnsicht_ValueChanged
+        End If
+    End Sub
+
+    Private Sub Evt_radsldAnsicht_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double))
+        AppData.Einstellungen.TerminPlanerAnsichtWochen = CInt(radsldAnsicht.Value)
+    End Sub
+
+    ''' <summary>An appointment moved on the planner (sender: its ArbAufTermin): redraw.</summary>
+    Private Sub Evt_RefreshAfterDropEvent(sender As Object, e As EventArgs)
+        Try
+            RefreshTerminPlaner()
+            AlertInfo("Info Arbeitsauftrag...", "Auftrag verlegt auf: " & CType(sender, ArbAufTermin).DatumZeit.ToString("dd.MM.yyyy"), 3000, AlertScreenPosition.TopCenter)
+        Catch ex As Exception
+            CdMsgBox.ShowErr(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Orders dropped on a day (sender: the day): each selected order, all of them "ungeplant", gets an appointment
+    ''' (TerminAdd) and its document the status "geplant".
+    ''' </summary>
+    Private Sub Evt_UpdateAfterDropEvent(sender As Object, e As EventArgs)
+        Try
+            Dim datTermin As Date = CType(sender, Date)
+            Dim lisArbAuf = radgrdArbeitsauftraege.SelectedItems.Cast(Of ViewModels.ArbeitsauftragViewModel)().ToList()
+            Dim oNichtUngeplant = lisArbAuf.Find(Function(a) a.Dokument?.BearbStatus <> "ungeplant")
+            If Not IsNothing(oNichtUngeplant) Then
+                CdMsgBox.ShowMsg("Zuordnung ist nur bei ungeplanten Aufträgen zulässig!" & vbCrLf & "Der Bearbeitungsstatus des Auftrages: " & oNichtUngeplant.AuftragKey & " = " & oNichtUngeplant.Dokument?.BearbStatus & ".",
+                                 "Statusänderung...", MessageBoxButton.OK, MessageBoxImage.Error)
+                Exit Sub
+            End If
+            For Each oArbAuf In lisArbAuf
+                If TerminAdd(oArbAuf, datTermin) Then
+                    If Not AppSettings.DokuMan.DokumentDatenAktualisieren(oArbAuf.DokumentGUID, "geplant") Then
+                        CdMsgBox.ShowMsg("Statusänderung für Auftrag: " & oArbAuf.AuftragKey & " fehlgeschlagen!", "Statusänderung...",
+                                         AppSettings.DokuMan.LastError, "Details:", MessageBoxButton.OK, MessageBoxImage.Error)
+                    ElseIf Not IsNothing(oArbAuf.Dokument) Then
+                        oArbAuf.Dokument.BearbStatus = "geplant"
+                    End If
+                End If
+            Next
+            Refresh()
+        Catch ex As Exception
+            CdMsgBox.ShowErr(ex)
+        End Try
+    End Sub
 
 End Class

@@ -13,7 +13,7 @@ Imports ViewModels
 Imports Classes
 Imports Common.VB.Classes.WeatherForecast
 Imports Common.VB.Classes.Geocoding
-Imports Codex.OpenWeatherMap.Contract
+Imports Calvario.OpenWeatherMap.Contract
 
 #End Region
 
@@ -87,9 +87,9 @@ Partial Public Class Main
 
             ' Provider, geocoder factory and service are built anew on every refresh. 7 is the
             ' number of forecast days requested from the provider.
-            Dim objProvider As New OpenWeatherForecastProvider(strNKZ, 7, Consts.WeatherIconStyle.Color)
+            Dim objProvider As New OpenWeatherForecastProvider(strNKZ, 7, Consts.WeatherIconStyle.Colored)
             Dim objGeocoderFactory As New GeocoderFactory()
-            Dim objService As New WeatherForecastService(objProvider, objGeocoderFactory)
+            Dim objService As New WeatherForecastService(objProvider)
             Dim lstWetter As List(Of WeatherInfo) = Await objService.GetWeatherForecastAsync(strPLZ, strNKZ)
 
             ' Loading is switched off before the entries are added. A Nothing result makes ForEach

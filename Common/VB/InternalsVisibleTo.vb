@@ -15,3 +15,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenneTia")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchivDMS")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchiv")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinGALLENEX")>

@@ -36,6 +36,12 @@ namespace Telerik.Windows.Controls
         public static readonly RoutedEvent PreviewCollapsedEvent = EventManager.RegisterRoutedEvent("PreviewCollapsed", RoutingStrategy.Tunnel, typeof(RadRoutedEventHandler), typeof(RadPanelBarItem));
         public new event RadRoutedEventHandler Collapsed { add => AddHandler(CollapsedEvent, value); remove => RemoveHandler(CollapsedEvent, value); }
         public event RadRoutedEventHandler PreviewCollapsed { add => AddHandler(PreviewCollapsedEvent, value); remove => RemoveHandler(PreviewCollapsedEvent, value); }
+        public void ExpandAll() => ExpandSubtree();
+        public void CollapseAll()
+        {
+            IsExpanded = false;
+            foreach (var item in Items) (ItemContainerGenerator.ContainerFromItem(item) as RadPanelBarItem)?.CollapseAll();
+        }
 
         protected override void OnCollapsed(RoutedEventArgs e)
         {
