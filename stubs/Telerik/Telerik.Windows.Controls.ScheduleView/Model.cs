@@ -71,8 +71,9 @@ namespace Telerik.Windows.Controls.ScheduleView
     }
 
     /// <summary>Appointment: subject, time span, resources, category, marker.</summary>
-    public class AppointmentBase : IAppointment
+    public class AppointmentBase : IAppointment, IOccurrence
     {
+        IAppointment IOccurrence.Appointment => this;
         private string _subject;
         private DateTime _start, _end;
         private bool _isAllDay;
