@@ -121,7 +121,7 @@ Partial Public Class Main
                 Dim oSelAppoint As Telerik.Windows.Controls.ScheduleView.Appointment
                 oSelAppoint = CType(radschedTerminPlaner.SelectedAppointment, Telerik.Windows.Controls.ScheduleView.Appointment)
                 ' The appointment's Url carries the ArbAufTerminGUID. The Termin found with it
-                ' leads to the order through ArbAufRecNr. If either lookup finds nothing, no
+                ' leads to the order through ArbeitsauftragGUID. If either lookup finds nothing, no
                 ' message is shown and nothing changes.
                 Dim strSelTerminGUID = oSelAppoint.Url
                 Dim oSelTermin = AppData.Termine.Find(Function(a) a.ArbAufTerminGUID = strSelTerminGUID)
@@ -241,7 +241,7 @@ Partial Public Class Main
                 If Not IsNothing(oArbAuf.Dokument) Then
                     oArbAuf.Dokument.BearbStatus = "storniert"
                     Dim lstBereitsEingeplanteTermine As List(Of ArbAufTermin)
-                    ' Appointments are matched by ArbAufGUID against the order's DokumentGUID,
+                    ' Appointments are matched by the order's ArbeitsauftragGUID,
                     ' taken from the AppData.Termine list.
                     lstBereitsEingeplanteTermine = AppData.Termine.FindAll(Function(v) v.ArbeitsauftragGUID = oArbAuf.ArbeitsauftragGUID)
                     If lstBereitsEingeplanteTermine.Count > 0 Then
