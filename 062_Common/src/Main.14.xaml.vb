@@ -9,7 +9,7 @@ Partial Public Class Main
     ''' Errors, including a missing company address, end in a message box and a log entry rather
     ''' than propagating to the caller.
     ''' </summary>
-    Private Async Function WetterLadenAsync() As Threading.Tasks.Task
+    Private Async Function WetterLadenAsync() As Task
 
         Try
 

@@ -315,7 +315,6 @@ Partial Class Main
     Private _backgroundWorker As New System.ComponentModel.BackgroundWorker
 #End Region
 
-    Private CustomDragDropBehavior As New CustomDragDropBehavior
     ''' <summary>
     ''' The field initializer runs before the constructor body, so this holds the window cursor from
     ''' before InitializeComponent.

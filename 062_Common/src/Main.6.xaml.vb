@@ -17,7 +17,6 @@ Partial Public Class Main
     Inherits System.Windows.Window
 
     Friend WithEvents radschedViewTimeLineProjektÜbersicht As Telerik.Windows.Controls.TimelineViewDefinition
-    Friend WithEvents radctmPrjÜbersicht As Telerik.Windows.Controls.RadContextMenu
     Friend WithEvents radmnuPrjÜbersichtBearbeiten As Telerik.Windows.Controls.RadMenuItem
     Friend WithEvents radmnuPrjÜbersichtLöschen As Telerik.Windows.Controls.RadMenuItem
     Friend WithEvents radmnuPrjÜbersichtHinzufügen As Telerik.Windows.Controls.RadMenuItem

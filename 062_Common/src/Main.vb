@@ -17,8 +17,6 @@ Partial Public Class Main
     Friend WithEvents rowProjektkalender As RowDefinition
     Friend WithEvents radcboAnsicht As RadComboBox
     Friend WithEvents radcboBauleiter As RadComboBox
-    Friend WithEvents radSchedProjektÜbersicht As RadScheduleView
-    Friend WithEvents Kolonnenplanung As Kolonnenplanung
     Friend WithEvents Jahresübersicht As Jahresübersicht
     Friend WithEvents ProjektÜbersichtBauleiter As ProjektÜbersichtBauleiter
     Friend WithEvents ProjektÜbsersichtGeräte As ProjektÜbersichtGeräte

@@ -40,7 +40,7 @@ Partial Public Class Main
         End Set
     End Property
 
-    Public WithEvents CustomDragDropBehavior As CustomDragDropBehavior
+    Public WithEvents CustomDragDropBehavior As New CustomDragDropBehavior
 
     Private Shared _DropFahrzeugMaschine As DataObjects.FahrzeugMaschine
     ''' <summary>

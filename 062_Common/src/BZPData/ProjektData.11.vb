@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Windows
 Imports BZPData.BasicFunctions
 Imports BZPData.DateTimeFunctions
-Imports BZPData.DataObjects
+Imports DataObjects
 Imports Common.DataObjects
 Imports Common.VB.Data
 Imports CommonPlanBZP.Classes

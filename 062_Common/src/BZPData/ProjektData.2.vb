@@ -253,9 +253,9 @@ Partial Public Class ProjektData
     End Function
 
 
-    Public Shared Function GetDataFahrzeugeMaschinen(ByVal pbolFahrzeug As Boolean, Optional ByVal pbolAktiv As Boolean = True) As List(Of BZPData.DataObjects.FahrzeugMaschine)
+    Public Shared Function GetDataFahrzeugeMaschinen(ByVal pbolFahrzeug As Boolean, Optional ByVal pbolAktiv As Boolean = True) As List(Of DataObjects.FahrzeugMaschine)
         Try
-            Dim listFM As New List(Of BZPData.DataObjects.FahrzeugMaschine)
+            Dim listFM As New List(Of DataObjects.FahrzeugMaschine)
             Dim ds As New DataSet
             Dim strSql As String
 
@@ -282,7 +282,7 @@ Partial Public Class ProjektData
             objConnection = Nothing
 
             For Each dataRow As DataRow In ds.Tables(0).Rows
-                Dim objFahrzeugMaschine As New BZPData.DataObjects.FahrzeugMaschine
+                Dim objFahrzeugMaschine As New DataObjects.FahrzeugMaschine
                 objFahrzeugMaschine.FM_Index = CLng(dataRow.Item("FM_Index"))
                 objFahrzeugMaschine.Bezeichnung = If(IsDBNull(dataRow.Item("Bezeichnung")), String.Empty, dataRow.Item("Bezeichnung"))
                 objFahrzeugMaschine.Anzeigen = dataRow.Item("Anzeigen")
@@ -294,16 +294,16 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             ' Any failure, including a failed connection, returns an empty list without a message.
-            Return New List(Of BZPData.DataObjects.FahrzeugMaschine)
+            Return New List(Of DataObjects.FahrzeugMaschine)
         Finally
 
         End Try
 
     End Function
 
-    Public Shared Function GetDataLohnarten() As List(Of BZPData.DataObjects.Lohnart)
+    Public Shared Function GetDataLohnarten() As List(Of DataObjects.Lohnart)
         Try
-            Dim listLohnart As New List(Of BZPData.DataObjects.Lohnart)
+            Dim listLohnart As New List(Of DataObjects.Lohnart)
             Dim ds As New DataSet
             Dim strSql As String = "SELECT RecordNr, Nummer, Bezeichnung, StundenNichtRechnen FROM Nachka_Lohnarten ORDER BY Nummer"
 
@@ -318,7 +318,7 @@ Partial Public Class ProjektData
             objConnection = Nothing
 
             For Each dataRow As DataRow In ds.Tables(0).Rows
-                Dim objLohnart As New BZPData.DataObjects.Lohnart
+                Dim objLohnart As New DataObjects.Lohnart
                 objLohnart.RecordNr = CInt(dataRow.Item("RecordNr"))
                 objLohnart.Nummer = CType(IIf(IsDBNull(dataRow.Item("Nummer")), String.Empty, dataRow.Item("Nummer")), String)
                 objLohnart.Bezeichnung = CType(IIf(IsDBNull(dataRow.Item("Bezeichnung")), String.Empty, dataRow.Item("Bezeichnung")), String)
@@ -330,14 +330,14 @@ Partial Public Class ProjektData
             Return listLohnart
 
         Catch ex As Exception
-            Return New List(Of BZPData.DataObjects.Lohnart)
+            Return New List(Of DataObjects.Lohnart)
         End Try
 
     End Function
 
-    Public Shared Function GetDataProjektArten() As List(Of BZPData.DataObjects.ProjektArt)
+    Public Shared Function GetDataProjektArten() As List(Of DataObjects.ProjektArt)
         Try
-            Dim listProjektArten As New List(Of BZPData.DataObjects.ProjektArt)
+            Dim listProjektArten As New List(Of DataObjects.ProjektArt)
             Dim ds As New DataSet
             Dim strSql As String = "SELECT PA_Index, Bezeichnung, Farbe FROM Projek_Arten ORDER BY Bezeichnung"
 
@@ -352,7 +352,7 @@ Partial Public Class ProjektData
             objConnection = Nothing
 
             For Each dataRow As DataRow In ds.Tables(0).Rows
-                Dim objProjektArt As New BZPData.DataObjects.ProjektArt
+                Dim objProjektArt As New DataObjects.ProjektArt
                 objProjektArt.PA_Index = dataRow.Item("PA_Index")
 
                 objProjektArt.Bezeichnung = dataRow.Item("Bezeichnung")
@@ -373,7 +373,7 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             ' Failures return an empty list without a message.
-            Return New List(Of BZPData.DataObjects.ProjektArt)
+            Return New List(Of DataObjects.ProjektArt)
         End Try
 
     End Function

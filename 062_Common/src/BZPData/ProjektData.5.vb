@@ -6,7 +6,7 @@ Imports CommonPlanBZP.Classes.PlanBZPData
 Imports Common.VB.Dialogs
 Imports Common.VB.Classes.DataAccess
 Imports BZPData.Classes.DataAccess
-Imports BZPData.DataObjects
+Imports DataObjects
 Imports System.Windows.Media.Animation
 
 Namespace BZPData

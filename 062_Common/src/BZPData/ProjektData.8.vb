@@ -1,4 +1,4 @@
-Imports BZPData.DataObjects
+Imports DataObjects
 Imports System.Linq
 Imports Telerik.Windows.Controls
 Imports System.Data.SqlClient

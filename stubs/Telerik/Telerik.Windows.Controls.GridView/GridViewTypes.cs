@@ -166,6 +166,9 @@ namespace Telerik.Windows.Controls.GridView
     public class GridViewHeaderRow : GridViewRow { }
     public class GridViewFooterRow : GridViewRow { }
     public class GridViewNewRow : GridViewRow { }
+    /// <summary>Header cell of a column (target type of header cell styles).</summary>
+    public class GridViewHeaderCell : ContentControl { }
+    public class GridViewGroupFooterCell : ContentControl { }
 
     /// <summary>Sort arrow of a column header (styled by InnerTemplate).</summary>
     public class GridViewSortingIndicator : Control

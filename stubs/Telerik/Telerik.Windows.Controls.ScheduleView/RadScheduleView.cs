@@ -391,10 +391,12 @@ namespace Telerik.Windows.Controls
         }
     }
 
-    /// <summary>Context menu settings of the schedule (kept).</summary>
-    public class RadContextMenuExtension : DependencyObject
+    /// <summary>Header of a resource group in the schedule (target type of group header styles).</summary>
+    public class GroupHeader : ContentControl { }
+
+    /// <summary>Context menu of the schedule, with its alignment setting (kept).</summary>
+    public class RadContextMenuExtension : RadContextMenu
     {
         public HorizontalAlignment ContextMenuHorizontalAlignment { get; set; }
-        public event EventHandler Opening;
     }
 }

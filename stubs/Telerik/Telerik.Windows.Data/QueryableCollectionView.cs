@@ -10,17 +10,24 @@ namespace Telerik.Windows.Data
     /// <summary>The items shown by a data control (a page of a pager).</summary>
     public class DataItemCollection : System.Collections.ObjectModel.ObservableCollection<object> { }
 
+    /// <summary>A group of a view, with the group that holds it (null at the top level).</summary>
+    public interface IGroup
+    {
+        IGroup ParentGroup { get; }
+    }
+
     /// <summary>A group of a collection view: its key and its items (or subgroups).</summary>
-    public class QueryableCollectionViewGroup
+    public class QueryableCollectionViewGroup : IGroup
     {
         private readonly CollectionViewGroup _group;
-        internal QueryableCollectionViewGroup(CollectionViewGroup group) { _group = group; }
+        internal QueryableCollectionViewGroup(CollectionViewGroup group, IGroup parent = null) { _group = group; ParentGroup = parent; }
+        public IGroup ParentGroup { get; }
         public object Key => _group.Name;
         public object Name => _group.Name;
         public int ItemCount => _group.ItemCount;
         public bool HasSubgroups => !_group.IsBottomLevel;
         public System.Collections.Generic.IList<object> Items
-            => _group.Items.Select(i => i is CollectionViewGroup g ? new QueryableCollectionViewGroup(g) : i).ToList();
+            => _group.Items.Select(i => i is CollectionViewGroup g ? new QueryableCollectionViewGroup(g, this) : i).ToList();
         public System.Collections.Generic.IList<QueryableCollectionViewGroup> Subgroups => Items.OfType<QueryableCollectionViewGroup>().ToList();
         public override string ToString() => Key?.ToString();
     }
