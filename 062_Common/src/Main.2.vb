@@ -123,10 +123,10 @@ Partial Class Main
 
             ' Start - Wetter-Api-Provider:
             Dim owmFP As New Common.VB.Classes.WeatherForecast.OpenWeatherForecastProvider(AppSettings.FirmenAdresse.NKZ, 5,
-                                                                                           Codex.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Minimalistic)
+                                                                                           Calvario.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Minimalistic)
             Dim _geoFactory As New Common.VB.Classes.Geocoding.GeocoderFactory()
 
-            AppSettings.WeatherService = New Common.VB.Classes.WeatherForecast.WeatherForecastService(owmFP, _geoFactory)
+            AppSettings.WeatherService = New Common.VB.Classes.WeatherForecast.WeatherForecastService(owmFP)
             ' Ende - Wetter-Api-Provider.
 
             ' Behälter-Status - Rückwirkender Stichtag

@@ -606,8 +606,8 @@ Partial Public Class Main
 
             ' Both bounds are inclusive. The vehicle range is tested before the tool range, and an
             ' index outside both falls through to the message with a result of Nothing.
-            If plngIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.vehicle) _
-                AndAlso Not plngIndex > PlanBZPData.GetMaxFMIndex(ResourceTyp.vehicle) Then
+            If plngIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) _
+                AndAlso Not plngIndex > PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug) Then
 
                 For Each FM In AppSettings.Fahrzeuge
                     If FM.FM_Index = plngIndex Then
@@ -615,8 +615,8 @@ Partial Public Class Main
                         Exit Function
                     End If
                 Next
-            ElseIf plngIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.tool) _
-                AndAlso Not plngIndex > PlanBZPData.GetMaxFMIndex(ResourceTyp.tool) Then
+            ElseIf plngIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) _
+                AndAlso Not plngIndex > PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine) Then
 
                 For Each FM In AppSettings.Maschinen
                     If FM.FM_Index = plngIndex Then

@@ -52,39 +52,39 @@ Partial Public Class Main
             For Each fa As Farbe In hsh_Farben
                 ' Copies each entry, so later edits in the grid do not reach AppSettings until the
                 ' next click.
-                AppSettings.Farben.Add(New Farbe With {.Bezeichnung = fa.Bezeichnung, .SaveConfig = fa.SaveConfig, .ahq = fa.ahq})
+                AppSettings.Farben.Add(New Farbe With {.Bezeichnung = fa.Bezeichnung, .SaveConfig = fa.SaveConfig, .Farbe = fa.Farbe})
 
                 ' Entries are matched by exact label. Any other label goes into AppSettings.Farben
                 ' but is not stored in My.Settings.
                 Select Case fa.Bezeichnung
                     Case "Bauphase-1"
-                        My.Settings.BauphaseColor1 = fa.ahq
+                        My.Settings.BauphaseColor1 = fa.Farbe
                     Case "Bauphase-2"
-                        My.Settings.BauphaseColor2 = fa.ahq
+                        My.Settings.BauphaseColor2 = fa.Farbe
                     Case "Bauphase-3"
-                        My.Settings.BauphaseColor3 = fa.ahq
+                        My.Settings.BauphaseColor3 = fa.Farbe
                     Case "Bauphase-4"
-                        My.Settings.BauphaseColor4 = fa.ahq
+                        My.Settings.BauphaseColor4 = fa.Farbe
                     Case "Bauphase-5"
-                        My.Settings.BauphaseColor5 = fa.ahq
+                        My.Settings.BauphaseColor5 = fa.Farbe
                     Case "Bauphase-6"
-                        My.Settings.BauphaseColor6 = fa.ahq
+                        My.Settings.BauphaseColor6 = fa.Farbe
                     Case "Bauphase-7"
-                        My.Settings.BauphaseColor7 = fa.ahq
+                        My.Settings.BauphaseColor7 = fa.Farbe
                     Case "Bauphase-8"
-                        My.Settings.BauphaseColor8 = fa.ahq
+                        My.Settings.BauphaseColor8 = fa.Farbe
                     Case "Bauphase-9"
-                        My.Settings.BauphaseColor9 = fa.ahq
+                        My.Settings.BauphaseColor9 = fa.Farbe
                     Case "Bauphase-10"
-                        My.Settings.BauphaseColor10 = fa.ahq
+                        My.Settings.BauphaseColor10 = fa.Farbe
                     Case "Reparatur"
-                        My.Settings.ReparaturColor = fa.ahq
+                        My.Settings.ReparaturColor = fa.Farbe
                     Case "Geräte"
-                        My.Settings.GeräteColor = fa.ahq
+                        My.Settings.GeräteColor = fa.Farbe
                     Case "abgeschlossene Bauphasen"
-                        My.Settings.BauphaseAbgeschlossenColor = fa.ahq
+                        My.Settings.BauphaseAbgeschlossenColor = fa.Farbe
                     Case "Projektkalender"
-                        My.Settings.BauphaseProjektkalenderColor = fa.ahq
+                        My.Settings.BauphaseProjektkalenderColor = fa.Farbe
                 End Select
             Next
 

@@ -777,7 +777,7 @@ Public Class Stammdaten
     ''' </summary>
     Private Function GetNewFMIndex(ByVal pintTyp As Integer) As Long
         Try
-            Dim typ As CommonPlanBZP.Classes.ResourceTyp = CType(pintTyp, CommonPlanBZP.Classes.ResourceTyp)
+            Dim typ As CommonPlanMILALIA.Classes.ResourceTyp = CType(pintTyp, CommonPlanMILALIA.Classes.ResourceTyp)
             Dim lngFMIndex As Long = CommonPlanBZP.Classes.PlanBZPData.GetNewFMIndex(typ)
 
             Return lngFMIndex

@@ -491,13 +491,13 @@ Public Class ViewModelProjektÜbersicht
                         ' Rows whose FM_Index lies in neither the vehicle range nor the machine
                         ' range are ignored. The vehicle range is tested first, so an index in
                         ' both ranges counts as a vehicle.
-                        If (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeuge) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeuge)) _
-                        Or (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschinen) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschinen)) Then
+                        If (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug)) _
+                        Or (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine)) Then
 
                             Dim groupName As String = Nothing
                             Dim resname As String = ""
 
-                            If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeuge) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeuge) Then
+                            If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug) Then
                                 Dim _gefFahrzeuge = AppSettings.Fahrzeuge.Find(Function(fc) fc.FM_Index = FM_Index)
                                 If Not IsNothing(_gefFahrzeuge) Then
                                     ' For example, URL "abc" and FM_Index 12 give "abc[G]12". An
@@ -508,7 +508,7 @@ Public Class ViewModelProjektÜbersicht
                                 Else
                                 End If
                             Else
-                                If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschinen) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschinen) Then
+                                If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine) Then
                                     Dim _gefGeräte = AppSettings.Maschinen.Find(Function(fc) fc.FM_Index = FM_Index)
                                     If Not IsNothing(_gefGeräte) Then
                                         groupName = Bauphase.URL & "[G]" & _gefGeräte.FM_Index.ToString

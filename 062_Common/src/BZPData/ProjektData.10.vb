@@ -18,7 +18,7 @@ Partial Public Class ProjektData
             ' When a filter is given, each name is registered as an allowed property before Update
             ' runs.
             If Not IsNothing(plisPropFilter) Then
-                plisPropFilter.ForEach(Sub(f) rep.AddToAllowedProperties(f))
+                plisPropFilter.ForEach(Sub(f) rep.PropertiesFilter.Add(f))
             End If
 
             rep.Update(pEinst, 0, prefstrErrMsg)
@@ -73,7 +73,7 @@ Partial Public Class ProjektData
             ' When a filter is given, each name is registered as an allowed property before Update
             ' runs.
             If Not IsNothing(plisPropFilter) Then
-                plisPropFilter.ForEach(Sub(f) rep.AddToAllowedProperties(f))
+                plisPropFilter.ForEach(Sub(f) rep.PropertiesFilter.Add(f))
             End If
 
             rep.Update(pEinst, 0, prefstrErrMsg)

@@ -528,7 +528,7 @@ Partial Public Class ProjektData
         Dim listFahrzeugMaschineJaNein As New List(Of String)
         ' Reads the DataSet held in AppSettings, so it runs no database query and only sees what
         ' was loaded there.
-        Dim ds As DataSet = BZPData.AppSettings.FahrzeugeMaschinenZuordnungWinPlaner
+        Dim ds As DataSet = AppSettings.FahrzeugeMaschinenZuordnungWinPlaner
         'filter on PrjNr (WinPlaner PR_Nummer)
         Dim strSuchbegriff As String = "PR_Nummer = '" & Replace(pstrPrjNr, "'", "''") & "' AND (Datum >= '" & pdatVon & "' AND Datum <= '" & pdatBis & "')"
 

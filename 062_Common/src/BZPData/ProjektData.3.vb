@@ -188,7 +188,7 @@ Namespace BZPData
                     ' of the INNER JOIN.
                     Dim myMA As Mitarbeiter = AppSettings.Mitarbeiter.Find(Function(ma) ma.Nummer = row.Item("Nummer"))
                     If Not IsNothing(myMA) Then
-                        myList.Add(New KolonneMitarbeiter With {.KO_Index = IIf(IsDBNull(row("KO_INDEX")), 0, row("KO_INDEX")),
+                        myList.Add(New DataObjects.KolonneMitarbeiter With {.KO_Index = IIf(IsDBNull(row("KO_INDEX")), 0, row("KO_INDEX")),
                                                                 .Bezeichnung = IIf(IsDBNull(row("BEZEICHNUNG")), "", row("BEZEICHNUNG")),
                                                                 .KurzBezeichnung = IIf(IsDBNull(row("KURZBEZEICHNUNG")), "", row("KURZBEZEICHNUNG")),
                                                                 .Nummer = IIf(IsDBNull(row("Nummer")), "", row("Nummer")),

@@ -214,7 +214,7 @@ Partial Public Class ProjektData
 
                   ' A BauphaseFirst or BauphaseLast equal to New Date(2000, 1, 1) is treated as
                   ' not yet set. Only the first matching PrjNr entry is updated.
-                  For Each pA As ProjektAuswahl In AppSettings.ProjektAuswahl
+                  For Each pA As DataObjects.ProjektAuswahl In AppSettings.ProjektAuswahl
                      If pA.PrjNr = CStr(datRow("PrjNr")) Then
                         If pA.BauphaseFirst = New Date(2000, 1, 1) Then
                            pA.BauphaseFirst = datRow("Beginn")

@@ -577,7 +577,7 @@ Partial Public Class ProjektData
                         Dim lngCnt = ds.Tables(0).Rows.Count
                         'Ressourcen suchen und neu anlegen
                         'Jeder Mitarbeiter bekommt eine Option
-                        DeleteResources(Bauphase.URL, True)
+                        DeleteResources(Bauphase.URL, True, False, "", 0)
 
                         'Options eintragen
                         InsertResource(Bauphase, 0, "9999", lngZyklus, Bauphase.MitarbeiterAnzahl, pbolSetVorplanungMitarbeiter, ds)

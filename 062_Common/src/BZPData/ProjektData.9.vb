@@ -103,7 +103,7 @@ Namespace BZPData
 										' also pulls that vehicle into the day. Its existing row
 										' for this project is deleted and written again with
 										' FM_Index of the vehicle.
-										ma = AppSettings.Fahrzeuge.Find(Function(fx) fx.StandardmitarbeiterPersNr = strResNr)
+										ma = AppSettings.Fahrzeuge.Find(Function(fx) fx.FahrerNummer = strResNr)
 										If Not IsNothing(ma) Then
 											boolLoeschen = True
 											sqlDelete2 = "DELETE FROM Plan_ProjektDaten WHERE Datum = '" & pdatBegin.ToString("dd.MM.yyyy") & "' AND PrjNr = @PrjNr AND FM_Index = " & ma.FM_Index.ToString

@@ -446,7 +446,7 @@ Partial Public Class ProjektData
                         Select Case intFM_Index
                             ' Indexes outside both the vehicle range and the machine range are
                             ' neither reported nor deleted.
-                            Case PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeuge) To PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeuge)
+                            Case PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) To PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug)
                                 For Each fahrzeug In AppSettings.Fahrzeuge
                                     If fahrzeug.FM_Index = intFM_Index Then
                                         bolFound = True
@@ -461,7 +461,7 @@ Partial Public Class ProjektData
                                     End If
                                 End If
 
-                            Case PlanBZPData.GetMinFMIndex(ResourceTyp.Geräte) To PlanBZPData.GetMaxFMIndex(ResourceTyp.Geräte)
+                            Case PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) To PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine)
                                 For Each maschine In AppSettings.Maschinen
                                     If maschine.FM_Index = intFM_Index Then
                                         bolFound = True

@@ -74,7 +74,7 @@ Public Class XMLData
                             If m.Reparatur Then
                                 .WriteString("")
                             Else
-                                .WriteString(GetKundeFromPrjNr(m.PrjNr))
+                                .WriteString(Main.GetKundeFromPrjNr(m.PrjNr))
                             End If
                             .WriteEndElement()
 

@@ -966,7 +966,7 @@ Public Class PlanBZPData
   ''' pdatDatum only matches a stored date with the same time. prefstrFeiertag stays unchanged when
   ''' no holiday matches.
   ''' </summary>
-  Public Shared Function IsFeiertag(pdatDatum As Date, ByRef prefstrFeiertag As String) As Boolean
+  Public Shared Function IsFeiertag(pdatDatum As Date, Optional ByRef prefstrFeiertag As String = "") As Boolean
 
     ' Feiertage-Datensätze einlesen und Prüfung auf Datum
     If IsNothing(GlobalData.Feiertage) Then Throw New InvalidOperationException("GlobalData.Feiertage leer")
