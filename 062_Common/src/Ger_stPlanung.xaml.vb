@@ -163,7 +163,7 @@ Public Class GerüstPlanung
                         TmpBauphase.GerüstStichtag = datNewGerüstStichtag
                         ' Booking starts the day after the old end so that day is not booked
                         ' twice.
-                        ProjektData.InsertResourcen(TmpBauphase, DateAdd(DateInterval.Day, 1, _datGerüstStichtagBefore), datNewGerüstStichtag)
+                        ProjektData.InsertResourcen(TmpBauphase, DateAdd(DateInterval.Day, 1, _datGerüstStichtagBefore), datNewGerüstStichtag, "")
                         Refresh = True
                     End If
                     ' Redraws the grid with the changed end date.

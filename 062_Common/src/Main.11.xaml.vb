@@ -150,7 +150,7 @@ Partial Public Class Main
                     ' AnzahlMitarbeiterAutoStart as the staff count.
                     Dim bolReparatur As Boolean = False
                     Dim pstrPrjNr As String = "P" & AppSettings.PrjNrAutoStart
-                    Dim lstProjektAuswahlWin As List(Of DataObjects.DataObjectProjektAuswahlVelveLor)
+                    Dim lstProjektAuswahlWin As List(Of CommonPlanBZP.DataObjects.DataObjectProjektAuswahlVelveLor)
 
                     lstProjektAuswahlWin = PlanBZPData.GetDataProjektAuswahlVelveLor(bolReparatur, "", pstrPrjNr, False)
                     If lstProjektAuswahlWin.Count > 0 Then

@@ -320,7 +320,7 @@ Partial Class Main
     ''' before InitializeComponent.
     ''' </summary>
     Private _curDefault As Cursor = Me.Cursor
-    Private _bolMainLoaded As Boolean = False
+    Friend _bolMainLoaded As Boolean = False
     Private _strResNameBeforeEdit As String = ""
     Private _strResNameAfterEdit As String = ""
     Private _strPrjNrBringIntoView As String = ""

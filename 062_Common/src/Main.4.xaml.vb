@@ -79,7 +79,7 @@ Partial Public Class Main
             End If
         Else
             ' The project is read again to learn whether it is already inactive.
-            Dim tmpProjektAuswahl As ProjektAuswahl = BZPData.ProjektData.GetDataProjektAuswahlByPrjNr(strError, pstrPrjNr, pbolReparatur)
+            Dim tmpProjektAuswahl As DataObjects.ProjektAuswahl = BZPData.ProjektData.GetDataProjektAuswahlByPrjNr(strError, pstrPrjNr, pbolReparatur)
 
             If Not String.IsNullOrEmpty(strError) Then
                 strMessage = $"Fehler beim Einlesen des BZP-{If(pbolReparatur, "Reparatur-", "")}Projekts {pstrPrjNr}"
@@ -218,7 +218,7 @@ Partial Public Class Main
 
     Private Sub ResetSollIstStunden()
         Try
-            For Each tmpProjekt As ProjektAuswahl In AppSettings.ProjektAuswahl
+            For Each tmpProjekt As DataObjects.ProjektAuswahl In AppSettings.ProjektAuswahl
                 tmpProjekt.SollStunden = 0
                 tmpProjekt.IstStunden = 0
             Next
@@ -260,7 +260,7 @@ Partial Public Class Main
             ' The colour map is rebuilt from the current staff list. Colours of staff no longer in
             ' the list are dropped, and a repeated staff number keeps the last colour.
             AppSettings.EinstellungenFirma.BauleiterFarben.Clear()
-            For Each mitarb As Mitarbeiter In AppSettings.Mitarbeiter
+            For Each mitarb As DataObjects.Mitarbeiter In AppSettings.Mitarbeiter
                 AppSettings.EinstellungenFirma.BauleiterFarben(mitarb.Nummer) = mitarb.Farbe
             Next
             ' The projects pane is selected before saving, so the switch happens even when saving

@@ -164,9 +164,9 @@ Namespace BZPData
 
 #Region "Kolonnen-Mitarbeiter zuordnungen"
 
-        Public Shared Function GetDataKolonnenMitarbeiter() As List(Of KolonneMitarbeiter)
+        Public Shared Function GetDataKolonnenMitarbeiter() As List(Of DataObjects.KolonneMitarbeiter)
 
-            Dim myList As New List(Of KolonneMitarbeiter)
+            Dim myList As New List(Of DataObjects.KolonneMitarbeiter)
 
             Dim myDataSet As New DataSet
             ' Yields one row per crew/member pair, sorted by crew name.
@@ -202,7 +202,7 @@ Namespace BZPData
                 Return myList
 
             Catch ex As Exception
-                Return New List(Of KolonneMitarbeiter)
+                Return New List(Of DataObjects.KolonneMitarbeiter)
             End Try
 
         End Function
