@@ -104,6 +104,10 @@ namespace Telerik.Windows.Controls
         public string DataFormatString { get => (string)GetValue(DataFormatStringProperty); set => SetValue(DataFormatStringProperty, value); }
         public string GroupMemberPath { get; set; }
 
+        /// <summary>Value of the bound member for a row item.</summary>
+        public object GetValueForItem(object item)
+            => DataMemberBinding is Binding b && b.Path != null ? Telerik.Windows.Data.MemberPath.GetValue(item, b.Path.Path) : item;
+
         /// <summary>The column's filter (by its bound member).</summary>
         public MemberColumnFilterDescriptor ColumnFilterDescriptor => new MemberColumnFilterDescriptor(SortMemberPath);
         public GridViewEditTriggers EditTriggers { get; set; }

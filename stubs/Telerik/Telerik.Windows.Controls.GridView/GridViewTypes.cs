@@ -243,6 +243,8 @@ namespace Telerik.Windows.Controls.GridView
         public static readonly DependencyProperty ColumnProperty = DependencyProperty.Register(nameof(Column), typeof(GridViewColumn), typeof(ColumnGroupDescriptor));
         public GridViewColumn Column { get => (GridViewColumn)GetValue(ColumnProperty); set => SetValue(ColumnProperty, value); }
         public ListSortDirection? SortDirection { get; set; }
+        /// <summary>Text shown for the group in the grouping panel.</summary>
+        public object DisplayContent { get; set; }
         public string GroupPropertyName => (Column as GridViewBoundColumnBase)?.GroupMemberPath ?? Column?.SortMemberPath;
     }
 

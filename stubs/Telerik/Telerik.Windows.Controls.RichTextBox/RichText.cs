@@ -14,6 +14,9 @@ using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using Telerik.Windows.Documents.FormatProviders;
 using Telerik.Windows.Documents.Model;
+using Paragraph = System.Windows.Documents.Paragraph;
+using Table = System.Windows.Documents.Table;
+using Span = System.Windows.Documents.Span;
 
 [assembly: XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Controls")]
 
@@ -27,7 +30,46 @@ namespace Telerik.Windows.Documents.Model
         public FlowDocument FlowDocument { get; }
         public Size SectionDefaultPageSize { get; set; } = PaperTypeConverter.ToSize(PaperTypes.A4);
         public string Text => new TextRange(FlowDocument.ContentStart, FlowDocument.ContentEnd).Text;
+
+        /// <summary>Sections of a document built in code (tables of paragraphs); the PDF export writes them.</summary>
+        public List<Section> Sections { get; } = new List<Section>();
+        public PageOrientation SectionDefaultPageOrientation { get; set; } = PageOrientation.Portrait;
+        public Layout.Padding SectionDefaultPageMargin { get; set; } = new Layout.Padding(48, 48, 48, 48);
+        public DocumentLayoutMode LayoutMode { get; set; }
+        public static readonly SizeF MAX_DOCUMENT_SIZE = new SizeF(float.MaxValue, float.MaxValue);
+        public SizeF DesiredSize { get; private set; }
+        /// <summary>Layout is done by the export itself; the size asked for is kept.</summary>
+        public void Measure(SizeF availableSize) { DesiredSize = availableSize; }
+        public void Arrange(RectangleF finalRect) { DesiredSize = finalRect.Size; }
     }
+
+    public enum PageOrientation { Portrait, Landscape, Rotate180, Rotate270 }
+
+    public struct PointF { public PointF(float x, float y) { X = x; Y = y; } public float X { get; } public float Y { get; } public static readonly PointF Empty = new PointF(); }
+    public struct SizeF { public SizeF(float w, float h) { Width = w; Height = h; } public float Width { get; } public float Height { get; } }
+    public struct RectangleF { public RectangleF(PointF location, SizeF size) { Location = location; Size = size; } public PointF Location { get; } public SizeF Size { get; } }
+
+    public abstract class Block { }
+    public abstract class Inline { }
+
+    public class Section { public List<Block> Blocks { get; } = new List<Block>(); }
+    public class Paragraph : Block { public List<Inline> Inlines { get; } = new List<Inline>(); }
+    public class Span : Inline { public string Text { get; set; } = ""; }
+
+    public class Table : Block { public List<TableRow> Rows { get; } = new List<TableRow>(); }
+    public class TableRow { public List<TableCell> Cells { get; } = new List<TableCell>(); }
+    public class TableCell
+    {
+        public List<Block> Blocks { get; } = new List<Block>();
+        public Color Background { get; set; } = Colors.Transparent;
+        public TableWidthUnit PreferredWidth { get; set; }
+        public int ColumnSpan { get; set; } = 1;
+        /// <summary>The cell's paragraphs, one line each.</summary>
+        public IEnumerable<string> Lines => Blocks.OfType<Paragraph>().Select(p => string.Concat(p.Inlines.OfType<Span>().Select(i => i.Text)));
+    }
+
+    /// <summary>Width of a table cell in device-independent pixels (null: shares the rest of the row).</summary>
+    public class TableWidthUnit { public TableWidthUnit(float value) { Value = value; } public float Value { get; } }
 
     public enum PaperTypes { A3, A4, A5, Letter, Legal }
 
@@ -49,6 +91,15 @@ namespace Telerik.Windows.Documents.Model
     }
 
     public enum DocumentLayoutMode { Flow, Paged, FlowNoWrap }
+}
+
+namespace Telerik.Windows.Documents.Layout
+{
+    public struct Padding
+    {
+        public Padding(int left, int top, int right, int bottom) { Left = left; Top = top; Right = right; Bottom = bottom; }
+        public int Left { get; } public int Top { get; } public int Right { get; } public int Bottom { get; }
+    }
 }
 
 namespace Telerik.Windows.Documents.FormatProviders
@@ -200,13 +251,63 @@ namespace Telerik.Windows.Documents.FormatProviders.OpenXml.Docx
 
 namespace Telerik.Windows.Documents.FormatProviders.Pdf
 {
-    /// <summary>PDF export provider: named in the parts catalog; this stand-in writes no PDF.</summary>
+    /// <summary>PDF export provider: writes the tables of a document's sections with PDFsharp (cell backgrounds, one text line per
+    /// paragraph, column widths scaled to the page, new page when full).</summary>
     public class PdfFormatProvider : DocumentFormatProviderBase
     {
+        static PdfFormatProvider() { PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver = new PdfSharp.Snippets.Font.FailsafeFontResolver(); }
+
         protected override string DataFormat => DataFormats.Text;
         public override IEnumerable<string> SupportedExtensions => new[] { ".pdf" };
         public override RadDocument Import(Stream input) => throw new NotSupportedException("PDF import is not supported.");
-        public override void Export(RadDocument document, Stream output) => throw new NotSupportedException("PDF export is not part of this stand-in.");
+
+        public override void Export(RadDocument document, Stream output)
+        {
+            const double pt = 72.0 / 96.0, lineHeight = 12;
+            var pdf = new PdfSharp.Pdf.PdfDocument();
+            var font = new PdfSharp.Drawing.XFont("Arial", 8);
+            var m = document.SectionDefaultPageMargin;
+            PdfSharp.Drawing.XGraphics g = null;
+            double y = 0, bottom = 0, left = m.Left * pt, width = 0;
+            void NewPage()
+            {
+                g?.Dispose();
+                var page = pdf.AddPage();
+                page.Size = PdfSharp.PageSize.A4;
+                page.Orientation = document.SectionDefaultPageOrientation == PageOrientation.Landscape ? PdfSharp.PageOrientation.Landscape : PdfSharp.PageOrientation.Portrait;
+                g = PdfSharp.Drawing.XGraphics.FromPdfPage(page);
+                y = m.Top * pt; bottom = page.Height.Point - m.Bottom * pt; width = page.Width.Point - left - m.Right * pt;
+            }
+            NewPage();
+            foreach (var table in document.Sections.SelectMany(s => s.Blocks).OfType<Telerik.Windows.Documents.Model.Table>())
+            {
+                var first = table.Rows.FirstOrDefault(r => r.Cells.All(c => c.ColumnSpan <= 1)) ?? table.Rows.FirstOrDefault();
+                double total = first == null ? 1 : first.Cells.Sum(c => c.PreferredWidth?.Value ?? 100);
+                double scale = width / Math.Max(total, 1);
+                foreach (var row in table.Rows)
+                {
+                    double h = Math.Max(1, row.Cells.Max(c => (int?)c.Lines.Count()) ?? 1) * lineHeight + 2;
+                    if (y + h > bottom) NewPage();
+                    double x = left;
+                    foreach (var cell in row.Cells)
+                    {
+                        double w = cell.ColumnSpan > 1 || row.Cells.Count == 1 ? left + width - x : (cell.PreferredWidth?.Value ?? 100) * scale;
+                        if (cell.Background.A > 0)
+                            g.DrawRectangle(new PdfSharp.Drawing.XSolidBrush(PdfSharp.Drawing.XColor.FromArgb(cell.Background.A, cell.Background.R, cell.Background.G, cell.Background.B)), x, y, w, h);
+                        double ly = y + 1;
+                        foreach (var line in cell.Lines)
+                        {
+                            g.DrawString(line ?? "", font, PdfSharp.Drawing.XBrushes.Black, new PdfSharp.Drawing.XRect(x + 2, ly, Math.Max(w - 4, 1), lineHeight), PdfSharp.Drawing.XStringFormats.TopLeft);
+                            ly += lineHeight;
+                        }
+                        x += w;
+                    }
+                    y += h;
+                }
+            }
+            g.Dispose();
+            pdf.Save(output, false);
+        }
     }
 }
 
@@ -249,6 +350,29 @@ namespace Telerik.Windows.Controls
 
         public DocumentLayoutMode LayoutMode { get; set; }
         public bool IsSelectionEnabled { get; set; } = true;
+
+        /// <summary>Prints the document's tables (as a WPF flow document) on the printer the print dialog gives.</summary>
+        public void Print(string documentName)
+        {
+            var flow = new FlowDocument();
+            foreach (var table in _document.Sections.SelectMany(s => s.Blocks).OfType<Telerik.Windows.Documents.Model.Table>())
+            {
+                var t = new System.Windows.Documents.Table();
+                var group = new TableRowGroup();
+                t.RowGroups.Add(group);
+                foreach (var row in table.Rows)
+                {
+                    var r = new System.Windows.Documents.TableRow();
+                    foreach (var cell in row.Cells)
+                        r.Cells.Add(new System.Windows.Documents.TableCell(new System.Windows.Documents.Paragraph(new Run(string.Join(Environment.NewLine, cell.Lines))))
+                        { ColumnSpan = Math.Max(cell.ColumnSpan, 1), Background = new SolidColorBrush(cell.Background) });
+                    group.Rows.Add(r);
+                }
+                flow.Blocks.Add(t);
+            }
+            var dialog = new PrintDialog();
+            if (dialog.ShowDialog() == true) dialog.PrintDocument(((IDocumentPaginatorSource)flow).DocumentPaginator, documentName);
+        }
         public bool IsSpellCheckingEnabled { get => SpellCheck.IsEnabled; set => SpellCheck.IsEnabled = value; }
         public TimeSpan ScaleFactorAutoHideInterval { get; set; }
         public double ScaleIncrement { get; set; }

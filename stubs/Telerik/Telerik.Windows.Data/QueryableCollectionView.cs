@@ -10,6 +10,13 @@ namespace Telerik.Windows.Data
     /// <summary>The items shown by a data control (a page of a pager).</summary>
     public class DataItemCollection : System.Collections.ObjectModel.ObservableCollection<object> { }
 
+    /// <summary>Result of an aggregate function.</summary>
+    public class AggregateResult
+    {
+        public object Value { get; set; }
+        public object FormattedValue { get; set; }
+    }
+
     /// <summary>A group of a view, with the group that holds it (null at the top level).</summary>
     public interface IGroup
     {
@@ -22,6 +29,8 @@ namespace Telerik.Windows.Data
         private readonly CollectionViewGroup _group;
         internal QueryableCollectionViewGroup(CollectionViewGroup group, IGroup parent = null) { _group = group; ParentGroup = parent; }
         public IGroup ParentGroup { get; }
+        /// <summary>Results of the aggregate functions of this group (this view computes none: an empty list).</summary>
+        public System.Collections.Generic.IList<AggregateResult> AggregateResults { get; } = new System.Collections.Generic.List<AggregateResult>();
         public object Key => _group.Name;
         public object Name => _group.Name;
         public int ItemCount => _group.ItemCount;
