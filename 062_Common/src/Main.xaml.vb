@@ -275,7 +275,7 @@ Partial Public Class Main
                                 Else
                                     Dim fundMitarbeiter As DataObjects.Mitarbeiter
                                     ' Numbers without a matching Mitarbeiter add no tooltip line.
-                                    fundMitarbeiter = AppSettings.Mitarbeiter.Find(Function(ma) ma.PersNr = row("Nummer").ToString())
+                                    fundMitarbeiter = AppSettings.Mitarbeiter.Find(Function(ma) ma.Nummer = row("Nummer").ToString())
 
                                     If Not IsNothing(fundMitarbeiter) Then
                                         strTooltipText = strTooltipText & fundMitarbeiter.Name1 & " am: " & itemMA1.Datum.ToString("dd.MM.yy") & vbCrLf
@@ -498,7 +498,7 @@ Partial Public Class Main
                             Dim arrMehrfach() As String = itemMA.MitarbeiterMehrfachzuordnung.ToString.Split(";"c)
                             For Each itemMehrfach As String In arrMehrfach
                                 Dim fundMitarbeiter As DataObjects.Mitarbeiter = Nothing
-                                fundMitarbeiter = AppSettings.Mitarbeiter.Find(Function(ma) ma.PersNr = itemMehrfach)
+                                fundMitarbeiter = AppSettings.Mitarbeiter.Find(Function(ma) ma.Nummer = itemMehrfach)
                                 If Not IsNothing(fundMitarbeiter) Then
                                     strTooltipText = strTooltipText & fundMitarbeiter.Name1 & " am: " & itemMA.Datum.ToString("dd.MM.yy") & vbCrLf
                                 End If

@@ -234,7 +234,7 @@ Partial Public Class Main
                 ' dialog are read from its shared list and turned into pre-planning after the
                 ' reload.
                 If BauphaseDetail.MitarbeiterZuordnungNeu AndAlso AppSettings.EinstellungenFirma.AnsichtDefaultEnum = XBZPEinstellungen.EnumPlanungsAnsicht.Standard Then
-                    Dim MitarbeiterzuordnungDialog As New MitarbeiterZuordnung(strURL, New List(Of Mitarbeiter))
+                    Dim MitarbeiterzuordnungDialog As New MitarbeiterZuordnung(strURL, New List(Of DataObjects.Mitarbeiter))
                     MitarbeiterzuordnungDialog.ShowDialog()
                     If MitarbeiterZuordnung._RegisterFehlzeitenMitarbeiterList.Count > 0 Then
                         RegisterFehlzeitenMitarbeiterList = MitarbeiterZuordnung._RegisterFehlzeitenMitarbeiterList

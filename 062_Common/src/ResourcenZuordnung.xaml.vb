@@ -290,7 +290,7 @@ Public Class ResourcenZuordnung
     Try
       Dim MitarbeiterCollection As New List(Of ResItem)
 
-      For Each Mitarbeiter In AppSettings.Mitarbeiter
+      For Each Mitarbeiter As DataObjects.Mitarbeiter In AppSettings.Mitarbeiter
         If Not IsNothing(pdatStichtag) Then
           ' A Nothing Stichtag disables the filter. Otherwise an employee whose DatumAustritt is
           ' before the day is left out; on the leaving day itself they are still listed.

@@ -81,7 +81,7 @@ Public Class ViewModelKolonnenÜbersicht
             For Each aktKolonne As Kolonne In AppSettings.Kolonnen
                 Dim ausstattungText As String = String.Empty
 
-                Dim listMitarbeiter As List(Of KolonneMitarbeiter) = AppSettings.KolonnenMitarbeiter.FindAll(Function(fc As KolonneMitarbeiter) fc.KO_Index = aktKolonne.KO_Index)
+                Dim listMitarbeiter As List(Of DataObjects.KolonneMitarbeiter) = AppSettings.KolonnenMitarbeiter.FindAll(Function(fc As DataObjects.KolonneMitarbeiter) fc.KO_Index = aktKolonne.KO_Index)
                 If listMitarbeiter.Count = 0 Then
                     ausstattungText = "keine Mitarbeiter zugeordnet!"
                 Else
@@ -89,7 +89,7 @@ Public Class ViewModelKolonnenÜbersicht
                     ' <Name1>" and "2. <Name1>", each ending in a line break.
                     ausstattungText = "Mitarbeiter der Kolonne " & aktKolonne.Bezeichnung & ":" & vbCrLf
                     Dim i As Integer = 1
-                    For Each aktMitarbeiter As KolonneMitarbeiter In listMitarbeiter
+                    For Each aktMitarbeiter As DataObjects.KolonneMitarbeiter In listMitarbeiter
                         ausstattungText &= i.ToString & ". " & aktMitarbeiter.Name1 & vbCrLf
                         i += 1
                     Next aktMitarbeiter

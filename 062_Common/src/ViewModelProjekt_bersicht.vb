@@ -358,7 +358,7 @@ Public Class ViewModelProjektÜbersicht
                             End If
                             Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = "ReparaturColor")
                             If Not IsNothing(foundColor) Then
-                                _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                _clrTemp = New SolidColorBrush(foundColor.Farbe)
                             Else
                                 _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                             End If
@@ -376,7 +376,7 @@ Public Class ViewModelProjektÜbersicht
                                     Dim cSaveConfig = $"BauphaseColor{Bauphase.ColorIndex.ToString}"
                                     Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = cSaveConfig)
                                     If Not IsNothing(foundColor) Then
-                                        _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                        _clrTemp = New SolidColorBrush(foundColor.Farbe)
                                     Else
                                         _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                                     End If
@@ -410,7 +410,7 @@ Public Class ViewModelProjektÜbersicht
                         If datEnde < Date.Today Then
                             Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = "BauphaseAbgeschlossenColor")
                             If Not IsNothing(foundColor) Then
-                                _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                _clrTemp = New SolidColorBrush(foundColor.Farbe)
                             Else
                                 _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                             End If
@@ -535,7 +535,7 @@ Public Class ViewModelProjektÜbersicht
                                     .End = DateAdd(DateInterval.Day, 1, .Start)
                                     Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = "GeräteColor")
                                     If Not IsNothing(foundColor) Then
-                                        _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                        _clrTemp = New SolidColorBrush(foundColor.Farbe)
                                     Else
                                         _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                                     End If

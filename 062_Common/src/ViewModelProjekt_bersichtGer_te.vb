@@ -171,7 +171,7 @@ Public Class ViewModelProjektÜbersichtGeräte
 
                     ' Rows whose FM_Index falls outside the machine range are skipped without a
                     ' message.
-                    If intFMIndex >= CommonPlanBZP.Classes.PlanBZPData.GetMinFMIndex(CommonPlanMILALIA.Classes.ResourceTyp.Geraete) AndAlso intFMIndex <= CommonPlanBZP.Classes.PlanBZPData.GetMaxFMIndex(CommonPlanMILALIA.Classes.ResourceTyp.Geraete) Then
+                    If intFMIndex >= CommonPlanBZP.Classes.PlanBZPData.GetMinFMIndex(CommonPlanMILALIA.Classes.ResourceTyp.Maschine) AndAlso intFMIndex <= CommonPlanBZP.Classes.PlanBZPData.GetMaxFMIndex(CommonPlanMILALIA.Classes.ResourceTyp.Maschine) Then
 
                         For Each maschine As FahrzeugMaschine In AppSettings.Maschinen
 

@@ -10,3 +10,4 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PhotoAppSynchro")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ChefInfoSystem")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("IxtaRex")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinBZP")>

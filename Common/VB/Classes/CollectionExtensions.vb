@@ -2,7 +2,7 @@ Imports System.Runtime.CompilerServices
 
 Namespace Common.VB.Classes
     ''' <summary>
-    ''' AddRange for the collections that have none (ObservableCollection of the view models).
+    ''' AddRange for the collections that have none (ObservableCollection of the view models, dictionaries).
     ''' </summary>
     Public Module CollectionExtensions
         <Extension()>
