@@ -224,7 +224,7 @@ namespace Telerik.Windows.Controls.Calendar
     {
         public CalendarButtonContent(DateTime date, string text, CalendarButtonType buttonType) { Date = date; Text = text; ButtonType = buttonType; }
         public DateTime Date { get; }
-        public string Text { get; }
+        public string Text { get; set; }
         public CalendarButtonType ButtonType { get; }
         public bool IsInAnotherView { get; set; }
         public bool IsSelected { get; set; }

@@ -14,7 +14,7 @@ using Telerik.Windows.Controls.ScheduleView;
 
 namespace Telerik.Windows.Controls.ScheduleView
 {
-    public enum AppointmentViewMode { Add, Edit }
+    public enum AppointmentViewMode { Add, Edit, View }
     public enum ColumnLayoutMode { Auto, FitToWidth }
     public enum DateTimeFormat { Custom, Day24Hours, DayOfWeekAbbreviated, DayOfWeek, Hour, Month }
     public enum Precision { PreciseDays, PreciseHours, PreciseMinutes }
@@ -256,6 +256,14 @@ namespace Telerik.Windows.Controls
         public static readonly DependencyProperty SelectedAppointmentProperty = DependencyProperty.Register(nameof(SelectedAppointment), typeof(IAppointment), typeof(RadScheduleView),
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => { var s = (RadScheduleView)d; if (!Equals(s.SelectedItem, e.NewValue)) s.SelectedItem = e.NewValue; }));
         public IAppointment SelectedAppointment { get => (IAppointment)GetValue(SelectedAppointmentProperty); set => SetValue(SelectedAppointmentProperty, value); }
+        /// <summary>All selected appointments (the list's selected items).</summary>
+        public IList<IAppointment> SelectedAppointments => SelectedItems.OfType<IAppointment>().ToList();
+
+        /// <summary>Brings a slot's day into view (an item: the list scrolls to it).</summary>
+        public void ScrollIntoView(object item, bool scrollToStart)
+        {
+            if (item is IDateSpan span) CurrentDate = span.Start.Date; else ScrollIntoView(item);
+        }
 
         public static readonly DependencyProperty SelectedSlotProperty = DependencyProperty.Register(nameof(SelectedSlot), typeof(Slot), typeof(RadScheduleView),
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
