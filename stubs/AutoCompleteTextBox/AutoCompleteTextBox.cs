@@ -27,5 +27,14 @@ namespace AutoCompleteTextBox.Editors
 
         /// <summary>The text box of the control's template.</summary>
         public TextBox Editor => GetTemplateChild("PART_EditableTextBox") as TextBox;
+
+        /// <summary>Gives the offered items for the typed text (set: the list follows the text).</summary>
+        public ISuggestionProvider Provider { get; set; }
+
+        protected override void OnKeyUp(System.Windows.Input.KeyEventArgs e)
+        {
+            base.OnKeyUp(e);
+            if (Provider != null && !IsDropDownOpen) { ItemsSource = Provider.GetSuggestions(Text ?? ""); IsDropDownOpen = HasItems; }
+        }
     }
 }

@@ -132,6 +132,11 @@ namespace Telerik.Windows.Controls
         public bool ShowNavigationControls { get; set; }
         public TimelineNavigationMode NavigationMode { get; set; }
         public TimelineResizeMode ResizeMode { get; set; }
+        /// <summary>Marks shown over the timeline (items with a date).</summary>
+        public System.Collections.IEnumerable AnnotationsSource { get; set; }
+        public static readonly DependencyProperty SelectedItemProperty = DependencyProperty.Register(nameof(SelectedItem), typeof(object), typeof(RadTimeline));
+        public object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
+        public RadTimeline() { PreviewMouseLeftButtonUp += (s, e) => SelectedItem = (e.OriginalSource as FrameworkElement)?.DataContext; }
     }
 
     /// <summary>Code 93 barcode: shows its text (no bars are drawn).</summary>

@@ -47,3 +47,19 @@ namespace Telerik.Windows.Input.Touch
         public static bool IsTouchEnabled { get; set; } = true;
     }
 }
+
+namespace Telerik.Windows.Media.Imaging
+{
+    /// <summary>Writes an element as it is drawn into an image file (format by the encoder).</summary>
+    public static class ExportExtensions
+    {
+        public static void ExportToImage(this FrameworkElement element, string fileName, System.Windows.Media.Imaging.BitmapEncoder encoder)
+        {
+            var size = new Size(System.Math.Max(element.ActualWidth, 1), System.Math.Max(element.ActualHeight, 1));
+            var bitmap = new System.Windows.Media.Imaging.RenderTargetBitmap((int)System.Math.Ceiling(size.Width), (int)System.Math.Ceiling(size.Height), 96, 96, PixelFormats.Pbgra32);
+            bitmap.Render(element);
+            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(bitmap));
+            using (var stream = System.IO.File.Create(fileName)) encoder.Save(stream);
+        }
+    }
+}
