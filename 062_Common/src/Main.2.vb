@@ -383,7 +383,7 @@ Partial Class Main
             End If
 
             ' Zum Beginn der ersten Bauphase scrollen...
-            Dim lstFoundBauphase As List(Of CommonPlanBZP.DataObjects.Bauphase) = AppSettings.ProjektÜbersichtBauphasen.FindAll(Function(Bauphase As CommonPlanBZP.DataObjects.Bauphase) Bauphase.Projektnummer = pstrPrjNr)
+            Dim lstFoundBauphase As List(Of CommonPlanBZP.DataObjects.Bauphase) = AppSettings.ProjektÜbersichtBauphasen.FindAll(Function(Bauphase As CommonPlanBZP.DataObjects.Bauphase) Bauphase.PrjNr = pstrPrjNr)
             If lstFoundBauphase.Count > 0 Then
                 ' After sorting, element 0 is the phase with the earliest Beginn, and the overview
                 ' moves to that date.

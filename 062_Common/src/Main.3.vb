@@ -306,12 +306,12 @@ Partial Public Class Main
 			For Each bp As Bauphase In AppSettings.ProjektÜbersichtBauphasen
 				' prüfen ob Bauphase im Bereich
 				If bp.Ende < datBasis Or bp.Beginn > datBasisEnd Then Continue For
-				Dim prjArt As ProjektArt = lstProjektArten.Find(Function(x) x.PA_Index = bp.ProjektArt)
+				Dim prjArt As ProjektArt = lstProjektArten.Find(Function(x) x.PA_Index = bp.PA_Index)
 				If IsNothing(prjArt) Then
-					Dim tmpProjektArt As ProjektArt = AppSettings.ProjektArten.Find(Function(x) x.PA_Index = bp.ProjektArt)
+					Dim tmpProjektArt As ProjektArt = AppSettings.ProjektArten.Find(Function(x) x.PA_Index = bp.PA_Index)
 					If Not IsNothing(tmpProjektArt) Then
 						lstProjektArten.Add(New ProjektArt With {.PA_Index = tmpProjektArt.PA_Index, .Bezeichnung = tmpProjektArt.Bezeichnung, .Aufwand = 0, .MediaBrush = tmpProjektArt.MediaBrush})
-						prjArt = lstProjektArten.Find(Function(x) x.PA_Index = bp.ProjektArt)
+						prjArt = lstProjektArten.Find(Function(x) x.PA_Index = bp.PA_Index)
 					End If
 				End If
 				If Not IsNothing(prjArt) Then prjArt.Aufwand += (bp.Dauer * bp.MitarbeiterAnzahl)

@@ -56,7 +56,7 @@ Partial Public Class Main
 
                 dtoBauphaseUrl = AppSettings.ProjektÜbersichtBauphasen.Find(
                         Function(m As CommonPlanBZP.DataObjects.Bauphase)
-                            Return m.PrjNrReference = pstrURL
+                            Return m.URL = pstrURL
                         End Function)
 
                 If Not IsNothing(dtoBauphaseUrl) Then
@@ -309,7 +309,7 @@ Partial Public Class Main
 
                 ptrBauphase = AppSettings.ProjektÜbersichtBauphasen.Find(
                     Function(m As CommonPlanBZP.DataObjects.Bauphase)
-                        Return m.PrjNrReference = strURL
+                        Return m.URL = strURL
                     End Function)
                 If Not IsNothing(ptrBauphase) Then
                     datStart = ptrBauphase.Beginn

@@ -414,7 +414,7 @@ Partial Public Class Main
                             ' Rows without BZPGUID, or with no matching phase, count as own work.
                             If Not IsDBNull(row("BZPGUID")) Then
                                 strBZPGUID = row("BZPGUID").ToString
-                                objBauPhase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(bp) bp.GUID = strBZPGUID)
+                                objBauPhase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(bp) bp.BZPGUID = strBZPGUID)
                                 If Not IsNothing(objBauPhase) Then
                                     If objBauPhase.Fremdleistung = True Then
                                         resultFremdleistung = True
