@@ -235,7 +235,7 @@ Partial Public Class BauphaseDetail
                             If MessageBox.Show("Projektbeginn fällt auf ein Wochenende." & vbNewLine &
                                                    "Soll der Projektbeginn auf den Montag der Folgewoche verlegt werden?",
                                                    "Projektbeginn am Wochende?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
-                                myBauVergleich.Beginn = DateAdd(DateInterval.Day, intCheckDay, raddtpBeginn.SelectedDate)
+                                myBauVergleich.Beginn = DateAdd(DateInterval.Day, intCheckDay, raddtpBeginn.SelectedDate.Value)
                             End If
                         End If
 
@@ -264,7 +264,7 @@ Partial Public Class BauphaseDetail
                         ' Only existing phases are offered the recalculation; a new phase just
                         ' gets Aufwand recomputed.
                         If _InsertNew = False Then
-                            If AppSettings.EinstellungenFirma.AnsichtDefaultEnum = CommonPlanBZP.Data.ENAnsichtsTyp.Standard Then
+                            If AppSettings.EinstellungenFirma.AnsichtDefaultEnum = Common.VB.Data.Entities.XBZPEinstellungen.EnumPlanungsAnsicht.Standard Then
                                 ' Scaffold phases hide the staff field, so they are not offered a
                                 ' staff recalculation.
                                 If _BauPhase.Gerüst = False Then
