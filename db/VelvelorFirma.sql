@@ -598,7 +598,10 @@ CREATE TABLE SLiefe_Adressen (
     [SAPKundenNr] nvarchar(15) NULL,
     [Stadtteil] nvarchar(40) NULL,
     [Mobil1] nvarchar(20) NULL,
-    [Mobil2] nvarchar(20) NULL
+    [Mobil2] nvarchar(20) NULL,
+    -- 090 (ProfiBuchen: supplier found by the customer number the invoice names; the address shown)
+    [EigenKundenNrNeu] nvarchar(20) NULL,
+    [Strasse] nvarchar(50) NULL
 );
 
 CREATE TABLE Rechaus_Buchungen (
@@ -1441,7 +1444,7 @@ CREATE TABLE Plan_BZP_Projekte (
     [Arbeitsauftrag] bit NULL
 );
 
--- 119 IxtaRex (Infocenter): the reminders of activities, calls (kind 6) and projects/repairs (kinds 1-5)
+-- 119 IxtaRex (Infocenter), 130 WinReport (PDF forms of a project) and 020 WinArchiv (Wiedervorlage): the reminders of activities, calls (kind 6) and projects/repairs (kinds 1-5)
 CREATE TABLE Tat_Erinnerungen (
     [TatNr] int IDENTITY(1,1) PRIMARY KEY,
     [Datum] datetime NULL,
@@ -1451,4 +1454,116 @@ CREATE TABLE Tat_Erinnerungen (
     [Reparatur] bit NULL,
     [RecNrTaetigkeiten] int NULL,
     [AnruflisteGUID] nvarchar(36) NULL
+);
+
+-- 090 (ProfiBuchen): the DATEV accounts a supplier invoice is booked to (Skontokonto: the cash-discount accounts)
+CREATE TABLE OP_DatevKonten2 (
+    [KontoNr] nvarchar(20) NOT NULL PRIMARY KEY,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Buchungsschlüssel] nvarchar(10) NULL,
+    [MWSt] float NULL,
+    [Skontokonto] bit NULL
+);
+
+-- 091 PlanerVorplanung (and the planner): staff, planner projects (PR_INDEX from 2000; 1000-1999 absences) and the
+-- planned employee days (MA_INDEX 3998: pre-planning)
+CREATE TABLE Plan_Mitarbeiter (
+    [MA_INDEX] int NOT NULL PRIMARY KEY,
+    [MA_NUMMER] nvarchar(10) NULL,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Anzeigen] bit NULL
+);
+
+CREATE TABLE Plan_Projekte (
+    [PR_INDEX] int NOT NULL PRIMARY KEY,
+    [PR_NUMMER] nvarchar(20) NULL,
+    [BEZEICHNUNG] nvarchar(100) NULL,
+    [Anzeigen] bit NULL,
+    [Reparatur] bit NULL
+);
+
+CREATE TABLE Plan_Planung_Mitarbeiter (
+    [PR_INDEX] int NOT NULL,
+    [MA_INDEX] int NOT NULL,
+    [DATUM] datetime NOT NULL
+);
+
+-- 059 WinPlaner and 099 Infoboard: the start time of a project's day, the day's notes per project and of the day,
+-- the construction phases of the projects, the crews (Kolonnen) and their members (columns as 002's TableDefinitions)
+CREATE TABLE Plan_Kolonne (
+    [KO_Index] bigint NOT NULL,
+    [Bezeichnung] nvarchar(40) NOT NULL,
+    [Kurzbezeichnung] nvarchar(3) NOT NULL,
+    [Farbe] nvarchar(20) NULL
+);
+CREATE TABLE Plan_Kolonne_Mitarbeiter (
+    [KO_Index] bigint NOT NULL,
+    [Nummer] varchar(10) NULL,
+    [Bau_Leiter] bit NOT NULL,
+    [Techn_Leiter] bit NOT NULL
+);
+CREATE TABLE Plan_Notizen (
+    [Datum] datetime NOT NULL,
+    [Notizen] ntext NULL
+);
+CREATE TABLE Plan_BZP_Bauphasen (
+    [PrjNr] varchar(8) NOT NULL,
+    [Bauphase] bigint NOT NULL,
+    [Bezeichnung] varchar(100) NULL,
+    [Dauer] bigint NOT NULL,
+    [MitarbeiterAnzahl] bigint NOT NULL,
+    [Aufwand] bigint NOT NULL,
+    [Beginn] datetime NOT NULL,
+    [VorgängerBauphase] bigint NULL,
+    [Verzug] smallint NULL,
+    [MitarbeiterNachkalk] varchar(300) NULL,
+    [FahrzeugeMaschinen] varchar(100) NULL,
+    [Bemerkung] varchar(255) NULL,
+    [UnterbrechungGUID] varchar(50) NULL,
+    [SamstagArbeit] bit NULL,
+    [Fremdleistung] bit NULL,
+    [Reparatur] bit NULL,
+    [BZPGUID] varchar(50) NULL,
+    [PA_Index] bigint NULL,
+    [KO_Index] bigint NULL,
+    [Gerüst] bit NULL,
+    [ArbeitsStd] float NULL
+);
+CREATE TABLE Plan_ProjektStart (
+    [DatumZeit] datetime NOT NULL,
+    [PrjNr] varchar(8) NOT NULL,
+    [Reparatur] bit NOT NULL
+);
+CREATE TABLE Plan_Zusatz_Info (
+    [Datum] datetime NOT NULL,
+    [PrjNr] varchar(8) NOT NULL,
+    [Wetter] ntext NULL,
+    [Notizen] ntext NULL,
+    [ZusatzInfoboard] varchar(100) NULL,
+    [ArbeitsNotizen] ntext NULL
+);
+
+-- 150 WinGALLENEX (and 062 WinBZP): work orders, their categories and their dates on the planning board
+CREATE TABLE ArbAuf_Rubriken (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArbAufRubrikGUID] nvarchar(40) NULL,
+    [Bezeichnung] nvarchar(100) NULL,
+    [Farbe] nvarchar(20) NULL,
+    [KurzBezeichnung] nvarchar(20) NULL
+);
+
+CREATE TABLE ArbAuf_Arbeitsauftraege (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArbeitsauftragGUID] nvarchar(40) NULL,
+    [DokumentGUID] nvarchar(40) NULL,
+    [ArbAufRubrikGUID] nvarchar(40) NULL,
+    [AdresseKey] nvarchar(50) NULL,
+    [AuftragKey] nvarchar(50) NULL
+);
+
+CREATE TABLE ArbAuf_Termine (
+    [RecordNr] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArbAufTerminGUID] nvarchar(40) NULL,
+    [ArbeitsauftragGUID] nvarchar(40) NULL,
+    [DatumZeit] datetime NULL
 );

@@ -34,9 +34,6 @@ Partial Public Class Main
 
     Private _KategorieSelectedTreeViewItem As RadTreeViewItem
 
-    Friend WithEvents borWait As Border
-    Friend WithEvents radtreitmBilder As RadTreeViewItem
-    Friend WithEvents radtreitmBriefe As RadTreeViewItem
 
 #Region "Drag und Drop TreeView"
 
@@ -68,7 +65,7 @@ Partial Public Class Main
 
             ' Only the first member with a matching key is used.
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -147,7 +144,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -218,7 +215,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -319,7 +316,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -397,7 +394,7 @@ Partial Public Class Main
             End If
 
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelectedVergleichsgröße)
+                FirstOrDefault(Function(am) am.GUID = vgrSelectedVergleichsgröße)
 
             If IsNothing(selectedArchivMember) Then
                 Exit Sub
@@ -488,7 +485,7 @@ Partial Public Class Main
                 If Not String.IsNullOrEmpty(vgrSelected) Then
 
                     Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                            FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelected)
+                            FirstOrDefault(Function(am) am.GUID = vgrSelected)
 
                     If IsNothing(selectedArchivMember) OrElse String.IsNullOrEmpty(selectedArchivMember.FullPath) Then Return
                     Dim objectsCount As Integer? = GetTreeViewItemObjectsCount(pradtviSelected)
@@ -557,7 +554,7 @@ Partial Public Class Main
 
             Dim vgrSelected As String = CStr(radtviChild.Tag)
             Dim selectedArchivMember As ArchivMember = AppSettings.ArchivMembers.
-                                        FirstOrDefault(Function(am) am.Vergleichsgröße = vgrSelected)
+                                        FirstOrDefault(Function(am) am.GUID = vgrSelected)
             AppSettings.ArchivMembers.Remove(selectedArchivMember)
 
             Call RemoveArchivMembersFromTreeViewItem(radtviChild)

@@ -11,3 +11,8 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ChefInfoSystem")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("IxtaRex")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinBZP")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinPlaner")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PelbeRel")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenneTia")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchivDMS")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinArchiv")>

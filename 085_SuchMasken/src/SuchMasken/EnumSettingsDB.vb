@@ -31,6 +31,9 @@ Namespace SuchMasken
         WinTelefonie = 6
         OP = 7
         WinArchivDMS = 8
+        ' the name ProfiBuchen (090) uses for the OP settings database
+        OpenProdBasic = OP
+        SASIEXT = 9
     End Enum
 
 #End Region ' Enumerations

@@ -40,7 +40,16 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
             set => SetProperty(ref _longText, value);
         }
 
+        public string GaebXmlId { get; set; }
+
         public string ShortText { get; set; }
+
+        public string AddendumNumber { get; set; }
+
+        /// <summary>
+        /// The position whose description this repetition position repeats.
+        /// </summary>
+        public Guid? RepetitionTo { get; set; }
 
         public string HtmlLongText { get; set; }
 
