@@ -25,56 +25,8 @@ Partial Public Class Main
 
                 Dim WetterListe = Await AppSettings.WeatherService.GetWeatherForecastAsync(AppSettings.FirmenAdresse.PLZ, Nationalitätskennzeichen)
 
-                ' Entries are sorted into time windows. When several entries fall into the same
-                ' window, the later one in the list overwrites the earlier.
-                WetterListe.ForEach(Sub(item)
-
-                                        ' For today, hours 6 to 11 fill the morning fields and
-                                        ' hours 18 to 22 fill the evening fields. Vorteile and
-                                        ' HinweiseBauphysik come from whichever of these entries
-                                        ' comes last.
-                                        If item.Datum.Date = Date.Now.Date Then
-
-                                            'Werte auslesen für Heute...
-                                            If item.Datum.Hour >= 6 AndAlso item.Datum.Hour < 12 Then
-
-                                                'Morgen
-                                                Wetter.Wettersymbol_TagMorgen = item.Wettersymbol
-                                                Wetter.Wetter_TagMorgen = item.WettertextLang
-                                                Wetter.Temperatur_TagMorgen = If(IsNothing(item.Temperatur.TempMin), "unbekannt", item.Temperatur.TempMin)
-                                                Wetter.Temperatur_TagMorgenHigh = If(IsNothing(item.Temperatur.TempMax), "unbekannt", item.Temperatur.TempMax)
-                                                Wetter.Wetter_Vorteile = item.Vorteile.ToList
-                                                Wetter.Wetter_HinweiseBauphysik = item.HinweiseBauphysik.ToList
-
-                                            ElseIf item.Datum.Hour >= 18 AndAlso item.Datum.Hour <= 22 Then
-
-                                                'Nacht
-                                                Wetter.Wettersymbol_Heute = item.Wettersymbol
-                                                Wetter.Wetter_Heute = item.WettertextLang
-                                                Wetter.Temperatur_Heute = If(IsNothing(item.Temperatur.TempMin), "unbekannt", item.Temperatur.TempMin)
-                                                Wetter.Temperatur_HeuteHigh = If(IsNothing(item.Temperatur.TempMin), "unbekannt", item.Temperatur.TempMin)
-                                                Wetter.Wetter_Vorteile = item.Vorteile.ToList
-                                                Wetter.Wetter_HinweiseBauphysik = item.HinweiseBauphysik.ToList
-
-                                            End If
-
-                                        ElseIf item.Datum.Date = Date.Now.Date.AddDays(1) Then
-
-                                            'Werte auslesen für Morgen
-
-                                            If item.Datum.Hour >= 18 AndAlso item.Datum.Hour < 23 Then
-
-                                                'Nacht
-                                                Wetter.Wettersymbol_NachtMorgen = item.Wettersymbol
-                                                ' For tomorrow, only hours 18 to 22 are read.
-                                                Wetter.Wetter_NachtMorgen = item.WettertextLang
-                                                Wetter.Temperatur_Nachtmorgen = If(IsNothing(item.Temperatur.TempMin), "unbekannt", item.Temperatur.TempMin)
-
-                                            End If
-
-                                        End If
-
-                                    End Sub)
+                ' One entry a day, shown by UIAktualisierenWetter from Liste.
+                WetterListe.ForEach(Sub(item) Wetter.Liste.Add(New WetterInfo(item)))
 
             Else
                 Logging.Logger.WriteEntry("Die Wetter-Daten konnten nicht geladen werden, weil keine PLZ in der Firmen-Adresse angegeben wurde.", TraceEventType.Warning, "")

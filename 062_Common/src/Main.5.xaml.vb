@@ -397,7 +397,7 @@ Partial Public Class Main
             End If
 
             If AppSettings.WinGALLENEXLizenziert Then
-                If Not IsNothing(AppSettings.ArbeitsauftraegeTermine.Find(Function(aat) CellTagCuurent(originalAppointment.CellTag, aat))) Then
+                If Not IsNothing(AppSettings.ArbeitsauftraegeTermine.Find(Function(aat) aat.ArbAufTerminGUID = originalAppointment.Url)) Then
                     MessageBox.Show("die Korrektur von Arbeitsaufträgen ist nicht zulässig", "Prüfe Arbeitsaufträge...",
                                     MessageBoxButton.OK, MessageBoxImage.Information)
                     e.Cancel = True
@@ -413,7 +413,7 @@ Partial Public Class Main
             End If
 
             'Prüfung Lohnwerte aus der Nachkalkulation
-            Dim objBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(ph) CellTagCuurent(originalAppointment.CellTag, ph))
+            Dim objBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(ph) ph.URL = originalAppointment.Url)
             If Not IsNothing(objBauphase) Then
                 datEnde = DateBauphaseEnde(objBauphase.Beginn, objBauphase.Dauer, objBauphase.SamstagArbeit)
                 ' Any wage entry already recorded for the project in this period blocks all

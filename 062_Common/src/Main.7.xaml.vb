@@ -96,7 +96,7 @@ Partial Public Class Main
                     If strProjektArt <> "Reparatur" Then
                         lstProjektArten = AppSettings.ProjektÜbersichtBauphasen.FindAll(
                                 Function(m As CommonPlanBZP.DataObjects.Bauphase)
-                                    Return m.PA_Bezeichnung = strProjektArt
+                                    Return AppSettings.ProjektArten.Exists(Function(pa) pa.PA_Index = m.PA_Index AndAlso pa.Bezeichnung = strProjektArt)
                                 End Function)
                     End If
 
@@ -320,7 +320,7 @@ Partial Public Class Main
             Me.Cursor = System.Windows.Input.Cursors.Wait
             ' Any running WINPLANER process is ended first, so the planner always starts anew with
             ' the DateStart passed below.
-            Processes.KillProcess("WINPLANER", False)
+            ProcessHelper.KillProcess("WINPLANER", False)
 
             Dim strGALLENEXPath As String
             Dim strCallArgs As String
@@ -334,7 +334,7 @@ Partial Public Class Main
             bolCreateNoWindow = False
             intExitCode = 0
 
-            Processes.StartProcess(strGALLENEXPath, strCallArgs, bolCreateNoWindow, intExitCode, False)
+            ProcessHelper.StartProcess(strGALLENEXPath, strCallArgs, bolCreateNoWindow, intExitCode, "")
 
 
             Me.Cursor = Nothing
@@ -664,12 +664,12 @@ Partial Public Class Main
 
                 If IsNothing(strKey) Then Exit Sub
                 ' The grid's ItemsSource must be a List(Of Farbe). The picker edits that list's
-                ' entry with the matching ZellArt directly, so the grid and the list stay the same
+                ' entry with the matching SaveConfig directly, so the grid and the list stay the same
                 ' objects.
                 lstFarben = CType(radgrdFarben.ItemsSource, List(Of DataObjects.Farbe))
                 dtoFarbe = lstFarben.Find(
                         Function(m As DataObjects.Farbe)
-                            Return m.ZellArt = strKey
+                            Return m.SaveConfig = strKey
                         End Function)
 
                 If Not IsNothing(CType(sender, RadColorPicker).SelectedColor) Then dtoFarbe.Farbe = CType(sender, RadColorPicker).SelectedColor

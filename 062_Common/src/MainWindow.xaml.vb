@@ -54,10 +54,8 @@ Partial Public Class Main
             Dim bolReparatur As Boolean = GetReparaturFromAppointmentURL(pstrURL)
             Dim intBauphase As Integer = 0
 
-            ' The key is prefix, project number, machine, ";", phase number and a trailing "_" or
-            ' " ". StartsWith makes this a prefix match, so Find returns the first hit while
-            ' RemoveAll drops every hit.
-            Dim BauphaseCopy As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(x) String.Concat(If(x.Reparatur, "RP", "BA"), x.PrjNr, x.Maschine, ";", x.Bauphase, If(x.InfoAnzahl, "_", " ")).StartsWith(pstrURL))
+            ' The key is the phase's URL (its BZPGUID); Find returns the first hit while RemoveAll drops every hit.
+            Dim BauphaseCopy As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(x) x.URL = pstrURL)
             If Not IsNothing(BauphaseCopy) Then
                 If Not bolGerät Then
                     ' A whole phase cannot be removed once wages for its period are booked in the
@@ -77,7 +75,7 @@ Partial Public Class Main
                         ' The number is kept before RemoveAll, because the renumbering below needs
                         ' it after the entry is gone.
                         intBauphase = BauphaseCopy.Bauphase
-                        AppSettings.ProjektÜbersichtBauphasen.RemoveAll(Function(x) String.Concat(If(x.Reparatur, "RP", "BA"), x.PrjNr, x.Maschine, ";", x.Bauphase, If(x.InfoAnzahl, "_", " ")).StartsWith(pstrURL))
+                        AppSettings.ProjektÜbersichtBauphasen.RemoveAll(Function(x) x.URL = pstrURL)
                         BZPData.ProjektData.DeleteResources(BauphaseCopy.URL, True, True, "", 0)
                         ' Only the first phase that named the deleted phase as its predecessor is
                         ' unlinked, because the loop exits on the first match.
@@ -175,7 +173,7 @@ Partial Public Class Main
             If String.IsNullOrEmpty(strURL) Then Exit Sub
             ' While WinGALLENEX is licensed, a phase that has work-order dates cannot be edited.
             If AppSettings.WinGALLENEXLizenziert Then
-                If Not IsNothing(AppSettings.ArbeitsauftraegeTermine.Find(Function(y) y.PrjAufTerminURL.StartsWith(strURL))) Then
+                If Not IsNothing(AppSettings.ArbeitsauftraegeTermine.Find(Function(y) y.ArbAufTerminGUID = strURL)) Then
                     MessageBox.Show("die Korrektur von Arbeitsaufträgen ist nicht zulässig", "Prüfe Arbeitsaufträge...", MessageBoxButton.OK, MessageBoxImage.Information)
                     Exit Sub
                 End If
@@ -183,7 +181,7 @@ Partial Public Class Main
 
 
             'alte Bauphase sichern, um Änderungen der Mitarbeiteranzahl detektieren zu können
-            Dim AlteBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(z) String.Concat(If(z.Reparatur, "RP", "BA"), z.PrjNr, z.Maschine, ";", z.Bauphase, If(z.InfoAnzahl, "_", " ")).StartsWith(strURL))
+            Dim AlteBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(z) z.URL = strURL)
             ' Dauer is compared after the dialog; if it grew, the crew staff are restored.
             Dim AlteBauphaseMitarbeiterAnzahl As Integer = AlteBauphase.Dauer
 
@@ -214,7 +212,7 @@ Partial Public Class Main
                 Dim RegisterFehlzeitenMitarbeiterList As New List(Of MitarbeiterZuordnung.RegisterFehlzeitenMitarbeiter)
 
                 ' The phase is looked up again because the dialog has changed the list entry.
-                Dim changedBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(z) String.Concat(If(z.Reparatur, "RP", "BA"), z.PrjNr, z.Maschine, ";", z.Bauphase, If(z.InfoAnzahl, "_", " ")).StartsWith(strURL))
+                Dim changedBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(z) z.URL = strURL)
 
                 ReCalc(strPrjNr, bolReparatur)
                 AppSettings.PrjChanged = True

@@ -99,7 +99,7 @@ Public Class ViewModelProjektÜbersicht
         Try
             ' Only the single view sorts, so only there does the row order follow the project
             ' type.
-            If My.Settings.Ansicht = EnuProjektÜbersichtAnsicht.EinzelAnsicht Then
+            If My.Settings.Ansicht = AnsichtTyp.Projektart Then
                 SortProjekteByProjektArt()
             End If
             ' The repairs row is always added first.
@@ -419,7 +419,7 @@ Public Class ViewModelProjektÜbersicht
                         ' This is the last colour step. In the single view every non-repair phase
                         ' gets its project type's brush, or transparent, whatever the
                         ' Unterbrechung or finished steps set before.
-                        If My.Settings.Ansicht = EnuProjektÜbersichtAnsicht.EinzelAnsicht Then
+                        If My.Settings.Ansicht = AnsichtTyp.Projektart Then
                             If Not Bauphase.Reparatur Then
                                 _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                                 If Not Bauphase.PA_Index = 0 Then

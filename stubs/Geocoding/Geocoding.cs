@@ -1,5 +1,5 @@
 // Stand-in for Geocoding.Net (Geocoding.Core, Geocoding.Google; not the real library): only what 119's weather
-// forecast calls. GoogleGeocoder asks the Google Geocoding JSON API (maps/api/geocode/json with address, components,
+// forecast and 062's geocoder call. GoogleGeocoder asks the Google Geocoding JSON API (maps/api/geocode/json with address, components,
 // key, language) at the appSetting GoogleGeocodingBaseUrl, else https://maps.googleapis.com/.
 using System;
 using System.Collections.Generic;
@@ -27,7 +27,10 @@ namespace Geocoding
 
     public interface IGeocoder
     {
+        Task<IEnumerable<Address>> GeocodeAsync(string address);
         Task<IEnumerable<Address>> GeocodeAsync(string street, string city, string state, string postalCode, string country);
+        Task<IEnumerable<Address>> ReverseGeocodeAsync(Location location);
+        Task<IEnumerable<Address>> ReverseGeocodeAsync(double latitude, double longitude);
     }
 }
 
@@ -70,10 +73,19 @@ namespace Geocoding.Google
         private static GoogleAddressType TypeOf(string name) =>
             name == "country" ? GoogleAddressType.Country : name == "postal_code" ? GoogleAddressType.PostalCode : name == "locality" ? GoogleAddressType.Locality : GoogleAddressType.Unknown;
 
-        public async Task<IEnumerable<Address>> GeocodeAsync(string street, string city, string state, string postalCode, string country)
+        public Task<IEnumerable<Address>> GeocodeAsync(string street, string city, string state, string postalCode, string country) =>
+            GeocodeAsync(string.Join(" ", new[] { street, city, state, postalCode, country }.Where(s => !string.IsNullOrEmpty(s))));
+
+        public Task<IEnumerable<Address>> GeocodeAsync(string address) => QueryAsync("address=" + Uri.EscapeDataString(address));
+
+        public Task<IEnumerable<Address>> ReverseGeocodeAsync(Location location) => ReverseGeocodeAsync(location.Latitude, location.Longitude);
+
+        public Task<IEnumerable<Address>> ReverseGeocodeAsync(double latitude, double longitude) =>
+            QueryAsync("latlng=" + latitude.ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + longitude.ToString(System.Globalization.CultureInfo.InvariantCulture));
+
+        private async Task<IEnumerable<Address>> QueryAsync(string query)
         {
-            string address = string.Join(" ", new[] { street, city, state, postalCode, country }.Where(s => !string.IsNullOrEmpty(s)));
-            string url = BaseUrl + "maps/api/geocode/json?address=" + Uri.EscapeDataString(address) + "&key=" + Uri.EscapeDataString(ApiKey ?? "");
+            string url = BaseUrl + "maps/api/geocode/json?" + query + "&key=" + Uri.EscapeDataString(ApiKey ?? "");
             if (!string.IsNullOrEmpty(Language)) url += "&language=" + Uri.EscapeDataString(Language);
             if (ComponentFilters != null && ComponentFilters.Count > 0) url += "&components=" + Uri.EscapeDataString(string.Join("|", ComponentFilters.Select(f => f.ComponentFilter)));
             var json = JObject.Parse(await Http.GetStringAsync(url).ConfigureAwait(false));
