@@ -399,8 +399,14 @@ namespace Telerik.Windows.Controls
         }
     }
 
-    /// <summary>Header of a resource group in the schedule (target type of group header styles).</summary>
-    public class GroupHeader : ContentControl { }
+    /// <summary>Header of a resource group in the schedule (target type of group header styles); its date formats are kept.</summary>
+    public class GroupHeader : ContentControl
+    {
+        public static readonly DependencyProperty SubHeaderFormatProperty = DependencyProperty.Register(nameof(SubHeaderFormat), typeof(string), typeof(GroupHeader));
+        public string SubHeaderFormat { get => (string)GetValue(SubHeaderFormatProperty); set => SetValue(SubHeaderFormatProperty, value); }
+        public static readonly DependencyProperty ContentFormatProperty = DependencyProperty.Register(nameof(ContentFormat), typeof(string), typeof(GroupHeader));
+        public string ContentFormat { get => (string)GetValue(ContentFormatProperty); set => SetValue(ContentFormatProperty, value); }
+    }
 
     /// <summary>Context menu of the schedule, with its alignment setting (kept).</summary>
     public class RadContextMenuExtension : RadContextMenu
