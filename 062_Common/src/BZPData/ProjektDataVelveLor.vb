@@ -43,11 +43,12 @@ Partial Public Class ProjektData
     End Function
 
     ''' <summary>
-    ''' A repair order for the import: one phase named by its search term (its labour is planned by hand).
+    ''' A repair order for the import: one phase of one working day for one person, named by its search term (the
+    ''' planner adjusts it in the import window).
     ''' </summary>
     Public Shared Function GetDataVelveLorReparatur(pstrRepNr As String, ByRef pstrRet As String, pstrSuchbegriff As String) As List(Of DataObjects.ProjektPositionVelveLor)
-        Dim objPos As New DataObjects.ProjektPositionVelveLor With {.PrjNr = pstrRepNr, .Bauphase = 0, .BauphaseBez = pstrSuchbegriff, .Positionen = ""}
-        SetArbeitszeit(objPos, 1)
+        Dim objPos As New DataObjects.ProjektPositionVelveLor With {.PrjNr = pstrRepNr, .Bauphase = 0, .BauphaseBez = pstrSuchbegriff, .Positionen = "",
+                                                                    .ArbeitsStd = 8, .Arbeitstage = 1, .Personen = 1}
         Return New List(Of DataObjects.ProjektPositionVelveLor) From {objPos}
     End Function
 
