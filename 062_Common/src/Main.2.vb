@@ -123,10 +123,10 @@ Partial Class Main
 
             ' Start - Wetter-Api-Provider:
             Dim owmFP As New Common.VB.Classes.WeatherForecast.OpenWeatherForecastProvider(AppSettings.FirmenAdresse.NKZ, 5,
-                                                                                           Codex.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Minimalistic)
+                                                                                           Calvario.OpenWeatherMap.Contract.Consts.WeatherIconStyle.Minimalistic)
             Dim _geoFactory As New Common.VB.Classes.Geocoding.GeocoderFactory()
 
-            AppSettings.WeatherService = New Common.VB.Classes.WeatherForecast.WeatherForecastService(owmFP, _geoFactory)
+            AppSettings.WeatherService = New Common.VB.Classes.WeatherForecast.WeatherForecastService(owmFP)
             ' Ende - Wetter-Api-Provider.
 
             ' Behälter-Status - Rückwirkender Stichtag
@@ -315,13 +315,12 @@ Partial Class Main
     Private _backgroundWorker As New System.ComponentModel.BackgroundWorker
 #End Region
 
-    Private CustomDragDropBehavior As New CustomDragDropBehavior
     ''' <summary>
     ''' The field initializer runs before the constructor body, so this holds the window cursor from
     ''' before InitializeComponent.
     ''' </summary>
     Private _curDefault As Cursor = Me.Cursor
-    Private _bolMainLoaded As Boolean = False
+    Friend _bolMainLoaded As Boolean = False
     Private _strResNameBeforeEdit As String = ""
     Private _strResNameAfterEdit As String = ""
     Private _strPrjNrBringIntoView As String = ""
@@ -384,7 +383,7 @@ Partial Class Main
             End If
 
             ' Zum Beginn der ersten Bauphase scrollen...
-            Dim lstFoundBauphase As List(Of CommonPlanBZP.DataObjects.Bauphase) = AppSettings.ProjektÜbersichtBauphasen.FindAll(Function(Bauphase As CommonPlanBZP.DataObjects.Bauphase) Bauphase.Projektnummer = pstrPrjNr)
+            Dim lstFoundBauphase As List(Of CommonPlanBZP.DataObjects.Bauphase) = AppSettings.ProjektÜbersichtBauphasen.FindAll(Function(Bauphase As CommonPlanBZP.DataObjects.Bauphase) Bauphase.PrjNr = pstrPrjNr)
             If lstFoundBauphase.Count > 0 Then
                 ' After sorting, element 0 is the phase with the earliest Beginn, and the overview
                 ' moves to that date.

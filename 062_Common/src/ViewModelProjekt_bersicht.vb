@@ -99,7 +99,7 @@ Public Class ViewModelProjektÜbersicht
         Try
             ' Only the single view sorts, so only there does the row order follow the project
             ' type.
-            If My.Settings.Ansicht = EnuProjektÜbersichtAnsicht.EinzelAnsicht Then
+            If My.Settings.Ansicht = AnsichtTyp.Projektart Then
                 SortProjekteByProjektArt()
             End If
             ' The repairs row is always added first.
@@ -358,7 +358,7 @@ Public Class ViewModelProjektÜbersicht
                             End If
                             Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = "ReparaturColor")
                             If Not IsNothing(foundColor) Then
-                                _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                _clrTemp = New SolidColorBrush(foundColor.Farbe)
                             Else
                                 _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                             End If
@@ -376,7 +376,7 @@ Public Class ViewModelProjektÜbersicht
                                     Dim cSaveConfig = $"BauphaseColor{Bauphase.ColorIndex.ToString}"
                                     Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = cSaveConfig)
                                     If Not IsNothing(foundColor) Then
-                                        _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                        _clrTemp = New SolidColorBrush(foundColor.Farbe)
                                     Else
                                         _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                                     End If
@@ -410,7 +410,7 @@ Public Class ViewModelProjektÜbersicht
                         If datEnde < Date.Today Then
                             Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = "BauphaseAbgeschlossenColor")
                             If Not IsNothing(foundColor) Then
-                                _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                _clrTemp = New SolidColorBrush(foundColor.Farbe)
                             Else
                                 _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                             End If
@@ -419,7 +419,7 @@ Public Class ViewModelProjektÜbersicht
                         ' This is the last colour step. In the single view every non-repair phase
                         ' gets its project type's brush, or transparent, whatever the
                         ' Unterbrechung or finished steps set before.
-                        If My.Settings.Ansicht = EnuProjektÜbersichtAnsicht.EinzelAnsicht Then
+                        If My.Settings.Ansicht = AnsichtTyp.Projektart Then
                             If Not Bauphase.Reparatur Then
                                 _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                                 If Not Bauphase.PA_Index = 0 Then
@@ -491,13 +491,13 @@ Public Class ViewModelProjektÜbersicht
                         ' Rows whose FM_Index lies in neither the vehicle range nor the machine
                         ' range are ignored. The vehicle range is tested first, so an index in
                         ' both ranges counts as a vehicle.
-                        If (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeuge) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeuge)) _
-                        Or (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschinen) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschinen)) Then
+                        If (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug)) _
+                        Or (FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine)) Then
 
                             Dim groupName As String = Nothing
                             Dim resname As String = ""
 
-                            If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeuge) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeuge) Then
+                            If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug) Then
                                 Dim _gefFahrzeuge = AppSettings.Fahrzeuge.Find(Function(fc) fc.FM_Index = FM_Index)
                                 If Not IsNothing(_gefFahrzeuge) Then
                                     ' For example, URL "abc" and FM_Index 12 give "abc[G]12". An
@@ -508,7 +508,7 @@ Public Class ViewModelProjektÜbersicht
                                 Else
                                 End If
                             Else
-                                If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschinen) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschinen) Then
+                                If FM_Index >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) And FM_Index <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine) Then
                                     Dim _gefGeräte = AppSettings.Maschinen.Find(Function(fc) fc.FM_Index = FM_Index)
                                     If Not IsNothing(_gefGeräte) Then
                                         groupName = Bauphase.URL & "[G]" & _gefGeräte.FM_Index.ToString
@@ -535,7 +535,7 @@ Public Class ViewModelProjektÜbersicht
                                     .End = DateAdd(DateInterval.Day, 1, .Start)
                                     Dim foundColor = AppSettings.Farben.Find(Function(fc) fc.SaveConfig = "GeräteColor")
                                     If Not IsNothing(foundColor) Then
-                                        _clrTemp = New SolidColorBrush(foundColor.BrushColor)
+                                        _clrTemp = New SolidColorBrush(foundColor.Farbe)
                                     Else
                                         _clrTemp = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
                                     End If

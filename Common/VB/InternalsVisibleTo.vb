@@ -10,6 +10,7 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PhotoAppSynchro")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ChefInfoSystem")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("IxtaRex")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinBZP")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("WinPlaner")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PelbeRel")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("RenneTia")>

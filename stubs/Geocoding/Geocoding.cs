@@ -1,5 +1,5 @@
 // Stand-in for Geocoding.Net (Geocoding.Core, Geocoding.Google; not the real library): only what 119's weather
-// forecast and 150's geocoder and map search call. GoogleGeocoder asks the Google Geocoding JSON API
+// forecast, 062 and 150's geocoders and 150's map search call. GoogleGeocoder asks the Google Geocoding JSON API
 // (maps/api/geocode/json with address or latlng, components, key, language) at the appSetting GoogleGeocodingBaseUrl, else https://maps.googleapis.com/.
 using System;
 using System.Collections.Generic;

@@ -164,9 +164,9 @@ Namespace BZPData
 
 #Region "Kolonnen-Mitarbeiter zuordnungen"
 
-        Public Shared Function GetDataKolonnenMitarbeiter() As List(Of KolonneMitarbeiter)
+        Public Shared Function GetDataKolonnenMitarbeiter() As List(Of DataObjects.KolonneMitarbeiter)
 
-            Dim myList As New List(Of KolonneMitarbeiter)
+            Dim myList As New List(Of DataObjects.KolonneMitarbeiter)
 
             Dim myDataSet As New DataSet
             ' Yields one row per crew/member pair, sorted by crew name.
@@ -188,7 +188,7 @@ Namespace BZPData
                     ' of the INNER JOIN.
                     Dim myMA As Mitarbeiter = AppSettings.Mitarbeiter.Find(Function(ma) ma.Nummer = row.Item("Nummer"))
                     If Not IsNothing(myMA) Then
-                        myList.Add(New KolonneMitarbeiter With {.KO_Index = IIf(IsDBNull(row("KO_INDEX")), 0, row("KO_INDEX")),
+                        myList.Add(New DataObjects.KolonneMitarbeiter With {.KO_Index = IIf(IsDBNull(row("KO_INDEX")), 0, row("KO_INDEX")),
                                                                 .Bezeichnung = IIf(IsDBNull(row("BEZEICHNUNG")), "", row("BEZEICHNUNG")),
                                                                 .KurzBezeichnung = IIf(IsDBNull(row("KURZBEZEICHNUNG")), "", row("KURZBEZEICHNUNG")),
                                                                 .Nummer = IIf(IsDBNull(row("Nummer")), "", row("Nummer")),
@@ -202,7 +202,7 @@ Namespace BZPData
                 Return myList
 
             Catch ex As Exception
-                Return New List(Of KolonneMitarbeiter)
+                Return New List(Of DataObjects.KolonneMitarbeiter)
             End Try
 
         End Function

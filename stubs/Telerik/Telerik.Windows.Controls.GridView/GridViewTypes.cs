@@ -171,6 +171,9 @@ namespace Telerik.Windows.Controls.GridView
     public class GridViewHeaderRow : GridViewRow { }
     public class GridViewFooterRow : GridViewRow { }
     public class GridViewNewRow : GridViewRow { }
+    /// <summary>Header cell of a column (target type of header cell styles).</summary>
+    public class GridViewHeaderCell : ContentControl { }
+    public class GridViewGroupFooterCell : ContentControl { }
 
     /// <summary>Sort arrow of a column header (styled by InnerTemplate).</summary>
     public class GridViewSortingIndicator : Control
@@ -245,6 +248,8 @@ namespace Telerik.Windows.Controls.GridView
         public static readonly DependencyProperty ColumnProperty = DependencyProperty.Register(nameof(Column), typeof(GridViewColumn), typeof(ColumnGroupDescriptor));
         public GridViewColumn Column { get => (GridViewColumn)GetValue(ColumnProperty); set => SetValue(ColumnProperty, value); }
         public ListSortDirection? SortDirection { get; set; }
+        /// <summary>Text shown for the group in the grouping panel.</summary>
+        public object DisplayContent { get; set; }
         public string GroupPropertyName => (Column as GridViewBoundColumnBase)?.GroupMemberPath ?? Column?.SortMemberPath;
     }
 

@@ -14,7 +14,7 @@ using Telerik.Windows.Controls.ScheduleView;
 
 namespace Telerik.Windows.Controls.ScheduleView
 {
-    public enum AppointmentViewMode { Add, Edit }
+    public enum AppointmentViewMode { Add, Edit, View }
     public enum ColumnLayoutMode { Auto, FitToWidth }
     public enum DateTimeFormat { Custom, Day24Hours, DayOfWeekAbbreviated, DayOfWeek, Hour, Month }
     public enum Precision { PreciseDays, PreciseHours, PreciseMinutes }
@@ -275,6 +275,14 @@ namespace Telerik.Windows.Controls
         public static readonly DependencyProperty SelectedAppointmentProperty = DependencyProperty.Register(nameof(SelectedAppointment), typeof(IAppointment), typeof(RadScheduleView),
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => { var s = (RadScheduleView)d; if (!Equals(s.SelectedItem, e.NewValue)) s.SelectedItem = e.NewValue; }));
         public IAppointment SelectedAppointment { get => (IAppointment)GetValue(SelectedAppointmentProperty); set => SetValue(SelectedAppointmentProperty, value); }
+        /// <summary>All selected appointments (the list's selected items).</summary>
+        public IList<IAppointment> SelectedAppointments => SelectedItems.OfType<IAppointment>().ToList();
+
+        /// <summary>Brings a slot's day into view (an item: the list scrolls to it).</summary>
+        public void ScrollIntoView(object item, bool scrollToStart)
+        {
+            if (item is IDateSpan span) CurrentDate = span.Start.Date; else ScrollIntoView(item);
+        }
 
         public static readonly DependencyProperty SelectedSlotProperty = DependencyProperty.Register(nameof(SelectedSlot), typeof(Slot), typeof(RadScheduleView),
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
@@ -410,10 +418,18 @@ namespace Telerik.Windows.Controls
         }
     }
 
-    /// <summary>Context menu settings of the schedule (kept).</summary>
-    public class RadContextMenuExtension : DependencyObject
+    /// <summary>Header of a resource group in the schedule (target type of group header styles); its date formats are kept.</summary>
+    public class GroupHeader : ContentControl
+    {
+        public static readonly DependencyProperty SubHeaderFormatProperty = DependencyProperty.Register(nameof(SubHeaderFormat), typeof(string), typeof(GroupHeader));
+        public string SubHeaderFormat { get => (string)GetValue(SubHeaderFormatProperty); set => SetValue(SubHeaderFormatProperty, value); }
+        public static readonly DependencyProperty ContentFormatProperty = DependencyProperty.Register(nameof(ContentFormat), typeof(string), typeof(GroupHeader));
+        public string ContentFormat { get => (string)GetValue(ContentFormatProperty); set => SetValue(ContentFormatProperty, value); }
+    }
+
+    /// <summary>Context menu of the schedule, with its alignment setting (kept).</summary>
+    public class RadContextMenuExtension : RadContextMenu
     {
         public HorizontalAlignment ContextMenuHorizontalAlignment { get; set; }
-        public event EventHandler Opening;
     }
 }
