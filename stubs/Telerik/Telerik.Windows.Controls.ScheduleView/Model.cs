@@ -135,7 +135,6 @@ namespace Telerik.Windows.Controls.ScheduleView
         public bool IsReadOnly { get; set; }
         public ResourceCollection Resources { get; } = new ResourceCollection();
         public RecurrencePattern RecurrencePattern { get; set; }
-        public static implicit operator DateSpan(Slot slot) => new DateSpan(slot.Start, slot.End);
         public virtual Slot Copy() { var s = new Slot(); s.CopyFrom(this); return s; }
         public virtual void CopyFrom(Slot other) { Start = other.Start; End = other.End; IsReadOnly = other.IsReadOnly; RecurrencePattern = other.RecurrencePattern; Resources.Clear(); foreach (var r in other.Resources) Resources.Add(r); }
     }
