@@ -47,6 +47,12 @@ namespace Calvobex.GoogleMap.Geocodings.Requests
         #endregion
 
         #region Language
+        /// <summary>The key and value that mark a request written member by member as a geocoder request.</summary>
+        internal const string RequestTypeKey = "requestType";
+        internal const string RequestTypeValue = "geocoder";
+
+        internal ECultureType? PreferredCultureInResults { get; }
+
         /// <summary>
         /// Private setter: the language comes only from the culture given to the constructor.
         /// </summary>
@@ -84,6 +90,7 @@ namespace Calvobex.GoogleMap.Geocodings.Requests
             Bounds = null;
             ComponentRestrictions = null;
             // A null culture leaves the language null, so it is left to the map to choose.
+            PreferredCultureInResults = preferredCultureInResults;
             Language = preferredCultureInResults != null ? preferredCultureInResults.Value.ToLiteralNotation() : null;
             Region = null;
         }
