@@ -35,10 +35,32 @@ namespace Calvobex.GoogleMap.Cultures
 
 namespace Calvobex.GoogleMap.DisplaySettings
 {
-    public enum EFeatureDisplayMode { NotSet, Default, Highlight }
+    /// <summary>
+    /// The display modes, as slots of a feature's and a layer's settings: 0 the normal look (NotSet, Default, Standard),
+    /// 1 the highlight look.
+    /// </summary>
+    public enum EFeatureDisplayMode { Normal = 0, NotSet = Normal, Default = Normal, Standard = Normal, Highlight = 1, Highlighted = Highlight }
 }
 
 namespace Calvobex.GoogleMap.Features.AdvancedMarkers
 {
     public enum ECollisionBehavior { Required, RequiredAndHidesOptional, OptionalAndHidesLowerPriority }
+}
+
+namespace Calvobex.GoogleMap.FeatureLayers
+{
+    /// <summary>The layer kinds; each has the names its layer and the layer collection use for it.</summary>
+    public enum EFeatureLayerType
+    {
+        HeatmapLayer, PolylineLayer, PolygonLayer, CircleLayer, RectangleLayer, IconLayer, BubblePinLayer, FoamPinLayer, BallPinLayer,
+        AdvancedPinLayer, SvgPinLayer, GlyphPinLayer,
+        Heatmap = HeatmapLayer, Polyline = PolylineLayer, Circle = CircleLayer, Rectangle = RectangleLayer, IconMarkers = IconLayer,
+        PointMarkerLayerFoamPin = FoamPinLayer, BallPin = BallPinLayer, GlyphPin = GlyphPinLayer
+    }
+}
+
+namespace Calvobex.GoogleMap.DisplaySettings.Styles
+{
+    /// <summary>A line's style (LineStyle, ArrowStyle).</summary>
+    public interface IStyle { }
 }

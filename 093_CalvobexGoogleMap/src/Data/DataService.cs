@@ -3,14 +3,12 @@ using System.Collections.Generic;
 using System.IO;
 using System.Threading.Tasks;
 using System.Web.Script.Serialization;
-using Calvobex.GoogleMap.Abstract;
 using Calvobex.GoogleMap.Events;
 using Calvobex.GoogleMap.Exceptions;
 using Calvobex.GoogleMap.FeatureLayers;
 using Calvobex.GoogleMap.Features.Collections;
 using Calvobex.GoogleMap.Helpers;
 using Calvobex.GoogleMap.Places;
-using Calvobex.GoogleMap.Streetview;
 
 namespace Calvobex.GoogleMap.Data
 {

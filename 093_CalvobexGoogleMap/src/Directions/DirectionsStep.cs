@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using Calvobex.GoogleMap.Data.DataClients;
 using Calvobex.GoogleMap.Exceptions;
 using Calvobex.GoogleMap.GeoData;
 

@@ -1,4 +1,3 @@
-using Calvobex.GoogleMap.Data.DataClients;
 using Calvobex.GoogleMap.JavaScript;
 
 namespace Calvobex.GoogleMap.Directions

@@ -1,4 +1,3 @@
-using Calvobex.GoogleMap.Data.DataClients;
 
 namespace Calvobex.GoogleMap.Directions
 {

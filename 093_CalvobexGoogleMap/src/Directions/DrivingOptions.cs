@@ -1,5 +1,4 @@
 using System;
-using Calvobex.GoogleMap.Data.DataClients;
 using Calvobex.GoogleMap.JavaScript;
 
 namespace Calvobex.GoogleMap.Directions

@@ -1,5 +1,4 @@
 using System;
-using Calvobex.GoogleMap.Data.DataClients;
 using Calvobex.GoogleMap.Exceptions;
 
 namespace Calvobex.GoogleMap.Directions

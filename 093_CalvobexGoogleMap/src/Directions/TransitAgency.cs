@@ -5,7 +5,6 @@ namespace Calvobex.GoogleMap.Directions
     ///  This class defines an agency object that is part of the transit company.
     /// </summary>
     ///
-    [System.Security.SecurityCritical]
     public class TransitAgency
     {
         #region Private
@@ -19,16 +18,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The agency's name, e.g. Toei Subway.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Name
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _name;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _name = value;
@@ -39,16 +35,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The agency's localized phone number.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Phone
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _phone;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _phone = value;
@@ -60,16 +53,13 @@ namespace Calvobex.GoogleMap.Directions
         /// http://www.kotsu.metro.tokyo.jp/subway/.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Url
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _url;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _url = value;
@@ -80,7 +70,6 @@ namespace Calvobex.GoogleMap.Directions
         /// Builds an agency from one delimited record, where level picks the separator so nested
         /// records do not split on their parent's separator.
         /// </summary>
-        [System.Security.SecurityCritical]
         internal TransitAgency(string data, uint level)
         {
             // Fields are read by fixed position in the split data, so indexes 0, 2 and 5 must
@@ -99,7 +88,6 @@ namespace Calvobex.GoogleMap.Directions
         /// 	A TransitAgency object contains information about the transit agency and its properties.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitAgency(string name, string phone, string url)
         {
             Name = name;

@@ -6,7 +6,6 @@ namespace Calvobex.GoogleMap.Directions
     ///  This class defines an transit details object that describes the specifics about the step.
     /// </summary>
     ///
-    [System.Security.SecurityCritical]
     public class TransitDetails
     {
         #region Private
@@ -32,16 +31,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The arrival stop for this leg of the journey.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitStop ArrivalStop
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _arrivalStop;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _arrivalStop = value;
@@ -52,16 +48,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The arrival time.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public Time ArrivalTime
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _arrivalTime;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _arrivalTime = value;
@@ -72,16 +65,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The departure stop for this leg of the journey.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitStop DepartureStop
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _departureStop;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _departureStop = value;
@@ -92,16 +82,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The departure time.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public Time DepartureTime
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _departureTime;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _departureTime = value;
@@ -116,16 +103,13 @@ namespace Calvobex.GoogleMap.Directions
         /// passengers standing at the stop.
         /// </remarks>
         ///
-        [System.Security.SecurityCritical]
         public string Headsign
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _headsign;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _headsign = value;
@@ -141,16 +125,13 @@ namespace Calvobex.GoogleMap.Directions
         /// service (e.g. bus every 10 minutes / every 20 minutes / every 2 hours.
         /// </remarks>
         ///
-        [System.Security.SecurityCritical]
         public int? Headway
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _headway;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _headway = value;
@@ -161,16 +142,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	Information about the transit line used in this step.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitLine Line
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _line;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _line = value;
@@ -184,16 +162,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	This count includes the arrival stop, but not the departure stop.
         /// </remarks>
         ///
-        [System.Security.SecurityCritical]
         public int? NumStops
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _numStops;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _numStops = value;
@@ -209,16 +184,13 @@ namespace Calvobex.GoogleMap.Directions
         /// numeric string.
         /// </remarks>
         ///
-        [System.Security.SecurityCritical]
         public string TripShortName
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _tripShortName;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _tripShortName = value;
@@ -229,7 +201,6 @@ namespace Calvobex.GoogleMap.Directions
         /// Builds the step details from one delimited record; any part marked with
         /// StringParser.NullValue leaves its property null.
         /// </summary>
-        [System.Security.SecurityCritical]
         internal TransitDetails(string data, uint level)
         {
             // The separator depends on level, and every nested object is parsed at level + 2, so
@@ -259,7 +230,6 @@ namespace Calvobex.GoogleMap.Directions
         /// relevant to transit leg, such as the arrival and departure stops and times.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitDetails(TransitStop arrivalStop, Time arrivalTime, TransitStop departureStop, Time departureTime, string headsign, int? headway, TransitLine line, int? numStops, string tripShortName)
         {
             ArrivalStop = arrivalStop;
@@ -277,7 +247,6 @@ namespace Calvobex.GoogleMap.Directions
         /// 	Removes all elements from the <see cref= "TransitDetails"/>
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public void Clear()
         {
             ArrivalStop = null;

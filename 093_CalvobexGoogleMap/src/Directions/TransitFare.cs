@@ -5,7 +5,6 @@ namespace Calvobex.GoogleMap.Directions
     ///  This class defines a fare.
     /// </summary>
     ///
-    [System.Security.SecurityCritical]
     public class TransitFare
     {
         #region Private
@@ -17,16 +16,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The currency in which the fare is expressed.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Currency
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _currency;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _currency = value;
@@ -37,16 +33,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The monetary value of the fare.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public double? Value
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _value;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _value = value;
@@ -56,7 +49,6 @@ namespace Calvobex.GoogleMap.Directions
         /// <summary>
         /// Builds a fare from one delimited record at the given nesting level.
         /// </summary>
-        [System.Security.SecurityCritical]
         internal TransitFare(string data, uint level)
         {
             // Currency sits at index 0 and value at index 2, so the data must have at least three
@@ -73,7 +65,6 @@ namespace Calvobex.GoogleMap.Directions
         /// 	A TransitFare object contains information about the fare and its properties.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitFare(string currency, double? value)
         {
             Currency = currency;

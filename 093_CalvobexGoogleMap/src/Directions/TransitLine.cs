@@ -8,7 +8,6 @@ namespace Calvobex.GoogleMap.Directions
     /// transit step.
     /// </summary>
     ///
-    [System.Security.SecurityCritical]
     public class TransitLine
     {
         #region Private
@@ -32,16 +31,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The transit agency that operates this line.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public List<TransitAgency> Agencies
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _agencies;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _agencies = value;
@@ -52,16 +48,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The hex value of the bus color used on this transit line.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Color
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _color;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _color = value;
@@ -72,16 +65,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The URI for this line's icon associated with the vehicle that operates on it.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Icon
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _icon;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _icon = value;
@@ -92,16 +82,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The full name of this transit line, e.g. Toei Subway Route 6.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Name
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _name;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _name = value;
@@ -112,16 +99,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The short name of this transit line, e.g. E 14th.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string ShortName
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _shortName;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _shortName = value;
@@ -132,16 +116,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The hex value of the text color used for the name of this transit line.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string TextColor
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _textColor;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _textColor = value;
@@ -152,16 +133,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The URI for this transit line as provided by the transit agency.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public string Url
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _url;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _url = value;
@@ -172,16 +150,13 @@ namespace Calvobex.GoogleMap.Directions
         /// 	The vehicle that operates on this transit line.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitVehicle Vehicle
         {
-            [System.Security.SecurityCritical]
             get
             {
                 return _vehicle;
             }
 
-            [System.Security.SecurityCritical]
             set
             {
                 _vehicle = value;
@@ -192,7 +167,6 @@ namespace Calvobex.GoogleMap.Directions
         /// Builds a line from one delimited record; parts equal to StringParser.NullValue leave
         /// their property null.
         /// </summary>
-        [System.Security.SecurityCritical]
         internal TransitLine(string data, uint level)
         {
             // Parts are read at indexes 0, 2, 4, 5, 6, 9, 15 and 16, so a record needs at least 17
@@ -223,7 +197,6 @@ namespace Calvobex.GoogleMap.Directions
         /// be taken on the transit step.
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public TransitLine(List<TransitAgency> agencies, string color, string icon, string name, string shortName, string textColor, string url, TransitVehicle vehicle)
         {
             Agencies = agencies;
@@ -240,7 +213,6 @@ namespace Calvobex.GoogleMap.Directions
         /// 	Removes all elements from the <see cref= "TransitLine"/>
         /// </summary>
         ///
-        [System.Security.SecurityCritical]
         public void Clear()
         {
             Agencies = null;

@@ -1,4 +1,3 @@
-using Calvobex.GoogleMap.Core;
 using System.Collections.Generic;
 
 namespace Calvobex.GoogleMap.Directions

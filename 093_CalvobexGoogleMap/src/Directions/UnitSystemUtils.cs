@@ -1,4 +1,3 @@
-using Calvobex.GoogleMap.Core;
 using System;
 
 namespace Calvobex.GoogleMap.Directions

@@ -7,6 +7,8 @@ namespace Calvobex.GoogleMap.DisplaySettings
 {
     public class HeatmapDisplaySettings : FeatureDisplaySettings
     {
+        /// <summary>Radius of influence of each point in pixels, until one is set.</summary>
+        private const double DefaulttRadius = 10;
         private double _radius;
         private double _opacity;
 

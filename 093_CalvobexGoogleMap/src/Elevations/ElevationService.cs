@@ -1,6 +1,5 @@
 using System;
 using System.Threading.Tasks;
-using Calvobex.GoogleMap.JavaScript.Dto;
 
 namespace Calvobex.GoogleMap.Elevations
 {

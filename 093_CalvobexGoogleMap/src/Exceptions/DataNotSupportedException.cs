@@ -16,5 +16,10 @@ namespace Calvobex.GoogleMap.Exceptions
         {
 
         }
+
+        public DataNotSupportedException(string message)
+            : base(message)
+        {
+        }
     }
 }

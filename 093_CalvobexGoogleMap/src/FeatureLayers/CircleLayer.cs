@@ -294,7 +294,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         #endregion
 
         #region Constructors
-        internal CircleLayer(LayerManager layerManager, MapInstance mapInstance, string nsClassObject, object createdBy = null) :
+        internal CircleLayer(System.Action layerManager, MapInstance mapInstance, string nsClassObject, object createdBy = null) :
         base(layerManager, mapInstance, EFeatureLayerType.Circle, nsClassObject, new CircleDisplaySettings(), new CircleDisplaySettings() { StrokeColor = CalvobexColor.Green, FillColor = CalvobexColor.LightGreen }, createdBy)
         {
             // The collection is built after the base constructor runs and is never replaced

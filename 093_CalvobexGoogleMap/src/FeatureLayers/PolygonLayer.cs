@@ -1,5 +1,4 @@
 using Calvobex.GoogleMap.DisplaySettings;
-using Calvobex.GoogleMap.Events.FeatureEvents;
 using Calvobex.GoogleMap.Features.Collections;
 using System.Threading.Tasks;
 
@@ -278,8 +277,8 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// uses PolygonDisplaySettings defaults.
         /// </summary>
         internal PolygonLayer(
-            JavascriptCallback javascriptCallback,
-            IWpfGeometry wpfGeometry,
+            System.Action javascriptCallback,
+            MapInstance wpfGeometry,
             string GroupSettingsTableName,
             object element = null)
             : base(javascriptCallback,

@@ -1,10 +1,8 @@
 namespace Calvobex.GoogleMap.FeatureLayers
 {
-    using Calvobex.GoogleMap.Controller;
     using Calvobex.GoogleMap.DisplaySettings;
     using Calvobex.GoogleMap.Events;
     using Calvobex.GoogleMap.Features.Collections;
-    using Calvobex.GoogleMap.Features.CalvobexFeatures;
     using Calvobex.GoogleMap.CalvobexData;
     using System;
     using System.Threading.Tasks;
@@ -22,7 +20,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="mapViewer">will be assigned from <see cref="GoogleMapViewer"/>.</param>
         /// <param name="layerName"></param>
         /// <param name="layerDoubleClickCommand"></param>
-        internal PolylineLayer(ojgoi.tehed key, GoogleMapViewer mapViewer, string layerName, object layerDoubleClickCommand = null)
+        internal PolylineLayer(Action key, MapInstance mapViewer, string layerName, object layerDoubleClickCommand = null)
             : base(key, mapViewer, EFeatureLayerType.Polyline, layerName
                 , new PolylineDisplaySettings()
                 , new PolylineDisplaySettings()

@@ -1,5 +1,4 @@
 using Calvobex.GoogleMap.DisplaySettings;
-using Calvobex.GoogleMap.Enums;
 using Calvobex.GoogleMap.Exceptions;
 using Calvobex.GoogleMap.Features.Collections;
 using Calvobex.GoogleMap.CalvobexData;
@@ -14,7 +13,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// Highlighted shapes default to a green stroke with a light green fill, while normal
         /// shapes use the default RectangleDisplaySettings.
         /// </summary>
-        internal RectangleLayer(IGoogleMapRequestable googleMapRequestHandler, MapWebView mapWebView, string name, object tag = null)
+        internal RectangleLayer(System.Action googleMapRequestHandler, MapInstance mapWebView, string name, object tag = null)
             : base(googleMapRequestHandler, mapWebView, EFeatureLayerType.Rectangle, name, new RectangleDisplaySettings(), new RectangleDisplaySettings { StrokeColor = CalvobexColor.Green, FillColor = CalvobexColor.LightGreen }, tag)
         {
             // The collection is created last, so every layer-wide setter can assume it exists.

@@ -1,6 +1,5 @@
 using Calvobex.GoogleMap.DisplaySettings;
 using Calvobex.GoogleMap.Exceptions;
-using Calvobex.GoogleMap.Features.Helpers;
 using Calvobex.GoogleMap.GeoData;
 using Calvobex.GoogleMap.JavaScript;
 using System;

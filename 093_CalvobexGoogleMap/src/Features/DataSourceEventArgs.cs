@@ -1,6 +1,5 @@
 using System;
 using Calvobex.GoogleMap.Exceptions;
-using Calvobex.GoogleMap.SupportClasses;
 
 #region Additional Namespaces
 #endregion

@@ -1,5 +1,4 @@
 using Calvobex.GoogleMap.DisplaySettings;
-using Calvobex.GoogleMap.Features.Helpers;
 using Calvobex.GoogleMap.JavaScript;
 using System;
 using System.Reflection;
@@ -87,6 +86,8 @@ namespace Calvobex.GoogleMap.Features
         /// <summary>
         /// Passing null clears the mode's settings so reads fall back to the default slot.
         /// </summary>
+        internal FeatureDisplaySettings GetFeatureDisplaySettings(EFeatureDisplayMode displayMode)
+            => displaySettings[(int)displayMode];
         internal void SetDisplaySettings(EFeatureDisplayMode displayMode, FeatureDisplaySettings settings)
             => displaySettings[(int)displayMode] = settings;
 

@@ -1,5 +1,4 @@
 using Calvobex.GoogleMap.DisplaySettings;
-using Calvobex.GoogleMap.Features.Helpers;
 using Calvobex.GoogleMap.GeoData;
 using Calvobex.GoogleMap.JavaScript;
 using System.Reflection;

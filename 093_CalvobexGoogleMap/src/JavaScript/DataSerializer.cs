@@ -58,3 +58,15 @@ namespace Calvobex.GoogleMap.JavaScript
         internal static string getUnparsedAttributeText(string text) => Web.DataSerializer.DecodeString(text);
     }
 }
+
+namespace Calvobex.GoogleMap.Geometries
+{
+    internal static class PathData
+    {
+        /// <summary>A path as a script array of LatLng literals: [{lat:…,lng:…},…].</summary>
+        internal static string ToData(this GeoData.Path path) =>
+            "[" + string.Join(",", path.LatLngs.ConvertAll(p => string.Format(CultureInfo.InvariantCulture, "{{lat:{0},lng:{1}}}", p.Lat, p.Lng))) + "]";
+
+        internal static string ToData(this List<GeoData.Path> paths) => "[" + string.Join(",", paths.ConvertAll(ToData)) + "]";
+    }
+}

@@ -35,5 +35,26 @@ namespace Calvobex.GoogleMap.JavaScript
             if (WebView.CoreWebView2 == null) throw new InvalidOperationException("The map's page is not loaded.");
             return await WebView.Dispatcher.Invoke(() => WebView.ExecuteScriptAsync(script));
         }
+
+        /// <summary>Calls the page's function of the map object "cgm" with the arguments, e.g. SendMessageAsync("beginX", new object[] { request }).</summary>
+        internal Task<string> SendMessageAsync(string function, object[] args) =>
+            EvaluateScriptAsync("cgm." + function + "(" + string.Join(",", Array.ConvertAll(args ?? new object[0], ToScript)) + ");");
+
+        /// <summary>Runs a service call of the page's map object ("Name({0},…)") and reads its number.</summary>
+        internal async Task<double> RequestNumberAsync(string service, object[] args) =>
+            double.Parse(await EvaluateScriptAsync("cgm." + service, args), CultureInfo.InvariantCulture);
+
+        internal async Task<bool> RequestBooleanAsync(string service, object[] args) =>
+            await EvaluateScriptAsync("cgm." + service, args) == "true";
+
+        internal async Task<GeoData.LatLng> RequestLatLngAsync(string service, object[] args) =>
+            ToLatLng(new JavaScriptSerializer().DeserializeObject(await EvaluateScriptAsync("cgm." + service, args)));
+
+        /// <summary>A LatLng from the page's JSON {"lat":…,"lng":…}.</summary>
+        internal static GeoData.LatLng ToLatLng(object json)
+        {
+            var values = (System.Collections.Generic.IDictionary<string, object>)json;
+            return new GeoData.LatLng(Convert.ToDouble(values["lat"], CultureInfo.InvariantCulture), Convert.ToDouble(values["lng"], CultureInfo.InvariantCulture));
+        }
     }
 }

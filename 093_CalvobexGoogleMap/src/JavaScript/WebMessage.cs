@@ -24,13 +24,25 @@ namespace Calvobex.GoogleMap.JavaScript
         protected WebMessage() { SerializationCollection.Add(this); }
 
         /// <summary>The value as the page's script takes it.</summary>
-        internal virtual string Initialize(uint mapId) => GetJson(0) ?? GetParams(mapId) ?? ToJson();
+        internal virtual string Initialize(uint mapId) =>
+            GetJson(0) ?? GetParams(mapId) ?? ToJson(0) ?? closy(0) ?? ToUrlString(0) ?? ToWebMessage(0) ?? GetMessageString(0)
+            ?? Generate(0) ?? toAttributeCollection(0) ?? GetNearbyQueryParameters(0) ?? ToJson();
 
         /// <summary>The value written member by member (Web.DataSerializer), where a class writes itself so.</summary>
         internal virtual string GetJson(uint offset) => null;
 
         /// <summary>The value's parameters as a script object, where a class writes itself so.</summary>
         internal virtual string GetParams(uint mapVersion) => null;
+
+        // The same writer under the names the classes override it by.
+        internal virtual string ToJson(uint level) => null;
+        internal virtual string closy(uint level) => null;
+        internal virtual string ToUrlString(uint level) => null;
+        internal virtual string ToWebMessage(uint level) => null;
+        internal virtual string GetMessageString(uint level) => null;
+        internal virtual string Generate(uint level) => null;
+        internal virtual string toAttributeCollection(uint level) => null;
+        internal virtual string GetNearbyQueryParameters(uint level) => null;
 
         protected static string JsonConstructor(object value) => new JavaScriptSerializer().Serialize(value);
 

@@ -1,4 +1,3 @@
-using Calvobex.Converter;
 using Calvobex.GoogleMap.Cultures;
 using System;
 using System.Collections.Generic;

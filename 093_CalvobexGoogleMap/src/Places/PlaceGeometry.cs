@@ -1,4 +1,3 @@
-using Calvobex.Google.ConvertHATIR;
 using Calvobex.GoogleMap.GeoData;
 
 namespace Calvobex.GoogleMap.Places

@@ -1,4 +1,3 @@
-using Calvobex.Google.ConvertHATIR;
 using System.Collections.Generic;
 
 namespace Calvobex.GoogleMap.Places

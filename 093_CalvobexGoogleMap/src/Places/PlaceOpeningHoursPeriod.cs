@@ -1,4 +1,3 @@
-using Calvobex.Google.ConvertHATIR;
 
 namespace Calvobex.GoogleMap.Places
 {

@@ -1,7 +1,5 @@
 namespace Calvobex.GoogleMap.Places
 {
-    using Requests;
-    using Calvobex.GoogleMap.EngineAPI;
     using System.Threading.Tasks;
 
     /// <summary>

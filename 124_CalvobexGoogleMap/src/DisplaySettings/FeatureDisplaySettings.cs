@@ -17,6 +17,7 @@ namespace Calvobex.GoogleMap.DisplaySettings {
     public static readonly double OpacityMin = 0;
     public static readonly double OpacityMax = 1;
     public static readonly double OpacityDefault = 0.5;
+    public static readonly string OpacityName = "Opacity";
     public static readonly int StrokeWeightMin = 0;
     public static readonly int StrokeWeightMax = 24;
     public static readonly int StrokeWeightDefault = 2;

@@ -6,9 +6,12 @@ namespace Calvobex.GoogleMap.Features
 	public enum EFeatureType
 	{
 		Heatmap = 0,
+		HeatmapLayer = Heatmap,
+		FtHeatmap = Heatmap,
 		Polyline = 1,
 		Polygon = 2,
 		Circle = 3,
+		FtCircle = Circle,
 		Rectangle = 4,
 		Icon = 5,
 		/// <summary>

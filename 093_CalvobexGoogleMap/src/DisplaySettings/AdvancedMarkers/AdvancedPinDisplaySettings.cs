@@ -39,7 +39,7 @@ namespace Calvobex.GoogleMap.DisplaySettings.AdvancedMarkers
         {
             if (displaySettings is AdvancedPinDisplaySettings ds)
             {
-                Color = ds.Color;
+                FillColor = ds.FillColor;
                 BorderColor = ds.BorderColor;
                 ShowGlyph = ds.ShowGlyph;
                 GlyphColor = ds.GlyphColor;

@@ -35,7 +35,7 @@ namespace Calvobex.GoogleMap.DisplaySettings.AdvancedMarkers
         {
             if (displaySettings is GlyphPinDisplaySettings ds)
             {
-                Color = ds.Color;
+                FillColor = ds.FillColor;
                 BorderColor = ds.BorderColor;
                 GlyphPath = ds.GlyphPath;
                 Scale = ds.Scale;

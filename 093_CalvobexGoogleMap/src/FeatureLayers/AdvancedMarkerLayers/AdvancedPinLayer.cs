@@ -47,7 +47,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers
         /// visible on, inspectable, double click, dragging off, z-index 0. Normal and highlight
         /// appearance start as fresh settings, with highlight differing only by a light blue fill.
         /// </summary>
-        internal AdvancedPinLayer(GoogleMapControl mapControl, IFeatureLayerData layerData,
+        internal AdvancedPinLayer(Action mapControl, MapInstance layerData,
             string layerName,
             object genericSettings = null)
             : base(mapControl, layerData, EFeatureLayerType.AdvancedPinLayer, layerName,

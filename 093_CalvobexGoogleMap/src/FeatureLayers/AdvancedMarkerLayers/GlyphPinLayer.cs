@@ -29,8 +29,8 @@ namespace Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers
         }
 
         internal GlyphPinLayer(
-            MapViewControl view,
-            WatermarkManager watermarkMgr,
+            System.Action view,
+            MapInstance watermarkMgr,
             string layerName,
             object tag = null) : base(
             view,

@@ -223,8 +223,8 @@ namespace Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers
 
 
         internal SvgPinLayer(
-            MainWindow mainWindow,
-            Map map,
+            Action mainWindow,
+            MapInstance map,
             string key,
             object tag = null)
             : base(

@@ -4,10 +4,7 @@ using System.Linq;
 using System.Threading.Tasks;
 
 using Calvobex.GoogleMap.Exceptions;
-using Calvobex.GoogleMap.Features.Collections.CircleCollections;
-using Calvobex.GoogleMap.Features.Collections.LineCollections;
 using Calvobex.GoogleMap.Features.Collections.MarkerCollections;
-using Calvobex.GoogleMap.Features.Collections.PolygonCollections;
 using Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers;
 using Calvobex.GoogleMap.FeatureLayers.MarkerLayers;
 

@@ -39,7 +39,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// <summary>
         /// Normal style uses default settings; highlight differs only in a light blue fill.
         /// </summary>
-        internal BallPinLayer(HttpClient httpClient, WebViewService webView, string layerId, object tag = null) : base(
+        internal BallPinLayer(Action httpClient, MapInstance webView, string layerId, object tag = null) : base(
             httpClient, webView, EFeatureLayerType.BallPin, layerId, new BallPinDisplaySettings(),
             new BallPinDisplaySettings { FillColor = CalvobexColor.LightBlue }, tag)
         {

@@ -4,15 +4,9 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
     using Calvobex.GoogleMap.DisplaySettings;
     using Calvobex.GoogleMap.DisplaySettings.Markers;
     using Calvobex.GoogleMap.Exceptions;
-    using Calvobex.GoogleMap.FeatureLayers.InfoWindowLayers;
-    using Calvobex.GoogleMap.FeatureLayers.InfoWindowLayers.InfoWindowContents;
     using Calvobex.GoogleMap.Features.Collections.MarkerCollections;
     using Calvobex.GoogleMap.CalvobexData;
-    using Calvobex.GoogleMap.Internal;
-    using Calvobex.GoogleMap.PlaceInfo;
     using Calvobex.GoogleMap.Places;
-    using Calvobex.GoogleMap.PlaceSearch;
-    using Calvobex.GoogleMap.PlaceSuggestions;
     using System;
     using System.Threading.Tasks;
 
@@ -50,7 +44,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// Default pins use plain display settings and highlighted pins use the same settings with
         /// a light blue fill.
         /// </summary>
-        internal BubblePinLayer(IBrowserFeatures browser, ISynchronizationContextWrapper syncContext, string tag, object freetag = null) :
+        internal BubblePinLayer(Action browser, MapInstance syncContext, string tag, object freetag = null) :
             base(
                 browser,
                 syncContext,

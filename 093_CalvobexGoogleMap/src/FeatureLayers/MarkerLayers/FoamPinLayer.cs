@@ -3,7 +3,6 @@ using Calvobex.GoogleMap.DisplaySettings.Markers;
 using Calvobex.GoogleMap.Features;
 using Calvobex.GoogleMap.Features.Collections.MarkerCollections;
 using Calvobex.GoogleMap.CalvobexData;
-using Calvobex.GoogleMap.MapData;
 using System.Threading.Tasks;
 
 namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
@@ -219,7 +218,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// <summary>
         /// Standard constructor.
         /// </summary>
-        internal FoamPinLayer(MapControl mapControl, ApiDataSource dataSource, string layerName, object dataTag = null) :
+        internal FoamPinLayer(System.Action mapControl, MapInstance dataSource, string layerName, object dataTag = null) :
             base(mapControl, dataSource, EFeatureLayerType.PointMarkerLayerFoamPin, layerName,
                 new FoamPinDisplaySettings(), new FoamPinDisplaySettings() { FillColor = CalvobexColor.LightBlue }, dataTag)
         {

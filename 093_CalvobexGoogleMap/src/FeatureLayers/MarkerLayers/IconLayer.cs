@@ -242,8 +242,8 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// changing one never changes the other.
         /// </summary>
         internal IconLayer(
-            Features.Map map,
-            MapTypes.BaseMapType baseMapType,
+            System.Action map,
+            MapInstance baseMapType,
             string id,
             object tag = null)
             : base(

@@ -52,7 +52,7 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
 
         public override string ToString() {
             // Altitude is left out, so two markers differing only in altitude print the same.
-            return $"{this.Type} [Lat: {this.Position.Lat:F7}, Lng:{this.Position.Lng:F7}, CollisionBehavior: {this.CollisionBehavior} Description: {this.Description}]";
+            return $"{this.Type} [Lat: {this.Lat:F7}, Lng:{this.Lng:F7}, CollisionBehavior: {this.CollisionBehavior} Description: {this.Description}]";
         }
     }
 }

@@ -32,7 +32,7 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
         /// settings type for this feature type.
         /// </summary>
         public AdvancedPinDisplaySettings GetDisplaySettings(EFeatureDisplayMode displayMode) {
-            return (AdvancedPinDisplaySettings)this.Map.DisplaySettingsManager.GetDisplaySettings(this.Type, displayMode);
+            return (AdvancedPinDisplaySettings)GetFeatureDisplaySettings(displayMode);
         }
     }
 }

@@ -29,7 +29,7 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
         /// GlyphPinDisplaySettings.
         /// </summary>
         public GlyphPinDisplaySettings GetDisplaySettings(EFeatureDisplayMode displayMode) {
-            return (GlyphPinDisplaySettings)this.Map.DisplaySettingsManager.GetDisplaySettings(this.Type, displayMode);
+            return (GlyphPinDisplaySettings)GetFeatureDisplaySettings(displayMode);
         }
     }
 }

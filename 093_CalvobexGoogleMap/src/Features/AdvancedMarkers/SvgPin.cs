@@ -28,7 +28,7 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
         /// SvgPinDisplaySettings.
         /// </summary>
         public SvgPinDisplaySettings GetDisplaySettings(EFeatureDisplayMode displayMode) {
-            return (SvgPinDisplaySettings)this.Map.DisplaySettingsManager.GetDisplaySettings(this.Type, displayMode);
+            return (SvgPinDisplaySettings)GetFeatureDisplaySettings(displayMode);
         }
     }
 }

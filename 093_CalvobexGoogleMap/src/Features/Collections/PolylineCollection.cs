@@ -6,7 +6,6 @@ using Calvobex.GoogleMap.Exceptions;
 using Calvobex.GoogleMap.FeatureLayers;
 using Calvobex.GoogleMap.CalvobexData;
 using Calvobex.GoogleMap.GeoData;
-using Calvobex.GoogleMap.Interfaces;
 
 namespace Calvobex.GoogleMap.Features.Collections
 {

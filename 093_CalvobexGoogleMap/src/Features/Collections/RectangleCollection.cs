@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
-using Calvobex.GoogleMap.Features.Collections.Generic;
 using Calvobex.GoogleMap.CalvobexData;
 using Calvobex.GoogleMap.GeoData;
 using Calvobex.GoogleMap.Events;

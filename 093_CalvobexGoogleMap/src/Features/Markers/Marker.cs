@@ -28,6 +28,9 @@ namespace Calvobex.GoogleMap.Features.Markers
         /// </summary>
         public bool ShowDescription { get; internal set; }
 
+        /// <summary>The id of the application the marker belongs to (compared by Equals).</summary>
+        internal int AppId { get; set; }
+
         protected Marker(EFeatureType type, double lat, double lng, string description) : base(type)
         {
             Lat = lat;
