@@ -24,7 +24,7 @@ namespace Calvobex.GoogleMap
     public enum ERankBy { Prominence, Distance }
     public enum EKmlLayerStatus { Unknown, OK, DocumentNotFound, DocumentTooLarge, FetchError, InvalidDocument, InvalidRequest, LimitsExceeded, TimedOut }
     public enum EGeometryType { POINT, MULTIPOINT, LINESTRING, MULTILINESTRING, POLYGON, MULTIPOLYGON, GEOMETRYCOLLECTION }
-    public enum ELineStyleType { Normal, Geodesic }
+    public enum ELineStyleType { Geodesic, Dashed }
     public enum EArrowStyleType { None, Forward, Backward }
 }
 

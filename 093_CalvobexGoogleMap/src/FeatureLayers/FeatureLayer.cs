@@ -7,7 +7,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
     /// <summary>
     /// Represents a layer of a type of features on the map. Feature layers can have different display settings.
     /// </summary>
-    public abstract class FeatureLayer
+    public abstract partial class FeatureLayer
     {
         /// <summary>
         /// Gets the type of the feature layer.

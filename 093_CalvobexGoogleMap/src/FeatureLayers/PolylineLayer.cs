@@ -101,7 +101,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             // are reached.
             for (int index = 0; index < this.Collection.Count; index++)
             {
-                await this.Collection.UpdatePolylineAsync(index, inspectable);
+                await this.Collection.DoSetInspectableAsync(index, inspectable);
             }
         }
 
@@ -139,7 +139,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // The clickable flag is passed to each polyline through the collection's
                 // highlight-mode update.
-                await this.Collection.UpdatePolylineHighlightModeAsync(index, clickable);
+                await this.Collection.DoSetClickableAsync(index, clickable);
             }
         }
 
@@ -175,7 +175,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int index = 0; index < this.Collection.Count; index++)
             {
-                await this.Collection.UpdatePolylineDoubleClickModeAsync(index, doubleClickable);
+                await this.Collection.DoSetDoubleClickableAsync(index, doubleClickable);
             }
         }
 
@@ -207,7 +207,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int index = 0; index < this.Collection.Count; index++)
             {
-                await this.Collection.UpdateVisibilityAsync(index, visible);
+                await this.Collection.DoSetVisibleAsync(index, visible);
             }
         }
 
@@ -249,7 +249,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int index = 0; index < this.Collection.Count; index++)
             {
-                await this.Collection.UpdateZIndexAsync(index, zIndex);
+                await this.Collection.DoSetZIndexAsync(index, zIndex);
             }
         }
 
@@ -284,7 +284,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int index = 0; index < this.Collection.Count; index++)
             {
-                await this.Collection.UpdateDraggableAsync(index, draggable);
+                await this.Collection.DoSetDraggableAsync(index, draggable);
             }
         }
 
@@ -315,7 +315,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int index = 0; index < this.Collection.Count; index++)
             {
-                await this.Collection.UpdateEditableAsync(index, editable);
+                await this.Collection.DoSetEditableAsync(index, editable);
             }
         }
 
@@ -350,7 +350,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // The third argument is null for every polyline, so each one is restyled from the
                 // layer's normal-mode settings.
-                await this.Collection.UpdatePolylineStyleAsync(index, EFeatureDisplayMode.Normal, null);
+                await this.Collection.DoSetDisplaySettingsAsync(index, EFeatureDisplayMode.Normal, null);
             }
         }
 
@@ -378,7 +378,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Each polyline is restyled for highlight mode only; its normal style is left
                 // unchanged.
-                await this.Collection.UpdatePolylineStyleAsync(index, EFeatureDisplayMode.Highlight, null);
+                await this.Collection.DoSetDisplaySettingsAsync(index, EFeatureDisplayMode.Highlight, null);
             }
         }
 

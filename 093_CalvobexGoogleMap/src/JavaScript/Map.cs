@@ -36,6 +36,17 @@ namespace Calvobex.GoogleMap.JavaScript
             return await WebView.Dispatcher.Invoke(() => WebView.ExecuteScriptAsync(script));
         }
 
+        internal Task<string> ExecuteScriptAsync(string template, params object[] args) => EvaluateScriptAsync(template, args);
+
+        /// <summary>Runs a command of the page's polyline object: {0} is that object, {1}… the arguments.</summary>
+        internal Task<string> ExecGMapCommandAsync(string command, params object[] args)
+        {
+            var all = new object[(args?.Length ?? 0) + 1];
+            all[0] = "cgm.polylines";
+            args?.CopyTo(all, 1);
+            return EvaluateScriptAsync(command, all);
+        }
+
         /// <summary>Calls the page's function of the map object "cgm" with the arguments, e.g. SendMessageAsync("beginX", new object[] { request }).</summary>
         internal Task<string> SendMessageAsync(string function, object[] args) =>
             EvaluateScriptAsync("cgm." + function + "(" + string.Join(",", Array.ConvertAll(args ?? new object[0], ToScript)) + ");");

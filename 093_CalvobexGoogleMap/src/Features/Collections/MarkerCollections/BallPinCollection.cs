@@ -165,7 +165,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
         {
             // This default icon path is the starting point that GetIconPath builds on, using the
             // settings and the pin's text.
-            string iconPath = PointIcon.IconPaths[(nameof(BallPins) + "Default")];
+            string iconPath = PointIcon.IconPaths["BallPinsDefault"];
 
             // Only the settings for the pin's current display mode decide its icon; settings
             // stored for the other mode wait until the mode changes.
@@ -221,7 +221,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
         {
             BallPin pin = Items[index];
 
-            string iconPath = PointIcon.IconPaths[(nameof(BallPins) + "Default")];
+            string iconPath = PointIcon.IconPaths["BallPinsDefault"];
 
             BallPinDisplaySettings displaySettings = pin.GetDisplaySettings(pin.DisplayMode);
 
