@@ -10,6 +10,10 @@ using BemassungsLinieRepository = GoogleMapsBemassung::Classes.Repositories.Bema
 using EnumAdressArt = GoogleMapsBemassung::EnumAdressArt;
 using KundenBild = GoogleMapsBemassung::Classes.Entities.KundenBild;
 using KundenBildRepository = GoogleMapsBemassung::Classes.Repositories.KundenBildRepository;
+using MainWindowViewModel = GoogleMapsBemassung::ViewModels.MainWindowViewModel;
+using BemassungsLinieViewModel = GoogleMapsBemassung::ViewModels.BemassungsLinieViewModel;
+using PinLine = GoogleMapsBemassung::Classes.CALVOBEX.PinLine;
+using BallPin = Calvobex.GoogleMap.Features.Markers.BallPin;
 
 namespace CS.Tests.GoogleMapsBemassung
 {
@@ -56,6 +60,39 @@ namespace CS.Tests.GoogleMapsBemassung
             repo.Delete(line.RecordNr, ref err);
             Assert.Empty(repo.GetListByKundenNrBaustellenNr("10001", 2, ref err));
             Assert.Single(repo.GetListByKundenNrBaustellenNr("10001", 3, ref err));
+        }
+
+        // Job 7 as MainWindow joins it: the site's lines read on Loaded, the second click's pin line P1-P2 becomes a new
+        // line, "Löschen" flags a stored one, "Übernehmen" saves the picture and the lines.
+        [Fact]
+        public void MeasuredLine_FromTwoPins_SavedWithThePicture()
+        {
+            var da = Da();
+            var repo = new BemassungsLinieRepository(da, EnumAdressArt.Kunde);
+            var err = "";
+            repo.Insert(new BemassungsLinie { KundenNr = "30003", BaustellenNr = 7, Laenge = 4 }, ref err);
+            var vm = new MainWindowViewModel(da);
+            vm.BemassungsLinienAusDBEinlesen(EnumAdressArt.Kunde, "30003", 7);
+            var stored = Assert.Single(vm.Lines);
+
+            var pins = new PinLine();
+            pins.Pins.Add(new BallPin(48.1, 11.5, "", "P1"));
+            pins.Pins.Add(new BallPin(48.2, 11.6, "", "P2"));
+            vm.Lines.Add(new BemassungsLinieViewModel(new BemassungsLinie()) { KundenNr = "30003", BaustellenNr = 7, Laenge = 12.3, Auswahl = true, PinLine = pins });
+            stored.IsDeleted = true;
+
+            var file = @"C:\Bilder\GoogleMapsBemassungB7.jpg";
+            vm.BildInDBSpeichern(EnumAdressArt.Kunde, "30003", 7, file);
+            vm.BemassungsLinienInDBSpeichern(EnumAdressArt.Kunde);
+
+            var line = Assert.Single(repo.GetListByKundenNrBaustellenNr("30003", 7, ref err));
+            Assert.Equal(12.3, line.Laenge);
+            Assert.Equal(1, line.StartpunktIndex);
+            Assert.Equal(48.1, line.StartpunktBreitengrad);
+            Assert.Equal(2, line.EndpunktIndex);
+            Assert.Equal(11.6, line.EndpunktLaengengrad);
+            Assert.True(vm.KundenBild.RecordNr > 0);
+            Assert.Equal(vm.KundenBild.RecordNr, new KundenBildRepository(da, EnumAdressArt.Kunde).GetByKundennrBaustellennrDateiname("30003", 7, file, ref err).RecordNr);
         }
 
         [Fact]
