@@ -28,3 +28,16 @@ namespace Calvobex.GoogleMap
         internal static int clpts(int id) => throw new NotSupportedException("The table of default values (" + id + ") is not in the repository.");
     }
 }
+
+namespace Calvobex.GoogleMap
+{
+    /// <summary>
+    /// The KML classes' property bodies, run by number through a table of members that is not in the repository
+    /// (the code hides them); not decoded or replaced here: a call fails.
+    /// </summary>
+    internal static class ojgsz
+    {
+        internal static object clpts(int id, object type, object instance, object[] args) =>
+            throw new NotSupportedException("The table of members (" + id + ") is not in the repository.");
+    }
+}

@@ -50,6 +50,18 @@ namespace Calvobex.GoogleMap
     }
 }
 
+namespace Calvobex.GoogleMap
+{
+    /// <summary>The page-script layer's text format (Web.DataSerializer) under the names some classes read it by.</summary>
+    internal static class ojgou
+    {
+        internal const string closs = Web.DataSerializer.EmptyValue;
+        internal static string closw(uint level) => Web.DataSerializer.GetMemberDelimiter(level);
+        internal static string[] closx(string data, string separator) => Web.DataSerializer.SplitMembers(data, separator);
+        internal static string clotg(string text) => Web.DataSerializer.DecodeString(text);
+    }
+}
+
 namespace Calvobex.HelperFunctionsData
 {
     /// <summary>The page-script layer's text format (Web.DataSerializer) under the names the KML classes read it by.</summary>
@@ -58,6 +70,8 @@ namespace Calvobex.HelperFunctionsData
         internal const string NullValue = Calvobex.GoogleMap.Web.DataSerializer.EmptyValue;
         internal static string GetSeparator(uint depth) => Calvobex.GoogleMap.Web.DataSerializer.GetMemberDelimiter(depth);
         internal static string[] SplitFields(string data, string separator) => Calvobex.GoogleMap.Web.DataSerializer.SplitMembers(data, separator);
+        internal static string DecodeString(string text) => Calvobex.GoogleMap.Web.DataSerializer.DecodeString(text);
+        internal static bool ParseBool(string text) => Calvobex.GoogleMap.Web.DataSerializer.ReadBoolean(text);
     }
 }
 

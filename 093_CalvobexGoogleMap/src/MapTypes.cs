@@ -22,7 +22,7 @@ namespace Calvobex.GoogleMap
     public enum EPriceLevel { Free, Inexpensive, Moderate, Expensive, VeryExpensive }
     public enum EBusinessStatus { OPERATIONAL, CLOSED_TEMPORARILY, CLOSED_PERMANENTLY }
     public enum ERankBy { Prominence, Distance }
-    public enum EKmlLayerStatus { Unknown, OK, DocumentNotFound, DocumentTooLarge, FetchError, InvalidDocument, InvalidRequest, LimitsExceeded, TimedOut }
+    public enum EKmlLayerStatus { Unknown, eStatusMissing = Unknown, OK, DocumentNotFound, DocumentTooLarge, FetchError, InvalidDocument, InvalidRequest, LimitsExceeded, TimedOut }
     public enum EGeometryType { POINT, MULTIPOINT, LINESTRING, MULTILINESTRING, POLYGON, MULTIPOLYGON, GEOMETRYCOLLECTION }
     public enum ELineStyleType { Geodesic, Dashed }
     public enum EArrowStyleType { None, Forward, Backward }

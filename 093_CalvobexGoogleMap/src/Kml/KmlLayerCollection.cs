@@ -58,7 +58,7 @@ namespace Calvobex.GoogleMap.Kml
             // Status goes back to Unknown because the layer is about to load a different URL, so
             // any earlier status no longer applies.
             layer.Status = EKmlLayerStatus.Unknown;
-            layer.SetUrl(url);
+            layer.UpdateUrl(url);
             await _executeScriptAsync(
                 "window.Calvobex.GoogleMap.API.KmlLayer.setLayerUrl", 
                 new object[2]
@@ -74,7 +74,7 @@ namespace Calvobex.GoogleMap.Kml
             _ensureReady();
 
             layer = Layers[layerId];
-            layer.SetOptions(options);
+            layer.UpdateOptions(options);
             // Options are read back through GetOptions after SetOptions, so the map receives
             // whatever the layer holds, not necessarily the argument as passed.
             await _executeScriptAsync(
