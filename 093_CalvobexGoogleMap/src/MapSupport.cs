@@ -59,6 +59,13 @@ namespace Calvobex.GoogleMap
         internal static string closw(uint level) => Web.DataSerializer.GetMemberDelimiter(level);
         internal static string[] closx(string data, string separator) => Web.DataSerializer.SplitMembers(data, separator);
         internal static string clotg(string text) => Web.DataSerializer.DecodeString(text);
+        internal static Data.Geometry cloth(string text, uint level) => Data.DataText.ReadGeometry(text, level);
+        internal static void cloti(System.Collections.Generic.Dictionary<string, string> properties, string text, uint level) => Data.DataText.ReadProperties(properties, text, level);
+    }
+
+    internal static class ojgpk
+    {
+        internal const string closs = Web.DataSerializer.EmptyValue;
     }
 }
 

@@ -137,7 +137,7 @@ namespace Calvobex.GoogleMap.Data
             // Eleven arguments in a fixed order: fill R, G, B, A, fill opacity, stroke R, G, B, A,
             // stroke opacity, weight. A red fill at opacity 0.5 with no stroke gives
             // SetStyle(255,0,0,255,0.5,-1,-1,-1,-1,-1,-1).
-            return $"SetStyle({FillColor?.Red ?? -1},{FillColor?.Green ?? -1},{FillColor?.Blue ?? -1},{FillColor?.Alpha ?? -1},{FillOpacity ?? -1},{StrokeColor?.Red ?? -1},{StrokeColor?.Green ?? -1},{StrokeColor?.Blue ?? -1},{StrokeColor?.Alpha ?? -1},{StrokeOpacity ?? -1},{StrokeWeight ?? -1});";
+            return $"SetStyle({FillColor?.R ?? -1},{FillColor?.G ?? -1},{FillColor?.B ?? -1},{FillColor?.A ?? -1},{FillOpacity ?? -1},{StrokeColor?.R ?? -1},{StrokeColor?.G ?? -1},{StrokeColor?.B ?? -1},{StrokeColor?.A ?? -1},{StrokeOpacity ?? -1},{StrokeWeight ?? -1});";
         }
     }
 }

@@ -38,6 +38,7 @@ namespace Calvobex.GoogleMap.JavaScript
         internal virtual string ToJson(uint level) => null;
         internal virtual string closy(uint level) => null;
         internal virtual string ToUrlString(uint level) => null;
+        internal string ToUrlString() => ToUrlString(0) ?? (this is GeoData.Path path ? Features.Collections.PathText.ConvertToString(path) : ToString());
         internal virtual string ToWebMessage(uint level) => null;
         internal virtual string GetMessageString(uint level) => null;
         internal virtual string Generate(uint level) => null;
