@@ -33,6 +33,16 @@ namespace Calvobex.GoogleMap.Helpers
     }
 }
 
+namespace Calvobex.GoogleMap
+{
+    internal static class CultureTexts
+    {
+        /// <summary>The culture's language code ("de-DE") under the names the requests use.</summary>
+        internal static string ToLanguageCode(this ECultureType culture) => culture.ToLiteralNotation();
+        internal static string AsString(this ECultureType culture) => culture.ToLiteralNotation();
+    }
+}
+
 namespace Calvobex.GoogleMap.Geocodings.Requests
 {
     internal static class LiteralNotations

@@ -41,3 +41,12 @@ namespace Calvobex.GoogleMap
             throw new NotSupportedException("The table of members (" + id + ") is not in the repository.");
     }
 }
+
+namespace Calvobex.GoogleMap
+{
+    /// <summary>Texts read by number (the vehicle types' script names) from a table that is not in the repository.</summary>
+    internal sealed class HiddenStringTable
+    {
+        internal string this[int id] => throw new NotSupportedException("The table of texts (" + id + ") is not in the repository.");
+    }
+}

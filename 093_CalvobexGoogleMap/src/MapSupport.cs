@@ -66,6 +66,7 @@ namespace Calvobex.GoogleMap
     internal static class ojgpk
     {
         internal const string closs = Web.DataSerializer.EmptyValue;
+        internal static readonly HiddenStringTable clptl = new HiddenStringTable();
     }
 }
 

@@ -38,6 +38,8 @@ namespace Calvobex.GoogleMap.JavaScript
 
         internal Task<string> ExecuteScriptAsync(string template, params object[] args) => EvaluateScriptAsync(template, args);
 
+        internal async Task<bool> ExecuteScriptBoolAsync(string template, params object[] args) => await EvaluateScriptAsync(template, args) == "true";
+
         /// <summary>Runs a command of the page's polyline object: {0} is that object, {1}… the arguments.</summary>
         internal Task<string> ExecGMapCommandAsync(string command, params object[] args)
         {

@@ -19,6 +19,9 @@ namespace Calvobex.GoogleMap.JavaScript
     public abstract class WebMessage
     {
         /// <summary>Values handed to the page but not yet turned into its script variables.</summary>
+        /// <summary>How much deeper a nested value's members are delimited.</summary>
+        internal const uint IncrementIndentation = 2;
+
         internal static readonly HashSet<WebMessage> SerializationCollection = new HashSet<WebMessage>();
 
         protected WebMessage() { SerializationCollection.Add(this); }
@@ -27,6 +30,9 @@ namespace Calvobex.GoogleMap.JavaScript
         internal virtual string Initialize(uint mapId) =>
             GetJson(0) ?? GetParams(mapId) ?? ToJson(0) ?? closy(0) ?? ToUrlString(0) ?? ToWebMessage(0) ?? GetMessageString(0)
             ?? Generate(0) ?? toAttributeCollection(0) ?? GetNearbyQueryParameters(0) ?? ToJson();
+
+        /// <summary>The value as the page's script takes it (a request handed to a service).</summary>
+        internal string Serialize(uint level) => Initialize(level);
 
         /// <summary>The value written member by member (Web.DataSerializer), where a class writes itself so.</summary>
         internal virtual string GetJson(uint offset) => null;
