@@ -56,6 +56,8 @@ namespace Calvobex.GoogleMap.JavaScript
         internal static string getSeparators(uint level) => Web.DataSerializer.GetMemberDelimiter(level);
         internal static string[] getParsedAttributes(string json, string separators) => Web.DataSerializer.SplitMembers(json, separators);
         internal static string getUnparsedAttributeText(string text) => Web.DataSerializer.DecodeString(text);
+        internal static int parseInt(string text) => int.Parse(text, CultureInfo.InvariantCulture);
+        internal static void parseList<T>(List<T> list, string text, uint level) => Web.DataSerializer.ReadArray(list, text, level);
     }
 }
 

@@ -49,6 +49,9 @@ namespace Calvobex.GoogleMap.JavaScript
             return EvaluateScriptAsync(command, all);
         }
 
+        /// <summary>Calls the page's function of the map object "cgm" (a service call: the request and a callback slot).</summary>
+        internal Task<string> InvokeAsync(string function, object[] args) => SendMessageAsync(function, args);
+
         /// <summary>Calls the page's function of the map object "cgm" with the arguments, e.g. SendMessageAsync("beginX", new object[] { request }).</summary>
         internal Task<string> SendMessageAsync(string function, object[] args) =>
             EvaluateScriptAsync("cgm." + function + "(" + string.Join(",", Array.ConvertAll(args ?? new object[0], ToScript)) + ");");

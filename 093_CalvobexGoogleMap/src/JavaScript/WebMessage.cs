@@ -51,6 +51,13 @@ namespace Calvobex.GoogleMap.JavaScript
         internal virtual string toAttributeCollection(uint level) => null;
         internal virtual string GetNearbyQueryParameters(uint level) => null;
 
+        /// <summary>
+        /// The builder of a request's attributes by number (PlaceRequest): the attribute codes are hidden in a table that
+        /// is not in the repository; not decoded or replaced here: building fails.
+        /// </summary>
+        internal static object createAttributeBuilder(out bool first, out bool second, out bool third) =>
+            throw new NotSupportedException("The table of request attributes is not in the repository.");
+
         protected static string JsonConstructor(object value) => new JavaScriptSerializer().Serialize(value);
 
         /// <summary>

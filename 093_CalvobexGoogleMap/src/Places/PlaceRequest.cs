@@ -3,6 +3,7 @@ using System.Globalization;
 using System.Linq;
 using Calvobex.GoogleMap.Cultures;
 using Calvobex.GoogleMap.Data;
+using Calvobex.GoogleMap.GeoData;
 using Calvobex.GoogleMap.JavaScript;
 
 namespace Calvobex.GoogleMap.Places
@@ -29,7 +30,7 @@ namespace Calvobex.GoogleMap.Places
 			// A missing bias is allowed and skips the type check.
 			if (locationBias != null)
 			{
-				Expression.VerifyArgument(locationBias is LatLngBounds || locationBias is MapCircle, nameof(locationBias), "The location bias must by either a ViewBox (rectangle) or a MapCircle (circle area)");
+				Expression.VerifyArgument(locationBias is LatLngBounds || locationBias is LocationBiasCircle, nameof(locationBias), "The location bias must by either a ViewBox (rectangle) or a MapCircle (circle area)");
 			}
 		}
 
@@ -57,9 +58,9 @@ namespace Calvobex.GoogleMap.Places
 			{
 				// The invariant culture keeps '.' as the decimal mark whatever the UI culture is.
 				// For example, corners (1.5, 2) and (3, 4) give "rectangle:1.5,2|3,4".
-				return string.Format(CultureInfo.InvariantCulture, "rectangle:{0},{1}|{2},{3}", viewBox.SouthWest.Latitude, viewBox.SouthWest.Longitude, viewBox.NorthEast.Latitude, viewBox.NorthEast.Longitude);
+				return string.Format(CultureInfo.InvariantCulture, "rectangle:{0},{1}|{2},{3}", viewBox.South, viewBox.West, viewBox.North, viewBox.East);
 			}
-			if (!(locationBias is Circle circle))
+			if (!(locationBias is LocationBiasCircle circle))
 			{
 				throw new ArgumentException("Invalid type: see API documentation");
 			}
@@ -67,7 +68,7 @@ namespace Calvobex.GoogleMap.Places
 			{
 				throw new ArgumentOutOfRangeException("The bias circle radius must be between 0 and " + 50000000L);
 			}
-			return string.Format(CultureInfo.InvariantCulture, "circle:{0}@{1},{2}", circle.Radius, circle.Center.Latitude, circle.Center.Longitude);
+			return string.Format(CultureInfo.InvariantCulture, "circle:{0}@{1},{2}", circle.Radius, circle.Center.Lat, circle.Center.Lng);
 		}
 
 		internal override string toAttributeCollection(uint level)

@@ -96,7 +96,6 @@ namespace Calvobex.GoogleMap.Places
         /// </summary>
         public override void Validate()
         {
-            base.Validate();
 
 
         }    
