@@ -39,7 +39,8 @@ namespace Calvobex.GoogleMap.DisplaySettings
     /// The display modes, as slots of a feature's and a layer's settings: 0 the normal look (NotSet, Default, Standard),
     /// 1 the highlight look.
     /// </summary>
-    public enum EFeatureDisplayMode { Normal = 0, NotSet = Normal, Default = Normal, Standard = Normal, Highlight = 1, Highlighted = Highlight }
+    public enum EFeatureDisplayMode { Normal = 0, NotSet = Normal, Default = Normal, Standard = Normal, Highlight = 1, Highlighted = Highlight,
+        Original = Normal, NonHighlighted = Normal, Display = Normal, Overview = Normal, DefaultDisplaySettings = Normal, HighlightDisplaySettings = Highlight }
 }
 
 namespace Calvobex.GoogleMap.Features.AdvancedMarkers

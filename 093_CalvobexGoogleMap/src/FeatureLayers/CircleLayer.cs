@@ -54,7 +54,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Circles are updated one at a time by index, each awaited before the next; on an
                 // empty layer only the stored flag changes.
-                await this.Collection.clovp(i, inspectable);
+                await this.Collection.SetInspectableCoreAsync(i, inspectable);
             }
         }
 
@@ -79,7 +79,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovq(i, clickable);
+                await this.Collection.SetClickableCoreAsync(i, clickable);
             }
         }
 
@@ -104,7 +104,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovr(i, doubleClickable);
+                await this.Collection.SetDoubleClickableCoreAsync(i, doubleClickable);
             }
         }
 
@@ -129,7 +129,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovs(i, visible);
+                await this.Collection.SetVisibleCoreAsync(i, visible);
             }
         }
 
@@ -160,7 +160,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
                 {
                     // The same zIndex is given to every circle, so the layer overrides any order
                     // set on single circles.
-                    await this.Collection.clovt(i, zIndex);
+                    await this.Collection.SetZIndexCoreAsync(i, zIndex);
                 }
             }
         }
@@ -186,7 +186,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovu(i, draggable);
+                await this.Collection.SetDraggableCoreAsync(i, draggable);
             }
         }
 
@@ -211,7 +211,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovv(i, editable);
+                await this.Collection.SetEditableCoreAsync(i, editable);
             }
         }
 
@@ -241,7 +241,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovn(i, EFeatureDisplayMode.Standard, null);
+                await this.Collection.SetDisplaySettingsCoreAsync(i, EFeatureDisplayMode.Standard, null);
             }
         }
 
@@ -270,7 +270,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             // untouched.
             for (int i = 0; i < this.Collection.Count; i++)
             {
-                await this.Collection.clovn(i, EFeatureDisplayMode.Highlight, null);
+                await this.Collection.SetDisplaySettingsCoreAsync(i, EFeatureDisplayMode.Highlight, null);
             }
         }
         #endregion

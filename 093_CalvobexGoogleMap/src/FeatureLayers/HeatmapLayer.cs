@@ -82,7 +82,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Each feature is updated and awaited one at a time, so a failure partway leaves
                 // earlier features updated and later ones unchanged.
-                await Collection.Apply(i, EFeatureDisplayMode.Normal, null);
+                await Collection.SetDisplaySettingsInternalAsync(i, EFeatureDisplayMode.Normal, null);
             }
         }
 
@@ -108,7 +108,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Only the highlight mode is applied here; features drawn in the normal mode keep
                 // their current appearance.
-                await Collection.Apply(i, EFeatureDisplayMode.Highlight, null);
+                await Collection.SetDisplaySettingsInternalAsync(i, EFeatureDisplayMode.Highlight, null);
             }
         }
 

@@ -54,7 +54,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Each polygon is awaited before the next one starts, so updates reach the map one
                 // at a time, in index order.
-                await this.Collection.SetInspectableAtAsync(i, inspectable);
+                await this.Collection.SetPolygonInspectableAndApplyIfPolygonOnTheMap(i, inspectable);
 
                 i++;
             }
@@ -78,7 +78,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetClickableAtAsync(i, clickable);
+                await this.Collection.SetPolygonClickableAndApplyIfPolygonOnTheMap(i, clickable);
 
                 i++;
             }
@@ -102,7 +102,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetDoubleClickableAtAsync(i, doubleClickable);
+                await this.Collection.SetPolygonDoubleClickableAndApplyIfPolygonOnTheMap(i, doubleClickable);
 
                 i++;
             }
@@ -126,7 +126,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetVisibleAtAsync(i, visible);
+                await this.Collection.SetPolygonVisibleAndApplyIfPolygonOnTheMap(i, visible);
 
                 i++;
             }
@@ -162,7 +162,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetZIndexAtAsync(i, zIndex);
+                await this.Collection.SetPolygonZIndexAndApplyIfPolygonOnTheMap(i, zIndex);
 
                 i++;
             }
@@ -186,7 +186,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetDraggableAtAsync(i, draggable);
+                await this.Collection.SetPolygonDraggableAndApplyIfPolygonOnTheMap(i, draggable);
 
                 i++;
             }
@@ -210,7 +210,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetEditableAtAsync(i, editable);
+                await this.Collection.SetPolygonEditableAndApplyIfPolygonOnTheMap(i, editable);
 
                 i++;
             }
@@ -236,7 +236,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.RenderElementAsync(i, EFeatureDisplayMode.Normal, displaySettings);
+                await this.Collection.SetPolygonDisplaySettingsAndApplyIfPolygonOnTheMap(i, EFeatureDisplayMode.Normal, displaySettings);
 
                 i++;
             }
@@ -260,7 +260,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Only the Highlight mode rendering is refreshed. Normal appearance is left as it
                 // is.
-                await this.Collection.RenderElementAsync(i, EFeatureDisplayMode.Highlight, displaySettings);
+                await this.Collection.SetPolygonDisplaySettingsAndApplyIfPolygonOnTheMap(i, EFeatureDisplayMode.Highlight, displaySettings);
 
                 i++;
             }

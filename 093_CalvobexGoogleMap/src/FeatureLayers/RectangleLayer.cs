@@ -192,14 +192,14 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             // The cast holds because the constructor always passes RectangleDisplaySettings for
             // the normal style.
-            return (RectangleDisplaySettings)DisplaySettings;
+            return (RectangleDisplaySettings)base.GetDisplaySettings();
         }
 
         public async Task SetDisplaySettingsAsync(RectangleDisplaySettings displaySettings)
         {
             EnsureValid.Invoke();
 
-            SetDisplaySettingsAsync(EFeatureDisplayMode.NonHighlighted, displaySettings);
+            SetDisplaySettings(EFeatureDisplayMode.NonHighlighted, displaySettings);
 
             for (int i = 0; i < Collection.Count; ++i)
             {
@@ -221,7 +221,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             EnsureValid.Invoke();
 
-            SetDisplaySettingsAsync(EFeatureDisplayMode.Highlighted, displaySettings);
+            SetDisplaySettings(EFeatureDisplayMode.Highlighted, displaySettings);
 
             for (int i = 0; i < Collection.Count; ++i)
             {

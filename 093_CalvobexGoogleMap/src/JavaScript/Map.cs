@@ -31,12 +31,24 @@ namespace Calvobex.GoogleMap.JavaScript
         /// <summary>Runs the template filled with the arguments; returns the script's result as JSON ("null" if none).</summary>
         internal async Task<string> EvaluateScriptAsync(string template, params object[] args)
         {
-            var script = args == null || args.Length == 0 ? template : string.Format(CultureInfo.InvariantCulture, template, Array.ConvertAll(args, ToScript));
+            // A bare function name ("addHeatmapDataAsync", "window.….setLayerUrl") is called with the arguments as script
+            // values (strings quoted); a template ("cgm.x({0}, '{1}')") is filled with them as script text.
+            var script = System.Text.RegularExpressions.Regex.IsMatch(template, @"^[A-Za-z_][\w.]*$")
+                ? (template.Contains(".") ? template : "cgm." + template) + "(" + string.Join(",", Array.ConvertAll(args ?? new object[0], a => a is string s ? new JavaScriptSerializer().Serialize(s) : ToScript(a))) + ");"
+                : args == null || args.Length == 0 ? template : string.Format(CultureInfo.InvariantCulture, template, Array.ConvertAll(args, ToScript));
             if (WebView.CoreWebView2 == null) throw new InvalidOperationException("The map's page is not loaded.");
             return await WebView.Dispatcher.Invoke(() => WebView.ExecuteScriptAsync(script));
         }
 
         internal Task<string> ExecuteScriptAsync(string template, params object[] args) => EvaluateScriptAsync(template, args);
+
+        // The runner under the names the feature collections call it by: a page function or template and its values.
+        internal Task<string> clort(string function, params object[] args) => EvaluateScriptAsync(function, args);
+        internal Task<string> ExecuteFunctionAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);
+        internal Task<string> RunScriptAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);
+        internal Task<string> ExecuteAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);
+        internal Task<string> ExecuteScriptFunctionAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);
+        internal Task<string> DoAddFeatureLayerAsync(string layerId, int type) => EvaluateScriptAsync("addFeatureLayer", layerId, type);
 
         internal async Task<bool> ExecuteScriptBoolAsync(string template, params object[] args) => await EvaluateScriptAsync(template, args) == "true";
 

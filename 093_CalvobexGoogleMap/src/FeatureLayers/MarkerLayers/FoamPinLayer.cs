@@ -183,7 +183,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
             DefaultDisplaySettings = displaySettings;
 
             for (int i = 0; i < Collection.Count; i++)
-                await Collection.SetDisplaySettingsDataAsync(i, EFeatureDisplayMode.Default, null);
+                await Collection.OnSetDisplaySettingsAsync(i, EFeatureDisplayMode.Default, null);
         }
 
         /// <summary>
@@ -204,7 +204,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
             this.HighlightDisplaySettings = displaySettings;
 
             for (int i = 0; i < Collection.Count; i++)
-                await Collection.SetDisplaySettingsDataAsync(i, EFeatureDisplayMode.Highlight, null);
+                await Collection.OnSetDisplaySettingsAsync(i, EFeatureDisplayMode.Highlight, null);
         }
 
         /// <summary>

@@ -180,7 +180,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         {
             // The base class keeps the style as a general type; the cast holds because the
             // constructor always supplies icon settings.
-            return (Calvobex.GoogleMap.DisplaySettings.Markers.IconDisplaySettings)this.DisplaySettings;
+            return (Calvobex.GoogleMap.DisplaySettings.Markers.IconDisplaySettings)base.GetDisplaySettings();
         }
 
         /// <summary>

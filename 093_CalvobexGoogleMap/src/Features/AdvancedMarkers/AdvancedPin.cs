@@ -8,6 +8,9 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
     /// </summary>
     public class AdvancedPin : AdvancedMarker {
 
+        /// <summary>The description a pin added without one gets.</summary>
+        internal static string DefaultFormatDescription() => "";
+
         /// <summary>
         /// Constructor
         /// </summary>

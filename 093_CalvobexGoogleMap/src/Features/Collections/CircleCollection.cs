@@ -223,7 +223,7 @@ namespace Calvobex.GoogleMap.Features.Collections
             // following the layer.
             if (ds == null)
             {
-                ds = Layer.clovc(circle.DisplayMode);
+                ds = (CircleDisplaySettings)Layer.clovc(circle.DisplayMode);
             }
 
             // Despite the variable name, this first value is the stroke colour. The fill colour is
@@ -351,7 +351,7 @@ namespace Calvobex.GoogleMap.Features.Collections
 
             if (ds == null)
             {
-                ds = Layer.clovc(circle.DisplayMode);
+                ds = (CircleDisplaySettings)Layer.clovc(circle.DisplayMode);
             }
 
             // This variable holds the stroke colour, and fillColorCss2 holds the fill colour. The

@@ -357,7 +357,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
             // mode. The cast assumes the layer returns FoamPinDisplaySettings.
             var displaySettings = pin.GetDisplaySettings(pin.DisplayMode);
             if (displaySettings == null)
-                displaySettings = (FoamPinDisplaySettings) ParentLayer.DefaultDisplaySettings(pin.DisplayMode);
+                displaySettings = (FoamPinDisplaySettings) ParentLayer.GetDefaultDisplaySettings(pin.DisplayMode);
             // The pin's text is passed into the icon drawing, so text changes must go through a
             // new icon path rather than a separate script.
             var iconPath = PointIconDrawingUtility.GetIconPath(displaySettings, BaseUrls.ExecutionAssemblyFolder, pin.Text);
@@ -414,7 +414,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
 
             var displaySettings = pin.GetDisplaySettings(pin.DisplayMode);
             if (displaySettings == null)
-                displaySettings = (FoamPinDisplaySettings) ParentLayer.DefaultDisplaySettings(pin.DisplayMode);
+                displaySettings = (FoamPinDisplaySettings) ParentLayer.GetDefaultDisplaySettings(pin.DisplayMode);
             var iconPath = PointIconDrawingUtility.GetIconPath(displaySettings, BaseUrls.ExecutionAssemblyFolder, pin.Text);
 
             iconPath = BaseUrls.ToLocalUrl(iconPath);
