@@ -11,27 +11,12 @@ using Calvobex.GoogleMap.Events;
 using Calvobex.GoogleMap.FeatureLayers.Collections;
 using Calvobex.GoogleMap.Geometries;
 using Calvobex.GoogleMap.Geocodings;
-using Calvobex.GoogleMap.Internal.Loaders;
-using Calvobex.GoogleMap.Internal.Proxies;
-using Calvobex.GoogleMap.Internal.Web;
-using Calvobex.GoogleMap.Internal.Extensions;
-using Calvobex.GoogleMap.Internal.Infos;
-using Calvobex.GoogleMap.Internal.Utils;
-using Calvobex.GoogleMap.Internal.WebView2s;
 using Calvobex.GoogleMap.Directions;
-using Calvobex.GoogleMap.Gmaps;
 using Calvobex.GoogleMap.GeoData;
 using System.Globalization;
 using Calvobex.GoogleMap.Elevations;
-using Calvobex.GoogleMap.FeatureLayers.Features;
-using Calvobex.GoogleMap.Internal.Converters;
-using Calvobex.GoogleMap.Events.DataLayers;
-using Calvobex.GoogleMap.Events.Features;
-using Calvobex.GoogleMap.Events.Geometries;
-using Calvobex.GoogleMap.Events.Automations;
+using Calvobex.GoogleMap.Internals;
 using Microsoft.Web.WebView2.Core;
-using Calvobex.GoogleMap.Internal.Flags;
-using Calvobex.GoogleMap.Events.MapParts;
 using Calvobex.GoogleMap.Places;
 using Calvobex.GoogleMap.Kml;
 using Calvobex.Shared.Proxies;
@@ -58,53 +43,6 @@ namespace Calvobex.GoogleMap
 
         #endregion
 
-        #region Properties
-
-        public event FeatureMouseClickEventHandler SvgPinMouseClick;
-
-        public event FeatureMouseEventHandler SvgPinDragStart;
-        public event FeatureMouseEventHandler SvgPinDrag;
-        public event FeatureMouseEventHandler SvgPinDragEnd;
-
-        public event FeatureMouseClickEventHandler GlyphPinMouseClick;
-
-        public event FeatureMouseEventHandler GlyphPinDragStart;
-        public event FeatureMouseEventHandler GlyphPinDrag;
-        public event FeatureMouseEventHandler GlyphPinDragEnd;
-
-        public event GeocodingCompletedEventHandler GeocodingCompleted;
-
-        public event DirectionsServiceCompletedEventHandler DirectionsServiceCompleted;
-
-        public event ElevationServiceCompletedEventHandler ElevationServiceCompleted;
-
-        public event PlacesServiceCompletedEventHandler PlacesServiceCompleted;
-
-        public event GetPlaceDetailsCompletedEventHandler GetPlaceDetailsCompleted;
-
-        public event KmlLayerStatusChangedEventHandler KmlLayerStatusChanged;
-
-        public event KmlLayerDefaultViewportChangedEventHandler KmlLayerDefaultViewportChanged;
-
-        public event KmlLayerClickEventHandler KmlLayerClick;
-
-        public event DataFeatureEventHandler DataFeatureAdd;
-
-        public event DataFeatureEventHandler DataFeatureRemove;
-
-        public event DataFeatureMouseClickEventHandler DataFeatureMouseClick;
-
-        public event DataFeatureMouseEventHandler DataFeatureMouseDoubleClick;
-
-        public event DataFeatureMouseEventHandler DataFeatureMouseDown;
-
-        public event DataFeatureMouseEventHandler DataFeatureMouseOut;
-
-        public event DataFeatureMouseEventHandler DataFeatureMouseOver;
-
-        public event DataFeatureMouseEventHandler DataFeatureMouseUp;
-
-        #endregion
 
         #region Static
 
@@ -116,6 +54,7 @@ namespace Calvobex.GoogleMap
         {
             cloga = new GmapGlobal();
             cloek = new object();
+            RegisterRoutedEvents();
         }
 
         /// <summary>

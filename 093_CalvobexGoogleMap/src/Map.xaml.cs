@@ -4,7 +4,6 @@ using Calvobex.GoogleMap.Features.Collections.MarkerCollections;
 using Calvobex.GoogleMap.Features.Markers;
 using Calvobex.GoogleMap.FeatureLayers;
 using Calvobex.GoogleMap.GeoData;
-using Calvobex.GoogleMap.KmlLayer;
 using Microsoft.Web.WebView2.Core;
 using System;
 using System.Globalization;
@@ -16,7 +15,6 @@ using System.Web.Script.Serialization;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Imaging;
-using DataCollection = Calvobex.GoogleMap.Features.Collections.DataCollection;
 
 namespace Calvobex.GoogleMap
 {
@@ -72,11 +70,11 @@ namespace Calvobex.GoogleMap
             return new JavaScriptSerializer().Deserialize<LatLng>(result);
         }
 
-        public async Task<Point> ConvertLatLngToPointAsync(double lat, double lng)
+        public async Task<System.Windows.Point> ConvertLatLngToPointAsync(double lat, double lng)
         {
             string result = await _webView.ExecuteScriptWithResultAsync(FormattableString.Invariant($"convertLatLngToPoint({lat}, {lng});"));
 
-            return new JavaScriptSerializer().Deserialize<Point>(result);
+            return new JavaScriptSerializer().Deserialize<System.Windows.Point>(result);
         }
 
         public async Task FitBoundsAsync(LatLngBounds bounds)

@@ -2,7 +2,7 @@
 // member names as the files use them.
 namespace Calvobex.GoogleMap
 {
-    public enum EMapTypeId { Roadmap, Satellite, Hybrid, Terrain }
+    public enum EMapTypeId { Roadmap, Satellite, Hybrid, Terrain, roadmap = Roadmap }
     public enum EMouseButtonType { Left, Right, Middle }
     public enum EGeocoderRequestType { Address, Location, PlaceId }
     public enum EGeocoderStatus { OK, ZERO_RESULTS, OVER_QUERY_LIMIT, REQUEST_DENIED, INVALID_REQUEST, UNKNOWN_ERROR, ERROR }

@@ -14,7 +14,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.Collections
     /// Holds every feature layer by its id. Each id maps to one layer, and the Get methods cast to
     /// the type that was used when it was added.
     /// </summary>
-    public sealed class FeatureLayerCollection
+    public sealed partial class FeatureLayerCollection
     {
         private readonly Dictionary<string, FeatureLayer> _dict;
         internal Action InitScript { get; private set; }

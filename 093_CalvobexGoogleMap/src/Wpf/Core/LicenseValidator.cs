@@ -3,7 +3,6 @@ namespace Calvobex.GoogleMap.Wpf.Core
     using System;
     using System.Runtime.CompilerServices;
     using System.Threading.Tasks;
-    using Calvobex.GoogleMap.Wpf.Controls;
     using Calvobex.GoogleMap.FeatureLayers;
 
     #region Other class(s)
