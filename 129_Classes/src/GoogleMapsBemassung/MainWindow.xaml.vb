@@ -246,7 +246,7 @@ Class MainWindow
 
             If (Directory.Exists(tempPath) = False) Then Directory.CreateDirectory(tempPath)
 
-            Dim tempFile As String = Path.Combine(tempPath, "GoogleMapsBemassung.jpg")
+            Dim tempFile As String = IO.Path.Combine(tempPath, "GoogleMapsBemassung.jpg")
 
             If File.Exists(tempFile) Then
 
@@ -282,7 +282,7 @@ Class MainWindow
 
             imageCaption &= ".jpg"
 
-            Dim imageFile As String = Path.Combine(app.BildPfad, imageCaption)
+            Dim imageFile As String = IO.Path.Combine(app.BildPfad, imageCaption)
 
             If File.Exists(imageFile) Then File.Delete(imageFile)
 
