@@ -52,11 +52,11 @@ namespace Calvobex.GoogleMap.JavaScript
 
         internal async Task<bool> ExecuteScriptBoolAsync(string template, params object[] args) => await EvaluateScriptAsync(template, args) == "true";
 
-        /// <summary>Runs a command of the page's polyline object: {0} is that object, {1}… the arguments.</summary>
-        internal Task<string> ExecGMapCommandAsync(string command, params object[] args)
+        /// <summary>Runs a command of a layer's object on the page: {0} is that object (cgm.layer(id)), {1}… the arguments.</summary>
+        internal Task<string> ExecGMapCommandAsync(string command, string layerId, params object[] args)
         {
             var all = new object[(args?.Length ?? 0) + 1];
-            all[0] = "cgm.polylines";
+            all[0] = "cgm.layer(" + new JavaScriptSerializer().Serialize(layerId) + ")";
             args?.CopyTo(all, 1);
             return EvaluateScriptAsync(command, all);
         }
