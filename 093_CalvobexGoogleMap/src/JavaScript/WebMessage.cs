@@ -18,13 +18,12 @@ namespace Calvobex.GoogleMap.JavaScript
 
     public abstract class WebMessage
     {
-        /// <summary>Values handed to the page but not yet turned into its script variables.</summary>
         /// <summary>How much deeper a nested value's members are delimited.</summary>
         internal const uint IncrementIndentation = 2;
 
+        /// <summary>Values waiting to be turned into the page's script variables (a value leaves it when it is).</summary>
         internal static readonly HashSet<WebMessage> SerializationCollection = new HashSet<WebMessage>();
 
-        protected WebMessage() { SerializationCollection.Add(this); }
 
         /// <summary>The value as the page's script takes it.</summary>
         internal virtual string Initialize(uint mapId) =>
