@@ -74,6 +74,10 @@ namespace Calvobex.GoogleMap
 
         private IntPtr GetWebViewHandle() => _webView2.Handle;
 
+        /// <summary>The same check and runner under the names Map.3.cs uses.</summary>
+        private void CheckInitialized() => GetGhandle();
+        private WebViewInvoker _jsInvokeHelper => clogg;
+
         private async void Map_Loaded(object sender, RoutedEventArgs e)
         {
             Current = this;

@@ -101,6 +101,16 @@ namespace Calvobex.GoogleMap
             return true;
         }
 
+        // A page function's result read as the type the caller wants ("google.maps.getCenter" …).
+        internal async Task<bool> InvokeBool(string function) => await EvaluateScriptAsync(function + "()") == "true";
+        internal async Task<LatLng> InvokeLatLng(string function) => ToLatLng(new JavaScriptSerializer().DeserializeObject(await EvaluateScriptAsync(function + "()")));
+        internal async Task<LatLngBounds> InvokeLatLngBounds(string function) => ToLatLngBounds(new JavaScriptSerializer().DeserializeObject(await EvaluateScriptAsync(function + "()")));
+        internal async Task<double?> InvokeNullableDouble(string function)
+        {
+            var text = await EvaluateScriptAsync(function + "()");
+            return text == "null" ? (double?)null : double.Parse(text, CultureInfo.InvariantCulture);
+        }
+
         internal static LatLngBounds ToLatLngBounds(object json)
         {
             var values = (IDictionary<string, object>)json;
