@@ -39,14 +39,16 @@ namespace Calvobex.GoogleMap.GoogleData
 
 namespace Calvobex.GoogleMap
 {
-    /// <summary>The web proxy the map's page and downloads go through.</summary>
+    /// <summary>The web proxy the data source's requests go through.</summary>
     public class WebProxyServer
     {
-        public string Address { get; set; }
-        public int Port { get; set; }
-        public ICredentials Credentials { get; set; }
+        public string ipAddress { get; set; }
+        public int portNumber { get; set; }
+        public string username { get; set; }
+        public string password { get; set; }
 
-        public IWebProxy ToWebProxy() => string.IsNullOrEmpty(Address) ? WebRequest.DefaultWebProxy : new WebProxy(Address, Port) { Credentials = Credentials };
+        internal bool isValid() => !string.IsNullOrEmpty(ipAddress) && portNumber > 0 && portNumber <= 65535;
+        internal bool useCredentials() => !string.IsNullOrEmpty(username);
     }
 }
 

@@ -1,4 +1,3 @@
-using Calvobex.GoogleMap.Enums;
 using Calvobex.GoogleMap.GeoData;
 using System;
 using System.Globalization;
