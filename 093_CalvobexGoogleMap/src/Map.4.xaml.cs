@@ -5,27 +5,13 @@ using System.Threading.Tasks;
 using System.Web.Script.Serialization;
 using System.Windows;
 using System.Windows.Controls;
-using DataCore.Entity;
 using Calvobex.GoogleMap.Data;
-using Calvobex.GoogleMap.Data.Options;
-using Calvobex.GoogleMap.Data.Types;
-using Calvobex.GoogleMap.Data.Wpf;
 using Calvobex.GoogleMap.Events;
 using Calvobex.GoogleMap.Exceptions;
 using Calvobex.GoogleMap.FeatureLayers;
 using Calvobex.GoogleMap.Features;
 using Calvobex.GoogleMap.Features.Collections;
-using Calvobex.GoogleMap.Features.Controls;
-using Calvobex.GoogleMap.Filters;
 using Calvobex.GoogleMap.Helpers;
-using Calvobex.GoogleMap.MapTypes;
-using Calvobex.GoogleMap.Models;
-using Calvobex.GoogleMap.Models.Wpf;
-using Calvobex.GoogleMap.Services;
-using Calvobex.GoogleMap.Services.Wpf;
-using Calvobex.GoogleMap.Types;
-using Calvobex.GoogleMap.Wpf.Strings;
-using Calvobex.GoogleMap.Wpf.Themes;
 using Microsoft.Web.WebView2.Wpf;
 
 namespace Calvobex.GoogleMap
@@ -120,7 +106,7 @@ namespace Calvobex.GoogleMap
             // defined member. It is wrapped in single quotes in the script.
             string mapType = value.ToString("G");
             await this.Dispatcher.Invoke<Task>(async () => await this._webView2.ExecuteScriptAsync(string.Format("setMapTypeId('{0}')", mapType)));
-            this.PropMap.MapTypeId = new MapTypeId?(this.MapTypeId);
+            this.PropMap.MapTypeId = new MapTypeId?(value);
         }
 
         public async Task SetAltitude(double value)
