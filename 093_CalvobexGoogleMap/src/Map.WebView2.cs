@@ -77,6 +77,8 @@ namespace Calvobex.GoogleMap
         /// <summary>The same check and runner under the names Map.3.cs uses.</summary>
         private void CheckInitialized() => GetGhandle();
         private WebViewInvoker _jsInvokeHelper => clogg;
+        private void InnerCheckMapAvailable() => GetGhandle();
+        private WebViewInvoker _webService => clogg;
 
         private async void Map_Loaded(object sender, RoutedEventArgs e)
         {

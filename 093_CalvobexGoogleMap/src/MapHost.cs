@@ -111,6 +111,15 @@ namespace Calvobex.GoogleMap
             return text == "null" ? (double?)null : double.Parse(text, CultureInfo.InvariantCulture);
         }
 
+        // A script's result read as the type the caller wants (Map.4.cs).
+        internal async Task<double?> ExecuteScriptForDoubleAsync(string script) => ParseDouble(await EvaluateScriptAsync(script));
+        internal async Task<bool> ExecuteScriptForBooleanAsync(string script) => await EvaluateScriptAsync(script) == "true";
+        internal Task<string> ExecuteScriptForStringAsync(string script) => EvaluateScriptAsync(script);
+        internal async Task<int> ExecuteScriptForInt32Async(string script) => int.Parse(await EvaluateScriptAsync(script), CultureInfo.InvariantCulture);
+
+        private static double? ParseDouble(string text) =>
+            double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out var value) ? value : (double?)null;
+
         internal static LatLngBounds ToLatLngBounds(object json)
         {
             var values = (IDictionary<string, object>)json;
@@ -275,6 +284,12 @@ namespace Calvobex.GoogleMap
             var folder = Features.Collections.MarkerCollections.PointIcon.IconPaths["BallPinsDefault"];
             if (Directory.Exists(folder)) Directory.Delete(folder, true);
         }
+    }
+
+    internal static class GoogleMapHelper
+    {
+        /// <summary>The map type the page names ("satellite" …).</summary>
+        internal static EMapTypeId InnerMapTypeIdFromString(string mapTypeId) => (EMapTypeId)Enum.Parse(typeof(EMapTypeId), mapTypeId, true);
     }
 
     internal static class CultureNames
