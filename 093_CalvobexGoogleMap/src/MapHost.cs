@@ -137,7 +137,8 @@ namespace Calvobex.GoogleMap
         }
     }
 
-    /// <summary>Runs the scripts the map's values queue for its page (Map.2.cs keeps one per map).</summary>
+    /// <summary>The map's script processor that Map.2.cs keeps per map (the scripts queued before the page is ready run
+    /// when its DOM is loaded: Map.WebView2.cs, OnDOMContentLoaded).</summary>
     internal sealed class EvalScriptProcessor
     {
         private readonly Map _map;
