@@ -2,7 +2,7 @@
 // member names as the files use them.
 namespace Calvobex.GoogleMap
 {
-    public enum EMapTypeId { Roadmap, Satellite, Hybrid, Terrain }
+    public enum EMapTypeId { Roadmap, Satellite, Hybrid, Terrain, roadmap = Roadmap }
     public enum EMouseButtonType { Left, Right, Middle }
     public enum EGeocoderRequestType { Address, Location, PlaceId }
     public enum EGeocoderStatus { OK, ZERO_RESULTS, OVER_QUERY_LIMIT, REQUEST_DENIED, INVALID_REQUEST, UNKNOWN_ERROR, ERROR }
@@ -22,9 +22,9 @@ namespace Calvobex.GoogleMap
     public enum EPriceLevel { Free, Inexpensive, Moderate, Expensive, VeryExpensive }
     public enum EBusinessStatus { OPERATIONAL, CLOSED_TEMPORARILY, CLOSED_PERMANENTLY }
     public enum ERankBy { Prominence, Distance }
-    public enum EKmlLayerStatus { Unknown, OK, DocumentNotFound, DocumentTooLarge, FetchError, InvalidDocument, InvalidRequest, LimitsExceeded, TimedOut }
+    public enum EKmlLayerStatus { Unknown, eStatusMissing = Unknown, OK, DocumentNotFound, DocumentTooLarge, FetchError, InvalidDocument, InvalidRequest, LimitsExceeded, TimedOut }
     public enum EGeometryType { POINT, MULTIPOINT, LINESTRING, MULTILINESTRING, POLYGON, MULTIPOLYGON, GEOMETRYCOLLECTION }
-    public enum ELineStyleType { Normal, Geodesic }
+    public enum ELineStyleType { Geodesic, Dashed }
     public enum EArrowStyleType { None, Forward, Backward }
 }
 
@@ -35,10 +35,33 @@ namespace Calvobex.GoogleMap.Cultures
 
 namespace Calvobex.GoogleMap.DisplaySettings
 {
-    public enum EFeatureDisplayMode { NotSet, Default, Highlight }
+    /// <summary>
+    /// The display modes, as slots of a feature's and a layer's settings: 0 the normal look (NotSet, Default, Standard),
+    /// 1 the highlight look.
+    /// </summary>
+    public enum EFeatureDisplayMode { Normal = 0, NotSet = Normal, Default = Normal, Standard = Normal, Highlight = 1, Highlighted = Highlight,
+        Original = Normal, NonHighlighted = Normal, Display = Normal, Overview = Normal, DefaultDisplaySettings = Normal, HighlightDisplaySettings = Highlight }
 }
 
 namespace Calvobex.GoogleMap.Features.AdvancedMarkers
 {
     public enum ECollisionBehavior { Required, RequiredAndHidesOptional, OptionalAndHidesLowerPriority }
+}
+
+namespace Calvobex.GoogleMap.FeatureLayers
+{
+    /// <summary>The layer kinds; each has the names its layer and the layer collection use for it.</summary>
+    public enum EFeatureLayerType
+    {
+        HeatmapLayer, PolylineLayer, PolygonLayer, CircleLayer, RectangleLayer, IconLayer, BubblePinLayer, FoamPinLayer, BallPinLayer,
+        AdvancedPinLayer, SvgPinLayer, GlyphPinLayer,
+        Heatmap = HeatmapLayer, Polyline = PolylineLayer, Circle = CircleLayer, Rectangle = RectangleLayer, IconMarkers = IconLayer,
+        PointMarkerLayerFoamPin = FoamPinLayer, BallPin = BallPinLayer, GlyphPin = GlyphPinLayer
+    }
+}
+
+namespace Calvobex.GoogleMap.DisplaySettings.Styles
+{
+    /// <summary>A line's style (LineStyle, ArrowStyle).</summary>
+    public interface IStyle { }
 }

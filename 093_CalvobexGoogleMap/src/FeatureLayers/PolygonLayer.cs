@@ -1,5 +1,4 @@
 using Calvobex.GoogleMap.DisplaySettings;
-using Calvobex.GoogleMap.Events.FeatureEvents;
 using Calvobex.GoogleMap.Features.Collections;
 using System.Threading.Tasks;
 
@@ -55,7 +54,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Each polygon is awaited before the next one starts, so updates reach the map one
                 // at a time, in index order.
-                await this.Collection.SetInspectableAtAsync(i, inspectable);
+                await this.Collection.SetPolygonInspectableAndApplyIfPolygonOnTheMap(i, inspectable);
 
                 i++;
             }
@@ -79,7 +78,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetClickableAtAsync(i, clickable);
+                await this.Collection.SetPolygonClickableAndApplyIfPolygonOnTheMap(i, clickable);
 
                 i++;
             }
@@ -103,7 +102,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetDoubleClickableAtAsync(i, doubleClickable);
+                await this.Collection.SetPolygonDoubleClickableAndApplyIfPolygonOnTheMap(i, doubleClickable);
 
                 i++;
             }
@@ -127,7 +126,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetVisibleAtAsync(i, visible);
+                await this.Collection.SetPolygonVisibleAndApplyIfPolygonOnTheMap(i, visible);
 
                 i++;
             }
@@ -163,7 +162,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetZIndexAtAsync(i, zIndex);
+                await this.Collection.SetPolygonZIndexAndApplyIfPolygonOnTheMap(i, zIndex);
 
                 i++;
             }
@@ -187,7 +186,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetDraggableAtAsync(i, draggable);
+                await this.Collection.SetPolygonDraggableAndApplyIfPolygonOnTheMap(i, draggable);
 
                 i++;
             }
@@ -211,7 +210,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.SetEditableAtAsync(i, editable);
+                await this.Collection.SetPolygonEditableAndApplyIfPolygonOnTheMap(i, editable);
 
                 i++;
             }
@@ -237,7 +236,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
 
             while (i < this.Collection.Count)
             {
-                await this.Collection.RenderElementAsync(i, EFeatureDisplayMode.Normal, displaySettings);
+                await this.Collection.SetPolygonDisplaySettingsAndApplyIfPolygonOnTheMap(i, EFeatureDisplayMode.Normal, displaySettings);
 
                 i++;
             }
@@ -261,7 +260,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             {
                 // Only the Highlight mode rendering is refreshed. Normal appearance is left as it
                 // is.
-                await this.Collection.RenderElementAsync(i, EFeatureDisplayMode.Highlight, displaySettings);
+                await this.Collection.SetPolygonDisplaySettingsAndApplyIfPolygonOnTheMap(i, EFeatureDisplayMode.Highlight, displaySettings);
 
                 i++;
             }
@@ -278,8 +277,8 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// uses PolygonDisplaySettings defaults.
         /// </summary>
         internal PolygonLayer(
-            JavascriptCallback javascriptCallback,
-            IWpfGeometry wpfGeometry,
+            System.Action javascriptCallback,
+            MapInstance wpfGeometry,
             string GroupSettingsTableName,
             object element = null)
             : base(javascriptCallback,

@@ -1,5 +1,4 @@
 using Calvobex.GoogleMap.DisplaySettings;
-using Calvobex.GoogleMap.Enums;
 using Calvobex.GoogleMap.Exceptions;
 using Calvobex.GoogleMap.Features.Collections;
 using Calvobex.GoogleMap.CalvobexData;
@@ -14,7 +13,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// Highlighted shapes default to a green stroke with a light green fill, while normal
         /// shapes use the default RectangleDisplaySettings.
         /// </summary>
-        internal RectangleLayer(IGoogleMapRequestable googleMapRequestHandler, MapWebView mapWebView, string name, object tag = null)
+        internal RectangleLayer(System.Action googleMapRequestHandler, MapInstance mapWebView, string name, object tag = null)
             : base(googleMapRequestHandler, mapWebView, EFeatureLayerType.Rectangle, name, new RectangleDisplaySettings(), new RectangleDisplaySettings { StrokeColor = CalvobexColor.Green, FillColor = CalvobexColor.LightGreen }, tag)
         {
             // The collection is created last, so every layer-wide setter can assume it exists.
@@ -193,14 +192,14 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             // The cast holds because the constructor always passes RectangleDisplaySettings for
             // the normal style.
-            return (RectangleDisplaySettings)DisplaySettings;
+            return (RectangleDisplaySettings)base.GetDisplaySettings();
         }
 
         public async Task SetDisplaySettingsAsync(RectangleDisplaySettings displaySettings)
         {
             EnsureValid.Invoke();
 
-            SetDisplaySettingsAsync(EFeatureDisplayMode.NonHighlighted, displaySettings);
+            SetDisplaySettings(EFeatureDisplayMode.NonHighlighted, displaySettings);
 
             for (int i = 0; i < Collection.Count; ++i)
             {
@@ -222,7 +221,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             EnsureValid.Invoke();
 
-            SetDisplaySettingsAsync(EFeatureDisplayMode.Highlighted, displaySettings);
+            SetDisplaySettings(EFeatureDisplayMode.Highlighted, displaySettings);
 
             for (int i = 0; i < Collection.Count; ++i)
             {

@@ -8,6 +8,9 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
     /// </summary>
     public class AdvancedPin : AdvancedMarker {
 
+        /// <summary>The description a pin added without one gets.</summary>
+        internal static string DefaultFormatDescription() => "";
+
         /// <summary>
         /// Constructor
         /// </summary>
@@ -32,7 +35,7 @@ namespace Calvobex.GoogleMap.Features.AdvancedMarkers {
         /// settings type for this feature type.
         /// </summary>
         public AdvancedPinDisplaySettings GetDisplaySettings(EFeatureDisplayMode displayMode) {
-            return (AdvancedPinDisplaySettings)this.Map.DisplaySettingsManager.GetDisplaySettings(this.Type, displayMode);
+            return (AdvancedPinDisplaySettings)GetFeatureDisplaySettings(displayMode);
         }
     }
 }
