@@ -409,6 +409,13 @@ Partial Public Class AppSettings
     Inaktiv
   End Enum
 
+  ''' <summary>
+  ''' Planning modes of the absence planner: the index of the standard project that it books (Urlaub).
+  ''' </summary>
+  Public Enum AppPlanMode
+    PLM_URLAUB = Standard_Projekt_Default_Mitarbeiter_Alternative_1
+  End Enum
+
 End Class
 
 Public Class CustomTemplateSelector

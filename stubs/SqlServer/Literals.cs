@@ -21,33 +21,35 @@ public static class Literals
 
     public static string Coerce(string s, List<string> literals, ITranslationContext ctx)
     {
-        void Fix(string column, string lit, string table = null)
+        // A literal met by a column takes the type of that column of its table (see TypeOf): Datum is datetime in one
+        // table and text in another.
+        void Fix(string column, string name, string lit, string table = null)
         {
-            string type = table == null ? ctx.ColumnType(Unquote(column)) : ctx.Columns(table)?.FirstOrDefault(c => c.Name.Equals(Unquote(column), StringComparison.OrdinalIgnoreCase)).Type;
+            string type = table == null ? TypeOf(column, name) : ctx.Columns(table)?.FirstOrDefault(c => c.Name.Equals(Unquote(name), StringComparison.OrdinalIgnoreCase)).Type;
             int i = int.Parse(lit);
             literals[i] = As(type, literals[i]);
         }
         // A parameter met by a datetime column is converted as SQL Server converts it: '01.11.2026' is a date, not text.
         // The column's table is the one its alias (or the only table) names in FROM/JOIN; else any table holding it.
-        string TypeOf(Match m)
+        string TypeOf(string column, string name)
         {
-            var alias = Regex.Match(m.Groups[1].Value, @"(""[^""]+""|\w+)\.(""[^""]+""|\w+)$");
+            var alias = Regex.Match(column, @"(""[^""]+""|\w+)\.(""[^""]+""|\w+)$");
             var tables = Regex.Matches(s, @"\b(?:FROM|JOIN|UPDATE)\s+(""[^""]+""|\w+)(?:\s+(?:AS\s+)?(?!WHERE\b|SET\b|INNER\b|LEFT\b|JOIN\b|ON\b|ORDER\b|GROUP\b)(""[^""]+""|\w+))?", RegexOptions.IgnoreCase);
             var table = tables.Cast<Match>().FirstOrDefault(t => alias.Success ? Unquote(t.Groups[t.Groups[2].Success ? 2 : 1].Value).Equals(Unquote(alias.Groups[1].Value), StringComparison.OrdinalIgnoreCase) : tables.Count == 1);
-            var col = table == null ? null : ctx.Columns(Unquote(table.Groups[1].Value))?.FirstOrDefault(c => c.Name.Equals(Unquote(m.Groups[2].Value), StringComparison.OrdinalIgnoreCase));
-            return col?.Type ?? ctx.ColumnType(Unquote(m.Groups[2].Value));
+            var col = table == null ? null : ctx.Columns(Unquote(table.Groups[1].Value))?.FirstOrDefault(c => c.Name.Equals(Unquote(name), StringComparison.OrdinalIgnoreCase));
+            return col?.Type ?? ctx.ColumnType(Unquote(name));
         }
-        s = ColOpParam.Replace(s, m => Regex.IsMatch(TypeOf(m) ?? "", @"^(SMALL)?DATETIME", RegexOptions.IgnoreCase)
+        s = ColOpParam.Replace(s, m => Regex.IsMatch(TypeOf(m.Groups[1].Value, m.Groups[2].Value) ?? "", @"^(SMALL)?DATETIME", RegexOptions.IgnoreCase)
             ? $"{m.Groups[1].Value} {m.Groups[3].Value} TSQL_CONVERT('datetime', {m.Groups[4].Value})" : m.Value);
         // A text column met by a number is compared as a number, as SQL Server converts by type precedence:
         // KundenNr = 0005000 finds '0005000'.
-        s = ColOpNum.Replace(s, m => Regex.IsMatch(TypeOf(m) ?? "", @"^(N?(VAR)?CHAR|N?TEXT|SYSNAME)", RegexOptions.IgnoreCase)
+        s = ColOpNum.Replace(s, m => Regex.IsMatch(TypeOf(m.Groups[1].Value, m.Groups[2].Value) ?? "", @"^(N?(VAR)?CHAR|N?TEXT|SYSNAME)", RegexOptions.IgnoreCase)
             ? $"CAST({m.Groups[1].Value} AS NUMERIC) {m.Groups[3].Value} {m.Groups[4].Value}" : m.Value);
-        foreach (Match m in ColOpLit.Matches(s)) Fix(m.Groups[2].Value, m.Groups[4].Value);
-        foreach (Match m in LitOpCol.Matches(s)) Fix(m.Groups[4].Value, m.Groups[1].Value);
-        foreach (Match m in Between.Matches(s)) { Fix(m.Groups[2].Value, m.Groups[3].Value); Fix(m.Groups[2].Value, m.Groups[4].Value); }
+        foreach (Match m in ColOpLit.Matches(s)) Fix(m.Groups[1].Value, m.Groups[2].Value, m.Groups[4].Value);
+        foreach (Match m in LitOpCol.Matches(s)) Fix(m.Groups[3].Value, m.Groups[4].Value, m.Groups[1].Value);
+        foreach (Match m in Between.Matches(s)) { Fix(m.Groups[1].Value, m.Groups[2].Value, m.Groups[3].Value); Fix(m.Groups[1].Value, m.Groups[2].Value, m.Groups[4].Value); }
         foreach (Match m in InList.Matches(s))
-            foreach (Match l in Regex.Matches(m.Groups[3].Value, Lit)) Fix(m.Groups[2].Value, l.Groups[1].Value);
+            foreach (Match l in Regex.Matches(m.Groups[3].Value, Lit)) Fix(m.Groups[1].Value, m.Groups[2].Value, l.Groups[1].Value);
 
         var ins = Insert.Match(s);
         if (ins.Success && ctx.Columns(Unquote(ins.Groups[1].Value.Replace("temp.", ""))) is { } columns)
@@ -64,7 +66,7 @@ public static class Literals
                 for (int k = 0; k < tuple.Count && k < names.Count; k++)
                 {
                     var lit = Regex.Match(tuple[k], $@"^\s*{Lit}\s*$");
-                    if (lit.Success) Fix(names[k], lit.Groups[1].Value, Unquote(ins.Groups[1].Value.Replace("temp.", "")));
+                    if (lit.Success) Fix(names[k], names[k], lit.Groups[1].Value, Unquote(ins.Groups[1].Value.Replace("temp.", "")));
                 }
         }
         return s;

@@ -15,10 +15,12 @@ Namespace DataObjects
         ''' Returns copies of AppSettings.Lohnarten with zero hours in the same order. Only when
         ''' pbolVorbelegung is set and VorbelegungAktuell is 0 does one wage type get the day's
         ''' default hours. With pbolStdProjekt those hours go to the wage type whose number
-        ''' GetStdProjektBezeichnung returns, instead of the day's configured one.
+        ''' GetStdProjektBezeichnung returns, instead of the day's configured one. The day is pdatStichtag, else
+        ''' AppSettings.SelectedDate.
         ''' </summary>
-        Public Shared Function GetNewLohnartenInstance(Optional pbolVorbelegung As Boolean = True, Optional pbolStdProjekt As Boolean = False) As List(Of DataObjectLohnart)
+        Public Shared Function GetNewLohnartenInstance(Optional pbolVorbelegung As Boolean = True, Optional pbolStdProjekt As Boolean = False, Optional pdatStichtag As Date? = Nothing) As List(Of DataObjectLohnart)
 
+            Dim datStichtag As Date = If(pdatStichtag, AppSettings.SelectedDate)
             Dim intVorbelegung As Integer = My.Settings.VorbelegungAktuell
             Dim strAZ As String = String.Empty
             Dim strLA As String = String.Empty
@@ -39,10 +41,10 @@ Namespace DataObjects
                         ' The summer window takes month and day from the settings and the year
                         ' from SelectedDate. If SommerZeitVon falls after SommerZeitBis, no date
                         ' can match and winter is always used.
-                        Dim SommerZeitVon As DateTime = New DateTime(DatePart(DateInterval.Year, AppSettings.SelectedDate), DatePart(DateInterval.Month, My.Settings.SommerZeitVon), DatePart(DateInterval.Day, My.Settings.SommerZeitVon))
-                        Dim SommerZeitBis As DateTime = New DateTime(DatePart(DateInterval.Year, AppSettings.SelectedDate), DatePart(DateInterval.Month, My.Settings.SommerZeitBis), DatePart(DateInterval.Day, My.Settings.SommerZeitBis))
+                        Dim SommerZeitVon As DateTime = New DateTime(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitVon), DatePart(DateInterval.Day, My.Settings.SommerZeitVon))
+                        Dim SommerZeitBis As DateTime = New DateTime(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitBis), DatePart(DateInterval.Day, My.Settings.SommerZeitBis))
                         'Standardmäßig ist die Winterzeitaufzeichnung hinterlegt
-                        If AppSettings.SelectedDate >= SommerZeitVon And AppSettings.SelectedDate <= SommerZeitBis Then
+                        If datStichtag >= SommerZeitVon And datStichtag <= SommerZeitBis Then
                             strAZ = My.Settings.Sommer_AZ
                             strLA = My.Settings.Sommer_LA
                         Else
@@ -60,7 +62,7 @@ Namespace DataObjects
                         If strAZ.Split("|").GetUpperBound(0) = 6 Then
                             ' With Sunday as first day, Weekday gives Sunday = 1 to Saturday = 7,
                             ' so 2 (Monday) maps to entry 0 and 1 (Sunday) to entry 6.
-                            Select Case Weekday(AppSettings.SelectedDate, FirstDayOfWeek.Sunday)
+                            Select Case Weekday(datStichtag, FirstDayOfWeek.Sunday)
                                 Case = 2
                                     arbZeit = strAZ.Split("|")(0)
                                     lohnart = strLA.Split("|")(0)

@@ -536,5 +536,61 @@ Partial Public Class ProjektData
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Books the absence pStdPrj (e.g. Urlaub) for the employee pstrNummer on every working day from Von to Bis (both
+    ''' inclusive; Saturdays, Sundays and holidays are skipped): the day's planning of the employee is replaced by one
+    ''' row on the standard project "99999999" with the text pstrBezeichnung. With pbolVorbelegung the day's preset
+    ''' hours (Vorbelegung: summer/winter working time of the weekday) are booked as wage values of that day on
+    ''' "99999999", on the standard project's wage type, else on the weekday's one.
+    ''' </summary>
+    Public Shared Sub InsertFehlzeitMitarbeiter(ByVal pStdPrj As DataObjects.DataObjectProjektStandard,
+                                                ByVal pdatFehlzeitVon As Date, ByVal pdatFehlzeitBis As Date,
+                                                ByVal pstrNummer As String, ByVal pstrBezeichnung As String, ByVal pbolVorbelegung As Boolean)
+        Try
+            Dim objMitarbeiter As DataObjectMitarbeiter = AppSettings.MitarbeiterAll.Find(Function(fc) fc.Nummer = pstrNummer)
+            Using objCon As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+                objCon.Open()
+                Dim datTempDatum As Date = pdatFehlzeitVon.Date
+                While datTempDatum <= pdatFehlzeitBis.Date
+                    If Microsoft.VisualBasic.Weekday(datTempDatum) <> FirstDayOfWeek.Saturday AndAlso Microsoft.VisualBasic.Weekday(datTempDatum) <> FirstDayOfWeek.Sunday _
+                        AndAlso PlanBZPData.IsFeiertag(datTempDatum, "") = False Then
+                        Using objCmd As New SqlCommand("DELETE FROM Plan_Projektdaten WHERE Nummer = @Nummer AND Datum = @Datum", objCon)
+                            objCmd.Parameters.AddWithValue("@Nummer", pstrNummer)
+                            objCmd.Parameters.AddWithValue("@Datum", datTempDatum)
+                            objCmd.ExecuteNonQuery()
+                        End Using
+                        Using objCmd As New SqlCommand("INSERT INTO Plan_Projektdaten (PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, BZPGUID, Bezeichnung, Reparatur, GUID, StdPrjIndex) " &
+                                                       "VALUES ('99999999', @Datum, 0, @Nummer, 3, 0, 0, 1, 1, '0', '', @Bezeichnung, 0, @GUID, @StdPrjIndex)", objCon)
+                            objCmd.Parameters.AddWithValue("@Datum", datTempDatum)
+                            objCmd.Parameters.AddWithValue("@Nummer", pstrNummer)
+                            objCmd.Parameters.AddWithValue("@Bezeichnung", If(pstrBezeichnung, String.Empty))
+                            objCmd.Parameters.AddWithValue("@GUID", Guid.NewGuid.ToString)
+                            objCmd.Parameters.AddWithValue("@StdPrjIndex", pStdPrj.StdPrjIndex)
+                            objCmd.ExecuteNonQuery()
+                        End Using
+                        If pbolVorbelegung AndAlso Not IsNothing(objMitarbeiter) Then
+                            Dim lisLohnarten As List(Of DataObjectLohnart) = DataObjectLohnart.GetNewLohnartenInstance(True, False, datTempDatum)
+                            Dim objLohnartTag As DataObjectLohnart = lisLohnarten.Find(Function(fc) fc.Stunden > 0)
+                            If Not IsNothing(objLohnartTag) Then
+                                Dim objLohnart As DataObjectLohnart = If(lisLohnarten.Find(Function(fc) fc.Nummer = pStdPrj.LA_Nummer), objLohnartTag)
+                                Using objCmd As New SqlCommand("INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1, Reparatur) " &
+                                                               "VALUES (@Datum, '99999999', @MitarbeiterRecNr, @LohnartRecNr, @Stunden, 0)", objCon)
+                                    objCmd.Parameters.AddWithValue("@Datum", datTempDatum)
+                                    objCmd.Parameters.AddWithValue("@MitarbeiterRecNr", objMitarbeiter.RecordNr)
+                                    objCmd.Parameters.AddWithValue("@LohnartRecNr", objLohnart.RecordNr)
+                                    objCmd.Parameters.AddWithValue("@Stunden", objLohnartTag.Stunden)
+                                    objCmd.ExecuteNonQuery()
+                                End Using
+                            End If
+                        End If
+                    End If
+                    datTempDatum = datTempDatum.AddDays(1)
+                End While
+            End Using
+        Catch exc As Exception
+            CdMsgBox.ShowErr(exc, "", System.Windows.MessageBoxButton.OK)
+        End Try
+    End Sub
+
 End Class
 End Namespace

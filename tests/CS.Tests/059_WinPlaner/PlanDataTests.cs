@@ -120,5 +120,37 @@ namespace CS.Tests.WinPlanerTests
             Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '99999999' AND FM_Index = 5000 AND StdPrjIndex = 1000 AND Typ = '1'")));
             Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE Datum = '16.03.2026'")));
         }
+
+        [Fact]
+        public void An_employee_vacation_books_working_days_with_preset_hours_and_is_deleted_as_one_block()
+        {
+            // the absence planner's OK: Huber on vacation Friday 13.03. to Tuesday 17.03.2026, Monday a holiday, planned
+            // on project 1001 on the Friday; the preset (Vorbelegung) gives 6 hours on Fridays and 8 on other weekdays
+            Planer.Feiertage = new List<CommonPlanBZP.DataObjects.DataObjectFeiertag> { new CommonPlanBZP.DataObjects.DataObjectFeiertag { Datum = new DateTime(2026, 3, 16), Bezeichnung = "Feiertag" } };
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('10', 'Lohn', 1)");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('20', 'Urlaub', 2)");
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            var settings = (System.Configuration.ApplicationSettingsBase)typeof(Planer).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(null);
+            settings["VorbelegungAktuell"] = 0;
+            settings["Winter_AZ"] = "8|8|8|8|6|0|0";
+            settings["Winter_LA"] = "10|10|10|10|10|10|10";
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, new DateTime(2026, 3, 13));
+            var urlaub = new DataObjectProjektStandard { StdPrjIndex = (int)Planer.AppPlanMode.PLM_URLAUB, LA_Nummer = "20" };
+            ProjektData.InsertFehlzeitMitarbeiter(urlaub, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17), "104", "", true);
+
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '1001'")));
+            var fehler = "";
+            var tage = ProjektData.GetDataUrlKalender("104", 2026, ref fehler).FindAll(d => d.StdPrjIndex == 1001);
+            Assert.Equal(new[] { new DateTime(2026, 3, 13), new DateTime(2026, 3, 17) }, tage.Select(d => d.Datum.Value).OrderBy(d => d));
+            var urlaubRecNr = Planer.Lohnarten.Single(l => l.Nummer == "20").RecordNr;
+            Assert.Equal(14.0, Convert.ToDouble(Scalar("SELECT SUM(Stunden_1) FROM Nachka_Lohnwerte WHERE PrjNr = '99999999' AND MitarbeiterRecNr = 1 AND LohnartRecNr_1 = " + urlaubRecNr)));
+
+            // the planner's delete of the block: its days by GUID, its wage values over the span
+            ProjektData.DeletePrjDatenByGUIDs(tage.Select(d => d.GUID).ToList());
+            ProjektData.DeleteLohnwerteMitarbeiterProjektDatumSelektiv("104", "99999999", false, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17));
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten")) + Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Nachka_Lohnwerte")));
+        }
     }
 }
