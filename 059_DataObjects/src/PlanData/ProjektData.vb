@@ -18,11 +18,11 @@ Partial Public Class ProjektData
 
         Try
 
-            ' lngTypeFM is 1 for the vehicle index range, 2 for the employee range, and stays 0 if
+            ' lngTypeFM is 1 for the vehicle index range, 2 for the machine range, and stays 0 if
             ' the index lies in neither; that value is written as Typ.
             If plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug) Then
                 lngTypeFM = 1
-            ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Mitarbeiter) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Mitarbeiter) Then
+            ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine) Then
                 lngTypeFM = 2
             End If
 

@@ -152,5 +152,59 @@ namespace CS.Tests.WinPlanerTests
             ProjektData.DeleteLohnwerteMitarbeiterProjektDatumSelektiv("104", "99999999", false, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17));
             Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten")) + Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Nachka_Lohnwerte")));
         }
+
+        [Fact]
+        public void An_employee_moved_in_the_week_plan_stands_on_the_new_day()
+        {
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            ProjektData.MoveMitarbeiterNewDate(new List<string> { Planer.Projekte[0].ItemsSource[0].GUID }, Tag.AddDays(2));
+            Assert.Empty(ProjektData.GetDataProjekteTagesplanung(Tag, true));
+            Assert.Equal("Huber", Assert.Single(Assert.Single(ProjektData.GetDataProjekteTagesplanung(Tag.AddDays(2), true)).ItemsSource).Name);
+        }
+
+        [Fact]
+        public void A_machine_copied_from_a_project_tile_stands_as_machine_on_the_following_working_days()
+        {
+            // the tile's "assign until": the excavator from Wednesday 11.03. to Monday 16.03.2026
+            Execute("INSERT INTO Plan_Fahrzeuge_Maschinen (FM_Index, Bezeichnung, Anzeigen, Nummer) VALUES (6000, 'Bagger 8t', 1, 2)");
+            Planer.Maschinen = ProjektData.GetDataFahrzeugeMaschinen(false, true);
+            Planer.Feiertage = new List<CommonPlanBZP.DataObjects.DataObjectFeiertag>();
+            ProjektData.CopyFahrzeugMaschine(new DataObjectProjekt { PrjNr = "1001" }, new DateTime(2026, 3, 11), new DateTime(2026, 3, 16), 6000, 0);
+            Assert.Equal(4, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '1001' AND FM_Index = 6000")));
+            var pos = Assert.Single(Assert.Single(ProjektData.GetDataProjekteTagesplanung(new DateTime(2026, 3, 16), true)).ItemsSource);
+            Assert.Equal("Bagger 8t", pos.Name);
+            Assert.Equal(2, pos.Typ);
+        }
+
+        [Fact]
+        public void Recorded_hours_are_saved_changed_and_deleted_as_wage_values()
+        {
+            // the hours entry: Huber 7.5 hours wage type 10 on project 1001, then 6 hours on wage type 20, then deleted
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('10', 'Lohn', 1)");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('20', 'Regen', 2)");
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            var eintrag = new DataObjectLohnwertErfassung { Datum = Tag, PrjNr = "1001", MitarbeiterRecNr = 1, Tätigkeit = "Schalung",
+                StundenLohnartVerbucht = DataObjectLohnart.GetNewLohnartenInstance(false, false) };
+            eintrag.StundenLohnartVerbucht[0].Stunden = 7.5;
+            var pruefen = new List<string>();
+            var fehler = "";
+            ProjektData.SetDataLohnwerteKomfort(new List<DataObjectLohnwertErfassung> { eintrag }, new List<long>(), ref pruefen, ref fehler);
+            Assert.Equal(new[] { "10.03.2026;P1001" }, pruefen);
+            var gespeichert = Assert.Single(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler));
+            Assert.Equal(7.5, gespeichert.StundenGesamt);
+            Assert.Equal("Schalung", gespeichert.Tätigkeit);
+
+            gespeichert.StundenLohnartVerbucht[0].Stunden = 0;
+            gespeichert.StundenLohnartVerbucht[1].Stunden = 6;
+            gespeichert.Changed = true;
+            ProjektData.SetDataLohnwerteKomfort(new List<DataObjectLohnwertErfassung> { gespeichert }, new List<long>(), ref pruefen, ref fehler);
+            Assert.StartsWith("Regen (6,00)", Assert.Single(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler)).LohnartenInfo);
+
+            ProjektData.SetDataLohnwerteKomfort(new List<DataObjectLohnwertErfassung>(), new List<long> { gespeichert.RecordNr }, ref pruefen, ref fehler);
+            Assert.Equal("", fehler);
+            Assert.Empty(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler));
+        }
     }
 }
