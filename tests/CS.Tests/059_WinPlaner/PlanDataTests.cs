@@ -146,6 +146,8 @@ namespace CS.Tests.WinPlanerTests
             Assert.Equal(new[] { new DateTime(2026, 3, 13), new DateTime(2026, 3, 17) }, tage.Select(d => d.Datum.Value).OrderBy(d => d));
             var urlaubRecNr = Planer.Lohnarten.Single(l => l.Nummer == "20").RecordNr;
             Assert.Equal(14.0, Convert.ToDouble(Scalar("SELECT SUM(Stunden_1) FROM Nachka_Lohnwerte WHERE PrjNr = '99999999' AND MitarbeiterRecNr = 1 AND LohnartRecNr_1 = " + urlaubRecNr)));
+            // the employees' year overview without projects shows the two days
+            Assert.Equal(2, ProjektData.GetDataMitarbeiterJahresÜbersicht(new DateTime(2026, 1, 1), new DateTime(2026, 12, 31), false).Tables[0].Rows.Count);
 
             // the planner's delete of the block: its days by GUID, its wage values over the span
             ProjektData.DeletePrjDatenByGUIDs(tage.Select(d => d.GUID).ToList());
@@ -176,6 +178,19 @@ namespace CS.Tests.WinPlanerTests
             var pos = Assert.Single(Assert.Single(ProjektData.GetDataProjekteTagesplanung(new DateTime(2026, 3, 16), true)).ItemsSource);
             Assert.Equal("Bagger 8t", pos.Name);
             Assert.Equal(2, pos.Typ);
+        }
+
+        [Fact]
+        public void The_note_and_the_board_text_of_a_project_tile_are_shown_with_the_project_of_that_day()
+        {
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            ProjektData.UpatePlanZusatzInfo(Tag, "1001", null, "Kran bestellt", null);
+            ProjektData.UpatePlanZusatzInfo(Tag, "1001", null, null, "Treffpunkt Bauhof 6:30");
+            var prj = Assert.Single(ProjektData.GetDataProjekteTagesplanung(Tag, true));
+            Assert.Equal("Kran bestellt", prj.Notizen);
+            Assert.Equal("Treffpunkt Bauhof 6:30", prj.ZusatzInfoboard);
         }
 
         [Fact]
