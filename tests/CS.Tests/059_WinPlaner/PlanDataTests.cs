@@ -120,5 +120,106 @@ namespace CS.Tests.WinPlanerTests
             Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '99999999' AND FM_Index = 5000 AND StdPrjIndex = 1000 AND Typ = '1'")));
             Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE Datum = '16.03.2026'")));
         }
+
+        [Fact]
+        public void An_employee_vacation_books_working_days_with_preset_hours_and_is_deleted_as_one_block()
+        {
+            // the absence planner's OK: Huber on vacation Friday 13.03. to Tuesday 17.03.2026, Monday a holiday, planned
+            // on project 1001 on the Friday; the preset (Vorbelegung) gives 6 hours on Fridays and 8 on other weekdays
+            Planer.Feiertage = new List<CommonPlanBZP.DataObjects.DataObjectFeiertag> { new CommonPlanBZP.DataObjects.DataObjectFeiertag { Datum = new DateTime(2026, 3, 16), Bezeichnung = "Feiertag" } };
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('10', 'Lohn', 1)");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('20', 'Urlaub', 2)");
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            var settings = (System.Configuration.ApplicationSettingsBase)typeof(Planer).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(null);
+            settings["VorbelegungAktuell"] = 0;
+            settings["Winter_AZ"] = "8|8|8|8|6|0|0";
+            settings["Winter_LA"] = "10|10|10|10|10|10|10";
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, new DateTime(2026, 3, 13));
+            var urlaub = new DataObjectProjektStandard { StdPrjIndex = (int)Planer.AppPlanMode.PLM_URLAUB, LA_Nummer = "20" };
+            ProjektData.InsertFehlzeitMitarbeiter(urlaub, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17), "104", "", true);
+
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '1001'")));
+            var fehler = "";
+            var tage = ProjektData.GetDataUrlKalender("104", 2026, ref fehler).FindAll(d => d.StdPrjIndex == 1001);
+            Assert.Equal(new[] { new DateTime(2026, 3, 13), new DateTime(2026, 3, 17) }, tage.Select(d => d.Datum.Value).OrderBy(d => d));
+            var urlaubRecNr = Planer.Lohnarten.Single(l => l.Nummer == "20").RecordNr;
+            Assert.Equal(14.0, Convert.ToDouble(Scalar("SELECT SUM(Stunden_1) FROM Nachka_Lohnwerte WHERE PrjNr = '99999999' AND MitarbeiterRecNr = 1 AND LohnartRecNr_1 = " + urlaubRecNr)));
+            // the employees' year overview without projects shows the two days
+            Assert.Equal(2, ProjektData.GetDataMitarbeiterJahresÜbersicht(new DateTime(2026, 1, 1), new DateTime(2026, 12, 31), false).Tables[0].Rows.Count);
+
+            // the planner's delete of the block: its days by GUID, its wage values over the span
+            ProjektData.DeletePrjDatenByGUIDs(tage.Select(d => d.GUID).ToList());
+            ProjektData.DeleteLohnwerteMitarbeiterProjektDatumSelektiv("104", "99999999", false, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17));
+            Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten")) + Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Nachka_Lohnwerte")));
+        }
+
+        [Fact]
+        public void An_employee_moved_in_the_week_plan_stands_on_the_new_day()
+        {
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            ProjektData.MoveMitarbeiterNewDate(new List<string> { Planer.Projekte[0].ItemsSource[0].GUID }, Tag.AddDays(2));
+            Assert.Empty(ProjektData.GetDataProjekteTagesplanung(Tag, true));
+            Assert.Equal("Huber", Assert.Single(Assert.Single(ProjektData.GetDataProjekteTagesplanung(Tag.AddDays(2), true)).ItemsSource).Name);
+        }
+
+        [Fact]
+        public void A_machine_copied_from_a_project_tile_stands_as_machine_on_the_following_working_days()
+        {
+            // the tile's "assign until": the excavator from Wednesday 11.03. to Monday 16.03.2026
+            Execute("INSERT INTO Plan_Fahrzeuge_Maschinen (FM_Index, Bezeichnung, Anzeigen, Nummer) VALUES (6000, 'Bagger 8t', 1, 2)");
+            Planer.Maschinen = ProjektData.GetDataFahrzeugeMaschinen(false, true);
+            Planer.Feiertage = new List<CommonPlanBZP.DataObjects.DataObjectFeiertag>();
+            ProjektData.CopyFahrzeugMaschine(new DataObjectProjekt { PrjNr = "1001" }, new DateTime(2026, 3, 11), new DateTime(2026, 3, 16), 6000, 0);
+            Assert.Equal(4, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '1001' AND FM_Index = 6000")));
+            var pos = Assert.Single(Assert.Single(ProjektData.GetDataProjekteTagesplanung(new DateTime(2026, 3, 16), true)).ItemsSource);
+            Assert.Equal("Bagger 8t", pos.Name);
+            Assert.Equal(2, pos.Typ);
+        }
+
+        [Fact]
+        public void The_note_and_the_board_text_of_a_project_tile_are_shown_with_the_project_of_that_day()
+        {
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            ProjektData.UpatePlanZusatzInfo(Tag, "1001", null, "Kran bestellt", null);
+            ProjektData.UpatePlanZusatzInfo(Tag, "1001", null, null, "Treffpunkt Bauhof 6:30");
+            var prj = Assert.Single(ProjektData.GetDataProjekteTagesplanung(Tag, true));
+            Assert.Equal("Kran bestellt", prj.Notizen);
+            Assert.Equal("Treffpunkt Bauhof 6:30", prj.ZusatzInfoboard);
+        }
+
+        [Fact]
+        public void Recorded_hours_are_saved_changed_and_deleted_as_wage_values()
+        {
+            // the hours entry: Huber 7.5 hours wage type 10 on project 1001, then 6 hours on wage type 20, then deleted
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('10', 'Lohn', 1)");
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('20', 'Regen', 2)");
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            var eintrag = new DataObjectLohnwertErfassung { Datum = Tag, PrjNr = "1001", MitarbeiterRecNr = 1, Tätigkeit = "Schalung",
+                StundenLohnartVerbucht = DataObjectLohnart.GetNewLohnartenInstance(false, false) };
+            eintrag.StundenLohnartVerbucht[0].Stunden = 7.5;
+            var pruefen = new List<string>();
+            var fehler = "";
+            ProjektData.SetDataLohnwerteKomfort(new List<DataObjectLohnwertErfassung> { eintrag }, new List<long>(), ref pruefen, ref fehler);
+            Assert.Equal(new[] { "10.03.2026;P1001" }, pruefen);
+            var gespeichert = Assert.Single(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler));
+            Assert.Equal(7.5, gespeichert.StundenGesamt);
+            Assert.Equal("Schalung", gespeichert.Tätigkeit);
+
+            gespeichert.StundenLohnartVerbucht[0].Stunden = 0;
+            gespeichert.StundenLohnartVerbucht[1].Stunden = 6;
+            gespeichert.Changed = true;
+            ProjektData.SetDataLohnwerteKomfort(new List<DataObjectLohnwertErfassung> { gespeichert }, new List<long>(), ref pruefen, ref fehler);
+            Assert.StartsWith("Regen (6,00)", Assert.Single(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler)).LohnartenInfo);
+
+            ProjektData.SetDataLohnwerteKomfort(new List<DataObjectLohnwertErfassung>(), new List<long> { gespeichert.RecordNr }, ref pruefen, ref fehler);
+            Assert.Equal("", fehler);
+            Assert.Empty(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler));
+        }
     }
 }
