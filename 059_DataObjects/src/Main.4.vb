@@ -86,7 +86,7 @@ Partial Public Class Main
                 Dim strSubject As String = If(boolBLC, "Krankheit, Urlaub, Instandsetzung, ...", DOProjekt.PrjNr & " - " & DOProjekt.Suchbegriff)
                 ' One line per staff entry. ArbZeitMin 450 gives "7.5" hours, and the decimal sign
                 ' follows the current culture. Beginn and Ende must have values, or .Value throws.
-                Dim strBegrüßung = String.Join(vbNewLine, (From mi In DOProjekt.ItemsSource Select mi.MA & ": " & mi.Beginn.Value.ToString("dd.MM.yyyy") & ", " & mi.Beginn.Value.ToString("HH:mm") & " - " & mi.Ende.Value.ToString("HH:mm") & " Uhr (Arbeitszeit: " & (mi.ArbZeitMin / 60).ToString & " Std.)"))
+                Dim strBegrüßung = String.Join(vbNewLine, (From mi In DOProjekt.ItemsSource Select mi.Name & ": " & mi.Beginn.Value.ToString("dd.MM.yyyy") & ", " & mi.Beginn.Value.ToString("HH:mm") & " - " & mi.Ende.Value.ToString("HH:mm") & " Uhr (Arbeitszeit: " & (mi.ArbZeitMin / 60).ToString & " Std.)"))
                 If Not String.IsNullOrEmpty(DOProjekt.Notizen) Then
                     strBegrüßung &= vbNewLine & vbNewLine & "Notizen:" & vbNewLine & DOProjekt.Notizen
                 End If

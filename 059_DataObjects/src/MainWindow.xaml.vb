@@ -22,6 +22,17 @@ Partial Public Class Main
     ' Projektdaten gemäß Auswahl darstellen
     '####################################################################################################################################################
 
+    ''' <summary>
+    ''' Width of the description column of the project tile being built, as SetProjektDataIntoView computes it.
+    ''' </summary>
+    Private dblColWidthBezeichnungNeu As Double
+
+    ''' <summary>
+    ''' Gives a position of the tile the tile's description column width, as the week views do.
+    ''' </summary>
+    Private Sub Projektdaten(pDOPosition As DataObjectProjektPosition)
+        pDOPosition.StdBezeichnungColWidth = CInt(dblColWidthBezeichnungNeu)
+    End Sub
 
     ''' <summary>
     ''' With pstrPrjNr Nothing, all tiles are rebuilt and the layout is recomputed. Otherwise only
@@ -167,7 +178,6 @@ Partial Public Class Main
 
                 ' Spaltenbreite Bezeichnung neu berechnen
                 ' #############################################
-                Dim dblColWidthBezeichnungNeu As Double
                 ' Workaround wegen Scrollbar
                 If dtoPrjData.PrjNr = "99999999" Then
                     ' Width left for the description column after the fixed columns. For example,

@@ -56,6 +56,12 @@ Namespace DataObjects
         End Property
         Public Property BLString As String
 
+        ''' <summary>
+        ''' Planned begin and end of the position's day and its planned working time in minutes (the day plan fills them).
+        ''' </summary>
+        Public Property Beginn As DateTime?
+        Public Property Ende As DateTime?
+        Public Property ArbZeitMin As Integer
         Public Property BZPGUID As String
         Public Property ColBez1 As String
         Public Property ColBez2 As String

@@ -302,6 +302,14 @@ Partial Public Class ProjektData
         ' Positions are sorted only after all rows are added, so insertion order does not matter.
         For Each DOPrj In lisPrj
             DOPrj.ItemsSource.Sort(AddressOf DataObjects.DataObjectProjektPosition.SortPositionTypName)
+            ' Planned working time: the day's preset hours (Vorbelegung), half of them for a morning (VM) or afternoon (NM)
+            ' only; the day begins at the project's start time, an afternoon after the morning's half.
+            For Each DOP In DOPrj.ItemsSource
+                DOP.ArbZeitMin = CInt(DataObjectLohnart.GetNewLohnartenInstance(True, False, DOP.Datum).Sum(Function(l) l.Stunden) * 60)
+                If DOP.VM Xor DOP.NM Then DOP.ArbZeitMin \= 2
+                DOP.Beginn = DOP.Datum.Date.Add(If(DOPrj.PrjStart, DOP.Datum).TimeOfDay).AddMinutes(If(DOP.NM And Not DOP.VM, DOP.ArbZeitMin, 0))
+                DOP.Ende = DOP.Beginn.Value.AddMinutes(DOP.ArbZeitMin)
+            Next
         Next
         ' Liste mit Projekten der Tagesplanung ergänzen
         plisProjekteTagesplanung.AddRange(lisPrj)
@@ -409,6 +417,41 @@ Partial Public Class ProjektData
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Employees that took the place of a pre-planning entry (Nummer 9999) of a construction phase: each entry
+    ''' "Nummer;BZPGUID" puts the employee's number into the phase's staff list (Plan_BZP_Bauphasen.MitarbeiterNachkalk,
+    ''' "Nummer;Nummer;..."), in place of a 9999 or added at its end; a number already listed stays as it is.
+    ''' </summary>
+    Public Shared Sub ReorgMitarbeiterNummern(ByVal plstMitarbeiterBZPGUID As List(Of String))
+
+        Try
+            Dim SqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SqlConn.Open()
+            For Each strEintrag As String In plstMitarbeiterBZPGUID
+                Dim strNummer As String = strEintrag.Split(";"c)(0)
+                Dim strBZPGUID As String = strEintrag.Substring(strNummer.Length + 1)
+                If String.IsNullOrEmpty(strBZPGUID) Then Continue For
+
+                Dim sqlcmd As New SqlCommand("SELECT MitarbeiterNachkalk FROM Plan_BZP_Bauphasen WHERE BZPGUID = @BZPGUID", SqlConn)
+                sqlcmd.Parameters.AddWithValue("@BZPGUID", strBZPGUID)
+                Dim lstNummern As List(Of String) = DataAccess.CStr(sqlcmd.ExecuteScalar()).Split(";"c).Where(Function(n) n <> "").ToList
+                If lstNummern.Contains(strNummer) Then Continue For
+                Dim intVorplanung As Integer = lstNummern.IndexOf("9999")
+                If intVorplanung >= 0 Then lstNummern(intVorplanung) = strNummer Else lstNummern.Add(strNummer)
+
+                sqlcmd = New SqlCommand("UPDATE Plan_BZP_Bauphasen SET MitarbeiterNachkalk = @MitarbeiterNachkalk WHERE BZPGUID = @BZPGUID", SqlConn)
+                sqlcmd.Parameters.AddWithValue("@MitarbeiterNachkalk", String.Join(";", lstNummern))
+                sqlcmd.Parameters.AddWithValue("@BZPGUID", strBZPGUID)
+                sqlcmd.ExecuteNonQuery()
+            Next
+            SqlConn.Close()
+
+        Catch ex As Exception
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
