@@ -397,11 +397,23 @@ Partial Public Class Main
     End Function
 
     ''' <summary>
-    ''' Komponenten initialisieren: fills the side lists (employees, vehicles, machines, crews, standard projects, site
-    ''' managers, print lists) from the company's data, as the master data window reloads them. False on an error.
+    ''' Komponenten initialisieren: loads the company's planner settings, address, holidays, wage types, all employees
+    ''' (the day plan names its positions from them) and the project list, and fills the side lists (employees,
+    ''' vehicles, machines, crews, standard projects, site managers, print lists) from the company's data, as the
+    ''' master data window reloads them. False on an error.
     ''' </summary>
     Private Function InitControls() As Boolean
         Try
+            Dim strErr As String = ""
+            AppSettings.Einstellungen.Firma = PlanData.ProjektData.GetXPlanerEinstellungen(strErr)
+            If strErr = "" Then AppSettings.FirmenAdresse = PlanData.ProjektData.GetFirmenAdresse(strErr)
+            If strErr <> "" Then Throw New Exception(strErr)
+            AppSettings.Feiertage = CommonPlanBZP.Classes.FeiertageXML.GetDataFeiertage(AppSettings.FirmenAdresse.NKZ, AppSettings.FirmenAdresse.Bundesland)
+            AppSettings.Lohnarten = PlanData.ProjektData.GetDataLohnarten()
+            AppSettings.MitarbeiterAll = PlanData.ProjektData.GetDataMitarbeiter(False, False)
+            AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(strErr, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+            AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
+            radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
             AppSettings.Mitarbeiter = PlanData.ProjektData.GetDataMitarbeiter(False, True)
             AppSettings.Fahrzeuge = PlanData.ProjektData.GetDataFahrzeugeMaschinen(True, True)
             AppSettings.Maschinen = PlanData.ProjektData.GetDataFahrzeugeMaschinen(False, True)

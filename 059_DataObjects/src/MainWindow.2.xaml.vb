@@ -12,40 +12,6 @@ Partial Public Class Main
 
     Inherits System.Windows.Window
 
-#Region "Fenster starten"
-
-    ''' <summary>
-    ''' The window hides itself as soon as it has loaded. It stays hidden until FensterLaden sets it
-    ''' visible again, because nothing else in this class shows it.
-    ''' </summary>
-    Private Sub WindowShown() Handles Me.Loaded
-
-        'Hauptfenster ausblenden
-        Me.Visibility = Windows.Visibility.Hidden
-
-
-    End Sub
-
-    ''' <summary>
-    ''' This method reverses the hiding done in WindowShown. The window is made visible before the
-    ''' splash screen is shown, so with topMost set the splash screen appears above an already
-    ''' visible main window.
-    ''' </summary>
-    Private Sub FensterLaden()
-
-        'Hauptfenster einblenden
-        Me.Visibility = Windows.Visibility.Visible
-        'Splashscreen anzeigen
-        Dim splash As New SplashScreen("graphics/" & AppSettings.SplashImage)
-        ' The first True closes the splash screen by itself once the application has finished
-        ' loading. The second True keeps it above all other windows until then.
-        splash.Show(True, True)
-
-
-    End Sub
-
-#End Region
-
 #Region "Sonstige Sub's"
 
     ''' <summary>
