@@ -1444,6 +1444,16 @@ CREATE TABLE Plan_BZP_Projekte (
     [Pinned] bit NULL,
     [Arbeitsauftrag] bit NULL
 );
+-- 059 WinPlaner: the standard projects (absences such as sickness, vacation, school, repair; columns as 002's TableDefinitions)
+CREATE TABLE Plan_BZP_ProjekteStandard (
+    [StdPrjIndex] bigint NULL,
+    [Bezeichnung] varchar(40) NOT NULL,
+    [KurzBezeichnung] varchar(5) NOT NULL,
+    [GültigMitarbeiter] bit NULL,
+    [GültigFahrzeugGerät] bit NULL,
+    [Fix] bit NOT NULL,
+    [LA_Nummer] varchar(4) NULL
+);
 
 -- 119 IxtaRex (Infocenter), 130 WinReport (PDF forms of a project) and 020 WinArchiv (Wiedervorlage): the reminders of activities, calls (kind 6) and projects/repairs (kinds 1-5)
 CREATE TABLE Tat_Erinnerungen (

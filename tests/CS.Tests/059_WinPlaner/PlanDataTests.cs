@@ -152,5 +152,92 @@ namespace CS.Tests.WinPlanerTests
             ProjektData.DeleteLohnwerteMitarbeiterProjektDatumSelektiv("104", "99999999", false, new DateTime(2026, 3, 13), new DateTime(2026, 3, 17));
             Assert.Equal(0, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_Projektdaten")) + Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Nachka_Lohnwerte")));
         }
+
+        // the preset (Vorbelegung) of the winter: 8 hours on weekdays, booked to wage type 10
+        static void PresetHours()
+        {
+            var settings = (System.Configuration.ApplicationSettingsBase)typeof(Planer).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(null);
+            settings["VorbelegungAktuell"] = 0;
+            settings["Winter_AZ"] = "8|8|8|8|6|0|0";
+            settings["Winter_LA"] = "10|10|10|10|10|10|10";
+        }
+
+        [Fact]
+        public void The_day_plan_sent_to_Outlook_gives_each_position_its_times_from_the_project_start_and_the_preset_hours()
+        {
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('10', 'Lohn', 1)");
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            PresetHours();
+            // Huber the whole day, the truck in the morning only; the project starts at 07:30 (the tile's time picker)
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true },
+                new DataObjectProjektPosition { Typ = 1, FM_Index = 5000, VM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            ProjektData.SetDataPrjStart(Tag, "1001", false, new TimeSpan(7, 30, 0));
+
+            // the upload's reads (Main.TagesplanungUploadToOutlook)
+            var err = "";
+            var daten = CommonPlanBZP.Classes.PlanBZPData.GetDataProjektDatenZeitraum(ref err, "", false, Tag, Tag, true, true);
+            var liste = new List<DataObjectProjekt>();
+            ProjektData.InitProjekteTagesplanungByDataSet(liste, daten, ProjektData.GetDataProjekteStart(Planer.SelectedDate, ""));
+            var pos = Assert.Single(liste).ItemsSource;
+            Assert.Equal(new[] { "Huber 07:30-15:30 480", "Pritsche M-AB 12 07:30-11:30 240" },
+                pos.Select(p => p.Name + " " + p.Beginn.Value.ToString("HH:mm") + "-" + p.Ende.Value.ToString("HH:mm") + " " + p.ArbZeitMin));
+        }
+
+        [Fact]
+        public void An_employee_who_takes_a_pre_planning_place_is_entered_in_the_phase_staff_list()
+        {
+            Execute("INSERT INTO Plan_BZP_Bauphasen (PrjNr, Bauphase, Dauer, MitarbeiterAnzahl, Aufwand, Beginn, MitarbeiterNachkalk, BZPGUID) VALUES ('1001', 1, 3, 2, 6, '10.03.2026', '9999;9999', 'BZP-7')");
+            // the drop onto project 1001 replaced a placeholder of the phase by Huber (DragDropActions: "Nummer;BZPGUID")
+            ProjektData.ReorgMitarbeiterNummern(new List<string> { "104;BZP-7" });
+            Assert.Equal("104;9999", Scalar("SELECT MitarbeiterNachkalk FROM Plan_BZP_Bauphasen WHERE BZPGUID = 'BZP-7'"));
+            // Huber takes a second place of the same phase on another day: he stands in the list once
+            ProjektData.ReorgMitarbeiterNummern(new List<string> { "104;BZP-7" });
+            Assert.Equal("104;9999", Scalar("SELECT MitarbeiterNachkalk FROM Plan_BZP_Bauphasen WHERE BZPGUID = 'BZP-7'"));
+        }
+
+        [Fact]
+        public void An_employee_moved_in_the_week_plan_is_planned_on_the_new_day()
+        {
+            var huber = new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true };
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> { huber } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            // dragged in the week schedule from Tuesday to Thursday
+            ProjektData.MoveMitarbeiterNewDate(new List<string> { huber.GUID }, Tag.AddDays(2));
+            var woche = ProjektData.GetDataProjekteTagesplanung(default(DateTime), false, true);
+            Assert.Equal(Tag.AddDays(2), Assert.Single(Assert.Single(woche).ItemsSource).Datum);
+        }
+
+        [Fact]
+        public void An_employee_dropped_onto_the_standard_projects_is_shown_there_with_his_standard_project()
+        {
+            // the first start creates the fixed standard projects (sickness 1000, vacation 1001, …)
+            var err = "";
+            Planer.ProjektListStandard = ProjektData.GetDataProjektAuswahlStandard(ref err);
+            Assert.Equal(5, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_BZP_ProjekteStandard")));
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "99999999", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true, StdPrjIndex = 1000 } } } };
+            ProjektData.SetDataProjekt("99999999", false, Tag);
+            var pos = Assert.Single(Assert.Single(ProjektData.GetDataProjekteTagesplanung()).ItemsSource);
+            Assert.Equal("Krankheit", pos.StdPrjBezeichnung);
+        }
+
+        [Fact]
+        public void The_week_schedule_print_writes_the_planned_projects_into_the_report_file()
+        {
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", BL = true, VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag);
+            var datei = System.IO.Path.GetTempFileName();
+            var daten = false;
+            WinPlaner::XML.WriteXMLFile_ArbeitseinteilungWoche(datei, new DateTime(2026, 3, 9), ref daten, false, 5);
+            Assert.True(daten);
+            var xml = System.Xml.Linq.XDocument.Load(datei);
+            var projekt = xml.Root.Elements("ProjektRessourcen").Single(e => e.Element("ProjektSuchbegriff").Value == "MEIER");
+            Assert.Contains("Huber", projekt.Element("RessourcenDi").Value);
+            Assert.Equal("", projekt.Element("RessourcenMo").Value);
+            System.IO.File.Delete(datei);
+        }
     }
 }
