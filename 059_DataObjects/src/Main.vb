@@ -400,7 +400,7 @@ Partial Public Class Main
     ''' Komponenten initialisieren: loads the company's planner settings, address, holidays, wage types, all employees
     ''' (the day plan names its positions from them) and the project list, and fills the side lists (employees,
     ''' vehicles, machines, crews, standard projects, site managers, print lists) from the company's data, as the
-    ''' master data window reloads them. False on an error.
+    ''' master data window reloads them, and registers the drag and drop of the lists and tiles. False on an error.
     ''' </summary>
     Private Function InitControls() As Boolean
         Try
@@ -428,6 +428,7 @@ Partial Public Class Main
             radgrdProjekteStandard.ItemsSource = AppSettings.ProjektListStandard
             SetAuswahlBauleiter()
             DruckListenEinlesen()
+            AddDragDropHandler()
             Return True
         Catch ex As Exception
             CdMsgBox.ShowErr(ex)
