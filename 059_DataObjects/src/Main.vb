@@ -408,6 +408,7 @@ Partial Public Class Main
             AppSettings.Einstellungen.Firma = PlanData.ProjektData.GetXPlanerEinstellungen(strErr)
             If strErr = "" Then AppSettings.FirmenAdresse = PlanData.ProjektData.GetFirmenAdresse(strErr)
             If strErr <> "" Then Throw New Exception(strErr)
+            AddHandler AppSettings.Einstellungen.Firma.PropertyChanged, AddressOf Event_EinstellungenFirma_PropertyChanged
             AppSettings.Feiertage = CommonPlanBZP.Classes.FeiertageXML.GetDataFeiertage(AppSettings.FirmenAdresse.NKZ, AppSettings.FirmenAdresse.Bundesland)
             AppSettings.Lohnarten = PlanData.ProjektData.GetDataLohnarten()
             AppSettings.MitarbeiterAll = PlanData.ProjektData.GetDataMitarbeiter(False, False)
