@@ -22,7 +22,10 @@ namespace CS.Tests.DruckModulTests
             var velvelor = Path.Combine(Dir, "velvelor");
             Directory.CreateDirectory(Path.Combine(velvelor, "Listen"));
             using (var key = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(@"Software\Codex\Pfade"))
+            {
                 key.SetValue("Velvelor", velvelor);
+                key.Flush(); // Mono writes its registry file a few seconds later; the program is started at once
+            }
             File.WriteAllText(Path.Combine(velvelor, "calsavex.ini"), $"[Version]\r\nSQLServer={DataSource}\r\nSQLUser={User}\r\nSQLPasswort={Password}\r\n");
             File.WriteAllText(Path.Combine(velvelor, "Listen", "cdformula.001"),
                 $"[Mitarbeiter-Mitarbeiterliste]\r\n1=Standard,{Dir}/Standard.lst,1\r\n2=MitLohn,{Dir}/MitLohn.lst,0\r\n");

@@ -97,6 +97,9 @@ namespace CS.Tests.ProfiBuchenTests
         /// <summary>Selects the file as a click in the list does and waits for the analysis.</summary>
         static void Auswaehlen(MainVM vm, string name)
         {
+            // the analysis reports its end to the context of the thread that starts it; a context an earlier test left on
+            // this pool thread belongs to another thread's message loop, so this thread gets its own (pumped below)
+            System.Threading.SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
             vm.InvoiceFile = vm.InvoiceFiles.Single(x => x.FileName == name);
             var ende = DateTime.Now.AddSeconds(60);
             while ((vm.ShowProgress || string.IsNullOrEmpty(vm.RechnungsNr)) && DateTime.Now < ende) { Application.DoEvents(); Thread.Sleep(20); }
