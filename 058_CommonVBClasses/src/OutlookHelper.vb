@@ -9,6 +9,13 @@ Public Class OutlookHelper
     ''' The logger receives the warnings from folder traversal, item lookup, mail retrieval and
     ''' shared-folder access.
     ''' </summary>
+    Public Sub New(pLogger As ILogger(Of OutlookHelper))
+        _Logger = pLogger
+    End Sub
+
+    ''' <summary>
+    ''' The same for the programs that hand in a logger of their own (WinPlaner, WinArchivDMS, WinArchiv).
+    ''' </summary>
     Public Sub New(pLogger As ILogger)
         _Logger = pLogger
     End Sub
