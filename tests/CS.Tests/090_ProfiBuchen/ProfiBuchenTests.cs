@@ -94,12 +94,21 @@ namespace CS.Tests.ProfiBuchenTests
             return vm;
         }
 
+        /// <summary>The test thread as UI thread: posted work runs in its message loop (Application.DoEvents).</summary>
+        sealed class UiThread : SynchronizationContext
+        {
+            readonly Control _control = new Control();
+            public UiThread() { var handle = _control.Handle; } // the window of the posted work, on this thread
+            public override void Post(SendOrPostCallback d, object state) => _control.BeginInvoke(d, state);
+            public override void Send(SendOrPostCallback d, object state) => _control.Invoke(d, state);
+        }
+
         /// <summary>Selects the file as a click in the list does and waits for the analysis.</summary>
         static void Auswaehlen(MainVM vm, string name)
         {
-            // the analysis reports its end to the context of the thread that starts it; a context an earlier test left on
-            // this pool thread belongs to another thread's message loop, so this thread gets its own (pumped below)
-            System.Threading.SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+            // the analysis reports its end to the context of the thread that starts it, as to a UI thread; Mono's WinForms
+            // context posts to the thread that first made one (an earlier test's), so this thread gets its own
+            SynchronizationContext.SetSynchronizationContext(new UiThread());
             vm.InvoiceFile = vm.InvoiceFiles.Single(x => x.FileName == name);
             var ende = DateTime.Now.AddSeconds(60);
             while ((vm.ShowProgress || string.IsNullOrEmpty(vm.RechnungsNr)) && DateTime.Now < ende) { Application.DoEvents(); Thread.Sleep(20); }

@@ -86,6 +86,8 @@ namespace CS.Tests.Shared
         {
             try { if (!_process.HasExited) { _process.Kill(); _process.WaitForExit(10000); } } catch (InvalidOperationException) { }
             _process.Dispose();
+            // a later stand-in may get this port again: pooled connections to this one must not be handed to it
+            System.Data.SqlClient.SqlConnection.ClearAllPools();
             try { if (Directory.Exists(DataFolder)) Directory.Delete(DataFolder, true); } catch (IOException) { }
         }
     }

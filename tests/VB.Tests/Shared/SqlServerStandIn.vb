@@ -96,6 +96,8 @@ Namespace [Shared]
             Catch ex As InvalidOperationException
             End Try
             _process.Dispose()
+            ' a later stand-in may get this port again: pooled connections to this one must not be handed to it
+            System.Data.SqlClient.SqlConnection.ClearAllPools()
             Try
                 If Directory.Exists(DataFolder) Then Directory.Delete(DataFolder, True)
             Catch ex As IOException
