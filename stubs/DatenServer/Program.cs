@@ -3,8 +3,12 @@
 // Data server (api/v1, api/v2): rows posted to a table are kept in memory per customer (and company),
 // keyed by the table's key column; "…/Aktuelle" drops the rows whose key is not in the posted list;
 // a GET answers the rows of the table changed after lastUpdate; last-update times are stored as posted.
-// Sync server (api/sync/): knows the scopes given with --scope NAME=TABLE,TABLE…; it holds no rows, so
-// every sync of a known scope reports no changes.
+// Sync server (api/sync/): knows the scopes given with --scope NAME=TABLE,TABLE…; keeps the rows of their
+// tables per server database ("<customer>.<database>") by key, each stamped with a timestamp counted up
+// from 0. A sync (POST) takes the client's rows unless the server's row of that key changed since the
+// client's last sync (then the server's row wins and goes back down), and answers the rows changed since
+// then (except those just taken from the client; rows whose columns named like a parameter hold another
+// value are left out) with the timestamp now.
 //   dotnet DatenServer.dll --port 5090 [--scope Velvelor_v6=Velvelor_Mitarbeiter,XVELVELORGlobal_Sichten …]
 using System.Net;
 using System.Text;
@@ -26,6 +30,8 @@ var keys = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase)
     ["Dokumente"] = "dokument.dokumentGUID", ["Zeitwerte"] = "recordNr",
 };
 var tables = new Dictionary<string, Dictionary<string, JsonNode>>();
+var syncRows = new Dictionary<string, Dictionary<string, (long Timestamp, JsonNode Row)>>();
+long syncTimestamp = 0;
 var lastUpdates = new Dictionary<string, string>();
 var nodeOptions = new JsonNodeOptions { PropertyNameCaseInsensitive = true };
 
@@ -65,9 +71,27 @@ while (true)
     if (path.Length >= 2 && path[1] == "sync")
     {
         if (!scopes.TryGetValue(Q("scope"), out var scopeTables)) return (404, $"Scope {Q("scope")} unknown");
-        return request.HttpMethod == "GET"
-            ? (200, JsonSerializer.Serialize(new { name = Q("scope"), tables = scopeTables }))
-            : (200, JsonSerializer.Serialize(new { changesDownloaded = 0, changesUploaded = 0 }));
+        if (request.HttpMethod == "GET") return (200, JsonSerializer.Serialize(new { name = Q("scope"), tables = scopeTables }));
+        var sync = JsonNode.Parse(body, nodeOptions)!;
+        var lastSync = (long)sync["timestamp"]!;
+        var parameters = sync["parameters"]!.AsArray().Select(p => (Name: (string)p!["Name"]!, Value: p["Value"]?.ToString())).ToList();
+        var taken = new HashSet<string>();
+        foreach (var (syncTable, syncTableRows) in sync["changes"]!.AsObject())
+            foreach (var (key, row) in syncTableRows!.AsObject())
+            {
+                var kept = SyncRows($"{Q("db")}/{syncTable}");
+                // the server's row wins over a client row of the same key when it changed after the client's last sync
+                if (kept.TryGetValue(key, out var old) && old.Timestamp > lastSync) continue;
+                kept[key] = (++syncTimestamp, row!.DeepClone());
+                taken.Add(syncTable + "|" + key);
+            }
+        var changes = new JsonObject();
+        foreach (var syncTable in scopeTables)
+            changes[syncTable] = new JsonObject(SyncRows($"{Q("db")}/{syncTable}")
+                .Where(r => r.Value.Timestamp > lastSync && !taken.Contains(syncTable + "|" + r.Key) && parameters.All(p => r.Value.Row[p.Name] is not JsonNode v || v.ToString() == p.Value))
+                .Select(r => KeyValuePair.Create(r.Key, (JsonNode?)r.Value.Row.DeepClone())));
+        var downloaded = changes.Sum(t => t.Value!.AsObject().Count);
+        return (200, new JsonObject { ["changesDownloaded"] = downloaded, ["changesUploaded"] = taken.Count, ["timestamp"] = syncTimestamp, ["changes"] = changes }.ToJsonString());
     }
     if (string.IsNullOrEmpty(request.Headers["Authorization"])) return (401, "no credentials");
     if (path.Length < 3) return (404, "");
@@ -109,6 +133,8 @@ while (true)
     var changed = rows.Values.Where(r => !DateTime.TryParse((string?)(r["geaendertWann"] ?? r["bearbeitetWann"]), out var w) || w > since);
     return (200, new JsonArray(changed.Select(r => r.DeepClone()).ToArray()).ToJsonString());
 }
+
+Dictionary<string, (long Timestamp, JsonNode Row)> SyncRows(string name) => syncRows.TryGetValue(name, out var r) ? r : syncRows[name] = new();
 
 Dictionary<string, JsonNode> Rows(string name) => tables.TryGetValue(name, out var r) ? r : tables[name] = new();
 

@@ -3,13 +3,23 @@
 // <ScopeInfoTableName>_client of its own database (SQL Server, here the SQL stand-in); the scope
 // definitions (name and tables) come from the web sync server, which answers
 // GET <url>?scope=NAME&db=DB with {"name":…,"tables":[…]} (404: no such scope) and
-// POST <url>?scope=NAME&db=DB (body: the parameters) with {"changesDownloaded":n,"changesUploaded":n}
-// (410: the client's scope is out of date). It moves no rows: a sync reports the server's counts,
-// which are 0 for the stand-in server, and stamps the client's scope row.
+// POST <url>?scope=NAME&db=DB with {"changesDownloaded":n,"changesUploaded":n,"timestamp":n,"changes":{table:{key:row}}}
+// (410: the client's scope is out of date). A sync reads the rows of the scope's tables (those with a
+// primary key that the client database holds; rows whose columns named like a parameter hold another
+// value are left out), sends those whose hash differs from the one stored at the scope's last sync
+// (body: parameters, the server timestamp of that sync and the changes, rows keyed by the JSON array of
+// their key values), applies the rows the server sends back (update by key, else insert) and stores the
+// server's timestamp and the rows' hashes in the scope's _client row. Rows deleted on the client are
+// not sent.
+using System.Data;
+using System.Data.Common;
 using System.Net;
+using System.Security.Cryptography;
+using System.Text;
 using Dotmim.Sync.Enumerations;
 using Microsoft.Data.SqlClient;
 using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
 
 namespace Dotmim.Sync
 {
@@ -34,6 +44,8 @@ namespace Dotmim.Sync
         public string Name { get; set; } = "";
         public SyncParameters? Parameters { get; set; }
         public DateTime? LastSync { get; set; }
+        internal long ServerTimestamp { get; set; }
+        internal Dictionary<string, Dictionary<string, string>> RowHashes { get; set; } = new();
     }
 
     public class SyncParameter
@@ -76,6 +88,21 @@ namespace Dotmim.Sync
         public override string ToString() => $"Synchronization done. Total changes downloaded: {TotalChangesDownloadedFromServer}, uploaded: {TotalChangesUploadedToServer}";
     }
 
+    /// <summary>
+    /// The rows of one table of a scope, keyed by the JSON array of their primary key values.
+    /// </summary>
+    internal class SyncTable
+    {
+        public string Name = "";
+        public List<DbColumn> Columns = new();
+        public Dictionary<string, JObject> Rows = new();
+
+        public static string Hash(JObject row) => Convert.ToHexString(MD5.HashData(Encoding.UTF8.GetBytes(row.ToString(Formatting.None))));
+
+        public static bool Matches(JObject row, SyncParameters? parameters) =>
+            parameters == null || parameters.All(p => row.GetValue(p.Name, StringComparison.OrdinalIgnoreCase) is not JToken value || value.ToString() == p.Value?.ToString());
+    }
+
     public class OutOfDateException : Exception
     {
         public OutOfDateException(string message) : base(message) { }
@@ -105,7 +132,7 @@ namespace Dotmim.Sync
             await using var connection = new SqlConnection(_provider.ConnectionString);
             await connection.OpenAsync();
             await using (var create = new SqlCommand($"IF OBJECT_ID('{_options.ScopeInfoTableName}') IS NULL CREATE TABLE {Table} (sync_scope_name NVARCHAR(100) NOT NULL PRIMARY KEY, sync_scope_schema NVARCHAR(MAX) NULL); " +
-                $"IF OBJECT_ID('{_options.ScopeInfoTableName}_client') IS NULL CREATE TABLE {ClientTable} (sync_scope_name NVARCHAR(100) NOT NULL, sync_scope_parameters NVARCHAR(MAX) NULL, scope_last_sync DATETIME NULL)", connection))
+                $"IF OBJECT_ID('{_options.ScopeInfoTableName}_client') IS NULL CREATE TABLE {ClientTable} (sync_scope_name NVARCHAR(100) NOT NULL, sync_scope_parameters NVARCHAR(MAX) NULL, scope_last_sync DATETIME NULL, scope_server_timestamp BIGINT NULL, scope_row_hashes NVARCHAR(MAX) NULL)", connection))
                 await create.ExecuteNonQueryAsync();
             await using var command = new SqlCommand(sql, connection);
             foreach (var (name, value) in args) command.Parameters.AddWithValue(name, value ?? DBNull.Value);
@@ -125,11 +152,13 @@ namespace Dotmim.Sync
             QueryAsync($"SELECT sync_scope_name, sync_scope_schema FROM {Table}", ReadScopeInfo);
 
         public Task<List<ScopeInfoClient>> GetAllScopeInfoClientsAsync() =>
-            QueryAsync($"SELECT sync_scope_name, sync_scope_parameters, scope_last_sync FROM {ClientTable}", r => new ScopeInfoClient
+            QueryAsync($"SELECT sync_scope_name, sync_scope_parameters, scope_last_sync, scope_server_timestamp, scope_row_hashes FROM {ClientTable}", r => new ScopeInfoClient
             {
                 Name = r.GetString(0),
                 Parameters = r.IsDBNull(1) ? null : JsonConvert.DeserializeObject<SyncParameters>(r.GetString(1)),
-                LastSync = r.IsDBNull(2) ? null : r.GetDateTime(2)
+                LastSync = r.IsDBNull(2) ? null : r.GetDateTime(2),
+                ServerTimestamp = r.IsDBNull(3) ? 0 : r.GetInt64(3),
+                RowHashes = r.IsDBNull(4) ? new() : JsonConvert.DeserializeObject<Dictionary<string, Dictionary<string, string>>>(r.GetString(4))!
             });
 
         /// <summary>
@@ -165,15 +194,69 @@ namespace Dotmim.Sync
         }
 
         /// <summary>
-        /// Without tracking tables no row is untracked: nothing to mark.
+        /// Rows that have no hash stored for the scope are sent on every sync anyway: nothing to mark.
         /// </summary>
         public Task<bool> UpdateUntrackedRowsAsync(string scopeName) => Task.FromResult(true);
 
-        internal async Task StampAsync(string scopeName, SyncParameters? parameters)
+        static string Quote(string name) => "[" + name.Replace("]", "]]") + "]";
+
+        /// <summary>
+        /// The rows of the table that match the parameters; null for a table the database doesn't
+        /// hold or that has no primary key.
+        /// </summary>
+        internal async Task<SyncTable?> ReadTableAsync(string table, SyncParameters? parameters)
+        {
+            if ((await QueryAsync("SELECT OBJECT_ID(@t)", r => r.IsDBNull(0), ("@t", table)))[0]) return null;
+            await using var connection = new SqlConnection(_provider.ConnectionString);
+            await connection.OpenAsync();
+            await using var command = new SqlCommand($"SELECT * FROM {Quote(table)}", connection);
+            await using var reader = await command.ExecuteReaderAsync(CommandBehavior.KeyInfo);
+            var result = new SyncTable { Name = table, Columns = reader.GetColumnSchema().Where(c => c.IsHidden != true).ToList() };
+            var keys = result.Columns.Where(c => c.IsKey == true).ToList();
+            if (keys.Count == 0) return null;
+            while (await reader.ReadAsync())
+            {
+                var row = new JObject(result.Columns.Select(c => new JProperty(c.ColumnName, reader.IsDBNull(c.ColumnOrdinal!.Value) ? null : reader.GetValue(c.ColumnOrdinal.Value))));
+                if (SyncTable.Matches(row, parameters))
+                    result.Rows[new JArray(keys.Select(k => row[k.ColumnName])).ToString(Formatting.None)] = row;
+            }
+            return result;
+        }
+
+        /// <summary>
+        /// Writes each row over the one with its key, or inserts it (with its identity value).
+        /// </summary>
+        internal async Task ApplyAsync(SyncTable table, Dictionary<string, JObject> rows)
+        {
+            await using var connection = new SqlConnection(_provider.ConnectionString);
+            await connection.OpenAsync();
+            var keys = table.Columns.Where(c => c.IsKey == true).ToList();
+            var set = table.Columns.Where(c => c.IsKey != true && c.IsAutoIncrement != true).ToList();
+            string P(DbColumn c) => "@p" + table.Columns.IndexOf(c);
+            var identity = table.Columns.Any(c => c.IsAutoIncrement == true);
+            var update = $"UPDATE {Quote(table.Name)} SET {string.Join(", ", set.Select(c => $"{Quote(c.ColumnName)} = {P(c)}"))} WHERE {string.Join(" AND ", keys.Select(c => $"{Quote(c.ColumnName)} = {P(c)}"))}";
+            var insert = (identity ? $"SET IDENTITY_INSERT {Quote(table.Name)} ON; " : "") +
+                $"INSERT INTO {Quote(table.Name)} ({string.Join(", ", table.Columns.Select(c => Quote(c.ColumnName)))}) VALUES ({string.Join(", ", table.Columns.Select(P))})" +
+                (identity ? $"; SET IDENTITY_INSERT {Quote(table.Name)} OFF" : "");
+            foreach (var row in rows.Values)
+            {
+                async Task<int> RunAsync(string sql)
+                {
+                    await using var command = new SqlCommand(sql, connection);
+                    foreach (var c in table.Columns)
+                        command.Parameters.AddWithValue(P(c), row.GetValue(c.ColumnName, StringComparison.OrdinalIgnoreCase) is JToken v && v.Type != JTokenType.Null ? v.ToObject(c.DataType!) : DBNull.Value);
+                    return await command.ExecuteNonQueryAsync();
+                }
+                if (await RunAsync(update) == 0) await RunAsync(insert);
+            }
+        }
+
+        internal async Task StampAsync(string scopeName, SyncParameters? parameters, long serverTimestamp, Dictionary<string, Dictionary<string, string>> rowHashes)
         {
             var json = parameters == null ? null : JsonConvert.SerializeObject(parameters);
             await QueryAsync($"DELETE FROM {ClientTable} WHERE sync_scope_name = @name AND (sync_scope_parameters = @p OR (sync_scope_parameters IS NULL AND @p IS NULL))", r => 0, ("@name", scopeName), ("@p", json));
-            await QueryAsync($"INSERT INTO {ClientTable} (sync_scope_name, sync_scope_parameters, scope_last_sync) VALUES (@name, @p, @now)", r => 0, ("@name", scopeName), ("@p", json), ("@now", DateTime.Now));
+            await QueryAsync($"INSERT INTO {ClientTable} (sync_scope_name, sync_scope_parameters, scope_last_sync, scope_server_timestamp, scope_row_hashes) VALUES (@name, @p, @now, @ts, @hashes)", r => 0,
+                ("@name", scopeName), ("@p", json), ("@now", DateTime.Now), ("@ts", serverTimestamp), ("@hashes", JsonConvert.SerializeObject(rowHashes)));
         }
     }
 
@@ -194,8 +277,26 @@ namespace Dotmim.Sync
             var local = await LocalOrchestrator.GetScopeInfoAsync(scopeName);
             if (local.Schema == null) throw new Exception($"Scope {scopeName} is not provisioned on the client");
             progress?.Report(new ProgressArgs(0, $"Scope {scopeName}: {string.Join(", ", local.Schema.Tables)}"));
-            var result = await _remote.SynchronizeAsync(scopeName, parameters);
-            await LocalOrchestrator.StampAsync(scopeName, parameters);
+            var json = parameters == null ? null : JsonConvert.SerializeObject(parameters);
+            var client = (await LocalOrchestrator.GetAllScopeInfoClientsAsync())
+                .FirstOrDefault(c => c.Name == scopeName && (c.Parameters == null ? null : JsonConvert.SerializeObject(c.Parameters)) == json) ?? new ScopeInfoClient();
+
+            var tables = new List<SyncTable>();
+            foreach (var name in local.Schema.Tables)
+                if (await LocalOrchestrator.ReadTableAsync(name, parameters) is SyncTable table) tables.Add(table);
+            // the rows whose hash differs from the one of the last sync (or that have none) are new or changed
+            var changes = tables.ToDictionary(t => t.Name, t => t.Rows
+                .Where(r => client.RowHashes.GetValueOrDefault(t.Name)?.GetValueOrDefault(r.Key) != SyncTable.Hash(r.Value))
+                .ToDictionary(r => r.Key, r => r.Value));
+
+            var (result, timestamp, serverChanges) = await _remote.SynchronizeAsync(scopeName, parameters, client.ServerTimestamp, changes);
+            var hashes = new Dictionary<string, Dictionary<string, string>>();
+            foreach (var table in tables)
+            {
+                if (serverChanges.TryGetValue(table.Name, out var rows)) await LocalOrchestrator.ApplyAsync(table, rows);
+                hashes[table.Name] = (await LocalOrchestrator.ReadTableAsync(table.Name, parameters))!.Rows.ToDictionary(r => r.Key, r => SyncTable.Hash(r.Value));
+            }
+            await LocalOrchestrator.StampAsync(scopeName, parameters, timestamp, hashes);
             progress?.Report(new ProgressArgs(1, $"Scope {scopeName} synchronized"));
             return result;
         }
@@ -250,14 +351,21 @@ namespace Dotmim.Sync.Web.Client
             return new ScopeInfo { Name = answer.name, Schema = new SyncSet { Tables = answer.tables } };
         }
 
-        internal async Task<SyncResult> SynchronizeAsync(string scopeName, SyncParameters? parameters)
+        /// <summary>
+        /// Sends the client's changes since the server timestamp of its last sync; answers the server's
+        /// changes since then (by table, then key) and the server's timestamp now.
+        /// </summary>
+        internal async Task<(SyncResult, long, Dictionary<string, Dictionary<string, JObject>>)> SynchronizeAsync(string scopeName, SyncParameters? parameters,
+            long serverTimestamp, Dictionary<string, Dictionary<string, JObject>> changes)
         {
-            using var response = await HttpClient.PostAsync(Url(scopeName), new StringContent(JsonConvert.SerializeObject(parameters ?? new SyncParameters())));
+            var body = JsonConvert.SerializeObject(new { parameters = parameters ?? new SyncParameters(), timestamp = serverTimestamp, changes });
+            using var response = await HttpClient.PostAsync(Url(scopeName), new StringContent(body, Encoding.UTF8, "application/json"));
             var text = await response.Content.ReadAsStringAsync();
             if (response.StatusCode == HttpStatusCode.Gone) throw new OutOfDateException(text);
             response.EnsureSuccessStatusCode();
-            var answer = JsonConvert.DeserializeAnonymousType(text, new { changesDownloaded = 0, changesUploaded = 0 })!;
-            return new SyncResult { TotalChangesDownloadedFromServer = answer.changesDownloaded, TotalChangesUploadedToServer = answer.changesUploaded };
+            var answer = JsonConvert.DeserializeAnonymousType(text, new { changesDownloaded = 0, changesUploaded = 0, timestamp = 0L, changes = new Dictionary<string, Dictionary<string, JObject>>() },
+                new JsonSerializerSettings { DateParseHandling = DateParseHandling.None })!;
+            return (new SyncResult { TotalChangesDownloadedFromServer = answer.changesDownloaded, TotalChangesUploadedToServer = answer.changesUploaded }, answer.timestamp, answer.changes);
         }
     }
 }

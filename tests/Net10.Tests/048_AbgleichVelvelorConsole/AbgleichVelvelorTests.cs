@@ -115,12 +115,14 @@ namespace Net10.Tests.Part048
             Assert.Contains(logger.Lines, l => l.Contains("ApiException"));
         }
 
-        private WebSyncClientService WebSync(ListLogger logger)
+        private WebSyncClientService WebSync(ListLogger logger, SqlServerStandIn? client = null, string kundenNummer = "4711")
         {
-            var settings = new UserDbSettings(new DbConnectionSettings { DbProvider = DbProvider.SQLServer, Server = _hosts.DataSource, UserId = SqlServerStandIn.User, Password = SqlServerStandIn.Password },
+            client ??= _hosts;
+            var settings = new UserDbSettings(new DbConnectionSettings { DbProvider = DbProvider.SQLServer, Server = client.DataSource, UserId = SqlServerStandIn.User, Password = SqlServerStandIn.Password },
                 0, SettingsDb.SettingsVelvelor, UserScope.Global);
-            var local = new LocalDataServiceVelvelor(_hosts.DbSettings, settings);
-            return new WebSyncClientService(logger, "Velvelor", "4711", _hosts.DbSettings, _hosts.ServerUrl + "api/sync/", new SyncOptions { ScopeInfoTableName = "_scope_info" },
+            var dbSettings = new VelvelorDbSettings(client.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password);
+            var local = new LocalDataServiceVelvelor(dbSettings, settings);
+            return new WebSyncClientService(logger, "Velvelor", kundenNummer, dbSettings, _hosts.ServerUrl + "api/sync/", new SyncOptions { ScopeInfoTableName = "_scope_info" },
                 Sichten(), local, new ScopeParametersFactoryVelvelor(local), false, true);
         }
 
@@ -147,6 +149,45 @@ namespace Net10.Tests.Part048
                 "INSERT INTO [_scope_info] (sync_scope_name, sync_scope_schema) VALUES ('Velvelor_v7', '{\"Tables\":[\"Dokumente\"]}')");
             Assert.False(await WebSync(logger).SynchronizeDmsAsync());
             Assert.Contains(logger.Lines, l => l.Contains("SetupVersionMismatchException") && l.Contains("v7"));
+        }
+
+        private static object? Sql(SqlServerStandIn host, string sql)
+        {
+            using var connection = new SqlConnection(host.ConnectionString("Velvelor") + ";Encrypt=false");
+            connection.Open();
+            return new SqlCommand(sql, connection).ExecuteScalar();
+        }
+
+        [Fact]
+        public async Task WebSync_TwoClientsOfOneCustomer_ExchangeNewAndChangedRows_TheServersRowWins()
+        {
+            using var a = new SqlServerStandIn("Velvelor=db/Velvelor.sql");
+            using var b = new SqlServerStandIn("Velvelor=db/Velvelor.sql");
+            async Task<string> Sync(SqlServerStandIn client)
+            {
+                var logger = new ListLogger();
+                Assert.True(await WebSync(logger, client, "4712").SynchronizeVelvelorGlobalAsync(), string.Join("\n", logger.Lines));
+                return logger.Lines.Single(l => l.StartsWith("Synchronization done"));
+            }
+            const string name2 = "SELECT Name1 FROM Velvelor_Mitarbeiter WHERE MitarbeiterGUID = 'm-2'";
+
+            Sql(a, "INSERT INTO Velvelor_Mitarbeiter (MitarbeiterGUID, FirmenNr, Nummer, Name1, GeaendertWann) VALUES ('m-1', 1, '0001', 'Maier', '2026-01-01'), ('m-2', 1, '0002', 'Huber', '2026-01-01')");
+            Assert.EndsWith("downloaded: 0, uploaded: 2", await Sync(a));
+            Assert.EndsWith("downloaded: 2, uploaded: 0", await Sync(b));
+            Assert.Equal(2, Sql(b, "SELECT COUNT(*) FROM Velvelor_Mitarbeiter WHERE Nummer IN ('0001', '0002')"));
+            Assert.Equal("Huber", Sql(b, name2));
+
+            Sql(b, "UPDATE Velvelor_Mitarbeiter SET Name1 = 'Huber-Lang' WHERE MitarbeiterGUID = 'm-2'");
+            Assert.EndsWith("downloaded: 0, uploaded: 1", await Sync(b));
+            Assert.EndsWith("downloaded: 1, uploaded: 0", await Sync(a));
+            Assert.Equal("Huber-Lang", Sql(a, name2));
+
+            // both change the same row: the one that syncs first is on the server, and its row replaces the other's
+            Sql(a, "UPDATE Velvelor_Mitarbeiter SET Name1 = 'Huber A' WHERE MitarbeiterGUID = 'm-2'");
+            Sql(b, "UPDATE Velvelor_Mitarbeiter SET Name1 = 'Huber B' WHERE MitarbeiterGUID = 'm-2'");
+            Assert.EndsWith("downloaded: 0, uploaded: 1", await Sync(a));
+            Assert.EndsWith("downloaded: 1, uploaded: 0", await Sync(b));
+            Assert.Equal("Huber A", Sql(b, name2));
         }
 
         private static (int, string) RunConsole(string velvelorPath, string ini)
