@@ -54,7 +54,7 @@ namespace Dravitia.AVA.Converter.ToGaebAva
             };
             _plugin?.HandleConversionStart(_project, gaeb);
 
-            var boqInfo = new tgBoQInfo { Name = serviceSpecification.Name, LblTx = serviceSpecification.Description };
+            var boqInfo = new tgBoQInfo { Name = serviceSpecification.Name, LblTx = serviceSpecification.Description == null ? null : GetText(serviceSpecification.Description) };
             foreach (var tier in _schema?.Tiers ?? Enumerable.Empty<ItemNumberSchemaTier>())
             {
                 boqInfo.BoQBkdn.Add(new tgBoQBkdn { Type = GetBkdnType(tier.TierType), Length = tier.Length, Num = tier.Type == ItemNumberType.Alphanumeric ? "No" : "Yes" });
@@ -133,7 +133,7 @@ namespace Dravitia.AVA.Converter.ToGaebAva
 
         private tgBoQCtgy GetGroup(ServiceSpecificationGroup group, int depth)
         {
-            var gaebGroup = new tgBoQCtgy { ID = group.GetGaebXmlId(), LblTx = group.ShortText };
+            var gaebGroup = new tgBoQCtgy { ID = group.GetGaebXmlId(), LblTx = GetText(group.ShortText) };
             _plugin?.HandleGroupStart(group, gaebGroup);
             gaebGroup.RNoPart = string.Join(".", GetIdentifiers(group.ItemNumber).Skip(depth));
             var catalogueReferences = group.CatalogueReferences.Select(reference => new tgCtlgAssign

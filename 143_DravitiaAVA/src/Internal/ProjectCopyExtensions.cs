@@ -109,7 +109,7 @@ namespace Dravitia.AVA.Internal
                         }
                         foreach (var priceComponent in position.PriceComponents)
                         {
-                            var priceComponentCopy = new PriceComponent { Label = priceComponent.Label, Price = priceComponent.Price };
+                            var priceComponentCopy = new PriceComponent { Label = priceComponent.Label };
                             priceComponentCopy.Values.AddRange(priceComponent.Values.Select(c => c.Copy(keepId)));
                             positionCopy.PriceComponents.Add(priceComponentCopy);
                         }

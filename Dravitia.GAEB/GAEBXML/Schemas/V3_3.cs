@@ -258,7 +258,7 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_3
     public class tgBoQInfo
     {
         public string Name { get; set; }
-        public string LblTx { get; set; }
+        public tgFText LblTx { get; set; }
         [XmlElement("BoQBkdn")]
         public List<tgBoQBkdn> BoQBkdn { get; set; } = new List<tgBoQBkdn>();
         [XmlElement("Ctlg")]
@@ -291,7 +291,7 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_3
         public string ID { get; set; }
         [XmlAttribute]
         public string RNoPart { get; set; }
-        public string LblTx { get; set; }
+        public tgFText LblTx { get; set; }
         [XmlElement("CtlgAssign")]
         public List<tgCtlgAssign> CtlgAssign { get; set; }
         public tgBoQBody BoQBody { get; set; }

@@ -139,6 +139,81 @@ namespace CS.Tests.CalvarioGAEB
             Assert.Contains("91120=", rows[2]);
         }
 
+        /// <summary>
+        /// An offer as AVA programs write it: group labels as formatted text, quantities and unit prices.
+        /// </summary>
+        internal const string PricedX83 = @"<?xml version=""1.0"" encoding=""utf-8""?>
+<GAEB xmlns=""http://www.gaeb.de/GAEB_DA_XML/DA83/3.3"">
+  <GAEBInfo><Version>3.3</Version><VersDate>2019-05</VersDate><Date>2026-12-01</Date><Time>10:00:00</Time><ProgSystem>AVA</ProgSystem></GAEBInfo>
+  <PrjInfo><NamePrj>Schule Nord</NamePrj><LblPrj>Erweiterung</LblPrj></PrjInfo>
+  <Award><DP>83</DP>
+    <BoQ ID=""LV1"">
+      <BoQInfo><Name>Rohbau</Name><LblTx><p><span>Rohbauarbeiten</span></p></LblTx>
+        <BoQBkdn><Type>BoQLevel</Type><Length>2</Length><Num>Yes</Num></BoQBkdn><BoQBkdn><Type>Item</Type><Length>4</Length><Num>Yes</Num></BoQBkdn>
+      </BoQInfo>
+      <BoQBody>
+        <BoQCtgy ID=""G01"" RNoPart=""01""><LblTx><p><span>Erdarbeiten</span></p></LblTx>
+          <BoQBody><Itemlist>
+            <Item ID=""P1"" RNoPart=""0010""><Qty>125.500</Qty><QU>m3</QU><UP>12.40</UP><Description><CompleteText><OutlineText><OutlTxt><TextOutlTxt><p><span>Baugrubenaushub</span></p></TextOutlTxt></OutlTxt></OutlineText></CompleteText></Description></Item>
+            <Item ID=""P2"" RNoPart=""0020""><Qty>42.75</Qty><QU>m2</QU><UP>3.15</UP><Description><CompleteText><OutlineText><OutlTxt><TextOutlTxt><p><span>Planum herstellen</span></p></TextOutlTxt></OutlTxt></OutlineText></CompleteText></Description></Item>
+          </Itemlist></BoQBody>
+        </BoQCtgy>
+        <BoQCtgy ID=""G02"" RNoPart=""02""><LblTx><p><span>Beton</span><span>arbeiten</span></p></LblTx>
+          <BoQBody><Itemlist>
+            <Item ID=""P3"" RNoPart=""0010""><Qty>8</Qty><QU>St</QU><UP>185</UP><Description><CompleteText><OutlineText><OutlTxt><TextOutlTxt><p><span>Fundament</span></p></TextOutlTxt></OutlTxt></OutlineText></CompleteText></Description></Item>
+          </Itemlist></BoQBody>
+        </BoQCtgy>
+      </BoQBody>
+    </BoQ>
+  </Award>
+</GAEB>";
+
+        /// <summary>
+        /// The project of a GAEB XML text, read the way 023 reads a GAEB XML file.
+        /// </summary>
+        internal static Dravitia.AVA.Project ReadGaebXml(string xml)
+        {
+            using (var stream = new MemoryStream(System.Text.Encoding.UTF8.GetBytes(xml)))
+            {
+                return Dravitia.AVA.Converter.Converter.ConvertFromGaeb(Dravitia.GAEB.Reader.GAEBReader.ReadGaeb(stream));
+            }
+        }
+
+        /// <summary>
+        /// The quantities and unit prices of a GAEB XML file's items.
+        /// </summary>
+        internal static string[] QuantitiesAndPrices(string file)
+        {
+            var invariant = System.Globalization.CultureInfo.InvariantCulture;
+            string Number(System.Xml.Linq.XElement item, string name) => double.Parse(item.Elements().Single(e => e.Name.LocalName == name).Value, invariant).ToString(invariant);
+            return System.Xml.Linq.XDocument.Load(file).Descendants().Where(e => e.Name.LocalName == "Item").Select(i => Number(i, "Qty") + "@" + Number(i, "UP")).ToArray();
+        }
+
+        [Fact]
+        public void GaebXmlQuantitiesAndPricesGoThroughExcelAndBack()
+        {
+            File.WriteAllText(FilePath("lv.x83"), PricedX83);
+            Assert.Null(Convert("lv.x83", "lv.xlsx", FileFormat.Excel).Error);
+            using (var workbook = new ClosedXML.Excel.XLWorkbook(FilePath("lv.xlsx")))
+            {
+                // The overview sheet shows each quantity (Menge) and the calculation sheet each unit price.
+                var overview = workbook.Worksheet(1);
+                Assert.Equal(new[] { 125.5, 42.75, 8 }, new[] { 6, 7, 10 }.Select(row => overview.Cell(row, 5).GetDouble()));
+                Assert.Equal(new[] { 12.4, 3.15, 185 }, new[] { 2, 3, 4 }.Select(row => workbook.Worksheet(3).Cell(row, 4).GetDouble()));
+            }
+            Assert.Null(Convert("lv.xlsx", "lv.x84", FileFormat.GaebXml, exchangePhase: 84).Error);
+            Assert.Equal(new[] { "125.5@12.4", "42.75@3.15", "8@185" }, QuantitiesAndPrices(FilePath("lv.x84")));
+
+            // A unit price typed into the overview sheet replaces the calculated one.
+            using (var workbook = new ClosedXML.Excel.XLWorkbook(FilePath("lv.xlsx")))
+            {
+                workbook.Worksheet(1).Cell(7, 7).Value = 3.5;
+                workbook.SaveAs(FilePath("typed.xlsx"));
+            }
+            Assert.Null(Convert("typed.xlsx", "typed.x84", FileFormat.GaebXml, exchangePhase: 84).Error);
+            Assert.Equal(new[] { "125.5@12.4", "42.75@3.5", "8@185" }, QuantitiesAndPrices(FilePath("typed.x84")));
+        }
+
         [Fact]
         public void X31OfGaebXml323And33IsReadByItsReader()
         {

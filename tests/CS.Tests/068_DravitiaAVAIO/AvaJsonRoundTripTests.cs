@@ -31,7 +31,7 @@ namespace CS.Tests.DravitiaAVAIO
         public void ProjectToJsonAndBack()
         {
             var project = ReadSample();
-            project.ServiceSpecifications.Single().RecursiveElements().OfType<Position>().First().PriceComponents.Add(new PriceComponent { Label = "Lohn", Price = 12.5m });
+            project.ServiceSpecifications.Single().RecursiveElements().OfType<Position>().First().PriceComponents.Add(new PriceComponent { Label = "Lohn", Values = { new Calculation { Formula = "12.5" } } });
 
             var json = project.ToJson();
             var read = JsonHelper.DeserializeFromJson(json);
@@ -39,6 +39,15 @@ namespace CS.Tests.DravitiaAVAIO
             Assert.Equal(Positions(project), Positions(read));
             Assert.Equal(2, Positions(read).Length);
             Assert.Equal(12.5m, read.ServiceSpecifications.Single().RecursiveElements().OfType<Position>().First().UnitPrice);
+        }
+
+        [Fact]
+        public void GaebXmlProjectKeepsQuantitiesAndPricesThroughJson()
+        {
+            var read = JsonHelper.DeserializeFromJson(CalvarioGAEB.GaebServiceTests.ReadGaebXml(CalvarioGAEB.GaebServiceTests.PricedX83).ToJson());
+
+            Assert.Equal(new[] { "125.5@12.4", "42.75@3.15", "8@185" }, read.ServiceSpecifications.Single().RecursiveElements().OfType<Position>()
+                .Select(p => p.Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture) + "@" + p.UnitPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)));
         }
 
         [Fact]

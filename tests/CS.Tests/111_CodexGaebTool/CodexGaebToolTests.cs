@@ -9,7 +9,8 @@ namespace CS.Tests.CodexGaebTool
 {
     /// <summary>
     /// Job 1 of 111: the console program converts a REB DA11 file to X31 with takeoffs and prints the row addresses
-    /// of the result; its exit codes (1 success, 3 command line error).
+    /// of the result, and a GAEB XML file with formatted group labels to an offer; its exit codes (1 success, 3 command
+    /// line error).
     /// </summary>
     public class CodexGaebToolTests : IDisposable
     {
@@ -53,6 +54,19 @@ namespace CS.Tests.CodexGaebTool
             Assert.Contains("<Name1>Bau GmbH</Name1>", File.ReadAllText(FilePath("out.x31")));
             Assert.Equal("0002D0", Run("--command=GetFirstRebFileRowAddress", "--input=" + FilePath("out.x31")).Log.Trim());
             Assert.Equal("0002I0", Run("--command=GetLastRebFileRowAddress", "--input=" + FilePath("out.x31")).Log.Trim());
+        }
+
+        [Fact]
+        public void GaebXmlWithFormattedGroupLabelsToOffer()
+        {
+            File.WriteAllText(FilePath("lv.x83"), GaebServiceTests.PricedX83);
+            var convert = Run("--command=ConvertFile", "--input=" + FilePath("lv.x83"), "--output=" + FilePath("lv.x84"), "--target=GaebXml", "--exchangePhase=84");
+
+            Assert.Equal(1, convert.ExitCode);
+            var x84 = System.Xml.Linq.XDocument.Load(FilePath("lv.x84"));
+            System.Xml.Linq.XNamespace ns = "http://www.gaeb.de/GAEB_DA_XML/DA84/3.3";
+            Assert.Equal(3, x84.Descendants(ns + "Item").Count());
+            Assert.Equal(new[] { "Erdarbeiten", "Betonarbeiten" }, x84.Descendants(ns + "BoQCtgy").Select(g => g.Element(ns + "LblTx").Value));
         }
 
         [Fact]

@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using System.Xml;
 using System.Xml.Linq;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
 using Dravitia.TextConverter.Html;
@@ -18,6 +20,12 @@ namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML
             public string HtmlLongText { get; set; }
             public AdditionType AdditionType { get; set; }
         }
+
+        /// <summary>
+        /// The plain text of a formatted GAEB XML text such as a label (LblTx): its p / span paragraphs, one a line.
+        /// </summary>
+        internal static string GetPlainText(IEnumerable<XmlElement> paragraphs)
+            => paragraphs == null ? null : HtmlToText.ConvertHtmlToPlaintext(string.Concat(paragraphs.Select(p => p.OuterXml)), true);
 
         /// <param name="htmlPostProcessor">Applied to the HTML long text when given.</param>
         internal static DescriptionTexts DeserializeDescription(string descriptionXml, Func<string, string> htmlPostProcessor = null)

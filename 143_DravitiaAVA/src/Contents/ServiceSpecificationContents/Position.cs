@@ -98,12 +98,15 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
         }
 
         /// <summary>
-        /// Drops the quantity and price calculations and any set quantity or unit price.
+        /// Drops the quantity and price calculations and any set quantity or unit price; the price components stay.
         /// </summary>
         public void ClearPricesAndQuantities()
         {
             QuantityComponents.Clear();
-            PriceComponents.Clear();
+            foreach (var priceComponent in PriceComponents)
+            {
+                priceComponent.Values.Clear();
+            }
             LabourComponents.Values.Clear();
             _quantityOverride = null;
             _unitPriceOverride = null;

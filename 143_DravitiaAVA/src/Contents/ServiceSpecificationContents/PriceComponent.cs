@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 
 namespace Dravitia.AVA.Contents.ServiceSpecificationContents
 {
@@ -9,7 +10,10 @@ namespace Dravitia.AVA.Contents.ServiceSpecificationContents
     {
         public string Label { get; set; }
 
-        public decimal Price { get; set; }
+        /// <summary>
+        /// The sum of the valid calculations.
+        /// </summary>
+        public decimal Price => Values.Where(c => c.Valid).Sum(c => c.Result);
 
         public List<Calculation> Values { get; } = new List<Calculation>();
     }

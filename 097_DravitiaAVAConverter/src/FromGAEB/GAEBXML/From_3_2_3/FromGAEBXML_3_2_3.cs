@@ -55,7 +55,7 @@ namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML.From_3_2_3
             if (boq.BoQInfo != null)
             {
                 serviceSpecification.Name = boq.BoQInfo.Name;
-                serviceSpecification.Description = boq.BoQInfo.LblTx;
+                serviceSpecification.Description = GAEBHtmlReader.GetPlainText(boq.BoQInfo.LblTx?.Any);
                 if (boq.BoQInfo.ShouldSerializeBoQBkdn())
                 {
                     var schema = new GetItemNumberSchema(boq.BoQInfo.BoQBkdn).Get();

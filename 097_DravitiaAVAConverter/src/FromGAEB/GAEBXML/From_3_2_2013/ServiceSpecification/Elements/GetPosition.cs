@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using Dravitia.AVA.Contents;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
@@ -55,13 +56,15 @@ namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML.From_3_2_2013.ServiceSpecifica
             var itemNumber = string.Join(".", new[] { _precedingItemNumber, rNoPart, rNoIndex }.Where(s => !string.IsNullOrEmpty(s)));
             position.ItemNumber = new ItemNumber(itemNumber) { HierarchyLevel = _hierarchyLevel };
             position.GaebXmlId = _item != null ? _item.ID : _markupItem.ID;
-            position.SetQuantity(_item != null ? _item.Qty : _markupItem.Qty);
+            // Quantity and unit price as the calculations they are summed from, one price component for the unit price.
+            position.QuantityComponents.Add(new Calculation { Formula = (_item != null ? _item.Qty : _markupItem.Qty).ToString(CultureInfo.InvariantCulture) });
             position.UnitTag = _item != null ? _item.QU : _markupItem.QU;
+            position.PriceComponents.Add(new PriceComponent());
             if (_item != null)
             {
                 if (_item.UPSpecified)
                 {
-                    position.SetUnitPrice(_item.UP);
+                    position.PriceComponents[0].Values.Add(new Calculation { Formula = _item.UP.ToString(CultureInfo.InvariantCulture) });
                 }
                 if (Guid.TryParse(_item.GUID, out var id))
                 {

@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using Dravitia.AVA.Contents.ServiceSpecificationContents;
 using Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013;
 
@@ -21,8 +22,9 @@ namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML.From_3_2_2013.ServiceSpecifica
             var position = new Position();
             importPlugin?.HandlePositionStart(position, _orderItem);
             position.GaebXmlId = _orderItem.ID;
-            position.SetQuantity(_orderItem.Qty);
-            position.SetUnitPrice(_orderItem.UP);
+            position.QuantityComponents.Add(new Calculation { Formula = _orderItem.Qty.ToString(CultureInfo.InvariantCulture) });
+            position.PriceComponents.Add(new PriceComponent());
+            position.PriceComponents[0].Values.Add(new Calculation { Formula = _orderItem.UP.ToString(CultureInfo.InvariantCulture) });
             position.UnitTag = _orderItem.QU;
             var texts = GAEBHtmlReader.DeserializeDescription(_orderItem.Description?.Serialize());
             position.ShortText = string.IsNullOrWhiteSpace(texts.ShortText) ? _orderItem.ArtNo : texts.ShortText;

@@ -39,7 +39,7 @@ namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML.From_3_2_2013.ServiceSpecifica
             var group = new ServiceSpecificationGroup();
             importPlugin?.HandleGroupStart(group, _gaebGroup);
             group.GaebXmlId = _gaebGroup.ID;
-            group.ShortText = _gaebGroup.LblTx;
+            group.ShortText = GAEBHtmlReader.GetPlainText(_gaebGroup.LblTx?.Any);
             var itemNumber = string.IsNullOrEmpty(_precedingItemNumber) ? _gaebGroup.RNoPart : _precedingItemNumber + "." + _gaebGroup.RNoPart;
             group.ItemNumber = new ItemNumber(itemNumber) { HierarchyLevel = _hierarchyLevel };
             _baseGroupIdsByGroupIdentifier[itemNumber ?? string.Empty] = group.Id;
