@@ -150,8 +150,9 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_2.Y2013
     /// </summary>
     public class tgFText
     {
+        [XmlText]
         [XmlAnyElement]
-        public XmlElement[] Any { get; set; }
+        public XmlNode[] Any { get; set; }
     }
 
     public class tgOutlineText

@@ -149,8 +149,9 @@ namespace Dravitia.GAEB.GAEBXML.Schemas.V3_3
     /// </summary>
     public class tgFText
     {
+        [XmlText]
         [XmlAnyElement]
-        public XmlElement[] Any { get; set; }
+        public XmlNode[] Any { get; set; }
     }
 
     public class tgOutlineText

@@ -131,6 +131,7 @@ namespace CS.Tests.CalvarioGAEB
             Assert.Equal(items[0].Element(ns + "Description").ToString(), items[1].Element(ns + "Description").ToString());
             Assert.Contains("Baugrundgutachten beachten.", x84.Descendants(ns + "Remark").Single().Value);
             Assert.Equal("Stadt Hannover", x84.Descendants(ns + "Name1").Single().Value);
+            Assert.Equal("Erdarbeiten", x84.Descendants(ns + "BoQCtgy").Single().Element(ns + "LblTx").Value);
 
             File.WriteAllText(FilePath("takeoffs2.xml"), "<QuantityTakeoffs><QuantityTakeoff><PosItemNumber>01.0010</PosItemNumber><Description>Baugrube</Description><Formula>12*8*1.25</Formula><Quantity>120</Quantity></QuantityTakeoff></QuantityTakeoffs>");
             Assert.Null(Convert("lv.x83", "lv.d11", FileFormat.RebDA11, null, "takeoffs2.xml").Error);

@@ -24,7 +24,7 @@ namespace Dravitia.AVA.Converter.FromGAEB.GAEBXML
         /// <summary>
         /// The plain text of a formatted GAEB XML text such as a label (LblTx): its p / span paragraphs, one a line.
         /// </summary>
-        internal static string GetPlainText(IEnumerable<XmlElement> paragraphs)
+        internal static string GetPlainText(IEnumerable<XmlNode> paragraphs)
             => paragraphs == null ? null : HtmlToText.ConvertHtmlToPlaintext(string.Concat(paragraphs.Select(p => p.OuterXml)), true);
 
         /// <param name="htmlPostProcessor">Applied to the HTML long text when given.</param>
