@@ -141,7 +141,7 @@ public partial class MainForm : Form
                 throw new FileNotFoundException("The given outputpath (output) is not a file", commandLineArguments.Output);
             }
 
-            var filePath = commandLineArguments.Output;
+            var filePath = fileUri.LocalPath;
             var directory = Path.GetDirectoryName(filePath);
             // GetDirectoryName returns null for a root path such as C:\.
             if (directory is null)

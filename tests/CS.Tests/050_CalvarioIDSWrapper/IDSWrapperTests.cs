@@ -1,12 +1,17 @@
 // 050 IDSWrapper, action WKS against the IDS shop stand-in (stubs/IDSShop): the typed client as Program registers it
 // (no automatic redirects) posts the cart; the shop's page (what MainForm's WebView2 shows) holds the priced cart in the
-// form that posts it back to the hook URL. The WebView2 form and its hook capture are Windows-only (traced).
+// form that posts it back to the hook URL. The WebView2 form and its hook capture are Windows-only (traced): the body
+// posted to the hook goes to MainForm's own step that parses it and saves the cart (HandleMultipartRequest).
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Net;
 using System.Net.Http;
+using System.Reflection;
+using System.Runtime.Serialization;
 using System.Text.RegularExpressions;
 using System.Threading.Tasks;
+using Calvario.IDSWrapper;
 using Calvario.IDSWrapper.Actions;
 using Calvario.IDSWrapper.Clients;
 using Calvario.IDSWrapper.Models;
@@ -61,6 +66,27 @@ namespace CS.Tests.IDSWrapperTests
             string page = await new HttpClient().GetStringAsync(redirect);
             Assert.Contains("action=\"http://localhost/ids-hook/\"", page);
             Assert.Contains("&lt;ArtNo&gt;123&lt;/ArtNo&gt;&lt;NetPrice&gt;12.5&lt;/NetPrice&gt;", page.Replace("\r", "").Replace("\n", "").Replace(" ", ""));
+        }
+
+        [Fact]
+        public async Task ShopPostsTheCartToTheHook_ItsXmlIsSavedToOutput()
+        {
+            string page = await new HttpClient().GetStringAsync(await _shop.Command("WKS", "geheim").ExecuteAsync());
+            string cart = WebUtility.HtmlDecode(Regex.Match(page, "name=\"warenkorb\" value=\"([^\"]*)\"").Groups[1].Value);
+            // the shop's form posted to the hook URL, as the browser sends it (multipart/form-data)
+            var body = new MultipartFormDataContent { { new StringContent(cart), IDSFormField.Cart.ToString() } };
+            string output = Path.Combine(Path.GetTempPath(), "ids-" + Guid.NewGuid().ToString("N"), "out.xml");
+            var form = (MainForm)FormatterServices.GetUninitializedObject(typeof(MainForm));
+            typeof(MainForm).GetField("logger", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(form, NullLogger<MainForm>.Instance);
+            typeof(MainForm).GetField("commandLineArguments", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(form,
+                new CommandLineArguments { StoreURL = _shop.Url, Username = "huber", Password = "geheim", Action = "WKS", Output = new Uri(output).AbsoluteUri });
+
+            await (Task)typeof(MainForm).GetMethod("HandleMultipartRequest", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(form, new object[] { new MemoryStream(await body.ReadAsByteArrayAsync()), body.Headers.ContentType.ToString() });
+
+            Assert.Contains("<NetPrice>12.5</NetPrice>", cart);
+            Assert.Equal(cart, File.ReadAllText(output));
+            Directory.Delete(Path.GetDirectoryName(output), true);
         }
 
         [Fact]

@@ -5,6 +5,8 @@
 extern alias WinArchivDMSReorg;
 using System.Linq;
 using Common.VB.Classes;
+using Common.VB.Data.Entities;
+using Common.VB.Data.Repositories;
 using CS.Tests.DMS;
 using Dokumentenmanagement.API;
 using Xunit;
@@ -44,6 +46,44 @@ namespace CS.Tests.WinArchivDMSReorg
             Assert.DoesNotContain(service.InDBGespeicherteDokumenteEinlesenAsync(1, false, false).Result, d => d.DokumentGUID == guid);
             Assert.Contains(service.AufDateiSysGespeicherteDokumenteEinlesenAsync(1, false, false).Result, d => d.DokumentGUID == guid);
             Assert.Equal("im DB-Feld", System.IO.File.ReadAllText(dms.GetDokumentDatei(guid)));
+        }
+
+        [Fact]
+        public void DateisystemNachDb_VerschiebtDieDateienInDieDatenbank()
+        {
+            var dms = _f.Dms;
+            dms.SharedDokuInDBSpeichern = false;
+            string guid = dms.DokumentHinzufuegen(1, _f.NeueDatei("akte.txt", "im Ordner"), "I91", "Akte", "", "", kundeID: "10079");
+            string datei = (string)_f.Scalar("Dokumentenmanagement", "SELECT FilenameMitPfad FROM Dokumente WHERE DokumentGUID = @p0", guid);
+            Assert.True(System.IO.File.Exists(datei));
+            // DB storage of documents and pictures switched on in the WinArchivDMS settings
+            string err = "";
+            var repo = new XWinArchivDMSGlobalEinstellungenRepository(DA);
+            repo.Update(new XWinArchivDMSGlobalEinstellungen { DokuInDBSpeichern = true, BilderInDBSpeichern = true }, 999, ref err);
+            try
+            {
+                var einst = new Reorg.DataService(DA).GetDMSEinst(999, ref err);
+                Assert.True(einst.DokuInDBSpeichern && einst.BilderInDBSpeichern);
+                // DMSServiceErzeugen: a new DMS whose Init reads those settings
+                var neu = DokumentenmanagementFactory.Create();
+                neu.Init(DA.Server, DA.User, DA.Password, "Reorg: Dateisystem --> DB", 0, "WinArchivDMS Reorganisation");
+                Assert.Equal("", neu.LastError);
+                var service = new Reorg.DMSService(neu);
+                var aufDateiSys = service.AufDateiSysGespeicherteDokumenteEinlesenAsync(1, false, false).Result;
+                Assert.Contains(aufDateiSys, d => d.DokumentGUID == guid);
+                var progress = new ProgressViewModel();
+                service.DokumenteNeuAbspeichernAsync(aufDateiSys, progress).Wait();
+
+                Assert.Equal(aufDateiSys.Count, progress.CurrentStep);
+                Assert.False(System.IO.File.Exists(datei));
+                Assert.Contains(service.InDBGespeicherteDokumenteEinlesenAsync(1, false, false).Result, d => d.DokumentGUID == guid);
+                Assert.Equal("im Ordner", System.Text.Encoding.UTF8.GetString((byte[])_f.Scalar("Dokumentenmanagement", "SELECT Content FROM DokumentContent WHERE DokumentGUID = @p0", guid)));
+            }
+            finally
+            {
+                repo.Update(new XWinArchivDMSGlobalEinstellungen(), 999, ref err);
+                dms.SharedDokuInDBSpeichern = dms.SharedBilderInDBSpeichern = false;
+            }
         }
 
         [Fact]
