@@ -143,8 +143,72 @@ namespace Syncfusion.Pdf
 
         public void Append(PdfLoadedDocument source) => ImportPageRange(source, 0, source.Pages.Count - 1);
 
-        public override void Save(Stream stream) { Attachments.WriteTo(_inner); base.Save(stream); }
-        public override void Save(string fileName) { Attachments.WriteTo(_inner); base.Save(fileName); }
+        /// <summary>A PDF/A document gets its XMP packet (<see cref="Xmp"/>); PDF/A-3 also relates its attachments (/AF).</summary>
+        public override void Save(Stream stream)
+        {
+            Attachments.WriteTo(_inner, ConformanceLevel == PdfConformanceLevel.Pdf_A3B);
+            if (ConformanceLevel == PdfConformanceLevel.None) { base.Save(stream); return; }
+            var pdf = new MemoryStream();
+            base.Save(pdf);
+            var bytes = ReplaceObject(pdf.ToArray(), _inner.Internals.Catalog.Elements.GetReference("/Metadata").ObjectNumber, Xmp());
+            stream.Write(bytes, 0, bytes.Length);
+        }
+
+        public override void Save(string fileName) { using (var file = File.Create(fileName)) Save(file); }
+
+        /// <summary>The XMP packet: the document information, the PDF/A part (the level's number) with conformance B and, with a ZUGFeRD
+        /// conformance level, the invoice's description (file, type, version, level) in the schema of the set version, declared as
+        /// a PDF/A extension schema.</summary>
+        private byte[] Xmp()
+        {
+            string Esc(string v) => System.Security.SecurityElement.Escape(v ?? "");
+            var info = _inner.Info;
+            var date = info.CreationDate.ToString("yyyy-MM-ddTHH:mm:sszzz", System.Globalization.CultureInfo.InvariantCulture);
+            var sb = new System.Text.StringBuilder("<?xpacket begin=\"\uFEFF\" id=\"W5M0MpCehiHzreSzNTczkc9d\"?>\n<x:xmpmeta xmlns:x=\"adobe:ns:meta/\">\n<rdf:RDF xmlns:rdf=\"http://www.w3.org/1999/02/22-rdf-syntax-ns#\">\n")
+                .Append("<rdf:Description rdf:about=\"\" xmlns:pdf=\"http://ns.adobe.com/pdf/1.3/\" xmlns:xmp=\"http://ns.adobe.com/xap/1.0/\">")
+                .Append($"<pdf:Producer>{Esc(info.Producer)}</pdf:Producer><xmp:CreatorTool>{Esc(info.Creator)}</xmp:CreatorTool>")
+                .Append($"<xmp:CreateDate>{date}</xmp:CreateDate><xmp:ModifyDate>{date}</xmp:ModifyDate></rdf:Description>\n")
+                .Append($"<rdf:Description rdf:about=\"\" xmlns:pdfaid=\"http://www.aiim.org/pdfa/ns/id/\"><pdfaid:part>{(int)ConformanceLevel}</pdfaid:part><pdfaid:conformance>B</pdfaid:conformance></rdf:Description>\n");
+            if (ZugferdConformanceLevel != ZugferdConformanceLevel.None)
+            {
+                var ns = ZugferdVersion == ZugferdVersion.ZugferdVersion1_0 ? "urn:ferd:pdfa:CrossIndustryDocument:invoice:1p0#"
+                    : ZugferdVersion == ZugferdVersion.ZugferdVersion2_0 ? "urn:zugferd:pdfa:CrossIndustryDocument:invoice:2p0#" : "urn:factur-x:pdfa:CrossIndustryDocument:invoice:1p0#";
+                var values = new[]
+                {
+                    ("DocumentFileName", "name of the embedded XML invoice file", Attachments.FirstOrDefault(a => a.Relationship == PdfAttachmentRelationship.Alternative)?.FileName ?? "factur-x.xml"),
+                    ("DocumentType", "INVOICE", "INVOICE"),
+                    ("Version", "version of the invoice's XML schema", ZugferdVersion == ZugferdVersion.ZugferdVersion2_0 ? "2p0" : "1.0"),
+                    ("ConformanceLevel", "conformance level of the invoice", ZugferdConformanceLevel == ZugferdConformanceLevel.EN16931 ? "EN 16931" : ZugferdConformanceLevel.ToString().ToUpperInvariant()),
+                };
+                sb.Append($"<rdf:Description rdf:about=\"\" xmlns:fx=\"{ns}\">").Append(string.Concat(values.Select(v => $"<fx:{v.Item1}>{Esc(v.Item3)}</fx:{v.Item1}>"))).Append("</rdf:Description>\n")
+                  .Append("<rdf:Description rdf:about=\"\" xmlns:pdfaExtension=\"http://www.aiim.org/pdfa/ns/extension/\" xmlns:pdfaSchema=\"http://www.aiim.org/pdfa/ns/schema#\" xmlns:pdfaProperty=\"http://www.aiim.org/pdfa/ns/property#\">")
+                  .Append($"<pdfaExtension:schemas><rdf:Bag><rdf:li rdf:parseType=\"Resource\"><pdfaSchema:schema>Factur-X PDFA Extension Schema</pdfaSchema:schema><pdfaSchema:namespaceURI>{ns}</pdfaSchema:namespaceURI><pdfaSchema:prefix>fx</pdfaSchema:prefix><pdfaSchema:property><rdf:Seq>")
+                  .Append(string.Concat(values.Select(v => $"<rdf:li rdf:parseType=\"Resource\"><pdfaProperty:name>{v.Item1}</pdfaProperty:name><pdfaProperty:valueType>Text</pdfaProperty:valueType><pdfaProperty:category>external</pdfaProperty:category><pdfaProperty:description>{v.Item2}</pdfaProperty:description></rdf:li>")))
+                  .Append("</rdf:Seq></pdfaSchema:property></rdf:li></rdf:Bag></pdfaExtension:schemas></rdf:Description>\n");
+            }
+            return System.Text.Encoding.UTF8.GetBytes(sb.Append("</rdf:RDF>\n</x:xmpmeta>\n<?xpacket end=\"w\"?>").ToString());
+        }
+
+        /// <summary>PDFsharp writes its own XMP packet on every save: an incremental update (a new revision of that object, its xref
+        /// section and a trailer pointing back with /Prev) puts the given metadata stream in its place.</summary>
+        private static byte[] ReplaceObject(byte[] pdf, int number, byte[] data)
+        {
+            var text = System.Text.Encoding.ASCII.GetString(pdf);
+            int trailer = text.LastIndexOf("trailer"), startxref = text.LastIndexOf("startxref");
+            var prev = text.Substring(startxref + 9).Trim().Split('\r', '\n')[0];
+            var dict = text.Substring(trailer + 7, text.LastIndexOf(">>", startxref) - trailer - 7).Trim() + "/Prev " + prev + ">>";
+            var ms = new MemoryStream();
+            void Write(string s) { var b = System.Text.Encoding.ASCII.GetBytes(s); ms.Write(b, 0, b.Length); }
+            ms.Write(pdf, 0, pdf.Length);
+            Write("\n");
+            var offset = ms.Length;
+            Write($"{number} 0 obj\n<</Type/Metadata/Subtype/XML/Length {data.Length}>>\nstream\n");
+            ms.Write(data, 0, data.Length);
+            Write("\nendstream\nendobj\n");
+            var xref = ms.Length;
+            Write($"xref\n0 1\n0000000000 65535 f \n{number} 1\n{offset:D10} 00000 n \ntrailer\n{dict}\nstartxref\n{xref}\n%%EOF\n");
+            return ms.ToArray();
+        }
     }
 
     public class PdfDocumentInformation
@@ -307,10 +371,23 @@ namespace Syncfusion.Pdf.Interactive
         public IEnumerator<PdfAttachment> GetEnumerator() => _items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
 
-        /// <summary>Embeds the attachments added since loading.</summary>
-        internal void WriteTo(Sharp.PdfDocument doc)
+        /// <summary>Embeds the attachments added since loading, each with its description and MIME type (the embedded file's
+        /// /Subtype); <paramref name="associate"/> (PDF/A-3) adds its /AFRelationship and lists it in the catalog's /AF.</summary>
+        internal void WriteTo(Sharp.PdfDocument doc, bool associate = false)
         {
-            foreach (var a in _items.Skip(_written)) doc.AddEmbeddedFile(a.FileName, new MemoryStream(a.Data));
+            foreach (var a in _items.Skip(_written))
+            {
+                doc.AddEmbeddedFile(a.FileName, new MemoryStream(a.Data));
+                var tree = (Sharp.PdfNameTreeNode)doc.Internals.Catalog.Elements.GetDictionary("/Names").Elements.GetDictionary("/EmbeddedFiles");
+                var spec = (Sharp.PdfDictionary)tree.GetValue(a.FileName, false);
+                if (!string.IsNullOrEmpty(a.Description)) spec.Elements.SetString("/Desc", a.Description);
+                if (!string.IsNullOrEmpty(a.MimeType)) spec.Elements.GetDictionary("/EF").Elements.GetDictionary("/F").Elements.SetName("/Subtype", "/" + a.MimeType);
+                if (!associate) continue;
+                spec.Elements.SetName("/AFRelationship", "/" + a.Relationship);
+                var af = doc.Internals.Catalog.Elements.GetArray("/AF");
+                if (af == null) doc.Internals.Catalog.Elements["/AF"] = af = new Sharp.PdfArray(doc);
+                af.Elements.Add(spec.Reference);
+            }
             _written = _items.Count;
         }
     }
@@ -319,6 +396,7 @@ namespace Syncfusion.Pdf.Interactive
 namespace Syncfusion.Pdf.Parsing
 {
     using Syncfusion.Pdf;
+    using Letter = UglyToad.PdfPig.Content.Letter;
 
     /// <summary>A page of a loaded document; its text comes from PdfPig.</summary>
     public class PdfLoadedPage : PdfPageBase
@@ -333,7 +411,31 @@ namespace Syncfusion.Pdf.Parsing
                 return pig.GetPage(_index + 1).Text;
         }
 
-        public string ExtractText(bool layout) => ExtractText();
+        /// <summary>With layout, one line per printed line: runs of letters drawn one after the other on one baseline, left to right
+        /// (PdfPig, content order), gathered by baseline (within half the letter size) top to bottom; each line's runs left to right,
+        /// their words (PdfPig's word extractor) one space apart. Text printed over other text stays after it, not woven into it.</summary>
+        public string ExtractText(bool layout)
+        {
+            if (!layout) return ExtractText();
+            using (var pig = UglyToad.PdfPig.PdfDocument.Open(_doc.Bytes))
+            {
+                var runs = new List<List<Letter>>();
+                foreach (var letter in pig.GetPage(_index + 1).Letters)
+                {
+                    var last = runs.LastOrDefault()?.Last();
+                    if (last != null && SameLine(last, letter) && letter.StartBaseLine.X >= last.StartBaseLine.X) runs.Last().Add(letter);
+                    else runs.Add(new List<Letter> { letter });
+                }
+                var lines = new List<List<List<Letter>>>();
+                foreach (var run in runs.OrderByDescending(r => r[0].StartBaseLine.Y))
+                    if (lines.Count > 0 && SameLine(lines.Last()[0][0], run[0])) lines.Last().Add(run);
+                    else lines.Add(new List<List<Letter>> { run });
+                return string.Join(Environment.NewLine, lines.Select(l => string.Join(" ", l.OrderBy(r => r[0].StartBaseLine.X)
+                    .SelectMany(r => UglyToad.PdfPig.Util.DefaultWordExtractor.Instance.GetWords(r)).Select(w => w.Text))));
+            }
+        }
+
+        private static bool SameLine(Letter a, Letter b) => Math.Abs(a.StartBaseLine.Y - b.StartBaseLine.Y) < a.PointSize / 2;
 
         public PdfTemplate CreateTemplate() => new PdfTemplate(_doc.Bytes, _index);
     }

@@ -64,6 +64,38 @@ Namespace CodexPdfTool
             Assert.Contains("Rechnung 4711", Text(strPdf))
         End Sub
 
+        ''' <summary>A 2-page PDF and a CII invoice that passes the XML rules: 047's check (the Mustang stand-in, started as 047 starts it)
+        ''' finds the invoice related as Alternative and the PDF/A-3 metadata.</summary>
+        <Fact>
+        Public Sub CreateZugferdPdf_TwoPages_MustangFindsItValid()
+            Dim strPdf = Path.Combine(_tmp, "rechnung.pdf")
+            Assert.Equal(0, Run("Action=Merge", "PdfFilePath=" & strPdf, "InputDirectory=" & Data, "PdfFileNames=eins.pdf;zwei.pdf"))
+            Dim strInvoice = Path.Combine([Shared].SqlServerStandIn.RepoRoot, "tests", "CS.Tests", "047_CalvarioERechnungKonverter", "xrechnung.xml")
+            Assert.Equal(0, Run("Action=CreateZugferdPdf", "PdfFilePath=" & strPdf, "ZugferdXmlFilePath=" & strInvoice, "AttachmentFilePaths=" & Path.Combine(Data, "bg.jpg")))
+
+            Dim strJar = Path.Combine([Shared].SqlServerStandIn.RepoRoot, "stubs", "ERechnungTools", "bin", "ZUGFeRD", "Mustang-CLI-2.15.1.jar")
+            Dim p = Process.Start(New ProcessStartInfo("java", $"-jar ""{strJar}"" --action validate --source ""{strPdf}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim strReport = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Assert.DoesNotContain("<error>", strReport)
+            Assert.EndsWith("<summary status=""valid""/>" & vbLf & "</validation>", strReport.TrimEnd())
+        End Sub
+
+        ''' <summary>ExportText writes one line per printed line, each line's words left to right.</summary>
+        <Fact>
+        Public Sub ExportText_OneLinePerPrintedLine()
+            Dim builder As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
+            Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+            Dim page = builder.AddPage(UglyToad.PdfPig.Content.PageSize.A4)
+            page.AddText("Betrag 1190,00 EUR", 12, New UglyToad.PdfPig.Core.PdfPoint(50, 730), font)
+            page.AddText("4711", 12, New UglyToad.PdfPig.Core.PdfPoint(120, 750), font)
+            page.AddText("Rechnung", 12, New UglyToad.PdfPig.Core.PdfPoint(50, 750), font)
+            Dim strPdf = Path.Combine(_tmp, "zeilen.pdf")
+            File.WriteAllBytes(strPdf, builder.Build())
+
+            Assert.Equal({"Rechnung 4711", "Betrag 1190,00 EUR"}, Text(strPdf).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        End Sub
+
         <Theory>
         <InlineData("XFDF", "<field name=""Kunde"">", "<value>Müller Bau</value>")>
         <InlineData("XML", "<Kunde>Müller Bau</Kunde>", "<Bezahlt>Yes</Bezahlt>")>
@@ -78,7 +110,7 @@ Namespace CodexPdfTool
         <Fact>
         Public Sub SetBackgroundPage_FromPdfAndFromJpg_KeepsThePageText()
             Assert.Equal(0, Run("Action=SetBackgroundPage", "PdfFilePath=" & Path.Combine(Data, "eins.pdf"), "BackgroundFilePath=" & Path.Combine(Data, "zwei.pdf"), "OutputDirectory=" & Path.Combine(_tmp, "pdf")))
-            Assert.Equal("Rechnung 4711 Seite einsZweites Dokument", Text(Path.Combine(_tmp, "pdf", "Output.pdf")).Trim())
+            Assert.Equal("Rechnung 4711 Seite eins Zweites Dokument", Text(Path.Combine(_tmp, "pdf", "Output.pdf")).Trim())
             Assert.Equal(0, Run("Action=SetBackgroundPage", "PdfFilePath=" & Path.Combine(Data, "eins.pdf"), "BackgroundFilePath=" & Path.Combine(Data, "bg.jpg"), "OutputDirectory=" & Path.Combine(_tmp, "jpg")))
             Assert.Equal("Rechnung 4711 Seite eins", Text(Path.Combine(_tmp, "jpg", "Output.pdf")).Trim())
         End Sub
