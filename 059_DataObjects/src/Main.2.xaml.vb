@@ -223,6 +223,8 @@ Partial Public Class Main
 
             AddHandler WinPlanerProjekt.ProjektAddNew, AddressOf ProjektAddNew
             AddHandler WinPlanerProjekt.ProjektDeleteWithFeedback, AddressOf ProjektDelete
+            AddHandler WinPlanerProjekt.RefreshTagesplanungFromProjekt, AddressOf RefreshTagesplanung
+            AddHandler WinPlanerProjekt.UpdateLayoutPlanungFromProjekt, AddressOf UpdateLayoutPlanung
 
             AddHandler WochenplanungProjekt.ProjektDeleteWithFeedback, AddressOf ProjektDelete
             AddHandler WochenplanungMitarbeiter.ProjektDeleteWithFeedback, AddressOf ProjektDelete

@@ -87,9 +87,10 @@ namespace Calvario.AppLicenseCheck
         /// </summary>
         private string GetRegErrMsg(IEnumerable<string> appCodes = null)
         {
-            // Duplicate names are removed, so two codes that map to the same app name produce one
-            // entry. A null list gives an empty list and the "no apps registered" text.
-            var lstAppNames = appCodes is null ? new List<string>() : appCodes.Select(strAppCode => CodexAppCode.GetAppName(strAppCode)).Distinct().ToList();
+            // Each code is named first; duplicate names are removed after, so two codes that map to
+            // the same app name produce one entry. A null list gives an empty list and the "no apps
+            // registered" text.
+            var lstAppNames = appCodes is null ? new List<string>() : appCodes.Select(strAppCode => CodexAppCode.GetAppName(strAppCode)).ToList();
 
             for (var i = 0; i < lstAppNames.Count(); i++)
             {
@@ -105,11 +106,12 @@ namespace Calvario.AppLicenseCheck
                 // An unknown code gives an empty name; the fallback shows that code.
                 if (string.IsNullOrEmpty(aName))
                 {
-                    aName = $"App (AppCode: {appCodes.First(strAppCode => string.IsNullOrEmpty(CodexAppCode.GetAppName(strAppCode)))})";
+                    aName = $"App (AppCode: {appCodes.ElementAt(i)})";
                 }
 
                 lstAppNames[i] = aName;
             }
+            lstAppNames = lstAppNames.Distinct().ToList();
 
             string retVal;
             if (lstAppNames.Count <= 0)

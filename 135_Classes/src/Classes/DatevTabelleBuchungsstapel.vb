@@ -510,7 +510,14 @@ Namespace Classes
                     ' The first character of ProjektNr selects the source: P reads from the Projek
                     ' tables, R from Repara. The rest is the key, so P1234 queries PrjNr 1234.
                     ' Left returns an empty string for Nothing, so a booking without a ProjektNr
-                    ' skips both lookups.
+                    ' skips both lookups. The project fields are cleared first, so a booking whose
+                    ' project is not found carries none of the previous booking's.
+                    BuchungsStapelZusatz.RepPrjSuchbegriff = ""
+                    BuchungsStapelZusatz.RepPrjBezeichnung = ""
+                    BuchungsStapelZusatz.BNr = ""
+                    BuchungsStapelZusatz.Projektart = ""
+                    BuchungsStapelZusatz.Sachbearbeiter = ""
+                    BuchungsStapelZusatz.WartungsPrjNr = ""
                     If Left(BuchungsStapelKunden.ProjektNr, 1) = "P" Then
                         Dim SQL As String = "Select PrjNr, PrjSuchbegriff, PrjBezeichnung, BNr, ProjektArt, Sachbearbeiter, WartungPrjNr " &
                                             "From " & DA.GetTableName("Projek", "Vormaske") & " " &
@@ -525,8 +532,6 @@ Namespace Classes
                         End With
 
                         Dim dsNr3 As DataSet = DA.DBSelectDS("Projek", SQL, myParameters)
-                        ' The fields below are set only when a row is found. Nothing clears them
-                        ' between bookings.
                         If dsNr3.Tables(0).Rows.Count > 0 Then
                             Dim drNr3 As DataRow = dsNr3.Tables(0).Rows(0)
                             BuchungsStapelZusatz.RepPrjSuchbegriff = DataAccess.CStr(drNr3.Item("PrjSuchbegriff"))
@@ -548,8 +553,6 @@ Namespace Classes
                         End With
 
                         Dim dsNr3 As DataSet = DA.DBSelectDS("Repara", SQL, myParameters)
-                        ' Repair data has no project type, so Projektart keeps its previous value,
-                        ' while WartungsPrjNr is blanked.
                         If dsNr3.Tables(0).Rows.Count > 0 Then
                             Dim drNr3 As DataRow = dsNr3.Tables(0).Rows(0)
                             BuchungsStapelZusatz.RepPrjSuchbegriff = DataAccess.CStr(drNr3.Item("RepSuchbegriff"))

@@ -58,16 +58,16 @@ namespace CS.Tests.AppLicenseCheck
         }
 
         [Fact]
-        public async Task LicenceExpiringToday_IsNotActive_UnknownCodeNamedInMessage()
+        public async Task LicenceExpiringToday_IsNotActive_EachUnknownCodeNamedInMessage()
         {
             var today = DateTime.Today.ToString("yyyy-MM-dd");
             var url = TestHttp.ServeJson("[{\"AppCode\":\"X\",\"AnzahlLizenzen\":5,\"AblaufDatum\":\"" + today + "\"}]");
 
-            var result = await Checker("velvelor", url).CheckAppLicenseAsync(AppLicenseCheckMode.CheckCalvarioAppPro, new[] { "T", "X" });
+            var result = await Checker("velvelor", url).CheckAppLicenseAsync(AppLicenseCheckMode.CheckCalvarioAppPro, new[] { "T", "X", "Y" });
 
             Assert.True(result.Success);
             Assert.False(result.Licensed);
-            Assert.Equal("Es wurde keine der folgenden Apps registriert: ZeitApp, App (AppCode: X)", result.Message);
+            Assert.Equal("Es wurde keine der folgenden Apps registriert: ZeitApp, App (AppCode: X), App (AppCode: Y)", result.Message);
         }
 
         [Fact]

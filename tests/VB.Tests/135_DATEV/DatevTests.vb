@@ -163,6 +163,24 @@ Namespace DATEV
         End Sub
 
         <Fact>
+        Public Sub Buchungsstapel_BookingWithoutProject_CarriesNoTextOrCostCentresOfThePreviousProject()
+            _db.Execute("INSERT INTO Projek_Vormaske (PrjNr, PrjSuchbegriff, PrjBezeichnung, BNr, Projektart, Sachbearbeiter) VALUES ('2001', 'Bäckerei', 'Dachsanierung Bäckerei', 'B-5', 'Sanierung', 'Jürgens');" &
+                        "INSERT INTO Projek_Vormaske2 (PrjNr2, WartungPrjNr) VALUES ('2001', '');" &
+                        "INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (7, 'P2001', '0010001', 'Bau Müller GmbH', '2026201', 800, 19, '07.09.2026', 'Rechnung', '', 0);" &
+                        "INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, KundenName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug) VALUES (8, 'R2002', '0010001', 'Bau Müller GmbH', '2026202', 300, 19, '14.09.2026', 'Rechnung', '', 0)")
+            ' September: P2001 first, then R2002, a repair that has no row in Repara_Vormaske
+            Dim k = Export(_Buchungsstapel.Select(Function(a) a.Replace(".11.2026", ".09.2026")).Concat({"Buchungstext=Projektbezeichnung", "Kostenstelle1=Baustelle", "Kostenstelle2=Sachbearbeiter",
+                           "AdressArt=Kunde", "BeiSchlussRechnungNurRestbetrag=0", "BuchungstypUebergabe=0", "AusgabeBemerkung=0", "BeiZahlungTRKundenkontoStattErloese=0"}).ToArray())
+            Assert.Equal(4, k.Length)
+            Assert.Contains(";""Dachsanierung Bäckerei"";", k(2))
+            Assert.Contains(";""B-5"";""Jürgens"";", k(2))
+            Assert.StartsWith("300,00;""H"";", k(3))
+            Assert.DoesNotContain("Dachsanierung", k(3))
+            Assert.DoesNotContain("B-5", k(3))
+            Assert.DoesNotContain("Jürgens", k(3))
+        End Sub
+
+        <Fact>
         Public Sub MissingArgument_MessageOnStandardErrorAsWorded_NoFile()
             Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
             Dim strAusgabe = Run(strDatei, "Tabelle=Buchungsstapel")
