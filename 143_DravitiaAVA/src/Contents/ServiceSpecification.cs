@@ -77,11 +77,23 @@ namespace Dravitia.AVA.Contents
         public decimal TotalPrice => PriceInformation.FlatSum != 0m ? PriceInformation.FlatSum
             : RecursiveElements().OfType<Position>().Where(p => p.PriceType == PriceType.GrundPreis).Sum(p => p.DeductedPrice);
 
+        /// <summary>
+        /// Clears every position; each keeps or gets one price component per project price component label, and at
+        /// least one, to take the prices read in afterwards.
+        /// </summary>
         public void ClearPricesAndQuantities()
         {
             foreach (var position in RecursiveElements().OfType<Position>())
             {
                 position.ClearPricesAndQuantities();
+                foreach (var label in (ProjectPriceComponents ?? new List<string>()).Where(l => position.PriceComponents.All(c => c.Label != l)))
+                {
+                    position.PriceComponents.Add(new PriceComponent { Label = label });
+                }
+                if (!position.PriceComponents.Any())
+                {
+                    position.PriceComponents.Add(new PriceComponent());
+                }
             }
         }
 

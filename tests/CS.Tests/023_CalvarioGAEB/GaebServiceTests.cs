@@ -89,6 +89,15 @@ namespace CS.Tests.CalvarioGAEB
             var rows = File.ReadAllLines(FilePath("fromexcel.d11")).Where(l => l.StartsWith("11")).ToList();
             Assert.Equal("0001A0", rows[0].Substring(69, 6));
             Assert.Equal(6, rows.Count);
+
+            // A unit price typed into the overview sheet of the workbook made from REB is read back.
+            using (var workbook = new ClosedXML.Excel.XLWorkbook(FilePath("out.xlsx")))
+            {
+                workbook.Worksheet(1).Cell(7, 7).Value = 12.5;
+                workbook.SaveAs(FilePath("typed.xlsx"));
+            }
+            Assert.Null(Convert("typed.xlsx", "typed.x84", FileFormat.GaebXml, exchangePhase: 84).Error);
+            Assert.Equal(new[] { "18@12.5", "10@0" }, QuantitiesAndPrices(FilePath("typed.x84")));
         }
 
         internal const string TenderX83 = @"<?xml version=""1.0"" encoding=""utf-8""?>
