@@ -372,13 +372,18 @@ namespace Syncfusion.Pdf.Interactive
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
 
         /// <summary>Embeds the attachments added since loading, each with its description and MIME type (the embedded file's
-        /// /Subtype); <paramref name="associate"/> (PDF/A-3) adds its /AFRelationship and lists it in the catalog's /AF.</summary>
+        /// /Subtype); <paramref name="associate"/> (PDF/A-3, or a loaded document with a catalog /AF) adds its /AFRelationship and
+        /// lists it in the catalog's /AF. PDFsharp starts a new embedded-files tree, so a loaded document's files move into it.</summary>
         internal void WriteTo(Sharp.PdfDocument doc, bool associate = false)
         {
+            var loaded = doc.Internals.Catalog.Elements.GetDictionary("/Names")?.Elements.GetDictionary("/EmbeddedFiles");
+            associate |= doc.Internals.Catalog.Elements.ContainsKey("/AF");
             foreach (var a in _items.Skip(_written))
             {
                 doc.AddEmbeddedFile(a.FileName, new MemoryStream(a.Data));
                 var tree = (Sharp.PdfNameTreeNode)doc.Internals.Catalog.Elements.GetDictionary("/Names").Elements.GetDictionary("/EmbeddedFiles");
+                if (loaded != null && loaded != tree) Keep(loaded, tree);
+                loaded = null;
                 var spec = (Sharp.PdfDictionary)tree.GetValue(a.FileName, false);
                 if (!string.IsNullOrEmpty(a.Description)) spec.Elements.SetString("/Desc", a.Description);
                 if (!string.IsNullOrEmpty(a.MimeType)) spec.Elements.GetDictionary("/EF").Elements.GetDictionary("/F").Elements.SetName("/Subtype", "/" + a.MimeType);
@@ -389,6 +394,14 @@ namespace Syncfusion.Pdf.Interactive
                 af.Elements.Add(spec.Reference);
             }
             _written = _items.Count;
+        }
+
+        private static void Keep(Sharp.PdfDictionary node, Sharp.PdfNameTreeNode tree)
+        {
+            var names = node.Elements.GetArray("/Names");
+            for (var i = 0; names != null && i < names.Elements.Count; i += 2) tree.AddName(names.Elements.GetString(i), names.Elements[i + 1]);
+            var kids = node.Elements.GetArray("/Kids");
+            for (var i = 0; kids != null && i < kids.Elements.Count; i++) Keep(kids.Elements.GetDictionary(i), tree);
         }
     }
 }

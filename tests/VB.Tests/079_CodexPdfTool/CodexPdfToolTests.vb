@@ -64,6 +64,19 @@ Namespace CodexPdfTool
             Assert.Contains("Rechnung 4711", Text(strPdf))
         End Sub
 
+        ''' <summary>Adding to a PDF that already holds attachments keeps them: the invoice and bg.jpg stay beside zwei.pdf.</summary>
+        <Fact>
+        Public Sub AddAttachments_ToAPdfWithAttachments_KeepsThem()
+            Dim strPdf = Path.Combine(_tmp, "rechnung.pdf")
+            File.Copy(Path.Combine(Data, "eins.pdf"), strPdf)
+            Assert.Equal(0, Run("Action=CreateZugferdPdf", "PdfFilePath=" & strPdf, "ZugferdXmlFilePath=" & Path.Combine(Data, "rechnung.xml"), "AttachmentFilePaths=" & Path.Combine(Data, "bg.jpg")))
+            Assert.Equal(0, Run("Action=AddAttachmentsToPdf", "PdfFilePath=" & strPdf, "AttachmentFilePaths=" & Path.Combine(Data, "zwei.pdf")))
+
+            Assert.Equal(3, Run("Action=ExportAttachments", "PdfFilePath=" & strPdf, "OutputDirectory=" & _tmp))
+            Assert.Equal(File.ReadAllText(Path.Combine(Data, "rechnung.xml")), File.ReadAllText(Path.Combine(_tmp, "factur-x.xml")))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(Data, "zwei.pdf")), File.ReadAllBytes(Path.Combine(_tmp, "zwei.pdf")))
+        End Sub
+
         ''' <summary>A 2-page PDF and a CII invoice that passes the XML rules: 047's check (the Mustang stand-in, started as 047 starts it)
         ''' finds the invoice related as Alternative and the PDF/A-3 metadata.</summary>
         <Fact>
