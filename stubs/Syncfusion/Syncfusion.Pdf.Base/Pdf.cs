@@ -191,7 +191,7 @@ namespace Syncfusion.Pdf
 
         /// <summary>PDFsharp writes its own XMP packet on every save: an incremental update (a new revision of that object, its xref
         /// section and a trailer pointing back with /Prev) puts the given metadata stream in its place.</summary>
-        private static byte[] ReplaceObject(byte[] pdf, int number, byte[] data)
+        internal static byte[] ReplaceObject(byte[] pdf, int number, byte[] data)
         {
             var text = System.Text.Encoding.ASCII.GetString(pdf);
             int trailer = text.LastIndexOf("trailer"), startxref = text.LastIndexOf("startxref");
@@ -483,7 +483,11 @@ namespace Syncfusion.Pdf.Parsing
             var files = ReadAttachments(data);
             if (files.Count > 0) { Attachments = new PdfAttachmentCollection(); foreach (var f in files) Attachments.AddLoaded(f); }
             if (_inner.Internals.Catalog.Elements.ContainsKey("/AcroForm")) Form = new PdfLoadedForm(_inner);
+            _xmp = (_inner.Internals.Catalog.Elements.GetObject("/Metadata") as Sharp.PdfDictionary)?.Stream?.UnfilteredValue;
         }
+
+        /// <summary>The document's own XMP packet (a PDF/A file's pdfaid and invoice description), put back after PDFsharp's save.</summary>
+        private readonly byte[] _xmp;
 
         public PdfLoadedPageCollection Pages { get; }
         public PdfDocumentInformation DocumentInformation { get; }
@@ -496,13 +500,18 @@ namespace Syncfusion.Pdf.Parsing
 
         public void CreateAttachment() { if (Attachments == null) Attachments = new PdfAttachmentCollection(); }
 
-        public override void Save(string fileName) { Attachments?.WriteTo(_inner); Form?.WriteTo(_inner); base.Save(fileName); }
+        public override void Save(string fileName) { using (var file = File.Create(fileName)) Save(file); }
         public override void Save(Stream stream)
         {
-            if (CompressionOptions?.RemoveMetadata == true) { _inner.Internals.Catalog.Elements.Remove("/Metadata"); _inner.Info.Elements.Clear(); }
+            var removeMetadata = CompressionOptions?.RemoveMetadata == true;
+            if (removeMetadata) { _inner.Internals.Catalog.Elements.Remove("/Metadata"); _inner.Info.Elements.Clear(); }
             Attachments?.WriteTo(_inner);
             Form?.WriteTo(_inner);
-            base.Save(stream);
+            if (removeMetadata || _xmp == null) { base.Save(stream); return; }
+            var pdf = new MemoryStream();
+            base.Save(pdf);
+            var bytes = PdfDocument.ReplaceObject(pdf.ToArray(), _inner.Internals.Catalog.Elements.GetReference("/Metadata").ObjectNumber, _xmp);
+            stream.Write(bytes, 0, bytes.Length);
         }
 
         private static byte[] ReadAll(Stream s)

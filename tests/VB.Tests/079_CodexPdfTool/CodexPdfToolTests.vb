@@ -75,7 +75,18 @@ Namespace CodexPdfTool
             Assert.Equal(3, Run("Action=ExportAttachments", "PdfFilePath=" & strPdf, "OutputDirectory=" & _tmp))
             Assert.Equal(File.ReadAllText(Path.Combine(Data, "rechnung.xml")), File.ReadAllText(Path.Combine(_tmp, "factur-x.xml")))
             Assert.Equal(File.ReadAllBytes(Path.Combine(Data, "zwei.pdf")), File.ReadAllBytes(Path.Combine(_tmp, "zwei.pdf")))
+            ' The invoice keeps its PDF/A-3 metadata when the file is saved again.
+            Assert.DoesNotContain("kein PDF/A-3", Mustang(strPdf))
         End Sub
+
+        ''' <summary>047's check of a ZUGFeRD PDF: the Mustang stand-in, started as 047 starts it; its report.</summary>
+        Private Shared Function Mustang(strPdf As String) As String
+            Dim strJar = Path.Combine([Shared].SqlServerStandIn.RepoRoot, "stubs", "ERechnungTools", "bin", "ZUGFeRD", "Mustang-CLI-2.15.1.jar")
+            Dim p = Process.Start(New ProcessStartInfo("java", $"-jar ""{strJar}"" --action validate --source ""{strPdf}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim strReport = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return strReport
+        End Function
 
         ''' <summary>A 2-page PDF and a CII invoice that passes the XML rules: 047's check (the Mustang stand-in, started as 047 starts it)
         ''' finds the invoice related as Alternative and the PDF/A-3 metadata.</summary>
@@ -85,11 +96,7 @@ Namespace CodexPdfTool
             Assert.Equal(0, Run("Action=Merge", "PdfFilePath=" & strPdf, "InputDirectory=" & Data, "PdfFileNames=eins.pdf;zwei.pdf"))
             Dim strInvoice = Path.Combine([Shared].SqlServerStandIn.RepoRoot, "tests", "CS.Tests", "047_CalvarioERechnungKonverter", "xrechnung.xml")
             Assert.Equal(0, Run("Action=CreateZugferdPdf", "PdfFilePath=" & strPdf, "ZugferdXmlFilePath=" & strInvoice, "AttachmentFilePaths=" & Path.Combine(Data, "bg.jpg")))
-
-            Dim strJar = Path.Combine([Shared].SqlServerStandIn.RepoRoot, "stubs", "ERechnungTools", "bin", "ZUGFeRD", "Mustang-CLI-2.15.1.jar")
-            Dim p = Process.Start(New ProcessStartInfo("java", $"-jar ""{strJar}"" --action validate --source ""{strPdf}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim strReport = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
+            Dim strReport = Mustang(strPdf)
             Assert.DoesNotContain("<error>", strReport)
             Assert.EndsWith("<summary status=""valid""/>" & vbLf & "</validation>", strReport.TrimEnd())
         End Sub
