@@ -49,8 +49,14 @@ namespace OfficeHost
             }
             var progId = args[1];
             var type = Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-                .SelectMany(f => { try { return Assembly.LoadFrom(f).GetTypes(); } catch (Exception) { return new Type[0]; } })
-                .FirstOrDefault(t => t.GetCustomAttribute<ProgIdAttribute>()?.Value == progId);
+                .SelectMany(f =>
+                {
+                    // an add-in assembly may hold types this host can't load (WPF controls under Mono): the others count
+                    try { return Assembly.LoadFrom(f).GetTypes(); }
+                    catch (ReflectionTypeLoadException e) { return e.Types.Where(t => t != null).ToArray(); }
+                    catch (Exception) { return new Type[0]; }
+                })
+                .FirstOrDefault(t => ProgId(t) == progId);
             if (type == null) { Console.Error.WriteLine("No add-in registered as " + progId); return 1; }
             var addIn = Activator.CreateInstance(type);
             var rest = args.Skip(2).ToList();
@@ -118,6 +124,12 @@ namespace OfficeHost
                 Console.WriteLine("open at shutdown:" + Environment.NewLine + hierarchy);
             }
             return 0;
+        }
+
+        private static string ProgId(Type type)
+        {
+            try { return type.GetCustomAttribute<ProgIdAttribute>()?.Value; }
+            catch (TypeLoadException) { return null; } // its attributes name types that don't load here: no add-in
         }
 
         private static RibbonControl Control(XElement e) => new RibbonControl { Id = (string)e.Attribute("id"), Tag = (string)e.Attribute("tag") ?? "" };

@@ -45,25 +45,29 @@ namespace Microsoft.Office.Interop.Outlook
     public class TimeZone { }
     public enum OlUserPropertyType { olText = 1 }
 
-    /// <summary>A named value the user put on an item.</summary>
+    /// <summary>A named value the user put on an item, kept with the item's values (file line "User.Name: value").</summary>
     public class UserProperty
     {
-        public string Name { get; set; }
-        public object Value { get; set; }
+        readonly OutlookItem _item;
+        internal UserProperty(OutlookItem item, string name) { _item = item; Name = name; }
+        public string Name { get; }
+        public object Value { get => _item.Props[UserProperties.Key(Name)]; set => _item.Props[UserProperties.Key(Name)] = Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture); }
     }
 
-    /// <summary>The user's own named values of an item (kept in memory).</summary>
+    /// <summary>The user's own named values of an item; saved with it, and Items.Restrict filters on them.</summary>
     public class UserProperties
     {
-        readonly System.Collections.Generic.Dictionary<string, UserProperty> _properties = new System.Collections.Generic.Dictionary<string, UserProperty>(StringComparer.OrdinalIgnoreCase);
+        readonly OutlookItem _item;
+        internal UserProperties(OutlookItem item) { _item = item; }
+        internal static string Key(string name) => "User." + name;
 
         public UserProperty Add(string name, OlUserPropertyType type)
         {
-            if (!_properties.TryGetValue(name, out var property)) _properties[name] = property = new UserProperty { Name = name };
-            return property;
+            if (!_item.Props.ContainsKey(Key(name))) _item.Props[Key(name)] = "";
+            return new UserProperty(_item, name);
         }
 
-        public UserProperty this[object index] => _properties.TryGetValue(index.ToString(), out var property) ? property : null;
+        public UserProperty this[object index] => _item.Props.ContainsKey(Key(index.ToString())) ? new UserProperty(_item, index.ToString()) : null;
     }
 
     public partial class MailItem
@@ -150,7 +154,6 @@ namespace Microsoft.Office.Interop.Outlook
         public string TaskSubject { get => Get(); set => Set(value); }
         public DateTime ToDoTaskOrdinal { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; } = new UserProperties();
         public string VotingOptions { get => Get(); set => Set(value); }
         public string VotingResponse { get => Get(); set => Set(value); }
         /// <summary>User interface or server action: does nothing here.</summary>
@@ -242,7 +245,6 @@ namespace Microsoft.Office.Interop.Outlook
         public TimeZone StartTimeZone { get; set; }
         public DateTime StartUTC { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; } = new UserProperties();
         /// <summary>User interface or server action: does nothing here.</summary>
         public void ClearRecurrencePattern() { }
         /// <summary>User interface or server action: does nothing here.</summary>
@@ -393,7 +395,6 @@ namespace Microsoft.Office.Interop.Outlook
         public string TTYTDDTelephoneNumber { get => Get(); set => Set(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
         public string UserCertificate { get => Get(); set => Set(value); }
-        public UserProperties UserProperties { get; set; } = new UserProperties();
         public string YomiCompanyName { get => Get(); set => Set(value); }
         public string YomiFirstName { get => Get(); set => Set(value); }
         public string YomiLastName { get => Get(); set => Set(value); }
@@ -474,7 +475,6 @@ namespace Microsoft.Office.Interop.Outlook
         public NameSpace Session { get; set; }
         public DateTime ToDoTaskOrdinal { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; } = new UserProperties();
         public int ActualWork { get => (int)GetInt(); set => Set(value.ToString()); }
         public string CardData { get => Get(); set => Set(value); }
         public bool Complete { get => Get() == "True"; set => Set(value.ToString()); }
@@ -578,7 +578,6 @@ namespace Microsoft.Office.Interop.Outlook
         public string TaskSubject { get => Get(); set => Set(value); }
         public DateTime ToDoTaskOrdinal { get => GetDate(); set => SetDate(value); }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; } = new UserProperties();
         /// <summary>User interface or server action: does nothing here.</summary>
         public void ClearConversationIndex() { }
         /// <summary>User interface or server action: does nothing here.</summary>
@@ -631,7 +630,6 @@ namespace Microsoft.Office.Interop.Outlook
         public OlSensitivity Sensitivity { get => (OlSensitivity)GetInt(); set => Set(((int)value).ToString()); }
         public NameSpace Session { get; set; }
         public bool UnRead { get => Get() == "True"; set => Set(value.ToString()); }
-        public UserProperties UserProperties { get; set; } = new UserProperties();
         /// <summary>User interface or server action: does nothing here.</summary>
         public void Display(object Modal = null) { }
         /// <summary>User interface or server action: does nothing here.</summary>

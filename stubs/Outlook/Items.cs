@@ -29,7 +29,7 @@ namespace Microsoft.Office.Interop.Outlook
             return item;
         }
 
-        /// <summary>Filter like "[ReceivedTime] >= '05.03.2024'"; conditions joined by AND.</summary>
+        /// <summary>Filter like "[ReceivedTime] >= '05.03.2024'" on an item property or a user property; conditions joined by AND.</summary>
         public Items Restrict(string filter)
         {
             var conditions = Regex.Split(filter, @"\s+AND\s+", RegexOptions.IgnoreCase)
@@ -49,8 +49,10 @@ namespace Microsoft.Office.Interop.Outlook
         private static bool Matches(object item, string property, string op, string text)
         {
             var prop = item.GetType().GetProperty(property);
-            if (prop == null) return false;
-            object value = prop.GetValue(item);
+            object value;
+            if (prop != null) value = prop.GetValue(item);
+            else if (!((OutlookItem)item).Props.TryGetValue(UserProperties.Key(property), out var user)) return false;
+            else value = user; // a user property of that name
             int cmp = value is DateTime date ? date.CompareTo(ParseDate(text))
                 : string.Compare(Convert.ToString(value, CultureInfo.InvariantCulture), text, StringComparison.OrdinalIgnoreCase);
             switch (op)
@@ -91,6 +93,7 @@ namespace Microsoft.Office.Interop.Outlook
         public string Subject { get => Get(); set => Set(value); }
         public string Body { get => Get(); set => Set(value); }
         public string Categories { get => Get(); set => Set(value); }
+        public UserProperties UserProperties => new UserProperties(this);
         public Attachments Attachments { get; internal set; } = new Attachments(new List<Attachment>());
         public MAPIFolder Parent => new Folder(Path.GetDirectoryName(File ?? Path.Combine(DefaultFolder(), "x")));
 

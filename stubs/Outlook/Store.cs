@@ -3,8 +3,8 @@
 // it is a store, each directory below a store is a folder; a file ".defaultitemtype" in a folder holds its
 // OlItemType number (none: mail). Each item is a file "*.item": lines "Name: value" (MessageClass IPM.Note /
 // IPM.Contact / IPM.Appointment, Subject, SentOn, ReceivedTime as yyyy-MM-ddTHH:mm:ss, SenderEmailAddress,
-// To "a@x; b@y", Categories, Attachment "file|base64", any other property by its name), a blank line, then the body.
-// EntryIDs are the paths relative to the store folder.
+// To "a@x; b@y", Categories, Attachment "file|base64", any other property by its name, user properties as
+// User.<name>), a blank line, then the body. EntryIDs are the paths relative to the store folder.
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -429,7 +429,11 @@ public static class Translator
                 if (!hasPlus || (!stringy && seg.Any(x => x.Val.Number)))
                     output.Append(string.Concat(seg.Select(x => (x.Op ?? "") + x.Val.Text)));
                 else if (stringy)
-                    output.Append(string.Concat(seg.Select(x => (x.Op == "+" ? " || " : x.Op ?? "") + x.Val.Text.Trim())));
+                {
+                    string last = seg[^1].Val.Text; // its trailing space parts it from the next word (FROM, AS …)
+                    output.Append(string.Concat(seg.Select(x => (x.Op == "+" ? " || " : x.Op ?? "") + x.Val.Text.Trim())))
+                          .Append(last, last.TrimEnd().Length, last.Length - last.TrimEnd().Length);
+                }
                 else
                 {
                     string acc = seg[0].Val.Text.Trim();

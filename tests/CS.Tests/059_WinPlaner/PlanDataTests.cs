@@ -1,13 +1,19 @@
 // WinPlaner (059): the day planning as the planner's views save and load it (SetDataProjekt after a drop onto a
 // project, GetDataProjekteTagesplanung when a day is shown, the day's notes), through PlanData.ProjektData with the
 // settings the start sets (DataAccess of company 1, the selected day, the loaded employees and vehicles), on the SQL
-// Server stand-in. 059 is referenced under an alias: its classes stand in the global namespace.
+// Server stand-in; the day plan sent to the Outlook stand-in. 059 is referenced under an alias: its classes stand in the
+// global namespace.
 extern alias WinPlaner;
 using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
+using System.IO;
 using System.Linq;
 using Common.VB.Classes;
+using Common.VB.Classes.Logging;
+using Common.VB.Data.Entities;
+using Microsoft.Extensions.Logging;
+using OlUserPropertyType = Microsoft.Office.Interop.Outlook.OlUserPropertyType;
 using CS.Tests.Shared;
 using Xunit;
 using WinPlaner::DataObjects;
@@ -16,6 +22,7 @@ using WinPlaner::PlanData;
 
 namespace CS.Tests.WinPlanerTests
 {
+    [Collection("Outlook stand-in")]
     public class PlanDataTests : IDisposable
     {
         readonly SqlServerStandIn _sql = new SqlServerStandIn("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql");
@@ -241,6 +248,41 @@ namespace CS.Tests.WinPlanerTests
             var pos = Assert.Single(liste).ItemsSource;
             Assert.Equal(new[] { "Huber 07:30-15:30 480", "Pritsche M-AB 12 07:30-11:30 240" },
                 pos.Select(p => p.Name + " " + p.Beginn.Value.ToString("HH:mm") + "-" + p.Ende.Value.ToString("HH:mm") + " " + p.ArbZeitMin));
+        }
+
+        [Fact]
+        public void The_day_plan_sent_twice_to_Outlook_stands_there_once_beside_the_entries_made_by_hand()
+        {
+            // the planner's Outlook calendar (company settings) on the Outlook stand-in, with an entry made by hand
+            var store = Path.Combine(Path.GetTempPath(), "olstore-" + Guid.NewGuid().ToString("N"));
+            var kalender = Path.Combine(store, "Postfach", "Kalender");
+            Directory.CreateDirectory(kalender);
+            File.WriteAllText(Path.Combine(kalender, ".defaultitemtype"), "1");
+            File.WriteAllLines(Path.Combine(kalender, "hand.item"), new[] { "MessageClass: IPM.Appointment", "Subject: Abnahme Meier", "Start: " + DateTime.Today.AddHours(10).ToString("s"), "" });
+            Environment.SetEnvironmentVariable("OUTLOOK_STANDIN_STORE", store);
+            Planer.Einstellungen.Firma = new XPlanerEinstellungen { OutlookKalender = @"Postfach\Kalender", TagesplanungUploadZeitraumTage = 1 };
+            OutlookHelper.IsOutlookInstalled = true;
+            Planer.OutlookHelper = new OutlookHelper(new NetCoreLoggerAdapter(LogLevel.Information)); // as Main's start joins it
+
+            // the upload's Outlook calls (Main.TagesplanungUploadToOutlook; Main's WPF fields don't load under Mono)
+            void Hochladen()
+            {
+                var ordner = Planer.OutlookHelper.GetFolderByPath("\\\\" + Planer.Einstellungen.Firma.OutlookKalender);
+                foreach (var alt in Planer.OutlookHelper.GetAppointments(ordner, "[Datenquelle] = 'WinPlaner Tagesplanung' AND [Start] >= '" + DateTime.Today.ToString("dd.MM.yyyy") + " 00:00'", false))
+                    alt.Delete();
+                var neu = Planer.OutlookHelper.CreateAppointment(ordner, "1001 - MEIER", "Huber", false, DateTime.Today.AddHours(7.5), DateTime.Today.AddHours(9.5), "");
+                neu.UserProperties.Add("Datenquelle", OlUserPropertyType.olText);
+                neu.UserProperties["Datenquelle"].Value = "WinPlaner Tagesplanung";
+                neu.Save();
+            }
+            try
+            {
+                Hochladen();
+                Hochladen();
+                Assert.Equal(new[] { "Subject: 1001 - MEIER", "Subject: Abnahme Meier" },
+                    Directory.GetFiles(kalender, "*.item").Select(f => File.ReadAllLines(f).First(l => l.StartsWith("Subject: "))).OrderBy(l => l));
+            }
+            finally { Directory.Delete(store, true); }
         }
 
         [Fact]

@@ -1,8 +1,8 @@
 // OneNote add-in RenneTia (102) in the OneNote stand-in (stubs/OneNote), behind its licence check (module 600, which
 // refuses here: the group stays hidden, see stubs/OfficeHost): the note copy it opens at startup, and at shutdown the
 // note into the DMS (on the DMS fixture of 025) where module 1500 is licensed, or the unused copy thrown away. The
-// licence object stands for a licence that the check would have handed on. Referenced under an alias: its Connect and
-// AppSettings have the names of other programs' classes.
+// licence object stands for a licence that the check would have handed on; the host stand-in starts it as the README's
+// OneNote example does. Referenced under an alias: its Connect and AppSettings have the names of other programs' classes.
 extern alias RenneTia;
 using System;
 using System.IO;
@@ -15,6 +15,7 @@ using System.Xml.Linq;
 using CS.Tests.DMS;
 using CS.Tests.Shared;
 using LIC_Check_Interfaces;
+using Microsoft.Win32;
 using Xunit;
 using Adresse = RenneTia::Classes.DataClasses.Adresse;
 using AppSettings = RenneTia::AppSettings;
@@ -121,6 +122,41 @@ namespace CS.Tests.RenneTia
             var adresse = Adresse.GetAdressenListe(AppSettings.DataAccess, Adresse.EnumAdressArt.Kunde, ref msg).Single(a => a.KundenNr == "20001");
             Assert.Equal("", msg);
             Assert.Equal("Herr\r\nMax Muster\r\nPostfach 1234\r\nD-30001 Hannover\r\n", adresse.GetAnschrift());
+        }
+
+        /// <summary>Runs stubs/OfficeHost as the README's OneNote example does, in a domain of its own whose folder (this
+        /// one) holds RenneTia beside the PresentationFramework stand-in; the user closes each message box.</summary>
+        static void OfficeHostStarten()
+        {
+            var domain = AppDomain.CurrentDomain;
+            var output = new StringWriter();
+            Console.SetOut(output);
+            var boxes = MessageBoxes.Of(() => domain.SetData("exit", domain.ExecuteAssembly((string)domain.GetData("host"), new[] { "OneNote", "RenneTia.Connect" })));
+            domain.SetData("boxes", string.Join("\n", boxes));
+            domain.SetData("output", output.ToString());
+        }
+
+        [Fact]
+        public void OfficeHost_FindetDasAddInUndStartetEsHinterDerLizenzpruefung()
+        {
+            File.WriteAllText(Path.Combine(_f.VelvelorPfad, "calsavex.ini"), $"[Version]\r\nSQLServer={_f.Sql.DataSource}\r\nSQLUser={SqlServerStandIn.User}\r\nSQLPasswort={SqlServerStandIn.Password}\r\n");
+            using (var key = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(@"Software\Calvario\Pfade"))
+            {
+                key.SetValue("Velvelor", _f.VelvelorPfad);
+                key.Flush(); // read in the host's domain, which has a registry cache of its own
+            }
+            var domain = AppDomain.CreateDomain("OfficeHost", null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(typeof(RenneTiaTests).Assembly.Location) });
+            try
+            {
+                domain.SetData("host", Path.Combine(SqlServerStandIn.RepoRoot, "stubs", "OfficeHost", "bin", "Debug", "net48", "OfficeHost.exe"));
+                domain.DoCallBack(OfficeHostStarten);
+
+                // the licence check refuses (module 600): its box, the group hidden, the host ends normally
+                Assert.Equal(0, domain.GetData("exit"));
+                Assert.Contains("Lizenz", (string)domain.GetData("boxes"));
+                Assert.Contains("group GroupCalvario hidden", (string)domain.GetData("output"));
+            }
+            finally { AppDomain.Unload(domain); }
         }
 
         [Fact]

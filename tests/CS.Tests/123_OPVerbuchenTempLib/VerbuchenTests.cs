@@ -1,9 +1,11 @@
 // Job of 090 ProfiBuchen: booking a supplier invoice through 123's OPVerbuchenTempLib as 090's VerbuchenClass calls it
 // (Helfer.getNextBuchungsNr, Verbuchen.Execute, ExecuteNachkalkMaterialwerte/-Fremdleistung) against the SQL Server and
-// DMS stand-ins; the duplicate check answered "No" by the user (MESSAGEBOX_ANSWER of the WPF message box stand-in).
+// DMS stand-ins; the duplicate check answered "No" by the user (MESSAGEBOX_ANSWER of the WPF message box stand-in); the
+// list of open invoices 090 shows (GetOffeneRechnungen).
 extern alias OPVerbuchenTempLib;
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using CS.Tests.DMS;
 using CS.Tests.Shared;
 using Xunit;
@@ -62,6 +64,20 @@ namespace CS.Tests.OPVerbuchen
             Assert.Equal(200.0, Assert.Single(lib.Verbuchen.GetNachkalkFremdleistungen(buchung.BuchungsNr)).RechnungBetrag);
             // filed with the project's customer (HNr K10001) in the project's folder
             Assert.Contains(Dokumente(buchung.ArchivDMSGUID), d => d.AdresseKey == "K10001" && d.AuftragKey == "P4711");
+        }
+
+        [Fact]
+        public void OffeneRechnungen_OhneDieAusgeglichenen()
+        {
+            // 4 bookings of 3 suppliers: 70011's invoice is settled by its payment, 70012's and 70013's are open
+            int nr = lib.Helfer.getNextBuchungsNr();
+            foreach (var (lieferant, rechnungsNr, betrag) in new[] { ("70011", "RE-11", 500.0), ("70011", "RE-11", -500.0), ("70012", "RE-12", 200.0), ("70013", "RE-13", 300.0) })
+                f.Execute("Velvelor001", "INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, RechnungsNr, Betrag, StatusRechnung, BenutzerNummer) VALUES (@p0, @p1, @p2, @p3, 'ungeprüft', 0)",
+                    nr++, lieferant, rechnungsNr, betrag);
+
+            var offen = lib.Verbuchen.GetOffeneRechnungen(1);
+            Assert.Equal("", lib.Verbuchen.LastError);
+            Assert.Equal(new[] { "70012~RE-12", "70013~RE-13" }, offen.Where(b => b.LieferantNr.StartsWith("7001")).Select(b => b.LieferantNr + "~" + b.RechnungsNr).OrderBy(k => k));
         }
 
         [Fact]
