@@ -58,19 +58,26 @@ namespace Traysoft.AddTapi
                 lines.Add(new TapiLine(name));
             var feed = Environment.GetEnvironmentVariable("ADDTAPI_FEED");
             if (string.IsNullOrEmpty(feed)) return;
-            feedPosition = File.Exists(feed) ? new FileInfo(feed).Length : 0;
+            lock (feedLock) { feedFile = feed; feedPosition = File.Exists(feed) ? new FileInfo(feed).Length : 0; }
             timer = new Timer(_ => ReadFeed(feed), null, 200, 200);
         }
 
+        static readonly object feedLock = new object();
+        static string feedFile;
+
         static void ReadFeed(string feed)
         {
-            if (!File.Exists(feed) || new FileInfo(feed).Length <= feedPosition) return;
             string text;
-            using (var stream = new FileStream(feed, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            // the timer's callbacks may overlap on a busy machine (or outlast a new Initialize): each line is read once
+            lock (feedLock)
             {
-                stream.Position = feedPosition;
-                text = new StreamReader(stream).ReadToEnd();
-                feedPosition = stream.Position;
+                if (feed != feedFile || !File.Exists(feed) || new FileInfo(feed).Length <= feedPosition) return;
+                using (var stream = new FileStream(feed, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                {
+                    stream.Position = feedPosition;
+                    text = new StreamReader(stream).ReadToEnd();
+                    feedPosition = stream.Position;
+                }
             }
             foreach (var command in text.Split('\n').Select(l => l.Trim()).Where(l => l.Length > 0))
                 Raise(() => Execute(command.Split(';')));
