@@ -1112,7 +1112,7 @@ namespace Dokumentenmanagement.Utils
 
             // Ensures the document row itself is saved even when the caller attached nothing,
             // because FilenameMitPfad and InDBGespeichert change below.
-            if (context.Entry(dok).State == EntityState.Unchanged)
+            if (context.Entry(dok).State == EntityState.Unchanged || context.Entry(dok).State == EntityState.Detached)
                 context.Entry(dok).State = dok.ID == 0 ? EntityState.Added : EntityState.Modified;
 
             dok.FilenameMitPfad = ziel;

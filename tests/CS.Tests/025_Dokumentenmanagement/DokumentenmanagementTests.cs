@@ -162,6 +162,20 @@ namespace CS.Tests.DMS
         }
 
         [Fact]
+        public void GetDokumentDatei_InhaltAusDemDownloadBufferBleibtGespeichert()
+        {
+            // stored in the database, then read with file-system storage: the device's content moves to the archive
+            _dms.SharedDokuInDBSpeichern = true;
+            string guid;
+            try { guid = Ablegen("liste.txt", "Liste alt"); }
+            finally { _dms.SharedDokuInDBSpeichern = false; }
+            _dms.DokumentUploadenZuCodexAppPro(guid, "g-adam");
+            _f.Execute("Dokumentenmanagement", "INSERT INTO DokumentDownloadBuffer (DokumentGUID, Content) VALUES (@p0, @p1)", guid, System.Text.Encoding.UTF8.GetBytes("Liste neu"));
+            Assert.Equal("Liste neu", File.ReadAllText(_dms.GetDokumentDatei(guid)));
+            Assert.Equal("Liste neu", File.ReadAllText(_dms.GetDokumentDatei(guid)));
+        }
+
+        [Fact]
         public void Geraete_DokumentHochladenUndUploadsHolen()
         {
             string pdf = _dms.DokumentHinzufuegen(1, _f.NeueDatei("zeichnung.pdf", "%PDF-1.4\n%%EOF\n"), "I91", "Zeichnung", "", "", kundeID: "10001");
