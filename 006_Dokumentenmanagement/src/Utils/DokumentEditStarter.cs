@@ -155,7 +155,7 @@ namespace Dokumentenmanagement.Utils
             };
             processEditor.Start();
 
-            if (showCodexPdfEditor || istCOC)
+            if (showCodexPdfEditor || showCodexImageEditor || istCOC)
             {
                 _EditedDokGUIDs.Add(dok.DokumentGUID);
             }
