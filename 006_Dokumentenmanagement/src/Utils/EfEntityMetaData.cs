@@ -21,7 +21,8 @@ namespace Dokumentenmanagement.Utils
             Facet maxLength;
             facets.TryGetValue("MaxLength", true, out maxLength);
             if (maxLength == null) return 0;
-            return (int)maxLength.Value;
+            // An unbounded (max) column has no limit.
+            return maxLength.Value is int ? (int)maxLength.Value : int.MaxValue;
         }
    
         public static ReadOnlyMetadataCollection<Facet> GetFacets<T>
