@@ -8,38 +8,36 @@ namespace Dokumentenmanagement.Utils
     internal class KategorieDA
     {
         /// <summary>
-        /// Opens its own context, so entries added but not yet saved in a caller's context are not
-        /// seen by this lookup.
+        /// Uses the caller's context, so entries added there but not yet saved are also counted.
         /// </summary>
-        private static string GetNextCodexID(bool istVorlagenKategorie, bool istInterneKategorie)
+        private static string GetNextCodexID(DokumentenmanagementEntities context, bool istVorlagenKategorie, bool istInterneKategorie)
         {
             // Prefix is "V" for template categories, then "I" for internal or "E" for external,
             // giving one of "I", "E", "VI", "VE".
             string prefix = istVorlagenKategorie ? "V" : "";
             prefix += istInterneKategorie ? "I" : "E";
-            using (DokumentenmanagementEntities context = new DokumentenmanagementEntities())
-            {
-                int intTmp;
-                // ToList pulls the rows into memory because int.TryParse and Substring on the
-                // suffix cannot run in the database query; codes whose suffix is not numeric are
-                // ignored.
-                var IDs1 = context.Hauptkategorien.Where(c => !string.IsNullOrEmpty(c.CodexID) && c.CodexID.StartsWith(prefix)).ToList()
-                    .Where(c => int.TryParse(c.CodexID.Substring(prefix.Length), out intTmp))
-                    .Select(c => int.Parse(c.CodexID.Substring(prefix.Length)));
-                // Main and sub categories share one numbering space per prefix, so both tables are
-                // scanned.
-                var IDs2 = context.Unterkategorien.Where(c => !string.IsNullOrEmpty(c.CodexID) && c.CodexID.StartsWith(prefix)).ToList()
-                    .Where(c => int.TryParse(c.CodexID.Substring(prefix.Length), out intTmp))
-                    .Select(c => int.Parse(c.CodexID.Substring(prefix.Length)));
-                var IDs = new System.Collections.Generic.List<int>();
-                IDs.AddRange(IDs1);
-                IDs.AddRange(IDs2);
-                // The lowest free number is wanted: after sorting distinct values, the count of
-                // leading entries equal to their index is the first gap. Example: existing 0,1,2,4
-                // gives 3, so prefix "VI" yields "VI03"; an empty set gives "VI00".
-                int nextID = IDs.Distinct().OrderBy(c => c).ToList().TakeWhile((c, i) => c == i).Count();
-                return prefix + nextID.ToString("00");
-            }
+            int intTmp;
+            // ToList pulls the rows into memory because int.TryParse and Substring on the
+            // suffix cannot run in the database query; codes whose suffix is not numeric are
+            // ignored.
+            var IDs1 = context.Hauptkategorien.Where(c => !string.IsNullOrEmpty(c.CodexID) && c.CodexID.StartsWith(prefix)).ToList()
+                .Union(context.Hauptkategorien.Local.Where(c => !string.IsNullOrEmpty(c.CodexID) && c.CodexID.StartsWith(prefix)))
+                .Where(c => int.TryParse(c.CodexID.Substring(prefix.Length), out intTmp))
+                .Select(c => int.Parse(c.CodexID.Substring(prefix.Length)));
+            // Main and sub categories share one numbering space per prefix, so both tables are
+            // scanned.
+            var IDs2 = context.Unterkategorien.Where(c => !string.IsNullOrEmpty(c.CodexID) && c.CodexID.StartsWith(prefix)).ToList()
+                .Union(context.Unterkategorien.Local.Where(c => !string.IsNullOrEmpty(c.CodexID) && c.CodexID.StartsWith(prefix)))
+                .Where(c => int.TryParse(c.CodexID.Substring(prefix.Length), out intTmp))
+                .Select(c => int.Parse(c.CodexID.Substring(prefix.Length)));
+            var IDs = new System.Collections.Generic.List<int>();
+            IDs.AddRange(IDs1);
+            IDs.AddRange(IDs2);
+            // The lowest free number is wanted: after sorting distinct values, the count of
+            // leading entries equal to their index is the first gap. Example: existing 0,1,2,4
+            // gives 3, so prefix "VI" yields "VI03"; an empty set gives "VI00".
+            int nextID = IDs.Distinct().OrderBy(c => c).ToList().TakeWhile((c, i) => c == i).Count();
+            return prefix + nextID.ToString("00");
         }
 
         public static System.Collections.Generic.List<Hauptkategorien> LoadHauptkategorien(bool? istVorlage = null, string adressgruppeGUID = null, bool? istIntern = null, bool? nurTextErlaubt = null, 
@@ -214,9 +212,9 @@ namespace Dokumentenmanagement.Utils
 
             if (string.IsNullOrEmpty(hauptkategorie.CodexID))
             {
-                // The code is computed in a separate context, so two categories added in one
-                // unsaved batch can both receive the same code.
-                hauptkategorie.CodexID = GetNextCodexID(hauptkategorie.IstVorlage, hauptkategorie.IstIntern);
+                // The code is computed against the caller's context, including categories added in
+                // the same unsaved batch.
+                hauptkategorie.CodexID = GetNextCodexID(context, hauptkategorie.IstVorlage, hauptkategorie.IstIntern);
             }
 
 
@@ -282,7 +280,7 @@ namespace Dokumentenmanagement.Utils
 
             if (string.IsNullOrEmpty(unterkategorie.CodexID))
             {
-                unterkategorie.CodexID = GetNextCodexID(unterkategorie.IstVorlage, unterkategorie.IstIntern);
+                unterkategorie.CodexID = GetNextCodexID(context, unterkategorie.IstVorlage, unterkategorie.IstIntern);
             }
         }
     }
