@@ -69,11 +69,10 @@ namespace Calvario.Mapping{
                     {
                         object v = kvp.Value;
                         // Convert.ChangeType runs only when the runtime type differs from the
-                        // exact property type. It needs the value to be IConvertible, and a
-                        // Nullable<T> target may throw, because ChangeType does not accept
-                        // Nullable types.
+                        // exact property type. A Nullable<T> target may throw, because ChangeType
+                        // does not accept Nullable types.
                         if (p.PropertyType!= kvp.Value.GetType() && TypeDescriptor.GetConverter(kvp.Value.GetType()).CanConvertTo(p.PropertyType))
-                        v= Convert.ChangeType(v, p.PropertyType);
+                        v= v is IConvertible ? Convert.ChangeType(v, p.PropertyType) : TypeDescriptor.GetConverter(kvp.Value.GetType()).ConvertTo(v, p.PropertyType);
                         p.SetValue(objTo, v);
                     }
                     //Convert DateTime to DateTimeOffset

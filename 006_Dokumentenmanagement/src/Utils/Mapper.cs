@@ -49,7 +49,7 @@ namespace Dokumentenmanagement.Utils
                         // a Nullable type.
                         if (piTo.PropertyType != kvp.Value.GetType() & TypeDescriptor.GetConverter(kvp.Value.GetType()).CanConvertTo(piTo.PropertyType))
                         {
-                            convertedValue = Convert.ChangeType(convertedValue, piTo.PropertyType);
+                            convertedValue = convertedValue is IConvertible ? Convert.ChangeType(convertedValue, piTo.PropertyType) : TypeDescriptor.GetConverter(kvp.Value.GetType()).ConvertTo(convertedValue, piTo.PropertyType);
                         }
                         piTo.SetValue(objTo, convertedValue, null);
                     }
@@ -63,8 +63,9 @@ namespace Dokumentenmanagement.Utils
                             {
                                 var value = (DateTime)kvp.Value;
                                 // DateTime to DateTimeOffset uses the local time zone offset at
-                                // that moment, so a DateTime meant as UTC is shifted.
-                                DateTimeOffset convertedValue = new DateTimeOffset(value, TimeZoneInfo.Local.GetUtcOffset(value));
+                                // that moment unless the kind is Utc, so an unspecified DateTime
+                                // meant as UTC is shifted.
+                                DateTimeOffset convertedValue = new DateTimeOffset(value);
                                 piTo.SetValue(objTo, convertedValue, null);
                                 continue;
                             }

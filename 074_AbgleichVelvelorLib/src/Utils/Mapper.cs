@@ -61,9 +61,8 @@ namespace AbgleichVelvelor.Lib.Utils
                         //wenn TypeDescriptor funktioniert, ersetzen.
                         if (destination.PropertyType != kvp.Value.GetType() && TypeDescriptor.GetConverter(kvp.Value.GetType()).CanConvertTo(destination.PropertyType))
                         {
-                            // Convert.ChangeType fails for Nullable targets and types without
-                            // IConvertible, throwing out of Map.
-                            newValue = Convert.ChangeType(newValue, destination.PropertyType);
+                            // Convert.ChangeType fails for Nullable targets, throwing out of Map.
+                            newValue = newValue is IConvertible ? Convert.ChangeType(newValue, destination.PropertyType) : TypeDescriptor.GetConverter(kvp.Value.GetType()).ConvertTo(newValue, destination.PropertyType);
                         }
 
                         destination.SetValue(objTo, newValue, null);
