@@ -302,7 +302,12 @@ namespace Dokumentenmanagement.Viewmodels
                     // the long save begins. Otherwise the window would not see the cancellation in
                     // time.
                     await Task.Yield();
-                    await DokumenteInDBSpeichernAsync(ZuSpeicherndeDokumente);
+                    if (!await DokumenteInDBSpeichernAsync(ZuSpeicherndeDokumente))
+                    {
+                        IsBusy = false;
+                        DialogResult = null;
+                        return;
+                    }
 
                     IsBusy = false;
 
@@ -458,7 +463,7 @@ namespace Dokumentenmanagement.Viewmodels
             }
         }
 
-        private async Task DokumenteInDBSpeichernAsync(List<DokumenteVM> dokumente)
+        private async Task<bool> DokumenteInDBSpeichernAsync(List<DokumenteVM> dokumente)
         {
             // Überprüfen
             var dokQuels = DokumenteValidieren(dokumente);
@@ -469,7 +474,7 @@ namespace Dokumentenmanagement.Viewmodels
                 dokQuels[0].item.IstSelektiert = true;
 
                 Message.Instance.ShowMsg(dokQuels[0].msg);
-                return;
+                return false;
             }
 
 
@@ -558,6 +563,7 @@ namespace Dokumentenmanagement.Viewmodels
 
                 Message.Instance.ShowMsg(msg);
             }
+            return true;
         }
         private async Task<List<(VerzeichnisseDokumente d, long oldId)>> SaveDocumentsAsync(IEnumerable<DokumenteVM> documents, IProgress<int> progress = null)
         {
