@@ -348,7 +348,7 @@ namespace Dokumentenmanagement.Viewmodels
                     lisFilenames.Add(outputFilename);
                     // Missing source files are skipped silently, so the zip can hold fewer entries
                     // than were selected.
-                    using var fileStream = System.IO.File.Open(filePath, FileMode.Open);
+                    using var fileStream = System.IO.File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite);
                     MemoryStream memoryStream = new MemoryStream();
                     fileStream.CopyTo(memoryStream);
                     archive.AddItem(outputFilename, memoryStream, true, default(FileAttributes));
