@@ -787,12 +787,13 @@ namespace Dokumentenmanagement.Viewmodels
             {
                 if (value == _model.VerzeichnisGUID) { return; }
                 // Both caches are cleared so that the folder for the new GUID is loaded. The
-                // cached OrdnerPfad is not reset here.
+                // cached OrdnerPfad is reset as well.
                 _Verzeichnis = null;
                 _model.Verzeichnis = null;
                 _model.VerzeichnisGUID = value;
                 OnPropertyChanged(VerzeichnisGUIDPropertyName);
                 OnPropertyChanged(VerzeichnisPropertyName);
+                OrdnerPfad = null;
             }
         }
 
