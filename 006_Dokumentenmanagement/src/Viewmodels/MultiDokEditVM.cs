@@ -650,6 +650,8 @@ namespace Dokumentenmanagement.Viewmodels
             var ausgewaehltes = CallbackOrdnerAuswaehlen?.Invoke(ordnerListe);
             if (ausgewaehltes != null)
             {
+                if (OrdnerPfadSelectedItem?.IsPreservationItem == true)
+                    OrdnerPfadSelectedItem = null;
                 OrdnerPfad = ausgewaehltes.OrdnerPfad;
             }
         }
