@@ -249,6 +249,7 @@ namespace Dokumentenmanagement.Views
             Auftraege = auftraege == null ? new List<CodexSSt.Auftrag>() : auftraege.ToList();
             SelektierteHauptkategorie = null;
             SelektierteUnterkategorie = null;
+            SelektierterAuftrag = null;
             List<Geraete> geraete;
 
             using (var dbKontext = new DokumentenmanagementEntities())
