@@ -114,6 +114,8 @@ namespace Dokumentenmanagement.Views
                     else
                         this.Document.HauptkategorieGUID = "";
                     this.AlleUnterkategorien.Clear();
+                    this.Unterkategorie = null;
+                    this.OnPropertyChanged("Unterkategorie");
                     if (this.pHauptkategorie != null)
                         this.Unterkategorien.Where<Unterkategorien>((Func<Unterkategorien, bool>)(c => c.HauptkategorieGUID == this.pHauptkategorie.HauptkategorieGUID)).ToList<Unterkategorien>().ForEach((Action<Unterkategorien>)(c => this.AlleUnterkategorien.Add(c)));
                     this.OnPropertyChanged("AlleUnterkategorien");
