@@ -124,7 +124,14 @@ namespace Calvario.DmsDoksViewer
 		private static async void OnSqlDoksFilterCondPropertyChanged(System.Windows.DependencyObject d, System.Windows.DependencyPropertyChangedEventArgs e)
 		{
 			var _this = (DmsDoksViewer)d;
-			await _this.LoadDoksAsync(_this.SqlDoksFilterCond);
+			try
+			{
+				await _this.LoadDoksAsync(_this.SqlDoksFilterCond);
+			}
+			catch (Exception ex)
+			{
+				System.Diagnostics.Trace.WriteLine(ex);
+			}
 		}
 		#endregion
 
@@ -224,7 +231,8 @@ namespace Calvario.DmsDoksViewer
 			}
 
 			// The tiles are looked up again in the visual tree because the item containers change
-			// with the collection; only containers that already exist at this point get handlers.
+			// with the collection; the layout is updated first so the new containers exist here.
+			this.tileViewControl.UpdateLayout();
 			_tileViewItems = UIHelper.FindVisualChildren<TileViewItem>(this.tileViewControl).ToList();
 
 			foreach (TileViewItem tileViewItem in _tileViewItems)
