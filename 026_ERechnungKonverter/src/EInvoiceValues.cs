@@ -64,8 +64,8 @@ namespace ERechnungKonverter
 
         /// <summary>
         /// Reads the standard XML written by the first Saxon transform. Returns null when the file
-        /// is missing; a parse failure is only logged and yields a partly filled object, so callers
-        /// must check both cases.
+        /// is missing; a parse failure is logged and yields a partly filled object with Result set
+        /// to NotValid, so callers must check both cases.
         /// </summary>
         public static EInvoiceValues ReadInvoiceStandardXML(string FileName)
         {
@@ -98,7 +98,9 @@ namespace ERechnungKonverter
                 }
                 // Only the first VAT breakdown is read, so an invoice with several rates reports
                 // just the first one.
-                cResult.Mwst = ConvertStringInDouble(xmldoc.Root.Elements(ns + "VAT_BREAKDOWN").Elements(ns + "VAT_category_rate").FirstOrDefault()?.Value);
+                var mwstValue = xmldoc.Root.Elements(ns + "VAT_BREAKDOWN").Elements(ns + "VAT_category_rate").FirstOrDefault()?.Value;
+                if (mwstValue != null)
+                    cResult.Mwst = ConvertStringInDouble(mwstValue);
                 cResult.Rechnungsbetrag = ConvertStringInDouble(xmldoc.Root.Elements(ns + "DOCUMENT_TOTALS").Elements(ns + "Amount_due_for_payment").FirstOrDefault()?.Value);
 
                 cResult.EigenKundenNr = xmldoc.Root.Elements(ns + "Buyer_reference").FirstOrDefault()?.Value;
@@ -120,6 +122,7 @@ namespace ERechnungKonverter
             catch (Exception ex)
             {
                 LogManager.GetCurrentClassLogger().Error(ex, MethodBase.GetCurrentMethod().Name);
+                cResult.Result = ConvertResult.NotValid;
 
             }
             return cResult;

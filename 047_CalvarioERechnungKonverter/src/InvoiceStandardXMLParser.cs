@@ -55,9 +55,11 @@ namespace Calvario.ERechnungKonverter
                 {
                     inv.Rechnungsart = EInvoiceValues.ArtDerRechnung.Rechnung;
                 }
-                // A missing rate or amount passes null to ConvertStringInDouble, which throws and
-                // ends the parse here.
-                inv.Mwst = ConvertStringInDouble( doc.Root.Elements( ns + "VAT_BREAKDOWN" ).Elements( ns + "VAT_category_rate" ).FirstOrDefault()?.Value );
+                // A missing rate leaves Mwst at 0. A missing amount passes null to
+                // ConvertStringInDouble, which throws and ends the parse here.
+                var mwst = doc.Root.Elements( ns + "VAT_BREAKDOWN" ).Elements( ns + "VAT_category_rate" ).FirstOrDefault()?.Value;
+                if( mwst != null )
+                    inv.Mwst = ConvertStringInDouble( mwst );
                 inv.Rechnungsbetrag = ConvertStringInDouble( doc.Root.Elements( ns + "DOCUMENT_TOTALS" ).Elements( ns + "Amount_due_for_payment" ).FirstOrDefault()?.Value );
                 inv.Zahlungsbedingungen = doc.Root.Elements( ns + "Payment_terms" ).FirstOrDefault()?.Value;
                 inv.EigenKundenNr = doc.Root.Elements(ns + "Buyer_reference").FirstOrDefault()?.Value;

@@ -179,6 +179,8 @@ namespace CS.Tests.ERechnungKonverter
         [InlineData(null, null)]
         [InlineData("<Invoice_number>7</Invoice_number>", "7|0001-01-01|Rechnung|")]
         [InlineData("<Invoice_number>8</Invoice_number><Invoice_issue_date>2026-12-01</Invoice_issue_date><Invoice_type_code>381</Invoice_type_code><VAT_BREAKDOWN><VAT_category_rate>7</VAT_category_rate></VAT_BREAKDOWN><DOCUMENT_TOTALS><Amount_due_for_payment>-53.50</Amount_due_for_payment></DOCUMENT_TOTALS><BUYER><Buyer_identifier>K9</Buyer_identifier></BUYER>", "8|2026-12-01|Gutschrift|K9")]
+        // not subject to VAT: the breakdown has no rate
+        [InlineData("<Invoice_number>9</Invoice_number><Invoice_issue_date>2026-12-02</Invoice_issue_date><VAT_BREAKDOWN/><DOCUMENT_TOTALS><Amount_due_for_payment>100.00</Amount_due_for_payment></DOCUMENT_TOTALS><Buyer_reference>K1</Buyer_reference>", "9|2026-12-02|Rechnung|K1")]
         public void InvoiceStandardXMLParser_Branches(string body, string expected)
         {
             string file = Path.Combine(settings.OutputFolder, "s.stdxml");
