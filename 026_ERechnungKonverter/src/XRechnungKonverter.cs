@@ -135,11 +135,12 @@ namespace ERechnungKonverter
             ps.StartInfo.RedirectStandardError = true;
             ps.StartInfo.CreateNoWindow = true;
             ps.Start();
-            // Stdout is read to the end before stderr; a tool that fills the stderr pipe first can
-            // stall here.
+            // Stderr is read in the background while stdout is read to the end, so neither pipe
+            // can fill up and stall the tool.
+            var ErrorTask = ps.StandardError.ReadToEndAsync();
             Result.Append(ps.StandardOutput.ReadToEnd());
             var ResultError = new StringBuilder();
-            ResultError.Append(ps.StandardError.ReadToEnd());
+            ResultError.Append(ErrorTask.Result);
             ps.WaitForExit();
 
             if (ResultError.Length > 0)
@@ -214,6 +215,7 @@ namespace ERechnungKonverter
             catch (Exception ex)
             {
                 Logger.Error(ex, MethodBase.GetCurrentMethod().Name);
+                Result = EInvoiceValues.ConvertResult.NotValid;
                 // Raised on the worker thread, not the UI thread.
                 ErrorOccurred?.Invoke(sender, new ExceptionEventArgs() { ErrorMethod = MethodBase.GetCurrentMethod().Name, ErrorException = ex });
 

@@ -196,9 +196,8 @@ namespace ERechnungKonverter
 
                 ZUGFeRDWorker.ReportProgress(90);
 
-                // Result is set before reading the output, so if ReadInvoiceStandardXML throws,
-                // Result is already Ok while ResultValues keeps its earlier value; the catch only
-                // raises ErrorOccurred.
+                // Result is set before reading the output; if a step throws, the catch sets it to
+                // NotValid.
                 Result = EInvoiceValues.ConvertResult.Ok;
 
                 ResultValues = EInvoiceValues.ReadInvoiceStandardXML(outputFile);
@@ -208,6 +207,7 @@ namespace ERechnungKonverter
             catch (Exception ex)
             {
                 Logger.Error(ex, MethodBase.GetCurrentMethod().Name);
+                Result = EInvoiceValues.ConvertResult.NotValid;
                 // ErrorOccurred is raised on the worker thread, not through the completed or
                 // progress path, so handlers may need to marshal to the UI thread. Completed still
                 // fires afterwards.
