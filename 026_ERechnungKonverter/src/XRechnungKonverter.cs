@@ -64,6 +64,8 @@ namespace ERechnungKonverter
             {
                 // Fresh values per run, so a NotValid result does not carry data from an earlier
                 // invoice.
+                if (XRechnungWorker.IsBusy)
+                    throw new InvalidOperationException("Conversion already running");
                 ResultValues = new EInvoiceValues();
                 OutputFolder = ResultFolder;
                 ReportFolder = ErrorReportFolder;

@@ -63,6 +63,8 @@ namespace ERechnungKonverter
             {
                 // A fresh result object per run keeps values from a previous invoice out of this
                 // run's Completed event.
+                if (ZUGFeRDWorker.IsBusy)
+                    throw new InvalidOperationException("Conversion already running");
                 ResultValues = new EInvoiceValues();
                 OutputFolder = ResultFolder;
                 ReportFolder = ErrorReportFolder;
@@ -175,6 +177,7 @@ namespace ERechnungKonverter
                     // failure.
                     if (XRechnungKonverter.CheckValidationResult(xmlFileName, validationFile, ref xType) == EInvoiceValues.ConvertResult.NotValid)
                     {
+                        Result = EInvoiceValues.ConvertResult.NotValid;
                         File.Delete(validationFile);
                         string reportValidate = Path.Combine(ReportFolder, Path.GetFileNameWithoutExtension(FilePath) + "-report.html");
                         // An older report with the same name is deleted first because File.Move
