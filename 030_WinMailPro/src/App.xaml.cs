@@ -42,6 +42,7 @@ public partial class App : Application
 
     // only one Instance of the App should run
     static Mutex _mutex;
+    static bool _ownsMutex;
 
     // if Programm is started via windows 
     public bool OpenUI = false;
@@ -85,6 +86,7 @@ public partial class App : Application
         catch (Exception ex)
         {
             MessageBox.Show(ex.ToString(), "Fehler beim Initialisieren");
+            Shutdown();
         }
     }
 
@@ -104,6 +106,7 @@ public partial class App : Application
         // allow a single instance
         bool isNew;
         _mutex = new Mutex(true, appName, out isNew);
+        _ownsMutex = isNew;
         if (!isNew)
         {
             foreach (var process in Process.GetProcessesByName(appName))
@@ -235,7 +238,10 @@ public partial class App : Application
             _host.Dispose();
             _host = null;
         }
-        _mutex?.ReleaseMutex();
+        if (_ownsMutex)
+        {
+            _mutex?.ReleaseMutex();
+        }
     }
 
     private void OnDispatcherUnhandledException(object sender, DispatcherUnhandledExceptionEventArgs e)
