@@ -17,7 +17,7 @@ namespace WinMailPro.Models;
 /// Builds the main page view models from the mail detection service and the saved per-user
 /// settings.
 /// </summary>
-public class MainPageModel
+public partial class MainPageModel
 {
 
     private FirmenRepository _firmenRepository;
