@@ -158,8 +158,8 @@ namespace WinMailPro.Service
             var (folders, error) = _outlookHandler.GetAllMailFolders();
             if (error is not null || folders == null)
             {
-                _iLogger.LogCritical(error.Exception, error.ErrorType.ToString() + ": " + error.Exception.Message);
-                MessageBox.Show($"Fehler beim abrufen von Outlook\n\n{error.Exception.Message}\n\n{error.Exception.InnerException?.Message}", "WinMailPro - Fehler", MessageBoxButton.OK, MessageBoxImage.Error);
+                _iLogger.LogCritical(error?.Exception, error?.ErrorType.ToString() + ": " + error?.Exception?.Message);
+                MessageBox.Show($"Fehler beim abrufen von Outlook\n\n{error?.Exception?.Message}\n\n{error?.Exception?.InnerException?.Message}", "WinMailPro - Fehler", MessageBoxButton.OK, MessageBoxImage.Error);
                 return new List<Folder>();
             }
             return folders;
@@ -190,10 +190,17 @@ namespace WinMailPro.Service
                 }
                 // Settings are read every cycle, so changes to look-back weeks or selected
                 // delimiters apply on the next pass.
-                await DetectAndHandleEmails(IntWeeksToTimeSpan(_lookBackWeeksSelected), _selectedDelimiters);
-                if (olUeberwachungCounter % _olFolderSampleRateInMin == 0)
+                try
                 {
-                    await SyncMailsInOLFolder();
+                    await DetectAndHandleEmails(IntWeeksToTimeSpan(_lookBackWeeksSelected), _selectedDelimiters);
+                    if (olUeberwachungCounter % _olFolderSampleRateInMin == 0)
+                    {
+                        await SyncMailsInOLFolder();
+                    }
+                }
+                catch (Exception ex)
+                {
+                    _iLogger.LogError(ex, "Error during email detection cycle: " + ex.Message);
                 }
 
                 if (_emailDetectionRunning == false) { return; }
