@@ -55,7 +55,7 @@ namespace Dravitia.GAEB.Validation.GAEBXML
             new OriginalXsdNamespace("GAEB_DA_XML_84P_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA84P/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
             new OriginalXsdNamespace("GAEB_DA_XML_84Z_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA84Z/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
             new OriginalXsdNamespace("GAEB_DA_XML_84_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA84/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
-            new OriginalXsdNamespace("GAEB_DA_XML_85_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA83/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
+            new OriginalXsdNamespace("GAEB_DA_XML_85_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA85/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
             new OriginalXsdNamespace("GAEB_DA_XML_86ZE_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA86ZE/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
             new OriginalXsdNamespace("GAEB_DA_XML_86ZR_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA86ZR/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
             new OriginalXsdNamespace("GAEB_DA_XML_86_3.2_2012-01.xsd", "http://www.gaeb.de/GAEB_DA_XML/DA86/3.2", "GAEB_DA_XML_00_3.2_2012-01_Lib.xsd", "3.2.3 - 2012-01"),
