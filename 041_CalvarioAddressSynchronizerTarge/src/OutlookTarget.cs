@@ -145,8 +145,9 @@ namespace Calvario.AddressSynchronizer.Target.Outlook
       }
       catch (Exception ex)
       {
-        // Errors are swallowed here, so CreateOrUpdate never sees them in its per-contact list.
+        // Errors are logged here and rethrown, so CreateOrUpdate collects them in its per-contact list.
         Logger.Error(ex, nameof(CreateContact));
+        throw;
       }
     }
 
@@ -202,6 +203,7 @@ namespace Calvario.AddressSynchronizer.Target.Outlook
       catch (Exception ex)
       {
         Logger.Error(ex, nameof(UpdateContact));
+        throw;
       }
     }
 
