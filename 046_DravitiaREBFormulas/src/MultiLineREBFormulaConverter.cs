@@ -451,7 +451,7 @@ namespace Dravitia.REB.Formulas
         }
 
         /// <summary>
-        /// Root mean square of every present value: 3 and 4 give "sqrt(3^2+4^2/2)".
+        /// Root mean square of every present value: 3 and 4 give "sqrt((3^2+4^2)/2)".
         /// </summary>
         private static string ConvertFormulaNumber32(List<REBFormula> formulas)
         {
@@ -489,7 +489,7 @@ namespace Dravitia.REB.Formulas
                 .Select(v => $"{v}^2")
                 .Aggregate((c, n) => $"{c}+{n}");
 
-            return $"sqrt({sum}/{allValues.Count})";
+            return $"sqrt(({sum})/{allValues.Count})";
         }
     }
 }

@@ -26,6 +26,14 @@ namespace CS.Tests.DravitiaREBFormulas
             Assert.Equal(line, RowSerializer.SerializeRow(row));
         }
 
+        [Fact]
+        public void Formula32IsTheRootMeanSquareOfAllValues()
+        {
+            var rows = new System.Collections.Generic.List<REBFormula> { new REBFormula { FormulaNumber = 32, Value1 = new REBNumericalOrAddress("3"), Value2 = new REBNumericalOrAddress("4") } };
+            var calculation = new Calculation { Formula = MultiLineREBFormulaConverter.ToSingleLineCalculationFormula(rows) };
+            Assert.Equal(3.535534m, decimal.Round(calculation.Result, 6));
+        }
+
         [Theory]
         [InlineData(null, false, "0001A0")]
         [InlineData("0003C1", false, "0003D0")]
