@@ -75,8 +75,9 @@ namespace Dravitia.REB.Formulas.Utilities
                                 // Replace also hits every other occurrence of the same token.
                                 // Results are written invariant so that the decimal separator
                                 // stays a dot.
-                                calculation.Formula = calculation.Formula.Replace(
-                                    match.ToString(),
+                                calculation.Formula = Regex.Replace(
+                                    calculation.Formula,
+                                    @"(?<!\d)" + Regex.Escape(match.ToString()) + @"(?!\d)",
                                     referencedCalculation.Result.ToString(CultureInfo.InvariantCulture));
                                 if (calculation.Formula != originalFormula)
                                 {
