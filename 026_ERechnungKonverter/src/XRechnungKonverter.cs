@@ -103,10 +103,9 @@ namespace ERechnungKonverter
                     return false;
 
                 Logger.Debug(Result.ToString(), MethodBase.GetCurrentMethod().Name);
-                // A one-part version such as "17" has no second dot part, so the index below
-                // throws and the check returns false.
                 var s = Result.ToString().Split('\r')[0].Split(' ')[2].Replace("\"", "");
-                var version = s.Split('.')[0] + "." + s.Split('.')[1];
+                var parts = s.Split('.');
+                var version = parts.Length > 1 ? parts[0] + "." + parts[1] : parts[0];
                 var dVer = double.Parse(version, CultureInfo.InvariantCulture);
                 if (dVer >= 1.8)
                     return true;

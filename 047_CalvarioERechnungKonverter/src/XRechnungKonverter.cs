@@ -150,7 +150,8 @@ namespace Calvario.ERechnungKonverter
                 {
                     Logger.LogDebug(sb.ToString(), MethodBase.GetCurrentMethod().Name);
                     String stu = sb.ToString().Split('\r')[0].Split(' ')[2].Replace("\"", "");
-                    double dou = double.Parse(stu.Split('.')[0] + "." + stu.Split('.')[1], System.Globalization.CultureInfo.InvariantCulture);
+                    String[] parts = stu.Split('.');
+                    double dou = double.Parse(parts.Length > 1 ? parts[0] + "." + parts[1] : parts[0], System.Globalization.CultureInfo.InvariantCulture);
                     if (dou >= 11)
                     {
                         return true;
