@@ -106,7 +106,7 @@ namespace Calvario.ERechnungKonverter
                 // Clears files left over from the previous run before the worker starts.
                 // Subfolders are left in place.
                 DirectoryInfo tempPath = new DirectoryInfo(GetZugferdTempPath());
-                if (tempPath.Exists)
+                if (tempPath.Exists && !ZUGFeRDWorker.IsBusy)
                 {
                     // Temp-Dateien löschen
                     foreach (FileInfo f in tempPath.GetFiles())
