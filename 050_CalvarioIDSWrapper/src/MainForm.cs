@@ -23,8 +23,12 @@ public partial class MainForm : Form
         this.commandLineArguments = commandLineArguments;
         InitializeComponent();
         // Started without await so the constructor can return; it resumes on the UI thread once
-        // WebView2 is ready, and exceptions from it are not observed here.
-        InitializeAsync();
+        // WebView2 is ready, and a failure is logged and ends the process with code 1.
+        InitializeAsync().ContinueWith(t =>
+        {
+            logger.LogError("Initialization failed: {Ex}", t.Exception?.GetBaseException().Message);
+            Environment.Exit(1);
+        }, CancellationToken.None, TaskContinuationOptions.OnlyOnFaulted, TaskScheduler.Default);
     }
 
     private async Task InitializeAsync()
@@ -57,6 +61,7 @@ public partial class MainForm : Form
 
     private async void WebResourceRequestedHandler(object sender, CoreWebView2WebResourceRequestedEventArgs e)
     {
+        var deferral = e.GetDeferral();
         try
         {
             var uri = e.Request.Uri;
@@ -94,6 +99,10 @@ public partial class MainForm : Form
         {
             logger.LogError("Unexpected error in WebResourceRequestedHandler: {Ex}", ex.Message);
             throw;
+        }
+        finally
+        {
+            deferral.Complete();
         }
     }
 
