@@ -10,7 +10,7 @@ public class ExcelWorker
             IWorkbook workbook;
             // The source stream closes once the workbook is loaded, so the file is no longer held
             // open during the save.
-            using (var fileStream = new FileStream(inputExcelFilePath, FileMode.Open))
+            using (var fileStream = new FileStream(inputExcelFilePath, FileMode.Open, FileAccess.Read))
             {
                 workbook = excelEngine.Excel.Workbooks.Open(fileStream);
             }
