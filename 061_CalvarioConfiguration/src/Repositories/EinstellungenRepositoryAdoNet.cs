@@ -63,9 +63,9 @@ namespace Calvario.Configuration.Repositories
         public Einstellungen GetByEinstellungUserId(string einstellung, string userId)
         {
             // The table name is built from the database name, e.g. "XPAS" gives
-            // XPAS_Einstellungen; values go in as parameters. LIKE treats % and _ in the setting
-            // name as wildcards, and a composed key always contains _.
-            var sql = $"SELECT * FROM {_DbName}_Einstellungen WHERE ([Einstellung] LIKE @Einstellung" +
+            // XPAS_Einstellungen; values go in as parameters. The setting name is compared
+            // exactly, so % and _ in it have no special meaning.
+            var sql = $"SELECT * FROM {_DbName}_Einstellungen WHERE ([Einstellung] = @Einstellung" +
                 (string.IsNullOrEmpty(einstellung) ? " OR [Einstellung] IS NULL)" : ")") +
                 " AND  ([UserID] = @UserID" +
                 (string.IsNullOrEmpty(userId) ? " OR [UserID] IS NULL)" : ")");

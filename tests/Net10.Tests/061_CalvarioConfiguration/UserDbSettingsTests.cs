@@ -110,6 +110,17 @@ namespace Net10.Tests.Part061
         }
 
         [Fact]
+        public void SettingNames_AreComparedExactly()
+        {
+            // the composed key "Export_Pfad" must not find and overwrite the setting "ExportXPfad"
+            ISettings settings = Settings(SettingsDb.XPASGLOBAL, UserScope.None);
+            settings.WriteSetting("ExportXPfad", "b", UserScope.None);
+            settings.WriteSetting("Export", "Pfad", "a", UserScope.None);
+            Assert.True(settings.TryReadSetting("ExportXPfad", out string value));
+            Assert.Equal("b", value);
+        }
+
+        [Fact]
         public void ReadWithoutScope_TakesTheUserBeforeMachineAndEveryone()
         {
             var settings = Settings(SettingsDb.GlobalSettings, UserScope.OP);
