@@ -28,7 +28,7 @@ public partial class EditorWindowViewModel : ObservableObject {
     /// </summary>
     public EditorWindowViewModel(string imagePath, byte[] imageData) {
         ImagePath = imagePath;
-        LoadImageAsync(imageData);
+        LoadImage(imageData);
     }
 
     private void LoadImage(string path) {
