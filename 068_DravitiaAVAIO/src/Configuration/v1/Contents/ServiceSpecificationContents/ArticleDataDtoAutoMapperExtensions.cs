@@ -19,7 +19,7 @@ namespace Dravitia.AVA.IO.Configuration.v1.Contents.ServiceSpecificationContents
                     // of the IO DTO represented the model's <LongText> property
                     // Only run this after the whole operation is finished, otherwise this could lead to duplicate mappings
                     if (dto.LongText == null && dto.HtmlLongText != null) {
-                        dest.HtmlLongText = dto.HtmlLongText;
+                        dest.LongText = dto.HtmlLongText;
                     }
                     else if (dto.LongText != null && dto.HtmlLongText == null) {
                         dest.LongText = dto.LongText;
