@@ -42,6 +42,19 @@ namespace CS.Tests.DravitiaAVAIO
         }
 
         [Fact]
+        public void PriceSettingsWithTheirTypeDefaultsSurviveJson()
+        {
+            var project = ReadSample();
+            project.PriceAccuracy = 0;
+            project.ForceStrictTotals = false;
+
+            var read = JsonHelper.DeserializeFromJson(project.ToJson());
+
+            Assert.Equal(0, read.PriceAccuracy);
+            Assert.False(read.ForceStrictTotals);
+        }
+
+        [Fact]
         public void GaebXmlProjectKeepsQuantitiesAndPricesThroughJson()
         {
             var read = JsonHelper.DeserializeFromJson(CalvarioGAEB.GaebServiceTests.ReadGaebXml(CalvarioGAEB.GaebServiceTests.PricedX83).ToJson());

@@ -4,6 +4,7 @@ using Dravitia.AVA.IO.Dto.v1.Contents;
 using Dravitia.AVA.IO.Dto.v1.Interfaces;
 using System;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.Linq;
 
 namespace Dravitia.AVA.IO.Dto.v1
@@ -18,7 +19,9 @@ namespace Dravitia.AVA.IO.Dto.v1
         /// These initializers are the values that apply when the JSON leaves a field out, because
         /// default-valued fields are dropped on write.
         /// </summary>
+        [DefaultValue(3)]
         public int PriceAccuracy { get; set; } = 3;
+        [DefaultValue(true)]
         public bool ForceStrictTotals { get; set; } = true;
         public PriceRoundingModeDto PriceRoundingMode { get; set; } = default(Dravitia.AVA.PriceRoundingMode).ConvertToDto();
     }
