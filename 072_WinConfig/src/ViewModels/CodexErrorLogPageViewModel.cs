@@ -46,7 +46,7 @@ public partial class CodexErrorLogPageViewModel : ObservableObject
 
     private ObservableCollection<Errorlog> FilterErrorlogs(string filterText)
     {
-        IEnumerable<Errorlog> data = _errorlogs;
+        IEnumerable<Errorlog> data = _errorlogs ?? Enumerable.Empty<Errorlog>();
 
 
         // Each space- or comma-separated term must match, so "A,B" keeps only logs containing
