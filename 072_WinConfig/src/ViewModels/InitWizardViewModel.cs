@@ -425,9 +425,12 @@ namespace WinConfig.ViewModels
             //hideAbgleich wird übergeben. Sollen die  Anzeigen / Abfragen nicht angez. werden, muss der Parameter hier initial true sein.
             //Sollen die Anzeigen / Abfragen bei einem nachträglichen Abgleich angezeigt werden, muss der Parameter false sein!
 
-            SelectedMandant.AbgleichCloud = true;
+            if (SelectedMandant != null)
+            {
+                SelectedMandant.AbgleichCloud = true;
 
-            _sichtenRepo.Update(SelectedMandant);
+                _sichtenRepo.Update(SelectedMandant);
+            }
 
             var firma = _firmaRepo.GetList().FirstOrDefault();
 
