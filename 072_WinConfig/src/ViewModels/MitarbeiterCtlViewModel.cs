@@ -127,7 +127,7 @@ public partial class MitarbeiterCtlViewModel : ObservableObject
         // Equal counts mean the full list is shown, so this switches back to active staff by
         // reloading from the service. Otherwise the full list is copied in. A search text typed
         // earlier is not applied again here.
-        if (Mitarbeiter.Count == FilteredMitarbeiter.Count)
+        if (Mitarbeiter.Count == (FilteredMitarbeiter?.Count ?? 0))
         {
             MitarbeiterLaden(KundeNr);
             MitarbeiterFilterButtonText = "Alle Mitarbeiter anzeigen";
