@@ -79,9 +79,9 @@ namespace AbgleichVelvelor.Lib.Utils
                             || (Nullable.GetUnderlyingType(destination.PropertyType) != null && Nullable.GetUnderlyingType(destination.PropertyType) == typeof(DateTimeOffset)))
                             {
                                 DateTime dt = (DateTime)kvp.Value;
-                                // A DateTime is read as local time, e.g. 12:00 in summer in UTC+2
+                                // A DateTime that is not UTC is read as local time, e.g. 12:00 in summer in UTC+2
                                 // becomes 12:00 +02:00.
-                                DateTimeOffset dto = new(dt, TimeZoneInfo.Local.GetUtcOffset(dt));
+                                DateTimeOffset dto = new(dt);
                                 destination.SetValue(objTo, dto, null);
                             }
                         }
