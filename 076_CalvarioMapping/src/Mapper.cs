@@ -24,10 +24,10 @@ namespace Calvario.Mapping{
             {
                 throw new ArgumentNullException(nameof(dicTo));
             }
-            // This copies every readable property, indexers included, and overwrites any existing
+            // This copies every readable property, indexers excluded, and overwrites any existing
             // keys of the same name. An exception thrown by a getter propagates, and the
             // dictionary may be left partly filled.
-            objFrom.GetType().GetProperties(bindingAttr).Where(pi => pi.CanRead).ToList().ForEach(pi => dicTo[pi.Name] = pi.GetValue(objFrom));
+            objFrom.GetType().GetProperties(bindingAttr).Where(pi => pi.CanRead && pi.GetIndexParameters().Length == 0).ToList().ForEach(pi => dicTo[pi.Name] = pi.GetValue(objFrom));
         }
         /// <summary>
         /// Maps from dictionary.
@@ -82,7 +82,7 @@ namespace Calvario.Mapping{
                         // The offset is the local zone's offset at that instant, so it follows
                         // daylight saving. A DateTime of kind Utc gets offset zero, since the
                         // DateTimeOffset constructor rejects any other offset for a Utc value.
-                        p.SetValue(objTo, new DateTimeOffset(val, TimeZoneInfo.Local.GetUtcOffset(val)));
+                        p.SetValue(objTo, new DateTimeOffset(val, val.Kind == DateTimeKind.Utc ? TimeSpan.Zero : TimeZoneInfo.Local.GetUtcOffset(val)));
                     }
                     //Convert DateTimeOffset to DateTime
                     else if (kvp.Value is DateTimeOffset && (p.PropertyType == typeof(DateTime) || Nullable.GetUnderlyingType(p.PropertyType) != null && Nullable.GetUnderlyingType(p.PropertyType) == typeof(DateTime)))

@@ -9,7 +9,7 @@ namespace Dokumentenmanagement.Utils
     public class Mapper
     {
         /// <summary>
-        /// Copies every readable property into the dictionary by name, overwriting existing keys;
+        /// Copies every readable property but indexers into the dictionary by name, overwriting existing keys;
         /// DeclaredOnly by default skips inherited properties.
         /// </summary>
         public static void Map(object objFrom, Dictionary<string, object> dicTo, BindingFlags bindingAttr = BindingFlags.Instance | BindingFlags.Public | BindingFlags.DeclaredOnly)
@@ -17,7 +17,7 @@ namespace Dokumentenmanagement.Utils
             if (objFrom == null) { throw new ArgumentNullException(nameof(objFrom)); }
             if (dicTo == null) { throw new ArgumentNullException(nameof(dicTo)); }
 
-            objFrom.GetType().GetProperties(bindingAttr).Where(pi => pi.CanRead).ToList().ForEach(pi =>
+            objFrom.GetType().GetProperties(bindingAttr).Where(pi => pi.CanRead && pi.GetIndexParameters().Length == 0).ToList().ForEach(pi =>
             {
                 dicTo[pi.Name] = pi.GetValue(objFrom, null);
             });

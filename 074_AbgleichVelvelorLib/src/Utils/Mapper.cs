@@ -18,7 +18,7 @@ namespace AbgleichVelvelor.Lib.Utils
             if (dicTo == null) throw new ArgumentNullException("dicTo");
 
             //map objFrom to dicTo
-            objFrom.GetType().GetProperties(bindingAttr).Where(pi => pi.CanRead).ToList().ForEach(pi =>
+            objFrom.GetType().GetProperties(bindingAttr).Where(pi => pi.CanRead && pi.GetIndexParameters().Length == 0).ToList().ForEach(pi =>
             {
                 // Existing keys are overwritten; with default flags only public instance
                 // properties declared on the runtime type are read, not inherited ones.
