@@ -96,8 +96,9 @@ namespace Dokumentenmanagement.DB {
             }
             // Result found in Database, remove if in Local Context
             else if (Entry(result).State == EntityState.Deleted) {
-                // An entity that is deleted in this context but not yet saved counts as not found.
-                result = null;
+                // An entity that is deleted in this context but not yet saved counts as not found;
+                // another match from the database or the added entities takes its place.
+                result = FindEntities(searchCondition).FirstOrDefault();
             }
 
             return result;

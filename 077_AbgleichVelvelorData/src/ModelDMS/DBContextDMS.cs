@@ -286,7 +286,7 @@ public class DBContextDMS : DbContext
         {
             //gelöschte Einträge herausfiltern
             if (Entry(entity).State == EntityState.Deleted)
-                entity = null;
+                entity = FindEntities(searchCondition).FirstOrDefault();
         }
 
         return entity;
