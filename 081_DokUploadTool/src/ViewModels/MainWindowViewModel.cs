@@ -158,6 +158,7 @@ namespace DokUploadTool.ViewModels
 
         private void RemoveDoks()
         {
+            var errors = new List<string>();
             foreach (var dokGuid in DokumentGUIDs)
             {
                 var mitarbeiterGUIDsByDokument = _dokuMan.GetMitarbeiterGUIDsByDokumentGUID(dokGuid);
@@ -166,17 +167,32 @@ namespace DokUploadTool.ViewModels
                 if (mitarbeiterGUIDsByDokument.Any(string.IsNullOrEmpty))
                 {
                     _dokuMan.DokumentEntfernenVonCodexAppProFuerAlle(dokGuid);
+                    if (!string.IsNullOrEmpty(_dokuMan.LastError))
+                    {
+                        errors.Add(_dokuMan.LastError);
+                        continue;
+                    }
                     // Mitarbeiters is unfiltered in this case, so all current employees of the
                     // company except the selection get the document.
                     var mitarbZuordnung = string.Join(",", Mitarbeiters.Except(SelectedMitarbeiters).Select(x => x.MitarbeiterGUID));
                     _dokuMan.DokumentUploadenZuCodexAppPro(dokGuid, mitarbZuordnung);
+                    if (!string.IsNullOrEmpty(_dokuMan.LastError))
+                    {
+                        errors.Add(_dokuMan.LastError);
+                    }
                 }
                 else
                 {
                     var mitarbZuordnung = string.Join(",", SelectedMitarbeiters.Select(x => x.MitarbeiterGUID));
                     _dokuMan.DokumentEntfernenVonCodexAppPro(dokGuid, mitarbZuordnung);
+                    if (!string.IsNullOrEmpty(_dokuMan.LastError))
+                    {
+                        errors.Add(_dokuMan.LastError);
+                    }
                 }
             }
+            if (errors.Count > 0)
+                MessageBox.Show((DokumentGUIDs.Count > 1 ? "Es konnten nicht alle Dokumente entfernt werden." : "Das Dokument konnte nicht entfernt werden.") + "\n\n" + errors[0], "Fehler beim Entfernen", MessageBoxButton.OK, MessageBoxImage.Error);
         }
     }
 }
