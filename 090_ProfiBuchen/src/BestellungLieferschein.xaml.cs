@@ -339,7 +339,16 @@ namespace ProfiBuchen
         public Stream DocumentStream
         {
             get { return _documentStream; }
-            set { _documentStream = value; OnPropertyChanged("DocumentStream"); }
+            set
+            {
+                var previous = _documentStream;
+                _documentStream = value;
+                OnPropertyChanged("DocumentStream");
+                if (previous != null && !ReferenceEquals(previous, value))
+                {
+                    previous.Dispose();
+                }
+            }
         }
 
         private ProjektDokument _aktDokument;
@@ -367,7 +376,7 @@ namespace ProfiBuchen
                 {
                     // The file is opened with FileMode.Open, so it has to exist at the returned
                     // path.
-                    DocumentStream = new FileStream(filename, FileMode.Open);
+                    DocumentStream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read);
 
                 }
                 else
