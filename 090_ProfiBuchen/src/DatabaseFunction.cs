@@ -95,8 +95,7 @@ namespace ProfiBuchen
 
         /// <summary>
         /// Returns accounts filtered by the Skontokonto bit, ordered by KontoNr. On any error the
-        /// rows read so far are returned and the connection may stay open, because Close is
-        /// skipped.
+        /// rows read so far are returned and the connection is closed.
         /// </summary>
         public List<DataModel_DatevKonten> GetAllKonten(bool Skontokonten)
         {
@@ -151,6 +150,7 @@ namespace ProfiBuchen
             }
             catch (Exception ex)
             {
+                conn?.Close();
                 Logger.Error(ex, System.Reflection.MethodBase.GetCurrentMethod().Name);
             }
             return retVal;
@@ -182,6 +182,7 @@ namespace ProfiBuchen
             }
             catch (Exception ex)
             {
+                connWD?.Close();
                 Logger.Error(ex, System.Reflection.MethodBase.GetCurrentMethod().Name);
             }
             return retVal;
@@ -473,6 +474,7 @@ namespace ProfiBuchen
             }
             catch (Exception ex)
             {
+                conn?.Close();
                 Logger.Error(ex, System.Reflection.MethodBase.GetCurrentMethod().Name);
             }
         }

@@ -166,6 +166,19 @@ namespace CS.Tests.ProfiBuchenTests
         }
 
         [Fact]
+        public void Lieferantensuche_NachEinemKontoOhneMwSt_FindetDenLieferanten()
+        {
+            var db = new DatabaseFunction(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1);
+            f.Execute("Velvelor001", "INSERT INTO OP_DatevKonten2 (KontoNr, Bezeichnung, MWSt, Skontokonto) VALUES ('3736', 'Skonto ohne Satz', NULL, 1)");
+            try
+            {
+                db.GetAllKonten(true);
+                Assert.Equal(new[] { "0070090" }, db.FindLieferantenByUStId("DE811122233"));
+            }
+            finally { f.Execute("Velvelor001", "DELETE FROM OP_DatevKonten2 WHERE KontoNr = '3736'"); }
+        }
+
+        [Fact]
         public void Verbuchen_XRechnung_WerteAusDerERechnung()
         {
             RuntimeHelpers.RunClassConstructor(typeof(CS.Tests.ERechnungKonverter.ERechnungKonverterTests).TypeHandle); // installs 047's Java tools
