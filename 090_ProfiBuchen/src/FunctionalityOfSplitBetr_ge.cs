@@ -82,7 +82,7 @@ namespace ProfiBuchen
 
         private void MwstChanged(object sender, EventArgs e)
         {
-            CalculateBeträge("Beide");
+            CalculateBeträge("Brutto");
         }
 
         public double OverallMwst

@@ -166,6 +166,16 @@ namespace CS.Tests.ProfiBuchenTests
         }
 
         [Fact]
+        public void Aufteilung_EigenerMwStSatzEinerZeile_BehaeltDieBetraege()
+        {
+            var split = new SplitBeträge(null) { Summe = 1190 };
+            split.Beträge[0].Bruttobetrag = 714;
+            split.AddNewBetrag();
+            split.Beträge[1].Mwst = 7;
+            Assert.Equal(new[] { 714.0, 476.0 }, split.Beträge.Select(b => Math.Round(b.Bruttobetrag, 2)));
+        }
+
+        [Fact]
         public void Lieferantensuche_NachEinemKontoOhneMwSt_FindetDenLieferanten()
         {
             var db = new DatabaseFunction(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1);
