@@ -348,6 +348,10 @@ namespace ProfiBuchen
                 // and the open file, so no document from the other list stays on screen.
                 if (this._showGebuchteRechnungen != value)
                 {
+                    if (this.DocumentStream != null)
+                    {
+                        this.DocumentStream.Close();
+                    }
                     this.DocumentStream = new MemoryStream();
                     this.GebuchteRechnung = null;
                     this.InvoiceFile = null;
@@ -388,6 +392,10 @@ namespace ProfiBuchen
                     {
                         this.xRechnungKonverter.StopAnalyse();
                     }
+                    if (this.zugferdKonverter.IsBusy == true)
+                    {
+                        this.zugferdKonverter.StopAnalyse();
+                    }
                     if (!this.Rechnungsprüfung)
                     {
                         this.DMSBezeichnung = "Eingangsrechnung";
@@ -400,6 +408,10 @@ namespace ProfiBuchen
                         Application.DoEvents();
                     }
                     while (this.xRechnungKonverter.IsBusy == true)
+                    {
+                        Application.DoEvents();
+                    }
+                    while (this.zugferdKonverter.IsBusy == true)
                     {
                         Application.DoEvents();
                     }
@@ -851,6 +863,12 @@ namespace ProfiBuchen
         private void ShowArchivPDF()
         {
             this.ShowHtml = false;
+            // The previous document is closed first, so its file is not kept locked.
+            if (this.DocumentStream != null)
+            {
+                this.DocumentStream.Close();
+            }
+            this.DocumentStream = new MemoryStream();
 
             if (this.GebuchteRechnung != null && !string.IsNullOrEmpty(this.GebuchteRechnung.ArchivDMSGUID))
             {
@@ -873,7 +891,7 @@ namespace ProfiBuchen
                     }
                     else
                     {
-                        this.DocumentStream = new FileStream(archivPDF, FileMode.Open);
+                        this.DocumentStream = new FileStream(archivPDF, FileMode.Open, FileAccess.Read, FileShare.Read);
                     }
                 }
                 else
@@ -2955,9 +2973,9 @@ namespace ProfiBuchen
             {
                 Logger.Error(ex, System.Reflection.MethodBase.GetCurrentMethod().Name);
             }
-            // Null on a read error. Callers read infos.SachbearbeiterNr right away and would
-            // throw, which ends the whole reload in the outer catch.
-            return null;
+            // Empty infos on a read error, so one unreadable info file does not stop the whole
+            // reload.
+            return new RechnungsprüfungsInfos();
         }
 
         /// <summary>

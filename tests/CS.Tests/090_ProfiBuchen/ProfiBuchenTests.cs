@@ -176,6 +176,16 @@ namespace CS.Tests.ProfiBuchenTests
         }
 
         [Fact]
+        public void Rechnungsliste_EineUnlesbareInfoDatei_ZeigtDieRechnungTrotzdem()
+        {
+            Rechnung("RE-0818.pdf", "RE-2026-0818");
+            Directory.CreateDirectory(Path.Combine(ordner, "ProfiBuchen"));
+            File.WriteAllText(Path.Combine(ordner, "ProfiBuchen", "RE-0818.info"), "{ kein JSON");
+            var vm = Vm(new List<string>());
+            Assert.Equal("RE-0818.pdf", Assert.Single(vm.InvoiceFiles).FileName);
+        }
+
+        [Fact]
         public void Lieferantensuche_NachEinemKontoOhneMwSt_FindetDenLieferanten()
         {
             var db = new DatabaseFunction(f.Sql.DataSource, SqlServerStandIn.User, SqlServerStandIn.Password, 1);
