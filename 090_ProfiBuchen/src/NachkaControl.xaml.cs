@@ -13,7 +13,7 @@ namespace ProfiBuchen {
       if (e.Key == Key.Delete) {
         var grid = (Syncfusion.UI.Xaml.Grid.SfDataGrid)sender;
         var mainvm = (MainVM)DataContext;
-        _ = (Projektbetrag)grid.SelectedItem;
+        var selected = (Projektbetrag)grid.SelectedItem;
 
         // The last remaining row is never deleted.
         if (mainvm.Nachkabeträge.Beträge.Count > 1) {
@@ -30,10 +30,9 @@ namespace ProfiBuchen {
             mainvm.Nachkabeträge.Beträge.Add(nullSuchbegriff.First());
           }
 
-          // Removes by the grid's selected index after the reordering above, so the removed row is
-          // the one at that position now, which need not be the row that was selected.
-          if (mainvm.Nachkabeträge.Beträge.ElementAtOrDefault(grid.SelectedIndex) != null) {
-            mainvm.Nachkabeträge.Beträge.RemoveAt(grid.SelectedIndex);
+          // Removes the row that was selected before the reordering above.
+          if (selected != null) {
+            mainvm.Nachkabeträge.Beträge.Remove(selected);
           }
         }
       }
