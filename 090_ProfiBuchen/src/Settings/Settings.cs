@@ -107,7 +107,7 @@ public class Settings
             // Takes a day of one or two digits and then a numeric month with a dot, or a German
             // month name with optional spaces, then a four- or two-digit year, e.g. "3.12.2023" or
             // "03. Dezember 23".
-            RegExes.Datum = @"(?i)(([0-9][0-9]|[0-9])[.]((([0-9]|0[0-9]|1[0-2])[.])|([ ]?(Jan(uar)?|Feb(r|ruar)?|März|April|Mai|Juni|Juli|Aug(ust)?|Sept(ember)?|Nov(ember)?|Dez(ember)?)[ ]?))([0-9]{4}|([0-9]){2}))";
+            RegExes.Datum = @"(?i)(([0-9][0-9]|[0-9])[.]((([0-9]|0[0-9]|1[0-2])[.])|([ ]?(Jan(uar)?|Feb(r|ruar)?|März|April|Mai|Juni|Juli|Aug(ust)?|Sept(ember)?|Okt(ober)?|Nov(ember)?|Dez(ember)?)[ ]?))([0-9]{4}|([0-9]){2}))";
         }
         if (string.IsNullOrEmpty(RegExes.DatumLabel1))
         {
