@@ -103,7 +103,7 @@ namespace ProfiBuchen
                         {
                             // Entries compare by parsed number, so "19,00" and "19.0" merge into
                             // one.
-                            if (value.ValueFormatted == parsedValue)
+                            if (value.ValueFormatted == double.Parse(parsedValue.ToString("0.00")))
                             {
                                 AddFragments(value, result.FoundTexts[0]);
 
