@@ -636,9 +636,9 @@ namespace Calvobex.GoogleMap.Data
 
             Point point = (Point)obj;
 
-            // Throws NullReferenceException after Clear has set LatLng to null, because Equals is
-            // called on the null LatLng.
-            return this.LatLng.Equals(point.LatLng);
+            // After Clear has set LatLng to null, a cleared point equals only another cleared
+            // point.
+            return object.Equals(this.LatLng, point.LatLng);
         }
 
         public override int GetHashCode()
