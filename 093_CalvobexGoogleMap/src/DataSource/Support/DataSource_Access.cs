@@ -152,9 +152,9 @@ namespace Calvobex.GoogleMap.DataSource.Support
                         if (ex is HttpRequestException)
                         {
                             // A connection failure marks the attempt for retry. If all three
-                            // attempts fail this way, success is returned as true with the
+                            // attempts fail this way, success is returned as false with the
                             // internet connection status.
-                            AReturnStatus.success = true;
+                            AReturnStatus.success = attempt < 2;
                             AReturnStatus.returnStatusEnum = ReturnStatusEnum.errorWithIternetConnection;
                         }
                         else
@@ -168,8 +168,7 @@ namespace Calvobex.GoogleMap.DataSource.Support
                     {
                         break;
                     }
-                    // The thread is blocked for 16 * 17 = 272 ms before the next attempt,
-                    // including after the third attempt.
+                    // The thread is blocked for 16 * 17 = 272 ms before the next attempt.
                     System.Threading.Thread.Sleep(16 * 17);
                 }
             }
