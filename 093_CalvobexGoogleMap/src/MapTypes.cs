@@ -9,7 +9,7 @@ namespace Calvobex.GoogleMap
     public enum EGeocoderLocationType { ROOFTOP, RANGE_INTERPOLATED, GEOMETRIC_CENTER, APPROXIMATE }
     public enum ETravelMode { Driving, Walking, Bicycling, Transit }
     public enum ETransitMode { Bus, Rail, Subway, Train, Tram }
-    public enum ETransitRoutePreference { FEWER_TRANSFERS, LESS_WALKING }
+    public enum ETransitRoutePreference { LESS_WALKING, FEWER_TRANSFERS }
     public enum ETrafficModel { BestGuess, Optimistic, Pessimistic }
     public enum EUnitSystem { Metric, Imperial }
     public enum EVehicleType { Bus, CableCar, CommuterTrain, Ferry, Funicular, GondolaLift, HeavyRail, HighSpeedTrain, IntercityBus, MetroRail, Monorail, Other, Rail, ShareTaxi, Subway, Tram, Trolleybus }

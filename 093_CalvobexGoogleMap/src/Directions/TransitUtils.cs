@@ -20,11 +20,14 @@ namespace Calvobex.GoogleMap.Directions
     }
 
     /// <summary>
-    /// Enum.Parse matches the C# member names, so it throws when given the upper-case names this
-    /// class writes out.
+    /// The upper-case names this class writes out are mapped back by their position in
+    /// RoutePreferenceNames; other values are parsed as the C# member names.
     /// </summary>
     internal static ETransitRoutePreference FromJavaScript(string preference)
     {
+      int index = Array.IndexOf(TransitUtils.RoutePreferenceNames, preference);
+      if (index >= 0)
+        return (ETransitRoutePreference) index;
       return (ETransitRoutePreference) Enum.Parse(typeof (ETransitRoutePreference), preference);
     }
   }
