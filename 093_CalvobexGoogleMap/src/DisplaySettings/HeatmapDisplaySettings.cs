@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Calvobex.GoogleMap.Features;
 using Calvobex.GoogleMap.GoogleData;
 
@@ -73,7 +74,7 @@ namespace Calvobex.GoogleMap.DisplaySettings
             if (base.Equals(obj) != true)
                 return false;
 
-            if (obj is HeatmapDisplaySettings heatmapDisplaySettings && Gradients == heatmapDisplaySettings.Gradients && Radius == heatmapDisplaySettings.Radius
+            if (obj is HeatmapDisplaySettings heatmapDisplaySettings && Gradients.SequenceEqual(heatmapDisplaySettings.Gradients) && Radius == heatmapDisplaySettings.Radius
                 && Opacity == heatmapDisplaySettings.Opacity)
                 return true;
 
