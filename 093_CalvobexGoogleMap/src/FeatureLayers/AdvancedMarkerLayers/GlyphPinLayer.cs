@@ -14,9 +14,9 @@ namespace Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers
     public sealed class GlyphPinLayer : FeatureLayer
     {
         private bool _showDescription = true;
-        private readonly bool _inspectable;
+        private bool _inspectable;
         private bool _clickable = true;
-        private readonly bool _doubleClickable;
+        private bool _doubleClickable;
         private bool _visible = true;
         private int _zIndex;
         private bool _draggable;
@@ -71,12 +71,14 @@ namespace Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers
             return _inspectable;
         }
         /// <summary>
-        /// Only the pins are updated; the layer's own value is not stored, so GetInspectable keeps
-        /// returning its initial value.
+        /// The layer's own value is stored and then every pin is updated, so GetInspectable
+        /// returns the new value.
         /// </summary>
         public async Task SetInspectableAsync(bool inspectable)
         {
             Handler.Invoke();
+
+            _inspectable = inspectable;
 
             for (var i = 0; i < Collection.Count; i++)
             {
@@ -105,11 +107,13 @@ namespace Calvobex.GoogleMap.FeatureLayers.AdvancedMarkerLayers
             return _doubleClickable;
         }
         /// <summary>
-        /// As with inspectable, the layer value is not stored and GetDoubleClickable is unaffected.
+        /// As with inspectable, the layer value is stored and GetDoubleClickable returns it.
         /// </summary>
         public async Task SetDoubleClickableAsync(bool doubleClickable)
         {
             Handler.Invoke();
+
+            _doubleClickable = doubleClickable;
 
             for (var i = 0; i < Collection.Count; i++)
             {
