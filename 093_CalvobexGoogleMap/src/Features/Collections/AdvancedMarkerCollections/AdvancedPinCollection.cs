@@ -294,7 +294,7 @@ namespace Calvobex.GoogleMap.Features.Collections.AdvancedMarkerCollections
             // stored and the local list stays in step with the page. The new pin's page index is
             // the current Count, which is the index later Set*Async calls use.
             await this.FeatureLayer.Webview.ExecuteAsync(
-                "CalvobexMap.layers.getById('{0}').setEvents({1}, {2}, {3}, {4}, " +
+                "CalvobexMap.layers.getById('{0}').addAdvancedMarker({1}, {2}, {3}, {4}, " +
                 "'{5}', '{6}', {7}, '{8}', " +
                 "{9}, {10}, {11}, " +
                 "{12}, {13}, {14}, " +
