@@ -74,10 +74,10 @@ namespace Calvobex.GoogleMap.Features
         #region Implements methods
 
         /// <summary>
-        /// Slot 1 takes priority when set, otherwise the default settings are used.
+        /// The slot for the current display mode is used when set, otherwise the default settings are used.
         /// </summary>
         internal FeatureDisplaySettings GetActiveDisplaySettings()
-            => !(displaySettings[1] is null) ? displaySettings[1] : displaySettings[0];
+            => GetDisplaySettingsOrDefault(DisplayMode);
         /// <summary>
         /// An empty slot for the requested mode falls back to slot 0, which may itself be null.
         /// </summary>
