@@ -2,6 +2,7 @@ using Calvobex.GoogleMap.JavaScript;
 using System.Threading.Tasks;
 using System;
 using System.Diagnostics;
+using System.Globalization;
 
 namespace Calvobex.GoogleMap.GeoData
 {
@@ -83,7 +84,7 @@ namespace Calvobex.GoogleMap.GeoData
 
 		public override string ToString()
 		{
-			return $"{Lat},{Lng}";
+			return FormattableString.Invariant($"{Lat},{Lng}");
 		}
 
 		#endregion
@@ -94,13 +95,13 @@ namespace Calvobex.GoogleMap.GeoData
 		{
 			// The values are captured before they are zeroed, so the script still receives the
 			// caller's coordinates while this instance reads 0, 0 afterwards.
-			var asset = Lat + "," + Lng;
+			var asset = Lat.ToString(CultureInfo.InvariantCulture) + "," + Lng.ToString(CultureInfo.InvariantCulture);
 			Lat = Lng = 0.0;
 			return GetInitializeScript(variableName, asset);
 		}
 		internal override string Initialize(uint mapId)
 		{
-			var asset = Lat + "," + Lng;
+			var asset = Lat.ToString(CultureInfo.InvariantCulture) + "," + Lng.ToString(CultureInfo.InvariantCulture);
 			Lat = Lng = 0.0;
 			return GetInitializeScript(Format.VariableName(WebMessageType.LatLng) + mapId, asset);
 		}
