@@ -156,15 +156,15 @@ namespace Calvobex.GoogleMap.GeoData
             SerializationCollection.Remove(this);
             // The south-west corner comes first and the north-east corner second; the script takes
             // them in that order.
-            var vert1 = _southWest.Lat + "," + _southWest.Lng;
-            var vert2 = _northEast.Lat + "," + _northEast.Lng;
+            var vert1 = FormattableString.Invariant($"{_southWest.Lat},{_southWest.Lng}");
+            var vert2 = FormattableString.Invariant($"{_northEast.Lat},{_northEast.Lng}");
             return GetInitializeScript(variableName, vert1, vert2);
         }
         internal override string Initialize(uint mapId)
         {
             SerializationCollection.Remove(this);
-            var vert1 = _southWest.Lat + "," + _southWest.Lng;
-            var vert2 = _northEast.Lat + "," + _northEast.Lng;
+            var vert1 = FormattableString.Invariant($"{_southWest.Lat},{_southWest.Lng}");
+            var vert2 = FormattableString.Invariant($"{_northEast.Lat},{_northEast.Lng}");
             return GetInitializeScript(Format.VariableName(WebMessageType.LatLngBounds) + mapId, vert1, vert2);
         }
         internal string Initialize()
