@@ -93,7 +93,7 @@ namespace Calvobex.GoogleMap.GeoData
 				var path1LatLngs = _latLngs;
 				var path2LatLngs = path._latLngs;
 				// Two empty paths are equal; only non-empty paths reach the element loops below.
-				if (path1LatLngs?.Count == path2LatLngs?.Count && path1LatLngs?.Count == 0) return true; // Both empty, so equal.
+				if (path1LatLngs?.Count == path2LatLngs?.Count && (path1LatLngs?.Count ?? 0) == 0) return true; // Both empty, so equal.
 
 				for (int i = 0, n = path1LatLngs.Count; i < n; ++i)
 				{
