@@ -21,7 +21,7 @@ var lib2 = await google.maps.importLibrary('core');
 var p1used = new lib2.Point({lon}, {lat});
 var mappoint = overlayView.p_op.fromDivPixelToLatLng(p1used);
 console.log('lat: ' + mappoint.lat() + ', lng: ' + mappoint.lng());
-var latLngObj = new google.maps.LatLng(mappoint.lat(), mappoint.lng());  
+var latLngObj = new google.maps.LatLng({lat}, {lon});  
 const point1 = overlayView.p_op.fromLatLngToDivPixel(latLngObj);
 var h=point1.x.toString() + ' ' + point1.y.toString();
 h;
