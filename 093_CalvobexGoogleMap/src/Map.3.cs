@@ -85,6 +85,7 @@ namespace Calvobex.GoogleMap
                     // The preview is written as PNG into the memory stream, which must stay open
                     // until EndInit has finished reading it.
                     await _webView2.CoreWebView2.CapturePreviewAsync(CoreWebView2CapturePreviewImageFormat.Png, stream);
+                    stream.Position = 0;
                     image = new BitmapImage();
                     image.BeginInit();
                     // OnLoad decodes the whole image during EndInit, which is required because the
