@@ -1,6 +1,7 @@
 using Calvobex.GoogleMap.Cultures;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace Calvobex.GoogleMap.Places
 {
@@ -74,16 +75,16 @@ namespace Calvobex.GoogleMap.Places
                 if (LocationBias.GetType() == typeof(PlaceLocationBiasCircleType))
                 {
                     PlaceLocationBiasCircleType type = LocationBias as PlaceLocationBiasCircleType;
-                    // Coordinates are joined with the current culture's number format, so a
-                    // culture with a decimal comma changes the text.
-                    result += "locationbias=circle:" + type.Radius.ToString() + "@" + type.Location.Latitude + ',' + type.Location.Longitude + "&";
+                    // Coordinates are joined with the invariant number format, so the
+                    // current culture does not change the text.
+                    result += "locationbias=circle:" + Convert.ToString(type.Radius, CultureInfo.InvariantCulture) + "@" + Convert.ToString(type.Location.Latitude, CultureInfo.InvariantCulture) + ',' + Convert.ToString(type.Location.Longitude, CultureInfo.InvariantCulture) + "&";
                 }
                 else if (LocationBias.GetType() == typeof(PlaceLocationBiasRectangleType))
                 {
                     PlaceLocationBiasRectangleType type = LocationBias as PlaceLocationBiasRectangleType;
                     // "%7C" is an encoded '|' between the two corners, and Two is written before
                     // One. Swapping them changes which corner comes first.
-                    result += "locationbias=rectangle:" + type.Two.Latitude + "," + type.Two.Longitude + "%7C" + type.One.Latitude + ',' + type.One.Longitude + "&";
+                    result += "locationbias=rectangle:" + Convert.ToString(type.Two.Latitude, CultureInfo.InvariantCulture) + "," + Convert.ToString(type.Two.Longitude, CultureInfo.InvariantCulture) + "%7C" + Convert.ToString(type.One.Latitude, CultureInfo.InvariantCulture) + ',' + Convert.ToString(type.One.Longitude, CultureInfo.InvariantCulture) + "&";
                 }
                 else if (LocationBias.GetType() == typeof(PlaceLocationBiasIpBiasType))
                 {
@@ -92,7 +93,7 @@ namespace Calvobex.GoogleMap.Places
                 else if (LocationBias.GetType() == typeof(PlaceLocationBiasCoordinatesType))
                 {
                     PlaceLocationBiasCoordinatesType type = LocationBias as PlaceLocationBiasCoordinatesType;
-                    result += "locationbias=point:" + type.Coordinates.Latitude + ',' + type.Coordinates.Longitude + "&";
+                    result += "locationbias=point:" + Convert.ToString(type.Coordinates.Latitude, CultureInfo.InvariantCulture) + ',' + Convert.ToString(type.Coordinates.Longitude, CultureInfo.InvariantCulture) + "&";
                 }
                 else
                     throw new Exceptions.DataNotSupportedException("Type not found" + LocationBias.GetType().FullName);
