@@ -36,7 +36,7 @@ namespace Calvobex.GoogleMap.Places
 
             // The page function always receives two arguments: the request serialized with 0, and
             // null. Keep the array at this length and order when changing any call here.
-            await scriptInvoker.InvokeAsync("PlaceDetails", new object[] { request.Serialize(0), null });
+            await scriptInvoker.InvokeAsync("FindPlace", new object[] { request.Serialize(0), null });
         }
 
         /// <summary>
@@ -75,7 +75,7 @@ namespace Calvobex.GoogleMap.Places
             ensureReady();
             request.Validate();
 
-            await scriptInvoker.InvokeAsync("PlaceDetails", new object[] { request.Serialize(0), null });
+            await scriptInvoker.InvokeAsync("SearchPlace", new object[] { request.Serialize(0), null });
         }
 
         /// <summary>
@@ -88,7 +88,7 @@ namespace Calvobex.GoogleMap.Places
             ensureReady();
             request.Validate();
 
-            await scriptInvoker.InvokeAsync("PlaceAutocomplete", new object[] { request.Serialize(0), null });
+            await scriptInvoker.InvokeAsync("PlacesSearch", new object[] { request.Serialize(0), null });
         }
 
         /// <summary>
