@@ -31,7 +31,7 @@ namespace Dravitia.AVA.Converter.ToGAEB.GAEBXML
                 {
                     var textRow = new TextRow
                     {
-                        Address = _lastAddress.GetNewNextHigher(false),
+                        Address = _lastAddress = _lastAddress.GetNewNextHigher(false),
                         Text = textPart
                     };
                     yield return RowSerializer.SerializeRow(textRow);
@@ -47,14 +47,14 @@ namespace Dravitia.AVA.Converter.ToGAEB.GAEBXML
                 {
                     var textRow = new TextRow
                     {
-                        Address = _lastAddress.GetNewNextHigher(false),
+                        Address = _lastAddress = _lastAddress.GetNewNextHigher(false),
                         Text = formulaPart
                     };
                     yield return RowSerializer.SerializeRow(textRow);
                 }
                 var qtyRow = new QuantityTakeoffRow
                 {
-                    Address = _lastAddress.GetNewNextHigher(false),
+                    Address = _lastAddress = _lastAddress.GetNewNextHigher(false),
                     Formula = new FreeFormula
                     {
                         Content = calculation.Result.ToString(CultureInfo.InvariantCulture) + "="
@@ -76,7 +76,7 @@ namespace Dravitia.AVA.Converter.ToGAEB.GAEBXML
                 {
                     var textRow = new TextRow
                     {
-                        Address = _lastAddress.GetNewNextHigher(false),
+                        Address = _lastAddress = _lastAddress.GetNewNextHigher(false),
                         Text = formulaPart
                     };
                     yield return RowSerializer.SerializeRow(textRow);
