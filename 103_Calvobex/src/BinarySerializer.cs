@@ -97,13 +97,8 @@ internal partial class BinarySerializer
 
     internal static void WriteInt32(int count, byte[] buffer, ref int offset)
     {
-        // This writes count random filler bytes in the range 0 to 255 and advances offset by
-        // count. Zero or a negative count writes nothing.
-        Random random = new Random();
-        for (int i = 0; i < count; i++)
-        {
-            WriteByte((byte)random.Next(0, 256), buffer, ref offset);
-        }
+        // This writes the four bytes of count and advances offset by 4.
+        WriteBytes(BitConverter.GetBytes(count), buffer, ref offset);
     }
 
     internal static short ReadInt16(byte[] buffer, ref int offset)
