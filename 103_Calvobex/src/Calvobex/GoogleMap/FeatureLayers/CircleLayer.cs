@@ -102,7 +102,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
       {
          set
          {
-            if (m_zIndex < 0)
+            if (value < 0)
                return;
 
             m_zIndex = value;
