@@ -163,7 +163,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
 		{
 			set
 			{
-				if (zIndex < 0) return;
+				if (value < 0) return;
 				zIndex = value;
 
 				// With no pins there is nothing to notify, but the new value is still kept for

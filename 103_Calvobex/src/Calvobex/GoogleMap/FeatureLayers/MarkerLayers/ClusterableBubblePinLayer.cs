@@ -96,9 +96,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         public int ZIndex
         {
             set {
-                // The check reads the stored value before the new one is assigned, so once the
-                // stored value is negative every later set returns early.
-                if(_zIndex < 0) {
+                if(value < 0) {
                     return;
                 }
                 _zIndex = value;

@@ -74,7 +74,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers {
         public int ZIndex {
             get => zIndex;
             set {
-                if (zIndex < 0) {
+                if (value < 0) {
                     return;
                 }
                 zIndex = value;
