@@ -136,9 +136,8 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         {
             set
             {
-                // The guard checks the stored zIndex, not the incoming value, so a negative value
-                // can be stored once; after that every later assignment is ignored.
-                if (this.zIndex < 0)
+                // A negative incoming value is ignored and the stored index stays.
+                if (value < 0)
                 {
                     return;
                 }
