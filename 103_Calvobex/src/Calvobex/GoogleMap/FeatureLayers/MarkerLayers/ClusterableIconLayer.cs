@@ -128,12 +128,12 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
 
             set
             {
-                if (_zIndex < 0)
+                if (value < 0)
                 {
                     return;
                 }
 
-                // On a non-negative stored value, the new value is stored even when no icons
+                // On a non-negative new value, the new value is stored even when no icons
                 // exist, so it is still held on the layer.
                 int zindex = value;
 
