@@ -127,7 +127,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
             get => zIndex;
             set
             {
-                if (zIndex < 0)
+                if (value < 0)
                 {
                     return;
                 }
