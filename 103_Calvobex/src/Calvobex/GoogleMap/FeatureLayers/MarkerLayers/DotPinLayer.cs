@@ -109,10 +109,10 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// </summary>
         public int ZIndex
         {
-            // The guard tests the stored zIndex, not the incoming value.
+            // The guard tests the incoming value, so a negative stacking order is ignored.
             set
             {
-                if (zIndex < 0)
+                if (value < 0)
                 {
                     return;
                 }
