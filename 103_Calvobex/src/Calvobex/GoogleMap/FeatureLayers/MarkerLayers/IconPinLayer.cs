@@ -88,7 +88,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
             get { return _zIndex; }
             set
             {
-                if (_zIndex < 0)
+                if (value < 0)
                 {
                     return;
                 }
