@@ -78,7 +78,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// </summary>
         /// <value>The z index.</value>
         public int ZIndex {get => _zIndex;set 
-				{if (_zIndex < 0) return;
+				{if (value < 0) return;
 			// The stored value is written before the loop, so each pin gets the same value that
 			// the getter returns.
 			_zIndex = value;
