@@ -102,10 +102,8 @@ namespace Calvobex.GoogleMap.FeatureLayers
             get { return this.mZIndex; }
             set
             {
-                // The guard reads the stored zIndex, not the incoming value, so a negative value
-                // is accepted and stored; once the stored value is negative, every later set is
-                // ignored.
-                if (this.mZIndex < 0)
+                // A negative incoming value is ignored, leaving the current zIndex as it was.
+                if (value < 0)
                 {
                     return;
                 }

@@ -76,9 +76,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             set
             {
-                // The guard tests the stored _ZIndex, not the incoming value, so a negative value
-                // is accepted and passed to every line.
-                if (_ZIndex < 0)
+                if (value < 0)
                     return;
                 _ZIndex = value;
 
