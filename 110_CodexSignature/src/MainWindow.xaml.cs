@@ -107,7 +107,7 @@ namespace CodexSignature
                 CodexSignatureAPI.CodexSignatureAPI.SignaturfeldAnTextstelleErsetzen(FindTextString, FieldPosition, Filename);
                 // In command-line mode the window never stays open; it closes once the field has
                 // been placed.
-                this.Close();
+                this.Loaded += (sender, e) => this.Close();
             }
         }
 
