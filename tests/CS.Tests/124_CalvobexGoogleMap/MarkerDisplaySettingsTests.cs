@@ -58,6 +58,7 @@ namespace CS.Tests.CalvobexGoogleMap
             Assert.Equal(written, File.GetLastWriteTimeUtc(path));
             Assert.NotEqual(path, PointIconDrawingUtility.GetIconPath(look, _root, "P2"));
             Assert.NotEqual(path, PointIconDrawingUtility.GetIconPath(new BallPinDisplaySettings { FillColor = CalvobexColor.Red }, _root, "P1"));
+            Assert.NotEqual(path, PointIconDrawingUtility.GetIconPath(new BallPinDisplaySettings { FillColor = CalvobexColor.Orange, Size = EMarkerSize.S36, TextPosition = EMarkerTextPosition.CM }, _root, "P1"));
         }
     }
 }

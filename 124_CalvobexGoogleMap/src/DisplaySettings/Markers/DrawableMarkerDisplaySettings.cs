@@ -67,21 +67,21 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
         }
 
         /// <summary>
-        /// Compares only size and border colour; derived classes that override Equals decide which
-        /// other fields count.
+        /// Compares size, border colour and text position on top of the base fields; derived classes
+        /// that override Equals decide which other fields count.
         /// </summary>
         public override bool Equals(object obj)
         {
             return !(obj is DrawableMarkerDisplaySettings ds)
                 ? false
-                : Size == ds.Size && BorderColor == ds.BorderColor;
+                : base.Equals(obj) && Size == ds.Size && BorderColor == ds.BorderColor && TextPosition == ds.TextPosition;
         }
 
         public override int GetHashCode()
         {
             // The hash feeds the marker cache file name through GetIconPath. Any field that
             // changes the drawn image must change this value, or a stale file is reused.
-            return base.GetHashCode() ^ Size.GetHashCode() ^ BorderColor.GetHashCode();
+            return base.GetHashCode() ^ Size.GetHashCode() ^ BorderColor.GetHashCode() ^ TextPosition.GetHashCode();
         }
 
         public override string ToString()
