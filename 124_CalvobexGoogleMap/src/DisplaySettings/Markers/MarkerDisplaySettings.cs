@@ -41,9 +41,9 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
 
         public override bool Equals(object obj)
         {
-            // Equal when the fill colours match; derived classes add their own fields to the
-            // comparison.
-            return !(obj is MarkerDisplaySettings ds) ? false : FillColor == ds.FillColor;
+            // Equal when the feature types and fill colours match; derived classes add their own
+            // fields to the comparison.
+            return !(obj is MarkerDisplaySettings ds) ? false : base.Equals(obj) && FillColor == ds.FillColor;
         }
 
         public override int GetHashCode()

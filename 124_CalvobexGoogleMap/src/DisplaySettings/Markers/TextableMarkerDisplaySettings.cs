@@ -76,7 +76,8 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
         {
             return !(obj is TextableMarkerDisplaySettings ds) 
                 ? false
-                : TextFontFamily == ds.TextFontFamily
+                : base.Equals(obj)
+                    && TextFontFamily == ds.TextFontFamily
                     && TextFontSize == ds.TextFontSize
                     && TextFontStyle == ds.TextFontStyle
                     && TextColor == ds.TextColor;
