@@ -26,9 +26,9 @@ namespace WinMail.Host
                 stepDescription = "Sicherstellen, dass nur eine Programm-Instanz läuft";
 
                 const string mutexName = "WinMail.Host";
-                // The mutex is never stored or released, and initial ownership is requested, so a
+                // The mutex is kept alive until shutdown and never released, and initial ownership is requested, so a
                 // second process sees createdNew false while this one runs.
-                _ = new System.Threading.Mutex(true, mutexName, out bool createdNew);
+                var instanceMutex = new System.Threading.Mutex(true, mutexName, out bool createdNew);
 
                 if (!createdNew)
                 {
@@ -99,6 +99,7 @@ namespace WinMail.Host
 
                 stepDescription = "Herunterfahren des Hosts";
                 host.Close();
+                GC.KeepAlive(instanceMutex);
             }
             catch (Exception ex)
             {
