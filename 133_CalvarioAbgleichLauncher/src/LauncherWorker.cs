@@ -105,11 +105,12 @@ namespace Calvario.AbgleichLauncher
 			return;
 		  }
 		  // The wait is computed from the stored time, e.g. 90 s left gives a delay of 90000 ms.
-		  await Task.Delay((int)(naechsterAbgleich - DateTime.Now).TotalMilliseconds);
+		  await Task.Delay((int)Math.Min((naechsterAbgleich - DateTime.Now).TotalMilliseconds, int.MaxValue));
 		}
 		catch (Exception ex)
 		{
 		  _logger.LogError(ex, "Fehler in LauncherWorker.OnWaitUntilSyncStart");
+		  await Task.Delay(30 * 1000);
 		}
     }
 
@@ -126,6 +127,7 @@ namespace Calvario.AbgleichLauncher
 		catch (Exception ex)
 		{
 		  _logger.LogError(ex, "Fehler in LauncherWorker.OnStartSync");
+		  await Task.Delay(30 * 1000);
 		}
     }
     
