@@ -338,7 +338,15 @@ namespace Calvario.OutlookConnector
 			{
 				var currentDirName = dirs[i];
 
-				folder = folder.Folders[currentDirName] as Microsoft.Office.Interop.Outlook.Folder;
+				try
+				{
+					folder = folder.Folders[currentDirName] as Microsoft.Office.Interop.Outlook.Folder;
+				}
+				catch (Exception ex)
+				{
+					_logger.LogWarning("{ErrorMessage}", ex.GetErrMsg());
+					folder = null;
+				}
 			}
 
 			if (folder == null)
@@ -429,7 +437,7 @@ namespace Calvario.OutlookConnector
 			{
 				// Mails without subject, entry ID or sender address are skipped silently, without
 				// an error entry.
-				if (olMailItem.Subject != null && olMailItem.EntryID != null && olMailItem.Sender.Address != null)
+				if (olMailItem.Subject != null && olMailItem.EntryID != null && olMailItem.Sender?.Address != null)
 				{
 					// A null filter accepts every mail; an invalid pattern throws per mail and is
 					// collected as an error instead of aborting the loop.
@@ -690,10 +698,14 @@ namespace Calvario.OutlookConnector
 			}
 
 			// The copy is first created in the source mail's folder, so this move re-runs the
-			// duplicate check against the target; its returned error is discarded, so a failed or
-			// skipped move still reports success and leaves the copy behind.
-			MoveMailToOLFolder(copy.EntryID, targetFolderID, lookbackTimespan);
-			return null;
+			// duplicate check against the target; its returned error is passed to the caller, and a
+			// failed or skipped move deletes the copy again.
+			OCError? moveError = MoveMailToOLFolder(copy.EntryID, targetFolderID, lookbackTimespan);
+			if (moveError != null)
+			{
+				copy.Delete();
+			}
+			return moveError;
 		}
 
 		public OCError MoveMailToOLFolder(string mailEntryId, string targetFolderID, TimeSpan lookBackTimeSpan)
