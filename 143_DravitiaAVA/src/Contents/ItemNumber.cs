@@ -174,13 +174,13 @@ namespace Dravitia.AVA.Contents
         private void Tiers_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
             // Removing a tier drops the identifier at the same index and rewrites the string with
-            // "." plus a trailing "." if incomplete.
+            // the used separator plus a trailing separator if incomplete.
             if (e.Action == NotifyCollectionChangedAction.Remove)
             {
                 if (Identifiers.Count > e.OldStartingIndex)
                 {
                     IdentifiersWriteable.RemoveAt(e.OldStartingIndex);
-                    StringRepresentation = string.Join(".", Identifiers) + (Identifiers.Count == ItemNumberSchema.Tiers.Count ? string.Empty : ".");
+                    StringRepresentation = string.Join(this.GetUsedSeparator().ToString(), Identifiers) + (Identifiers.Count == ItemNumberSchema.Tiers.Count ? string.Empty : this.GetUsedSeparator().ToString());
                 }
             }
             else if (e.Action == NotifyCollectionChangedAction.Add)
@@ -190,7 +190,7 @@ namespace Dravitia.AVA.Contents
                     // An inserted tier gets a zero-filled identifier of its length, so existing
                     // levels keep their positions.
                     IdentifiersWriteable.Insert(e.NewStartingIndex, new string('0', ItemNumberSchema.Tiers[e.NewStartingIndex].Length));
-                    StringRepresentation = string.Join(".", Identifiers) + (Identifiers.Count == ItemNumberSchema.Tiers.Count ? string.Empty : ".");
+                    StringRepresentation = string.Join(this.GetUsedSeparator().ToString(), Identifiers) + (Identifiers.Count == ItemNumberSchema.Tiers.Count ? string.Empty : this.GetUsedSeparator().ToString());
                 }
                 SetIdentifiersFromString();
             }
@@ -220,7 +220,7 @@ namespace Dravitia.AVA.Contents
                         }
                     }
                 }
-                StringRepresentation = string.Join(".", Identifiers) + (Identifiers.Count == ItemNumberSchema.Tiers.Count ? string.Empty : ".");
+                StringRepresentation = string.Join(this.GetUsedSeparator().ToString(), Identifiers) + (Identifiers.Count == ItemNumberSchema.Tiers.Count ? string.Empty : this.GetUsedSeparator().ToString());
                 SetIdentifiersFromString();
             }
             else
