@@ -98,8 +98,18 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
     public async void OnNavigatedTo(object? parameter)
     {
         IsBusy = true;
-        await MailsAbrufenAsync();
-        IsBusy = false;
+        try
+        {
+            await MailsAbrufenAsync();
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Fehler beim Abrufen der Mail-Anhänge");
+        }
+        finally
+        {
+            IsBusy = false;
+        }
     }
 
     public void OnNavigatedFrom()
@@ -147,8 +157,14 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
     private async Task OnMailsAbrufen()
     {
         IsBusy = true;
-        await MailsAbrufenAsync();
-        IsBusy = false;
+        try
+        {
+            await MailsAbrufenAsync();
+        }
+        finally
+        {
+            IsBusy = false;
+        }
     }
 
     private async Task MailsAbrufenAsync()
@@ -388,7 +404,7 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
                     mailAnhang.GespeichertAm = now;
                     mailAnhang.GespeichertVon = _appConfig.Benutzer;
                     // Each attachment is stored on its own, so on an exception the attachments
-                    // handled before it stay imported and only the current one is rolled back.
+                    // handled before it stay imported; the current one and those after it are rolled back.
                     await _mailAnhangService.UpdateMailAnhangAsync(mailAnhang);
                     MailAnhaenge.Remove(mailAnhang);
                 }
@@ -406,14 +422,17 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
             _logger.LogError(ex, message);
             MessageBox.Show($"{message}\n{ex.Message}", "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error);
 
-            // Only the attachment that failed loses its "Importiert" tag; earlier ones were
-            // already saved and recorded.
+            // The attachment that failed and those not yet handled lose their "Importiert" tag;
+            // earlier ones were already saved and recorded.
             if (mailAnhang != null)
             {
-                var mailItem = _outlookService.GetMailItemByEntryID(mailAnhang.MailEntryIDNeu);
-                if (mailItem != null)
+                foreach (var offen in mailAnhaenge.Skip(mailAnhaenge.IndexOf(mailAnhang)))
                 {
-                    _outlookService.RemoveCategoryAssignment(mailItem, "Importiert");
+                    var mailItem = _outlookService.GetMailItemByEntryID(offen.MailEntryIDNeu);
+                    if (mailItem != null)
+                    {
+                        _outlookService.RemoveCategoryAssignment(mailItem, "Importiert");
+                    }
                 }
             }
 
