@@ -61,7 +61,7 @@ namespace Calvario.Velvelor.UI.Views.Utils
                 {
 					// The grid's internal row index counts header rows, so it is resolved from the
 					// row's data item rather than read directly.
-					int rowIndex = GridIndexResolver.ResolveToRowIndex(DataGrid, gridCellInfo.RowData);
+					int rowIndex = DataRows.IndexOf(gridCellInfo.RowData as DataRow);
 					int colIndex = DataGrid.Columns.IndexOf(gridCellInfo.Column);
 
 					CellCoord focusedCell = new CellCoord(rowIndex, colIndex);
@@ -82,7 +82,7 @@ namespace Calvario.Velvelor.UI.Views.Utils
                     // Invalid coordinates are ignored silently, leaving focus where it was.
                     if (IsRowIndexValid(rowIndex) && IsColIndexValid(colIndex))
                     {
-						var rowColIndex = new RowColumnIndex(rowIndex, colIndex);
+						var rowColIndex = new RowColumnIndex(GridIndexResolver.ResolveToRowIndex(DataGrid, DataRows[rowIndex]), colIndex);
 						
 						// Move focus to the specified cell.
 						DataGrid.MoveCurrentCell(rowColIndex, scrollIntoView: true);
