@@ -110,6 +110,7 @@ namespace ERechnungExport
             }
             catch (Exception ex)
             {
+                connWD?.Close();
                 Logger.Error(ex, MethodBase.GetCurrentMethod()?.Name);
             }
 
@@ -140,14 +141,20 @@ namespace ERechnungExport
                     myCommand.Parameters.Add("@knr", System.Data.SqlDbType.NVarChar).Value = Nr.Trim();
 
                     conn.Open();
-                    using (SqlDataReader rdr = myCommand.ExecuteReader())
+                    try
                     {
-                        if (rdr.Read() && rdr[0] != null)
+                        using (SqlDataReader rdr = myCommand.ExecuteReader())
                         {
-                            retValue = rdr[0].ToString();
+                            if (rdr.Read() && rdr[0] != null)
+                            {
+                                retValue = rdr[0].ToString();
+                            }
                         }
                     }
-                    conn.Close();
+                    finally
+                    {
+                        conn.Close();
+                    }
                     // Returns "" when no row matches. Returns null for a null or empty Nr, or on
                     // any error.
                     return retValue;
