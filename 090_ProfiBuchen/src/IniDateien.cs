@@ -149,7 +149,7 @@ namespace ProfiBuchen
                 bool IniSectionFound = false;
                 bool settingFound = false;
                 int indexIniSectionEnd = 0;
-                string[] lines = File.ReadAllLines(filePath);
+                string[] lines = File.ReadAllLines(filePath, Encoding.Default);
 
                 // Überprüfen, ob Ini-File bereits den Abschnitt enthält, dort sich hinstellen und Value hinschreiben.
                 // Wenn der Abschnitt nicht vorhanden ist, gleich an letzter Stelle einsetzen
@@ -212,7 +212,7 @@ namespace ProfiBuchen
                     newArray[lines.Length] = "[" + KeyName + "]";
                     newArray[lines.Length + 1] = ValueName + "=" + Value;
                 }
-                File.WriteAllLines(filePath, newArray);
+                File.WriteAllLines(filePath, newArray, Encoding.Default);
             }
             catch (Exception ex)
             {

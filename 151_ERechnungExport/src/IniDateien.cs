@@ -127,7 +127,7 @@ namespace ERechnungExport
                 bool Keyfound = false;
                 bool Valuefound = false;
 
-                string[] lines = File.ReadAllLines(IniFileName);
+                string[] lines = File.ReadAllLines(IniFileName, System.Text.Encoding.Default);
                 // linecounter marks where a new entry goes. It starts at the end of the file and
                 // moves to the header of the following section if one exists.
                 int linecounter = lines.Length;
@@ -182,7 +182,7 @@ namespace ERechnungExport
                 }
                 // The whole file is rewritten in one call. On any error it is left unchanged and
                 // the error is only logged.
-                File.WriteAllLines(IniFileName, newLines);
+                File.WriteAllLines(IniFileName, newLines, System.Text.Encoding.Default);
             }
             catch (Exception ex)
             {
