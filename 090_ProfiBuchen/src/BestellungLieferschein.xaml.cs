@@ -191,9 +191,8 @@ namespace ProfiBuchen
                     if (this.CurrentPageTextbox.Value != null &&
                        this.CurrentPageTextbox.Value > 0 && this.pdfViewer.PageCount > 0)
                     {
-                        // The text box shows pages from 1, GoToPageAtIndex takes an index from 0:
-                        // typing 3 goes to index 2.
-                        this.pdfViewer.GoToPageAtIndex((int)this.CurrentPageTextbox.Value.Value - 1);
+                        // The text box and GoToPageAtIndex both count pages from 1.
+                        this.pdfViewer.GoToPageAtIndex((int)this.CurrentPageTextbox.Value.Value);
                     }
                 }
             }

@@ -256,9 +256,9 @@ namespace ERechnungExport
                 // zero and out-of-range values are ignored.
                 if ((!this.pageNrChangedByButtons) && (this.CurrentPageTextbox.Value != null) && (this.CurrentPageTextbox.Value > 0) && (this.CurrentPageTextbox.Value <= this.pdfViewer.PageCount))
                 {
-                    // The textbox counts pages from 1 and the viewer's index from 0, so page 3
-                    // goes to index 2.
-                    this.pdfViewer.GoToPageAtIndex((int)this.CurrentPageTextbox.Value - 1);
+                    // The textbox and the viewer's index both count pages from 1, so page 3
+                    // goes to index 3.
+                    this.pdfViewer.GoToPageAtIndex((int)this.CurrentPageTextbox.Value);
                 }
             }
             catch (Exception excep)
@@ -445,6 +445,9 @@ namespace ERechnungExport
             // handler from a previous view model.
             this.mainVM = (MainVM)this.DataContext;
             this.mainVM.LoadHTML += this.LoadHTMLFile;
+            this.mainVM.RefreshRechnungen -= this.RefreshGrid;
+            this.mainVM.RefreshRechnungen += this.RefreshGrid;
+            this.RefreshGrid(this, new EventArgs());
         }
         /// <summary>
         /// Handles the SelectionChanged event of the ListBox - start the application with the selected invoice
