@@ -104,7 +104,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
                 if(Collection.Count <= 0) {
                     return;
                 }
-                Collection.RemoveAt(_zIndex);
+                Collection.SetAllZIndex(_zIndex);
             }
         }
 

@@ -171,7 +171,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
             ClusterableBubblePinCollectionExtensions.SetInspectable(this, index, inspectable);
         }
 
-        internal void RemoveAt(int zIndex)
+        internal void SetAllZIndex(int zIndex)
         {
             this.Layer.Source.EnsureInitialized();
             if (zIndex < 0)
