@@ -169,7 +169,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
 				// With no pins there is nothing to notify, but the new value is still kept for
 				// later use.
 				if (Collection.Count <= 0) return;
-				Collection.NotifyIndexChanged(zIndex);
+				Collection.SetAllZIndex(zIndex);
 			}
 		}
 

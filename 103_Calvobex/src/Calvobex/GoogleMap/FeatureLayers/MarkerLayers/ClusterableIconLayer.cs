@@ -146,7 +146,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
 
                 // One call passes the stored value to the whole collection rather than to each
                 // icon.
-                this.Collection.NotifyIndexChanged(_zIndex);
+                this.Collection.SetAllZIndex(_zIndex);
             }
         }
         public bool Draggable

@@ -109,7 +109,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
             MarkerCollectionExtensions2.SetMarkerVisible(this, index, visible);
         }
 
-        internal void NotifyIndexChanged(int zIndex)
+        internal void SetAllZIndex(int zIndex)
         {
             Layer.Source.EnsureInitialized();
 

@@ -200,20 +200,18 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
         }
 
         /// <summary>
-        /// Only negative indexes are filtered here, with no upper-bound check. An index at or above
-        /// the icon count goes on to SetZIndex, so the caller must pass an index that is already in
-        /// range. A negative index is treated as "no position" and silently returns rather than
-        /// throwing.
+        /// Sets the z-index of every icon. A negative z-index is ignored and silently returns
+        /// rather than throwing.
         /// </summary>
-        internal void NotifyIndexChanged(int index)
+        internal void SetAllZIndex(int zIndex)
         {
             ((FeatureLayer)ClusterLayer).Source.VerifyAccess();
-            bool isNegative = index < 0;
+            bool isNegative = zIndex < 0;
             if (isNegative)
             {
                 return;
             }
-            ClusterableIconCollectionExtensions.SetZIndex(this, index);
+            ClusterableIconCollectionExtensions.SetZIndex(this, zIndex);
         }
 
         /// <summary>
