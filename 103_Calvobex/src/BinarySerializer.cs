@@ -95,10 +95,10 @@ internal partial class BinarySerializer
         WriteBytes(bytes, buffer, ref offset);
     }
 
-    internal static void WriteInt32(int count, byte[] buffer, ref int offset)
+    internal static void WriteInt32(int value, byte[] buffer, ref int offset)
     {
-        // This writes the four bytes of count and advances offset by 4.
-        WriteBytes(BitConverter.GetBytes(count), buffer, ref offset);
+        // This writes the four bytes of value and advances offset by 4.
+        WriteBytes(BitConverter.GetBytes(value), buffer, ref offset);
     }
 
     internal static short ReadInt16(byte[] buffer, ref int offset)
