@@ -109,8 +109,8 @@ namespace Calvobex.GoogleMap
 
         internal bool IsLoading
         {
-            get { return isDisposed; }
-            private set { isDisposed = value; }
+            get { return isLoading; }
+            private set { isLoading = value; }
         }
 
         internal SearchPanel OverlayState

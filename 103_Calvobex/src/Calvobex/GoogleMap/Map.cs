@@ -288,10 +288,10 @@ namespace Calvobex.GoogleMap
         string lastError;
 
         /// <summary>
-        /// Whether or not the <see cref="Map"/> has been disposed.
+        /// Whether or not the <see cref="Map"/> is still loading.
         /// </summary>
         [DebuggerBrowsable(DebuggerBrowsableState.Never)]
-        bool isDisposed;
+        bool isLoading;
 
         /// <summary>
         /// The <see cref="FeatureLayerCollection"/> belonging to the <see cref="Map"/>
