@@ -62,16 +62,16 @@ namespace ERechnungKonverter
         {
             try
             {
-                // Fresh values per run, so a NotValid result does not carry data from an earlier
-                // invoice.
+                // Throws while a run is still busy, before its values are replaced; that exception
+                // is only logged here and no event is raised.
                 if (XRechnungWorker.IsBusy)
                     throw new InvalidOperationException("Conversion already running");
+                // Fresh values per run, so a NotValid result does not carry data from an earlier
+                // invoice.
                 ResultValues = new EInvoiceValues();
                 OutputFolder = ResultFolder;
                 ReportFolder = ErrorReportFolder;
 
-                // Throws while a run is still busy; that exception is only logged here and no
-                // event is raised.
                 XRechnungWorker.RunWorkerAsync(FileName);
             }
             catch (Exception ex)

@@ -61,10 +61,12 @@ namespace ERechnungKonverter
         {
             try
             {
-                // A fresh result object per run keeps values from a previous invoice out of this
-                // run's Completed event.
+                // Throws while a run is still busy, before its values and files are touched; the
+                // catch only logs it, so no Completed event follows for that call.
                 if (ZUGFeRDWorker.IsBusy)
                     throw new InvalidOperationException("Conversion already running");
+                // A fresh result object per run keeps values from a previous invoice out of this
+                // run's Completed event.
                 ResultValues = new EInvoiceValues();
                 OutputFolder = ResultFolder;
                 ReportFolder = ErrorReportFolder;
@@ -80,8 +82,6 @@ namespace ERechnungKonverter
                         fi.Delete();
                     }
                 }
-                // RunWorkerAsync throws if the worker is still busy; the catch only logs it, so no
-                // Completed event follows for that call.
                 ZUGFeRDWorker.RunWorkerAsync(FileName);
             }
             catch (Exception e)
