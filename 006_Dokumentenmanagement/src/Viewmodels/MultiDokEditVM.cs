@@ -234,12 +234,11 @@ namespace Dokumentenmanagement.Viewmodels
                 // These three flags allow only uniform selections. Every document must be
                 // text-only non-template, or all file non-templates, or all file templates. Any
                 // other mix, or an empty list, yields no categories.
-                var onlyDocuments = HasDocuments && !HasTemplates && HasTexts && !HasFiles;
+                var onlyTextDocuments = HasDocuments && !HasTemplates && HasTexts && !HasFiles;
                 var onlyTemplates = !HasDocuments && HasTemplates && !HasTexts && HasFiles;
-                // Despite the name, this covers non-template file documents only.
-                var bothTypes = HasDocuments && !HasTemplates && !HasTexts && HasFiles;
+                var onlyFileDocuments = HasDocuments && !HasTemplates && !HasTexts && HasFiles;
 
-                if (onlyDocuments)
+                if (onlyTextDocuments)
                 {
                     return
                         AlleHauptkategorien
@@ -247,7 +246,7 @@ namespace Dokumentenmanagement.Viewmodels
                             .ToList();
                 }
 
-                if (bothTypes)
+                if (onlyFileDocuments)
                 {
                     return
                         AlleHauptkategorien
