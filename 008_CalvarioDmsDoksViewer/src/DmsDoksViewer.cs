@@ -118,8 +118,8 @@ namespace Calvario.DmsDoksViewer
 		#region methods
 		/// <summary>
 		/// This is async void because a property-changed callback cannot return a Task; an
-		/// exception thrown by LoadDoksAsync therefore cannot be caught by whoever set the
-		/// property.
+		/// exception thrown by LoadDoksAsync cannot be caught by whoever set the property, so it
+		/// is caught and traced here.
 		/// </summary>
 		private static async void OnSqlDoksFilterCondPropertyChanged(System.Windows.DependencyObject d, System.Windows.DependencyPropertyChangedEventArgs e)
 		{

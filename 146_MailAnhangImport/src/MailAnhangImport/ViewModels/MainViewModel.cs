@@ -93,7 +93,7 @@ public partial class MainViewModel : ObservableObject, INavigationAware, ICloseW
 
     /// <summary>
     /// async void because the navigation interface returns void; exceptions here are not observed
-    /// by the caller.
+    /// by the caller, so they are logged here.
     /// </summary>
     public async void OnNavigatedTo(object? parameter)
     {
