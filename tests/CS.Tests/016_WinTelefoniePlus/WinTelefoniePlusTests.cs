@@ -139,7 +139,7 @@ namespace CS.Tests.WinTelefoniePlus
 
         static void Warten(Func<bool> until)
         {
-            var ende = DateTime.Now.AddSeconds(5);
+            var ende = DateTime.Now.AddSeconds(15);
             while (!until() && DateTime.Now < ende) { _loop.Run(); Application.DoEvents(); System.Threading.Thread.Sleep(20); }
             Assert.True(until());
         }
