@@ -1,4 +1,4 @@
-// The map's properties that Map.4.xaml.cs sets and reads (not in the repository; written from its calls): the values
+// The map's properties that Map.Setters.cs sets and reads (not in the repository; written from its calls): the values
 // last sent to the page (PropMap), the sphere arc's radius and altitude, and its readiness checks.
 using System;
 using System.Windows.Controls;

@@ -1,6 +1,6 @@
-// The map's WebView2 host (the page-script layer is not in the repository; written from Map.2.cs, Map.xaml.cs and
-// map.cs): the per-map fields Map.2.cs sets, the page it loads, the routed events' registration, and the messages the
-// page posts, raised as the map's routed events or handed to the waiting requests of Map.2.cs.
+// The map's WebView2 host (the page-script layer is not in the repository; written from Map.Core.cs, Map.xaml.cs and
+// map.cs): the per-map fields Map.Core.cs sets, the page it loads, the routed events' registration, and the messages the
+// page posts, raised as the map's routed events or handed to the waiting requests of Map.Core.cs.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -20,7 +20,7 @@ namespace Calvobex.GoogleMap
 {
     public partial class Map : UserControl
     {
-        /// <summary>The channel of all maps' requests to their pages (Map.2.cs: GmapLoaded, ReloadDone).</summary>
+        /// <summary>The channel of all maps' requests to their pages (Map.Core.cs: GmapLoaded, ReloadDone).</summary>
         private static readonly GmapGlobal cloga;
         /// <summary>Guards the count of maps (clogc).</summary>
         private static readonly object cloek;
@@ -74,7 +74,7 @@ namespace Calvobex.GoogleMap
 
         private IntPtr GetWebViewHandle() => _webView2.Handle;
 
-        /// <summary>The same check and runner under the names Map.3.cs uses.</summary>
+        /// <summary>The same check and runner under the names Map.ViewState.cs uses.</summary>
         private void CheckInitialized() => GetGhandle();
         private WebViewInvoker _jsInvokeHelper => clogg;
         private void InnerCheckMapAvailable() => GetGhandle();
@@ -121,7 +121,7 @@ namespace Calvobex.GoogleMap
 
         /// <summary>
         /// A message of the page: {"type":"MapInitialized"|"MapMouseClick"|…, …} raises the routed event of that name;
-        /// {"type":"reply", "value":…} answers the request of Map.2.cs that waits for it.
+        /// {"type":"reply", "value":…} answers the request of Map.Core.cs that waits for it.
         /// </summary>
         private void OnWebMessageReceived(object sender, CoreWebView2WebMessageReceivedEventArgs e)
         {

@@ -1,4 +1,4 @@
-// The map control's host layer (not in the repository; written from Map.2.cs, Map.xaml.cs and the files beside it):
+// The map control's host layer (not in the repository; written from Map.Core.cs, Map.xaml.cs and the files beside it):
 // the settings of Map.Initialize and its licence check, the request/reply channel between a map and its page, the
 // WebView2 the page runs in, and the messages the page posts.
 using System;
@@ -111,7 +111,7 @@ namespace Calvobex.GoogleMap
             return text == "null" ? (double?)null : double.Parse(text, CultureInfo.InvariantCulture);
         }
 
-        // A script's result read as the type the caller wants (Map.4.cs).
+        // A script's result read as the type the caller wants (Map.InnerQueries.cs).
         internal async Task<double?> ExecuteScriptForDoubleAsync(string script) => ParseDouble(await EvaluateScriptAsync(script));
         internal async Task<bool> ExecuteScriptForBooleanAsync(string script) => await EvaluateScriptAsync(script) == "true";
         internal Task<string> ExecuteScriptForStringAsync(string script) => EvaluateScriptAsync(script);
@@ -137,7 +137,7 @@ namespace Calvobex.GoogleMap
         }
     }
 
-    /// <summary>The map's script processor that Map.2.cs keeps per map (the scripts queued before the page is ready run
+    /// <summary>The map's script processor that Map.Core.cs keeps per map (the scripts queued before the page is ready run
     /// when its DOM is loaded: Map.WebView2.cs, OnDOMContentLoaded).</summary>
     internal sealed class EvalScriptProcessor
     {
