@@ -166,18 +166,18 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
         /// </summary>
         public BubblePinDisplaySettings HighlightDisplaySettings
         {
-            get => GetDisplaySettings(DisplayModeOption.Pressed) as BubblePinDisplaySettings;
+            get => GetDisplaySettings(DisplayModeOption.Highlighted) as BubblePinDisplaySettings;
             set
             {
                 if (value == null)
                     return;
 
-                // Pressed is the mode used for the highlighted look; as with Normal, the layer
+                // Highlighted is the mode used for the highlighted look; as with Normal, the layer
                 // keeps the settings and each pin is handed null instead of its own copy.
-                CopyDisplaySettings(DisplayModeOption.Pressed, value);
+                CopyDisplaySettings(DisplayModeOption.Highlighted, value);
                 for (int i = 0; i < Collection.Count; i++)
                 {
-                    Collection.SetDisplaySettings(i, DisplayModeOption.Pressed, null);
+                    Collection.SetDisplaySettings(i, DisplayModeOption.Highlighted, null);
                 }
             }
         }
@@ -206,7 +206,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
             Collection = new BubblePinCollection(this);
             SetDisplaySettings(DisplayModeOption.Normal, new BubblePinDisplaySettings());
             // The highlighted look differs from the normal one only by a light blue fill.
-            SetDisplaySettings(DisplayModeOption.Pressed, new BubblePinDisplaySettings { FillColor = CalvobexColor.LightBlue });
+            SetDisplaySettings(DisplayModeOption.Highlighted, new BubblePinDisplaySettings { FillColor = CalvobexColor.LightBlue });
         }
         #endregion
     }
