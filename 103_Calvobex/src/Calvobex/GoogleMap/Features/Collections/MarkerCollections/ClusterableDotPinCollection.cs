@@ -9,9 +9,8 @@ using System.Diagnostics;
 namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
 {
     /// <summary>
-    /// Collection of dot pins owned by one clusterable layer. Every public change, except a
-    /// non-negative SetZIndex, ends by calling UpdateCollection on the layer source so the clusters
-    /// are rebuilt.
+    /// Collection of dot pins owned by one clusterable layer. Every public change ends by calling
+    /// UpdateCollection on the layer source so the clusters are rebuilt.
     /// </summary>
     public sealed class ClusterableDotPinCollection : FeatureCollectionBase
     {
@@ -95,15 +94,15 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
         /// <param name="highlightDisplaySettings">マウスオーバー時の表示設定</param>
         public void Add(DotPin pin, DisplayModeOption displayMode, DotPinDisplaySettings displaySettings, DotPinDisplaySettings highlightDisplaySettings)
         {
-            // The pin is added first and then configured. The single UpdateCollection at the end
+            // The pin is configured first and then added. The single UpdateCollection at the end
             // therefore redraws it with the final mode and settings, not the defaults.
-            MarkerCollectionExtensions3.AddDotPin(this, pin);
-
             pin.DisplayMode = displayMode;
             // Default holds the normal look and MouseOver holds the look used while the pointer is
             // over the pin.
             pin.SetDisplaySettings(DisplayModeOption.Default, displaySettings);
             pin.SetDisplaySettings(DisplayModeOption.MouseOver, highlightDisplaySettings);
+
+            MarkerCollectionExtensions3.AddDotPin(this, pin);
 
             this.ClusterLayer.Source.UpdateCollection();
         }
@@ -230,8 +229,7 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
         public void SetZIndex(int index, int zIndex)
         {
             // A negative zIndex leaves the pin's order unchanged and only refreshes the layer. A
-            // value of 0 or more is applied through SetDotPinZIndex, and no UpdateCollection call
-            // is made here.
+            // value of 0 or more is applied through SetDotPinZIndex, followed by UpdateCollection.
             if (zIndex < 0)
             {
                 this.ClusterLayer.Source.UpdateCollection();
@@ -239,6 +237,8 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
             }
 
             MarkerCollectionExtensions3.SetDotPinZIndex(this, index, zIndex);
+
+            this.ClusterLayer.Source.UpdateCollection();
         }
 
         public void SetDraggable(int index, bool draggable)
