@@ -5,7 +5,7 @@ using Calvobex.GoogleMap;
 /// Subscribes to static connectivity, view-setting and status events for its lifetime and routes
 /// each to a map refresh, resize, reload or message page, marshalled onto the map's UI thread.
 /// </summary>
-internal class MapEventBinder
+internal class MapEventBinder : IDisposable
 {
     readonly StringBoolHandler updateMapHandler;
 
@@ -51,6 +51,14 @@ internal class MapEventBinder
     /// </summary>
     ~MapEventBinder()
     {
+        Dispose();
+    }
+
+    /// <summary>
+    /// Unsubscribes from the static events so the binder and its map can be collected.
+    /// </summary>
+    public void Dispose()
+    {
         ConnectivityMonitorBase.ConnectivityChanged -= OnRefreshRequested;
 
         ViewSettings.SecondaryChanged -= OnResizeRequested;
@@ -62,6 +70,8 @@ internal class MapEventBinder
         StatusEvents.DetailChanged -= OnDetailChanged;
 
         StatusEvents.StatusChanged -= OnStatusChanged;
+
+        GC.SuppressFinalize(this);
     }
 
     private void OnRefreshRequested(object sender, EventArgs e)

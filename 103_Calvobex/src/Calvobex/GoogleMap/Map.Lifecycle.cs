@@ -51,6 +51,9 @@ namespace Calvobex.GoogleMap
                 components.Dispose();
             }
 
+            if (disposing)
+                bridge.Dispose();
+
             base.Dispose(disposing);
         }
 
