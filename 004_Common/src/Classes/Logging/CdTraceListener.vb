@@ -111,7 +111,7 @@ Namespace Classes.Logging
             folderPath = System.IO.Path.GetDirectoryName(aktPath)
 
             'Prüfen, ob das Verzeichnis des Filename vorhanden ist => Erstellen, wenn nicht
-            If Not Directory.Exists(folderPath) Then Directory.CreateDirectory(folderPath)
+            If Not String.IsNullOrEmpty(folderPath) AndAlso Not Directory.Exists(folderPath) Then Directory.CreateDirectory(folderPath)
 
             'Neuen Filestream öffnen wegen Sharing, da microsoft selber als FileStreamOptions kein Feature dafür implementiert hat in den BaseClassen *seufz*
             var = New FileStream(aktPath, FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
@@ -160,7 +160,7 @@ Namespace Classes.Logging
                 If File.Exists(currFname) And _MaxFileSizeMB > 0 Then
                     ' Example: 5 gives 5,242,880 bytes, and only a file strictly larger is
                     ' rotated. A limit of 0 or less turns rotation off.
-                    maxbytes = _MaxFileSizeMB * 1024 * 1024
+                    maxbytes = CLng(_MaxFileSizeMB) * 1024 * 1024
                     aktFInfo = New FileInfo(currFname)
                     If aktFInfo.Length > maxbytes Then
                         'Bak File wegschreiben und alte löschen

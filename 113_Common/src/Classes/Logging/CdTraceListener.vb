@@ -33,7 +33,7 @@ Namespace Classes.Logging
             ' CreateDirectory also creates any missing parent folders.
             Dim _FileDirStr As String = Path.GetDirectoryName(_FileStr)
             Dim _FileStrm As FileStream
-            If Not Directory.Exists(_FileDirStr) Then
+            If Not String.IsNullOrEmpty(_FileDirStr) AndAlso Not Directory.Exists(_FileDirStr) Then
                 Directory.CreateDirectory(_FileDirStr)
             End If
             ' Append keeps earlier entries; FileShare.ReadWrite lets other processes keep reading
@@ -77,7 +77,7 @@ Namespace Classes.Logging
                 If File.Exists(_CurrFileStr) And _MaxFileSizeMB > 0 Then
                     ' Example: 5 MB gives 5 * 1024 * 1024 = 5,242,880 bytes; only a file strictly
                     ' larger than that is rotated.
-                    Dim _MaxFileSize As Long = _MaxFileSizeMB * 1024 * 1024
+                    Dim _MaxFileSize As Long = CLng(_MaxFileSizeMB) * 1024 * 1024
                     Dim _CurrFileInfo As New FileInfo(_CurrFileStr)
                     If _CurrFileInfo.Length > _MaxFileSize Then
                         'Backup der Protokolldatei erstellen
