@@ -90,8 +90,8 @@ Public Class frmReplikation
                     cmd.ExecuteNonQuery()
                 Finally
                     If cmd IsNot Nothing Then cmd.Dispose()
+                    conDB.Close()
                 End Try
-                conDB.Close()
                 ' Reloads the tree so that ListeTabellen and ListeSichten match the database after
                 ' the removal.
                 TabellenReplikationEinlesen()
@@ -149,7 +149,7 @@ Public Class frmReplikation
                         lstFehler.Text = "Folgende Tabellen konnten nicht aus der Replikation entfernt werden:" & vbNewLine
 
                         For Each errItem As KeyValuePair(Of String, String) In dicDropErrorTables
-                            str = str & "" & "Tabelle:" & errItem.ToString & " " & errItem.Value.ToString & vbNewLine
+                            str = str & "" & "Tabelle:" & errItem.Key & " " & errItem.Value.ToString & vbNewLine
                         Next
 
                         lstFehler.Text = lstFehler.Text & str & vbNewLine
@@ -161,7 +161,7 @@ Public Class frmReplikation
                         lstFehler.Text = lstFehler.Text & "Folgende Sichten konnten nicht aus der Replikation entfernt werden:" & vbNewLine
 
                         For Each errItem As KeyValuePair(Of String, String) In dicDropErrorViews
-                            str = str & "" & "Tabelle:" & errItem.ToString & " " & errItem.Value.ToString & vbNewLine
+                            str = str & "" & "Tabelle:" & errItem.Key & " " & errItem.Value.ToString & vbNewLine
                         Next
 
                         lstFehler.Text = lstFehler.Text & str & vbNewLine
@@ -173,7 +173,7 @@ Public Class frmReplikation
                         lstFehler.Text = lstFehler.Text & "Folgende Tabellen konnten nicht in die Replikation eingefügt werden:" & vbNewLine
 
                         For Each errItem As KeyValuePair(Of String, String) In dicAddErrorTables
-                            str = str & "" & "Tabelle:" & errItem.ToString & " " & errItem.Value.ToString & vbNewLine
+                            str = str & "" & "Tabelle:" & errItem.Key & " " & errItem.Value.ToString & vbNewLine
                         Next
 
                         lstFehler.Text = lstFehler.Text & str & vbNewLine
@@ -185,7 +185,7 @@ Public Class frmReplikation
                         lstFehler.Text = lstFehler.Text & "Folgende Sichten konnten nicht in die Replikation eingefügt werden:" & vbNewLine
 
                         For Each errItem As KeyValuePair(Of String, String) In dicAddErrorViews
-                            str = str & "" & "Tabelle:" & errItem.ToString & " " & errItem.Value.ToString & vbNewLine
+                            str = str & "" & "Tabelle:" & errItem.Key & " " & errItem.Value.ToString & vbNewLine
                         Next
 
                         lstFehler.Text = lstFehler.Text & str & vbNewLine
@@ -467,7 +467,7 @@ Public Class frmReplikation
                               & ", @article = @article" _
                               & ", @source_owner = 'dbo'" _
                               & ", @source_object = @article" _
-                              & ", @type = 'table'" _
+                              & ", @type = 'view schema only'" _
                               & ", @description = null" _
                               & ", @creation_script = null" _
                               & ", @pre_creation_cmd = 'drop'" _
@@ -496,7 +496,7 @@ Public Class frmReplikation
                               & ", @article = @article" _
                               & ", @source_owner = 'dbo'" _
                               & ", @source_object = @article" _
-                              & ", @type = 'table'" _
+                              & ", @type = 'view schema only'" _
                               & ", @description = null" _
                               & ", @creation_script = null" _
                               & ", @pre_creation_cmd = 'drop'" _
@@ -671,9 +671,9 @@ Public Class frmReplikation
             cmd.ExecuteNonQuery()
         Finally
             If cmd IsNot Nothing Then cmd.Dispose()
+            conDB.Close()
         End Try
 
-        conDB.Close()
         blnReturn = True
 
         Return blnReturn
@@ -820,6 +820,7 @@ Public Class frmReplikation
             If AllChildNodesChecked(treTabellen.Nodes("View")) Then treTabellen.Nodes("View").Checked = True
 
         Catch ex As Exception
+            conDB.Close()
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
