@@ -318,6 +318,10 @@ Public Class DatanormDbWriter
 
                 Rabatt = GetRabatt(pDatanormArtikel.RabattGruppe, strErrMsg)
 
+                If Not String.IsNullOrEmpty(strErrMsg) Then
+                    prefstrProtokoll = If(String.IsNullOrEmpty(prefstrProtokoll), strErrMsg, prefstrProtokoll & " / " & strErrMsg)
+                End If
+
             Else
 
                 Rabatt = CDbl(pDatanormArtikel.Rabatt)
@@ -365,6 +369,7 @@ Public Class DatanormDbWriter
 
 
         Catch ex As Exception
+            prefstrProtokoll = ErrorHelper.GetErrMsg(ex, False)
             Return Nothing
         End Try
 
