@@ -43,6 +43,7 @@ Public Class DatanormZeilenProcessor
 			Case "A"
 				objArtikel.AktionInDb = "UPDATE"
 			Case "L"
+				objArtikel.AktionInDb = "DELETE"
 		End Select
 		objArtikel.Zeilenart = pArtikel.First().Zeile.ZeilenArt
 		objArtikel.ArtikelNr = pArtikel.First().ArtikelNr
