@@ -363,6 +363,7 @@ Namespace Common.VB.Data.Repositories
 		End Function
 
 		Public Sub Insert(pEntity As ArtikelLieferantendaten, ByRef prefstrErrMsg As String)
+			prefstrErrMsg = ""
 			Try
 				Dim strSQL As String = SQLInsertString
 				Dim dicParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
