@@ -263,11 +263,12 @@ Namespace Common.VB.Data.Repositories
                 Dim strAddSQL As String
                 strSql = SQLUpdateString
                 ' Rows are matched on the entity's own TextNr, the same value bound to @TextNr in
-                ' the set part. A null or empty number also matches NULL rows.
+                ' the set part when TextNr is set. A null or empty number also matches NULL rows.
                 strAddSQL = " where ([TextNr] = @TextNr" & If(String.IsNullOrEmpty(pEntity.TextNr), " or [TextNr] is null)", ")")
                 strSql = strSql & strAddSQL
                 Dim dicParams As Dictionary(Of String, Object)
                 dicParams = CreateParamsDictFromEntity(pEntity)
+                If Not dicParams.ContainsKey("TextNr") Then dicParams.Add("TextNr", pEntity.TextNr)
                 DA.DBNonQuery(DBName, strSql, dicParams)
             Catch ex As Exception
                 prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
