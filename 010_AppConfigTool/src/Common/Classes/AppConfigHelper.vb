@@ -8,14 +8,14 @@ Namespace Common.Classes
 	Public Class AppConfigHelper
 
 		''' <summary>
-		''' Turns the entry assembly's CodeBase URI into a local path by removing the scheme prefix
-		''' and turning slashes into backslashes. Any exception gives "", which callers treat as "no
+		''' Turns the entry assembly's CodeBase URI into a local or network share path through its
+		''' LocalPath. Any exception gives "", which callers treat as "no
 		''' program file".
 		''' </summary>
 		Public Shared Function GetExeFilePath() As String
 			Dim strExeFilePath As String = ""
 			Try
-				strExeFilePath = System.Reflection.Assembly.GetEntryAssembly().CodeBase().Replace("file:///", "").Replace("/", "\")
+				strExeFilePath = New Uri(System.Reflection.Assembly.GetEntryAssembly().CodeBase()).LocalPath
 			Catch ex As Exception
 			End Try
 
