@@ -11,6 +11,7 @@ Class Application
             If System.Windows.MessageBox.Show(strMessage, "Fehlermeldung...", MessageBoxButton.OKCancel, MessageBoxImage.Error) = MessageBoxResult.Cancel Then
                 My.Application.Shutdown()
             End If
+            e.Handled = True
         Catch ex As Exception
 
         End Try
