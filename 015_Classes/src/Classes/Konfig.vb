@@ -73,6 +73,8 @@ Public Class Konfig
     _Schriftgroesse = PointsToPixels(pdblSetSchriftgroessePt)
     OnPropertyChanged("Schriftgroesse")
     OnPropertyChanged("SchriftgroesseUeberschrift")
+    OnPropertyChanged("SchriftgroessePt")
+    OnPropertyChanged("SchriftgroesseUeberschriftPt")
   End Sub
 
 End Class

@@ -109,14 +109,16 @@ Public Class Konfig
     End Function
 
     ''' <summary>
-    ''' Only the two pixel properties are announced here. SchriftgroessePt and
-    ''' SchriftgroesseUeberschriftPt get no change notification from this method.
+    ''' The two pixel properties and the two point properties derived from them are announced
+    ''' here.
     ''' </summary>
     Public Sub SetSchriftgroessePt(pdblSetSchriftgroessePt As Double)
 
         _Schriftgroesse = PointsToPixels(pdblSetSchriftgroessePt)
         OnPropertyChanged("Schriftgroesse")
         OnPropertyChanged("SchriftgroesseUeberschrift")
+        OnPropertyChanged("SchriftgroessePt")
+        OnPropertyChanged("SchriftgroesseUeberschriftPt")
 
     End Sub
 
