@@ -155,6 +155,10 @@ Namespace ViewModels
         Private Sub Evt_ProjektPositionViewModel_PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
             Try
                 Dim ppvm = CType(sender, ProjektPositionViewModel)
+                If Not Me.ProjektPositionen.Contains(ppvm) Then
+                    RemoveHandler ppvm.PropertyChanged, AddressOf Evt_ProjektPositionViewModel_PropertyChanged
+                    Exit Sub
+                End If
 
                 Select Case e.PropertyName
                     Case NameOf(ProjektPositionViewModel.IsSelected)
@@ -295,7 +299,9 @@ Namespace ViewModels
                 Return _Model
             End Get
             Set(ByVal value As ProjektPosition)
+                If _Model IsNot Nothing Then RemoveHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
                 _Model = value
+                If _Model IsNot Nothing Then AddHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
                 ' An empty property name signals that every property changed, including
                 ' CanBeSelected.
                 OnPropertyChanged("")

@@ -42,7 +42,9 @@ Public Class ProjektPositionViewModel
             Return _Model
         End Get
         Set(value As ProjektPosition)
+            If _Model IsNot Nothing Then RemoveHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
             _Model = value
+            If _Model IsNot Nothing Then AddHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
             OnPropertyChanged("")
         End Set
     End Property
@@ -59,8 +61,6 @@ Public Class ProjektPositionViewModel
     '################################################################################
     Public Sub New(pModel As ProjektPosition)
         Me.Model = pModel
-        ' The PosArt handler is attached once, to the model passed here.
-        AddHandler Me.Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
     End Sub
 
 End Class

@@ -135,6 +135,10 @@ Public Class ProjektPositionenViewModel
     Private Sub Evt_ProjektPositionViewModel_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
         Try
             Dim pp As ProjektPositionViewModel = CType(sender, ProjektPositionViewModel)
+            If Not ProjektPositionen.Contains(pp) Then
+                RemoveHandler pp.PropertyChanged, AddressOf Evt_ProjektPositionViewModel_PropertyChanged
+                Exit Sub
+            End If
             Select Case e.PropertyName
                 Case ProjektPositionViewModel.IsSelectedPropertyName
                     ' wenn im Single-Selection-Modus die Selektion gesetzt wurde müssen bei allen
