@@ -42,7 +42,7 @@ Namespace Common.Classes
                 Return intWert
             End Get
             Set(value As Integer)
-                IniFileHelper.WriteToIni("Allgemein", "Nachkommastellen", value.ToString, KonfigIniFilePath)
+                IniFileHelper.WriteToIni("Allgemein", "Nachkommastellen", value.ToString, KonfigIniFilePath(FirmenNr))
             End Set
         End Property
 

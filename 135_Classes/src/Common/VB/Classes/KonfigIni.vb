@@ -83,7 +83,7 @@ Namespace Common.VB.Classes
                     pstrApplikation:="Allgemein",
                     pstrSchluessel:="Nachkommastellen",
                     pstrEintrag:=value.ToString(),
-                    pstrDatei:=KonfigIniFilePath)
+                    pstrDatei:=KonfigIniFilePath(FirmenNr))
             End Set
         End Property
 
