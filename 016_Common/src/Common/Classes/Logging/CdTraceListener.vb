@@ -73,7 +73,7 @@ Namespace Common.Classes.Logging
             Dim fileName_replaced As String = ReplStrAppPath
 
             Dim strDirectory As String = Path.GetDirectoryName(fileName_replaced)
-            If Not Directory.Exists(strDirectory) Then Directory.CreateDirectory(strDirectory)
+            If Not String.IsNullOrEmpty(strDirectory) AndAlso Not Directory.Exists(strDirectory) Then Directory.CreateDirectory(strDirectory)
 
             ' Append keeps earlier entries, and FileShare.ReadWrite lets other listeners or
             ' processes open the same file meanwhile. AutoFlush writes each entry immediately.
@@ -101,7 +101,7 @@ Namespace Common.Classes.Logging
                 ' A limit of 0 or below, including a missing attribute, disables the backup.
                 If System.IO.File.Exists(filename) And _MaxFileSizeMB > 0 Then
                     ' Example: 5 MB gives 5 * 1024 * 1024 = 5,242,880 bytes.
-                    Dim maxFileSize As Long = _MaxFileSizeMB * 1024 * 1024
+                    Dim maxFileSize As Long = CLng(_MaxFileSizeMB) * 1024 * 1024
 
                     Dim fi As New System.IO.FileInfo(filename)
 
