@@ -64,8 +64,10 @@ Public Class PropertyChangedBase
     Protected Sub OnPropertyChanged(ByVal pstrPropertyName As String)
         Dim verifyName As Boolean = Me.PropertyNameVerificationEnabled
         If PropertyChangedEnabled Then
-            ' The name is passed on unchecked. By INotifyPropertyChanged convention, Nothing or an
-            ' empty name tells listeners that all properties changed.
+            If verifyName Then VerifyPropertyName(pstrPropertyName)
+            ' The name is checked in debug builds when verification is enabled. By
+            ' INotifyPropertyChanged convention, Nothing or an empty name tells listeners that all
+            ' properties changed.
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(pstrPropertyName))
         End If
 
