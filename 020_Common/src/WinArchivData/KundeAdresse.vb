@@ -239,7 +239,7 @@ Public Class KundeAdresse
             strAdresse = strAdresse & Me.Name4 & vbCrLf
         End If
         ' A Postfach takes precedence over the street, and the city line below then uses PLZ2
-        ' instead of PLZ1.
+        ' instead of PLZ1 when PLZ2 is filled.
         If Not String.IsNullOrEmpty(Me.Postfach) Then
             strAdresse = strAdresse & "Postfach " & Me.Postfach & vbCrLf
         ElseIf Not String.IsNullOrEmpty(Me.Straße) Then
@@ -252,7 +252,7 @@ Public Class KundeAdresse
         If Not String.IsNullOrEmpty(Me.NKZ) Then
             strResult = strResult & Me.NKZ & "-"
         End If
-        If Not String.IsNullOrEmpty(Me.Postfach) Then
+        If Not String.IsNullOrEmpty(Me.Postfach) AndAlso Not String.IsNullOrEmpty(Me.PLZ2) Then
             strResult = strResult & Me.PLZ2 & " "
         Else
             strResult = strResult & Me.PLZ1 & " "

@@ -774,9 +774,9 @@ Public Class Adresse : Inherits PropertyChangedBase
         ' Example: NKZ "X", PLZ1 "12345", Ort "Stadt" gives "X-12345 Stadt". With NKZ empty it
         ' gives "12345 Stadt".
         If Not String.IsNullOrEmpty(pstrNKZ) Then lstrNKZPLZOrt &= pstrNKZ & "-"
-        ' The postcode is chosen by Postfach alone. PLZ2 is taken whenever Postfach is filled,
-        ' without checking PLZ2.
-        If Not String.IsNullOrEmpty(pstrPostfach) Then
+        ' The postcode is chosen by Postfach and PLZ2. PLZ2 is taken when Postfach and PLZ2 are
+        ' both filled, otherwise PLZ1.
+        If Not String.IsNullOrEmpty(pstrPostfach) And Not String.IsNullOrEmpty(pstrPLZ2) Then
             lstrNKZPLZOrt &= pstrPLZ2 & " "
         Else
             lstrNKZPLZOrt &= pstrPLZ1 & " "

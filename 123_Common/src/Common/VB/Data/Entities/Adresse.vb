@@ -116,9 +116,9 @@ Public Class Adresse
         ' Ort und Postleitzahlen 
         Dim strStadt As String = ""
         If Not String.IsNullOrEmpty(pstrNKZ) Then strStadt = strStadt & pstrNKZ & "-"
-        ' PLZ2 goes with a post box and PLZ1 otherwise, following the same choice as the line
-        ' above. NKZ "D", PLZ1 "12345" and Ort "Beispielstadt" give "D-12345 Beispielstadt".
-        If Not String.IsNullOrEmpty(pstrPostfach) Then
+        ' PLZ2 goes with a post box when it is set and PLZ1 otherwise. NKZ "D", PLZ1 "12345" and
+        ' Ort "Beispielstadt" give "D-12345 Beispielstadt".
+        If Not String.IsNullOrEmpty(pstrPostfach) And Not String.IsNullOrEmpty(pstrPLZ2) Then
             strStadt = strStadt & pstrPLZ2 & " "
         Else
             strStadt = strStadt & pstrPLZ1 & " "
