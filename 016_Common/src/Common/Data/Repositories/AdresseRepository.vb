@@ -148,9 +148,9 @@ Namespace Common.Data.Repositories
 
         Private ReadOnly Property SQLSelectString(Optional ByVal pintMaxCount As Integer = 0) As String
             Get
-                ' Built once and cached until PropertiesFilter changes. The text from the first
-                ' build, including any top() clause, is reused by every later call.
-                If String.IsNullOrEmpty(_SQLSelectString) Then
+                ' Built once and cached until PropertiesFilter changes. A text with a top()
+                ' clause is built on each call and never cached.
+                If String.IsNullOrEmpty(_SQLSelectString) OrElse pintMaxCount > 0 Then
                     Dim sb As New System.Text.StringBuilder()
                     Dim dicPropMapping As New Dictionary(Of String, String)
                     For Each kvp As KeyValuePair(Of String, String) In DBColumnMapping
@@ -171,6 +171,7 @@ Namespace Common.Data.Repositories
                     ' This drops the trailing ", " after the last column.
                     sb.Remove(sb.Length - 2, 2)
                     sb.Append(" from " & DA.GetTableName(DBName, TableName) & " as " & TableAlias)
+                    If pintMaxCount > 0 Then Return sb.ToString
                     _SQLSelectString = sb.ToString
                 End If
                 Return _SQLSelectString
@@ -507,7 +508,7 @@ Namespace Common.Data.Repositories
             Dim lstAdressen As New List(Of Entities.Adresse)
             prefstrErrMsg = ""
             Try
-                Dim strSQL As String = SQLSelectString & " " & pstrAddSQL
+                Dim strSQL As String = SQLSelectString(pintMaxCount) & " " & pstrAddSQL
                 Dim lstTemp As List(Of Entities.Adresse) = DA.DBSelect(DBName, strSQL, pdicParams, AddressOf CreateEntityFromDataReader).OfType(Of Entities.Adresse).ToList
                 lstAdressen = lstTemp
             Catch ex As Exception
@@ -612,6 +613,7 @@ Namespace Common.Data.Repositories
                         ' This can come back empty when Name1 is empty or its letter group has no
                         ' record yet.
                         pEntity.KundenNr = Me.NaechsteKundenNrFuerBuchstabe(pEntity.Name1, prefstrErrMsg)
+                        If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Sub
                     End If
                     Dim strSQL As String = SQLInsertString
                     Dim dicParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
@@ -629,7 +631,7 @@ Namespace Common.Data.Repositories
                     Dim entTemp As Entities.Adresse = repTemp.GetByKundenNr(pEntity.KundenNr, prefstrErrMsg)
                     ' Leaving here skips ts.Complete, so this scope does not complete the insert.
                     If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Sub
-                    If Not IsNothing(entTemp) Then pEntity.RecordNr = entTemp.RecordNr
+                    If Not IsNothing(entTemp) AndAlso Not String.IsNullOrEmpty(pEntity.KundenNr) Then pEntity.RecordNr = entTemp.RecordNr
                     ts.Complete()
                 End Using
             Catch ex As Exception
@@ -758,6 +760,8 @@ Namespace Common.Data.Repositories
                     Case "Ü"
                         strAddSQL = strAddSQL & "Name1 LIKE @Buchstabe OR Name1 LIKE 'U%'"
                         strRepLetter = "U"
+                    Case "S"
+                        strAddSQL = strAddSQL & "Name1 LIKE @Buchstabe" & If(pbolErweiterteVorbesetzung.GetValueOrDefault, " AND Name1 NOT LIKE 'SCH%' AND Name1 NOT LIKE 'ST%'", "")
                     Case Else
                         strAddSQL = strAddSQL & "Name1 LIKE @Buchstabe"
                 End Select

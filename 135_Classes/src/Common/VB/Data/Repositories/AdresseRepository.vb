@@ -149,11 +149,11 @@ Namespace Common.VB.Data.Repositories
 
     ''' <summary>
     ''' Each column is aliased as TableAlias plus the mapping key, and CreateEntityFromDataReader
-    ''' looks the columns up by those names. The built text is cached until the filter changes.
+    ''' looks the columns up by those names. The text without top() is cached until the filter changes.
     ''' </summary>
     Private ReadOnly Property SQLSelectString(Optional pintMaxCount As Integer = 0) As String
       Get
-        If String.IsNullOrEmpty(_SQLSelectString) Then
+        If String.IsNullOrEmpty(_SQLSelectString) OrElse pintMaxCount > 0 Then
           Dim bldStr As New StringBuilder
           Dim hstDBColumnMapping As New Dictionary(Of String, String)
 
@@ -170,6 +170,7 @@ Namespace Common.VB.Data.Repositories
           ' Drops the trailing ", " left by the loop.
           bldStr.Remove(bldStr.Length - 2, 2)
           bldStr.Append(" from " & DA.GetTableName(DBName, TableName) & " as " & TableAlias)
+          If pintMaxCount > 0 Then Return bldStr.ToString
 
           _SQLSelectString = bldStr.ToString
         End If
@@ -619,7 +620,7 @@ Namespace Common.VB.Data.Repositories
       prefstrErrMsg = ""
 
       Try
-        sqlString = SQLSelectString() & " " & pstrAddSQL
+        sqlString = SQLSelectString(pintMaxCount) & " " & pstrAddSQL
         Adressen = DA.DBSelect(DBName, sqlString, pdicParams, AddressOf CreateEntityFromDataReader, Nothing).OfType(Of Adresse).ToList()
 
       Catch ex As Exception
@@ -775,6 +776,7 @@ Namespace Common.VB.Data.Repositories
           bolKundenNrLeer = String.IsNullOrEmpty(pEntity.KundenNr)
           If bolKundenNrLeer Then
             pEntity.KundenNr = NaechsteKundenNrFuerBuchstabe(pEntity.Name1, prefstrErrMsg)
+            If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Sub
           End If
 
           sqlString = SQLInsertString()
@@ -793,7 +795,7 @@ Namespace Common.VB.Data.Repositories
 
           ' Leaving here skips Complete(), so the scope is disposed without being completed.
           If Not String.IsNullOrEmpty(prefstrErrMsg) Then Exit Sub
-          If Not IsNothing(adressTmp) Then
+          If Not IsNothing(adressTmp) AndAlso Not String.IsNullOrEmpty(pEntity.KundenNr) Then
             pEntity.RecordNr = adressTmp.RecordNr
           End If
 
@@ -938,6 +940,8 @@ Namespace Common.VB.Data.Repositories
           Case "Ü"
             strWHERE = strWHERE & "Name1 LIKE @Vorbesetzung OR Name1 LIKE 'U%'"
             strKundenNrVorbesetzung = "U"
+          Case "S"
+            strWHERE = strWHERE & "Name1 LIKE @Vorbesetzung" & If(pbolErweiterteVorbesetzung.GetValueOrDefault, " AND Name1 NOT LIKE 'SCH%' AND Name1 NOT LIKE 'ST%'", "")
           Case Else
             strWHERE = strWHERE & "Name1 LIKE @Vorbesetzung"
         End Select
