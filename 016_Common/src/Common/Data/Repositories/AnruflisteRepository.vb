@@ -534,11 +534,11 @@ Public Class AnruflisteRepository
         GetByDatumTelNr = Nothing
         prefstrErrMsg = ""
         Try
-            ' With both values given, the clause is (Datum = @Datum AND TelefonNummer =
+            ' With both values given, the clause is (Datum = @Datum) AND (TelefonNummer =
             ' @TelefonNummer).
             Dim strAddSQL As String = "where (" & TableAlias & ".[Datum] = @Datum" &
-                                      If(IsNothing(pdatDatum), " or " & TableAlias & ".[Datum] is null)", " AND ")
-            strAddSQL &= TableAlias & ".[TelefonNummer] = @TelefonNummer" & If(String.IsNullOrEmpty(pTelNr), " or " & TableAlias & ".[Telefonnummer] is null)", ")")
+                                      If(IsNothing(pdatDatum), " or " & TableAlias & ".[Datum] is null)", ")")
+            strAddSQL &= " AND (" & TableAlias & ".[TelefonNummer] = @TelefonNummer" & If(String.IsNullOrEmpty(pTelNr), " or " & TableAlias & ".[Telefonnummer] is null)", ")")
             Dim dicParams = New Dictionary(Of String, Object)
             dicParams.Add("Datum", pdatDatum)
             dicParams.Add("TelefonNummer", pTelNr)
@@ -574,11 +574,11 @@ Public Class AnruflisteRepository
         GetByTelNrAndStatus = Nothing
         prefstrErrMsg = ""
         Try
-            ' With both values given, the clause is (Status = @Status AND TelefonNummer =
+            ' With both values given, the clause is (Status = @Status) AND (TelefonNummer =
             ' @TelefonNummer).
             Dim strAddSQL As String = "where (" & TableAlias & ".[Status] = @Status" &
-                                      If(String.IsNullOrEmpty(pStatus), " or " & TableAlias & ".[Status] is null)", " AND ")
-            strAddSQL &= TableAlias & ".[TelefonNummer] = @TelefonNummer" & If(String.IsNullOrEmpty(pTelNr), " or " & TableAlias & ".[Telefonnummer] is null)", ")")
+                                      If(String.IsNullOrEmpty(pStatus), " or " & TableAlias & ".[Status] is null)", ")")
+            strAddSQL &= " AND (" & TableAlias & ".[TelefonNummer] = @TelefonNummer" & If(String.IsNullOrEmpty(pTelNr), " or " & TableAlias & ".[Telefonnummer] is null)", ")")
             Dim dicParams = New Dictionary(Of String, Object)
             dicParams.Add("Status", pStatus)
             dicParams.Add("TelefonNummer", pTelNr)
@@ -599,12 +599,12 @@ Public Class AnruflisteRepository
         GetByTelNrStatusAnrufID = Nothing
         prefstrErrMsg = ""
         Try
-            ' With all three values given, the clause is (Status = @Status AND TelefonNummer =
-            ' @TelefonNummer AND AnrufID = @AnrufID).
+            ' With all three values given, the clause is (Status = @Status) AND (TelefonNummer =
+            ' @TelefonNummer) AND (AnrufID = @AnrufID).
             Dim strAddSQL As String = "where (" & TableAlias & ".[Status] = @Status" &
-                                      If(String.IsNullOrEmpty(pStatus), " or " & TableAlias & ".[Status] is null)", " AND ")
-            strAddSQL &= TableAlias & ".[TelefonNummer] = @TelefonNummer" & If(String.IsNullOrEmpty(pTelNr), " or " & TableAlias & ".[Telefonnummer] is null)", " AND ")
-            strAddSQL &= TableAlias & ".[AnrufID] = @AnrufID" & If(pAnrufID = 0, " or " & TableAlias & ".[AnrufID] is null)", ")")
+                                      If(String.IsNullOrEmpty(pStatus), " or " & TableAlias & ".[Status] is null)", ")")
+            strAddSQL &= " AND (" & TableAlias & ".[TelefonNummer] = @TelefonNummer" & If(String.IsNullOrEmpty(pTelNr), " or " & TableAlias & ".[Telefonnummer] is null)", ")")
+            strAddSQL &= " AND (" & TableAlias & ".[AnrufID] = @AnrufID" & If(pAnrufID = 0, " or " & TableAlias & ".[AnrufID] is null)", ")")
             Dim dicParams = New Dictionary(Of String, Object)
             dicParams.Add("Status", pStatus)
             dicParams.Add("TelefonNummer", pTelNr)
