@@ -301,9 +301,9 @@ Namespace Common.Data.Repositories
       Dim ENTEinst As Entities.Einstellung = Nothing
       prefstrErrMsg = ""
       Try
-        ' "like" makes % and _ in pstrEinstellung act as wildcards. An empty name or user also
+        ' The name must match pstrEinstellung exactly. An empty name or user also
         ' matches NULL in that column.
-        Dim strAddSQL As String = "where (" & TableAlias & ".[Einstellung] like @Einstellung" &
+        Dim strAddSQL As String = "where (" & TableAlias & ".[Einstellung] = @Einstellung" &
                                   If(String.IsNullOrEmpty(pstrEinstellung), " or " + TableAlias + ".[Einstellung] is null)", ")")
         strAddSQL &= " and (" & TableAlias & ".[UserID] = @UserID" &
                                   If(String.IsNullOrEmpty(pstrUserID), " or " + TableAlias + ".[UserID] is null)", ")")

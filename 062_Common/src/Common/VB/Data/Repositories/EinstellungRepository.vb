@@ -368,9 +368,8 @@ Namespace Common.VB.Data.Repositories
             prefstrErrMsg = ""
             Try
 
-                ' An empty name also matches NULL. Because of LIKE, % and _ in the name act as
-                ' wildcards.
-                Dim strWhere = "where (" & TableAlias & ".[Einstellung] like @Einstellung" &
+                ' The name must match exactly. An empty name also matches NULL.
+                Dim strWhere = "where (" & TableAlias & ".[Einstellung] = @Einstellung" &
                                            If(String.IsNullOrEmpty(pstrEinstellung), " or " & TableAlias & ".[Einstellung] is null)", ")")
                 ' An empty UserID matches both '' and NULL, which are the general settings.
                 strWhere &= " and (" & TableAlias & ".[UserID] = @UserID" &
