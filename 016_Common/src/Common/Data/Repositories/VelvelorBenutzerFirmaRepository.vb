@@ -394,6 +394,7 @@ Namespace Common.VB.Data.Repositories
                 dbSQLString &= " where ([RecordNr] = @RecordNr" & If(pEntity.RecordNr = 0, " or [RecordNr] is null)", ")")
 
                 Dim dicParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
+                If Not dicParams.ContainsKey("RecordNr") Then dicParams.Add("RecordNr", pEntity.RecordNr)
 
                 DA.DBNonQuery(DBName, dbSQLString, dicParams)
             Catch ex As Exception
