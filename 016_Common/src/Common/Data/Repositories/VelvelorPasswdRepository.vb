@@ -809,7 +809,7 @@ Namespace Common.Data.Repositories
                 dicParams = CreateParamsDictFromEntity(pEntity)
                 dicParams.Remove("RecordNr")
                 DA.DBNonQuery(DBName, strSQL, dicParams)
-                strSQL = "select RecordNr from " & DA.GetTableName(DBName, TableName) & " where (" & TableAlias & ".[Nummer] = @Nummer" & If(pEntity.Nummer = Nothing, " or " & TableAlias & ".[Nummer] is null)", ")")
+                strSQL = "select RecordNr from " & DA.GetTableName(DBName, TableName) & " as " & TableAlias & " where (" & TableAlias & ".[Nummer] = @Nummer" & If(pEntity.Nummer = Nothing, " or " & TableAlias & ".[Nummer] is null)", ")")
                 dicParams.Clear()
                 dicParams.Add("Nummer", pEntity.Nummer)
                 pEntity.RecordNr = Common.Classes.DataAccess.CInt(DA.DBScalar(DBName, strSQL, dicParams))
