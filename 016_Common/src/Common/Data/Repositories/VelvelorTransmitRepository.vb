@@ -316,12 +316,9 @@ Namespace Common.Data.Repositories
                 'Kunde
                 If PropertiesFilter.Count = 0 OrElse _
                    PropertiesFilter.Contains("Kunde") Then
-                    ' This overwrites Kunde on the caller's entity, so after Insert or Update the
-                    ' entity holds the encrypted text, not the plain value. Calling Insert or
-                    ' Update twice with the same entity encrypts the already encrypted value
-                    ' again. Kunde is encrypted only when the filter lets it through.
-                    pEntity.Kunde = Cryptography.Coding.Encrypt(pEntity.Kunde, CODING_KEY_DB)
-                    .Add("Kunde", pEntity.Kunde)
+                    ' Only the parameter holds the encrypted text; the caller's entity keeps the
+                    ' plain value. Kunde is encrypted only when the filter lets it through.
+                    .Add("Kunde", Cryptography.Coding.Encrypt(pEntity.Kunde, CODING_KEY_DB))
                 End If
                 'GUID
                 If PropertiesFilter.Count = 0 OrElse _
