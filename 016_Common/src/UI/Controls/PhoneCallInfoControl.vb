@@ -179,7 +179,8 @@ Public Class PhoneCallInfoControl
         If Not String.IsNullOrEmpty(pstrDBMSG) Then
             Dim pstrMSG As String = "Fehler beim Laden der Benutzer-Daten aus der Datenbank"
             Common.VB.Dialogs.CdMsgBox.ShowMsg(pstrMSG, "Fehlermeldung", String.Concat(pstrMSG, vbNewLine, vbNewLine, pstrDBMSG), "Details", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error, Windows.MessageBoxResult.None)
-            ' Returning here leaves _CallLog unassigned, because the assignment is the last step.
+            ' The call log is kept before returning, so save and the archive click can still use it.
+            Me._CallLog = poCallLog
             Return
         Else
             Me._Users = pUsers
@@ -274,7 +275,9 @@ Public Class PhoneCallInfoControl
 
         Dim pUser As Common.VB.Data.Entities.VelvelorPasswd = TryCast(Me.cmbRueckrufVon.SelectedItem, Common.VB.Data.Entities.VelvelorPasswd)
         ' Takes the user number from the entry selected in the callback list.
-        Me._CallLog.BenutzerNrRueckruf = pUser.Nummer
+        If pUser IsNot Nothing Then
+            Me._CallLog.BenutzerNrRueckruf = pUser.Nummer
+        End If
 
         Me._CallLog.DatumRueckruf = Me.dtpRueckrufDatum.Value
 
