@@ -204,6 +204,14 @@ namespace CS.Tests.WinTelefoniePlus
         }
 
         [Fact]
+        public void IncomingCall_WithoutCallerNumber_IsLogged_WhenThePhoneSystemKeepsThePrefix()
+        {
+            Set("_TelefonanlageFiltertAmtskennziffer", false);
+            Tapi("incoming;Leitung 1;", () => Anrufe().Count == 1);
+            Assert.Equal(("Eingehend", ""), (Anrufe()[0].Status, Anrufe()[0].TelefonNummer));
+        }
+
+        [Fact]
         public void Settings_AreSaved_AsTheyChange()
         {
             Menu("tsmiLetzte10Anzeigen").Checked = true;

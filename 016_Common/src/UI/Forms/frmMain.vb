@@ -244,6 +244,7 @@ Public Class frmMain
             Dim AS1 As Classes.AppSettings = GetAppSettings()
             If String.IsNullOrEmpty(AS1.VelvelorPathServer) Then
                 Windows.Forms.MessageBox.Show("Velvelor konnte nicht gefunden werden. Bitte überprüfen Sie die Einträge in der Registry.")
+                FormSchließen()
                 Exit Sub
             End If
             Logger.WriteEntry("ProgrammStart", TraceEventType.Verbose, "")
@@ -375,6 +376,7 @@ Public Class frmMain
         Try
             Dim intRow As Integer
             intRow = e.RowIndex
+            If intRow < 0 Then Exit Sub
             Dim lstCallLogs As List(Of Anrufliste) = CType(gridAnrufliste.DataSource, List(Of Anrufliste))
             Dim objCallLog As Anrufliste = lstCallLogs.Item(intRow)
             Dim strErrMsg As String = ""
@@ -687,7 +689,7 @@ Public Class frmMain
             ' Uses the same prefix rule as IncomingCall, so that the number matches the one stored
             ' when the call came in.
             If Not String.IsNullOrEmpty(_Amtskennziffer) And Not _TelefonanlageFiltertAmtskennziffer Then
-                If pstrPhoneNumber.Substring(0, _Amtskennziffer.Length) = _Amtskennziffer Then
+                If pstrPhoneNumber.StartsWith(_Amtskennziffer, StringComparison.Ordinal) Then
                     pstrPhoneNumber = pstrPhoneNumber.Substring(_Amtskennziffer.Length)
                 End If
             End If
@@ -753,7 +755,7 @@ Public Class frmMain
         Dim adr As Adresse = Nothing
         ' Returns the first matching address. It returns Nothing when there is no match or when
         ' the database reports an error.
-        Dim lstAdresse As List(Of Adresse) = _DataService.GetListAdressenByPhoneNumber(cmbTelephoneNumber.Text, errMsg)
+        Dim lstAdresse As List(Of Adresse) = _DataService.GetListAdressenByPhoneNumber(pPhoneNumber, errMsg)
         If Not String.IsNullOrEmpty(errMsg) Then
             Dim msg As String = "Fehler beim Laden der Adressen aus der Datenbank"
             CdMsgBox.ShowMsg(msg, "Fehlermeldung", msg & vbCrLf & vbCrLf & errMsg,
@@ -783,7 +785,7 @@ Public Class frmMain
             If Not AL Is Nothing Then
                 _CurrentCallLog = AL
             Else
-                If pblnNew = True Then
+                If pblnNew = True OrElse _CurrentCallLog Is Nothing OrElse _CurrentCallLog.CallGUID <> pstrCallGUID Then
                     _CurrentCallLog = New Anrufliste
                     _CurrentCallLog.Datum = Date.Now
                 End If
@@ -880,7 +882,7 @@ Public Class frmMain
             ' the phone system does not already remove it. With prefix "0", "089123" becomes
             ' "89123".
             If Not String.IsNullOrEmpty(_Amtskennziffer) And Not _TelefonanlageFiltertAmtskennziffer Then
-                If pstrPhoneNumber.Substring(0, _Amtskennziffer.Length) = _Amtskennziffer Then
+                If pstrPhoneNumber.StartsWith(_Amtskennziffer, StringComparison.Ordinal) Then
                     pstrPhoneNumber = pstrPhoneNumber.Substring(_Amtskennziffer.Length)
                 End If
             End If
@@ -1081,7 +1083,7 @@ Public Class frmMain
 
             TelefonbuchAnbindung(strNeueTelefonnummer)
         Catch ex As Exception
-
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
@@ -1116,7 +1118,9 @@ Public Class frmMain
         If Me.InvokeRequired Then
             Me.Invoke(New MethodInvoker(Sub() OutgoingCall(pstrPhoneNumber, pCallGuid, pintAnrufID)))
         Else
-            GetAnruflisteObjekt(cmbTelephoneNumber.Text, "Ausgehend", True, pCallGuid.ToString, pintAnrufID)
+            ' A number dialled here (Dial) is logged without the outside-line prefix it was dialled with.
+            If pstrPhoneNumber = _Amtskennziffer & cmbTelephoneNumber.Text Then pstrPhoneNumber = cmbTelephoneNumber.Text
+            GetAnruflisteObjekt(pstrPhoneNumber, "Ausgehend", True, pCallGuid.ToString, pintAnrufID)
             SaveCall(_CurrentCallLog)
             InitializePhoneCallInfoControl(_CurrentCallLog, GetAdresse(pstrPhoneNumber))
         End If
