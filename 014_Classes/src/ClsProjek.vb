@@ -395,6 +395,7 @@ Public Class Projek_AufmassPosition
             strSQL &= " where " & strFullTableName & ".Schluessel=@Schluessel and " & strFullTableName & ".AufmassNr=@AufmassNr"
             strSQL &= " and " & strFullTableName & ".Zeile=@Zeile"
             strSQL &= " and " & strFullTableName & ".PrjNr=@PrjNr"
+            strSQL &= " order by " & strFullTableName & ".RecordNr desc"
 
             Dim dctParams As New Dictionary(Of String, Object)
             dctParams.Add("Schluessel", pstrSchluessel)
@@ -407,8 +408,8 @@ Public Class Projek_AufmassPosition
             ' With no match the method returns False and leaves all properties unchanged.
             If result.Tables(0).Rows.Count <= 0 Then Exit Try
 
-            ' When several rows match the four key values, the first row returned is used. The
-            ' query has no order by, so which row that is, is not fixed.
+            ' When several rows match the four key values, the one with the highest RecordNr,
+            ' the newest row, is used.
             InitByDataRow(result.Tables(0).Rows(0))
 
             bolReturn = True

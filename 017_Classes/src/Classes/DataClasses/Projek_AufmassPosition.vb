@@ -236,8 +236,8 @@ Namespace Classes.DataClasses
             End If
 
             ' The row is read back by Schluessel, AufmassNr, Zeile and PrjNr. If several rows
-            ' share these four values, the first one returned is loaded, and its RecordNr may
-            ' belong to an older row.
+            ' share these four values, the one with the highest RecordNr, the newest row, is
+            ' loaded.
             If Not Me.ReadFromDB(pDA, Me.Schluessel, Me.AufmassNr, Me.Zeile, Me.PrjNr, pstrTempDB) Then
                 Exit Function
             Else
@@ -379,6 +379,7 @@ Namespace Classes.DataClasses
             strSQL &= " where " & strTbl & ".Schluessel=@Schluessel and " & strTbl & ".AufmassNr=@AufmassNr"
             strSQL &= " and " & strTbl & ".Zeile=@Zeile"
             strSQL &= " and " & strTbl & ".PrjNr=@PrjNr"
+            strSQL &= " order by " & strTbl & ".RecordNr desc"
             Dim htParams As New Dictionary(Of String, Object)
 
             htParams.Add("Schluessel", pstrSchluessel)
