@@ -564,7 +564,7 @@ Public Class Projek_Position2
         ' must carry the row's current values for any it should keep.
         lstrSQL &= " set Bezeichnung=@Bezeichnung, EHPreis=@EHPreis, Festpreis=@Festpreis, Fremdgruppe=@Fremdgruppe, Herkunft=@Herkunft, IstMenge=@IstMenge"
         lstrSQL &= ", LfdNr=@LfdNr, Lohngruppe=@Lohngruppe, Materialgruppe=@Materialgruppe, Mengeneinheit=@Mengeneinheit, Nr=@Nr, PosArt=@PosArt, PrjNr=@PrjNr, PosNr=@PosNr"
-        lstrSQL &= ", Schluessel=@Schluessel, SollMenge=@SollMenge, Text=@Text, UnterArt=@UnterArt, Variante=@Variante"
+        lstrSQL &= ", Schluessel=@Schluessel, SollMenge=@SollMenge, [Text]=@Text, UnterArt=@UnterArt, Variante=@Variante"
         lstrSQL &= " where RecordNr=@RecordNr"
 
         larrParams = New Dictionary(Of String, Object)
