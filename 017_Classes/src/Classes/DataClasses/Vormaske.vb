@@ -383,7 +383,8 @@ Public Class Vormaske
             "update " & pDA.GetTableName(GetDBName(IstReparatur), TABLENAME)
         strSQL &= " set AutoNr=@AutoNr, HName1=@HName1, HName2=@HName2, HNr=@HNr, HOrt=@HOrt, HPLZ=@HPLZ, " &
                   strProjektNr & "Bezeichnung=@Bezeichnung"
-        strSQL &= ", " & strProjektNr & "Nr=@Nr, " & strProjektNr & "Suchbegriff=@Suchbegriff, Status=@Status, Fremdgruppe=@Fremdgruppe, Materialgruppe=@Materialgruppe, Lohngruppe=@Lohngruppe, GAEBIMPOFile=@GAEBIMPOFile"
+        strSQL &= ", " & strProjektNr & "Nr=@Nr, " & strProjektNr & "Suchbegriff=@Suchbegriff, Status=@Status"
+        If Not IstReparatur Then strSQL &= ", Fremdgruppe=@Fremdgruppe, Materialgruppe=@Materialgruppe, Lohngruppe=@Lohngruppe, GAEBIMPOFile=@GAEBIMPOFile"
         ' The row is found by RecordNr, not by number, so the number itself can be changed by this
         ' update.
         strSQL &= " where RecordNr=@RecordNr"
@@ -401,10 +402,10 @@ Public Class Vormaske
         dctParameter.Add("Nr", Nr)
         dctParameter.Add("Suchbegriff", Suchbegriff)
         dctParameter.Add("Status", Status)
-        dctParameter.Add("Fremdgruppe", Fremdgruppe)
-        dctParameter.Add("Materialgruppe", Materialgruppe)
-        dctParameter.Add("Lohngruppe", Lohngruppe)
-        dctParameter.Add("GAEBIMPOFile", GAEBIMPOFile)
+        If Not IstReparatur Then dctParameter.Add("Fremdgruppe", Fremdgruppe)
+        If Not IstReparatur Then dctParameter.Add("Materialgruppe", Materialgruppe)
+        If Not IstReparatur Then dctParameter.Add("Lohngruppe", Lohngruppe)
+        If Not IstReparatur Then dctParameter.Add("GAEBIMPOFile", GAEBIMPOFile)
         dctParameter.Add("RecordNr", RecordNr)
         pDA.DBNonQuery(GetDBName(IstReparatur), strSQL, dctParameter)
     End Sub
