@@ -190,7 +190,7 @@ Public Class clsDrucken
 
         ' Uses SQL Server authentication with the user and password from AppSettings, not Windows
         ' authentication, and a 30-second connect timeout.
-        mSqlConnection = New SqlConnection("Server='" + AppSettings.SQLServerName + "';User='" + AppSettings.SQLUserName + "';Password='" + AppSettings.SQLPassword + "';Database='Velvelor" + Firma + "';Integrated Security='False';Connect Timeout=30")
+        mSqlConnection = New SqlConnection("Server='" + AppSettings.SQLServerName + "';User='" + Replace(AppSettings.SQLUserName, "'", "''") + "';Password='" + Replace(AppSettings.SQLPassword, "'", "''") + "';Database='Velvelor" + Firma + "';Integrated Security='False';Connect Timeout=30")
 
         Try
             mSqlConnection.Open()

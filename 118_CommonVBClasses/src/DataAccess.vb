@@ -122,7 +122,7 @@ Public Class DataAccess
                 ' company; for example, FirmenNr 3 gives "Velvelor3". SQL authentication is used,
                 ' not Windows login.
                 strVerbindung = "Server='" & AppSettings.SQLServerName & "';User='" &
-                    AppSettings.SQLUser & "';Password='" & AppSettings.SQLPassword & "';Database='" & "Velvelor" & AppSettings.FirmenNr &
+                    Replace(AppSettings.SQLUser, "'", "''") & "';Password='" & Replace(AppSettings.SQLPassword, "'", "''") & "';Database='" & "Velvelor" & AppSettings.FirmenNr &
                     "';Integrated Security='" & "False" & "';Connect Timeout=30"
             End If
             strConnection = strVerbindung

@@ -1126,8 +1126,8 @@ Public Class ProjektData
     Try
 
       Dim strSQLConnection As String = "Server='" & ApplicationWinControl.DataAccess.Server &
-                                       "';User='" & ApplicationWinControl.DataAccess.User &
-                                       "';Password='" & ApplicationWinControl.DataAccess.Password &
+                                       "';User='" & Replace(ApplicationWinControl.DataAccess.User, "'", "''") &
+                                       "';Password='" & Replace(ApplicationWinControl.DataAccess.Password, "'", "''") &
                                        "';initial catalog='Velvelor';Integrated Security='False'"
 
       Dim objSQLConnection As SqlConnection = New SqlConnection(strSQLConnection)

@@ -452,8 +452,8 @@ Public Class DataAccess
             sRetVal = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDBPath
         ElseIf Me.DBType = EnumDBType.SQL Then
             sRetVal = "Server='" & Me.Server & "';" &
-                "User='" & Me.User & "';" &
-                "Password='" & Me.Password & "';" &
+                "User='" & Replace(Me.User, "'", "''") & "';" &
+                "Password='" & Replace(Me.Password, "'", "''") & "';" &
                 "Database='Velvelor"
             ' The three-digit company number is appended unless the name is the base database,
             ' "cd" followed by a number, or starts with "x" and contains "global". FirmenNr 5

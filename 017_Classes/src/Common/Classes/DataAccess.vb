@@ -319,9 +319,9 @@ Public Class DataAccess
             strDB_Con = "Server='" & _
                   Me.Server & _
                   "';User='" & _
-                  Me.User & _
+                  Me.User.Replace("'", "''") & _
                   "';Password='" & _
-                  Me.Password & _
+                  Me.Password.Replace("'", "''") & _
                   "';Database='Velvelor"
             If Not String.Equals(pstrDBName, "velvelor", StringComparison.InvariantCultureIgnoreCase) Then
                 strDB_Con = strDB_Con & Me.FirmenNr.ToString("000")
@@ -345,8 +345,8 @@ Public Class DataAccess
         If Me.DBType = DBTyp.JET Then
             strDBQualifier = "[" + GetJETDBPath(pstrDBName) + "]."
         Else
-            ' The SQL qualifier always appends FirmenNr, e.g. "Velvelor007.dbo.".
-            strDBQualifier = "Velvelor" + FirmenNr.ToString("000") + ".dbo."
+            ' The SQL qualifier appends FirmenNr except for the velvelor database, e.g. "Velvelor007.dbo.".
+            strDBQualifier = "Velvelor" + If(String.Equals(pstrDBName, "velvelor", StringComparison.InvariantCultureIgnoreCase), "", FirmenNr.ToString("000")) + ".dbo."
 
         End If
         strResult = strDBQualifier + GetTableName(pstrDBName, pstrTableName)

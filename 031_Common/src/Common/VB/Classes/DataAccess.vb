@@ -636,7 +636,7 @@ Namespace Common.VB.Classes
                 ElseIf Me.DBType = EnumDBType.SQL Then
                     ' Global databases use the fixed database name; company databases append
                     ' FirmenNr as three digits. Example: FirmenNr 3 gives the suffix "003".
-                    strConString = "Server='" & Me.Server & "';User='" & Me.User & "';Password='" & Me.Password & "';Database='Velvelor"
+                    strConString = "Server='" & Me.Server & "';User='" & Replace(Me.User, "'", "''") & "';Password='" & Replace(Me.Password, "'", "''") & "';Database='Velvelor"
                     If Not Me.IsGlobalDB(pstrDBName) Then
                         strConString = strConString & Me.FirmenNr.ToString("000")
                     End If
