@@ -77,7 +77,7 @@ Public Class PathHelper
 				Return strRet
 			End If
 
-			Dim drive_paths As New Hashtable()
+			Dim drive_paths As New Hashtable(StringComparer.OrdinalIgnoreCase)
 			' DriveType 4 selects network drives. DeviceID is the letter with colon, and
 			' ProviderName is the UNC share.
 			Dim query As New WqlObjectQuery("select DriveType,DeviceID,ProviderName from Win32_LogicalDisk where DriveType=4")
@@ -85,10 +85,17 @@ Public Class PathHelper
 			scope.Options.Impersonation = ImpersonationLevel.Impersonate
 			scope.Options.EnablePrivileges = True
 
-			Dim search As New ManagementObjectSearcher(scope, query)
-			For Each disk As ManagementObject In search.Get
-				drive_paths.Add(disk("DeviceID").ToString, disk("ProviderName").ToString)
-			Next disk
+			Using search As New ManagementObjectSearcher(scope, query)
+				Using disks As ManagementObjectCollection = search.Get
+					For Each disk As ManagementObject In disks
+						Try
+							drive_paths.Add(disk("DeviceID").ToString, disk("ProviderName").ToString)
+						Finally
+							disk.Dispose()
+						End Try
+					Next disk
+				End Using
+			End Using
 
 			' The first two characters are the drive key. A path on a local or unmapped drive
 			' comes back unchanged.

@@ -146,7 +146,7 @@ Public Class PathHelper
 
    Public Shared Function GetDriveMappings() As Dictionary(Of String, String)
       Dim dicResult As New Dictionary(Of String, String)
-      Dim dicMappings As New Dictionary(Of String, String)
+      Dim dicMappings As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
       ' DriveType 4 selects network drives. Keys are DeviceIDs such as "X:", values are the UNC
       ' roots from ProviderName.
@@ -156,11 +156,13 @@ Public Class PathHelper
       Dim lscope As New ManagementScope("\\.\root\CIMV2")
       lscope.Options.Impersonation = ImpersonationLevel.Impersonate
       lscope.Options.EnablePrivileges = True
-      Dim lsearcher As ManagementObjectSearcher
-      lsearcher = New ManagementObjectSearcher(lscope, ltyQueryObj)
-      For Each mgmtObj As ManagementObject In lsearcher.Get
-         dicMappings.Add(mgmtObj("DeviceID").ToString, mgmtObj("ProviderName").ToString)
-      Next
+      Using lsearcher As New ManagementObjectSearcher(lscope, ltyQueryObj), lcolDisks As ManagementObjectCollection = lsearcher.Get
+         For Each mgmtObj As ManagementObject In lcolDisks
+            Using mgmtObj
+               dicMappings.Add(mgmtObj("DeviceID").ToString, mgmtObj("ProviderName").ToString)
+            End Using
+         Next
+      End Using
       ' WMI is queried again on every call, so drives mapped at runtime are seen, at the cost of a
       ' query each time.
       dicResult = dicMappings
@@ -232,8 +234,8 @@ Public Class PathHelper
       Else
          Dim dicMappings As Dictionary(Of String, String) = GetDriveMappings()
          Dim strDrive As String = pstrPath.Substring(0, 2)
-         ' The dictionary compares keys case-sensitively, so the drive must match WMI's form, e.g.
-         ' "X:". "X:\foo.txt" with X: mapped to "\\srv\share" gives "\\srv\share\foo.txt".
+         ' The dictionary ignores the case of the drive, so "x:" finds "X:". "X:\foo.txt" with X:
+         ' mapped to "\\srv\share" gives "\\srv\share\foo.txt".
          If dicMappings.ContainsKey(strDrive) Then
             strResult = pstrPath.Replace(strDrive, dicMappings(strDrive).ToString)
          Else
