@@ -364,10 +364,10 @@ Friend Module MwmOnrmXml
     Public Declare Unicode Function MwmOnrmXmlExpHeader Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByRef pHeader As MwmOnrmXmlHeader) As Boolean
 
     ''' <summary>
-    ''' The structure is passed by value, so the library gets a copy and nothing it writes reaches
-    ''' the caller. ExpHeader and ExpPos, by contrast, pass ByRef.
+    ''' The structure is passed by reference, so the library gets its address.
+    ''' ExpHeader and ExpPos pass ByRef as well.
     ''' </summary>
-    Public Declare Unicode Function MwmOnrmXmlExpPutGesamtSumme Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByVal pGesSum As MwmOnrmXmlGesamtsumme) As Boolean
+    Public Declare Unicode Function MwmOnrmXmlExpPutGesamtSumme Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByRef pGesSum As MwmOnrmXmlGesamtsumme) As Boolean
 
     Public Declare Unicode Function MwmOnrmXmlExpPos Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByRef pPos As MwmOnrmXmlPosition) As Boolean
 
@@ -376,7 +376,7 @@ Friend Module MwmOnrmXml
     ''' </summary>
     Public Declare Unicode Function MwmOnrmXmlExpPutText Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByVal wSourceType As Short, ByRef pszText As OENORMTEXT, ByVal bMore As Boolean) As Boolean
 
-    Public Declare Unicode Function MwmOnrmXmlExpPutGrafik Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByVal pGrafikInfo As MwmOnrmXmlGrafikInfo, ByVal pGrafik As Byte) As Boolean
+    Public Declare Unicode Function MwmOnrmXmlExpPutGrafik Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByRef pGrafikInfo As MwmOnrmXmlGrafikInfo, ByRef pGrafik As Byte) As Boolean
 
     Public Declare Unicode Function MwmOnrmXmlExpGetError Lib "MwmOnrmXml.dll" (ByVal hOenorm As Integer, ByRef pErrorInfo As MwmOnrmXmlError) As Boolean
 
