@@ -63,9 +63,10 @@ Public Module AlvaRiaModel
                 AppSettings.KundenNrBis = "9999999"
             End If
 
-            ' AdressArt is only taken from the arguments for BUCHUNGSSTAPEL.
+            ' AdressArt is only taken from the arguments for DEBITOREN/KREDITOREN and BUCHUNGSSTAPEL.
             Select Case UCase(AppSettings.Tabelle)
                 Case "DEBITOREN/KREDITOREN"
+                    AppSettings.AdressArt = parguments.AdressArt
                 Case "BUCHUNGSSTAPEL"
                     AppSettings.AdressArt = parguments.AdressArt
                     ' The tables take the dates as yyyyMMdd text (the batch header parses that form).
