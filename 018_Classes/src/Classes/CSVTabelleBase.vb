@@ -101,12 +101,16 @@ Public MustInherit Class CSVTabelleBase
     ''' a row without the trailing keys.
     ''' </summary>
     Protected Function AusDateiLesen(ByVal pstrDateiPfad As String) As List(Of Dictionary(Of String, Object)) Implements ITabelle.AusDateiLesen
-        Dim csvEinlesungParser As New Microsoft.VisualBasic.FileIO.TextFieldParser(pstrDateiPfad) With {
+        Dim lstFeldBeschreibungen = GetFeldBeschreibungen()
+        Dim lstRows As New List(Of Dictionary(Of String, Object))
+        Using csvEinlesungParser As New Microsoft.VisualBasic.FileIO.TextFieldParser(pstrDateiPfad) With {
                     .Delimiters = {Trennzeichen},
                     .TextFieldType = FieldType.Delimited
                 }
-        Dim lstFeldBeschreibungen = GetFeldBeschreibungen()
-        Dim lstRows As New List(Of Dictionary(Of String, Object))
+
+        If MitSpaltenkopf AndAlso Not csvEinlesungParser.EndOfData Then
+            csvEinlesungParser.ReadLine()
+        End If
 
         While Not csvEinlesungParser.EndOfData
             Dim data = csvEinlesungParser.ReadFields.ToList
@@ -121,6 +125,7 @@ Public MustInherit Class CSVTabelleBase
 
             lstRows.Add(row)
         End While
+        End Using
 
         ' This replaces Tabelle, so a following write exports what was just read.
         _Tabelle = lstRows
