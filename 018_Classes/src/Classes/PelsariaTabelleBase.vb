@@ -82,7 +82,7 @@ Public MustInherit Class PelsariaTabelleBase
                     ' 1234.5 with NKS 2 gives "1.234,50". These are then swapped for the
                     ' configured separators.
                     t = d.ToString("N" & pFieldDef.NKS.ToString, CultureInfo.CreateSpecificCulture("de-DE"))
-                    t = t.Replace(".", Me.TausenderPunkt).Replace(",", Me.DezimalPunkt)
+                    t = String.Join(Me.DezimalPunkt, Array.ConvertAll(Of String, String)(t.Split(","c), Function(s As String) s.Replace(".", Me.TausenderPunkt)))
                 End If
                 TempText = t
             Case "Betrag"
