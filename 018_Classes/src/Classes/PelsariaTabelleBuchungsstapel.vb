@@ -266,7 +266,7 @@ Public Class PelsariaTabelleBuchungsstapel
         Dim strErrorString As String = ""
         Dim lstBuchungenOut As New List(Of BuchungenLieferanten)
 
-        AlvaRiaModel.Progress.StepsCount += plstImportBuchungen.Count
+        AlvaRiaModel.Progress.StepsCount += plstImportBuchungen.Count * 2
 
         ' Caches supplier numbers already recognised, so a repeated Soll account skips the two
         ' repository lookups. It also collects the numbers for the batch address query below.
@@ -359,8 +359,10 @@ Public Class PelsariaTabelleBuchungsstapel
             ' set additional values
             _tmpBuchung.BuchungsNr = intBuchungsNr
             _tmpBuchung.ProjektNr = ""
-            _tmpBuchung.Skonto = 0
-            _tmpBuchung.SkontoZeit = 0
+            If strZahlungsziel.Count <> 6 AndAlso strZahlungsziel.Count <> 10 Then
+                _tmpBuchung.Skonto = 0
+                _tmpBuchung.SkontoZeit = 0
+            End If
             _tmpBuchung.Datevkonto = 0
             _tmpBuchung.Datevkonto2 = ""
             _tmpBuchung.DatevSkontoKonto = 0
@@ -385,7 +387,14 @@ Public Class PelsariaTabelleBuchungsstapel
         Dim repFIBULieferanten As New FIBURepository(DA, EnumAdressgruppe.Lieferant)
 
         Dim lstAdressen As List(Of Adresse) = repAdresse.GetListByKundenNrList(lstLieferantenNummern, strErrorString)
+        If Not String.IsNullOrEmpty(strErrorString) Then
+            Throw New Exception("Fehler beim Lesen der Lieferantendaten aus der Datenbank" & " - " & strErrorString)
+        End If
         Dim lstFIBUs As List(Of FIBU) = repFIBULieferanten.GetListByKundenNrList(lstLieferantenNummern, strErrorString)
+
+        If Not String.IsNullOrEmpty(strErrorString) Then
+            Throw New Exception("Fehler beim Lesen der Lieferantendaten aus der Datenbank" & " - " & strErrorString)
+        End If
 
         ' open dictionary to work with adress data
         Dim dicAdressDaten As Dictionary(Of String, List(Of Adresse))
@@ -991,7 +1000,7 @@ Public Class PelsariaTabelleBuchungsstapel
             If Left(objBuchungLieferant.ProjektNr, 1) = "P" Then
                 Dim strSqlSelect As String = "Select PrjNr, PrjSuchbegriff, PrjBezeichnung, BNr, ProjektArt, Sachbearbeiter From " & DA.GetTableName("Projek", "Vormaske") & " Where PrjNr = @PrjNr"
                 Dim dctSqlParameters As New Dictionary(Of String, Object)
-                dctSqlParameters.Add("PrjNr", objBuchungLieferant.ProjektNr)
+                dctSqlParameters.Add("PrjNr", objBuchungLieferant.ProjektNr.Substring(1))
                 Dim RS As DataSet = DA.DBSelectDS("Projek", strSqlSelect, dctSqlParameters)
                 If RS.Tables(0).Rows.Count > 0 Then
                     With RS.Tables(0).Rows(0)
@@ -1005,7 +1014,7 @@ Public Class PelsariaTabelleBuchungsstapel
             ElseIf Left(objBuchungLieferant.ProjektNr, 1) = "R" Then
                 Dim strSqlSelect As String = "Select RepNr, RepBezeichnung, RepSuchbegriff, BNr, Sachbearbeiter From " & DA.GetTableName("Repara", "Vormaske") & " Where RepNr = @RepNr"
                 Dim dctSqlParameters As New Dictionary(Of String, Object)
-                dctSqlParameters.Add("RepNr", objBuchungLieferant.ProjektNr)
+                dctSqlParameters.Add("RepNr", objBuchungLieferant.ProjektNr.Substring(1))
                 Dim RS As DataSet = DA.DBSelectDS("Repara", strSqlSelect, dctSqlParameters)
                 If RS.Tables(0).Rows.Count > 0 Then
                     With RS.Tables(0).Rows(0)

@@ -841,7 +841,7 @@ Namespace Classes
 
                         Dim myParameters As New Dictionary(Of String, Object)
                         With myParameters
-                            .Add("PrjNr", BuchungsStapelLieferant.ProjektNr)
+                            .Add("PrjNr", BuchungsStapelLieferant.ProjektNr.Substring(1))
                         End With
 
                         Dim dsNr3 As DataSet = DA.DBSelectDS("Projek", SQL, myParameters)
@@ -860,7 +860,7 @@ Namespace Classes
 
                         Dim myParameters As New Dictionary(Of String, Object)
                         With myParameters
-                            .Add("RepNr", BuchungsStapelLieferant.ProjektNr)
+                            .Add("RepNr", BuchungsStapelLieferant.ProjektNr.Substring(1))
                         End With
 
                         Dim dsNr3 As DataSet = DA.DBSelectDS("Repara", SQL, myParameters)

@@ -45,11 +45,11 @@ Namespace Pelsaria
 
         Private Function Lieferantenbuchungen(pstrRechnungsNr As String) As List(Of String)
             Dim lst As New List(Of String)
-            Using con As New SqlConnection(_db.ConnectionString("Velvelor001")), cmd As New SqlCommand("SELECT Buchungsart, Betrag, LieferantNr, LieferantName FROM OP_BuchungenLieferanten WHERE RechnungsNr = @r ORDER BY BuchungsNr", con)
+            Using con As New SqlConnection(_db.ConnectionString("Velvelor001")), cmd As New SqlCommand("SELECT Buchungsart, Betrag, LieferantNr, LieferantName, [Fälligkeit], SkontoZeit, Skonto FROM OP_BuchungenLieferanten WHERE RechnungsNr = @r ORDER BY BuchungsNr", con)
                 cmd.Parameters.AddWithValue("r", pstrRechnungsNr)
                 con.Open()
                 Using r = cmd.ExecuteReader()
-                    While r.Read() : lst.Add(String.Join("|", r(0), CDbl(r(1)), r(2), r(3))) : End While
+                    While r.Read() : lst.Add(String.Join("|", r(0), CDbl(r(1)), r(2), r(3), r(4), r(5), CDbl(r(6)))) : End While
                 End Using
             End Using
             Return lst
@@ -85,7 +85,7 @@ Namespace Pelsaria
 
         <Fact>
         Public Sub Import_Lieferanten_ReadThenWrite_InvoiceNegative_PaymentByTheHabenAccount()
-            Dim strDatei = "L;12.11.2026;R-5000;70001;3400;;595,00;19,00;95,00;;;000000;;;;;;" & vbCrLf &
+            Dim strDatei = "L;12.11.2026;R-5000;70001;3400;;595,00;19,00;95,00;;;301425;;;;;;" & vbCrLf &
                            "L;26.11.2026;R-5000;1200;70001;;595,00;19,00;95,00;;;000000;;;;;;"
 
             ' first click: the file is read for the user's choice, nothing is written
@@ -98,7 +98,8 @@ Namespace Pelsaria
             Try
                 Assert.Null(AlvaRiaModel.ExecuteImportExport(Args("IMPORT", "Buchungsstapel", "Lieferant", "import.csv")).Error)
                 Assert.Empty(AlvaRiaModel.BuchungenImport)
-                Assert.Equal({"Rechnung|-595|0070001|Holz Maier AG", "Zahlung|595|0070001|Holz Maier AG"}, Lieferantenbuchungen("R-5000"))
+                ' the invoice keeps its terms from the file: due in 30 days, 2,5 % Skonto within 14 days
+                Assert.Equal({"Rechnung|-595|0070001|Holz Maier AG|30|14|2,5", "Zahlung|595|0070001|Holz Maier AG|0|0|0"}, Lieferantenbuchungen("R-5000"))
             Finally
                 ' the imported bookings have no DATEV accounts: the export tests on the same database must not see them
                 Using con As New SqlConnection(_db.ConnectionString("Velvelor001")), cmd As New SqlCommand("DELETE FROM OP_BuchungenLieferanten WHERE RechnungsNr = @r", con)
