@@ -61,9 +61,11 @@ Public Class PelsariaTabelleZahlungsbedingungen
         End If
         ' Rows keep the order in which the repository returns the terms.
         For Each objBed As Common.VB.Data.Entities.Zahlungsbedingung In lstBeds
-            ' A term whose number is 0 still adds a row here, but that row holds no values.
-            Dim dctTabellenzeile = TabellenZeileErzeugen(objBed)
-            Me.Tabelle.Add(dctTabellenzeile)
+            ' A term whose number is 0 adds no row here, because that row would hold no values.
+            If objBed.DATEVNummer <> 0 Then
+                Dim dctTabellenzeile = TabellenZeileErzeugen(objBed)
+                Me.Tabelle.Add(dctTabellenzeile)
+            End If
         Next
 
         ' An Info result without a message tells the caller that reading succeeded.
@@ -329,7 +331,7 @@ Public Class PelsariaTabelleZahlungsbedingungen
     Private Function TabellenZeileErzeugen(ByVal pZBed As Common.VB.Data.Entities.Zahlungsbedingung) As Dictionary(Of String, Object)
 
         Dim lstZeileWerte = New Dictionary(Of String, Object)
-        ' A number of 0 means the term is exported without values, and every column of its row
+        ' A number of 0 means the term has no values, and every column of its row
         ' stays unset.
         If pZBed.DATEVNummer <> 0 Then
             lstZeileWerte("Nummer") = pZBed.DATEVNummer

@@ -62,11 +62,13 @@ Public Class DATEVTabelleZahlungsbedingungen
         If Not String.IsNullOrEmpty(Fehlermeldung) Then Throw New Exception(Common.VB.Classes.ErrorHelper.TruncateErrMsg(Fehlermeldung))
 
         For Each ZBED As Common.VB.Data.Entities.Zahlungsbedingung In ZBedingungen
-            ' A condition with DATEVNummer 0 still yields a row, but that row is an empty
+            ' A condition with DATEVNummer 0 yields no row, because that row would be an empty
             ' dictionary.
-            Dim dctZeile As Dictionary(Of String, Object) = TabellenZeileErzeugen(ZBED)
+            If ZBED.DATEVNummer <> 0 Then
+                Dim dctZeile As Dictionary(Of String, Object) = TabellenZeileErzeugen(ZBED)
 
-            Tabelle.Add(dctZeile)
+                Tabelle.Add(dctZeile)
+            End If
         Next
 
     End Sub
