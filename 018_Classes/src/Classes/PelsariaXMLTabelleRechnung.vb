@@ -42,7 +42,7 @@ Public Class PelsariaXMLTabelleRechnung
         xmlPath.SetAttributeValue("xml_data", XMLHelper.ToXMLString("Kopie nur zur Verbuchung berechtigt nicht zum Vorsteuerabzug", "dd.MM.yyyy HH:mm:ss"))
 
 
-        Dim clinvoice As XElement = New XElement("invoice_info")
+        Dim clinvoice As XElement = New XElement(ns + "invoice_info")
         With clinvoice
             ' Dates use yyyy-MM-dd. The hyphens are literal characters, so the result does not
             ' depend on culture.
@@ -54,13 +54,13 @@ Public Class PelsariaXMLTabelleRechnung
 
         xmlPath.Add(clinvoice)
 
-        Dim cacc_info As XElement = New XElement("accounting_info")
+        Dim cacc_info As XElement = New XElement(ns + "accounting_info")
         cacc_info.SetAttributeValue("booking_text", XMLHelper.ToXMLString("Erlöse", "dd.MM.yyyy HH:mm:ss"))
         xmlPath.Add(cacc_info)
 
-        Dim cinvpa As XElement = New XElement("invoice_party")
+        Dim cinvpa As XElement = New XElement(ns + "invoice_party")
         With cinvpa
-            Dim caddr As XElement = New XElement("address")
+            Dim caddr As XElement = New XElement(ns + "address")
             With caddr
                 .SetAttributeValue("street", XMLHelper.ToXMLString("Euroexempelgasse 12", "dd.MM.yyyy HH:mm:ss"))
                 .SetAttributeValue("name", XMLHelper.ToXMLString("Christiane Beispielrückers", "dd.MM.yyyy HH:mm:ss"))
@@ -69,16 +69,16 @@ Public Class PelsariaXMLTabelleRechnung
                 .SetAttributeValue("party_id", XMLHelper.ToXMLString("60304", "dd.MM.yyyy HH:mm:ss"))
             End With
             .Add(caddr)
-            Dim cbooking As XElement = New XElement("booking_info_bp")
+            Dim cbooking As XElement = New XElement(ns + "booking_info_bp")
             cbooking.SetAttributeValue("bp_account_no", XMLHelper.ToXMLString(60304, "dd.MM.yyyy HH:mm:ss"))
             .Add(cbooking)
         End With
         xmlPath.Add(cinvpa)
 
-        Dim cspa As XElement = New XElement("supplier_party")
+        Dim cspa As XElement = New XElement(ns + "supplier_party")
         With cspa
 
-            Dim caddr As XElement = New XElement("address")
+            Dim caddr As XElement = New XElement(ns + "address")
             With caddr
                 .SetAttributeValue("street", XMLHelper.ToXMLString("Musterhobelweg 5", "dd.MM.yyyy HH:mm:ss"))
                 .SetAttributeValue("zip", XMLHelper.ToXMLString("90451", "dd.MM.yyyy HH:mm:ss"))
@@ -88,7 +88,7 @@ Public Class PelsariaXMLTabelleRechnung
                 .SetAttributeValue("phone", XMLHelper.ToXMLString("09112769999", "dd.MM.yyyy HH:mm:ss"))
             End With
             .Add(caddr)
-            Dim caccount As XElement = New XElement("account")
+            Dim caccount As XElement = New XElement(ns + "account")
             With caccount
                 .SetAttributeValue("bank_account", XMLHelper.ToXMLString("87654321", "dd.MM.yyyy HH:mm:ss"))
                 .SetAttributeValue("bank_country", XMLHelper.ToXMLString("DE", "dd.MM.yyyy HH:mm:ss"))
@@ -102,7 +102,7 @@ Public Class PelsariaXMLTabelleRechnung
 
         xmlPath.Add(cspa)
 
-        Dim cpayc As XElement = New XElement("payment_conditions")
+        Dim cpayc As XElement = New XElement(ns + "payment_conditions")
         With cpayc
             .SetAttributeValue("currency", XMLHelper.ToXMLString("EUR", "dd.MM.yyyy HH:mm:ss"))
             .SetAttributeValue("due_date", New DateTime(2018, 1, 18).ToString("yyyy-MM-dd"))
@@ -111,13 +111,13 @@ Public Class PelsariaXMLTabelleRechnung
 
         xmlPath.Add(cpayc)
 
-        Dim cinvi As XElement = New XElement("invoice_item_list")
+        Dim cinvi As XElement = New XElement(ns + "invoice_item_list")
         With cinvi
             cinvi.SetAttributeValue("description_short", XMLHelper.ToXMLString("Furnier Palisander 200 cm Länge", "dd.MM.yyyy HH:mm:ss"))
             ' F2 with en-US always yields two decimals, so 7.0 becomes "7.00".
             cinvi.SetAttributeValue("quantity", (7.0).ToString("F2", usCult))
 
-            Dim cpricea As XElement = New XElement("price_line_amount")
+            Dim cpricea As XElement = New XElement(ns + "price_line_amount")
             With cpricea
                 ' The four amounts must stay consistent. 19 % of the net 1061.20 is 201.628,
                 ' rounded to 201.63, and 1061.20 + 201.63 gives the gross 1262.83.
@@ -128,7 +128,7 @@ Public Class PelsariaXMLTabelleRechnung
                 .SetAttributeValue("currency", XMLHelper.ToXMLString("EUR", "dd.MM.yyyy HH:mm:ss"))
             End With
             cinvi.Add(cpricea)
-            Dim cacci = New XElement("accounting_info")
+            Dim cacci = New XElement(ns + "accounting_info")
             With cacci
                 .SetAttributeValue("account_no", XMLHelper.ToXMLString("8401", "dd.MM.yyyy HH:mm:ss"))
                 .SetAttributeValue("booking_text", XMLHelper.ToXMLString("Erlöse Warengruppe A", "dd.MM.yyyy HH:mm:ss"))
