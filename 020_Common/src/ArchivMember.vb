@@ -2,7 +2,8 @@
 ''' Daten eines Archiv-Ordners
 ''' </summary>
 Public Class ArchivMember
-    Private _FolderDate As Date = Nothing
+    Private _FolderDate As Date? = Nothing
+    Private _FolderDateParsed As Boolean
 
     Public Property BereichDetail As Integer
     Public Property DokuTyp As String
@@ -11,10 +12,9 @@ Public Class ArchivMember
     ''' </summary>
     Public ReadOnly Property FolderDate As Date?
         Get
-            ' _FolderDate is a plain Date, so Nothing means Date.MinValue: a failed parse stores
-            ' MinValue, is re-parsed on every call, and the getter returns MinValue rather than
+            ' The folder name is parsed once per path; a name that is not a date gives
             ' Nothing.
-            If _FolderDate = Nothing Then
+            If Not _FolderDateParsed Then
                 Dim strDate As String = FolderName
                 ' Only the text before the first space is parsed, using the current culture. A
                 ' name without a space is parsed whole.
@@ -27,6 +27,7 @@ Public Class ArchivMember
                 Else
                     _FolderDate = Nothing
                 End If
+                _FolderDateParsed = True
             End If
 
             Return _FolderDate
@@ -64,6 +65,7 @@ Public Class ArchivMember
             _FullPath = value
             _FolderName = Nothing
             _FolderDate = Nothing
+            _FolderDateParsed = False
         End Set
     End Property
     Private _FolderName As String
