@@ -144,7 +144,7 @@ Namespace Common.VB.Classes
             ' Outlook only honours IncludeRecurrences on a collection sorted by [Start], so the
             ' sort must come first. Restrict then keeps these settings.
             lolFilteredItems.Sort("[Start]")
-            lolFilteredItems.IncludeRecurrences = pbolIncludeRecurrences
+            lolFilteredItems.IncludeRecurrences = pbolIncludeRecurrences AndAlso Not String.IsNullOrEmpty(pstrFilter)
             If Not String.IsNullOrEmpty(pstrFilter) Then lolFilteredItems = lolFilteredItems.Restrict(pstrFilter)
             ' Every item must be an AppointmentItem; any other item type in the folder makes this
             ' cast throw.

@@ -103,7 +103,7 @@ Namespace Common.VB.Classes
             ' Sorting by [Start] comes before IncludeRecurrences is set, because Outlook only
             ' expands recurring series into single occurrences on a collection sorted by Start.
             lolItems.Sort("[Start]")
-            lolItems.IncludeRecurrences = pbolIncludeRecurrences
+            lolItems.IncludeRecurrences = pbolIncludeRecurrences AndAlso Not String.IsNullOrEmpty(pstrFilter)
             If Not String.IsNullOrEmpty(pstrFilter) Then
                 lolItems = lolItems.Restrict(pstrFilter)
             End If
