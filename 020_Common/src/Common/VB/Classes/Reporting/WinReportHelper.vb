@@ -66,6 +66,7 @@ Namespace Common.VB.Classes.Reporting
             Dim strModul As String = If(Not String.IsNullOrEmpty(pstrModul), pstrModul, "Alle")
             If Not Directory.Exists(TempPath) Then Directory.CreateDirectory(TempPath)
             Dim strReportFilesXMLPath As String = TempPath & "\ReportFiles.xml"
+            If File.Exists(strReportFilesXMLPath) Then File.Delete(strReportFilesXMLPath)
             ' The module and path are quoted so that values with spaces stay one argument. This
             ' waits until WinReport has finished writing the file.
             StartWinReport("Modus=G Modul=""" & strModul & """ FirmenNr=" & pintFirmenNr.ToString & " XMLOut=""" & strReportFilesXMLPath & """", True)
@@ -79,9 +80,9 @@ Namespace Common.VB.Classes.Reporting
         Public Shared Function StartWinReport(pstrCmdLineArgs As String, pbolWaitForExit As Boolean) As Integer
             Dim intReturn As Integer
             Dim prs As Process
+            Dim arrProcesse() As Process = Nothing
 
             Try
-                Dim arrProcesse() As Process
                 Dim i As Integer
 
                 ' All running WinReport instances are killed before a new one starts; errors in
@@ -92,20 +93,30 @@ Namespace Common.VB.Classes.Reporting
                 Next
             Catch ex As Exception
                 ' dann eben nicht.
+            Finally
+                If arrProcesse IsNot Nothing Then
+                    For Each prsAlt As Process In arrProcesse
+                        prsAlt.Dispose()
+                    Next
+                End If
             End Try
             If Not File.Exists(WinReportFilePath) Then Throw New FileNotFoundException("WinReport.exe nicht gefunden.", WinReportFilePath)
             ' Without waiting, 0 is always returned, not the process's exit code.
             intReturn = 0
             prs = New Process
-            With prs
-                .StartInfo.FileName = WinReportFilePath
-                .StartInfo.Arguments = pstrCmdLineArgs
-                .Start()
-                If pbolWaitForExit Then
-                    .WaitForExit()
-                    If prs.HasExited Then intReturn = prs.ExitCode
-                End If
-            End With
+            Try
+                With prs
+                    .StartInfo.FileName = WinReportFilePath
+                    .StartInfo.Arguments = pstrCmdLineArgs
+                    .Start()
+                    If pbolWaitForExit Then
+                        .WaitForExit()
+                        If prs.HasExited Then intReturn = prs.ExitCode
+                    End If
+                End With
+            Finally
+                prs.Dispose()
+            End Try
 
             Return intReturn
         End Function

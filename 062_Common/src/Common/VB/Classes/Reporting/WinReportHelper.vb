@@ -67,6 +67,7 @@ Public Class WinReportHelper
             Directory.CreateDirectory(TempPath)
         End If
         Dim _ReportFilesListPath As String = TempPath & "\ReportFiles.xml"
+        If File.Exists(_ReportFilesListPath) Then File.Delete(_ReportFilesListPath)
 
         ' Example: company 3, no module gives Modus=G Modul="Alle" FirmenNr=3
         ' XMLOut="<TempPath>\ReportFiles.xml".
@@ -88,6 +89,7 @@ Public Class WinReportHelper
             Dim _Processes = Process.GetProcessesByName("WinReport")
             For Each _Process In _Processes
                 _Process.Kill()
+                _Process.Dispose()
             Next
         Catch ex As Exception
             ' We don't care if the program isn't running
@@ -97,20 +99,21 @@ Public Class WinReportHelper
             Throw New FileNotFoundException("WinReport.exe nicht gefunden.", WinReportHelper.WinReportFilePath)
         End If
 
-        Dim _WinReportProcess As New Process
-        With _WinReportProcess
-            .StartInfo.FileName = WinReportHelper.WinReportFilePath
-            .StartInfo.Arguments = pstrCmdLineArgs
+        Using _WinReportProcess As New Process
+            With _WinReportProcess
+                .StartInfo.FileName = WinReportHelper.WinReportFilePath
+                .StartInfo.Arguments = pstrCmdLineArgs
 
-            .Start()
+                .Start()
 
-            If pbolWaitForExit Then
-                .WaitForExit()
-                If _WinReportProcess.HasExited Then
-                    _ExitCode = _WinReportProcess.ExitCode
+                If pbolWaitForExit Then
+                    .WaitForExit()
+                    If _WinReportProcess.HasExited Then
+                        _ExitCode = _WinReportProcess.ExitCode
+                    End If
                 End If
-            End If
-        End With
+            End With
+        End Using
 
         Return _ExitCode
     End Function
