@@ -181,7 +181,7 @@ Namespace Common.VB.UserControls.DocumentViewer
                 Else
 
                     'open file (with system-handle, TX control is not able to open files that are already open)
-                    Dim pstmFS As FileStream
+                    Dim pstmFS As FileStream = Nothing
                     Try
                         ' Opening read-only with FileShare.ReadWrite still works while another
                         ' process has the file open for writing.
@@ -191,6 +191,8 @@ Namespace Common.VB.UserControls.DocumentViewer
                     Catch ex As Exception
                         ' Load errors appear as a message inside the pane instead of a dialog.
                         ShowErrMsg("Dieses Dokument kann nicht angezeigt werden.")
+                    Finally
+                        If pstmFS IsNot Nothing Then pstmFS.Dispose()
                     End Try
 
                 End If
