@@ -238,7 +238,7 @@ Public Class DokuSuche
 
             ' Each term is ANDed, and single quotes are doubled for the SQL literal. For example,
             ' "Dach Ziegel" becomes CONTAINS('Dach') AND CONTAINS('Ziegel').
-            Dim split As String() = txtSuchbegriff.Text.Trim().Split(New Char() {" "c})
+            Dim split As String() = txtSuchbegriff.Text.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             For Each term As String In split
                 cmdText &= "CONTAINS('" & term.Replace("'", "''") & "') AND "
             Next
@@ -249,10 +249,9 @@ Public Class DokuSuche
             If split.Length = 1 Then cmdText &= " OR CONTAINS(System.FileName, '" & split(0).Replace("'", "''") & "')"
 
             ' The closing parenthesis pairs with the "AND (" appended after the SCOPE clause.
-            cmdText &= ") ORDER BY System.ItemName"
+            cmdText &= If(String.IsNullOrEmpty(StiSummaryText), "", ")") & " ORDER BY System.ItemName"
 
-            Dim myReader As OleDbDataReader
-            myReader = WindowsSearch.GetResults(cmdText)
+            Using myReader As OleDbDataReader = WindowsSearch.GetResults(cmdText)
 
             If Not IsNothing(myReader) Then
                 If myReader.HasRows Then
@@ -276,13 +275,14 @@ Public Class DokuSuche
                     Loop
                 End If
             End If
+            End Using
 
             'Suche aus der VelveLor_Documents Tabelle nach den Bildern
             If (_SelectedArt = _SelectedArten.Bilder) Or (_SelectedArt = _SelectedArten.Alles) Then
                 Dim strKundenNr As String
                 ' The customer key is AdressArt followed by KundenNr. An empty KundenNr skips the
                 ' customer image search.
-                strKundenNr = If(String.IsNullOrEmpty(AppSettings.Kunde.KundenNr), String.Empty, AppSettings.Kunde.AdressArt & AppSettings.Kunde.KundenNr)
+                strKundenNr = If(IsNothing(AppSettings.Kunde) OrElse String.IsNullOrEmpty(AppSettings.Kunde.KundenNr), String.Empty, AppSettings.Kunde.AdressArt & AppSettings.Kunde.KundenNr)
 
                 If Not String.IsNullOrEmpty(strKundenNr) Then
 
