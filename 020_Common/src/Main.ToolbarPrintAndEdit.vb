@@ -99,6 +99,10 @@ Partial Public Class Main
                 End If
             End If
 
+            If IsNothing(tmpDruckParameterViewModel) Then
+                Return
+            End If
+
             Dim tmpDruckParameter = New DruckParameter() With {
                     .DataContext = tmpDruckParameterViewModel
                 }
