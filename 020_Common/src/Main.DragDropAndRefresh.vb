@@ -91,7 +91,7 @@ Partial Public Class Main
                         "Soll diese überschrieben werden?", "Bilder zuordnen...", MessageBoxButton.YesNo, MessageBoxImage.Question)
 
                     ' Answering No leaves the source file in place and goes on with the next file.
-                    If result = MessageBoxResult.Yes Then
+                    If result = MessageBoxResult.Yes AndAlso Not IsSameFile(pstrFileNamesQuelle(i), strZielDatei) Then
                         Try
                             ' The read-only flag is cleared first because File.Delete fails on
                             ' read-only files. The delete is needed because File.Move does not
@@ -165,7 +165,7 @@ Partial Public Class Main
                     Dim result As MessageBoxResult = MessageBox.Show("Die Datei: " & pstrFileNamesZiel(i) & " ist bereits vorhanden." & vbCrLf &
                         "Soll diese überschrieben werden?", "Bilder zuordnen...", MessageBoxButton.YesNo, MessageBoxImage.Question)
 
-                    If result = MessageBoxResult.Yes Then
+                    If result = MessageBoxResult.Yes AndAlso Not IsSameFile(pstrFileNamesQuelle(i), strZielDatei) Then
                         Try
                             ' The read-only flag is cleared so the delete can succeed. The delete
                             ' is needed because File.Move cannot overwrite.
@@ -257,7 +257,7 @@ Partial Public Class Main
                     result = MessageBox.Show("Die Datei: " & pstrFileNamesZiel(i) & " ist bereits vorhanden." & vbCrLf &
                                                  "Soll diese überschrieben werden?", "Bilder zuordnen...", MessageBoxButton.YesNo, MessageBoxImage.Question)
 
-                    If result = MessageBoxResult.Yes Then
+                    If result = MessageBoxResult.Yes AndAlso Not IsSameFile(pstrFileNamesQuelle(i), strZielDatei) Then
                         Try
                             FileHelper.SetFileAttributeReadOnly(strZielDatei, False)
                             ' The existing target is deleted first because neither File.Move nor
@@ -343,7 +343,7 @@ Partial Public Class Main
                     Dim result As MessageBoxResult = MessageBox.Show("Die Datei: " & pstrFileNamesZiel(i) & " ist bereits vorhanden." & vbCrLf &
                         "Soll diese überschrieben werden?", "Notizen zuordnen...", MessageBoxButton.YesNo, MessageBoxImage.Question)
 
-                    If result = MessageBoxResult.Yes Then
+                    If result = MessageBoxResult.Yes AndAlso Not IsSameFile(pstrFileNamesQuelle(i), strZielDatei) Then
                         Try
                             ' The read-only flag is cleared and the old file deleted, because
                             ' File.Move does not overwrite.
@@ -415,7 +415,7 @@ Partial Public Class Main
                     Dim result As MessageBoxResult = MessageBox.Show("Die Datei: " & pstrFileNamesZiel(i) & " ist bereits vorhanden." & vbCrLf &
                         "Soll diese überschrieben werden?", "Sprachnotizen zuordnen...", MessageBoxButton.YesNo, MessageBoxImage.Question)
 
-                    If result = MessageBoxResult.Yes Then
+                    If result = MessageBoxResult.Yes AndAlso Not IsSameFile(pstrFileNamesQuelle(i), strZielDatei) Then
                         Try
                             FileHelper.SetFileAttributeReadOnly(strZielDatei, False)
                             File.Delete(strZielDatei)
@@ -440,6 +440,10 @@ Partial Public Class Main
     End Sub
 
 #End Region
+
+    Private Function IsSameFile(pstrPfad1 As String, pstrPfad2 As String) As Boolean
+        Return String.Equals(Path.GetFullPath(pstrPfad1), Path.GetFullPath(pstrPfad2), StringComparison.OrdinalIgnoreCase)
+    End Function
 
     ''' <summary>
     ''' The window is shown before it is maximized, so it comes back from the tray at full size.
