@@ -264,7 +264,7 @@ Partial Public Class Main
     End Function
 
     Private Function GetTreeViewItems(pradtreitmStart As Telerik.Windows.Controls.RadTreeViewItem) As List(Of RadTreeViewItem)
-        Return GetAllTreeViewItems(radtreitmBilder)
+        Return GetAllTreeViewItems(pradtreitmStart)
     End Function
 
     Sub InfoPanel(ByVal pstrInfoText As String, Optional ByVal pbolActivate As Boolean = True)
