@@ -135,7 +135,7 @@ Partial Public Class Main
                                 strPng = "CAD_Walmdach.ico"
                             Case "clsDachKrueppelwalm"
                                 strDachtyp = "Krüppelwalm-Dach"
-                                strPng = "CAD_KrüppelwalmdachLBau.ico"
+                                strPng = "CAD_Krüppelwalmdach.ico"
 
                             Case "clsDachMansard"
                                 strDachtyp = "Mansarddach"
@@ -193,9 +193,11 @@ Partial Public Class Main
                         Dim newRowdefinition = New RowDefinition With {.Height = New GridLength(70)}
                         Grid.RowDefinitions.Add(newRowdefinition)
 
-                        Dim newImage = New Image() With {.Source = New BitmapImage(New Uri("/WinArchiv;component/Graphics/" & strPng, UriKind.Relative)), .Stretch = System.Windows.Media.Stretch.Uniform, .Margin = New Thickness(0, 2, 0, 0)}
-                        Grid.SetRow(newImage, 0)
-                        Grid.Children.Add(newImage)
+                        If Not String.IsNullOrEmpty(strPng) Then
+                            Dim newImage = New Image() With {.Source = New BitmapImage(New Uri("/WinArchiv;component/Graphics/" & strPng, UriKind.Relative)), .Stretch = System.Windows.Media.Stretch.Uniform, .Margin = New Thickness(0, 2, 0, 0)}
+                            Grid.SetRow(newImage, 0)
+                            Grid.Children.Add(newImage)
+                        End If
 
                         _DokumentUserCtrl.radtivDokumente.Items.Add(newRadTileViewItem)
                     End If
@@ -276,13 +278,20 @@ Partial Public Class Main
 
             ' Visible = True shows the icon at once. The icon file is read from the application
             ' resources.
+            Dim icoStream = System.Windows.Application.GetResourceStream(New Uri("Graphics\WinArchiv.ico", UriKind.Relative)).Stream
             Dim ni = New Forms.NotifyIcon With {
                 .Text = "WinArchiv...",
-                .Icon = New System.Drawing.Icon(System.Windows.Application.GetResourceStream(New Uri("Graphics\WinArchiv.ico", UriKind.Relative)).Stream),
+                .Icon = New System.Drawing.Icon(icoStream),
                 .ContextMenuStrip = oContextMenuStrip,
                 .Visible = True
             }
             AddHandler ni.MouseDoubleClick, AddressOf Evt_ToolStripMenuItem_MouseDoubleClick
+            AddHandler System.Windows.Application.Current.Exit, Sub(s, e)
+                                                                    ni.Visible = False
+                                                                    ni.Icon.Dispose()
+                                                                    ni.Dispose()
+                                                                    icoStream.Dispose()
+                                                                End Sub
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
@@ -526,7 +535,7 @@ Partial Public Class Main
                 strTelefon = AppSettings.Kunde.Telefon1
             End If
             If Not String.IsNullOrEmpty(AppSettings.Kunde.Telefon2) Then
-                strTelefon += AppSettings.Kunde.Telefon2
+                strTelefon += If(String.IsNullOrEmpty(strTelefon), "", " / ") & AppSettings.Kunde.Telefon2
             End If
             txbTelefon.Text = strTelefon
             If String.IsNullOrEmpty(strTelefon) Then
