@@ -90,9 +90,12 @@ Partial Public Class Main
         Try
             Me.Cursor = Cursors.Wait
 
-            ' This branch does not check or create the folder. If it is missing, GetFiles throws
-            ' and the error box is shown.
+            ' A missing folder is created first, so GetFiles returns an empty array and the grid
+            ' shows an empty list.
             If pArchivMember.Kategorie.KategorieTyp = ArchivKategorie.EnumKategorieTyp.Dokument Then
+                If Not Directory.Exists(pArchivMember.FullPath) Then
+                    Directory.CreateDirectory(pArchivMember.FullPath)
+                End If
                 Dim di As DirectoryInfo = New DirectoryInfo(pArchivMember.FullPath)
                 Dim fileInfos As FileInfo() = di.GetFiles()
                 Dim Docuinfos As List(Of DocuInfo) = New List(Of DocuInfo)()
