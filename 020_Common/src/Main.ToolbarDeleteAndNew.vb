@@ -84,12 +84,9 @@ Partial Public Class Main
 									MessageBoxButton.YesNo,
 									MessageBoxImage.Question) = System.Windows.MessageBoxResult.Yes Then
 
-							' The order is view, then database, then viewer cleared, then files,
+							' The order is database, then view, then viewer cleared, then files,
 							' so the viewer no longer shows a document whose file is being
 							' removed.
-							For Each tileItem In filesToDelete
-								_DokumentUserCtrl.radtivDokumente.Items.Remove(tileItem)
-							Next
 
 							'Die Dokumente aus der Datenbank löschen:
 							'==========================================
@@ -100,6 +97,18 @@ Partial Public Class Main
 
 							Dim errString = ""
 							ProjektData.DeleteDataTätigkeiten(tätigkeiten, errString)
+							If Not String.IsNullOrEmpty(errString) Then
+								Dim errormeldung = "Fehler beim Löschen der Dokumente aus der Datenbank"
+								CdMsgBox.ShowMsg(errormeldung,
+																	 "Fehlermeldung",
+																	 errormeldung & vbNewLine & vbNewLine & errString,
+																	 "Details:", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error, MessageBoxResult.None)
+								Exit Sub
+							End If
+
+							For Each tileItem In filesToDelete
+								_DokumentUserCtrl.radtivDokumente.Items.Remove(tileItem)
+							Next
 
 							_DokumentUserCtrl.ucDocuViewer.Document = ""
 
@@ -208,6 +217,14 @@ Partial Public Class Main
 
 						Dim errString = ""
 						ProjektData.DeleteDataTätigkeiten(ucRadGrid, errString)
+						If Not String.IsNullOrEmpty(errString) Then
+							Dim errormeldung = "Fehler beim Löschen der Tätigkeiten aus der Datenbank"
+							CdMsgBox.ShowMsg(errormeldung,
+																 "Fehlermeldung",
+																 errormeldung & vbNewLine & vbNewLine & errString,
+																 "Details:", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error, MessageBoxResult.None)
+							Exit Sub
+						End If
 
 						Dim treeViewItemMember = GetTreeViewItemFromArchivMember(AppSettings.ActiveMember)
 						Dim count = If(GetTreeViewItemObjectsCount(treeViewItemMember), 0)
@@ -246,7 +263,7 @@ Partial Public Class Main
 							anzahl += 1
 							' Caps the confirmation text at MaxMeldungLen names, then adds the
 							' number of further photos.
-							If anzahl < MaxMeldungLen Then
+							If anzahl <= MaxMeldungLen Then
 								messageText &= photo.FullName & vbNewLine
 							Else
 								messageText &= "und weitere " & (_PhotoViewer.VM.SelektiertePhotos.Count - MaxMeldungLen).ToString & " Bilder"
@@ -297,9 +314,9 @@ Partial Public Class Main
 						If child.IsSelected Then
 							selTileviewitem.Add(child)
 							selDateien.Add(CStr(child.Tag))
-							If selTileviewitem.Count < MaxMeldungLen Then
+							If selTileviewitem.Count <= MaxMeldungLen Then
 								messageText &= child.Header.ToString & vbNewLine
-							ElseIf selTileviewitem.Count = MaxMeldungLen AndAlso _DokumentUserCtrl.radtivDokumente.SelectedItems.Count - MaxMeldungLen > 0 Then
+							ElseIf selTileviewitem.Count = MaxMeldungLen + 1 AndAlso _DokumentUserCtrl.radtivDokumente.SelectedItems.Count - MaxMeldungLen > 0 Then
 								messageText &= "und weitere " & (_DokumentUserCtrl.radtivDokumente.SelectedItems.Count - MaxMeldungLen).ToString & " Dateien"
 							End If
 						End If
@@ -339,9 +356,9 @@ Partial Public Class Main
 						If child.IsSelected Then
 							selTileviewitem.Add(child)
 							selDateien.Add(CStr(child.Tag))
-							If selTileviewitem.Count < MaxMeldungLen Then
+							If selTileviewitem.Count <= MaxMeldungLen Then
 								messageText &= child.Header.ToString & vbNewLine
-							ElseIf selTileviewitem.Count = MaxMeldungLen AndAlso _DokumentUserCtrl.radtivDokumente.SelectedItems.Count - MaxMeldungLen > 0 Then
+							ElseIf selTileviewitem.Count = MaxMeldungLen + 1 AndAlso _DokumentUserCtrl.radtivDokumente.SelectedItems.Count - MaxMeldungLen > 0 Then
 								messageText &= "und weitere " & (_DokumentUserCtrl.radtivDokumente.SelectedItems.Count - MaxMeldungLen).ToString & " Dateien"
 							End If
 						End If
