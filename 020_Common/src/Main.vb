@@ -71,6 +71,7 @@ Partial Public Class Main
                 intTotalBesuche = 0
                 intTotalCADs = 0
                 intTotalOPs = 0
+                intTotalDokuApp = 0
 
                 ' A fresh list with Total 0 for every custom category item, so every one of them
                 ' gets its header rewritten at the end, even when nothing is found.
@@ -511,10 +512,10 @@ Partial Public Class Main
                 For Each recPrjRep As KundeProjekte In listProjektInfo
 
                     Dim boolShowRepOrPrj = True ' alle
-                    ' Matching uses Contains, so pstrPrjRepNr may carry the P/R prefix: "P001"
+                    ' Matching is exact, and pstrPrjRepNr may carry the P/R prefix: "P001"
                     ' still matches PrjNr "001". An empty value shows every project.
                     If pstrPrjRepNr <> String.Empty Then
-                        If Not pstrPrjRepNr.Contains(recPrjRep.PrjNr) Then
+                        If Not (pstrPrjRepNr = recPrjRep.PrjNr OrElse pstrPrjRepNr = pstrSelect & recPrjRep.PrjNr) Then
                             boolShowRepOrPrj = False ' kein Füllen des Inhaltes
                         End If
                     End If
@@ -1140,6 +1141,7 @@ Partial Public Class Main
             SetTreeViewItemObjectsCount(radtreitmBesuche, intTotalBesuche)
             SetTreeViewItemObjectsCount(radtreitmOP, intTotalOPs)
             SetTreeViewItemObjectsCount(radtreitmCAD, intTotalCADs)
+            SetTreeViewItemObjectsCount(radtreitmDokuApp, intTotalDokuApp)
 
             For Each treeViewItemsKategorienHelper As TreeViewItemsKategorienHelper In listTreeViewItemsKategorienHelper
                 Dim treeViewItemName As String = treeViewItemsKategorienHelper.TreeViewItemName
