@@ -176,7 +176,7 @@ Public Class Tätigkeiten
             Dim Kategorie As RadComboBoxItem = DirectCast(radcboKategorie.SelectedItem, RadComboBoxItem)
             Dim bezeichnung = Me._Tätigkeit.Titel
             Dim KategorieTitel = Kategorie.Tag.ToString()
-            If (bezeichnung + " ").StartsWith(KategorieTitel + " ") Then
+            If (bezeichnung.ToUpper() + " ").StartsWith(KategorieTitel.ToUpper() + " ") Then
                 bezeichnung = Mid(bezeichnung, KategorieTitel.Length + 2)
             End If
             txtBezeichnung.Text = bezeichnung.Trim()
@@ -187,6 +187,7 @@ Public Class Tätigkeiten
             If Not String.IsNullOrEmpty(ErrMsg) Then
                 Dim strMsg As String = "Fehler beim Einlesen der Wiedervorlage-Daten:"
                 Common.VB.Dialogs.CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg + vbCrLf + vbCrLf + ErrMsg, "Details:", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                txtBeschreibung.Text = Me._Tätigkeit.wr
                 Exit Sub
             End If
 
