@@ -162,8 +162,10 @@ Namespace UserControls
         If CType(sender, RadGridView).Name = "radgrdMails" Then
           Dim payload As IDragPayload = DragDropPayloadManager.GetDataFromObject(args.Data, "DragData")
           ' The mails that get filed are the current selection of radgrdMailsOutlook, not the data
-          ' carried by the drag payload.
-          MailsZuordnen()
+          ' carried by the drag payload. Filing runs only when the payload comes from an Outlook row.
+          If TypeOf payload Is ViewModels.MailItemViewModel Then
+            MailsZuordnen()
+          End If
           args.Handled = True
         End If
       End If
@@ -249,12 +251,13 @@ Namespace UserControls
           ' The check runs on the trimmed, upper-cased path, but the original FullName is what
           ' gets handed to the shell.
           If IO.File.Exists(strFileName) AndAlso strFileName.Contains(".MSG") Then
-            Dim Proc As New Process
-            With Proc
-              .StartInfo.FileName = di.FullName
-              .StartInfo.UseShellExecute = True
-              .Start()
-            End With
+            Using Proc As New Process
+              With Proc
+                .StartInfo.FileName = di.FullName
+                .StartInfo.UseShellExecute = True
+                .Start()
+              End With
+            End Using
           End If
         End If
 
@@ -713,9 +716,8 @@ Namespace UserControls
           Exit Sub
         End If
 
-        ' This comparison uses nullable dates, so it only stops the fetch when both pickers hold a
-        ' value.
-        If raddtpDatumBis.SelectedDate < raddtpDatumVon.SelectedDate Then
+        ' The fetch is stopped when either picker is empty or the range is reversed.
+        If Not raddtpDatumVon.SelectedDate.HasValue OrElse Not raddtpDatumBis.SelectedDate.HasValue OrElse raddtpDatumBis.SelectedDate < raddtpDatumVon.SelectedDate Then
           MessageBox.Show("Bitte geben einen gültigen Zeitraum ein.", "Mails filtern...", MessageBoxButton.OK, MessageBoxImage.Information)
           raddtpDatumVon.Focus()
 
