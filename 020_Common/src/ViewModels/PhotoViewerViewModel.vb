@@ -34,6 +34,8 @@ Public Class PhotoViewerViewModel
     ''' FullName gets its IsSelected restored from this list.
     ''' </summary>
     Private Shared _SelektiertePhotos As New List(Of DocuInfo)
+    ''' <summary> Photos this instance has attached its PropertyChanged handler to. </summary>
+    Private _AttachedPhotos As New List(Of DocuInfo)
     Private _ViewMode As EnumViewMode = EnumViewMode.TileView
 
 #Region "Bildbereich"
@@ -198,6 +200,7 @@ Public Class PhotoViewerViewModel
                     RemoveHandler Photo.PropertyChanged, AddressOf Evt_PhotoViewModel_PropertyChanged
                     'Fügt einen neuen Eventhandler hinzu. beim Informieren über eine Änderung durch ein Photo wird dieses Viewmodell benanchrichtigt und diese entscheidet wie gehandelt werden soll
                     AddHandler Photo.PropertyChanged, AddressOf Evt_PhotoViewModel_PropertyChanged
+                    If Not _AttachedPhotos.Contains(Photo) Then _AttachedPhotos.Add(Photo)
                     ' Selection is matched by FullName, not by reference, so a new instance of an
                     ' already selected file shows up selected.
                     Photo.IsSelected = (Not IsNothing(SelektiertePhotos.FirstOrDefault(Function(di) di.FullName = Photo.FullName)))
@@ -214,6 +217,18 @@ Public Class PhotoViewerViewModel
                     Photo.IsSelected = False
                     'Entfernt den Eventhandler ( zu einem Photo )
                     RemoveHandler Photo.PropertyChanged, AddressOf Evt_PhotoViewModel_PropertyChanged
+                    _AttachedPhotos.Remove(Photo)
+                Next
+            End If
+
+            ' A reset (Clear) carries no old items, so detach every photo no longer in the collection.
+            If e.Action = System.Collections.Specialized.NotifyCollectionChangedAction.Reset Then
+                For Each Photo In _AttachedPhotos.ToList
+                    If Not _Photos.Contains(Photo) Then
+                        Photo.IsSelected = False
+                        RemoveHandler Photo.PropertyChanged, AddressOf Evt_PhotoViewModel_PropertyChanged
+                        _AttachedPhotos.Remove(Photo)
+                    End If
                 Next
             End If
             ' Reassigning clamps the index to the new count and raises the page notifications.
