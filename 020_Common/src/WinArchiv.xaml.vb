@@ -50,13 +50,15 @@ Partial Public Class Main
 
                 Case sender Is radmnuitmRefresh
                     Me.Cursor = System.Windows.Input.Cursors.Wait
+                    Try
+                        ' Categories are reloaded before the data. SetData with an empty number is the
+                        ' same call the all-customers overview uses.
+                        Me.SetKategorien()
+                        Me.SetData("")
 
-                    ' Categories are reloaded before the data. SetData with an empty number is the
-                    ' same call the all-customers overview uses.
-                    Me.SetKategorien()
-                    Me.SetData("")
-
-                    Me.Cursor = Nothing
+                    Finally
+                        Me.Cursor = Nothing
+                    End Try
 
                 Case sender Is radmnuitmDokuSuchen
                     Dim oDokuSuche As New DokuSuche With {.CalledFromSysTray = False}
