@@ -478,6 +478,7 @@ Public Class KategorienAdd
       End If
 
 #If DEBUG Then
+      Me.Cursor = Nothing
 #Else
     Catch ex As Exception
       Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -513,15 +514,20 @@ Public Class KategorienAdd
         Else
           Throw New ArgumentException("LoadDataPrjRep: Ungültiges Funktions-Argument: pstrFlag=" & pstrFlag)
         End If
-        Me.radgrdPrjRep.ItemsSource = arrData
-        If arrData.Count = 0 Then
+        If String.IsNullOrEmpty(strMessages) Then
+          Me.radgrdPrjRep.ItemsSource = arrData
+          If arrData.Count = 0 Then
 
+          End If
+        Else
+          MessageBox.Show("Projektdaten konnten nicht geladen werden." & vbNewLine & "Fehler: " & strMessages, "Fehler beim Datenzugfriff...", MessageBoxButton.OK, MessageBoxImage.Error)
         End If
       Else
         MessageBox.Show("Bitte wählen Sie den Kunden/Interessenten/Lieferanten aus.", "keine Auswahl getroffen...", MessageBoxButton.OK, MessageBoxImage.Information)
       End If
 
 #If DEBUG Then
+      Me.Cursor = Nothing
 #Else
     Catch ex As Exception
       Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -697,6 +703,10 @@ Public Class KategorienAdd
 #End If
 
       If Me.radlstDokumente.SelectedItems.Count > 0 Then
+        If IsNothing(Me.radgrdKunden.SelectedItem) Then
+          MessageBox.Show("Bitte wählen Sie den Kunden/Interessenten/Lieferanten aus.", "keine Auswahl getroffen...", MessageBoxButton.OK, MessageBoxImage.Information)
+          Return
+        End If
         objKategorie = CType(Me.radcboKategorien.SelectedItem, ArchivKategorie)
 
         strMessage = String.Empty
@@ -748,16 +758,20 @@ Public Class KategorienAdd
         For Each rlbi In Me.radlstDokumente.SelectedItems
           strSourceFile = rlbi.Tag.ToString
           strTargetFile = strPath & "\" & rlbi.Content.ToString
+          Dim bolCopied As Boolean = False
           If File.Exists(strTargetFile) = False Then
             Try
               File.Copy(strSourceFile, strTargetFile, True)
+              bolCopied = True
               Me.radlstProtokoll.Items.Add(New RadListBoxItem With {.Content = "übertrage Dokument: " & strTargetFile})
             Catch ex As Exception
             End Try
           End If
-          ' File.Delete throws on read-only files, so the attribute is cleared first.
-          FileHelper.SetFileAttributeReadOnly(strSourceFile, False)
-          File.Delete(strSourceFile)
+          If bolCopied Then
+            ' File.Delete throws on read-only files, so the attribute is cleared first.
+            FileHelper.SetFileAttributeReadOnly(strSourceFile, False)
+            File.Delete(strSourceFile)
+          End If
         Next
         Me.Cursor = Nothing
 
