@@ -273,7 +273,7 @@ Public Class DocuInfo
 
     ''' <summary>
     ''' Reads the record date from the folder name directly below the last "\Bilder\". The match is
-    ''' case-sensitive, and the date is parsed with the current culture. Returns Nothing when there
+    ''' case-sensitive, and the digits before the first dash are parsed as yyMMdd. Returns Nothing when there
     ''' is no match, no subfolder or no parsable date.
     ''' </summary>
     Private Shared Function GetPhotoRecordDate(pstrImageFilePath As String) As Date?
@@ -290,7 +290,7 @@ Public Class DocuInfo
                 If i >= 0 Then
                     strResult = strResult.Substring(0, i)
                     Dim RecordDate As Date
-                    If Date.TryParse(strResult, RecordDate) Then
+                    If Date.TryParseExact(strResult.Split("-"c)(0), "yyMMdd", Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, RecordDate) Then
                         Return RecordDate
                     End If
                 End If
