@@ -274,7 +274,7 @@ Public Class KundeAdresse
         Dim strName As String = ""
         Dim strOrt As String = ""
         If Not String.IsNullOrEmpty(Me.Name1VornameVorNachname) Then
-            strName = Me.Name1VornameVorNachname & ", "
+            strName = Me.Name1VornameVorNachname
         End If
         If Not String.IsNullOrEmpty(Me.Ort) Then
             strOrt = Me.Ort
