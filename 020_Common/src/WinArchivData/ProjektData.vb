@@ -78,7 +78,7 @@ Public Class ProjektData
                 ' Mid drops the first character, and the leading "%" lets any prefix stand in for
                 ' it, so the match ignores the first character of the stored path.
                 ' "X:\Bilder\a.jpg" becomes "%:\Bilder\a.jpg" and also matches "Y:\Bilder\a.jpg".
-                dic.Add("Dateiname", "%" + Mid(pstrBildDateiPfad, 2))
+                dic.Add("Dateiname", "%" + Mid(pstrBildDateiPfad, 2).Replace("[", "[[]").Replace("_", "[_]").Replace("%", "[%]"))
 
                 ' Each table is a separate statement. An exception stops the loop, and the tables
                 ' already processed keep their deletions.
@@ -122,6 +122,10 @@ Public Class ProjektData
                 strSqlErinn += "RecNrTaetigkeiten=@RecNrTaetigkeiten" + intCount.ToString + " or "
                 dicErinn.Add("RecNrTaetigkeiten" + intCount.ToString, tät.RecordNr)
             Next
+
+            If intCount = 0 Then
+                Return True
+            End If
 
             ' Cutting three characters removes the final "or " and leaves a trailing space before
             ' the closing bracket, such as "...@RecordNr2 )".
@@ -1154,6 +1158,8 @@ Public Class ProjektData
                 Case "K" : strFullName += "\Kunden\"
                 Case "L" : strFullName += "\Lieferanten\"
                 Case "I" : strFullName += "\Interessenten\"
+                Case "A" : strFullName += "\Architekten\"
+                Case "S" : strFullName += "\Sonstige\"
             End Select
             ' The signed-in address number from AppSettings is used, not a value from the activity
             ' row.
@@ -1367,6 +1373,7 @@ Public Class ProjektData
 
             AppSettings.DataAccess.DBNonQuery("Velvelor", strSql, Nothing)
 
+            Dim bolAlleGespeichert As Boolean = True
             For Each Kategorie As ArchivKategorie In pKategorien
 
                 ' Entries outside the chosen kind are skipped so they are not inserted next to the
@@ -1403,13 +1410,14 @@ Public Class ProjektData
                 Try
                     AppSettings.DataAccess.DBNonQuery("Velvelor", strSql, dic)
                 Catch ex As Exception
-                    ' A failing insert only shows a message. The loop continues, and the method
-                    ' still returns True.
+                    ' A failing insert shows a message. The loop continues, and the method
+                    ' returns False.
                     MessageBox.Show(ex.Message.ToString, "SetArchivKategorien", MessageBoxButton.OK, MessageBoxImage.Information)
+                    bolAlleGespeichert = False
                 End Try
 
             Next
-            Return True
+            Return bolAlleGespeichert
 
         Catch ex As Exception
             ' An exception outside the per-row inserts, such as one from the delete, is shown to
