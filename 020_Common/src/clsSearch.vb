@@ -103,8 +103,8 @@ Public Class ScanDirectories
             Return intCount
 
         Catch ex As Exception
-            bolError = True
             If Not bolError Then
+                bolError = True
                 Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             End If
             ' Failure also returns 0, so a caller cannot tell an error from an empty or
@@ -247,6 +247,7 @@ Public Class WindowsSearch
     Public Shared Function GetResults(pstrQuery As String) As OleDbDataReader
 
         Dim objReader As OleDbDataReader
+        Dim ds As OleDbConnection = Nothing
         ' our standard search string
         Dim strConnectionString As String = AppConfigHelper.GetAppSetting("WDSConnectionString", "")
 
@@ -262,16 +263,19 @@ Public Class WindowsSearch
                                 "z.B.: <add key=WDSConnectionString value=" & "Provider=Search.CollatorDSO; Extended Properties='Application=Windows';" & "/>", "unvollständige Konfiguration...", MessageBoxButton.OK, MessageBoxImage.Information)
                 Return Nothing
             End If
-            Dim ds As New OleDbConnection(strConnectionString)
+            ds = New OleDbConnection(strConnectionString)
             ds.Open()
             Dim Cmd1 As New OleDbCommand(pstrQuery, ds)
 
-            objReader = Cmd1.ExecuteReader()
+            objReader = Cmd1.ExecuteReader(System.Data.CommandBehavior.CloseConnection)
             Return objReader
 
         Catch ex As Exception
             ' Provider, service and query errors all end here without a message, so callers must
             ' check for Nothing.
+            If ds IsNot Nothing Then
+                ds.Close()
+            End If
             Return Nothing
         End Try
 
