@@ -99,7 +99,7 @@ Public Class AusLagern
                     Dim objGeräte As New List(Of DataObjects.Gerät)
                     objGeräte.Add(_Gerät)
                     ' The second argument is the print time as "dd.MM.yyyy (HH:mm)".
-                    Classes.Reporting.PrintEntnahmescheinPro(New List(Of DataObjects.ScanData) From {New DataObjects.ScanData() With {.EntnahmeNr = 1, .MitarbeiterName = _Gerät.Mitarbeiter, .EntnahmeScheinID = Auftrag, .GeräteNummer = _Gerät.Nummer, .GeräteBezeichnung = _Gerät.Bezeichnung, .Notizen = "", .Projekt = ProjektNr}}, Date.Now.ToString("dd.MM.yyyy") + " (" + Date.Now.ToString("HH:mm") + ")")
+                    Classes.Reporting.PrintEntnahmescheinPro(New List(Of DataObjects.ScanData) From {New DataObjects.ScanData() With {.EntnahmeNr = 1, .MitarbeiterName = strMitarbeiterNr, .EntnahmeScheinID = Auftrag, .GeräteNummer = _Gerät.Nummer, .GeräteBezeichnung = _Gerät.Bezeichnung, .Notizen = "", .Projekt = ProjektNr}}, Date.Now.ToString("dd.MM.yyyy") + " (" + Date.Now.ToString("HH:mm") + ")")
 
                 End If
 
