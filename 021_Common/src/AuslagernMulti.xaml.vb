@@ -55,6 +55,7 @@ Partial Public Class AuslagernMulti
                 MitarbeiterNr = CType(Me.radcboMitarbeiter.SelectedItem, Mitarbeiter).Nummer
                 MitarbeiterName = CType(Me.radcboMitarbeiter.SelectedItem, Mitarbeiter).Name1
                 Dim check As Boolean
+                Dim ListOfVerwaltung As New List(Of GeräteVerwaltung)
                 ' Geräte must be set before OK is clicked, because this loops over that list.
                 For Each sGer As Gerät In radlstGeräteSelected.ItemsSource
                     ' True means the user declined a defective device. It is then skipped without
@@ -79,15 +80,18 @@ Partial Public Class AuslagernMulti
                             Dim tmp As New GeräteVerwaltung With {.CheckOut = Me.raddtpAusgabe.SelectedValue, .FM_Index = sGer.FM_Index, .GUID = Guid.NewGuid.ToString,
                                                                   .Nummer = MitarbeiterNr, .PrjNr = ProjektNr, .Reparatur = Reparatur, .Auftrag = Auftrag}
 
-                            ' Each device is saved on its own as soon as it passes. If a later
-                            ' device throws, the earlier ones stay booked.
-                            Classes.ProjektData.SetDataGeräteVerwaltungOut(New List(Of GeräteVerwaltung)({tmp}))
+                            ' Each device that passes is collected and all are saved together
+                            ' after the loop, so a later error books none of them.
+                            ListOfVerwaltung.Add(tmp)
 
                             ' Only saved devices are collected, so the slip lists just those.
                             ListOfGerätEnt.Add(sGer)
                         End If
                     End If
                 Next
+                If ListOfVerwaltung.Count > 0 Then
+                    Classes.ProjektData.SetDataGeräteVerwaltungOut(ListOfVerwaltung)
+                End If
 
             End If
             ' This also runs on Cancel, so the cached list and the check-in/out status are
@@ -129,7 +133,7 @@ Partial Public Class AuslagernMulti
     Private Sub Event_radcboMitarbeiter_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles radcboMitarbeiter.SelectionChanged
         Dim selMitarbeiter As Mitarbeiter = CType(radcboMitarbeiter.SelectedItem, Mitarbeiter)
         ' A project is only proposed while none is chosen, so a manual choice is never overridden.
-        If IsNothing(radacbFilterProjekt.SelectedItem) AndAlso Not IsNothing(selMitarbeiter) Then
+        If IsNothing(radacbFilterProjekt.SelectedItem) AndAlso Not IsNothing(selMitarbeiter) AndAlso Me.raddtpAusgabe.SelectedDate.HasValue Then
             Dim MitarbeiterNr As String = selMitarbeiter.Nummer
 
             Dim tmp = Classes.ProjektData.GetDataBezügeMitarbeiterWinPlaner(MitarbeiterNr, Me.raddtpAusgabe.SelectedDate.Value)
