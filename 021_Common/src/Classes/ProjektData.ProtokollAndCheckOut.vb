@@ -30,9 +30,9 @@ Namespace Classes
                 If pFilter Is Nothing Then
                     Exit Try
                 End If
-                ' Replaces whatever AuftragKeys the caller set with an empty list before the
-                ' filter is passed on.
-                pFilter.AuftragKeys = New List(Of String)
+                ' The key filter is switched off for the check-out query below, and the caller's
+                ' AuftragKeys are put back afterwards.
+                Dim _AuftragKeys = pFilter.AuftragKeys
 
                 ' With Alle every device passes. With InklDefekte a device passes if it is
                 ' IoToIntern and IstDefekteBG. A device with IoToExtern passes under every
@@ -56,7 +56,9 @@ Namespace Classes
                     Exit Try
                 End If
 
+                pFilter.AuftragKeys = Nothing
                 Dim _Auslagerungen = GetDataAuslagerungsProtokoll(pFilter)
+                pFilter.AuftragKeys = _AuftragKeys
 
                 ' Results come in device-list order, not date order.
                 _GeräteSuchliste.ForEach(Sub(g)
@@ -183,7 +185,7 @@ Namespace Classes
                                                With Result
                                                    ' The previous check-out is taken from each entry's
                                                    ' own LastAuslagerungVorher.
-                                                   .AddRange(_AuslVerwListe.Select(Function(a) New ProtokollEintrag With {.Auslagerung = a,
+                                                   .AddRange((New clsAuslagerung() {e}).Select(Function(a) New ProtokollEintrag With {.Auslagerung = a,
                                                                                                                           .AuslagerungVorher = a.LastAuslagerungVorher,
                                                                                                                           .Gerät = a.Gerät,
                                                                                                                           .Mitarb = _Mitarb,
@@ -221,11 +223,11 @@ Namespace Classes
         End Function
 
         ''' <summary>
-        ''' Parts are joined without padding each one, so 0, 12, 34 gives "01234" but 5, 7, 3 gives
-        ''' "00573". A Nothing part adds no text.
+        ''' The second and third parts are padded to two digits, so 0, 12, 34 gives "01234" and
+        ''' 5, 7, 3 gives "50703". A Nothing part adds no text.
         ''' </summary>
         Public Shared Function GetFMStringFromParts(Part1 As Integer?, Part2 As Integer?, Part3 As Integer?) As String
-            Return $"{Part1}{Part2}{Part3}".PadLeft(5, "0")
+            Return $"{Part1}{Part2:00}{Part3:00}".PadLeft(5, "0")
         End Function
 
         Public Shared Function CheckLabelData(SerienNr As String, pLdnr As Long, pCheckOutable As Boolean, Optional Info As String = "", Optional ByVal pAuslagerung As clsAuslagerung = Nothing, Optional pProjekt As Projekt = Nothing) As String
