@@ -90,11 +90,12 @@ Public Class ProjektData
   End Property
 
   Public Shared Function GetDataProjekte() As List(Of DataObjects.Projekt)
+    Dim objSQLConnection As SqlConnection = Nothing
 
     Try
       ' Projekte (lfd prüfen und nur dazufügen wenn noch nicht vorhanden)
       Dim lisResult As List(Of DataObjects.Projekt) = New List(Of DataObjects.Projekt)()
-      Dim objSQLConnection As SqlConnection = New SqlConnection(ApplicationWinControl.ConnectionString_SQLClient)
+      objSQLConnection = New SqlConnection(ApplicationWinControl.ConnectionString_SQLClient)
       objSQLConnection.Open()
       Dim objDataSet As System.Data.DataSet = New DataSet
       ' Only projects and repair orders whose end date is on or after the day two years before
@@ -199,6 +200,11 @@ Public Class ProjektData
       ' will not retry until it is set to Nothing.
       CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
       Return New List(Of DataObjects.Projekt)()
+    Finally
+      If Not IsNothing(objSQLConnection) AndAlso objSQLConnection.State = ConnectionState.Open Then
+        objSQLConnection.Close()
+        objSQLConnection = Nothing
+      End If
     End Try
   End Function
 
@@ -445,8 +451,8 @@ Public Class ProjektData
     Try
       Dim lisMitarbeiter As List(Of DataObjects.Mitarbeiter) = New List(Of DataObjects.Mitarbeiter)
 
-      ' Reads the _Geräte, _GeräteVerwaltung and _Projekte fields directly instead of the lazy
-      ' properties, so all three lists must already be loaded before this runs.
+      ' Reads the _Geräte and _GeräteVerwaltung fields directly instead of the lazy properties,
+      ' so both lists must already be loaded before this runs.
       For Each datGerät As DataObjects.Gerät In _Geräte
         Dim blnProcess As Boolean = True
         ' The default 0 refreshes every device; a positive FM_Index refreshes only that one
@@ -516,7 +522,7 @@ Public Class ProjektData
                 If Not IsNothing(objGeräteVerwaltung.PrjNr) Then
                   ' Projects and repair orders can share a number, so the match needs both PrjNr
                   ' and the Reparatur flag.
-                  Dim datProjekt As DataObjects.Projekt = _Projekte.Find(Function(p) p.PrjNr = objGeräteVerwaltung.PrjNr And p.Reparatur = objGeräteVerwaltung.Reparatur)
+                  Dim datProjekt As DataObjects.Projekt = Projekte.Find(Function(p) p.PrjNr = objGeräteVerwaltung.PrjNr And p.Reparatur = objGeräteVerwaltung.Reparatur)
                   If Not IsNothing(datProjekt) Then
                     strPrjNr = datProjekt.PrjNr
                     strSuchbegriff = datProjekt.Suchbegriff
@@ -534,6 +540,7 @@ Public Class ProjektData
                   .RückgabeDatum = objGeräteVerwaltung.CheckIn
                   .EinAuslagerungsNotizen = objGeräteVerwaltung.Notizen
                   .PrjNr = strPrjNr
+                  .Reparatur = objGeräteVerwaltung.Reparatur
                   .PrjNrSB = strPrjNr
                   If Not String.IsNullOrEmpty(strSuchbegriff) Then
                     .PrjNrSB &= vbCrLf & strSuchbegriff
@@ -712,9 +719,10 @@ Public Class ProjektData
 
         ' Projekt ermitteln
         If Not String.IsNullOrEmpty(objProtokollEintrag.Auslagerung.PrjNr) Then
-          ' Matched by number alone: where a project and a repair order share a number, the one
-          ' added to Projekte first wins, and projects are added before repair orders.
-          Dim objProjekt As DataObjects.Projekt = Projekte.Find(Function(p) p.PrjNr = objProtokollEintrag.Auslagerung.PrjNr)
+          ' Projects and repair orders can share a number, so the Reparatur flag is matched too. A
+          ' record whose flag matches none (ScanList books with False) is matched by number alone.
+          Dim objProjekt As DataObjects.Projekt = If(Projekte.Find(Function(p) p.PrjNr = objProtokollEintrag.Auslagerung.PrjNr And p.Reparatur = objProtokollEintrag.Auslagerung.Reparatur),
+                                                     Projekte.Find(Function(p) p.PrjNr = objProtokollEintrag.Auslagerung.PrjNr))
           If Not IsNothing(objProjekt) Then
             objProtokollEintrag.Projekt = objProjekt
           Else
@@ -1194,7 +1202,7 @@ Public Class ProjektData
   ''' on its own, so a failure midway leaves earlier devices already deleted.
   ''' </summary>
   Public Shared Function DeleteGeräteStamm(ByVal pGeräte As List(Of DataObjects.Gerät), ByRef pstrError As String) As Boolean
-    Dim objSQLConnection As SqlConnection
+    Dim objSQLConnection As SqlConnection = Nothing
 
     Try
       objSQLConnection = New SqlConnection(ApplicationWinControl.ConnectionString_SQLClient)
@@ -1222,6 +1230,11 @@ Public Class ProjektData
       pstrError = ex.Message
       CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
       Return False
+    Finally
+      If Not IsNothing(objSQLConnection) AndAlso objSQLConnection.State = ConnectionState.Open Then
+        objSQLConnection.Close()
+        objSQLConnection = Nothing
+      End If
     End Try
 
   End Function
@@ -1233,7 +1246,7 @@ Public Class ProjektData
   ''' </summary>
   Public Shared Function SetDataGerätStamm(pGeräteList As List(Of DataObjects.Gerät), ByVal pbolEdit As Boolean) As Boolean
 
-    Dim objSQLConnection As SqlConnection
+    Dim objSQLConnection As SqlConnection = Nothing
 
     Try
 
@@ -1285,6 +1298,11 @@ Public Class ProjektData
     Catch ex As Exception
       CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
       Return False
+    Finally
+      If Not IsNothing(objSQLConnection) AndAlso objSQLConnection.State = ConnectionState.Open Then
+        objSQLConnection.Close()
+        objSQLConnection = Nothing
+      End If
     End Try
 
   End Function
