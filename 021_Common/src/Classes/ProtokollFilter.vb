@@ -54,36 +54,36 @@ Public Class ProtokollFilter
         If ZeitKriterium = EnumProtokollZeitKriterium.AusgabeDatum Then
             If DatumVon.HasValue Then
                 ' Dates are compared without time of day, so both bounds are inclusive.
-                If (pProtokoll.Auslagerung.CheckOut.HasValue = False) OrElse (pProtokoll.Auslagerung.CheckOut.Value.Date < DatumVon.Value.Date) Then Return False
+                If ((pProtokoll.Auslagerung?.CheckOut).HasValue = False) OrElse ((pProtokoll.Auslagerung?.CheckOut).Value.Date < DatumVon.Value.Date) Then Return False
             End If
             If DatumBis.HasValue Then
-                If (pProtokoll.Auslagerung.CheckOut.HasValue = False) OrElse (pProtokoll.Auslagerung.CheckOut.Value.Date > DatumBis.Value.Date) Then Return False
+                If ((pProtokoll.Auslagerung?.CheckOut).HasValue = False) OrElse ((pProtokoll.Auslagerung?.CheckOut).Value.Date > DatumBis.Value.Date) Then Return False
             End If
         End If
         If ZeitKriterium = EnumProtokollZeitKriterium.RückgabeDatum Then
             If DatumVon.HasValue Then
                 ' An entry not yet returned passes the lower bound, since it is still out.
-                If pProtokoll.Auslagerung.CheckIn.HasValue = True Then
-                    If pProtokoll.Auslagerung.CheckIn.Value.Date < DatumVon.Value.Date Then Return False
+                If (pProtokoll.Auslagerung?.CheckIn).HasValue = True Then
+                    If (pProtokoll.Auslagerung?.CheckIn).Value.Date < DatumVon.Value.Date Then Return False
                 End If
             End If
             If DatumBis.HasValue Then
                 ' The upper bound requires a return, so entries still out are excluded.
-                If ((pProtokoll.Auslagerung.CheckIn.HasValue = False) OrElse (pProtokoll.Auslagerung.CheckIn.Value.Date > DatumBis.Value.Date)) Then Return False
+                If (((pProtokoll.Auslagerung?.CheckIn).HasValue = False) OrElse ((pProtokoll.Auslagerung?.CheckIn).Value.Date > DatumBis.Value.Date)) Then Return False
             End If
         End If
         '<== zeitraum für nicht verfügbare Geräte  20210125
         If ZeitKriterium = EnumProtokollZeitKriterium.NichtVerfügbareGeräte Then
             If DatumVon.HasValue Then
-                If pProtokoll.Auslagerung.CheckIn.HasValue = True Then
-                    If pProtokoll.Auslagerung.CheckIn.Value.Date < DatumVon.Value.Date Then Return False
+                If (pProtokoll.Auslagerung?.CheckIn).HasValue = True Then
+                    If (pProtokoll.Auslagerung?.CheckIn).Value.Date < DatumVon.Value.Date Then Return False
                 End If
             End If
 
 
             If DatumBis.HasValue Then
 
-                If pProtokoll.Auslagerung.CheckOut.HasValue = False OrElse pProtokoll.Auslagerung.CheckOut.Value.Date > DatumBis.Value.Date Then Return False
+                If (pProtokoll.Auslagerung?.CheckOut).HasValue = False OrElse (pProtokoll.Auslagerung?.CheckOut).Value.Date > DatumBis.Value.Date Then Return False
 
 
             End If
