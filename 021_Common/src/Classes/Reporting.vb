@@ -23,9 +23,9 @@ Public Class Reporting
             ' CreateDirectory runs only when the folder is missing, so an existing folder and its
             ' files are kept.
             If IO.Directory.Exists(strWorkPath) = False Then IO.Directory.CreateDirectory(strWorkPath)
-            ' The name has second resolution (12 digits from yyMMddHHmmss), so two prints started
-            ' within the same second get the same file name.
-            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & ".xml"
+            ' The name starts with a timestamp (yyMMddHHmmss) and ends with a unique suffix, so two
+            ' prints started within the same second get different file names.
+            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & "_" & Guid.NewGuid().ToString("N") & ".xml"
             XML.WriteXMLFile_Entnahmeschein(strXMLFileName, pGeräteListe, pstrDatum, pstrMitarbeiter, pstrProjekt, pstrAuftrag)
             ' The XML path is wrapped in doubled quotes so a temp path with spaces stays one
             ' argument; FirmenNr is passed unquoted.
@@ -45,7 +45,7 @@ Public Class Reporting
             End If
             Dim strWorkPath As String = Common.VB.Classes.Reporting.WinReportHelper.TempPath
             If IO.Directory.Exists(strWorkPath) = False Then IO.Directory.CreateDirectory(strWorkPath)
-            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & ".xml"
+            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & "_" & Guid.NewGuid().ToString("N") & ".xml"
             ' Uses the same module and window title as PrintEntnahmeschein; only the XML content
             ' differs.
             XML.WriteXMLFile_EntnahmescheinPro(strXMLFileName, pGeräteListe, pstrDatum)
@@ -65,7 +65,7 @@ Public Class Reporting
             End If
             Dim strWorkPath As String = Common.VB.Classes.Reporting.WinReportHelper.TempPath
             If IO.Directory.Exists(strWorkPath) = False Then IO.Directory.CreateDirectory(strWorkPath)
-            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & ".xml"
+            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & "_" & Guid.NewGuid().ToString("N") & ".xml"
             XML.WriteXMLFile_Geräteliste(strXMLFileName, pGeräteListe)
             Common.VB.Classes.Reporting.WinReportHelper.StartWinReport("Modul=""4002"" XML=""" & strXMLFileName & """ FirmenNr=" & ApplicationWinControl.Firma.Nr.ToString & " Modus=""P"" WinTitle=""Entnahmeschein""", False)
 
@@ -82,7 +82,7 @@ Public Class Reporting
             End If
             Dim strWorkPath As String = Common.VB.Classes.Reporting.WinReportHelper.TempPath
             If IO.Directory.Exists(strWorkPath) = False Then IO.Directory.CreateDirectory(strWorkPath)
-            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & ".xml"
+            Dim strXMLFileName As String = strWorkPath & "\" & Date.Now.ToString("yyMMddHHmmss") & "_" & Guid.NewGuid().ToString("N") & ".xml"
             ' Empty From/To dates are passed to the XML writer unchanged.
             XML.WriteXMLFile_Protokoll(strXMLFileName, plisProtokollEinträge, penuZeitKriterium, pdatDatumVon, pdatDataumBis)
             Common.VB.Classes.Reporting.WinReportHelper.StartWinReport("Modul=""4003"" XML=""" & strXMLFileName & """ FirmenNr=" & ApplicationWinControl.Firma.Nr.ToString & " Modus=""P"" WinTitle=""Protokoll""", False)
