@@ -16,14 +16,16 @@ Public Class ViewModel
     Private _WorkingHours As ObservableCollection(Of Slot)
     Private _SpecialSlots As ObservableCollection(Of Slot)
     ''' <summary>
-    ''' Each read of this getter attaches one "Geräte" resource per device to every slot again, so
-    ''' the slots' resource lists grow with every access.
+    ''' Each read of this getter attaches one "ResourceGeräte" resource per device to every slot
+    ''' that does not carry it yet.
     ''' </summary>
     Public Property SpecialSlots() As ObservableCollection(Of Slot)
         Get
             For Each objSlot In _SpecialSlots
                 For Each Gerät In ProjektData.Geräte
-                    objSlot.Resources.Add(New Resource(Gerät.Nummer.ToString, "Geräte"))
+                    If Not HasGeräteResource(objSlot, Gerät.Nummer.ToString) Then
+                        objSlot.Resources.Add(New Resource(Gerät.Nummer.ToString, "ResourceGeräte"))
+                    End If
                 Next
             Next
             Return _SpecialSlots
@@ -32,6 +34,13 @@ Public Class ViewModel
             _SpecialSlots = value
         End Set
     End Property
+
+    Private Shared Function HasGeräteResource(ByVal pSlot As Slot, ByVal pstrName As String) As Boolean
+        For Each objResource In pSlot.Resources
+            If objResource.ResourceName = pstrName AndAlso objResource.ResourceType = "ResourceGeräte" Then Return True
+        Next
+        Return False
+    End Function
 
     Private _Appointments As ObservableCollection(Of Appointment)
     Public Property Appointments() As ObservableCollection(Of Appointment)
