@@ -81,6 +81,11 @@ Public Class DatanormImportTests
         Dim strProtokoll As String = File.ReadAllText(strPfad & "DatpreisProtokoll.txt")
         Assert.Contains("4714: Artikel bei Preispflege nicht berücksichtigen", strProtokoll)
         Assert.Contains("9999: Preis nicht geändert, da nicht vorhanden", strProtokoll)
+        ' The next import appends to the same log and leaves its lines whole.
+        Dim lisZeilen As String() = File.ReadAllLines(strPfad & "DatpreisProtokoll.txt")
+        Dim vm As New ViewModels.MainWindowViewModel(New DatanormImporter, New List(Of String) From {strPfad & "datpreis.001"}, strPfad, "DATPREIS")
+        vm.ImportAusfuehrenAsync().Wait()
+        Assert.Equal(lisZeilen, File.ReadAllLines(strPfad & "DatpreisProtokoll.txt").Take(lisZeilen.Length))
     End Sub
 
     <Fact>

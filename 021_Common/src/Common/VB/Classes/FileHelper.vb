@@ -15,10 +15,23 @@ Namespace Common.VB.Classes
         ''' <returns>True - OK, False - Fehler</returns>
         Public Shared Function AppendAllLines(ByVal filePath As String, ByVal lines As List(Of String)) As Boolean
             Try
-                ' Lines are joined without a trailing line break, so the next append continues the
-                ' last line: appending {"a","b"} twice gives the lines "a", "ba", "b". An empty
-                ' list appends nothing but still creates a missing file.
+                ' Every appended line ends with a line break, and a missing break at the end of the
+                ' existing file is added first: appending {"a","b"} twice gives the lines "a", "b",
+                ' "a", "b". An empty list appends nothing but still creates a missing file.
                 Dim fileText As String = String.Join(vbNewLine, lines.ToArray)
+                If lines.Count > 0 Then
+                    fileText &= vbNewLine
+                    If File.Exists(filePath) Then
+                        Using fs As New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                            If fs.Length > 0 Then
+                                fs.Seek(-1, SeekOrigin.End)
+                                If fs.ReadByte() <> 10 Then
+                                    fileText = vbNewLine & fileText
+                                End If
+                            End If
+                        End Using
+                    End If
+                End If
                 File.AppendAllText(filePath, fileText)
                 Return True
             Catch ex As Exception
@@ -219,9 +232,9 @@ Namespace Common.VB.Classes
                     ' inside the folder are added, removed or renamed.
                     If Directory.GetLastWriteTime(strDir) < intDeleteDate Then
                         SetFileAttributeReadOnly(strDir, False)
-                        ' ReadOnly is cleared only on files directly in the folder.
+                        ' ReadOnly is cleared on all files in the folder and its subfolders.
                         ' Directory.Delete with recursion fails on read-only files.
-                        For Each strFile In Directory.EnumerateFiles(strDir)
+                        For Each strFile In Directory.EnumerateFiles(strDir, "*", SearchOption.AllDirectories)
                             SetFileAttributeReadOnly(strFile, False)
                         Next
                         ' A failed folder is collected and the loop goes on with the next one.

@@ -15,10 +15,21 @@ Namespace Common.VB.Classes
         ''' </summary>
         Public Shared Function AppendAllLines(filePath As String, lines As List(Of String)) As Boolean
             Try
-                ' The lines are joined without a trailing line break, so the next call continues
-                ' on the last line written here. File.AppendAllText creates the file if it is
-                ' missing.
+                ' Every appended line ends with a line break, and a missing break at the end of the
+                ' existing file is added first, so each call starts on a line of its own.
+                ' File.AppendAllText creates the file if it is missing.
                 Dim strLines As String = String.Join(vbCrLf, lines.ToArray)
+                If lines.Count > 0 Then
+                    strLines &= vbCrLf
+                    If File.Exists(filePath) Then
+                        Using fs As New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                            If fs.Length > 0 Then
+                                fs.Seek(-1, SeekOrigin.End)
+                                If fs.ReadByte() <> 10 Then strLines = vbCrLf & strLines
+                            End If
+                        End Using
+                    End If
+                End If
                 File.AppendAllText(filePath, strLines)
                 Return True
             Catch ex As Exception
@@ -223,8 +234,8 @@ Namespace Common.VB.Classes
                     ' für das Löschen nur nötig ReadOnly zurücksetzen, Dateien mit anderen Attributen werden nicht gelöscht
                     If Directory.GetLastWriteTime(filePath) < cutOff Then
                         SetFileAttributeReadOnly(filePath, False)
-                        ' Dateien des zu löschenden Verzeichnisses 
-                        Dim zuLoeschendeDateien As IEnumerable(Of String) = Directory.EnumerateFiles(filePath)
+                        ' Dateien des zu löschenden Verzeichnisses samt Unterverzeichnissen
+                        Dim zuLoeschendeDateien As IEnumerable(Of String) = Directory.EnumerateFiles(filePath, "*", SearchOption.AllDirectories)
                         For Each dateiPfad As String In zuLoeschendeDateien
                             SetFileAttributeReadOnly(dateiPfad, False)
                         Next
