@@ -76,7 +76,7 @@ Namespace Common.VB.Classes
                         If strDestFile.EndsWith("\") = False Then
                             strDestFile &= "\"
                         End If
-                        strDestFile &= System.Guid.NewGuid().ToString & objFileInfo.Extension
+                        strDestFile &= System.Guid.NewGuid().ToString & GetFileExt(ImageFormat.Jpeg)
 
                         ' Steps run at 100, 90 and on down to 10 percent of the original size,
                         ' always saved at quality 100. At step 70 an image of 2000 x 1500 becomes
