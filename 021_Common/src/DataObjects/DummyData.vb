@@ -44,7 +44,7 @@ Namespace DataObjects
                 CdMsgBox.ShowErr(Exc, "", System.Windows.MessageBoxButton.OK)
             End Try
 
-            Return Result
+            Return _Mitarbeiter
         End Function
 
     End Class
