@@ -123,9 +123,9 @@ Namespace DataObjects
         Public Const MitarbVorherAusgabeAnPropertyName As String = "MitarbVorherAusgabeAn"
         Public ReadOnly Property MitarbVorherAusgabeAn As String
             Get
-                ' The format string starts with a space, so two spaces separate the name from the
+                ' One space separates the name from the
                 ' date. A Nothing MitarbVorher or AuslagerungVorher throws here.
-                Return $"{MitarbVorher.Name1}" & If(AuslagerungVorher.CheckOut.HasValue, $" {AuslagerungVorher.CheckOut.Value.ToString(" dd.MM.yy (HH:mm)")}", "")
+                Return $"{MitarbVorher.Name1}" & If(AuslagerungVorher.CheckOut.HasValue, $" {AuslagerungVorher.CheckOut.Value.ToString("dd.MM.yy (HH:mm)")}", "")
             End Get
         End Property
         Private _MitarbVorher As Mitarbeiter
