@@ -124,6 +124,7 @@ Partial Public Class GerätEdit
             Me.Close()
 
         Catch ex As Exception
+            Cursor = Nothing
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
@@ -294,6 +295,7 @@ Partial Public Class GerätEdit
                 bmp = New System.Drawing.Bitmap(imgFile)
             End Using
             My.Computer.Clipboard.SetImage(bmp)
+            bmp.Dispose()
             MessageBox.Show("Barcode wurde in die Zwischenablage kopiert und eine Grafikdatei (" & strPathFile & ") erstellt.", "Barcode...", MessageBoxButton.OK, MessageBoxImage.Information)
 
         Catch ex As Exception
@@ -312,14 +314,16 @@ Partial Public Class GerätEdit
 
             strPathFile = strPathFile & pstrFileNameSingle
 
-            If IO.File.Exists(strPathFile) Then
-                Try
-                    IO.File.Delete(strPathFile)
-                Catch ex As IO.IOException
-                End Try
-            End If
+            If Not String.Equals(IO.Path.GetFullPath(pstrFileNameFullPath), IO.Path.GetFullPath(strPathFile), StringComparison.OrdinalIgnoreCase) Then
+                If IO.File.Exists(strPathFile) Then
+                    Try
+                        IO.File.Delete(strPathFile)
+                    Catch ex As IO.IOException
+                    End Try
+                End If
 
-            IO.File.Copy(pstrFileNameFullPath, strPathFile, True)
+                IO.File.Copy(pstrFileNameFullPath, strPathFile, True)
+            End If
 
             If IO.File.Exists(strPathFile) Then
                 pstrFileNameNewPath = strPathFile
