@@ -47,7 +47,7 @@ Partial Public Class GeräteKalender
         ' days, repeating Monday to Thursday.
         Dim appointment As New Slot(endDate, startDate.AddDays(1.0))
         appointment.RecurrencePattern = New RecurrencePattern(Nothing, RecurrenceDays.Monday Or RecurrenceDays.Tuesday Or RecurrenceDays.Wednesday Or RecurrenceDays.Thursday, _
-            RecurrenceFrequency.Monthly, 1)
+            RecurrenceFrequency.Weekly, 1)
 
         appointments.Add(appointment)
 
