@@ -51,6 +51,17 @@ Public Class Konfiguration
         End Try
     End Sub
 
+    Private Sub Event_Konfiguration_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
+        Try
+            'Event abbestellen
+            RemoveHandler ScannerInterface.BarCode.SendScanInfo, AddressOf Me.GetScanInfo
+            RemoveHandler DemoData.DemoInfoEvent, AddressOf Me.GetDemoInfo
+
+        Catch exc As Exception
+            CdMsgBox.ShowErr(exc, "", MessageBoxButton.OK)
+        End Try
+    End Sub
+
     Private Sub Event_radbtnDemoImportClear_Click(sender As Object, e As RoutedEventArgs)
         Try
             'Import von Demodaten aufrufen
