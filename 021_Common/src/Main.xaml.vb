@@ -472,10 +472,10 @@ Class Main
 						Me.Cursor = Cursors.Wait
 						Classes.ProjektData.Geräte = Nothing
 						radgrdGeräte.ItemsSource = Classes.ProjektData.Geräte
-						radgrdGeräte.SelectedItem = objGerät
+						radgrdGeräte.SelectedItem = CType(radgrdGeräte.ItemsSource, List(Of DataObjects.Gerät)).Find(Function(g) g.Nummer = objGerät.Nummer)
 						Dim cont As Object = radgrdGeräte.SelectedItem
 						Dim itemFrameWork = radgrdGeräte.ItemContainerGenerator.ContainerFromItem(cont)
-						radgrdGeräte.BringIntoView()
+						If cont IsNot Nothing Then radgrdGeräte.ScrollIntoView(cont)
 
 						Me.Cursor = Nothing
 					End If
@@ -656,7 +656,7 @@ Class Main
 					For intPage As Integer = 0 To raddtpGeräte.PageCount - 1
 						raddtpGeräte.PageIndex = intPage
 						For introws As Integer = 0 To CType(raddtpGeräte.PagedSource, Telerik.Windows.Data.DataItemCollection).Count - 1
-							If CType(CType(raddtpGeräte.Source, Telerik.Windows.Data.DataItemCollection)(introws), DataObjects.Gerät).Nummer = intLastSelNr Then
+							If CType(CType(raddtpGeräte.PagedSource, Telerik.Windows.Data.DataItemCollection)(introws), DataObjects.Gerät).Nummer = intLastSelNr Then
 								radgrdGeräte.SelectedItem = CType(radgrdGeräte.ItemsSource, List(Of DataObjects.Gerät)).Find(Function(gr) gr.Nummer = intLastSelNr)
 								pblnExit = True
 								Exit For
@@ -943,6 +943,8 @@ Class Main
 							MessageBox.Show(Me, "Sie haben sowohl ein-, als auch ausgelagerte Geräte zur Auswahl markiert.", "ungültige Mehrfachauswahl...", MessageBoxButton.OK, MessageBoxImage.Information)
 							lst.Remove(objGerät)
 							objGerät.IsSelected = False
+							pblnLager = lst.Exists(Function(g) g.Lager)
+							pblnNotLager = lst.Exists(Function(g) Not g.Lager)
 							radgrdGeräte.Rebind()
 						End If
 					End If
