@@ -139,16 +139,25 @@ Partial Public Class Protokoll
 
     ''' <summary>
     ''' The device text and the device combo exclude each other. KeyDown runs before the key is
-    ''' added to Text, so this sees only the text typed so far.
+    ''' added to Text, so the check is queued until the typed key is in Text.
     ''' </summary>
     Private Sub Event_radwtbGeraet_KeyDown(sender As Object, e As KeyEventArgs)
         Try
             If TypeOf (sender) Is RadWatermarkTextBox Then
-                If CType(sender, RadWatermarkTextBox).Text.Trim.Length > 0 Then
-                    If IsNothing(Me.VM.GerätSelected) = False Then
-                        Me.VM.GerätSelected = Nothing 'reset combo
-                    End If
-                End If
+                Dim tb = CType(sender, RadWatermarkTextBox)
+                ' The check runs after the pending input, when the key has been added to Text.
+                Me.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, New Action(
+                    Sub()
+                        Try
+                            If tb.Text.Trim.Length > 0 Then
+                                If IsNothing(Me.VM.GerätSelected) = False Then
+                                    Me.VM.GerätSelected = Nothing 'reset combo
+                                End If
+                            End If
+                        Catch ex As Exception
+                            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+                        End Try
+                    End Sub))
             End If
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
