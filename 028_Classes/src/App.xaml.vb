@@ -118,6 +118,14 @@ Partial Public Class Application
       'Pruefen, welche Programme installiert sind
       '-------------------------------------------
       AppSettings.Instance.ProgrammeInstalliert = HelperFunctions.ErmittleInstallierteProgramme(AppSettings.Instance.VelvelorPfadNetzSetup, strError)
+      If Not String.IsNullOrEmpty(strError) Then
+        Logger.WriteEntry("Die installierten Programme konnten nicht ermittelt werden", Diagnostics.TraceEventType.Information, "SetupFehlerSource")
+        MsgBox("Fehler beim Starten von Velvelor" & vbNewLine &
+               "Die installierten Programme konnten nicht ermittelt werden." & vbNewLine &
+               strError, MsgBoxStyle.OkOnly, "Velvelor-Starten Fehler")
+        Application.Current.Shutdown()
+        Exit Sub
+      End If
 
       'Pruefen, ob Administrator-Rechte erforderlich sind:
       '-------------------------------------------------------------------------------
