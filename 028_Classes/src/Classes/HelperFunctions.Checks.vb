@@ -320,15 +320,24 @@ Namespace Classes
                 For Each strProgramm In objAppData.ProgrammeInstalliert
 
                     'Version lokal
+                    strErrorMsg = ""
                     Dim strVersionLokal As String = GetVersionFromClientIni(objAppData.VelvelorPfadLokal, strProgramm, strErrorMsg)
+                    If Not String.IsNullOrEmpty(strErrorMsg) Then
+                        prefstrErrMsg = strProgramm & "-Version lokal konnte nicht geprüft werden." & vbNewLine & vbNewLine & objAppData.VelvelorPfadLokal & vbNewLine & strErrorMsg
+                        Return False
+                    End If
 
                     'Version im Setup
                     Dim strVersionNetz As String = GetVersionFromRestoreIni(objAppData.VelvelorPfadNetzRestore, strProgramm, strErrorMsg)
+                    If Not String.IsNullOrEmpty(strErrorMsg) Then
+                        prefstrErrMsg = strProgramm & "-Version Restore konnte nicht geprüft werden." & vbNewLine & vbNewLine & objAppData.VelvelorPfadNetzRestore & vbNewLine & strErrorMsg
+                        Return False
+                    End If
 
-                    ' Unlike the Velvelor reads above, strErrorMsg is passed to these reads but not
-                    ' tested here. The first program whose versions differ ends the loop with
-                    ' True.
-                    If Not String.Equals(strVersionLokal, strVersionNetz) Then
+                    ' Like the Velvelor reads above, a failed read stops the check with False and a
+                    ' message. A program without a restore version is not compared. The first
+                    ' program whose versions differ ends the loop with True.
+                    If Not String.IsNullOrEmpty(strVersionNetz) AndAlso Not String.Equals(strVersionLokal, strVersionNetz) Then
                         Return True
                     End If
                 Next
@@ -502,9 +511,11 @@ Namespace Classes
         ''' <returns>True, wenn es ein Update gibt</returns>
         Private Shared Function PruefeSysInstallationStartenProgramm(pstrProgramm As String, pstrVelvelorPfadNetzRestore As String, pstrVelvelorPfadLokal As String, ByRef prefstrErrorMsg As String) As Boolean
             Dim strVelvelorVersionLokal As String = GetVersionFromClientIni(pstrVelvelorPfadLokal, pstrProgramm, prefstrErrorMsg)
-            ' GetVersionFromRestoreIni clears prefstrErrorMsg on entry. A message left by the
-            ' client read just above is therefore overwritten, and only the restore read's message
-            ' reaches the caller.
+            ' GetVersionFromRestoreIni clears prefstrErrorMsg on entry. A failed client read
+            ' therefore ends the check here with False, and its message reaches the caller.
+            If Not String.IsNullOrEmpty(prefstrErrorMsg) Then
+                Return False
+            End If
             Dim strSysinstallNetz As String = GetVersionFromRestoreIni(pstrVelvelorPfadNetzRestore, pstrProgramm, prefstrErrorMsg)
 
             ' Any difference counts as an update, not only a newer network version. The comparison
