@@ -232,7 +232,7 @@ Partial Public Class HelperFunctions
             ' On failure the caller gets the names collected up to that point and a non-empty
             ' message. The list alone cannot tell a partial result from a complete one.
             prefstrErrorMsg = ex.Message.ToString()
-            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Information, "")
+            Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), Diagnostics.TraceEventType.Error, "")
             Return lisInstallierteProgramme
         End Try
     End Function
