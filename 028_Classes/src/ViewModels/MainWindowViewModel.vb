@@ -95,9 +95,11 @@ Public Class MainWindowViewModel
             ' Maps each changed setting onto the derived display property that reads it.
             If e.PropertyName = "AvailableSpace" Or String.IsNullOrEmpty(e.PropertyName) Then
                 OnPropertyChanged(VerfügbarerSpeicherPropertyName)
-            ElseIf e.PropertyName = "NecessarySpace" Or String.IsNullOrEmpty(e.PropertyName) Then
+            End If
+            If e.PropertyName = "NecessarySpace" Or String.IsNullOrEmpty(e.PropertyName) Then
                 OnPropertyChanged(SpeicherbedarfPropertyName)
-            ElseIf e.PropertyName = "ProgrammeZuKopieren" Or String.IsNullOrEmpty(e.PropertyName) Then
+            End If
+            If e.PropertyName = "ProgrammeZuKopieren" Or String.IsNullOrEmpty(e.PropertyName) Then
                 OnPropertyChanged(ZuKopierendeProgrammePropertyName)
             End If
         Catch ex As Exception
