@@ -304,8 +304,8 @@ Namespace Classes.Data.Repositories
                 If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("Paletten")) Then .Add("Paletten", pEntity.Paletten)
                 If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("MandatID")) Then .Add("MandatID", pEntity.MandatID)
                 If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("MandatDatum")) Then .Add("MandatDatum", pEntity.MandatDatum)
-                If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("SkontoBezugAuf")) Then .Add("SkontoBezug", pEntity.SkontoBezugAuf)
-                If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("ZBedDATEVNr")) Then .Add("ZBedDatevNr", pEntity.ZBedDATEVNr)
+                If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("SkontoBezug")) Then .Add("SkontoBezug", pEntity.SkontoBezugAuf)
+                If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("ZBedDatevNr")) Then .Add("ZBedDatevNr", pEntity.ZBedDATEVNr)
                 If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("UStG13bHinweisGedruckt")) Then .Add("UStG13bHinweisGedruckt", pEntity.UStG13bHinweisGedruckt)
                 If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("BearbeitetWer")) Then .Add("BearbeitetWer", pEntity.BearbeitetWer)
                 If (Me.PropertiesFilter.Count = 0 OrElse Me.PropertiesFilter.Contains("BearbeitetWann")) Then .Add("BearbeitetWann", pEntity.BearbeitetWann)
@@ -470,7 +470,7 @@ Namespace Classes.Data.Repositories
                 Dim dictParams As New Generic.Dictionary(Of String, Object)
                 lstParams.ToList.ForEach(Sub(kvp) dictParams.Add(kvp.Key, kvp.Value))
                 dictParams.Add("BuchungsNr", pEntity.BuchungsNr)
-                DA.DBNonQuery("", sqlString, dictParams)
+                DA.DBNonQuery(DBName, sqlString, dictParams)
             Catch ex As Exception
                 prefstrErrMsg = Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False)
             End Try
