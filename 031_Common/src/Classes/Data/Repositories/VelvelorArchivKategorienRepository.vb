@@ -406,6 +406,8 @@ Public Class VelvelorArchivKategorienRepository
 			strSQL &= " and ([Reihenfolge] = @Reihenfolge" & If(pEntity.Reihenfolge = Nothing, " or [Reihenfolge] is null)", ")")
 
 			Dim rdictParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
+			rdictParams("Bezeichnung") = pEntity.Bezeichnung
+			rdictParams("Reihenfolge") = pEntity.Reihenfolge
 			DA.DBNonQuery(DBName, strSQL, rdictParams)
 
 		Catch ex As Exception
