@@ -336,6 +336,7 @@ Namespace Common.VB.Classes
             RemoveMilliSecondsFromDateParams(pdicParams)
 
             If Me.DBType = EnumDBType.JET Then
+                CheckSQLParams(pstrSQL, pdicParams)
                 Dim dbJetCon As OleDbConnection
 
                 ' The JET connection is cached per database name and shared by all calls, so it is
@@ -390,6 +391,7 @@ Namespace Common.VB.Classes
             RemoveMilliSecondsFromDateParams(pdicParams)
 
             If Me.DBType = EnumDBType.JET Then
+                CheckSQLParams(pstrSQL, pdicParams)
                 Dim dbJetCon As OleDbConnection
 
                 dbJetCon = CType(Me.GetDBCon(pstrDBName), OleDbConnection)
@@ -445,6 +447,7 @@ Namespace Common.VB.Classes
             RemoveMilliSecondsFromDateParams(pdicParams)
 
             If Me.DBType = EnumDBType.JET Then
+                CheckSQLParams(pstrSQL, pdicParams)
                 Dim dbJetCon As OleDbConnection
 
                 dbJetCon = CType(Me.GetDBCon(pstrDBName), OleDbConnection)
@@ -511,6 +514,7 @@ Namespace Common.VB.Classes
             RemoveMilliSecondsFromDateParams(pdicParams)
 
             If Me.DBType = EnumDBType.JET Then
+                CheckSQLParams(pstrSQL, pdicParams)
                 Dim dbJetCon As OleDbConnection
 
                 dbJetCon = CType(Me.GetDBCon(pstrDBName), OleDbConnection)
@@ -606,11 +610,13 @@ Namespace Common.VB.Classes
             If Me.DBType = EnumDBType.JET Then
                 Dim jetDbCon As OleDbConnection = Nothing
 
-                If _JETDBConDict.TryGetValue(pstrDBName, jetDbCon) = False Then
-                    jetDbCon = New OleDbConnection(Me.GetDBConString(pstrDBName))
+                SyncLock _JETDBConSyncLock
+                    If _JETDBConDict.TryGetValue(pstrDBName, jetDbCon) = False Then
+                        jetDbCon = New OleDbConnection(Me.GetDBConString(pstrDBName))
 
-                    _JETDBConDict(pstrDBName) = jetDbCon
-                End If
+                        _JETDBConDict(pstrDBName) = jetDbCon
+                    End If
+                End SyncLock
 
                 dbCon = jetDbCon
             ElseIf Me.DBType = EnumDBType.SQL Then
@@ -725,7 +731,7 @@ Namespace Common.VB.Classes
                 Dim dicParams As New Generic.Dictionary(Of String, Object)
 
                 ' The LIKE pattern matches views named "<DBName>_" followed by anything.
-                dicParams.Add("DBName", pstrDBName & "_%")
+                dicParams.Add("DBName", pstrDBName & "[_]%")
 
                 Dim strViewDef As String = [CStr](Me.DBScalar(pstrDBName, strGetDBNameSQL, dicParams))
                 Dim strFirmenNr As String = ""
