@@ -114,9 +114,9 @@ Namespace Classes
                     pos = strkey.IndexOf("=")
                     ' IndexOf is 0-based and Mid is 1-based, so pos + 2 starts right after "=".
                     ' Example: "Timeout=30" gives pos 7, key "Timeout" and value "30". Entries
-                    ' without "=" are skipped. A duplicate key makes Add throw, which ends in the
-                    ' empty dictionary below.
-                    If pos >= 0 Then dictResult.Add(Left(strkey, pos), Mid(strkey, pos + 2))
+                    ' without "=" are skipped. A repeated key keeps its first value, as
+                    ' GetPrivateProfileString does.
+                    If pos >= 0 AndAlso Not dictResult.ContainsKey(Left(strkey, pos)) Then dictResult.Add(Left(strkey, pos), Mid(strkey, pos + 2))
                 Next
 
                 'Resultat

@@ -63,4 +63,15 @@ Public Class IniFileHelperTests
         Assert.Equal("C:\Export", IniFileHelper.ReadFromIni("Export", "Pfad", "", strIni))
     End Sub
 
+    <Fact>
+    Public Sub ASectionWithARepeatedKey_IsReadWhole_TheFirstValueCounts()
+        Dim strIni As String = Path.Combine(_Dir, "Konfig2.ini")
+        File.WriteAllText(strIni, "[Einheiten]" & vbCrLf & "1=m2" & vbCrLf & "2=Stk" & vbCrLf & "1=m3" & vbCrLf)
+
+        Dim dicEinheiten = IniFileHelper.ReadSection("Einheiten", strIni)
+        Assert.Equal(2, dicEinheiten.Count)
+        Assert.Equal("m2", dicEinheiten("1"))
+        Assert.Equal("Stk", dicEinheiten("2"))
+    End Sub
+
 End Class

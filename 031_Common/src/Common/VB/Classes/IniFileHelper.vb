@@ -168,9 +168,11 @@ Public Class IniFileHelper
           Dim lngEqualsPos As Integer = strPair.IndexOf("=")
           If lngEqualsPos >= 0 Then
             ' IndexOf is zero-based, but Mid is one-based, hence the +2. For "a=1", the position
-            ' is 1, so Left(…, 1) gives "a" and Mid(…, 3) gives "1". A repeated key makes Add
-            ' throw, and the catch then returns an empty dictionary for the whole section.
-            dicResult.Add(Left(strPair, lngEqualsPos), Mid(strPair, lngEqualsPos + 2))
+            ' is 1, so Left(…, 1) gives "a" and Mid(…, 3) gives "1". A repeated key keeps its
+            ' first value, as GetPrivateProfileString does.
+            If Not dicResult.ContainsKey(Left(strPair, lngEqualsPos)) Then
+              dicResult.Add(Left(strPair, lngEqualsPos), Mid(strPair, lngEqualsPos + 2))
+            End If
           End If
         Next
       End If
