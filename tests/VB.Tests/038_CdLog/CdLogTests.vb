@@ -57,4 +57,15 @@ Public Class CdLogTests
         Assert.Contains("geht wieder", TraceFile())
     End Sub
 
+    <Fact>
+    Public Sub ALimitOf4096MB_IsNoError_TheEntryIsWritten()
+        AddSource("CdLogGross", "4096")
+        Dim objLog As Object = CreateObject()
+
+        objLog.WriteEntry("Grosses Protokoll", 8, "CdLogGross")
+
+        Assert.Equal("", objLog.LastError)
+        Assert.Contains("Grosses Protokoll", TraceFile())
+    End Sub
+
 End Class

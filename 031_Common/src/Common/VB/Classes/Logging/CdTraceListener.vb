@@ -97,9 +97,9 @@ Public Class CdTraceListener
 
     'Verzeichnis erzeugen, falls nicht vorhanden
     Dim strDictPath As String = Path.GetDirectoryName(strDict)
-    ' The file name must contain a directory part. CreateDirectory builds any missing parent
-    ' folders too.
-    If Not Directory.Exists(strDictPath) Then
+    ' A bare file name has no directory part and opens relative to the working directory.
+    ' CreateDirectory builds any missing parent folders too.
+    If Not String.IsNullOrEmpty(strDictPath) AndAlso Not Directory.Exists(strDictPath) Then
       Directory.CreateDirectory(strDictPath)
     End If
 
@@ -122,8 +122,8 @@ Public Class CdTraceListener
     Dim strPath As String = stream.Name
     If File.Exists(strPath) And _MaxFileSizeMB > 0 Then
       ' For example, 5 MB gives 5 * 1024 * 1024 = 5242880 bytes. The product is computed as
-      ' Integer, so values must stay below 2048.
-      Dim maxSize As Long = _MaxFileSizeMB * 1024 * 1024
+      ' Long, so values of 2048 and above are allowed.
+      Dim maxSize As Long = CLng(_MaxFileSizeMB) * 1024 * 1024
       Dim fileInfoLog As New FileInfo(strPath)
       If fileInfoLog.Length > maxSize = True Then
         ' For example, "C:\Logs\app.log" gets the backup "C:\Logs\app.bak.log". Each rollover

@@ -100,7 +100,7 @@ Namespace Common.VB.Classes.Logging
                 Dim strFileName As String = fileStream.Name
                 If ((File.Exists(strFileName)) And (_MaxFileSizeMB > 0)) Then
                     ' Example: 5 MB gives 5 * 1024 * 1024 = 5,242,880 bytes.
-                    Dim lngMaxFileSizeBytes As Long = (_MaxFileSizeMB * 1024 * 1024)
+                    Dim lngMaxFileSizeBytes As Long = (CLng(_MaxFileSizeMB) * 1024 * 1024)
                     Dim fi As New System.IO.FileInfo(strFileName)
                     If (fi.Length > lngMaxFileSizeBytes) Then
                         ' C:\Logs\app.log is backed up as C:\Logs\app.bak.log, and an older backup

@@ -63,7 +63,7 @@ Namespace Common.VB.Classes.Logging
       correctedFileName = correctedFileName.Replace("%apppath%", AppPath.TrimEnd("\"c))
 
       Dim strDirectory As String = Path.GetDirectoryName(correctedFileName)
-      If Not Directory.Exists(strDirectory) Then
+      If Not String.IsNullOrEmpty(strDirectory) AndAlso Not Directory.Exists(strDirectory) Then
         Directory.CreateDirectory(strDirectory)
       End If
       ' Opening for append with ReadWrite sharing lets several processes or listeners write to the
@@ -85,7 +85,7 @@ Namespace Common.VB.Classes.Logging
       Dim strCurDateiname As String = fs.Name
       If (File.Exists(strCurDateiname)) And _MaxFileSizeMB > 0 Then
         ' Megabytes to bytes, e.g. 5 gives 5,242,880.
-        Dim lngCurMaxFileSize As Long = _MaxFileSizeMB * 1024 * 1024
+        Dim lngCurMaxFileSize As Long = CLng(_MaxFileSizeMB) * 1024 * 1024
         Dim fi As New FileInfo(strCurDateiname)
         If (fi.Length > lngCurMaxFileSize) Then
           ' For C:\Log\trace.xml the copy is C:\Log\trace.bak.xml. Only one copy is kept, and each

@@ -65,7 +65,7 @@ Namespace Common.VB.Classes.Logging
 
 			'Folder doesn't exist? --> create it.
 			Dim actualFolder As String = Path.GetDirectoryName(actualFilename)
-			If Directory.Exists(actualFolder) = False Then Directory.CreateDirectory(actualFolder)
+			If Not String.IsNullOrEmpty(actualFolder) AndAlso Directory.Exists(actualFolder) = False Then Directory.CreateDirectory(actualFolder)
 
 			' Append keeps earlier entries. ReadWrite sharing lets other processes and listeners
 			' open the same file while this one writes.
@@ -84,9 +84,9 @@ Namespace Common.VB.Classes.Logging
 			Dim filename As String = fs.Name
 
 			If File.Exists(filename) And (Me.MaxFileSizeMB > 0) Then
-				' The product is computed as Integer before widening, so 10 gives 10,485,760 bytes
-				' and values of 2048 or more overflow.
-				Dim maxFileSizeBytes As Long = Me.MaxFileSizeMB * 1024 * 1024
+				' The product is computed as Long, so 10 gives 10,485,760 bytes and values of 2048 or
+				' more are allowed.
+				Dim maxFileSizeBytes As Long = CLng(Me.MaxFileSizeMB) * 1024 * 1024
 				Dim fi As FileInfo = New FileInfo(filename)
 				If fi.Length > maxFileSizeBytes Then
 					'Datei sichern
