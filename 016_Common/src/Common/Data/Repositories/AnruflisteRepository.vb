@@ -609,8 +609,7 @@ Public Class AnruflisteRepository
             dicParams.Add("Status", pStatus)
             dicParams.Add("TelefonNummer", pTelNr)
             dicParams.Add("AnrufID", pAnrufID)
-            ' The maximum count is 1, so the returned list holds at most one entry.
-            Dim lstAnrufliste As List(Of Entities.Anrufliste) = GetList(strAddSQL, dicParams, prefstrErrMsg, 1)
+            Dim lstAnrufliste As List(Of Entities.Anrufliste) = GetList(strAddSQL, dicParams, prefstrErrMsg, 0)
             GetByTelNrStatusAnrufID = lstAnrufliste
         Catch ex As Exception
             prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)

@@ -506,7 +506,7 @@ Namespace Common.VB.Data.Repositories
                 tmpParams.Add("Status", pStatus)
                 tmpParams.Add("TelefonNummer", pTelNr)
                 tmpParams.Add("AnrufID", pAnrufID)
-                tmpListe = GetList(tmpSQLAdd, tmpParams, prefstrErrMsg, 1)
+                tmpListe = GetList(tmpSQLAdd, tmpParams, prefstrErrMsg, 0)
             Catch ex As Exception
                 prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
             End Try
