@@ -55,6 +55,7 @@ Namespace Common.VB.ExtensionMethods
       ' MemberwiseClone is Protected on Object and is reached through reflection. It makes a
       ' shallow copy of the same runtime type without running a constructor.
       Dim cloneObject = CloneMethod.Invoke(originalObject, Nothing)
+      visited.Add(originalObject, cloneObject)
 
       If typeToReflect.IsArray Then
         Dim arrayType = typeToReflect.GetElementType()
@@ -67,7 +68,6 @@ Namespace Common.VB.ExtensionMethods
 
       ' The clone is registered before its fields are copied, so a field that points back to the
       ' original resolves to this clone instead of recursing without end.
-      visited.Add(originalObject, cloneObject)
       CopyFields(originalObject, visited, cloneObject, typeToReflect)
       RecursiveCopyBaseTypePrivateFields(originalObject, visited, cloneObject, typeToReflect)
       Return cloneObject

@@ -113,6 +113,9 @@ Public Sub FromDictionary(Of T)(this As T, pdicSource As Dictionary(Of String, O
                 Return Nothing
             End If
             Dim cloneObject As Object = CloneMethod.Invoke(originalObject, Nothing)
+            ' Registered before the elements and fields are walked, so a reference back to this
+            ' object gets the clone instead of recursing endlessly.
+            visited.Add(originalObject, cloneObject)
             If typeToReflect.IsArray Then
                 Dim arrayType As Type = typeToReflect.GetElementType()
                 If Not IsPrimitive(arrayType) Then
@@ -122,9 +125,6 @@ Public Sub FromDictionary(Of T)(this As T, pdicSource As Dictionary(Of String, O
                     clonedArray.ForEach(Sub(array, indices) array.SetValue(InternalCopy(clonedArray.GetValue(indices), visited), indices))
                 End If
             End If
-            ' Registered before the fields are walked, so a field pointing back to this object
-            ' gets the clone instead of recursing endlessly.
-            visited.Add(originalObject, cloneObject)
             CopyFields(originalObject, visited, cloneObject, typeToReflect)
             RecursiveCopyBaseTypePrivateFields(originalObject, visited, cloneObject, typeToReflect)
             Return cloneObject
