@@ -319,7 +319,7 @@ Public Class frmStart
     Private Sub Evt_cmbFirma_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbFirma.SelectedIndexChanged
         Try
             Dim objFirma As VelvelorFirma = TryCast(cmbFirma.SelectedItem, VelvelorFirma)
-            _AppSettings.DataAccess.FirmenNr = objFirma.RecordNr
+            If Not IsNothing(objFirma) Then _AppSettings.DataAccess.FirmenNr = objFirma.RecordNr
         Catch ex As Exception
             Logger.WriteEntry(ErrorHelper.GetErrMsg(ex, False), TraceEventType.Error, "")
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
@@ -380,11 +380,10 @@ Public Class frmStart
             End If
 
             Dim objAppSettings As Classes.AppSettings = GetAppSettings(strCmdLineArgs)
-            ' Unlike the checks around it, this one returns instead of ending the process.
-            ' _AppSettings then stays Nothing.
+            ' Like the checks around it, this one ends the process.
             If String.IsNullOrEmpty(objAppSettings.VelvelorPathServer) Then
                 MessageBox.Show("Velvelor konnte nicht gefunden werden. Bitte überprüfen Sie die Einträge in der Registry.")
-                Return
+                End
             Else
                 _AppSettings = objAppSettings
             End If
@@ -426,6 +425,12 @@ Public Class frmStart
 
             Dim strError As String = ""
             Dim liFirmen As List(Of VelvelorFirma) = Classes.DataService.GetListVelvelorFirmen(_AppSettings.DataAccess, strError)
+            ' The form stays open, so the SQL connection can be corrected in its fields.
+            If Not String.IsNullOrEmpty(strError) Then
+                Logger.WriteEntry("Die Firmen konnten nicht eingelesen werden." & vbCrLf & vbCrLf & strError, TraceEventType.Error, "")
+                MessageBox.Show("Die Firmen konnten nicht eingelesen werden." & vbCrLf & strError,
+                                "WinArchivDMSUpdate - Fehlermeldung", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
             Dim firmaNr As Integer = _AppSettings.VelvelorFirmenNr
             cmbFirma.DataSource = liFirmen
 
@@ -715,7 +720,7 @@ Public Class frmStart
             ' name is not a key of strAdressArtUcase, so the lookup at 603 would throw if it were
             ' in the list at that point.
             Dim strDruckDokuPfad As String = txtDokuPfad.Text.TrimEnd("\"c) & "\Vorlagen\DruckDokumente"
-            If liKategorienAuswahl.Contains("V") Then liDokuPfadeMitAdressNr.Add(strDruckDokuPfad)
+            If liKategorienAuswahl.Contains("V") AndAlso Directory.Exists(strDruckDokuPfad) Then liDokuPfadeMitAdressNr.Add(strDruckDokuPfad)
 
             ' With no folders, the run stops before any history row is written.
             If liDokuPfadeMitAdressNr.Count = 0 Then
