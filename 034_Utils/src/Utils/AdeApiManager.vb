@@ -96,11 +96,12 @@ Public Class AdeApiManager
 
         'Datei downloaden
         Try
-            Dim webClient = New WebClient()
+            Using webClient = New WebClient()
 
-            ' WebClient overwrites an existing file at exportFilePath. Any download failure is
-            ' logged with the full exception, shown to the user, and reported as False.
-            Await webClient.DownloadFileTaskAsync(result.ResultUri, exportFilePath)
+                ' WebClient overwrites an existing file at exportFilePath. Any download failure is
+                ' logged with the full exception, shown to the user, and reported as False.
+                Await webClient.DownloadFileTaskAsync(result.ResultUri, exportFilePath)
+            End Using
         Catch ex As Exception
             mLogger.Error("Fehler beim Download: " & ex.ToString)
             MessageBox.Show("Fehler beim Download: " & ex.Message)
