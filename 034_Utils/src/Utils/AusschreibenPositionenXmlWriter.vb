@@ -66,7 +66,7 @@ Public Class AusschreibenPositionenXmlWriter
         Dim pathName As String = Path.GetDirectoryName(xmlFilePath)
         ' FileStream does not create missing folders, so the target directory must exist before
         ' the file is opened.
-        If Directory.Exists(pathName) = False Then Directory.CreateDirectory(pathName)
+        If Not String.IsNullOrEmpty(pathName) AndAlso Directory.Exists(pathName) = False Then Directory.CreateDirectory(pathName)
         Dim xmlRoot As New XmlPositionen
         _Postionen.ToList.ForEach(Sub(pos As AusschreibenPositionViewModel)
                                     xmlRoot.Positionen.Add(CreateXmlPosition(pos))
@@ -77,9 +77,10 @@ Public Class AusschreibenPositionenXmlWriter
         ' declarations to the root element.
         ns.Add("", "")
         ' FileMode.Create overwrites an existing file at this path.
-        Dim fs As FileStream = New FileStream(xmlFilePath, FileMode.Create)
-        ser.Serialize(fs, xmlRoot, ns)
-        fs.Close()
+        Using fs As FileStream = New FileStream(xmlFilePath, FileMode.Create)
+            ser.Serialize(fs, xmlRoot, ns)
+            fs.Close()
+        End Using
     End Sub
 
 #End Region ' Public Methods
