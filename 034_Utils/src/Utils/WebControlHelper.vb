@@ -26,7 +26,7 @@ Module WebControlHelper
     ''' <returns>The current Internet Explorer compatibility mode or <see cref="InternetExplorerCompatibilityMode.Default" /> if the mode is not specified.</returns>
     Function GetInternetExplorerCompatibilityMode() As InternetExplorerCompatibilityMode
         Try
-            Dim regFeature As RegistryKey = Registry.CurrentUser.OpenSubKey(mBrowserEmulationKey, True)
+            Using regFeature As RegistryKey = Registry.CurrentUser.OpenSubKey(mBrowserEmulationKey, True)
 
             If regFeature IsNot Nothing Then
                 ' If the path is not correct or
@@ -40,6 +40,7 @@ Module WebControlHelper
                     Return CType(Convert.ToInt32(value), InternetExplorerCompatibilityMode)
                 End If
             End If
+            End Using
             Return InternetExplorerCompatibilityMode.Default
         Catch ex As Exception
             Return InternetExplorerCompatibilityMode.Default
@@ -114,10 +115,12 @@ Module WebControlHelper
             Dim regFeature As RegistryKey = Registry.CurrentUser.OpenSubKey(mBrowserEmulationKey, True)
             If regFeature Is Nothing Then
                 ' When running in runtime and the regFeature hasn't been create yet when running from Visual Studio.
-                Registry.CurrentUser.CreateSubKey(mBrowserEmulationKey)
+                Using createdKey As RegistryKey = Registry.CurrentUser.CreateSubKey(mBrowserEmulationKey)
+                End Using
                 regFeature = Registry.CurrentUser.OpenSubKey(mBrowserEmulationKey, True)
             End If
 
+            Using regFeature
             If regFeature IsNot Nothing Then
                 Dim programName As String = Path.GetFileName(Environment.GetCommandLineArgs()(0))
 
@@ -131,6 +134,7 @@ Module WebControlHelper
 
                 Return True
             End If
+            End Using
 
             Return False
 
