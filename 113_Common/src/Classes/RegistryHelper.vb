@@ -43,9 +43,9 @@ Namespace Classes
         Private Shared Sub DelRegValue(ByVal penuRegHive As Microsoft.Win32.RegistryHive, ByVal penuRegView As Microsoft.Win32.RegistryView, ByVal pstrSubKey As String, ByVal pstrValueName As String, ByVal pbolThrowException As Boolean)
             Try
                 Using _RegistryBase As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
-                    ' OpenSubKey returns Nothing for a missing key; the next call then fails, and
-                    ' that failure is swallowed unless pbolThrowException is set.
+                    ' OpenSubKey returns Nothing for a missing key; then there is nothing to delete.
                     Using _RegistryKey As Microsoft.Win32.RegistryKey = _RegistryBase.OpenSubKey(pstrSubKey, True)
+                        If IsNothing(_RegistryKey) Then Exit Try
                         ' False: a missing value is not an error.
                         _RegistryKey.DeleteValue(pstrValueName, False)
                         _RegistryKey.Close()

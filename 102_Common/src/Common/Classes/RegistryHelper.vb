@@ -120,8 +120,8 @@ Namespace Common.Classes
                                        ByVal pbolThrowException As Boolean)
 
             ' The sub key must be opened writable, because DeleteValue on a read-only key is
-            ' refused. If the sub key does not exist, OpenSubKey returns Nothing and the call
-            ' below fails, so the outcome follows pbolThrowException.
+            ' refused. If the sub key does not exist, OpenSubKey returns Nothing and there is
+            ' nothing to delete.
             Try
                 ' OpenBaseKey opens a new base key with a specified RegistryView instance.
                 Using objRegBaseKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
@@ -129,6 +129,7 @@ Namespace Common.Classes
                     ' Using OpenSubKey below to get the value because OpenSubKey
                     ' allows you to choose a bool parameter "writeable"     
                     Using RegSubKey As RegistryKey = objRegBaseKey.OpenSubKey(pstrSubKey, True)
+                        If IsNothing(RegSubKey) Then Exit Try
 
                         ' False means a missing value is not an error.
                         RegSubKey.DeleteValue(pstrValueName, False)

@@ -72,6 +72,8 @@ Public Class RegistryHelper
             Using baseKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
                 Using subKey As RegistryKey = baseKey.OpenSubKey(pstrSubKey, True)
 
+                    If IsNothing(subKey) Then Exit Sub
+
                     ' False means a value that does not exist is ignored rather than raising an
                     ' error.
                     subKey.DeleteValue(pstrValueName, False)

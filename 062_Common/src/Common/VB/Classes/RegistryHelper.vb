@@ -134,12 +134,12 @@ Namespace Common.VB.Classes
 			Try
 
 				' The subkey is opened writable, as DeleteValue needs. A missing subkey gives
-				' Nothing, and the following DeleteValue throws. That exception reaches the caller
-				' only when pbolThrowException is True. A missing value is not an error.
+				' Nothing and, like a missing value, is not an error: there is nothing to delete.
 				Using objLocalRoot As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
 
 					' Open your subkey
 					Using objSubKey As Microsoft.Win32.RegistryKey = objLocalRoot.OpenSubKey(pstrSubKey, True)
+						If IsNothing(objSubKey) Then Exit Try
 
 						' Delete the value
 						objSubKey.DeleteValue(pstrValueName, False)
