@@ -40,7 +40,7 @@ Public Class ErrorHelper
         Catch ex As Exception
             ' Im Fehlerfall:
             ' nur den Message-Text des ursprünglichen Fehlers weitergeben
-            strErrMsg = ex.Message & vbCrLf & vbCrLf &
+            strErrMsg = pEx.Message & vbCrLf & vbCrLf &
                 "Der Fehler ist an folgender Stelle aufgetaucht:" & vbCrLf &
                 "ErrorHelper.GetErrMsg"
         End Try
