@@ -75,11 +75,14 @@ Public Class clsDrucken
         If AppSettings.DatabaseType = eDatabaseType.Jet Then
             ' The Jet employee file is per company: Daten\CDSMitarb.<FirmenNr> under the server
             ' path.
-            myJETConnection = getDatabaseConnectionJet(getDBNameJET("Mitarbeiter"))
-            If myJETConnection.State = ConnectionState.Closed Then
-                myJETConnection.Open()
+            If myJETConnection IsNot Nothing Then
+                myJETConnection.Dispose()
             End If
+            myJETConnection = getDatabaseConnectionJet(getDBNameJET("Mitarbeiter"))
             Try
+                If myJETConnection.State = ConnectionState.Closed Then
+                    myJETConnection.Open()
+                End If
                 myOleDbCommand = New OleDbCommand(SQLString, myJETConnection)
                 myOleDbDataAdapter = New OleDbDataAdapter(myOleDbCommand)
 
@@ -163,7 +166,7 @@ Public Class clsDrucken
 
     ''' <summary>
     ''' An empty Firma selects the main database "Velvelor"; otherwise the database is "Velvelor" plus
-    ''' Firma, e.g. Firma "12" gives Velvelor12. An open cached connection is returned as is; any
+    ''' Firma, e.g. Firma "12" gives Velvelor12. An open cached connection to that database is returned as is; any
     ''' other state builds a new one.
     ''' </summary>
     Public Function getDatabaseConnectionSQL(Firma As String) As SqlConnection
@@ -176,7 +179,7 @@ Public Class clsDrucken
         End If
 
         If mSqlConnection IsNot Nothing Then
-            If mSqlConnection.State = ConnectionState.Open Then
+            If mSqlConnection.State = ConnectionState.Open AndAlso String.Equals(mSqlConnection.Database, "Velvelor" & Firma, StringComparison.OrdinalIgnoreCase) Then
                 Return mSqlConnection
             Else
                 Try
@@ -314,11 +317,14 @@ Public Class clsDrucken
 
         ' JET Datenbank
         If AppSettings.DatabaseType = eDatabaseType.Jet Then
-            myJETVelvelorConnection = getDatabaseConnectionJet(getDBNameJET("Velvelor"))
-            If myJETVelvelorConnection.State = ConnectionState.Closed Then
-                myJETVelvelorConnection.Open()
+            If myJETVelvelorConnection IsNot Nothing Then
+                myJETVelvelorConnection.Dispose()
             End If
+            myJETVelvelorConnection = getDatabaseConnectionJet(getDBNameJET("Velvelor"))
             Try
+                If myJETVelvelorConnection.State = ConnectionState.Closed Then
+                    myJETVelvelorConnection.Open()
+                End If
                 myOleDbCommand = New OleDbCommand(getSQLString("VelvelorPasswd", "Nummer=" & AppSettings.BenutzerNr, ""), myJETVelvelorConnection)
                 myOleDbDataAdapter = New OleDbDataAdapter(myOleDbCommand)
 

@@ -5,6 +5,7 @@ extern alias DruckModul;
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Threading;
 using CS.Tests.Shared;
 using Microsoft.Win32;
@@ -17,7 +18,7 @@ namespace CS.Tests.DruckModulTests
     {
         public readonly string Dir = Path.Combine(Path.GetTempPath(), "druckmodul-" + Guid.NewGuid().ToString("N"));
 
-        public DruckModulFixture() : base("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql")
+        public DruckModulFixture() : base("Velvelor=db/Velvelor.sql", "Velvelor001=db/VelvelorFirma.sql", "Velvelor002=db/VelvelorFirma.sql")
         {
             var velvelor = Path.Combine(Dir, "velvelor");
             Directory.CreateDirectory(Path.Combine(velvelor, "Listen"));
@@ -37,6 +38,8 @@ namespace CS.Tests.DruckModulTests
             Execute("Velvelor001", "INSERT INTO SMitarb_Stammdaten (RecordNr, Nummer, Name1, Status) VALUES (2, '2', 'Schulz', 8)");
             Execute("Velvelor001", "INSERT INTO SMitarb_Lohndaten (Nummer, StdLohnAkt) VALUES ('1', 21.5)");
             Execute("Velvelor001", "INSERT INTO SMitarb_Lohndaten (Nummer, StdLohnAkt) VALUES ('2', 17)");
+            Execute("Velvelor002", "INSERT INTO SMitarb_Stammdaten (RecordNr, Nummer, Name1, Status) VALUES (1, '1', 'Weber', 0)");
+            Execute("Velvelor002", "INSERT INTO SMitarb_Lohndaten (Nummer, StdLohnAkt) VALUES ('1', 19)");
         }
 
         void Execute(string db, string sql)
@@ -83,6 +86,18 @@ namespace CS.Tests.DruckModulTests
             AppSettings.BenutzerNr = 2;
             Assert.False(drucken.getUserRight("MitarbeiterEinsehen"));
             Assert.False(drucken.getUserRight("MitarbeiterVerwalten"));
+        }
+
+        [Fact]
+        public void The_employee_list_follows_a_change_of_company()
+        {
+            var drucken = new clsDrucken();
+            string[] Namen() => drucken.CreateDataTableMitarbeiter(drucken.getSQLString("Mitarbeiter", "", "Name"), "")
+                .Rows.Cast<System.Data.DataRow>().Select(r => r["Name1"].ToString()).ToArray();
+            AppSettings.FirmenNr = "001";
+            Assert.Equal(new[] { "Meier", "Schulz" }, Namen());
+            AppSettings.FirmenNr = "002";
+            Assert.Equal(new[] { "Weber" }, Namen());
         }
     }
 }
