@@ -63,14 +63,14 @@ Public Class frmDrucken
         ' re-enables it even after an error.
         btnPrint.Enabled = False
 
-        Dim tblTabelle As New DataTable
-        Dim strTabelle As String = ""
-
-        strTabelle = cDrucken.getTableName("MitarbeiterStammdaten")
-        tblTabelle = cDrucken.CreateDataTableMitarbeiter(cDrucken.getSQLString("Mitarbeiter", "", Me.cmbSortierung.Text), strTabelle)
-
         ' Only ListLabelException is handled here; other exceptions propagate to the caller.
         Try
+            Dim tblTabelle As New DataTable
+            Dim strTabelle As String = ""
+
+            strTabelle = cDrucken.getTableName("MitarbeiterStammdaten")
+            tblTabelle = cDrucken.CreateDataTableMitarbeiter(cDrucken.getSQLString("Mitarbeiter", "", Me.cmbSortierung.Text), strTabelle)
+
             LL.SetDataBinding(tblTabelle, tblTabelle.TableName)
             For Each cCDFormular As clsEintragCDFormular In EintragCDFormular
                 If cCDFormular.Eintrag = Me.cmbListe.Text Then
@@ -120,10 +120,9 @@ Public Class frmDrucken
             cmbSortierung.SelectedItem = "MitarbeiterNr"
 
             ' The first right that holds wins, so a user with both rights still gets the
-            ' restricted view. With neither right, no list is preselected and the design button
-            ' stays visible.
+            ' restricted view. A user with neither right gets the restricted view as well.
             Select Case True
-                Case cDrucken.getUserRight("MitarbeiterEinsehen")
+                Case cDrucken.getUserRight("MitarbeiterEinsehen"), Not cDrucken.getUserRight("MitarbeiterVerwalten")
                     btndesign.Visible = False
                     ' Walks backwards so RemoveAt does not shift the indices still to be checked.
                     For i As Integer = Me.cmbListe.Items.Count - 1 To 0 Step -1
