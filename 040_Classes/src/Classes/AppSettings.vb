@@ -227,7 +227,11 @@ Namespace Classes
                     Dim strFehler As String = ""
                     Dim entWinPw = repVelvelorFirma.GetByRecordNr(intFirmenNr, strFehler)
 
-                    If Not IsNothing(entWinPw) Then Mapper.Map(entWinPw, _WDFirma, BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.Public)
+                    If Not IsNothing(entWinPw) Then
+                        Mapper.Map(entWinPw, _WDFirma, BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.Public)
+                    ElseIf String.IsNullOrEmpty(strFehler) Then
+                        Mapper.Map(New VelvelorFirma With {.RecordNr = intFirmenNr}, _WDFirma, BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.Public)
+                    End If
                     If Not String.IsNullOrEmpty(strFehler) Then MessageBox.Show("Fehler beim Laden der Firmendaten aus der Datenbank" + vbNewLine + vbNewLine + strFehler, "CodexWordAddIn - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
 
