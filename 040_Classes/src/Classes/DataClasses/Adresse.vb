@@ -293,7 +293,7 @@ Namespace Classes.DataClasses
             End If
 
             ' Here a set Postfach wins even when a street is present, and the postcode line below
-            ' then takes PLZ2. StraßeOderPostfach and PLZ use Postfach only when the street is
+            ' then takes PLZ2 when it is set. StraßeOderPostfach and PLZ use Postfach only when the street is
             ' empty.
             If Not String.IsNullOrEmpty(Postfach) Then
                 strAnschriftenZeilen &= "Postfach " & Postfach & vbNewLine
@@ -308,7 +308,7 @@ Namespace Classes.DataClasses
                 strNKZLinie &= NKZ & "-"
             End If
 
-            If Not String.IsNullOrEmpty(Postfach) Then
+            If Not String.IsNullOrEmpty(Postfach) And Not String.IsNullOrEmpty(PLZ2) Then
                 strNKZLinie &= PLZ2 & " "
             Else
                 strNKZLinie &= PLZ1 & " "

@@ -438,9 +438,8 @@ Public Class Adresse
         If Not String.IsNullOrEmpty(Me.NKZ) Then
             strAzeile2 += Me.NKZ & "-"
         End If
-        ' Whenever Postfach is filled, PLZ2 is taken even if it is empty. The space left over is
-        ' removed by the Trim below.
-        If Not String.IsNullOrEmpty(Me.Postfach) Then
+        ' With Postfach filled, PLZ2 is taken when it is set, else PLZ1.
+        If Not String.IsNullOrEmpty(Me.Postfach) And Not String.IsNullOrEmpty(Me.PLZ2) Then
             strAzeile2 += Me.PLZ2 & " "
         Else : strAzeile2 += Me.PLZ1 & " "
         End If

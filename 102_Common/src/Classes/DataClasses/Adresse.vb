@@ -394,9 +394,8 @@ Public Class Adresse
     ' When NKZ is set it is joined to the postal code with a hyphen, e.g. NKZ "X", PLZ1 "12345"
     ' and Ort "Y" give "X-12345 Y".
     If Not String.IsNullOrEmpty(NKZ) Then strZeile &= NKZ & "-"
-    ' PLZ2 goes with the post box and PLZ1 with the street. Swapping them would pair the wrong
-    ' code with the line above.
-    If Not String.IsNullOrEmpty(Postfach) Then
+    ' PLZ2 goes with the post box when it is set, PLZ1 otherwise.
+    If Not String.IsNullOrEmpty(Postfach) And Not String.IsNullOrEmpty(PLZ2) Then
       strZeile &= PLZ2 & " "
     Else
       strZeile &= PLZ1 & " "
