@@ -123,6 +123,10 @@ Namespace Classes.DataClasses
 
                 pDA.DBNonQuery(Tat_Taetigkeiten.DBNAME, strSQL, paramsDict)
 
+                ' The database assigns RecordNr, so the highest number is read back after the insert.
+                Dim dsNr = pDA.DBSelectDS(Tat_Taetigkeiten.DBNAME, "SELECT MAX(RecordNr) FROM " & pDA.GetTableName(Tat_Taetigkeiten.DBNAME, Tat_Taetigkeiten.TABLENAME), Nothing)
+                RecordNr = DataAccess.CInt(dsNr.Tables(0).Rows(0)(0))
+
                 If Not ReadFromDB(pDA, RecordNr, prefstrErrMsg) Then Exit Function
 
                 Return True
