@@ -349,6 +349,7 @@ Namespace Classes.ViewModels
                 RaisePropertyChanged(ProjektNrPropertyName)
                 RaisePropertyChanged(ProjektArtOptionPropertyName)
                 RaisePropertyChanged(ProjektBezPropertyName)
+                RaisePropertyChanged(KundenBezPropertyName)
                 RaisePropertyChanged(DokuPfadPropertyName)
                 RaisePropertyChanged(DateiPfadPropertyName)
             End Set
