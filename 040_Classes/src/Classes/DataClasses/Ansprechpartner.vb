@@ -37,9 +37,9 @@ Public Class Ansprechpartner
                     ' none of the cases and falls to Case Else.
                     Case Left(Anrede, 3) = "Fr."
                         strRet = "z. Hd. Frau " & Name
-                    Case Left(Anrede, 8) = "Eheleute"
+                    Case Left(Anrede, 4) = "Ehel"
                         strRet = "z. Hd. Eheleute " & Name
-                    Case Left(Anrede, 7) = "Familie"
+                    Case Left(Anrede, 4) = "Fami"
                         strRet = "z. Hd. Familie " & Name
                     Case Else
                         strRet = "z. Hd. " & Name

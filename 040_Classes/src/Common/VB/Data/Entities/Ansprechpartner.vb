@@ -170,9 +170,9 @@ Namespace Common.VB.Data.Entities
                             ZuHd = "z. Hd. Frau " & Me.Name
                         Case Left(Me.Anrede, 3) = "Fr."
                             ZuHd = "z. Hd. Frau " & Me.Name
-                        Case Left(Me.Anrede, 8) = "Eheleute"
+                        Case Left(Me.Anrede, 4) = "Ehel"
                             ZuHd = "z. Hd. Eheleute " & Me.Name
-                        Case Left(Me.Anrede, 7) = "Familie"
+                        Case Left(Me.Anrede, 4) = "Fami"
                             ZuHd = "z. Hd. Familie " & Me.Name
                         Case Else
                             ZuHd = "z. Hd. " & Me.Name
@@ -195,6 +195,7 @@ Namespace Common.VB.Data.Entities
                 End If
                 _Name = value
                 OnPropertyChanged(NamePropertyName)
+                OnPropertyChanged(ZuHaendenPropertyName)
             End Set
         End Property
 

@@ -285,6 +285,7 @@ Public Class Ansprechpartner
             If Not String.Equals(tmp, _Name) Then
                 _Name = tmp
                 OnPropertyChanged(NamePropertyName)
+                OnPropertyChanged(ZuHaendenPropertyName)
             End If
         End Set
     End Property
@@ -516,9 +517,9 @@ Public Class Ansprechpartner
                         res = "z. Hd. Frau " & Name
                     Case Left(Anrede, 3) = "Fr."
                         res = "z. Hd. Frau " & Name
-                    Case Left(Anrede, 8) = "Eheleute"
+                    Case Left(Anrede, 4) = "Ehel"
                         res = "z. Hd. Eheleute " & Name
-                    Case Left(Anrede, 7) = "Familie"
+                    Case Left(Anrede, 4) = "Fami"
                         res = "z. Hd. Familie " & Name
                     ' Any other salutation, such as "Dr.", is left out, and only "z. Hd. " plus
                     ' Name is returned.
