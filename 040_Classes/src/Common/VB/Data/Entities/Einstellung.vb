@@ -29,13 +29,13 @@ Namespace Common.VB.Data.Entities
             End Get
             Set(value As String)
                 ' Concatenating "" turns Nothing into "". There is no length limit, and
-                ' notifications go out under EinstellungPropertyName.
+                ' notifications go out under the property's own name.
                 value = value & ""
                 If String.Equals(value, _Einstellung) Then
                     Return
                 End If
                 _Einstellung = value
-                OnPropertyChanged(EinstellungPropertyName)
+                OnPropertyChanged(NameOf(kc))
             End Set
         End Property
 
