@@ -31,13 +31,14 @@ Partial Public Class Connect
   Private ReadOnly Property DokuMan As DMS.IDokumentenmanagement
     Get
       If IsNothing(_DokuMan) Then
-        _DokuMan = DMS.DokumentenmanagementFactory.Create()
-        _DokuMan.Init(AppSettings.DataAccess.Server, AppSettings.DataAccess.User, AppSettings.DataAccess.Password,
+        Dim objDokuMan As DMS.IDokumentenmanagement = DMS.DokumentenmanagementFactory.Create()
+        objDokuMan.Init(AppSettings.DataAccess.Server, AppSettings.DataAccess.User, AppSettings.DataAccess.Password,
                       AppSettings.WDBenutzer.Name, AppSettings.WDBenutzer.Nummer, "Word Add-In")
-        If Not String.IsNullOrEmpty(_DokuMan.LastError) Then
+        If Not String.IsNullOrEmpty(objDokuMan.LastError) Then
           Throw New Exception("Die Schnittstelle zu WinArchivDMS konnte nicht initialisiert werden." & vbNewLine & vbNewLine & _
-                              _DokuMan.LastError)
+                              objDokuMan.LastError)
         End If
+        _DokuMan = objDokuMan
       End If
       Return _DokuMan
     End Get
@@ -647,7 +648,7 @@ Partial Public Class Connect
 
       ' Collapse to the start so the address is inserted at the cursor and does not replace
       ' selected text.
-      wordSel.Range.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+      wordSel.Collapse(Word.WdCollapseDirection.wdCollapseStart)
 
       objField = pDataFieldsRep(DataFieldsRepository.EnumDataField.Adressanrede)
       strName = objField.Name
@@ -838,9 +839,8 @@ Partial Public Class Connect
 
       Dim wordSel As Word.Selection = AppSettings.WordApp.Selection
 
-      wordSel.Range.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-      ' The unit is left out, so it counts characters.
-      wordSel.Move(, wordSel.Range.End + 1)
+      ' Collapsed to the end, so the picture goes in after any selected text.
+      wordSel.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
 
       wordSel.TypeParagraph()
 
@@ -1037,6 +1037,10 @@ Partial Public Class Connect
         'Aktuelle Benutzer- UND Firmennummer testen
         Dim strErrMsg As String = Nothing
         Dim objFirmenList As List(Of DataClasses.cdPID_Firma) = DataClasses.cdPID_Firma.GetFirmenListe(AppSettings.DataAccess, AppSettings.WDBenutzer.Nummer, strErrMsg)
+        If Not String.IsNullOrEmpty(strErrMsg) Then
+          MessageBox.Show(String.Format("Fehler beim Laden der Firmen-Zugriffsberechtigungen aus der Datenbank (Benutzer-Nr: {0})", AppSettings.WDBenutzer.Nummer) + vbNewLine & vbNewLine & strErrMsg, "PelbeRel - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+          Exit Function
+        End If
         bolFirmenAuswahl = Not objFirmenList.Any(Function(bf) bf.RecordNr = AppSettings.WDFirma.RecordNr)
 
       End If
