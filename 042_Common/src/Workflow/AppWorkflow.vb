@@ -1,3 +1,6 @@
+Imports System.Diagnostics
+Imports System.Threading.Tasks
+Imports Common.VB.Classes
 Imports Stateless
 Imports Stateless.Graph
 
@@ -46,7 +49,9 @@ Public Class AppWorkflow
     Public Sub Start()
         ' FireAsync is not awaited, so Start returns at once and the loop keeps running in the
         ' background.
-        Me.StateMachine.FireAsync(Trigger.Start)
+        Me.StateMachine.FireAsync(Trigger.Start).ContinueWith(
+            Sub(t) Logging.Logger.WriteEntry("Workflow angehalten" & vbNewLine & t.Exception.ToString(), TraceEventType.Error),
+            TaskContinuationOptions.OnlyOnFaulted)
     End Sub
 
     ''' <summary>
