@@ -34,6 +34,7 @@ Public Class JETDatabase
 
         ' The connection is only created here; it is not opened.
         oOleDbConnection = New OleDbConnection(oOleDbConnectionStringBuilder.ConnectionString)
+        pResult = True
 
         Return pResult
     End Function
