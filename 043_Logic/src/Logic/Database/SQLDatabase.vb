@@ -37,6 +37,7 @@ Public Class SQLDatabase
 
         ' The connection is only created here; it is not opened.
         oSqlConnection = New SqlConnection(oSqlConnectionStringBuilder.ConnectionString)
+        pResult = True
 
         Return pResult
     End Function
