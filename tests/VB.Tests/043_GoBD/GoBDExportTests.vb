@@ -59,7 +59,8 @@ Public Class GoBDExportTests
             da.DBNonQuery("SKunde", strSql, Nothing)
         Next
         da.DBNonQuery("Velvelor", "DELETE FROM Velvelor_Firma", Nothing)
-        da.DBNonQuery("Velvelor", "INSERT INTO Velvelor_Firma (RecordNr, Firmenname) VALUES (1, 'Muster Bau GmbH'), (2, 'Andere GmbH')", Nothing)
+        ' a company without a name (NULL) must not stop the loading of the companies
+        da.DBNonQuery("Velvelor", "INSERT INTO Velvelor_Firma (RecordNr, Firmenname) VALUES (1, 'Muster Bau GmbH'), (2, 'Andere GmbH'), (3, NULL)", Nothing)
     End Sub
 
     Private Sub Write(Of T)(pList As T(), pstrFile As String)

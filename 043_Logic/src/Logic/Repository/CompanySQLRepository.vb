@@ -40,7 +40,7 @@ Namespace Logic.Repository
                 ' Fills each property from the column of the same name. Properties without such a
                 ' column keep their default, and extra columns are ignored.
                 For Each poProperties As Reflection.PropertyInfo In poCompany.GetType.GetProperties
-                    If podatTable.Columns.Contains(poProperties.Name) Then
+                    If podatTable.Columns.Contains(poProperties.Name) AndAlso Not oRow.IsNull(poProperties.Name) Then
                         poProperties.SetValue(poCompany, oRow(poProperties.Name))
                     End If
                 Next
