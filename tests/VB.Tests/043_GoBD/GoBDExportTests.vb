@@ -49,9 +49,10 @@ Public Class GoBDExportTests
         _Form = _Kernel.Get(Of UI.Forms.frmMain)()
 
         Dim da As DataAccess = cfg.DataAccess
+        ' the supplier's name stands on two lines in the database; its file keeps one record a line
         For Each strSql In {"DELETE FROM SKunde_Adressen", "DELETE FROM SLiefe_Adressen", "DELETE FROM Firmen_MWSt", "DELETE FROM Rechaus_Buchungen",
                             "INSERT INTO SKunde_Adressen (KundenNr, Name1, [Straße], PLZ1, Ort, UStID) VALUES ('K1', 'Müller', 'Hauptstr. 1', '80331', 'München', 'DE123'), ('K2', 'Schmidt', NULL, '10115', 'Berlin', NULL)",
-                            "INSERT INTO SLiefe_Adressen (KundenNr, Name1, [Straße], PLZ1, Ort, UStID) VALUES ('L1', 'Baustoffe AG', 'Ring 5', '50667', 'Köln', 'DE999')",
+                            "INSERT INTO SLiefe_Adressen (KundenNr, Name1, [Straße], PLZ1, Ort, UStID) VALUES ('L1', 'Baustoffe" & vbCrLf & "AG', 'Ring 5', '50667', 'Köln', 'DE999')",
                             "INSERT INTO Firmen_MWSt (Nummer, MWSt) VALUES (1, 19), (2, 7)",
                             "INSERT INTO Rechaus_Buchungen (Transaktionsnummer, Belegart, Belegnummer, Buchungsdatum, Konto, Betrag, Steuer) VALUES " &
                             "(1, 'Rechnung', 'R-1', '2025-03-15 10:30:00', '8400', 1190.5, 190.5), (2, 'Gutschrift', 'G-1', '2025-04-01', '8400', -119, -19), " &

@@ -201,6 +201,9 @@ Public Class frmMain
                     strValue = CDate(prop.GetValue(item)).ToString("dd.MM.yyyy")
                 Else
                     strValue = prop.GetValue(item)
+                    If TypeOf strValue Is String Then
+                        strValue = CStr(strValue).Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ")
+                    End If
                 End If
                 ' A property value of Nothing leaves the field empty but keeps its tab.
                 sb.Append(strValue)
