@@ -228,10 +228,10 @@ Namespace Entities
                 Return Me._DatumBis
             End Get
             Set(value As Date?)
-                ' With a nullable Date, "=" yields Nothing when either side is Nothing, and If
-                ' treats that as False. A change to or from Nothing is therefore always stored and
-                ' announced. Assigning Nothing over Nothing also raises a notice every time.
-                If value = Me._DatumBis Then
+                ' With a nullable Date, "=" yields Nothing when either side is Nothing, so the
+                ' comparison uses Nullable.Equals. A change to or from Nothing is stored and
+                ' announced, while assigning Nothing over Nothing raises no notice.
+                If System.Nullable.Equals(value, Me._DatumBis) Then
                     Return
                 End If
 
@@ -247,9 +247,9 @@ Namespace Entities
                 Return Me._DatumVon
             End Get
             Set(value As Date?)
-                ' Same comparison rule as DatumBis: any assignment where either side is Nothing
-                ' stores the value and raises a notice.
-                If value = Me._DatumVon Then
+                ' Same comparison rule as DatumBis: Nothing over Nothing raises no notice, while a
+                ' change to or from Nothing is stored and announced.
+                If System.Nullable.Equals(value, Me._DatumVon) Then
                     Return
                 End If
 
