@@ -206,8 +206,8 @@ Namespace Repositories
             prefstrErrMsg = ""
             Try
                 'Datenlesen
-                Dim strSQL = SQLSelectString & " where ([" & TableAlias & "Nummer] = @Nummer" &
-                             If(pintNummer = 0, " or [" & TableAlias & "Nummer] is null)", ")")
+                Dim strSQL = SQLSelectString & " where (" & TableAlias & ".[Nummer] = @Nummer" &
+                             If(pintNummer = 0, " or " & TableAlias & ".[Nummer] is null)", ")")
                 Dim dictParams As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
                 dictParams.Add("Nummer", pintNummer)
                 ' DBSelect returns untyped objects. OfType keeps only the entities built by the
