@@ -21,11 +21,11 @@ Namespace Repositories
                 If IsNothing(_AllEntities) Then
                     _AllEntities = New List(Of Entities.FremdKalk)
                     With _AllEntities
-                        ' All three presets share Nummer 0. GetByNummer(0) and Update therefore
-                        ' only ever reach the first one, and Delete(0) removes all three.
+                        ' Each preset has its own Nummer, so GetByNummer, Update and Delete
+                        ' reach exactly one entry.
                         .Add(New Entities.FremdKalk With {.Nummer = 0, .Bezeichnung = "Gerüstbauer 0% / 10%", .Gemeinkosten = 0.0, .Gewinn = 0.0, .DefaultFremdgruppe = True})
-                        .Add(New Entities.FremdKalk With {.Nummer = 0, .Bezeichnung = "Klempner 5% / 10%", .Gemeinkosten = 0.0, .Gewinn = 0.0, .DefaultFremdgruppe = False})
-                        .Add(New Entities.FremdKalk With {.Nummer = 0, .Bezeichnung = "Kran/Container 0% / 8%", .Gemeinkosten = 0.0, .Gewinn = 0.0, .DefaultFremdgruppe = False})
+                        .Add(New Entities.FremdKalk With {.Nummer = 1, .Bezeichnung = "Klempner 5% / 10%", .Gemeinkosten = 0.0, .Gewinn = 0.0, .DefaultFremdgruppe = False})
+                        .Add(New Entities.FremdKalk With {.Nummer = 2, .Bezeichnung = "Kran/Container 0% / 8%", .Gemeinkosten = 0.0, .Gewinn = 0.0, .DefaultFremdgruppe = False})
                     End With
                 End If
                 Return _AllEntities
