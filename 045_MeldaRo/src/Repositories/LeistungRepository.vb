@@ -755,6 +755,7 @@ Public Class LeistungRepository
             ' from the same filter state.
             Dim sqlInsString As String = SQLInsertString
             Dim colParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
+            colParams.Remove(NameOf(pEntity.RecordNr)) 'Autovalue
             DA.DBNonQuery(DBName, sqlInsString, colParams)
         Catch ex As Exception
             prefstrErrMsg = Common.Classes.ErrorHelper.GetErrMsg(ex, True)

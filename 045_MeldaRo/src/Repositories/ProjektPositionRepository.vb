@@ -671,6 +671,7 @@ Public Class ProjektPositionRepository
             ' digits, the 36-character Guid text minus its four hyphens. The new key is not
             ' written back to pEntity, so a caller that needs it must read the row again.
             myDicParams("Schluessel") = Guid.NewGuid.ToString.Replace("-", "").ToUpper
+            myDicParams.Remove("RecordNr") 'Autovalue
             ' Eintragen
             DA.DBNonQuery(DBName, mystrSQL, myDicParams)
         Catch ex As Exception
