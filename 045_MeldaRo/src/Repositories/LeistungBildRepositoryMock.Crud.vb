@@ -7,10 +7,10 @@ Namespace Repositories
         Implements ILeistungBildRepository
 
         ''' <summary>
-        ''' Partial class, so this list is set elsewhere. Every method reads and changes it in
-        ''' place, and GetList hands out this same instance.
+        ''' Every method reads and changes this list in place, and GetList hands out this same
+        ''' instance.
         ''' </summary>
-        Private ReadOnly Property AllEntities As List(Of LeistungBild)
+        Private ReadOnly Property AllEntities As List(Of LeistungBild) = New List(Of LeistungBild)
 
         Public Sub Delete(pstrLeistNr As String, pstrBildPfad As String, ByRef prefstrErrMsg As String) Implements ILeistungBildRepository.Delete
             ' Removes every entry matching both keys, ignoring case, not just the first.

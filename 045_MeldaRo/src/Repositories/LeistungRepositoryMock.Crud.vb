@@ -9,7 +9,7 @@ Partial Public Class LeistungRepositoryMock : Implements ILeistungRepository
     ''' Every member reads and writes this one list, so GetList hands out the stored list itself and
     ''' changes to it show in later calls.
     ''' </summary>
-    Private ReadOnly Property AllEntities As List(Of Leistung)
+    Private ReadOnly Property AllEntities As List(Of Leistung) = New List(Of Leistung)
 
 
     Public Sub Delete(pintRecordNr As Integer, ByRef prefstrErrMsg As String) Implements ILeistungRepository.Delete

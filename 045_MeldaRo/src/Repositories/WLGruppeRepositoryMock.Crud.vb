@@ -14,7 +14,7 @@ Namespace Repositories
     ''' GetList returns this same list object, so any change a caller makes to it shows up in every
     ''' later call.
     ''' </summary>
-    Private ReadOnly Property AllEntities As List(Of Entities.WLGruppe)
+    Private ReadOnly Property AllEntities As List(Of Entities.WLGruppe) = New List(Of Entities.WLGruppe)
 
 #End Region
 
