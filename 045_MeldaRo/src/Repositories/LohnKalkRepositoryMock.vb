@@ -15,8 +15,7 @@ Public Class LohnKalkRepositoryMock : Implements ILohnKalkRepository
             If IsNothing(_AllEntities) Then
                 _AllEntities = New List(Of LohnKalk)
                 With _AllEntities
-                    ' All three seed entries share Nummer 0, so GetByNummer(0) and Update reach
-                    ' only the first, while Delete(0) removes all three. Only the first is the
+                    ' Each seed entry has its own Nummer. Only the first is the
                     ' default wage group.
                     .Add(New LohnKalk With {
                         .Nummer = 0,
@@ -29,7 +28,7 @@ Public Class LohnKalkRepositoryMock : Implements ILohnKalkRepository
                         .DefaultLohngruppe = True,
                         .AuslTag = 0.0})
                     .Add(New LohnKalk With {
-                        .Nummer = 0,
+                        .Nummer = 1,
                         .Bezeichnung = "Stundensatz erhöht 51,15",
                         .BezLohn = 0.0,
                         .Gemeinkosten = 0.0,
@@ -39,7 +38,7 @@ Public Class LohnKalkRepositoryMock : Implements ILohnKalkRepository
                         .DefaultLohngruppe = False,
                         .AuslTag = 0.0})
                     .Add(New LohnKalk With {
-                        .Nummer = 0,
+                        .Nummer = 2,
                         .Bezeichnung = "Kostendeckend 40,50",
                         .BezLohn = 0.0,
                         .Gemeinkosten = 0.0,
