@@ -9,7 +9,7 @@ Namespace Repositories
         ''' <summary>
         ''' Single backing list that every method below reads and changes.
         ''' </summary>
-        Private ReadOnly Property AllEntities As List(Of ProjektPosition)
+        Private ReadOnly Property AllEntities As List(Of ProjektPosition) = New List(Of ProjektPosition)
 
 #Region "IProjektPositionRepository"
 
