@@ -26,6 +26,7 @@ Namespace Repositories
 					_AllEntities = New List(Of Velvelor_Passwd)
 					With _AllEntities
 						.Add(New Velvelor_Passwd With {
+							 .RecordNr = 1,
 							 .Nummer = 108,
 							 .Passwd = "X",
 							 .Name = "108 Pwd 1",
@@ -101,6 +102,7 @@ Namespace Repositories
 						' AufrufMitarbeiterEinsehen, each inverted, so checks on these three flags
 						' get both outcomes.
 						.Add(New Velvelor_Passwd With {
+							 .RecordNr = 2,
 							 .Nummer = 107,
 							 .Passwd = ")ˆ|À",
 							 .Name = "107 Pwd Leer",
