@@ -85,6 +85,8 @@ Public Class Konfig
         _Schriftgroesse = PointsToPixels(pdblSetSchriftgroessePt)
         OnPropertyChanged(NameOf(Schriftgroesse))
         OnPropertyChanged(NameOf(SchriftgroesseUeberschrift))
+        OnPropertyChanged(NameOf(SchriftgroessePt))
+        OnPropertyChanged(NameOf(SchriftgroesseUeberschriftPt))
     End Sub
 
 End Class
