@@ -48,6 +48,8 @@ Public Class RegistryHelper
 		Try
 			Using objRegBase As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
 				Using objRegKey As RegistryKey = objRegBase.OpenSubKey(pstrSubKey, True)
+					If IsNothing(objRegKey) Then Exit Try
+
 					' False means a missing value is not an error.
 					objRegKey.DeleteValue(pstrValueName, False)
 					objRegKey.Close()
