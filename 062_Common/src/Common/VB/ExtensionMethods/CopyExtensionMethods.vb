@@ -53,7 +53,7 @@ Public Sub FromDictionary(Of T)(this As T, pdicSource As Dictionary(Of String, O
                     ' Example: an Integer 5 for a Long property is converted to 5L, since SetValue
                     ' would reject the boxed Integer.
                     If propInfo.PropertyType IsNot kvp.Value.GetType() And System.ComponentModel.TypeDescriptor.GetConverter(kvp.Value.GetType()).CanConvertTo(propInfo.PropertyType) Then
-                        value = Convert.ChangeType(value, propInfo.PropertyType)
+                        value = If(TypeOf value Is IConvertible, Convert.ChangeType(value, propInfo.PropertyType), System.ComponentModel.TypeDescriptor.GetConverter(kvp.Value.GetType()).ConvertTo(value, propInfo.PropertyType))
                     End If
                     propInfo.SetValue(this, value, Nothing)
                 End If

@@ -120,10 +120,10 @@ Public Module ObjectExtensions
 																targetProperty.PropertyType.IsAssignableFrom(kvp.Value.GetType()) OrElse
 																ComponentModel.TypeDescriptor.GetConverter(kvp.Value.GetType()).CanConvertTo(targetProperty.PropertyType) Then
 						Dim val = kvp.Value
-						' The converter only decides whether conversion is allowed;
-						' Convert.ChangeType performs it.
+						' The converter decides whether conversion is allowed. Convert.ChangeType
+						' performs it, or the converter itself for a value that is not IConvertible.
 						If targetProperty.PropertyType <> kvp.Value.GetType() And ComponentModel.TypeDescriptor.GetConverter(kvp.Value.GetType()).CanConvertTo(targetProperty.PropertyType) Then
-							val = Convert.ChangeType(val, targetProperty.PropertyType)
+							val = If(TypeOf val Is IConvertible, Convert.ChangeType(val, targetProperty.PropertyType), ComponentModel.TypeDescriptor.GetConverter(kvp.Value.GetType()).ConvertTo(val, targetProperty.PropertyType))
 						End If
 						targetProperty.SetValue(this, val, Nothing)
 					End If
@@ -178,6 +178,9 @@ Public Module ObjectExtensions
 		If GetType([Delegate]).IsAssignableFrom(typeToReflect) Then Return Nothing
 
 		Dim cloneObject As Object = CloneMethod.Invoke(originalObject, Nothing)
+		' The object is registered before its elements and fields are copied, so a reference back
+		' to it returns the clone instead of recursing without end.
+		visited.Add(originalObject, cloneObject)
 		If typeToReflect.IsArray Then
 			Dim arrayType As Type = typeToReflect.GetElementType()
 			If IsPrimitive(arrayType) = False Then
@@ -188,9 +191,6 @@ Public Module ObjectExtensions
 			End If
 
 		End If
-		' The object is registered before its fields are copied, so a reference back to it returns
-		' the clone instead of recursing without end.
-		visited.Add(originalObject, cloneObject)
 		CopyFields(originalObject, visited, cloneObject, typeToReflect)
 		' GetFields does not return private fields of base classes, even with FlattenHierarchy.
 		' This walk copies them for each base type.
