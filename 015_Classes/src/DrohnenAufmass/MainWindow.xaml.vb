@@ -99,6 +99,12 @@ Namespace DrohnenAufmass
                 Dim alEigene As List(Of ProjektPosition)
                 ' Sorted by LfdNr so the list shows positions in running-number order.
                 alEigene = oEigeneserv.GetListByPrjNrVariante(AppSettings.Instance.PrjNr, AppSettings.Instance.VariantenNr, strError)
+                If Not String.IsNullOrEmpty(strError) Then
+                    Dim strMsg As String = "Fehler beim Laden der Projektpositionen"
+                    CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details:", MessageBoxButton.OK, MessageBoxImage.Hand, MessageBoxResult.None)
+                    DialogResult = False
+                    Return
+                End If
                 EigeneProjektpositionen = alEigene.OrderBy(Function(p) p.LfdNr).ToList
 
                 'Daten für ListView holen
@@ -107,6 +113,12 @@ Namespace DrohnenAufmass
                 ' Same repository, project number and variant as the own list. The two view models
                 ' differ only in the third constructor argument.
                 alFremd = oEigeneserv.GetListByPrjNrVariante(AppSettings.Instance.PrjNr, AppSettings.Instance.VariantenNr, strError)
+                If Not String.IsNullOrEmpty(strError) Then
+                    Dim strMsg As String = "Fehler beim Laden der Projektpositionen"
+                    CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details:", MessageBoxButton.OK, MessageBoxImage.Hand, MessageBoxResult.None)
+                    DialogResult = False
+                    Return
+                End If
                 FremdProjektpositionen = alFremd.OrderBy(Function(p) p.LfdNr).ToList
 
                 ' Positionsfarben einlesen

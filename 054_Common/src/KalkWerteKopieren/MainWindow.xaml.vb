@@ -58,6 +58,11 @@ Public Class MainWindow
                     Dim RepoProjektPositionen As New Common.VB.Data.Repositories.ProjektPositionRepository(Classes.AppSettings.Instance.DataAccess)
                     Dim FremdePPListeSortiert As New List(Of Common.VB.Data.Entities.ProjektPosition)
                     Dim objFremdeProjektPositionen As List(Of Common.VB.Data.Entities.ProjektPosition) = RepoProjektPositionen.GetListByPrjNr(strPrjNr, strError)
+                    If Not String.IsNullOrEmpty(strError) Then
+                        Dim strMsg As String = "Fehler beim Laden der Projektpositionen"
+                        CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details:", MessageBoxButton.OK, MessageBoxImage.Hand, MessageBoxResult.None)
+                        Return
+                    End If
 
                     ' Liste sortieren
                     FremdePPListeSortiert = objFremdeProjektPositionen.OrderBy(Function(p) p.LfdNr).ToList
@@ -116,6 +121,12 @@ Public Class MainWindow
             Dim RepoProjektPositionen As New Common.VB.Data.Repositories.ProjektPositionRepository(Classes.AppSettings.Instance.DataAccess)
             Dim listEigenePP_Sortiert As New List(Of Common.VB.Data.Entities.ProjektPosition)
             Dim listEigenePP As List(Of Common.VB.Data.Entities.ProjektPosition) = RepoProjektPositionen.GetListByPrjNrVariante(Classes.AppSettings.Instance.PrjNr, Classes.AppSettings.Instance.VariantenNr, strError)
+            If Not String.IsNullOrEmpty(strError) Then
+                Dim strMsg As String = "Fehler beim Laden der Projektpositionen"
+                CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details:", MessageBoxButton.OK, MessageBoxImage.Hand, MessageBoxResult.None)
+                Me.DialogResult = False
+                Return
+            End If
 
             ' Liste sortieren
             listEigenePP_Sortiert = listEigenePP.OrderBy(Function(p) p.LfdNr).ToList
@@ -125,6 +136,12 @@ Public Class MainWindow
             ' Until a search replaces them, the source side holds the same project and variant as
             ' the own side.
             Dim listFremdePP As List(Of Common.VB.Data.Entities.ProjektPosition) = RepoProjektPositionen.GetListByPrjNrVariante(Classes.AppSettings.Instance.PrjNr, Classes.AppSettings.Instance.VariantenNr, strError)
+            If Not String.IsNullOrEmpty(strError) Then
+                Dim strMsg As String = "Fehler beim Laden der Projektpositionen"
+                CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbCrLf & vbCrLf & strError, "Details:", MessageBoxButton.OK, MessageBoxImage.Hand, MessageBoxResult.None)
+                Me.DialogResult = False
+                Return
+            End If
 
             ' Liste sortieren
             listFremdePP_Sortiert = listFremdePP.OrderBy(Function(p) p.LfdNr).ToList
