@@ -36,8 +36,8 @@ Namespace Common.VB.Data.Repositories
         Public Shared ReadOnly Property DBColumnMapping As Dictionary(Of String, String)
             Get
                 If IsNothing(_DBColumnMapping) Then
-                    _DBColumnMapping = New Dictionary(Of String, String)
-                    With _DBColumnMapping
+                    Dim dicMapping As New Dictionary(Of String, String)
+                    With dicMapping
                         .Add("ID_Kunde", "ID_Kunde")
                         .Add("KundeNr", "KundeNr")
                         .Add("Name1", "Name1")
@@ -65,6 +65,7 @@ Namespace Common.VB.Data.Repositories
                         .Add("MailAnKundeGesendetAm", "MailAnKundeGesendetAm")
                         .Add("HatInteresseArchivDMS", "HatInteresseArchivDMS")
                     End With
+                    System.Threading.Interlocked.CompareExchange(_DBColumnMapping, dicMapping, Nothing)
                 End If
                 Return _DBColumnMapping
             End Get
