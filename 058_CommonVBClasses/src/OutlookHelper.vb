@@ -246,7 +246,7 @@ Public Class OutlookHelper
         ' expands recurring appointments into single occurrences only on a collection sorted
         ' by [Start].
         lolItems.Sort("[Start]")
-        lolItems.IncludeRecurrences = pbolIncludeRecurrences
+        lolItems.IncludeRecurrences = pbolIncludeRecurrences AndAlso Not String.IsNullOrEmpty(pstrFilter)
         If Not String.IsNullOrEmpty(pstrFilter) Then
             lolItems = lolItems.Restrict(pstrFilter)
         End If
