@@ -134,6 +134,7 @@ Public Class BZPInterface
 
             ' All rows are treated as one project, and PrjNr is taken from the first row.
             Dim strPrjNr As String = CStr(objDataSet.Tables(0).Rows(0)("PrjNr"))
+            Dim bolReparatur As Boolean = Common.VB.Classes.DataAccess.CBool(objDataSet.Tables(0).Rows(0)("Reparatur"))
 
             'Wo GUID im neuen Stichtag noch verwendet wird, müssen Bauphasen für diesen Stichtag duplziert werden
             If Not bolVerwendungInGleichemStichtag Then
@@ -153,14 +154,17 @@ Public Class BZPInterface
                     objSqlCommand.ExecuteNonQuery()
 
                     ' This runs after the copy, so the copied rows are counted in the maximum.
-                    strSql = "SELECT MAX(Bauphase) as BauphaseMax from Plan_BZP_Bauphasen where PrjNr = @PrjNr AND Reparatur = 'FALSE'"
+                    strSql = "SELECT MAX(Bauphase) as BauphaseMax from Plan_BZP_Bauphasen where PrjNr = @PrjNr AND Reparatur = '" & If(bolReparatur, "TRUE", "FALSE") & "'"
                     objSqlCommand = New SqlClient.SqlCommand(strSql, objSqlConnection)
                     ParameterHinzufuegen(objSqlCommand, "@PrjNr", strPrjNr)
                     objSqlDataAdapter = New SqlClient.SqlDataAdapter(objSqlCommand)
 
                     objDataSet = New DataSet
                     objSqlDataAdapter.Fill(objDataSet)
-                    Dim intBauphaseMax As Integer = CInt(objDataSet.Tables(0).Rows(0)("BauphaseMax"))
+                    Dim intBauphaseMax As Integer = 0
+                    If Not IsDBNull(objDataSet.Tables(0).Rows(0)("BauphaseMax")) Then
+                        intBauphaseMax = CInt(objDataSet.Tables(0).Rows(0)("BauphaseMax"))
+                    End If
 
                     ' All copied rows get the same number and name. For example, max 7 gives
                     ' Bauphase 8, "Bauphase-8".
@@ -172,7 +176,7 @@ Public Class BZPInterface
 
             'Wo GUID im alten Stichtag noch verwendet wird, müssen die Bauphasen so bleiben
             'Wenn Verwendung nur im aktuellen Stichtag bleibt GUID erhalten --> ansonsten GUID löschen
-            If Not bolVerwendungInAltemStichtag Then
+            If Not bolVerwendungInAltemStichtag AndAlso Not bolVerwendungInGleichemStichtag Then
                 BZPGUID_Delete(pstrBZPGUID)
             End If
 

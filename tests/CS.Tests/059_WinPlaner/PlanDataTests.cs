@@ -298,6 +298,23 @@ namespace CS.Tests.WinPlanerTests
         }
 
         [Fact]
+        public void The_phases_of_a_project_still_planned_on_the_selected_day_are_kept_when_a_position_leaves_it()
+        {
+            Planer.Projekte = new List<DataObjectProjekt> { new DataObjectProjekt { PrjNr = "1001", Reparatur = false, ItemsSource = new List<DataObjectProjektPosition> {
+                new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true } } } };
+            ProjektData.SetDataProjekt("1001", false, Tag, null, "BZP-9", true);
+            Execute("INSERT INTO Plan_BZP_Bauphasen (PrjNr, Bauphase, Dauer, MitarbeiterAnzahl, Aufwand, Beginn, Reparatur, BZPGUID) VALUES ('1001', 1, 3, 1, 3, '10.03.2026', 0, 'BZP-9')");
+            // a position moved out of the project (DragDropActions): the GUID is still used on this day, and no error box
+            var shown = new StringWriter();
+            var stderr = Console.Error;
+            Console.SetError(shown);
+            try { Assert.False(WinPlaner::BZPInterface.BZPGUID_Delete("BZP-9")); }
+            finally { Console.SetError(stderr); }
+            Assert.Equal("", shown.ToString());
+            Assert.Equal(1, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM Plan_BZP_Bauphasen WHERE BZPGUID = 'BZP-9'")));
+        }
+
+        [Fact]
         public void An_employee_moved_in_the_week_plan_is_planned_on_the_new_day()
         {
             var huber = new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true };
