@@ -17,7 +17,7 @@ Public Class BusyIndicator
         _radbsy = pradbsyIndicator
 
         With _radbsy
-            .BusyContent = "bin beschäftigt..."
+            .BusyContent = pstrInfoText
             .IsBusy = True
         End With
 
