@@ -30,7 +30,7 @@ Public Shared JahreMit53KW() As Integer = {2015, 2020, 2026, 2032}
     If Not pbolMinusSign Then
       h = Math.Abs(h)
     End If
-    Return h.ToString() & ":" & Math.Abs(tsp.Minutes).ToString("00")
+    Return If(pbolMinusSign AndAlso tsp < TimeSpan.Zero, "-", "") & Math.Abs(h).ToString() & ":" & Math.Abs(tsp.Minutes).ToString("00")
   End Function
 
   Public Shared Function ConvertHoursToHHMMTimeSpan(ByVal pdblHours As Double) As TimeSpan
@@ -47,11 +47,11 @@ Public Shared JahreMit53KW() As Integer = {2015, 2020, 2026, 2032}
     ' TryParse uses the current culture. An unparsable string yields an empty string, which
     ' callers must handle before building a query.
     If Date.TryParse(pstrDatIn, datIn) Then
-      ' Produces "#" + day/month/four-digit year + "#", with each part zero-padded and the day
+      ' Produces "#" + month/day/four-digit year + "#", with each part zero-padded and the month
       ' first.
       strOut = "#" & _
-        DatePart(DateInterval.Day, datIn, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1).ToString("00") & "/" & _
         DatePart(DateInterval.Month, datIn, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1).ToString("00") & "/" & _
+        DatePart(DateInterval.Day, datIn, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1).ToString("00") & "/" & _
         DatePart(DateInterval.Year, datIn, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1).ToString("0000") & "#"
     End If
 
@@ -112,8 +112,8 @@ Public Shared JahreMit53KW() As Integer = {2015, 2020, 2026, 2032}
     lngKW = DatePart(DateInterval.WeekOfYear, pdatDatum, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays)
 
     If lngKW = 53 Then
-      ' The year checked is the date's calendar year, taken independently of the week number.
-      If Array.IndexOf(JahreMit53KW, DatePart(DateInterval.Year, pdatDatum, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) < 0 Then
+      ' The year checked is the week's year, which in January is the previous calendar year.
+      If Array.IndexOf(JahreMit53KW, DatePart(DateInterval.Year, pdatDatum, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) - If(pdatDatum.Month = 1, 1, 0)) < 0 Then
         lngKW = 1
       End If
     End If
@@ -127,9 +127,13 @@ Public Shared JahreMit53KW() As Integer = {2015, 2020, 2026, 2032}
 
     lngKW = GetKalenderwoche(pdatIn)
 
-    ' Result has the form "n. KW (yyyy)", with the year taken from the date itself.
+    Dim intJahr As Integer = DatePart(DateInterval.Year, pdatIn, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+    If lngKW = 1 AndAlso pdatIn.Month = 12 Then intJahr += 1
+    If lngKW >= 52 AndAlso pdatIn.Month = 1 Then intJahr -= 1
+
+    ' Result has the form "n. KW (yyyy)", with the year the week belongs to.
     Return lngKW.ToString() & ". KW" & " (" & _
-      DatePart(DateInterval.Year, pdatIn, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1).ToString() & ")"
+      intJahr.ToString() & ")"
 
   End Function
 
