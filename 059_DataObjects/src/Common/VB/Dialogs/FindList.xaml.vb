@@ -210,7 +210,7 @@ Public Class FindList
                                                                                                  .SearchTerm = If(String.IsNullOrEmpty(pstrSuchbegriff), Nothing, pstrSuchbegriff),
                                                                                                  .SearchAsYouType = True,
                                                                                                  .DisplaySearchAsYouType = True,
-                                                                                                 .HighlightingEnabled = True,
+                                                                                                 .HighlightingEnabled = pbolDisplayHighlighting,
                                                                                                  .DisplayHighlighting = True,
                                                                                                  .Title = pstrTitle}
             ' Stored settings are loaded only when a storage key exists, and before the dialog is

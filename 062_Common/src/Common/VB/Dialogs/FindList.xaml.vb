@@ -315,7 +315,7 @@ Namespace Common.VB.Dialogs
           .SearchTerm = If(String.IsNullOrEmpty(pstrSuchbegriff), Nothing, pstrSuchbegriff)
           .SearchAsYouType = True
           .DisplaySearchAsYouType = True
-          .HighlightingEnabled = True
+          .HighlightingEnabled = pbolDisplayHighlighting
           .DisplayHighlighting = True
           .Title = pstrTitle
         End With
