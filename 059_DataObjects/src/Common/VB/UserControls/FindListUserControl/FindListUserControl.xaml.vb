@@ -312,10 +312,10 @@ Namespace Common.VB.UserControls.FindListUserControl
     Private Sub Evt_FindList_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
       VM.IsViewLoaded = True
       Me.VM.Columns.ForEach(Sub(c)
-                              Me.radgrdListPosition.Columns.Add(c)
+                              If Not Me.radgrdListPosition.Columns.Contains(c) Then Me.radgrdListPosition.Columns.Add(c)
                             End Sub)
       Me.VM.ColumnSortDescriptors.ForEach(Sub(csd)
-                                            Me.radgrdListPosition.SortDescriptors.Add(csd)
+                                            If Not Me.radgrdListPosition.SortDescriptors.Contains(csd) Then Me.radgrdListPosition.SortDescriptors.Add(csd)
                                           End Sub)
       VM.ApplySearchTerm()
       txtSuchbegriff.Focus()

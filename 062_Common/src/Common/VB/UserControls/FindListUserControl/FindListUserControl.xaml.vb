@@ -81,8 +81,8 @@ Public Class FindListUserControl : Implements IViewStateManagerClient
         VM.IsViewLoaded = True
 
         'Spalten dem GridView hinzufügen
-        VM.Columns.ForEach(Sub(c) radgrdListPosition.Columns.Add(c))
-        VM.ColumnSortDescriptors.ForEach(Sub(csd) radgrdListPosition.SortDescriptors.Add(csd))
+        VM.Columns.ForEach(Sub(c) If Not radgrdListPosition.Columns.Contains(c) Then radgrdListPosition.Columns.Add(c))
+        VM.ColumnSortDescriptors.ForEach(Sub(csd) If Not radgrdListPosition.SortDescriptors.Contains(csd) Then radgrdListPosition.SortDescriptors.Add(csd))
 
         'Nachdem alles geladen ist, ApplySearchTerm aufrufen. 
         'Die Logik wird hier benötigt, da wir sonst beim ersten Start der Pos-Auswahl eine leere Liste angezeigt bekommen können, falls eine nicht erreichbare ExtID als Express-Suche hineingegeben wird.
