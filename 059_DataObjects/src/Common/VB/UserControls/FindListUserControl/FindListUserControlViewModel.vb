@@ -365,6 +365,7 @@ Namespace Common.VB.UserControls.FindListUserControl
                 _Items = value
                 If Not IsNothing(_ItemsQCV) Then RemoveHandler _ItemsQCV.PropertyChanged, AddressOf Evt_ItemsQCV_PropertyChanged
                 _ItemsQCV = Nothing
+                _TextSearchFilterDescriptor = Nothing
                 OnPropertyChanged(ItemsPropertyName)
                 OnPropertyChanged(IsTextSearchLockedPropertyName)
                 OnPropertyChanged(ItemsQCVPropertyName)
@@ -595,7 +596,7 @@ Namespace Common.VB.UserControls.FindListUserControl
 
         Private Sub CreateColumns()
             Columns.Clear()
-            For Each column In _FieldInfos
+            For Each column In If(_FieldInfos, New List(Of FieldInfo))
                 Dim dataColumn As New GridViewDataColumn With {
                     .TabStopMode = GridViewTabStop.Skip,
                     .DataMemberBinding = New Binding(column.FieldName),
@@ -626,7 +627,7 @@ Namespace Common.VB.UserControls.FindListUserControl
             ' Only fields with a SortDirection take part, in SortOrder order. For example, A
             ' (order 2, ascending), B (no direction) and C (order 1, descending) give C
             ' descending, then A ascending.
-            For Each FieldInfo In _FieldInfos.Where(Function(fi) Not IsNothing(fi.SortDirection)).OrderBy(Function(fi) fi.SortOrder).ToList()
+            For Each FieldInfo In If(_FieldInfos, New List(Of FieldInfo)).Where(Function(fi) Not IsNothing(fi.SortDirection)).OrderBy(Function(fi) fi.SortOrder).ToList()
                 ' The match is by reference on the FieldInfo object, not by field name.
                 Dim gridColumn As GridViewDataColumn = Columns.FirstOrDefault(Function(c) c.DataContext Is FieldInfo)
 

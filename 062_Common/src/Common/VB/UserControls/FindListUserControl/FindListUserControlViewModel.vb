@@ -234,8 +234,8 @@ Namespace Common.VB.UserControls.FindListUserControl
 
                 _FieldInfos = value
                 ' Columns must be built before the sort descriptors, because
-                ' CreateColumnSortDescriptors finds each column by its DataContext. Both methods
-                ' enumerate the new list, so the value is expected to be non-Nothing.
+                ' CreateColumnSortDescriptors finds each column by its DataContext. Nothing gives no
+                ' columns.
                 CreateColumns()
                 CreateColumnSortDescriptors()
 
@@ -398,6 +398,7 @@ Namespace Common.VB.UserControls.FindListUserControl
                 _Items = value
                 If Not (IsNothing(_ItemsQCV)) Then RemoveHandler _ItemsQCV.PropertyChanged, AddressOf Evt_ItemsQCV_PropertyChanged
                 _ItemsQCV = Nothing
+                _TextSearchFilterDescriptor = Nothing
 
                 OnPropertyChanged(ItemsPropertyName)
                 OnPropertyChanged(IsTextSearchLockedPropertyName)
@@ -696,7 +697,7 @@ Namespace Common.VB.UserControls.FindListUserControl
 
         Private Sub CreateColumns()
             Columns.Clear()
-            For Each Fi As FieldInfo In _FieldInfos
+            For Each Fi As FieldInfo In If(_FieldInfos, New List(Of FieldInfo))
                 ' DataContext = Fi is the source for the property bindings below. ActiveColumns
                 ' and CreateColumnSortDescriptors also use it to map a column back to its
                 ' FieldInfo.
@@ -722,7 +723,7 @@ Namespace Common.VB.UserControls.FindListUserControl
             ColumnSortDescriptors.Clear()
             ' Only fields with a SortDirection take part, ordered by SortOrder, so the first
             ' descriptor is the primary sort key.
-            For Each SortField As FieldInfo In _FieldInfos.Where(Function(fi) Not (IsNothing(fi.SortDirection))).OrderBy(Function(fi) fi.SortOrder).ToList
+            For Each SortField As FieldInfo In If(_FieldInfos, New List(Of FieldInfo)).Where(Function(fi) Not (IsNothing(fi.SortDirection))).OrderBy(Function(fi) fi.SortOrder).ToList
                 ' Matched by reference identity, since each column's DataContext is the FieldInfo
                 ' instance it was built from.
                 Dim cC As GridViewDataColumn = Columns.FirstOrDefault(Function(c) c.DataContext Is SortField)
