@@ -235,7 +235,7 @@ Namespace DataObjects
                 ' so the sign is carried over from the previous Stunden. Nothing leaves Stunden
                 ' unchanged.
                 _StundenHHMM = value
-                sendPropertyChanged("StundenGesamtHHMM")
+                sendPropertyChanged("StundenHHMM")
 
                 If _StundenHHMM.HasValue Then
                     Dim MiStSet As Boolean = _Stunden < 0
