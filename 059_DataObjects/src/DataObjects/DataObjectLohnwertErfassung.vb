@@ -500,10 +500,10 @@ Public Class DataObjectLohnwertErfassung
                 End If
             ElseIf objDiag.DialogResult = 1 Then
                 dbLStd = Math.Round(dbLStd, 2)
-                ' hier Stundenverteilung festlegen - nur eine Lohnart ist verbucht
+                ' hier Stundenverteilung festlegen - die erste verbuchte Lohnart übernimmt die Differenz
                 For Each lArt In StundenLohnartVerbucht
                     If lArt.Stunden > 0 Then
-                        lArt.Stunden = dbLStd
+                        lArt.Stunden = Math.Round(lArt.Stunden + dbLStd - _StundenGesamt, 2)
                         Exit For
                     End If
                 Next
