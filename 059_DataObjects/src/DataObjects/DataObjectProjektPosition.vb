@@ -150,6 +150,7 @@ Namespace DataObjects
             Set(value As Single)
                 Me._Stunden = value
                 Me._StundenHHMM = Common.VB.Classes.DateTimeFunctions.ConvertHoursToHHMMString(Me._Stunden, False)
+                Me.sendPropertyChanged("StundenHHMM")
                 ' MinusStd carries the sign separately: -1.5 gives "-", while 0 and positive hours
                 ' give an empty string.
                 Me._MinusStd = If(Me._Stunden < 0, "-", String.Empty)
