@@ -58,6 +58,8 @@ Namespace DataObjects
                     ' Prüfe, ob die Eigenschaft ein Referenztyp ist
                     If prop.PropertyType.IsValueType OrElse prop.PropertyType = GetType(String) Then
                         prop.SetValue(copy, value)
+                    ElseIf TypeOf value Is ObservableCollection(Of DataObjectLohnart) Then
+                        prop.SetValue(copy, New ObservableCollection(Of DataObjectLohnart)(DirectCast(value, ObservableCollection(Of DataObjectLohnart))))
                     Else
                         prop.SetValue(copy, value)
                     End If
