@@ -213,7 +213,7 @@ Public Class DataOldRelease
                 conn.Close()
                 conn = Nothing
                 For Each row As DataRow In result.Tables(0).Rows
-                    ProjekteGefiltert.Add(New DataObjects.DataObjectProjekt With {.Index = row.Item("PR_Index"), .PrjNr = row.Item("PR_NUMMER"), .PrjBezeichnung = row.Item("Bezeichnung"), .Reparatur = row.Item("Reparatur"), .IsSelected = True})
+                    ProjekteGefiltert.Add(New DataObjects.DataObjectProjekt With {.Index = row.Item("PR_Index"), .PrjNr = row.Item("PR_NUMMER"), .PrjBezeichnung = IIf(IsDBNull(row.Item("Bezeichnung")), "", row.Item("Bezeichnung")), .Reparatur = row.Item("Reparatur"), .IsSelected = True})
                 Next
             Else
                 Dim SQLConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
@@ -234,6 +234,8 @@ Public Class DataOldRelease
                         End If
                         Return New Generic.List(Of DataObjects.DataObjectProjekt)
                     End If
+                    SQLConn.Close()
+                    Throw
                 End Try
                 SQLConn.Close()
                 SQLConn = Nothing
@@ -356,6 +358,7 @@ Public Class DataOldRelease
 
             ' Reloaded so later duplicate checks and imports see the new employees.
             AppSettings.Mitarbeiter = ProjektData.GetDataMitarbeiter(False, True)
+            Return True
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
@@ -476,6 +479,7 @@ Public Class DataOldRelease
             SQLConn = Nothing
 
             AppSettings.Kolonnen = ProjektData.GetDataKolonnen(False)
+            Return True
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -581,6 +585,7 @@ Public Class DataOldRelease
             SQLConn = Nothing
 
             AppSettings.Lohnarten = ProjektData.GetDataLohnarten
+            Return True
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
@@ -627,7 +632,7 @@ Public Class DataOldRelease
             For Each row As DataRow In result.Tables(0).Rows
                 ' A row is skipped when its description is blank or its PR_Index already exists as
                 ' StdPrjIndex.
-                If Not String.IsNullOrWhiteSpace(row.Item("Bezeichnung")) AndAlso IsNothing(AppSettings.ProjektListStandard.Find(Function(item) item.StdPrjIndex = row.Item("PR_Index"))) Then
+                If Not String.IsNullOrWhiteSpace(SqlText(row.Item("Bezeichnung"))) AndAlso IsNothing(AppSettings.ProjektListStandard.Find(Function(item) item.StdPrjIndex = row.Item("PR_Index"))) Then
                     Dim strKurzbez As String = String.Empty
                     ' Kurzbezeichnung is the first two characters: "Lager" gives "La". A
                     ' one-character description gives an empty short name.
@@ -651,6 +656,7 @@ Public Class DataOldRelease
             SQLConn = Nothing
 
             AppSettings.ProjektListStandard = ProjektData.GetDataProjektAuswahlStandard("")
+            Return True
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -699,6 +705,7 @@ Public Class DataOldRelease
                 Catch ex As Exception
                     dbconnection.Close()
                     dbconnection = Nothing
+                    SQLConn.Close()
                     Return False
                 End Try
 
@@ -714,6 +721,7 @@ Public Class DataOldRelease
                 Catch ex As Exception
                     dbconnection.Close()
                     dbconnection = Nothing
+                    SQLConn.Close()
                     Return False
                 End Try
 
@@ -736,6 +744,7 @@ Public Class DataOldRelease
                 Catch ex As Exception
                     dbconnection.Close()
                     dbconnection = Nothing
+                    SQLConn.Close()
                     Return False
                 End Try
                 Dim strSqlProjFms As String = "SELECT Plan_PLANUNG_FM.*, Plan_Projekte.PR_NUMMER" + _
@@ -750,6 +759,7 @@ Public Class DataOldRelease
                 Catch ex As Exception
                     dbconnection.Close()
                     dbconnection = Nothing
+                    SQLConn.Close()
                     Return False
                 End Try
                 dbconnection.Close()
@@ -881,6 +891,7 @@ Public Class DataOldRelease
                 SQLConn.Close()
             End If
             SQLConn = Nothing
+            Return True
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -950,6 +961,7 @@ Public Class DataOldRelease
             ' against them.
             AppSettings.Fahrzeuge = ProjektData.GetDataFahrzeugeMaschinen(True, True)
             AppSettings.Maschinen = ProjektData.GetDataFahrzeugeMaschinen(False, True)
+            Return True
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
@@ -959,6 +971,8 @@ Public Class DataOldRelease
     Public Shared Function ImportProjekt(pbolProviderJET As Boolean, pProjekte As Generic.List(Of DataObjects.DataObjectProjekt)) As Boolean
 
         Dim strConnectionJET As String = String.Empty
+        Dim SQLConn As SqlConnection = Nothing
+        Dim dbconnectionJET As OleDbConnection = Nothing
         ' There is no transaction. Rows inserted before an error stay in the target, the error is
         ' shown, and False is returned.
         Try
@@ -966,7 +980,7 @@ Public Class DataOldRelease
             _ImportTagesplanungMitarbeiter = 0
             _ImportTagesplanungFahrzeugeMaschinen = 0
 
-            Dim SQLConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim SQLCommand As New SqlCommand("SELECT * FROM Plan_BZP_Projekte", SQLConn)
             Dim da As New SqlDataAdapter
 
@@ -985,7 +999,7 @@ Public Class DataOldRelease
                                                  "FROM Planung_FM INNER JOIN Projekte ON Planung_FM.PR_Index = Projekte.PR_Index"
 
                 strConnectionJET = ConnectionstringJET + _DataBaseJet
-                Dim dbconnectionJET As New OleDbConnection(strConnectionJET)
+                dbconnectionJET = New OleDbConnection(strConnectionJET)
                 dbconnectionJET.Open()
                 Dim SQLCommandProjMtaJET As New OleDbCommand(strAccessProjMta, dbconnectionJET)
                 Dim SQLCommandProjFmJET As New OleDbCommand(strAccessProjFms, dbconnectionJET)
@@ -1197,6 +1211,12 @@ Public Class DataOldRelease
             SQLConn = Nothing
             Return True
         Catch ex As Exception
+            If Not IsNothing(SQLConn) AndAlso SQLConn.State = ConnectionState.Open Then
+                SQLConn.Close()
+            End If
+            If Not IsNothing(dbconnectionJET) AndAlso dbconnectionJET.State = ConnectionState.Open Then
+                dbconnectionJET.Close()
+            End If
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             Return False
         End Try
