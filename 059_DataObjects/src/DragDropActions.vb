@@ -206,11 +206,29 @@ Public Class DragDropActions
                 Dim objPrjTo As DataObjectProjekt = AppSettings.Projekte.Find(Function(f) f.PrjNr = objSourceProjektPosition.Projektzuordnung And
                                                                                            f.Reparatur = objSourceProjektPosition.ProjektzuordnungReparatur)
                 'gleiches Projekt nicht verschieben
-                If objPrjFrom.PrjNr = objPrjTo.PrjNr Then Exit Sub
+                If IsNothing(objPrjFrom) = False AndAlso objPrjFrom.PrjNr = objPrjTo.PrjNr AndAlso objPrjFrom.Reparatur = objPrjTo.Reparatur Then Exit Sub
+
+                Dim bolFound As Boolean = False
+                ' A target that already holds the same entry blocks the add. Staff compare by
+                ' Nummer; vehicles and machines compare by FM_Index.
+                For Each objPrjPosTo In objPrjTo.ItemsSource
+                    Select Case objSourceProjektPosition.Typ
+                        Case 0
+                            If objPrjPosTo.Nummer = objSourceProjektPosition.Nummer Then
+                                bolFound = True
+                                Exit For
+                            End If
+                        Case 1, 2
+                            If objPrjPosTo.FM_Index = objSourceProjektPosition.FM_Index Then
+                                bolFound = True
+                                Exit For
+                            End If
+                    End Select
+                Next
 
                 ' If no project holds the GUID, nothing is removed and the position is only added
                 ' to the target.
-                If IsNothing(objPrjFrom) = False Then
+                If IsNothing(objPrjFrom) = False AndAlso bolFound = False Then
 
                     Dim objProjektPosition As DataObjectProjektPosition = objPrjFrom.ItemsSource.Find(Function(f) f.GUID = objSourceProjektPosition.GUID)
 
@@ -301,23 +319,6 @@ Public Class DragDropActions
                 End If
 
                 'hinzufügen
-                Dim bolFound As Boolean = False
-                ' A target that already holds the same entry blocks the add. Staff compare by
-                ' Nummer; vehicles and machines compare by FM_Index.
-                For Each objPrjPosTo In objPrjTo.ItemsSource
-                    Select Case objSourceProjektPosition.Typ
-                        Case 0
-                            If objPrjPosTo.Nummer = objSourceProjektPosition.Nummer Then
-                                bolFound = True
-                                Exit For
-                            End If
-                        Case 1, 2
-                            If objPrjPosTo.FM_Index = objSourceProjektPosition.FM_Index Then
-                                bolFound = True
-                                Exit For
-                            End If
-                    End Select
-                Next
                 If bolFound = False Then
                     ' The position takes the target number in PrjNr and Projektzuordnung is
                     ' cleared. ProjektzuordnungReparatur keeps the value set by the drop and
@@ -334,6 +335,7 @@ Public Class DragDropActions
                         objSourceProjektPosition.IsBLTLVisible = False
                     ElseIf objSourceProjektPosition.Typ = 0 AndAlso
                         objSourceProjektPosition.IsBLTLVisible = False AndAlso
+                        IsNothing(objPrjFrom) = False AndAlso
                         objPrjFrom.PrjNr = "99999999" Then
                         objSourceProjektPosition.IsBLTLVisible = True
                     End If
@@ -391,7 +393,7 @@ Public Class DragDropActions
                         Next
                         objSourceProjektPosition.Stunden = 0
                         If bolStundenDeleted Then
-                            MessageBox.Show("Für " & objSourceProjektPosition.Name & " wurden bereits Lohnwerte auf das Projekt: " & objPrjFrom.PrjNr &
+                            MessageBox.Show("Für " & objSourceProjektPosition.Name & " wurden bereits Lohnwerte auf das Projekt: " & If(IsNothing(objPrjFrom), String.Empty, objPrjFrom.PrjNr) &
                                         " verbucht." & vbNewLine &
                                         "Da Standardprojekten feste Lohnarten zugeordnet werden, werden die bereits verbuchten Lohnwerte jetzt zurückgesetzt.",
                                         "Lohnwerte...", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -486,7 +488,7 @@ Public Class DragDropActions
                     Dim objMitarbeiterSingle As DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(f) f.Nummer = strMitarbeiter)
 
                     ' Looked up afresh for each staff member, because the placeholder is removed
-                    ' at the end of the pass in which it is found. From then on, later staff in
+                    ' in the pass in which a staff member is assigned. From then on, later staff in
                     ' the same drop find none and take their BZP GUID from other positions.
                     Dim objPrjPos As DataObjectProjektPosition = objPrj.ItemsSource.Find(Function(f) f.Nummer = "9999")
 
@@ -757,12 +759,12 @@ Public Class DragDropActions
                             End If
 
                             intCount += 1
-                        End If
-                    End If
 
-                    'Wenn Vorplanung vorhanden -> löschen
-                    If IsNothing(objPrjPos) = False Then
-                        objPrj.ItemsSource.Remove(objPrjPos)
+                            'Wenn Vorplanung vorhanden -> löschen
+                            If IsNothing(objPrjPos) = False Then
+                                objPrj.ItemsSource.Remove(objPrjPos)
+                            End If
+                        End If
                     End If
 
                 Next
@@ -924,7 +926,7 @@ Public Class DragDropActions
                                                                                                             .TL = False, .Typ = 0, .VM = True})
                                             End If
                                         Else
-                                            MessageBox.Show("dem Fahrzeug: " & objFzgFahrer.Bezeichnung & " wurde in den Stammdaten der Mitarbeiter: " & objMaFahrer.Name1 &
+                                            MessageBox.Show("dem Fahrzeug: " & objFzgFahrer.Bezeichnung & " wurde in den Stammdaten der Mitarbeiter: " & If(IsNothing(objMaFahrer), objFzgFahrer.FahrerNummer, objMaFahrer.Name1) &
                                                             " zugeteilt." & vbNewLine &
                                                             "Der Mitarbeiter wurde nicht in das Projekt übernommen da dieser bereits dem Projekt: " & lstBez(0).Substring(1) &
                                                             " zugeordnet wurde.", "Prüfe Mitarbeiterzuordnung...", MessageBoxButton.OK, MessageBoxImage.Information)
