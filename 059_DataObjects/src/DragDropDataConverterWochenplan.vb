@@ -187,6 +187,8 @@ Public Class DragDropDataConverterWochenplan
                             RaiseEvent UpdateAfterDragDrop(eWocheSource, EventArgs.Empty)
                             Return
                         End If
+                        MessageBox.Show($"Für die Zuordnung von Mitarbeitern muss an dem entsprechenden Tag ({dtmDropSlotDate.ToString("dd.MM.yy")}) ein Projekt vorliegen.", "prüfe Projektzuordnung...", MessageBoxButton.OK, MessageBoxImage.Information)
+                        Return
                     End If
                     'Mitarbeiter ist zuzuordnen...prüfe ob im WL das Projekt schon vorhanden ist...wenn ja fürg Projekt-Mitarbeiter hinzu...
                     Dim eWocheSource0 As New WoPlAction With {.Action = WoPlAction.Actions.InsertMA, .Content1 = myWoPlPrjListItem, .Content2 = Main.DropMitarbeiter, .Source = If(bolDropSlotIsModus1, "WochenplanProjekt", "WochenplanMitarbeiter")}
