@@ -501,7 +501,7 @@ Partial Public Class DruckAuswahl
                         End If
 
                         XML.WriteXMLFile_BautagebuchPDFFile(bautagebuchXmlFile, pdfFilename)
-                        tempPath = "Modul=""0002"" XML=""" & bautagebuchXmlFile & """ Modus=""P"" WinTitle=""" & """ WinHeigth=""768""WinWidth=""1024"""
+                        tempPath = "Modul=""0002"" XML=""" & bautagebuchXmlFile & """ Modus=""P"" WinTitle=""" & """ WinHeight=""768"" WinWidth=""1024"""
                     Else
                         Return
                     End If
@@ -586,6 +586,7 @@ Partial Public Class DruckAuswahl
         Catch ex As Exception
             ' Every exception from the branches ends here. Files written up to that point stay in
             ' the temp folder.
+            Me.Cursor = Nothing
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
