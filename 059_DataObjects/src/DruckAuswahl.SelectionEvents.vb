@@ -119,15 +119,16 @@ Partial Public Class DruckAuswahl
       ' removed so the quoted argument stays intact. For example, PrjNr 4711 that is not a repair
       ' gives PrjRepNr="P4711". RTF_ID is always 1000.
       Dim strArgument As String = String.Format("ConnectionString=""{0}"" PrjRepNr=""{1}{2}"" RTF_ID=""1000""", AppSettings.ConnectionString_SQLClient, If(objProjekt.Reparatur, "R", "P"), Replace(objProjekt.PrjNr, """", ""))
-      Dim objProcess As New Process
-      With objProcess.StartInfo
-        .FileName = strPath + "\WinRTFLight.exe"
-        .Arguments = strArgument
-        .CreateNoWindow = False
-      End With
-      ' The program is started without waiting for it to finish. Failures to start are caught
-      ' below and shown as an error.
-      objProcess.Start()
+      Using objProcess As New Process
+        With objProcess.StartInfo
+          .FileName = strPath + "\WinRTFLight.exe"
+          .Arguments = strArgument
+          .CreateNoWindow = False
+        End With
+        ' The program is started without waiting for it to finish. Failures to start are caught
+        ' below and shown as an error.
+        objProcess.Start()
+      End Using
     Catch ex As Exception
       CdMsgBox.ShowErr(ex)
     End Try
