@@ -362,10 +362,10 @@ Partial Public Class DruckAuswahl
                     Select Case True
                         Case kundenNr.Trim.ToUpper.StartsWith("K")
                             dokuPath &= "Kunden\"
-                            kundenNr = kundenNr.Substring(1)
+                            kundenNr = kundenNr.Trim.Substring(1)
                         Case kundenNr.Trim.ToUpper.StartsWith("I")
                             dokuPath &= "Interessenten\"
-                            kundenNr = kundenNr.Substring(1)
+                            kundenNr = kundenNr.Trim.Substring(1)
                         Case kundenNr.Trim.ToUpper.StartsWith("M")
                             dokuPath &= "Manuell\"
                         Case Else

@@ -59,10 +59,10 @@ Partial Public Class DruckAuswahl
                     ' The subfolder is appended directly, so VelvelorDokuPath has to end with a
                     ' backslash.
                     strBilderPath = strBilderPath & "Kunden\"
-                    strKundenNr = strKundenNr.Substring(1)
+                    strKundenNr = strKundenNr.Trim.Substring(1)
                 Case strKundenNr.Trim.ToUpper.StartsWith("I")       'Interessent
                     strBilderPath = strBilderPath & "Interessenten\"
-                    strKundenNr = strKundenNr.Substring(1)
+                    strKundenNr = strKundenNr.Trim.Substring(1)
                 Case strKundenNr.Trim.ToUpper.StartsWith("M")       'manuell
                     strBilderPath = strBilderPath & "Manuell\"
                 Case Else                      'alle anderen

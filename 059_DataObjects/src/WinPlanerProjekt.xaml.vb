@@ -683,13 +683,13 @@ Partial Public Class WinPlanerProjekt
             Select Case True
                 Case strKNummer.Trim.StartsWith("K")
                     strPathDokuRoot &= "Kunden\"
-                    strKNummer = strKNummer.Substring(1)
+                    strKNummer = strKNummer.Trim.Substring(1)
                 Case strKNummer.Trim.StartsWith("I")
                     strPathDokuRoot &= "Interessenten\"
-                    strKNummer = strKNummer.Substring(1)
+                    strKNummer = strKNummer.Trim.Substring(1)
                 Case strKNummer.Trim.StartsWith("M")
                     strPathDokuRoot &= "Manuell\"
-                    strKNummer = strKNummer.Substring(1)
+                    strKNummer = strKNummer.Trim.Substring(1)
                 Case Else
                     strPathDokuRoot &= "Kunden\"
             End Select
@@ -975,13 +975,13 @@ Partial Public Class WinPlanerProjekt
             Select Case True
                 Case strKNummer.Trim.StartsWith("K")
                     strPathDokuRoot &= "Kunden\"
-                    strKNummer = strKNummer.Substring(1)
+                    strKNummer = strKNummer.Trim.Substring(1)
                 Case strKNummer.Trim.StartsWith("I")
                     strPathDokuRoot &= "Interessenten\"
-                    strKNummer = strKNummer.Substring(1)
+                    strKNummer = strKNummer.Trim.Substring(1)
                 Case strKNummer.Trim.StartsWith("M")
                     strPathDokuRoot &= "Manuell\"
-                    strKNummer = strKNummer.Substring(1)
+                    strKNummer = strKNummer.Trim.Substring(1)
                 Case Else
                     strPathDokuRoot &= "Kunden\"
             End Select

@@ -320,10 +320,10 @@ Partial Public Class ProjektData
                         Select Case True
                             Case actCustDir.Trim.ToUpper().StartsWith("K")
                                 screeningPath = dokuPath & "Kunden\"
-                                actCustDir = actCustDir.Substring(1)
+                                actCustDir = actCustDir.Trim.Substring(1)
                             Case actCustDir.Trim.ToUpper().StartsWith("I")
                                 screeningPath = dokuPath & "Interessenten\"
-                                actCustDir = actCustDir.Substring(1)
+                                actCustDir = actCustDir.Trim.Substring(1)
                             Case actCustDir.Trim.ToUpper().StartsWith("M")
                                 screeningPath = dokuPath & "Manuell\"
                             Case Else
