@@ -81,10 +81,10 @@ Public Class Ferienzeiten
             ' calendar selection.
             SetTermineFeiertage()
 
-            Me.Cursor = Nothing
-
         Catch ex As Exception
             Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            Me.Cursor = Nothing
         End Try
 
     End Sub
