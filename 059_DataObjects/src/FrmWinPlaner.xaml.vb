@@ -124,7 +124,7 @@ Partial Class Main
                             ' The year minus 2014 gives the list index, and years before 2014
                             ' select the first entry. For example, a year of 2020 gives index 6,
                             ' which is the entry "2020".
-                            .SelectedIndex = Math.Min(Math.Max(0, CInt(DatePart(DateInterval.Year, DateTime.Today)) - 2014), 2029)
+                            .SelectedIndex = Math.Min(Math.Max(0, CInt(DatePart(DateInterval.Year, DateTime.Today)) - 2014), .Items.Count - 1)
                         End With
 
                         '#### Bundesländer pro Nation
@@ -277,8 +277,7 @@ Partial Class Main
             Task.Factory.StartNew(Function() WinReportHelper.DruckListenLaden(AppSettings.FirmenNr, "")) _
                 .ContinueWith(Sub(t)
                                   Try
-                                      If t.IsFaulted Then CdMsgBox.ShowErr(t.Exception, "", MessageBoxButton.OK)
-                                      DruckListenAktualisieren(t.Result)
+                                      If t.IsFaulted Then CdMsgBox.ShowErr(t.Exception, "", MessageBoxButton.OK) Else DruckListenAktualisieren(t.Result)
                                   Catch ex As Exception
                                       CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
                                   End Try

@@ -258,7 +258,7 @@ Partial Public Class Main
                         Next
                         ' The item index is the year minus 2014, so 2025 selects index 11, the
                         ' item "2025". Years before 2014 fall back to the first item.
-                        .SelectedIndex = Math.Min(Math.Max(0, DatePart(DateInterval.Year, Date.Today) - 2014), 2029)
+                        .SelectedIndex = Math.Min(Math.Max(0, DatePart(DateInterval.Year, Date.Today) - 2014), .Items.Count - 1)
                     End With
                     'Bundesländer als Combobox aufbauen
                     Dim lstBundesländer As List(Of DataObjectBundesland)
