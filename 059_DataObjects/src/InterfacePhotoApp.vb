@@ -165,7 +165,7 @@ Public Class InterfacePhotoApp
                            " Aktion=""" & intAktion.ToString & """" & _
                            " RegKeyCode=""" & AppSettings.RegKeyCode & """" & _
                            " PrjNr=""" & pstrPrjNr & """" & _
-                           " Bezeichnung=""" & pstrBezeichnung & """" & _
+                           " Bezeichnung=""" & EscapeArg(pstrBezeichnung) & """" & _
                            " UploadFile=""" & pstrUploadFile & """" & _
                            " DeviceList=""" & pstrDeviceList & """" & _
                            " DokuTyp=""3"""     'Bautagebuch
@@ -256,9 +256,36 @@ Public Class InterfacePhotoApp
             ' The exit code is returned unchecked. Codes outside ReturnValues go through to
             ' callers as they are.
             StartPhotoAppSynchro = myProzess.ExitCode
+            myProzess.Dispose()
 
         End If
 
+    End Function
+
+    ''' <summary>
+    ''' Escapes a value for a quoted command-line argument, so that the helper reads it back
+    ''' unchanged: a double quote becomes \" and backslashes before a quote or at the end are
+    ''' doubled. For example, 24" Monitor gives 24\" Monitor.
+    ''' </summary>
+    Private Shared Function EscapeArg(ByVal pstrValue As String) As String
+        If pstrValue Is Nothing Then Return ""
+        Dim sb As New System.Text.StringBuilder
+        Dim intBackslashes As Integer = 0
+        For Each c As Char In pstrValue
+            If c = "\"c Then
+                intBackslashes += 1
+            ElseIf c = """"c Then
+                sb.Append("\"c, intBackslashes * 2 + 1)
+                sb.Append(c)
+                intBackslashes = 0
+            Else
+                sb.Append("\"c, intBackslashes)
+                sb.Append(c)
+                intBackslashes = 0
+            End If
+        Next
+        sb.Append("\"c, intBackslashes * 2)
+        Return sb.ToString
     End Function
 
     ''' <summary>
