@@ -44,10 +44,13 @@ Partial Public Class Main
                     ' not trigger a second refresh. It is attached again only after RefreshAll has
                     ' run.
                     RemoveHandler raddtpTagesplanung.SelectionChanged, AddressOf Event_raddtpTagesplanung_SelectionChanged
-                    raddtpTagesplanung.SelectedDate = AppSettings.SelectedDate
-                    txbWochentag.Text = DateTimeFunctions.GetWochentag(AppSettings.SelectedDate, False)
-                    RefreshAll(False)
-                    AddHandler raddtpTagesplanung.SelectionChanged, AddressOf Event_raddtpTagesplanung_SelectionChanged
+                    Try
+                        raddtpTagesplanung.SelectedDate = AppSettings.SelectedDate
+                        txbWochentag.Text = DateTimeFunctions.GetWochentag(AppSettings.SelectedDate, False)
+                        RefreshAll(False)
+                    Finally
+                        AddHandler raddtpTagesplanung.SelectionChanged, AddressOf Event_raddtpTagesplanung_SelectionChanged
+                    End Try
 
                     radmnuitmHeute.Visibility = Windows.Visibility.Visible
                     radmnuitmTagMinus.Visibility = Windows.Visibility.Visible
@@ -310,7 +313,10 @@ Partial Public Class Main
                             Dim strErrMsg As String = ""
                             Dim dsProjektListDatum As DataSet = PlanData.ProjektData.GetDataProjektListDatum(strErrMsg, pProjekt.PrjNr, pProjekt.Reparatur)
 
-                            If dsProjektListDatum.Tables(0).Rows.Count > 0 Then
+                            If Not String.IsNullOrEmpty(strErrMsg) Then
+                                Dim strBetreff = "Fehler beim Einlesen der Bauphasen."
+                                CdMsgBox.ShowMsg(strBetreff, "Fehlermeldung", strBetreff + vbNewLine + vbNewLine + strErrMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Hand, MessageBoxResult.None)
+                            ElseIf dsProjektListDatum.Tables(0).Rows.Count > 0 Then
 
                                 ' Start from the selected date, so that only dates after it can
                                 ' raise the maximum.
@@ -449,7 +455,7 @@ Partial Public Class Main
 
             '1. Arg = Exe-Name
 
-            AppSettings.StartDate = CDate(DateTime.Today.ToString("dd.MM.yyyy"))
+            AppSettings.StartDate = DateTime.Today
             ' Defaults are set before parsing, so missing or invalid arguments leave these values
             ' in place.
             AppSettings.BauleiterNummer = String.Empty
@@ -465,9 +471,9 @@ Partial Public Class Main
                     Case arg.ToUpper.Contains(ParaDateStart.ToUpper + "=")
                         Dim datDateStart As DateTime
                         If DateTime.TryParse(arg.Substring(arg.IndexOf("=") + 1), datDateStart) = True Then
-                            ' The parsed date is turned into a date string and back, so any time
-                            ' part given in the argument is dropped.
-                            AppSettings.StartDate = CDate(datDateStart.ToString("dd.MM.yyyy"))
+                            ' Only the date part is kept, so any time part given in the argument
+                            ' is dropped.
+                            AppSettings.StartDate = datDateStart.Date
                         End If
                     Case arg.ToUpper.Contains(ParaBauleiterNr.ToUpper + "=")
                         Dim strBauleiterNr As String = arg.Substring(arg.IndexOf("=") + 1)
