@@ -143,7 +143,7 @@ Partial Public Class Main
                 AppSettings.Projekte = listProjekte
                 SetProjektDataIntoView(Nothing, False)
                 Dim errMsg = ""
-                AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(errMsg, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+                AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(errMsg, chkAlleProjekte.IsChecked <> True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
                 AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
                 ' AppSettings.ProjektList keeps every entry, including work orders, while the grid
                 ' shows only entries that are not Arbeitsauftrag.
@@ -225,7 +225,7 @@ Partial Public Class Main
                 ' daily-plan deletion leaves the project itself in place.
                 If dialog.radLöschenKomplett.IsChecked = True Then
                     Dim errMsg = ""
-                    AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(errMsg, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+                    AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(errMsg, chkAlleProjekte.IsChecked <> True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
                     AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
                     radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) f.Arbeitsauftrag = False)
                 End If

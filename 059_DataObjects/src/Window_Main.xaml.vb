@@ -181,7 +181,7 @@ Partial Public Class Main
                             Dim strError As String = ""
                             ' After a delete, the list is reloaded, sorted by PrjNr descending and
                             ' filtered to non-Arbeitsauftrag entries before the plan is redrawn.
-                            AppSettings.ProjektList = ProjektData.GetDataProjektAuswahl(strError, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+                            AppSettings.ProjektList = ProjektData.GetDataProjektAuswahl(strError, chkAlleProjekte.IsChecked <> True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
                             AppSettings.ProjektList.Sort(AddressOf DataObjectProjekt.SortProjekteByPrjNrDesc)
                             radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) f.Arbeitsauftrag = False)
                             SetDataTagesplanung()
