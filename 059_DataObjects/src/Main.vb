@@ -146,12 +146,20 @@ Partial Public Class Main
                     InfoPanel(txbInfoText.Text & vbNewLine & "übertrage die Projekte aus der Tagesplanung auf die Calvario-Apps ...", True)
                     mstrErr = ""
                     TagesplanungUploadToSelreVex(mstrErr)
+                    If Not String.IsNullOrEmpty(mstrErr) Then
+                        Dim mstrMsg As String = "Fehler beim Übertragen der Tagesplanung auf die Calvario-Apps."
+                        CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErr, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                    End If
                 End If
 
                 If AppSettings.Einstellungen.Firma.TagesplanungAutoUploadToOutlook Then
                     InfoPanel(txbInfoText.Text & vbNewLine & "übertrage die Projekte aus der Tagesplanung in den Outlook-Kalender ...", True)
                     mstrErr = ""
                     TagesplanungUploadToOutlook(mstrErr)
+                    If Not String.IsNullOrEmpty(mstrErr) Then
+                        Dim mstrMsg As String = "Fehler beim Übertragen der Tagesplanung in den Outlook-Kalender."
+                        CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErr, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                    End If
                 End If
 
                 ' The weather refresh, the last Bauleiter and the planning view are only stored
@@ -316,18 +324,27 @@ Partial Public Class Main
                     Dim mlstDOProjekte As List(Of DataObjectProjektAuswahlVelveLor) = PlanBZPData.GetDataProjektAuswahlVelveLor(AppSettings.PrjRepVelveLor, mstrErrProjekt,
                                                                         mstrProjektNr,
                                                                         True)
-                    If mlstDOProjekte.Count > 0 Then
+                    If Not String.IsNullOrEmpty(mstrErrProjekt) Then
+                        Dim mstrMsg As String = "Fehler beim Laden des Projekts aus VelveLor."
+                        CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErrProjekt, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                    ElseIf mlstDOProjekte.Count > 0 Then
                         ' Only the first returned project is inserted.
                         PlanBZPData.InsertProjektVelveLor(mlstDOProjekte(0), 0, "", "", 0.0, Nothing, False)
                         '*** Projektliste aktualisieren
                         mstrErrProjekt = ""
                         ' After an insert, the list is reloaded, sorted by project number
                         ' descending, and the grid is rebound. The grid shows only entries that
-                        ' are not work orders.
-                        AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProjekt, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
-                        '*** und sortieren
-                        AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
-                        radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
+                        ' are not work orders. If the reload fails, the previous list stays.
+                        Dim mlstProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProjekt, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+                        If Not String.IsNullOrEmpty(mstrErrProjekt) Then
+                            Dim mstrMsg As String = "Fehler beim Aktualisieren der Projektliste."
+                            CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErrProjekt, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                        Else
+                            AppSettings.ProjektList = mlstProjektList
+                            '*** und sortieren
+                            AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
+                            radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
+                        End If
                     End If
                 End If
                 DragDropActions.SelectProjektAndScrollIntoView(AppSettings.PrjNrVelveLor, AppSettings.PrjRepVelveLor)
@@ -338,10 +355,16 @@ Partial Public Class Main
             If ImportXML.StartImportXML((From p As DataObjects.DataObjectProjekt In AppSettings.ProjektList Select (If(p.Reparatur, "R", "P") & p.PrjNr)).ToList) Then
                 '*** wenn Projekt importiert wurde, Projektliste aktualisieren
                 Dim mstrErrProj As String = ""
-                AppSettings.ProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProj, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
-                '*** und sortieren
-                AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
-                radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
+                Dim mlstProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProj, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+                If Not String.IsNullOrEmpty(mstrErrProj) Then
+                    Dim mstrMsg As String = "Fehler beim Aktualisieren der Projektliste."
+                    CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErrProj, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                Else
+                    AppSettings.ProjektList = mlstProjektList
+                    '*** und sortieren
+                    AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
+                    radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
+                End If
             End If
 
             '*** Als erstes den Parameter AppSettings.BauleiterNummer richtig stellen!
