@@ -112,9 +112,9 @@ Partial Public Class Main
                 ' Anzahl der Zeilen ermitteln, jedoch muss im Rahmen einer Neuberechnung nach herausgelösten Projektdetails eine Zeile erzeugt werden, wenn keine Bauvorhbaben existieren
                 ' Ansonsten wird Division durch 0 herbeigeführt
                 sngSingleRowCount = 0
-                ' With no projects at all, one row is assumed so the height division below has a
+                ' With no tiles at all, one row is assumed so the height division below has a
                 ' non-zero divisor.
-                If AppSettings.Projekte.Count = 0 Then
+                If AppSettings.Projekte.Count = 0 OrElse intRowCount = 0 Then
                     sngSingleRowCount = 1
                 Else
                     ' Since intColCount is capped at intRowCount, this ratio is at least 1
@@ -209,7 +209,7 @@ Partial Public Class Main
                     }
 
                     Dim lblHeader1 As Telerik.Windows.Controls.Label = New Telerik.Windows.Controls.Label With {
-                        .Content = lblHeader.Text,
+                        .Content = lblHeader,
                         .HorizontalAlignment = HorizontalAlignment.Left
                     }
 
@@ -456,13 +456,13 @@ Partial Public Class Main
 
                     ' Projekt zu dieser PrjNr abrufen
                     Dim dtoPrj As DataObjectProjekt = Nothing
-                    ' Both prefixes look up the project by the text after the first character
-                    ' only, so Reparatur is not compared. With any other prefix no project is
+                    ' Both prefixes look up the project by the text after the first character,
+                    ' and the prefix decides Reparatur. With any other prefix no project is
                     ' found and the row shows "(keine Mitarb.)".
                     If daNew.AuftragKey.StartsWith("P") = True Then
-                        dtoPrj = AppSettings.Projekte.Find(Function(f) f.PrjNr = daNew.AuftragKey.Substring(1))
+                        dtoPrj = AppSettings.Projekte.Find(Function(f) f.PrjNr = daNew.AuftragKey.Substring(1) AndAlso f.Reparatur = False)
                     ElseIf daNew.AuftragKey.StartsWith("R") = True Then
-                        dtoPrj = AppSettings.Projekte.Find(Function(f) f.PrjNr = daNew.AuftragKey.Substring(1))
+                        dtoPrj = AppSettings.Projekte.Find(Function(f) f.PrjNr = daNew.AuftragKey.Substring(1) AndAlso f.Reparatur = True)
                     End If
 
                     ' Mitarbeiterinfos für Tooltip holen
