@@ -240,7 +240,7 @@ Public Class MitarbeiterJahresübersicht
                 .Items.Clear()
                 .Items.Add(New RadComboBoxItem With {.Content = (DatePart(DateInterval.Year, Date.Today) - 1).ToString, .Tag = DatePart(DateInterval.Year, Date.Today) - 1, .IsSelected = False})
                 .Items.Add(New RadComboBoxItem With {.Content = DatePart(DateInterval.Year, Date.Today).ToString, .Tag = DatePart(DateInterval.Year, Date.Today), .IsSelected = True})
-                .Items.Add(New RadComboBoxItem With {.Content = (DatePart(DateInterval.Year, Date.Today) + 1).ToString, .Tag = DatePart(DateInterval.Year, Date.Today) + 1, .IsSelected = True})
+                .Items.Add(New RadComboBoxItem With {.Content = (DatePart(DateInterval.Year, Date.Today) + 1).ToString, .Tag = DatePart(DateInterval.Year, Date.Today) + 1, .IsSelected = False})
             End With
 
             With Me.radcboZeitraum1
@@ -272,6 +272,7 @@ Public Class MitarbeiterJahresübersicht
             ' Assigning the Double to an Integer rounds to nearest, ties to even. A height of 630
             ' gives 15 rows, and 650 gives 16 (15.5 rounded).
             intLimit = (Me.radtliJahresübersicht.ActualHeight - 30) / 40
+            If intLimit < 1 Then intLimit = 1
 
             Dim oRLF As ReportFile = Me.DruckListenDataContext.SelectedReportFile
             If IsNothing(oRLF) Then
@@ -557,11 +558,12 @@ Public Class MitarbeiterJahresübersicht
                 Dim lintStdPrjIndex As Integer = 0
 
                 Dim oItem As Item = lstItemsSource.Find(Function(fc As Item) fc.Gruppe = lstrName And fc.DatumVon = lstrDatum)
-                ' A second row for the same name and date extends the first item's tooltip, then
-                ' still adds its own item.
+                ' A second row for the same name and date extends the first item's tooltip and
+                ' adds no item of its own.
                 If Not IsNothing(oItem) Then
                     'Falls es den Task schon gibt, fügt sich eine neue Zuordnung einfach an den vorhandenen Eintrag an
                     oItem.ToolTipText += vbCrLf & "Projekt: " & dr.Item("PrjNr").ToString
+                    Continue For
                 End If
 
                 ' A DBNull standard-project index counts as 0, a regular project shown as "P".
