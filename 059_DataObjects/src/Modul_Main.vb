@@ -60,8 +60,8 @@ Public Class Processes
       Dim intCount As Integer = 0
 
 
-      ' Any exception, such as a denied Kill, ends the loop silently, so later matching processes
-      ' are neither counted nor killed.
+      ' A denied Kill, e.g. of another user's process, is logged and the loop goes on with the
+      ' later matching processes; any other exception ends the loop silently.
       Try
 
          Dim myProcesses() As Process
@@ -74,7 +74,11 @@ Public Class Processes
                ' every later one is killed, e.g. three matches leave one running; without it every
                ' match is killed.
                If (pbolKillMultipleTasks And intCount > 1) Or Not pbolKillMultipleTasks Then
-                  Proc.Kill()
+                  Try
+                     Proc.Kill()
+                  Catch exKill As Exception
+                     Common.VB.Classes.Logging.Logger.WriteEntry(Common.VB.Classes.ErrorHelper.GetErrMsg(exKill, False), TraceEventType.Warning, "")
+                  End Try
                End If
             End If
          Next
@@ -102,8 +106,7 @@ Public Class Processes
 
       Try
 
-         Dim myProcess As Process = Nothing
-         myProcess = New Process
+         Using myProcess As New Process
          With myProcess
             .StartInfo.FileName = pstrProcessName
             .StartInfo.Arguments = pstrArguments
@@ -118,6 +121,7 @@ Public Class Processes
                End If
             End If
          End With
+         End Using
 
       Catch ex As Exception
          ' Ausnahmebehandlung
