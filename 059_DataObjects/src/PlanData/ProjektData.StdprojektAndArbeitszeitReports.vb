@@ -20,8 +20,9 @@ Public Class ProjektData
 
 
         Dim ds As New DataSet
+        Dim sqlConnection As SqlClient.SqlConnection = Nothing
         Try
-            Dim sqlConnection As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConnection = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCommand As New SqlClient.SqlCommand(sqlQuery, sqlConnection)
             Dim adp As New SqlClient.SqlDataAdapter
             sqlConnection.Open()
@@ -94,6 +95,8 @@ Public Class ProjektData
         Catch ex As Exception
             ' Any failure returns an empty list without a message, unlike the monthly report.
             Return New List(Of DataObjectArbeitseinteilungWoche)
+        Finally
+            If sqlConnection IsNot Nothing Then sqlConnection.Dispose()
         End Try
     End Function
 
@@ -114,8 +117,9 @@ Public Class ProjektData
         sqlQuery = sqlQuery & " ORDER BY MitarbeiterRecNr, Datum"
 
         Dim ds As New DataSet
+        Dim sqlConnection As SqlClient.SqlConnection = Nothing
         Try
-            Dim sqlConnection As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConnection = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCommand As New SqlClient.SqlCommand(sqlQuery, sqlConnection)
             Dim adp As New SqlClient.SqlDataAdapter
             sqlConnection.Open()
@@ -229,7 +233,7 @@ Public Class ProjektData
                 Dim AbwesenheitSTD As String = IIf(IsDBNull(dr("StdPrjKurzBez")), String.Empty, dr("StdPrjKurzBez"))
                 Dim AbwesenheitBez As String = IIf(IsDBNull(dr("StdPrjBez")), String.Empty, dr("StdPrjBez"))
 
-                Dim gefunden As DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(mmm) mmm.RecordNr = MaNummer)
+                Dim gefunden As DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(mmm) mmm.Nummer = MaNummer)
                 ' Absence rows whose employee is not in AppSettings.Mitarbeiter are dropped. The
                 ' others are added with zero hours and carry the short name in StdPrj.
                 If Not IsNothing(gefunden) Then
@@ -273,6 +277,8 @@ Public Class ProjektData
             ' a partial list.
             Call CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             Return New List(Of DataObjectDokumentationArbeitszeit)
+        Finally
+            If sqlConnection IsNot Nothing Then sqlConnection.Dispose()
         End Try
 
     End Function
