@@ -162,10 +162,16 @@ Partial Public Class ProjektData
 
             ' The connection is open only around Fill. All further work runs on the in-memory
             ' DataSet.
-            sqlConnection1.Open()
-            da.SelectCommand = cmd
-            da.Fill(dsPZR)
-            sqlConnection1.Close()
+            Try
+                sqlConnection1.Open()
+                da.SelectCommand = cmd
+                da.Fill(dsPZR)
+            Finally
+                sqlConnection1.Close()
+                da.Dispose()
+                cmd.Dispose()
+                sqlConnection1.Dispose()
+            End Try
             sqlConnection1 = Nothing
 
             ' Fill with a single SELECT yields one table. An empty result leaves all cells at
