@@ -16,12 +16,13 @@ Partial Public Class ProjektData
     Public Shared Function GetDataRTFNotizenBildDoku(ByVal pstrPrjNr As String, ByVal pbolReparatur As Boolean) As String
         Dim strSql As String = ""
         Dim strNotizenBildDoku As String = String.Empty
+        Dim SQLConnection As SqlConnection = Nothing
 
         Try
             Dim dstData As DataSet = New DataSet
             ' SQL Server converts the text 'TRUE' or 'FALSE' to a bit value.
             strSql = "SELECT * FROM Plan_RTF WHERE PrjNr = @PrjNr AND Reparatur = " & CStr(IIf(pbolReparatur, "'TRUE'", "'FALSE'"))
-            Dim SQLConnection As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim SQLCommand As SqlCommand = New SqlCommand(strSql, SQLConnection)
             SQLCommand.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, ""))
             Dim adapter As SqlDataAdapter = New SqlDataAdapter
@@ -43,6 +44,8 @@ Partial Public Class ProjektData
         Catch exc As Exception
             Call CdMsgBox.ShowErr(exc, "", System.Windows.MessageBoxButton.OK)
             Return strNotizenBildDoku
+        Finally
+            If SQLConnection IsNot Nothing Then SQLConnection.Dispose()
         End Try
     End Function
 
@@ -92,7 +95,7 @@ Partial Public Class ProjektData
 
                     ' Backward step. A Monday goes to Sunday, which jumps two more days to Friday.
                     ' Rows for Thu, Fri and Mon with the Stichtag on Monday give a start of
-                    ' Thursday.
+                    ' Thursday. Any weekend or holiday reached that way is skipped as well.
                     datDatum = DateAdd(DateInterval.Day, -1, datDatum)
                     If Microsoft.VisualBasic.Weekday(datDatum) = FirstDayOfWeek.Saturday Then
                         datDatum = DateAdd(DateInterval.Day, -1, datDatum)
@@ -101,6 +104,10 @@ Partial Public Class ProjektData
                     ElseIf PlanBZPData.IsFeiertag(datDatum, "") Then
                         datDatum = DateAdd(DateInterval.Day, -1, datDatum)
                     End If
+                    While Microsoft.VisualBasic.Weekday(datDatum) = FirstDayOfWeek.Saturday OrElse Microsoft.VisualBasic.Weekday(datDatum) = FirstDayOfWeek.Sunday _
+                        OrElse PlanBZPData.IsFeiertag(datDatum, "")
+                        datDatum = DateAdd(DateInterval.Day, -1, datDatum)
+                    End While
                 End While
 
                 datDatum = pdatStichtag
@@ -108,7 +115,8 @@ Partial Public Class ProjektData
                     pdatEnde = datDatum
 
                     ' Forward step. A Friday goes to Saturday, which jumps two more days to
-                    ' Monday. A holiday adds only one more day, and that day is not checked again.
+                    ' Monday. A holiday adds one more day, and any weekend or holiday reached
+                    ' that way is skipped as well.
                     datDatum = DateAdd(DateInterval.Day, 1, datDatum)
                     If Microsoft.VisualBasic.Weekday(datDatum) = FirstDayOfWeek.Saturday Then
                         datDatum = DateAdd(DateInterval.Day, 2, datDatum)
@@ -117,6 +125,10 @@ Partial Public Class ProjektData
                     ElseIf PlanBZPData.IsFeiertag(datDatum, "") Then
                         datDatum = DateAdd(DateInterval.Day, 1, datDatum)
                     End If
+                    While Microsoft.VisualBasic.Weekday(datDatum) = FirstDayOfWeek.Saturday OrElse Microsoft.VisualBasic.Weekday(datDatum) = FirstDayOfWeek.Sunday _
+                        OrElse PlanBZPData.IsFeiertag(datDatum, "")
+                        datDatum = DateAdd(DateInterval.Day, 1, datDatum)
+                    End While
                 End While
 
                 Return True
@@ -255,17 +267,17 @@ Partial Public Class ProjektData
             SQLConnection.Close()
             SQLConnection = Nothing
 
-            If dstData.Tables(0).Rows.Count > 0 Then
-                ' MAX without GROUP BY always returns one row, so the Else branch is never
-                ' reached. On an empty table the value is NULL, CLng throws, and the Catch returns
-                ' 0. The result is the current maximum, not a new number.
+            If dstData.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(dstData.Tables(0).Rows(0).Item("RecordNrMax")) Then
+                ' MAX without GROUP BY always returns one row. On an empty table the value is
+                ' NULL, and the Else branch returns 0. The result is the current maximum, not a
+                ' new number.
                 Return CLng(dstData.Tables(0).Rows(0).Item("RecordNrMax"))
             Else
                 Return 0
             End If
         Catch exc As Exception
-            ' A failed query also returns 0, the same value an empty table gives.
-            Return 0
+            ' A failed query is passed on to the caller.
+            Throw
         End Try
     End Function
 
@@ -461,12 +473,12 @@ Partial Public Class ProjektData
     End Function
 
     Public Shared Sub InsertFahrzeugMaschine(ByVal pFahrzeugMaschine As DataObjects.DataObjectFahrzeugMaschine)
+        Dim SQLConnection As SqlConnection = Nothing
         Try
             ' This changes the caller's object. After the insert, the object holds the cleaned
             ' Bezeichnung.
             pFahrzeugMaschine.Bezeichnung = PlanBZPData.RemoveSonderzeichen(pFahrzeugMaschine.Bezeichnung)
             Dim strSql As String
-            Dim SQLConnection As SqlConnection
             Dim SQLCommand As SqlCommand
 
             SQLConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
@@ -482,6 +494,8 @@ Partial Public Class ProjektData
             SQLConnection = Nothing
         Catch exc As Exception
             CdMsgBox.ShowErr(exc, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConnection IsNot Nothing Then SQLConnection.Dispose()
         End Try
     End Sub
 
@@ -490,6 +504,7 @@ Partial Public Class ProjektData
                                                      ByVal plngFMIndex As Long)
         Dim strSql As String = String.Empty
         Dim intTyp As Integer = 0
+        Dim SQLConnection As SqlConnection = Nothing
 
         Try
             ' The vehicle range is checked first. An index outside both ranges is stored with Typ
@@ -501,7 +516,7 @@ Partial Public Class ProjektData
                 intTyp = 2
             End If
 
-            Dim SQLConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim SQLCommand As SqlCommand
             SQLConnection.Open()
 
@@ -533,6 +548,8 @@ Partial Public Class ProjektData
             SQLConnection = Nothing
         Catch exc As Exception
             CdMsgBox.ShowErr(exc, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConnection IsNot Nothing Then SQLConnection.Dispose()
         End Try
     End Sub
 
