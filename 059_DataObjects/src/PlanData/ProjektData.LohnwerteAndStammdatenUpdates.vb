@@ -43,7 +43,7 @@ Partial Public Class ProjektData
             myDa.SelectCommand = myCmd
             myDa.Fill(myDaSet)
 
-            myProjekt = AppSettings.Projekte.Find(Function(x) x.PrjNr = pstrPrjNr)
+            myProjekt = AppSettings.Projekte.Find(Function(x) x.PrjNr = pstrPrjNr AndAlso x.Reparatur = pbolReparatur)
 
             ' If the project is not in the loaded list, nothing is deleted or inserted.
             If Not IsNothing(myProjekt) Then
@@ -58,9 +58,9 @@ Partial Public Class ProjektData
                         If Not IsNothing(mitarbeFound) Then
                             lngMitarbeRecNr = mitarbeFound.RecordNr
                             ' Only rows not marked ImpoZeitApp are removed; rows imported by the
-                            ' time recording stay. This delete is not limited by Reparatur, so it
-                            ' removes matching rows of both values.
-                            strSQLdelete = "DELETE FROM Nachka_Lohnwerte WHERE (Datum = '" & pdatStichtag.ToString("dd.MM.yyyy") & "') AND (PrjNr = @PrjNr) AND (ImpoZeitApp IS NULL or ImpoZeitApp = 'FALSE') AND (MitarbeiterRecNr = " & lngMitarbeRecNr.ToString & ")"
+                            ' time recording stay. This delete is limited to the given Reparatur
+                            ' value, like the select above.
+                            strSQLdelete = "DELETE FROM Nachka_Lohnwerte WHERE (Datum = '" & pdatStichtag.ToString("dd.MM.yyyy") & "') AND (PrjNr = @PrjNr) AND (ImpoZeitApp IS NULL or ImpoZeitApp = 'FALSE') AND (MitarbeiterRecNr = " & lngMitarbeRecNr.ToString & ") AND (Reparatur = '" & pbolReparatur.ToString & "')"
                             myCmd = New SqlClient.SqlCommand(strSQLdelete, myConn)
                             myCmd.Parameters.AddWithValue("@PrjNr", pstrPrjNr.ToString)
                             ' Each delete and insert runs on its own, without a transaction. An
@@ -191,6 +191,7 @@ Partial Public Class ProjektData
             myConn = Nothing
 
         Catch ex As Exception
+            If Not IsNothing(myConn) Then myConn.Close()
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
@@ -312,7 +313,7 @@ Partial Public Class ProjektData
                     If intCount > 10 Then
                         strSQL_Insert = strSQL_Insert.Trim
                         If strSQL_Insert.EndsWith(",") Then
-                            strSQL_Insert = strSQL_Insert.Substring(0, strSQL_Insert.Length - 1) & ")"
+                            strSQL_Insert = strSQL_Insert.Substring(0, strSQL_Insert.Length - 1) & ", "
                         End If
                         Exit For
                     Else
@@ -332,6 +333,7 @@ Partial Public Class ProjektData
                 myCmdNachKalk.ExecuteNonQuery()
 
             Next
+            bolReturn = True
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -404,7 +406,7 @@ Partial Public Class ProjektData
                      "WHERE FM_Index = " & pFahrzeugMaschine.FM_Index.ToString
             Dim myCmd As New SqlClient.SqlCommand(strSQL, myConn)
             myCmd.Parameters.AddWithValue("@Bezeichnung", If(pFahrzeugMaschine.Bezeichnung, String.Empty))
-            myCmd.Parameters.AddWithValue("@FahrerNummer", strFahrer)
+            myCmd.Parameters.AddWithValue("@FahrerNummer", IIf(IsNothing(pFahrzeugMaschine.FahrerNummer), DBNull.Value, strFahrer))
             myCmd.ExecuteNonQuery()
             myConn.Close()
             myConn = Nothing
