@@ -42,9 +42,9 @@ Partial Public Class ProjektData
     End Sub
 
     Public Shared Sub UpdateLohnartenReihenfolge(pLohnarten As ObservableCollection(Of DataObjectLohnart))
+        Dim Connection As SqlClient.SqlConnection = Nothing
         Try
 
-            Dim Connection As SqlClient.SqlConnection
             Dim mySQL As String
             Dim myCommand As SqlClient.SqlCommand
 
@@ -65,15 +65,18 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If Connection IsNot Nothing Then Connection.Dispose()
         End Try
     End Sub
 
 
     Public Shared Sub UpdateMitarbeiter(ByVal pMitarbeiter As DataObjectMitarbeiter)
 
+        Dim Connection1 As SqlClient.SqlConnection = Nothing
         Try
             Dim mySQL As String
-            Dim Connection1 As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Connection1 = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Connection1.Open()
 
             ' The cleaned name is written back to the passed object, so the caller sees it as
@@ -120,6 +123,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If Connection1 IsNot Nothing Then Connection1.Dispose()
         End Try
 
     End Sub
@@ -178,7 +183,7 @@ Partial Public Class ProjektData
     Public Shared Sub UpdateUnterrichtBlock(ByVal pstrNummer As String, pdatBlockunterricht As List(Of Date))
 
         Dim mySQL As String = String.Empty
-        Dim myConnection As SqlClient.SqlConnection
+        Dim myConnection As SqlClient.SqlConnection = Nothing
         Dim myCommand As SqlClient.SqlCommand
 
         Try
@@ -216,6 +221,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
 
     End Sub
@@ -223,7 +230,7 @@ Partial Public Class ProjektData
     Public Shared Sub UpdateUnterrichtBlockTagesplanung(ByVal pstrNummer As String, pdatBlockunterricht As List(Of Date), pdatStichtagVon As Date, pdatStichtagBis As Date)
 
         Dim mySQL As String = String.Empty
-        Dim myConnection As SqlClient.SqlConnection
+        Dim myConnection As SqlClient.SqlConnection = Nothing
         Dim myCommand As SqlClient.SqlCommand
         Dim Reparatur As Integer = 0
 
@@ -278,6 +285,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
 
     End Sub
@@ -286,7 +295,7 @@ Partial Public Class ProjektData
     Public Shared Sub UpdateUnterrichtWochentage(ByVal pstrNummer As String, pstrUnterrichtWochentage As String)
 
         Dim mySQL As String = String.Empty
-        Dim myConnection As SqlClient.SqlConnection
+        Dim myConnection As SqlClient.SqlConnection = Nothing
         Dim myCommand As SqlClient.SqlCommand
 
         Try
@@ -315,13 +324,15 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
     End Sub
 
     Public Shared Sub UpdateUnterrichtWochentagTagesplanung(ByVal pstrNummer As String, pstrUnterrichtWochentage As String, pdatStichtagVon As Date, pdatStichtagBis As Date)
 
         Dim mySQL As String = String.Empty
-        Dim myConnection As SqlClient.SqlConnection
+        Dim myConnection As SqlClient.SqlConnection = Nothing
         Dim myCommand As SqlClient.SqlCommand
         Dim Reparatur As Integer = 0
 
@@ -465,6 +476,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
 
 
