@@ -40,8 +40,11 @@ Partial Public Class ProjektData
             myDataAdapter = New SqlDataAdapter
             mySQLConn.Open()
             myDataAdapter.SelectCommand = cmdSqlCommand
-            myDataAdapter.Fill(myDataSet)
-            mySQLConn.Close()
+            Try
+                myDataAdapter.Fill(myDataSet)
+            Finally
+                mySQLConn.Close()
+            End Try
             mySQLConn = Nothing
 
             Dim lstLohnwerte As New List(Of DataObjectLohnwertErfassung)
@@ -160,8 +163,11 @@ Partial Public Class ProjektData
             cmdSqlCommand = New SqlCommand(mySQL, mySQLConn)
             myDataAdapter = New SqlDataAdapter(cmdSqlCommand)
             mySQLConn.Open()
-            myDataAdapter.Fill(myDataSet)
-            mySQLConn.Close()
+            Try
+                myDataAdapter.Fill(myDataSet)
+            Finally
+                mySQLConn.Close()
+            End Try
             mySQLConn = Nothing
 
 
@@ -447,8 +453,11 @@ Partial Public Class ProjektData
         Dim myDataAdapter = New SqlDataAdapter()
         mySQLConn.Open()
         myDataAdapter.SelectCommand = cmdSqlCommand
-        myDataAdapter.Fill(myDataSet)
-        mySQLConn.Close()
+        Try
+            myDataAdapter.Fill(myDataSet)
+        Finally
+            mySQLConn.Close()
+        End Try
         mySQLConn = Nothing
 
         Return myDataSet
@@ -520,13 +529,13 @@ Partial Public Class ProjektData
             Dim intPrjIdx As Integer = 0
             For Each strPrjRepNr As String In lstPr
 
-                ' Each entry is a one-letter prefix plus PrjNr. The appended "99999999" becomes
-                ' "9999999" after the cut, which Contains matches, so it is written as a literal
-                ' without a repair condition.
+                ' Each entry is a one-letter prefix plus PrjNr. The appended "99999999" is
+                ' recognised as the whole entry, so it is written as a literal without a repair
+                ' condition.
                 Dim repair As Boolean = strPrjRepNr.Substring(0, 1) = "R"
                 Dim PrjNr As String = strPrjRepNr.Substring(1)
 
-                If "99999999".Contains(PrjNr) Then
+                If strPrjRepNr = "99999999" Then
                     sqlPrjNr &= "PrjNr = '99999999'"
                 Else
                     intPrjIdx += 1
