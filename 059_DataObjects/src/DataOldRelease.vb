@@ -1040,7 +1040,7 @@ Public Class DataOldRelease
                 ' Projects are matched by PrjNr only. An existing project is skipped together with
                 ' all of its planning rows, so a second run adds nothing for it. Planning is
                 ' copied only alongside a newly inserted project.
-                Dim rowFound() As DataRow = ProjektRecordset.Tables(0).Select("PrjNr = '" & FS_Projekt.PrjNr & "'")
+                Dim rowFound() As DataRow = ProjektRecordset.Tables(0).Select("PrjNr = '" & Replace(FS_Projekt.PrjNr, "'", "''") & "'")
                 If rowFound.Length = 0 Then
                     Dim intIndex As Integer = FS_Projekt.Index
                     ' The description also becomes Suchbegriff. Reparatur is written as True/False

@@ -2579,7 +2579,7 @@ Public Class XML
                             If dsPrjZusatz.Tables(0).Rows.Count > 0 Then
                                 ' The filter compares PrjNr without the R/P prefix. Only the
                                 ' Wetter of the first matching row is used.
-                                Dim drs = dsPrjZusatz.Tables(0).Select("PrjNr = '" & prj.PrjNr & "'")
+                                Dim drs = dsPrjZusatz.Tables(0).Select("PrjNr = '" & Replace(prj.PrjNr, "'", "''") & "'")
                                 If drs.Length > 0 Then
                                     strWetter = DataAccess.CStr(drs(0).Item("Wetter"))
                                 End If

@@ -268,7 +268,7 @@ Partial Public Class ProjektData
                                 Dim lngRecNr As Long = new_objMA.RecordNr
                                 ' Only the first wage row for this project and staff member is
                                 ' copied. Any further rows are ignored.
-                                Dim rows() As DataRow = WPDataSet.Tables(0).Select("PrjNr = '" & row("PrjNr").ToString & "' AND MitarbeiterRecNr = " & lngRecNr.ToString)
+                                Dim rows() As DataRow = WPDataSet.Tables(0).Select("PrjNr = '" & row("PrjNr").ToString.Replace("'", "''") & "' AND MitarbeiterRecNr = " & lngRecNr.ToString)
                                 If rows.Length > 0 Then
                                     lngNewRecNr = lngNewRecNr + 1
                                     strSQL = "INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1, LohnartRecNr_2, Stunden_2," &

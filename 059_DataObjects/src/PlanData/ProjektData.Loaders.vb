@@ -288,7 +288,7 @@ Partial Public Class ProjektData
                             End If
                             ' Matches project number, employee record number and date. All
                             ' matching rows are summed.
-                            Dim rowsLW As DataRow() = tmpDataSetLW.Tables(0).Select("PrjNr = '" & tmpPrjnr & "' AND MitarbeiterRecNr = " & tmpRecNr.ToString & " AND Datum = '" & tmpdatum.ToString("dd.MM.yyyy") & "'")
+                            Dim rowsLW As DataRow() = tmpDataSetLW.Tables(0).Select("PrjNr = '" & Replace(tmpPrjnr, "'", "''") & "' AND MitarbeiterRecNr = " & tmpRecNr.ToString & " AND Datum = '" & tmpdatum.ToString("dd.MM.yyyy") & "'")
                             If rowsLW.Count > 0 Then
                                 For Each row As DataRow In rowsLW
                                     Dim tmpImpoZeitApp As Boolean = DataAccess.CBool(row("ImpoZeitApp"))
@@ -355,7 +355,7 @@ Partial Public Class ProjektData
                             If Not IsNothing(pdatVon) And Not IsNothing(pdatBis) Then
                                 tmpdatum = dom.Datum
                             End If
-                            Dim rowsLW As DataRow() = tmpDataSetLW.Tables(0).Select("PrjNr = '" & tmpPrjnr & "' AND MitarbeiterRecNr = " & tmpRecNr.ToString & " AND Datum = '" & tmpdatum.ToString("dd.MM.yyyy") & "'")
+                            Dim rowsLW As DataRow() = tmpDataSetLW.Tables(0).Select("PrjNr = '" & Replace(tmpPrjnr, "'", "''") & "' AND MitarbeiterRecNr = " & tmpRecNr.ToString & " AND Datum = '" & tmpdatum.ToString("dd.MM.yyyy") & "'")
 
                             If rowsLW.Count > 0 Then
                                 ' Machine hours are loaded only when the position's standard

@@ -155,7 +155,7 @@ Partial Public Class ProjektData
                                 Dim myRows1() As System.Data.DataRow
                                 ' Only the first matching row supplies the times, so an employee
                                 ' with several old rows keeps those of the first.
-                                myRows1 = myDaSet.Tables(0).Select("PrjNr = '" & pstrPrjNr & "' AND MitarbeiterRecNr = " & mitarbeiter.RecordNr.ToString)
+                                myRows1 = myDaSet.Tables(0).Select("PrjNr = '" & pstrPrjNr.Replace("'", "''") & "' AND MitarbeiterRecNr = " & mitarbeiter.RecordNr.ToString)
 
                                 'COMMENT: Zeiten übernehmen aus Zeiterfassung ZeitAnwesend
                                 Dim strTimeKommt As String = String.Empty

@@ -265,7 +265,7 @@ Partial Public Class ProjektData
                         If pdsProjekteStart.Tables(0).Rows.Count > 0 Then
                             ' Boolean.ToString gives "True" or "False", which DataTable.Select
                             ' reads as a boolean literal. Only the first matching row is used.
-                            Dim filterRows = pdsProjekteStart.Tables(0).Select("PrjNr = '" & strPrjNr & "' AND Reparatur = " & bolReparatur.ToString())
+                            Dim filterRows = pdsProjekteStart.Tables(0).Select("PrjNr = '" & strPrjNr.Replace("'", "''") & "' AND Reparatur = " & bolReparatur.ToString())
                             If filterRows.Length > 0 Then
                                 Dim possibleDate = DataAccess.CDate(filterRows(0)("DatumZeit"))
                                 datPlanGestartetAm = possibleDate.Value
@@ -275,7 +275,7 @@ Partial Public Class ProjektData
                         ' matched on PrjNr only.
                         Dim PdsPlanzusatzinfos = GetDataProjektePlanZusatzInfo(datDatum, Nothing)
                         If PdsPlanzusatzinfos.Tables(0).Rows.Count > 0 Then
-                            Dim filterRows = PdsPlanzusatzinfos.Tables(0).Select("PrjNr = '" & strPrjNr & "'")
+                            Dim filterRows = PdsPlanzusatzinfos.Tables(0).Select("PrjNr = '" & strPrjNr.Replace("'", "''") & "'")
                             If filterRows.Length > 0 Then
                                 strInfoboard = DataAccess.CStr(filterRows(0)("ZusatzInfoboard"))
                                 strNotes = DataAccess.CStr(filterRows(0)("Notizen"))

@@ -73,7 +73,7 @@ Partial Public Class ProjektData
                         ' order. For example, hours 0, 2.5, 0 and 1 put the second wage type in
                         ' slot 1 and the fourth in slot 2.
                         For Each objLohnart As DataObjectLohnart In objLohnwert.StundenLohnartVerbucht
-                            If objLohnart.Stunden <> 0 Then
+                            If objLohnart.Stunden <> 0 AndAlso i < 10 Then
                                 i = i + 1
                                 Dim strStunden As String = objLohnart.Stunden.ToString("0.00")
                                 ' The "0.00" format follows the current culture, so a decimal
@@ -135,11 +135,11 @@ Partial Public Class ProjektData
 
                         ' The key is the date, a semicolon, R for repair or P for project, and the
                         ' trimmed project number, for example DD.MM.YYYY;P4711. Keys are added
-                        ' only for inserted entries, and an existing entry starting with the same
-                        ' text prevents a second one.
+                        ' only for inserted entries, and an identical existing entry prevents a
+                        ' second one.
                         Dim key As String = objLohnwert.Datum.ToString("dd.MM.yyyy") & ";" &
                             If(objLohnwert.Reparatur, "R", "P") & strPrjNr
-                        If IsNothing(pstrCheckProjektListProjektdaten.Find(Function(x) x.StartsWith(key))) Then
+                        If IsNothing(pstrCheckProjektListProjektdaten.Find(Function(x) x = key)) Then
                             pstrCheckProjektListProjektdaten.Add(objLohnwert.Datum.ToString("dd.MM.yyyy") & ";" &
                                                                  If(objLohnwert.Reparatur, "R", "P") & strPrjNr)
                         End If
@@ -180,13 +180,13 @@ Partial Public Class ProjektData
                 " WHERE PrjNr = @PrjNr" &
                 " AND Reparatur = '" & pbolReparatur.ToString & "'"
 
-            Dim cn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using cn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
             cn.Open()
             Dim cmd As New SqlCommand(strSQL, cn)
             cmd.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, String.Empty))
             cmd.ExecuteNonQuery()
             cn.Close()
-            cn = Nothing
+            End Using
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -209,7 +209,7 @@ Partial Public Class ProjektData
 
             Dim ds As New System.Data.DataSet
 
-            Dim cn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using cn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
 
             Dim strSQL As String = "SELECT * FROM Plan_ProjektStart WHERE (" &
                 "DatumZeit >= '" & pdatDatum.ToString("dd.MM.yyyy") & "'" &
@@ -247,7 +247,7 @@ Partial Public Class ProjektData
             cmd.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, String.Empty))
             cmd.ExecuteNonQuery()
             cn.Close()
-            cn = Nothing
+            End Using
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -258,7 +258,7 @@ Partial Public Class ProjektData
     'Aktualisieren der KundenNr in den aktivierten Standardprojekten aus Velvelor
     Public Shared Sub CheckKundeNrFromVelveLor()
         Try
-            Dim cn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using cn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             cn.Open()
 
             Dim dsPrj As New DataSet
@@ -291,9 +291,9 @@ Partial Public Class ProjektData
                 ' Normal projects are looked up by PrjNr in Projek_Vormaske, and repairs by RepNr
                 ' in Repara_Vormaske. Only the first match is used.
                 If Not bolReparatur Then
-                    rowsProjekt = dsPrjNeu.Tables(0).Select("PrjNr = '" & strPrjNr & "'")
+                    rowsProjekt = dsPrjNeu.Tables(0).Select("PrjNr = '" & strPrjNr.Replace("'", "''") & "'")
                 Else
-                    rowsProjekt = dsRep.Tables(0).Select("RepNr = '" & strPrjNr & "'")
+                    rowsProjekt = dsRep.Tables(0).Select("RepNr = '" & strPrjNr.Replace("'", "''") & "'")
                 End If
 
                 ' "HNr" finds the selected column HNR because DataRow column lookup ignores case.
@@ -312,7 +312,7 @@ Partial Public Class ProjektData
             Next
 
             cn.Close()
-            cn = Nothing
+            End Using
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
@@ -438,6 +438,7 @@ Partial Public Class ProjektData
                 End If
 
             Next
+            Return True
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)

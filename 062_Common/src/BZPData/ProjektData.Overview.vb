@@ -111,7 +111,7 @@ Namespace BZPData
                                 ' of the same project, repair flag and date. It is at least 1,
                                 ' since the current row matches; with Dauer 1, Aufwand equals that
                                 ' count.
-                                Dim RowViewBauphasenGruppe() As DataRow = ObjektDataSet.Tables(0).Select("PrjNr = '" & strPrjNr & "' AND Reparatur = " & IIf(bolReparatur, "'TRUE'", "'FALSE'") & " AND Datum = '" & dtmBZPDatum.ToString("dd.MM.yyyy") & "' AND Typ = 0")
+                                Dim RowViewBauphasenGruppe() As DataRow = ObjektDataSet.Tables(0).Select("PrjNr = '" & strPrjNr.Replace("'", "''") & "' AND Reparatur = " & IIf(bolReparatur, "'TRUE'", "'FALSE'") & " AND Datum = '" & dtmBZPDatum.ToString("dd.MM.yyyy") & "' AND Typ = 0")
                                 intBauphasenAnzahl = RowViewBauphasenGruppe.Length
                                 Dim strVorgängerBauphasenIndex As String = String.Empty
                                 ' Builds "9999;9999". The loop leaves a trailing separator that
@@ -241,7 +241,7 @@ Namespace BZPData
                             ' stays "-".
                             If Not IsDBNull(RowView("VorgängerBauphase")) Then
                                 If RowView("VorgängerBauphase") > 0 Then
-                                    Dim RowViewBauphasen1() As DataRow = ObjektDataSet.Tables(0).Select("PrjNr = '" & strPrjNr1 & "' and Reparatur = " & IIf(bolReparatur1, "'TRUE'", "'FALSE'") & " and Bauphase = " & RowView("VorgängerBauphase").ToString)
+                                    Dim RowViewBauphasen1() As DataRow = ObjektDataSet.Tables(0).Select("PrjNr = '" & strPrjNr1.Replace("'", "''") & "' and Reparatur = " & IIf(bolReparatur1, "'TRUE'", "'FALSE'") & " and Bauphase = " & RowView("VorgängerBauphase").ToString)
                                     If RowViewBauphasen1.Count > 0 Then
                                         strVorgängerBauphaseBezeichnung = CStr(RowViewBauphasen1(0)("Bezeichnung"))
                                     End If

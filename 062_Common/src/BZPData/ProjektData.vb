@@ -320,7 +320,7 @@ Partial Public Class ProjektData
                 Dim strPrjNr As String = projekt.PrjNr
                 ' LIKE treats % and _ in PrjNr as wildcards. If several rows match, only the first
                 ' one is used.
-                Dim PrjStat() As DataRow = dsProjektStatus.Tables(0).Select("PrjNr LIKE '" & strPrjNr & "'")
+                Dim PrjStat() As DataRow = dsProjektStatus.Tables(0).Select("PrjNr LIKE '" & Replace(strPrjNr, "'", "''") & "'")
 
                 ' Projects with no status row are marked active and are therefore removed below.
                 If PrjStat.Length = 0 Then
