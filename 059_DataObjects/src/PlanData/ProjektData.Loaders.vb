@@ -84,7 +84,7 @@ Partial Public Class ProjektData
             Dim tmpDataSetKolonnen = New DataSet
             Dim tmpDataSetMA = New DataSet
             Dim tmpDataSetKoMa = New DataSet
-            Dim conn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using conn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim cmKolonnen As SqlCommand = New SqlCommand("SELECT * FROM Plan_Kolonne ORDER BY Bezeichnung", conn)
             Dim cmMitarbeiter As SqlCommand = New SqlCommand("SELECT * FROM SMitarb_Stammdaten WHERE Aktiv = 'TRUE' ORDER BY Name1", conn)
             Dim cmKoMa As SqlCommand = New SqlCommand("SELECT * FROM Plan_Kolonne_Mitarbeiter", conn)
@@ -97,7 +97,8 @@ Partial Public Class ProjektData
             daKoMa.Fill(tmpDataSetKoMa)
             ' All three tables are read over one connection. Everything after this works only on
             ' the in-memory data.
-            conn.Close() : conn = Nothing
+            conn.Close()
+            End Using
 
             If pbolVorauswahlKeine Then
                 ' The "keine" entry with KO_Index 0 comes before the crews sorted by name.
@@ -235,13 +236,14 @@ Partial Public Class ProjektData
                 strWhere &= "Datum >= '" & pdatVon.Value.ToString("dd.MM.yyyy") & "' AND Datum <= '" & pdatBis.Value.ToString("dd.MM.yyyy") & "'"
             End If
             Dim tmpDataSetLW = New DataSet
-            Dim conn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using conn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim cmLohnwerte As SqlCommand = New SqlCommand(strWhere, conn)
             Dim da As New SqlDataAdapter
             conn.Open()
             da.SelectCommand = cmLohnwerte
             da.Fill(tmpDataSetLW)
-            conn.Close() : conn = Nothing
+            conn.Close()
+            End Using
 
             ' With no rows the method returns before the reset below, so every position keeps the
             ' hours it had before this call.
@@ -315,7 +317,7 @@ Partial Public Class ProjektData
                                                 If IsNothing(dop.StdLohnart.Find(Function(x) x.RecordNr = 0)) Then
                                                     dop.StdLohnart.Add(New DataObjectLohnart With {.RecordNr = 0, .Nummer = "0000", .Stunden = 0, .Bezeichnung = "unbekannte Lohnart"})
                                                 End If
-                                                dop.StdLohnart.Find(Function(x) x.RecordNr = 0).Stunden = tmpStunden
+                                                dop.StdLohnart.Find(Function(x) x.RecordNr = 0).Stunden += tmpStunden
                                                 dop.Stunden += tmpStunden
                                             End If
                                         End If
