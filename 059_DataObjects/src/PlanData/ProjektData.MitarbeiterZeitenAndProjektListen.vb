@@ -61,6 +61,7 @@ Partial Public Class ProjektData
             ' *** DB-Abfrage ausführen
             Dim dtaLohnWerte As New DataSet
             Dim objCsB As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCsB
             Dim objCmd As New SqlCommand(strSQLStatement, objCsB)
 
             If pstrPrjNr <> String.Empty Then
@@ -76,6 +77,7 @@ Partial Public Class ProjektData
 
             objCsB.Close()
             objCsB = Nothing
+            End Using
 
             Dim listLohnwertErfassung As List(Of DataObjectLohnwertErfassung) = New List(Of DataObjectLohnwertErfassung)
 
@@ -222,6 +224,7 @@ Partial Public Class ProjektData
 
             Dim dtaReturn As New DataSet
             Dim objCn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCn
             Dim objCmd As New SqlCommand(strSQLStatement, objCn)
             Dim sqlAdapter As New SqlClient.SqlDataAdapter
             objCn.Open()
@@ -230,12 +233,13 @@ Partial Public Class ProjektData
 
             objCn.Close()
             objCn = Nothing
+            End Using
 
             Return dtaReturn
 
         Catch ex As Exception
-            ' Failures return an empty DataSet without any message, which looks the same as a
-            ' range with no entries.
+            ' Failures return a DataSet without tables and no message of their own; the
+            ' caller's read of Tables(0) then fails and shows an error.
             Return New DataSet
 
         End Try
@@ -253,6 +257,7 @@ Partial Public Class ProjektData
         ' *** Datensätze aus Stundenrückmeldungen selektieren
         Try
             Dim objCn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCn
             objCn.Open()
 
             Dim dtaMaKom As New DataSet
@@ -275,6 +280,7 @@ Partial Public Class ProjektData
             objCn = Nothing
 
             Return dtaMaKom
+            End Using
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", Windows.MessageBoxButton.OK)
@@ -294,6 +300,7 @@ Partial Public Class ProjektData
 
         Try
             Dim objCn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCn
             objCn.Open()
 
             Dim dtaMaNach As New DataSet
@@ -313,6 +320,7 @@ Partial Public Class ProjektData
             objCn = Nothing
 
             Return dtaMaNach
+            End Using
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", Windows.MessageBoxButton.OK)
@@ -340,6 +348,7 @@ Partial Public Class ProjektData
 
             ' *** DB-Abfrage ausführen
             Dim objCsB As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCsB
             Dim objCmd As New SqlCommand(strSQLStatement, objCsB)
             Dim sqlAdapter As New SqlClient.SqlDataAdapter
             objCsB.Open()
@@ -350,6 +359,7 @@ Partial Public Class ProjektData
 
             objCsB.Close()
             objCsB = Nothing
+            End Using
 
             If dtaMaKom.Tables(0).Rows.Count > 0 Then
                 ' Only the first row is read and the query has no ORDER BY, so with several notes
@@ -390,6 +400,7 @@ Partial Public Class ProjektData
 
             ' *** DB-Abfrage ausführen
             Dim objCsB As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCsB
             Dim objCmd As New SqlCommand(strSQLStatement, objCsB)
             ' A missing BauleiterNummer is sent as an empty string, so only rows with an empty
             ' Nummer can match.
@@ -403,6 +414,7 @@ Partial Public Class ProjektData
 
             objCsB.Close()
             objCsB = Nothing
+            End Using
 
             For Each objDataRow As DataRow In datSetProjekte.Tables(0).Rows
 
@@ -444,6 +456,7 @@ Partial Public Class ProjektData
         Try
 
             Dim objCsB As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCsB
             Dim objCmd As New SqlCommand(strSQLStatement, objCsB)
             Dim sqlAdapter As New SqlClient.SqlDataAdapter
             objCsB.Open()
@@ -556,6 +569,7 @@ Partial Public Class ProjektData
 
             objCsB.Close()
             objCsB = Nothing
+            End Using
 
             Return listReturn
 
@@ -590,6 +604,7 @@ Partial Public Class ProjektData
         Try
             ' *** DB-Abfrage ausführen
             Dim objCsB As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            Using objCsB
             Dim objCmdSelect As New SqlCommand(strSQLSelect, objCsB)
             ' A Nothing pstrPrjNr is sent as an empty string.
             objCmdSelect.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, String.Empty))
@@ -602,6 +617,7 @@ Partial Public Class ProjektData
 
             objCsB.Close()
             objCsB = Nothing
+            End Using
 
             Return datProjekte
 
