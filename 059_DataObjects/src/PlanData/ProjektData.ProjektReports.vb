@@ -270,6 +270,12 @@ Partial Public Class ProjektData
 
 			Return New List(Of Item)
 
+		Finally
+
+			If Not IsNothing(objConnection) Then
+				objConnection.Dispose()
+			End If
+
 		End Try
 
 	End Function
@@ -432,6 +438,12 @@ Partial Public Class ProjektData
 
 			Dim lstTemp As New List(Of DataObjects.DataObjectArbeitseinteilungWoche)
 			Return lstTemp
+
+		Finally
+
+			If Not IsNothing(objConnection) Then
+				objConnection.Dispose()
+			End If
 
 		End Try
 
