@@ -15,6 +15,7 @@ Partial Public Class ProjektData
     Public Shared Sub CopyFahrzeugMaschine(pPrj As DataObjects.DataObjectProjekt, pdatCopyVon As Date, pdatCopyBis As Date, plngFMIndex As Long, plngStdPrjIndex As Long)
         Dim sql As String = String.Empty
         Dim lngTypeFM As Integer = 0
+        Dim cn As SqlClient.SqlConnection = Nothing
 
         Try
 
@@ -26,7 +27,7 @@ Partial Public Class ProjektData
                 lngTypeFM = 2
             End If
 
-            Dim cn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            cn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             cn.Open()
 
             Dim datDatum As Date = pdatCopyVon
@@ -64,6 +65,7 @@ Partial Public Class ProjektData
             cn = Nothing
 
         Catch ex As Exception
+            If cn IsNot Nothing Then cn.Dispose()
             ' Errors are only shown, not rethrown; days written before the error stay in the
             ' table.
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
@@ -141,7 +143,7 @@ Partial Public Class ProjektData
         If pbolWochenplanung Then
             Dim datErsterTag As Date = Common.VB.Classes.DateTimeFunctions.GetDatumErsterTagWoche(pdatTagesDatum)
             ' The week covers seven days from the first day returned by GetDatumErsterTagWoche.
-            plisArbAufTermine = AppSettings.ArbeitsauftraegeTermine.Where(Function(t) t.Datum >= datErsterTag AndAlso t.Datum <= datErsterTag.AddDays(6)).ToList
+            plisArbAufTermine = AppSettings.ArbeitsauftraegeTermine.Where(Function(t) t.Datum.Date >= datErsterTag.Date AndAlso t.Datum.Date <= datErsterTag.Date.AddDays(6)).ToList
         Else
             ' Only the date parts are compared, so the time of day of a date is ignored.
             plisArbAufTermine = AppSettings.ArbeitsauftraegeTermine.Where(Function(t) t.Datum.Date.Equals(pdatTagesDatum.Date)).ToList
