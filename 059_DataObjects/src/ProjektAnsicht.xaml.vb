@@ -191,7 +191,7 @@ Public Class ProjektAnsicht
                     dblWidthPrj = AppSettings.Projekte.Count / intColumnCount
                     ' A fractional number of rows per column is rounded up. For example, 5
                     ' projects in 2 columns gives 2.5, then 3.
-                    If dblWidthPrj > 1 AndAlso dblWidthPrj Mod 2 > 0 Then dblWidthPrj = Fix(dblWidthPrj) + 1
+                    If dblWidthPrj > 1 AndAlso dblWidthPrj Mod 1 > 0 Then dblWidthPrj = Fix(dblWidthPrj) + 1
 
                 End If
 
@@ -473,6 +473,7 @@ Public Class ProjektAnsicht
             Me.Cursor = Nothing
 
         Catch ex As Exception
+            Me.Cursor = Nothing
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
