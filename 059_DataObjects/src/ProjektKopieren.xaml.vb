@@ -71,8 +71,11 @@ Public Class ProjektKopieren
                     ' The number is cleared only around this call and restored right after it, so
                     ' the list here is built without it.
                     AppSettings.BauleiterNummer = String.Empty
-                    ProjektItemsSource = PlanData.ProjektData.GetDataProjekteTagesplanung(Nothing, False, False)
-                    AppSettings.BauleiterNummer = _strBauleiterNummer
+                    Try
+                        ProjektItemsSource = PlanData.ProjektData.GetDataProjekteTagesplanung(Nothing, False, False)
+                    Finally
+                        AppSettings.BauleiterNummer = _strBauleiterNummer
+                    End Try
                 End If
 
                 For Each Projekt As DataObjects.DataObjectProjekt In ProjektItemsSource
@@ -135,6 +138,12 @@ Public Class ProjektKopieren
                 ' this check lets it through.
                 If raddtpDatumZiel.SelectedDate = AppSettings.SelectedDate Then
                     MessageBox.Show("Zieldatum ist identisch mit der akt. Tagesplanung.", "prüfe Zieldatum...", MessageBoxButton.OK, MessageBoxImage.Asterisk)
+                    raddtpDatumZiel.Focus()
+                    Return
+                End If
+
+                If Not raddtpDatumZiel.SelectedDate.HasValue Then
+                    MessageBox.Show("Kein Zieldatum ausgewählt.", "prüfe Zieldatum...", MessageBoxButton.OK, MessageBoxImage.Asterisk)
                     raddtpDatumZiel.Focus()
                     Return
                 End If
