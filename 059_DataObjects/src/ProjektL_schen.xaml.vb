@@ -51,7 +51,7 @@ Private Sub GetProjekteItemsSource()
                         Dim Notiz As String = CStr(IIf(hits = 0, "keine Zuordnungen", hits.ToString & " Zuordnungen"))
                         ' Rows are new objects with IsSelected False, so ticks in the project
                         ' lists are not touched and a mode switch clears all ticks.
-                        ProjektList.Add(New DataObjectProjekt With {.PrjNr = prj.PrjNr, .Reparatur = prj.Reparatur, .Suchbegriff = prj.Suchbegriff, .IsSelected = False, .Notizen = Notiz, .ItemsSource = prj.ItemsSource})
+                        ProjektList.Add(New DataObjectProjekt With {.PrjNr = prj.PrjNr, .Reparatur = prj.Reparatur, .Suchbegriff = prj.Suchbegriff, .IsSelected = False, .Notizen = Notiz, .ItemsSource = prj.ItemsSource, .Arbeitsauftrag = prj.Arbeitsauftrag})
 
                     End If
 
@@ -64,7 +64,7 @@ Private Sub GetProjekteItemsSource()
                     Dim hits As Integer = PlanData.ProjektData.GetProjektBezüge(prj.PrjNr, prj.Reparatur)
 
                     Dim Notiz As String = CStr(IIf(hits = 0, "keine Zuordnungen", hits.ToString & " Zuordnungen"))
-                    ProjektList.Add(New DataObjectProjekt With {.PrjNr = prj.PrjNr, .Reparatur = prj.Reparatur, .Suchbegriff = prj.Suchbegriff, .IsSelected = False, .Notizen = Notiz, .ItemsSource = prj.ItemsSource})
+                    ProjektList.Add(New DataObjectProjekt With {.PrjNr = prj.PrjNr, .Reparatur = prj.Reparatur, .Suchbegriff = prj.Suchbegriff, .IsSelected = False, .Notizen = Notiz, .ItemsSource = prj.ItemsSource, .Arbeitsauftrag = prj.Arbeitsauftrag})
 
                 Next
 
