@@ -51,6 +51,7 @@ Public Class ProjektListDatum
             Dim dsProjektDatum As DataSet = PlanData.ProjektData. _
                                         GetDataProjektListDatum(strError, _strPrjNr, _bolReparatur)
             Me.Cursor = Nothing
+            If Not String.IsNullOrEmpty(strError) Then Throw New Exception(strError)
 
             radlstProjektListDatum.Items.Clear()
 
