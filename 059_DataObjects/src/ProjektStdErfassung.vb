@@ -53,7 +53,7 @@ Public Class ProjektStdErfassung
             Exit Sub
           End If
           Dim objProjekt As DataObjectProjekt
-          objProjekt = AppSettings.Projekte.Find(Function(fc) fc.PrjNr = PrjNr)
+          objProjekt = AppSettings.Projekte.Find(Function(fc) fc.PrjNr = PrjNr And fc.Reparatur = Reparatur)
           ' The same-wage-type check only runs when hours are being booked, so setting a standard
           ' project back to zero is always allowed.
           If sngStdSum > 0 And objProjekt.PrjNr = "99999999" Then
@@ -61,8 +61,9 @@ Public Class ProjektStdErfassung
             ' nur bei einem Standardprojekt und auch nur dann wenn noch kein weiteres Projekt dieser Lohnart beim Mitarbeiter hat.
             Dim objProjektStd As DataObjectProjektPosition
             objProjektStd = objProjekt.ItemsSource.Find(Function(fc) fc.GUID = GUID)
-            Dim strLANummer As String
-            strLANummer = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = objProjektStd.StdPrjIndex).LA_Nummer
+            Dim strLANummer As String = Nothing
+            Dim objStdEintrag As DataObjectProjektStandard = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = objProjektStd.StdPrjIndex)
+            If Not IsNothing(objStdEintrag) Then strLANummer = objStdEintrag.LA_Nummer
             Dim strPrjNr As String = objProjektStd.Nummer
             Dim colStdProjekte As List(Of DataObjectProjektPosition)
             colStdProjekte = objProjekt.ItemsSource.FindAll(Function(fc) fc.Nummer = strPrjNr)
@@ -70,7 +71,7 @@ Public Class ProjektStdErfassung
             Dim strProjekteMitGleicherLohnart As String = String.Empty
             ' Conflicts are only possible when the employee has more than one position with this
             ' Nummer.
-            If colStdProjekte.Count > 1 Then
+            If colStdProjekte.Count > 1 AndAlso Not IsNothing(objStdEintrag) Then
               ' Prüfe ob beim Mitarbeiter möglicherweise mehrere Standardpprojekte hinterlegt wurden
               For Each objStdProgramm As DataObjectProjektPosition In colStdProjekte
                 ' The edited position itself is skipped, so it never conflicts with its own wage
@@ -303,9 +304,10 @@ Public Class ProjektStdErfassung
 
     Try
       ' Ermittle ob ein Detail bereits offen ist
-      Dim objEnum As Visibility? = _
-        (TryCast(Me.radgrdArbeitszeitenProjekt. _
-          ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)).DetailsVisibility
+      Dim objEnum As Visibility? = Nothing
+      Dim objRow As GridViewRow = TryCast(Me.radgrdArbeitszeitenProjekt. _
+          ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)
+      If Not IsNothing(objRow) Then objEnum = objRow.DetailsVisibility
       ' Visibility.Visible is 0, so an open detail is left as it is. A Nothing visibility makes
       ' the comparison Nothing, which If treats as False, so the detail gets opened.
       If objEnum = 0 Then
@@ -464,9 +466,9 @@ Public Class ProjektStdErfassung
                       End If
                     End If
                     If blnCheckOK Then
-                      ' The "9999" test reads the edited row's Nummer, not the target's, so it
-                      ' blocks either the whole copy or none of it.
-                      If objProjektPos IsNot objPrjPos AndAlso objProjektPos.Typ = 0 AndAlso objPrjPos.Nummer <> "9999" Then
+                      ' The "9999" test reads each target's Nummer, so positions with that Nummer
+                      ' are never overwritten.
+                      If objProjektPos IsNot objPrjPos AndAlso objProjektPos.Typ = 0 AndAlso objProjektPos.Nummer <> "9999" Then
                         ' The copy goes by index. Every target position needs at least as many
                         ' wage-type rows as the source, in the same order.
                         For intZeile As Integer = 0 To colOldValues.Count - 1
@@ -519,9 +521,10 @@ Public Class ProjektStdErfassung
     Try
       If e.Key = Key.Enter Then
         ' Ermittle ob ein Detail bereits offen ist
-        Dim objEnum As Visibility? = _
-          (TryCast(Me.radgrdArbeitszeitenProjekt. _
-            ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)).DetailsVisibility
+        Dim objEnum As Visibility? = Nothing
+        Dim objRow As GridViewRow = TryCast(Me.radgrdArbeitszeitenProjekt. _
+            ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)
+        If Not IsNothing(objRow) Then objEnum = objRow.DetailsVisibility
         If objEnum = 0 Then
           Exit Sub
         End If
