@@ -385,6 +385,8 @@ Public Class Stammdaten
                     SelectRowAndOpenDetails(radgrdMaschine)
                 Case radtivitmLohnart.TileState = TileViewItemState.Maximized
                     SelectRowAndOpenDetails(radgrdLohnArt)
+                Case radtivitmKolonne.TileState = TileViewItemState.Maximized
+                    SelectRowAndOpenDetails(radgrdKolonne)
                 Case radtivitmProjektStandard.TileState = TileViewItemState.Maximized
                     SelectRowAndOpenDetails(radgrdProjektStandard)
             End Select
@@ -1163,7 +1165,8 @@ Public Class Stammdaten
 
     ''' <summary>
     ''' OK validates the entry and then updates or inserts it depending on _Modus. Cancel removes
-    ''' the row only when it was a new, unsaved insert. Both end by closing the details and
+    ''' the row when it was a new, unsaved insert, and after an edit reloads the list from the
+    ''' store, so the unsaved changes are dropped. Both end by closing the details and
     ''' refreshing the summary and grid. The button is told apart by its x:Name from the details
     ''' template, so renaming it there breaks this.
     ''' </summary>
@@ -1185,6 +1188,10 @@ Public Class Stammdaten
             ElseIf CType(sender, Telerik.Windows.Controls.RadButton).Name = "radbtnStammFahrzeugCancel" Then
                 If _Modus = ModusTyp.Insert Then
                     _StammFahrzeuge.Remove(lFahrzeug)
+                ElseIf _Modus = ModusTyp.Edit Then
+                    SelectRowAndOpenDetails(radgrdFahrzeug, True)
+                    _StammFahrzeuge = PlanData.ProjektData.GetDataFahrzeugeMaschinen(True, False)
+                    radgrdFahrzeug.ItemsSource = _StammFahrzeuge
                 End If
             End If
             ' Details are closed before Rebind, while the row containers still belong to the
@@ -1267,6 +1274,10 @@ Public Class Stammdaten
             ElseIf CType(sender, Telerik.Windows.Controls.RadButton).Name = "radbtnStammMaschineCancel" Then
                 If _Modus = ModusTyp.Insert Then
                     _StammMaschinen.Remove(lobjMaschine)
+                ElseIf _Modus = ModusTyp.Edit Then
+                    SelectRowAndOpenDetails(radgrdMaschine, True)
+                    _StammMaschinen = PlanData.ProjektData.GetDataFahrzeugeMaschinen(False, False)
+                    radgrdMaschine.ItemsSource = _StammMaschinen
                 End If
             End If
             SelectRowAndOpenDetails(radgrdMaschine, True)

@@ -1062,9 +1062,9 @@ Public Class Stammdaten
             If Not IsNothing(radgrdFahrzeug.SelectedItem) Then
                 Dim fahrzeug As FahrzeugMaschine = CType(radgrdFahrzeug.SelectedItem, FahrzeugMaschine)
                 ' OK and Cancel share this handler and are told apart by button name. OK updates
-                ' or inserts depending on _Modus. Cancel removes the row only in Insert mode; in
-                ' Edit mode it just closes the details, and values already written through the
-                ' TwoWay bindings stay on the object.
+                ' or inserts depending on _Modus. Cancel removes the row in Insert mode; in Edit
+                ' mode it reloads the list from the store, so values already written through the
+                ' TwoWay bindings are dropped.
                 If CType(sender, RadButton).Name = "radbtnStammFahrzeugOK" Then
                     If _Modus = ModusTyp.Edit Then
                         BZPData.ProjektData.UpateFahrzeugMaschine(fahrzeug)
@@ -1075,6 +1075,10 @@ Public Class Stammdaten
                     If CType(sender, RadButton).Name = "radbtnStammFahrzeugCancel" Then
                         If _Modus = ModusTyp.Insert Then
                             _StammFahrzeuge.Remove(fahrzeug)
+                        ElseIf _Modus = ModusTyp.Edit Then
+                            SelectRowAndOpenDetails(radgrdFahrzeug, True)
+                            _StammFahrzeuge = BZPData.ProjektData.GetDataFahrzeugeMaschinen(True, False)
+                            radgrdFahrzeug.ItemsSource = _StammFahrzeuge
                         End If
                     End If
                 End If
@@ -1133,6 +1137,10 @@ Public Class Stammdaten
                     If CType(sender, RadButton).Name = "radbtnStammMaschineCancel" Then
                         If _Modus = ModusTyp.Insert Then
                             _StammMaschinen.Remove(maschine)
+                        ElseIf _Modus = ModusTyp.Edit Then
+                            SelectRowAndOpenDetails(radgrdMaschine, True)
+                            _StammMaschinen = BZPData.ProjektData.GetDataFahrzeugeMaschinen(False, False)
+                            radgrdMaschine.ItemsSource = _StammMaschinen
                         End If
                     End If
                 End If
