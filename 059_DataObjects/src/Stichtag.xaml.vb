@@ -4,11 +4,11 @@ Imports System.Windows
 
 Public Class Stichtag
 
-   Private _Cancel As Boolean
+   Private _Cancel As Boolean = True
 
    ''' <summary>
    ''' True after Cancel, False after OK with a valid range. Closing the window any other way leaves
-   ''' it False.
+   ''' it True.
    ''' </summary>
    Public Property Cancel As Boolean
       Get
