@@ -407,6 +407,8 @@ Public Class Stundenerfassung
                     Dim strGUID As String
                     If Not IsNothing(radgrdLohnwerte.SelectedItem) Then
                         strGUID = CType(radgrdLohnwerte.SelectedItem, DataObjectLohnwertErfassung).GUID
+                    ElseIf CType(radgrdLohnwerte.ItemsSource, List(Of DataObjectLohnwertErfassung)).Count > 0 Then
+                        strGUID = CType(radgrdLohnwerte.ItemsSource, List(Of DataObjectLohnwertErfassung))(0).GUID
                     Else
                         strGUID = SetEmptyItem(Date.Today, "", "")
                     End If
@@ -769,18 +771,18 @@ Public Class Stundenerfassung
 
             Me.Cursor = Nothing
         Catch ex As Exception
+            Me.Cursor = Nothing
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
     End Sub
 
     ''' <summary>
-    ''' Returns 0, the first employee, when no number matches, whereas GetListIndexProjekt returns
-    ''' -1. A row with an unknown employee number therefore shows the first employee, is kept by
-    ''' RemoveEmptyItems, and gets that employee's number from CompleteValues. It also returns 0
+    ''' Returns -1 when no number matches, like GetListIndexProjekt, so a row with an unknown
+    ''' employee number shows no employee and is dropped by RemoveEmptyItems. It returns 0
     ''' after an exception.
     ''' </summary>
     Private Function GetListIndexMitarbeiter(pstrNummer As String) As Integer
-        Dim intIndex As Integer = 0
+        Dim intIndex As Integer = -1
         Try
             Dim lstMitarbeiter As List(Of DataObjectMitarbeiter) = CType(radgrdcolMitarbeiter.ItemsSource, List(Of DataObjectMitarbeiter))
             Dim objMitarbeiter As DataObjectMitarbeiter = lstMitarbeiter.Find(Function(fc) fc.Nummer = pstrNummer)
@@ -977,7 +979,7 @@ Public Class Stundenerfassung
                 bolRemoved = False
                 For Each objLohnwert As DataObjectLohnwertErfassung In CType(radgrdLohnwerte.ItemsSource, List(Of DataObjectLohnwertErfassung))
                     If objLohnwert.ListIndexMitarbeiter = -1 Or objLohnwert.ListIndexProjekt = -1 Then
-                        If objLohnwert.ListIndexProjekt <> -1 OrElse objLohnwert.PrjNr <> "99999999" Then
+                        If objLohnwert.ListIndexMitarbeiter = -1 OrElse objLohnwert.ListIndexProjekt <> -1 OrElse objLohnwert.PrjNr <> "99999999" Then
                             CType(radgrdLohnwerte.ItemsSource, List(Of DataObjectLohnwertErfassung)).Remove(objLohnwert)
                             bolRemoved = True
                             Exit For
@@ -1015,8 +1017,8 @@ Public Class Stundenerfassung
 
     ''' <summary>
     ''' Saves the rows and the queued deletions. It then rechecks the post-calculation for each date
-    ''' and project the back end returns in lstNachkalkulation, and finally clears the changed flags
-    ''' and the deletion queue.
+    ''' and project the back end returns in lstNachkalkulation, and, when the back end reported no
+    ''' error, clears the changed flags and the deletion queue.
     ''' </summary>
     Private Sub SetDataStundenErfassung()
         Dim strErrorMessage As String
@@ -1048,7 +1050,7 @@ Public Class Stundenerfassung
                 Next
             End If
 
-            ResetChangedFlags()
+            If String.IsNullOrEmpty(strErrorMessage) Then ResetChangedFlags()
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
@@ -1056,8 +1058,8 @@ Public Class Stundenerfassung
 
     ''' <summary>
     ''' Replaces ItemsSource with a new list holding only this row, so any rows already in the grid
-    ''' drop out of it. Callers use it when the list is empty, and Add also uses it when no row is
-    ''' selected. Returns the new row's GUID, or Nothing after an exception.
+    ''' drop out of it. Callers use it when the list is empty. Returns the new row's GUID, or
+    ''' Nothing after an exception.
     ''' </summary>
     Private Function SetEmptyItem(Optional pdatDefault As Date = Nothing, Optional pstrPrjNr As String = "", Optional pstrNummer As String = "") As String
         If IsNothing(pdatDefault) Then
@@ -1070,7 +1072,7 @@ Public Class Stundenerfassung
 
             Dim intListIndexMitarbeiter As Integer = -1
             If Not String.IsNullOrEmpty(pstrNummer) Then
-                ' An unknown filter employee number yields index 0 here, as explained at
+                ' An unknown filter employee number yields index -1 here, as explained at
                 ' GetListIndexMitarbeiter.
                 intListIndexMitarbeiter = GetListIndexMitarbeiter(pstrNummer)
             End If
@@ -1271,6 +1273,7 @@ Public Class Stundenerfassung
                     Next
 
                     objNew.StundenGesamt = GetStundenGesamt(objNew.StundenLohnartVerbucht)
+                    objNew.StdGesamtIsEnabled = objNew.StundenLohnartVerbucht.FindAll(Function(fc) fc.Stunden <> 0).Count <= 1
                     CType(radgrdLohnwerte.ItemsSource, List(Of DataObjectLohnwertErfassung)).Add(objNew)
                     radgrdLohnwerte.Rebind()
                     Exit For
