@@ -668,9 +668,11 @@ Partial Public Class Unterricht
   Private Sub Event_radcalBlockunterricht_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles radcalBlockunterricht.SelectionChanged
     Try
       If e.RemovedItems.Count > 0 Then
-        ' Each event logs at most one removed date. Re-adding a date takes it back off the list,
+        ' Each event logs every removed date. Re-adding a date takes it back off the list,
         ' so only dates still deselected at save time are checked against bookings.
-        RemoveDateList.Add(e.RemovedItems(0))
+        For Each objRemovedDate As Object In e.RemovedItems
+          RemoveDateList.Add(objRemovedDate)
+        Next
       ElseIf e.AddedItems.Count > 0 Then
         If Not IsNothing(RemoveDateList) Then
           Dim datRemoveDate As Date = RemoveDateList.Find(Function(fc) fc = e.AddedItems(0))
