@@ -44,9 +44,9 @@ Public Class ViewModelKolonnenÜbersicht
             ' Zuordnung" row, so the marking shows in every crew row.
             For Each aktSlot As Slot In Me._SpecialSlots
                 For Each aktKolonne As DataObjects.Kolonne In AppSettings.Kolonnen
-                    aktSlot.Resources.Add(New Resource(aktKolonne.Bezeichnung, "Kolonne"))
+                    If Not aktSlot.Resources.Any(Function(r) r.ResourceName = aktKolonne.Bezeichnung AndAlso r.ResourceType = "Kolonne") Then aktSlot.Resources.Add(New Resource(aktKolonne.Bezeichnung, "Kolonne"))
                 Next aktKolonne
-                aktSlot.Resources.Add(New Resource("", "Kolonne"))
+                If Not aktSlot.Resources.Any(Function(r) r.ResourceName = "" AndAlso r.ResourceType = "Kolonne") Then aktSlot.Resources.Add(New Resource("", "Kolonne"))
             Next aktSlot
             Return Me._SpecialSlots
         End Get

@@ -34,9 +34,9 @@ Public Class ViewModelProjektÜbersicht
             ' Each slot gets the repairs resource and every selected project number, so each slot
             ' is tied to every row.
             For Each _Slot In _SpecialSlots
-                _Slot.Resources.Add(New Resource(_ResNameReparatur, "Projekt"))
+                If Not _Slot.Resources.Any(Function(r) r.ResourceName = _ResNameReparatur AndAlso r.ResourceType = "Projekt") Then _Slot.Resources.Add(New Resource(_ResNameReparatur, "Projekt"))
                 For Each itm In AppSettings.ProjektAuswahl
-                    _Slot.Resources.Add(New Resource(itm.PrjNr, "Projekt"))
+                    If Not _Slot.Resources.Any(Function(r) r.ResourceName = itm.PrjNr AndAlso r.ResourceType = "Projekt") Then _Slot.Resources.Add(New Resource(itm.PrjNr, "Projekt"))
                 Next
             Next
             Return Me._SpecialSlots

@@ -29,12 +29,12 @@ Public Class ViewModelProjektÜbersichtBauleiter
     Public Property SpecialSlots() As ObservableCollection(Of Slot)
         Get
             ' Every read of this property adds the Reparatur, Geräte and all project resources to
-            ' each slot again, so each slot applies to every project group.
+            ' each slot that does not have them yet, so each slot applies to every project group.
             For Each spSlot As Slot In _SpecialSlots
-                spSlot.Resources.Add(New Resource(_ResNameReparatur, "Projekt"))
-                spSlot.Resources.Add(New Resource(_ResNameGeräte, "Projekt"))
+                If Not spSlot.Resources.Any(Function(r) r.ResourceName = _ResNameReparatur AndAlso r.ResourceType = "Projekt") Then spSlot.Resources.Add(New Resource(_ResNameReparatur, "Projekt"))
+                If Not spSlot.Resources.Any(Function(r) r.ResourceName = _ResNameGeräte AndAlso r.ResourceType = "Projekt") Then spSlot.Resources.Add(New Resource(_ResNameGeräte, "Projekt"))
                 For Each prj As DataObjects.ProjektAuswahl In AppSettings.ProjektAuswahl
-                    spSlot.Resources.Add(New Resource(prj.PrjNr, "Projekt"))
+                    If Not spSlot.Resources.Any(Function(r) r.ResourceName = prj.PrjNr AndAlso r.ResourceType = "Projekt") Then spSlot.Resources.Add(New Resource(prj.PrjNr, "Projekt"))
                 Next
             Next
             Return _SpecialSlots

@@ -38,7 +38,7 @@ Public Class ViewModelProjektÜbersichtGeräte
             ' GenerateResourceTypesGeräteÜbersicht.
             For Each slot As Slot In _SpecialSlots
                 For Each maschine As FahrzeugMaschine In AppSettings.Maschinen
-                    slot.Resources.Add(New Resource(maschine.Bezeichnung, "Gerät"))
+                    If Not slot.Resources.Any(Function(r) r.ResourceName = maschine.Bezeichnung AndAlso r.ResourceType = "Gerät") Then slot.Resources.Add(New Resource(maschine.Bezeichnung, "Gerät"))
                 Next
             Next
             Return _SpecialSlots

@@ -38,7 +38,7 @@ Public Class ViewModelProjektÜbersichtMitarbeiter
                 ' Resources use Name1, matching the ResourceName set in
                 ' GenerateResourceTypesMitarbeiterÜbersicht.
                 For Each ma As Mitarbeiter In AppSettings.Mitarbeiter
-                    slot.Resources.Add(New Resource(ma.Name1, "Mitarbeiter"))
+                    If Not slot.Resources.Any(Function(r) r.ResourceName = ma.Name1 AndAlso r.ResourceType = "Mitarbeiter") Then slot.Resources.Add(New Resource(ma.Name1, "Mitarbeiter"))
                 Next
             Next
             Return _SpecialSlots

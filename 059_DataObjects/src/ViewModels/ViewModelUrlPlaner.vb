@@ -44,11 +44,12 @@ Public Class ViewModelUrlPlaner
     Public Property SpecialSlots() As ObservableCollection(Of Slot)
         Get
             ' Each read of this property appends one resource per employee in
-            ' AppSettings.Mitarbeiter to every slot. Nothing is removed first, so every read adds
-            ' the same resources again.
+            ' AppSettings.Mitarbeiter to every slot that does not have it yet.
             For Each lo_slot In Me._SpecialSlots
                 For Each lo_mitarbeiter In AppSettings.Mitarbeiter
-                    lo_slot.Resources.Add(New Telerik.Windows.Controls.Resource(lo_mitarbeiter.Nummer, "ResourceMitarbeiter"))
+                    If Not SlotHasMitarbeiter(lo_slot, lo_mitarbeiter.Nummer) Then
+                        lo_slot.Resources.Add(New Telerik.Windows.Controls.Resource(lo_mitarbeiter.Nummer, "ResourceMitarbeiter"))
+                    End If
                 Next
             Next
             Return _SpecialSlots
@@ -57,6 +58,15 @@ Public Class ViewModelUrlPlaner
             Me._SpecialSlots = value
         End Set
     End Property
+
+    Private Function SlotHasMitarbeiter(ByVal pSlot As Slot, ByVal pName As String) As Boolean
+        For Each lo_res As IResource In pSlot.Resources
+            If lo_res.ResourceName = pName AndAlso lo_res.ResourceType = "ResourceMitarbeiter" Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
 
     Private _Appointments As ObservableCollection(Of Appointment)
     Public Property Appointments() As ObservableCollection(Of Appointment)

@@ -85,9 +85,9 @@ Namespace ViewModels
                 ' Runs on every read. It links each slot to all three resource names so weekends
                 ' and holidays are marked in every group.
                 For Each lspeSlot As Slot In _SpecialSlots
-                    lspeSlot.Resources.Add(New Resource(ResourceNameArbAuf, ResourceTypeTerminPlaner))
-                    lspeSlot.Resources.Add(New Resource(ResourceNameBesBericht, ResourceTypeTerminPlaner))
-                    lspeSlot.Resources.Add(New Resource(ResourceNameMA, ResourceTypeTerminPlaner))
+                    If Not lspeSlot.Resources.Any(Function(r) r.ResourceName = ResourceNameArbAuf AndAlso r.ResourceType = ResourceTypeTerminPlaner) Then lspeSlot.Resources.Add(New Resource(ResourceNameArbAuf, ResourceTypeTerminPlaner))
+                    If Not lspeSlot.Resources.Any(Function(r) r.ResourceName = ResourceNameBesBericht AndAlso r.ResourceType = ResourceTypeTerminPlaner) Then lspeSlot.Resources.Add(New Resource(ResourceNameBesBericht, ResourceTypeTerminPlaner))
+                    If Not lspeSlot.Resources.Any(Function(r) r.ResourceName = ResourceNameMA AndAlso r.ResourceType = ResourceTypeTerminPlaner) Then lspeSlot.Resources.Add(New Resource(ResourceNameMA, ResourceTypeTerminPlaner))
                 Next
 
                 Return _SpecialSlots
