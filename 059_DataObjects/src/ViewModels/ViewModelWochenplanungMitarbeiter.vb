@@ -32,7 +32,9 @@ Public Class ViewModelWochenplanungMitarbeiter
         Get
             For Each sSlot As Slot In _SpecialSlots
                 For Each adb As DataObjects.DataObjectMitarbeiter In AppSettings.Mitarbeiter
-                    sSlot.Resources.Add(New Resource(adb.Name1, "Mitarbeiter"))
+                    If Not sSlot.Resources.Any(Function(r As IResource) r.ResourceName = adb.Name1 AndAlso r.ResourceType = "Mitarbeiter") Then
+                        sSlot.Resources.Add(New Resource(adb.Name1, "Mitarbeiter"))
+                    End If
                 Next
             Next
             Return _SpecialSlots
@@ -134,11 +136,11 @@ Public Class ViewModelWochenplanungMitarbeiter
 
     Private Sub SetSpecialSlotsFeiertage()
         Try
-            ' Only holidays in CurrentDate's year are loaded, so a week crossing New Year misses
-            ' the other year's days.
+            ' Holidays from the year before CurrentDate's year through the year after are loaded,
+            ' so a week crossing New Year also gets the other year's days.
             Dim intYear As Integer = DatePart(DateInterval.Year, _ScheduleControlWochenplan.CurrentDate)
 
-            Dim ldtblFeiertage As List(Of CommonPlanBZP.DataObjects.DataObjectFeiertag) = AppSettings.Feiertage.FindAll(Function(f As CommonPlanBZP.DataObjects.DataObjectFeiertag) f.Datum >= New Date(intYear, 1, 1) And f.Datum <= New Date(intYear, 12, 31))
+            Dim ldtblFeiertage As List(Of CommonPlanBZP.DataObjects.DataObjectFeiertag) = AppSettings.Feiertage.FindAll(Function(f As CommonPlanBZP.DataObjects.DataObjectFeiertag) f.Datum >= New Date(intYear - 1, 1, 1) And f.Datum <= New Date(intYear + 1, 12, 31))
 
 
             For Each drFeiertage As CommonPlanBZP.DataObjects.DataObjectFeiertag In ldtblFeiertage
@@ -254,13 +256,13 @@ Public Class ViewModelWochenplanungMitarbeiter
 
                             ' VM marks the morning and NM the afternoon, always on PrjStart's day:
                             ' VM alone gives 00:00 to 11:59, NM alone 12:00 to 23:59, and both
-                            ' together 00:00 to 23:59.
-                            If vm = True Then
+                            ' together or neither 00:00 to 23:59.
+                            If vm = True OrElse nm = False Then
                                 .Start = New Date(DatePart(DateInterval.Year, dateProjStart), DatePart(DateInterval.Month, dateProjStart), DatePart(DateInterval.Day, dateProjStart), 0, 0, 0)
                             Else
                                 .Start = New Date(DatePart(DateInterval.Year, dateProjStart), DatePart(DateInterval.Month, dateProjStart), DatePart(DateInterval.Day, dateProjStart), 12, 0, 0)
                             End If
-                            If nm = True Then
+                            If nm = True OrElse vm = False Then
                                 .End = New Date(DatePart(DateInterval.Year, dateProjStart), DatePart(DateInterval.Month, dateProjStart), DatePart(DateInterval.Day, dateProjStart), 23, 59, 0)
                             Else
                                 .End = New Date(DatePart(DateInterval.Year, dateProjStart), DatePart(DateInterval.Month, dateProjStart), DatePart(DateInterval.Day, dateProjStart), 11, 59, 0)
@@ -297,9 +299,9 @@ Public Class ViewModelWochenplanungMitarbeiter
         If pbolDisplayArbAuftraege Then
             For Each ArbAuftrag As ArbeitsauftragViewModel In _ArbAufTermine
                 ' A work order is skipped when an appointment with its AuftragKey as Url already
-                ' starts exactly at its Datum; work-order appointments start at midnight, so a key
-                ' repeated on one day is added once only when Datum carries no time of day.
-                If IsNothing(_Appointments.FirstOrDefault(Function(f As Telerik.Windows.Controls.ScheduleView.Appointment) f.Url = ArbAuftrag.AuftragKey And f.Start = ArbAuftrag.Datum.Value)) Then
+                ' starts on the day of its Datum, morning or afternoon, so a key planned or
+                ' repeated on one day is added once only.
+                If IsNothing(_Appointments.FirstOrDefault(Function(f As Telerik.Windows.Controls.ScheduleView.Appointment) f.Url = ArbAuftrag.AuftragKey And f.Start.Date = ArbAuftrag.Datum.Value.Date)) Then
                     Dim ptAppointment As Telerik.Windows.Controls.ScheduleView.Appointment = New Telerik.Windows.Controls.ScheduleView.Appointment
                     With ptAppointment
 

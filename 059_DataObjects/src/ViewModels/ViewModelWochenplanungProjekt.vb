@@ -177,10 +177,10 @@ Namespace ViewModels
 
         Private Sub SetSpecialSlotsFeiertage()
             Try
-                ' Only holidays in the calendar year of CurrentDate are added, so in a week
-                ' spanning New Year the other year's holidays are not marked.
+                ' Holidays from the year before CurrentDate's year through the year after are
+                ' added, so a week spanning New Year also gets the other year's holidays.
                 Dim jahr As Integer = DatePart(DateInterval.Year, _ScheduleControlWochenplan.CurrentDate)
-                Dim dtFT As List(Of DataObjectFeiertag) = AppSettings.Feiertage.FindAll(Function(f) f.Datum >= New Date(jahr, 1, 1) And f.Datum <= New Date(jahr, 12, 31))
+                Dim dtFT As List(Of DataObjectFeiertag) = AppSettings.Feiertage.FindAll(Function(f) f.Datum >= New Date(jahr - 1, 1, 1) And f.Datum <= New Date(jahr + 1, 12, 31))
                 For Each ft As DataObjectFeiertag In dtFT
                     ' die Felder "EndTime" und "StartTIme" können auch weggelassen werden, dann beinhaltet der Slot die gesamte Zeitspanne
                     ' für diesen Design-Workaround bis zum Fix des Bugs muss allerdings das Ende jeweils bis 00:00 des nächsten Tages verlängert werden 
