@@ -20,21 +20,25 @@ Namespace ViewModels
         '' Creating a collection with slots to display.
         Private _specialSlots As ObjectModel.ObservableCollection(Of Slot)
         ''' <summary>
-        ''' Every read appends one "Projekt" resource to every slot for each entry in _Wochenplanung
-        ''' and each job order, so the slots apply to every project row. This includes the
-        ''' working-hours slots shared with _WorkingHours. A project with several days adds its
-        ''' number several times, and each further read adds them all again.
+        ''' Every read adds to every slot one "Projekt" resource for each entry in _Wochenplanung
+        ''' and each job order not yet present, so the slots apply to every project row. This
+        ''' includes the working-hours slots shared with _WorkingHours. Each name is added to a
+        ''' slot only once, however often it occurs or the property is read.
         ''' </summary>
         Public Property SpecialSlots() As ObjectModel.ObservableCollection(Of Slot)
             Get
                 For Each sl As Slot In _SpecialSlots
 
                     For Each dopt As DataObjectProjekt In _Wochenplanung
-                        sl.Resources.Add(New Telerik.Windows.Controls.Resource(dopt.PrjNr, "Projekt"))
+                        If Not sl.Resources.Any(Function(r) r.ResourceName = dopt.PrjNr AndAlso r.ResourceType = "Projekt") Then
+                            sl.Resources.Add(New Telerik.Windows.Controls.Resource(dopt.PrjNr, "Projekt"))
+                        End If
                     Next
 
                     For Each arbAuftrag As ArbeitsauftragViewModel In _ArbAufTermine
-                        sl.Resources.Add(New Telerik.Windows.Controls.Resource(arbAuftrag.AuftragKey, "Projekt"))
+                        If Not sl.Resources.Any(Function(r) r.ResourceName = arbAuftrag.AuftragKey AndAlso r.ResourceType = "Projekt") Then
+                            sl.Resources.Add(New Telerik.Windows.Controls.Resource(arbAuftrag.AuftragKey, "Projekt"))
+                        End If
                     Next
                 Next
 
@@ -341,9 +345,9 @@ Namespace ViewModels
                         End If
                     Next
 
-                    ' With no positions the flags are still False, so the appointment spans the
-                    ' whole day.
-                    If dopt.ItemsSource.Count = 0 AndAlso Not plVormittag And Not plNachmittag Then
+                    ' With no positions, or none flagged, the flags are still False, so the
+                    ' appointment spans the whole day.
+                    If Not plVormittag And Not plNachmittag Then
                         ' Keine Zuordnung vorhanden => Termin über den ganzen Tag generieren
                         plVormittag = True
                         plNachmittag = True
@@ -399,9 +403,9 @@ Namespace ViewModels
 
                     ' The appointment lands in the resource row of the same name, so this must
                     ' match the names built in GenerateResourceTypesWochenPlanung.
-                    Dim projektnummer As String = If(dopt.Arbeitsauftrag, "P" & dopt.PrjNr, dopt.PrjNr)
+                    Dim projektnummer As String = If(dopt.Arbeitsauftrag, If(dopt.Reparatur, "R", "P") & dopt.PrjNr, dopt.PrjNr)
 
-                    ' jedes Projekt bzw. jeder Arbeitsauftrag bekommt eine als ID die Projektnummer (Arbeitsauftraege mit "P" davor) 
+                    ' jedes Projekt bzw. jeder Arbeitsauftrag bekommt eine als ID die Projektnummer (Arbeitsauftraege mit "P" bzw. bei Reparatur "R" davor) 
                     projektTermin.Resources.Add(New ProjektResource With {
                                                 .DisplayName = dopt.PrjNr,
                                                 .ResourceName = projektnummer,
@@ -426,7 +430,7 @@ Namespace ViewModels
             If pbolDisplayArbAuftraege Then
                 For Each arb As ArbeitsauftragViewModel In _ArbAufTermine
                     ' Termin exitiert?
-                    If IsNothing(_Appointments.FirstOrDefault(Function(f) f.Url = arb.AuftragKey And f.Start = arb.Datum.Value)) Then
+                    If IsNothing(_Appointments.FirstOrDefault(Function(f) f.Url = arb.AuftragKey And f.Start.Date = arb.Datum.Value.Date)) Then
                         ' erstelle als erste Option einen Termin über den gesamten Arbeitstag, damit Mitarbeiter, die diese Baustelle bereits mit einem Projekt verplant wurden auf Urlaub Krank- oder Ruhetag erhalten
 
                         Dim arbAuftragTermin As New Appointment
