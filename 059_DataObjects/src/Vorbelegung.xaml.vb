@@ -236,10 +236,9 @@ Public Class Vorbelegung
 
             ' Only the day and month of the stored date are kept, and the year is always the
             ' current one. For example, a stored 15.04.2020 shows as 15 April of this year. A
-            ' stored 29 February throws here in a non-leap year, and the catch below then skips
-            ' the rest of this method.
-            Me.raddtpSommerzeitVon.SelectedDate = New Date(DatePart(DateInterval.Year, Date.Today), DatePart(DateInterval.Month, My.Settings.SommerZeitVon), DatePart(DateInterval.Day, My.Settings.SommerZeitVon))
-            Me.raddtpSommerzeitBis.SelectedDate = New Date(DatePart(DateInterval.Year, Date.Today), DatePart(DateInterval.Month, My.Settings.SommerZeitBis), DatePart(DateInterval.Day, My.Settings.SommerZeitBis))
+            ' stored 29 February shows as 28 February in a non-leap year.
+            Me.raddtpSommerzeitVon.SelectedDate = New Date(DatePart(DateInterval.Year, Date.Today), DatePart(DateInterval.Month, My.Settings.SommerZeitVon), Math.Min(DatePart(DateInterval.Day, My.Settings.SommerZeitVon), Date.DaysInMonth(DatePart(DateInterval.Year, Date.Today), DatePart(DateInterval.Month, My.Settings.SommerZeitVon))))
+            Me.raddtpSommerzeitBis.SelectedDate = New Date(DatePart(DateInterval.Year, Date.Today), DatePart(DateInterval.Month, My.Settings.SommerZeitBis), Math.Min(DatePart(DateInterval.Day, My.Settings.SommerZeitBis), Date.DaysInMonth(DatePart(DateInterval.Year, Date.Today), DatePart(DateInterval.Month, My.Settings.SommerZeitBis))))
 
             Me.radbtnOK.IsEnabled = blnEnable
         Catch ex As Exception

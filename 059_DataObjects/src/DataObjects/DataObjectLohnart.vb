@@ -40,9 +40,10 @@ Namespace DataObjects
                     Case = 0 'Winteraufzeichnung
                         ' The summer window takes month and day from the settings and the year
                         ' from SelectedDate. If SommerZeitVon falls after SommerZeitBis, no date
-                        ' can match and winter is always used.
-                        Dim SommerZeitVon As DateTime = New DateTime(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitVon), DatePart(DateInterval.Day, My.Settings.SommerZeitVon))
-                        Dim SommerZeitBis As DateTime = New DateTime(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitBis), DatePart(DateInterval.Day, My.Settings.SommerZeitBis))
+                        ' can match and winter is always used. A stored 29 February counts as 28
+                        ' February in a non-leap year.
+                        Dim SommerZeitVon As DateTime = New DateTime(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitVon), Math.Min(DatePart(DateInterval.Day, My.Settings.SommerZeitVon), Date.DaysInMonth(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitVon))))
+                        Dim SommerZeitBis As DateTime = New DateTime(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitBis), Math.Min(DatePart(DateInterval.Day, My.Settings.SommerZeitBis), Date.DaysInMonth(DatePart(DateInterval.Year, datStichtag), DatePart(DateInterval.Month, My.Settings.SommerZeitBis))))
                         'Standardmäßig ist die Winterzeitaufzeichnung hinterlegt
                         If datStichtag >= SommerZeitVon And datStichtag <= SommerZeitBis Then
                             strAZ = My.Settings.Sommer_AZ
