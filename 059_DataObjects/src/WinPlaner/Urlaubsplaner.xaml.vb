@@ -75,6 +75,7 @@ Public Class Urlaubsplaner
                 ' values already stored on the objects.
                 If CInt(radcboKalenderjahr.SelectedItem) = DatePart(DateInterval.Year, Date.Today) Then
                     For Each objMitarbeiter As DataObjects.DataObjectMitarbeiter In _ListMitarbeiter
+                        If _ListProjektDatenNummer <> String.Empty AndAlso objMitarbeiter.Nummer <> _ListProjektDatenNummer Then Continue For
                         Dim strName1 As String = objMitarbeiter.Name1
                         Dim dblUrlaubGebuchtAkt As Double = 0.0
                         dblUrlaubGebuchtAkt = GetUrlaubGebuchtAkt(objMitarbeiter.Nummer)
@@ -103,6 +104,7 @@ Public Class Urlaubsplaner
     End Property
 
     Private _ListProjektDaten As List(Of DataObjects.DataObjectProjektdaten)
+    Private _ListProjektDatenNummer As String = String.Empty
     ''' <summary>
     ''' Lazy cache of the leave calendar rows for the selected year. It is scoped to the selected
     ''' employee, or to all employees when none is selected (empty number). Refresh with
@@ -117,8 +119,10 @@ Public Class Urlaubsplaner
                 If Not IsNothing(radcboMitarbeiter.SelectedItem) Then
                     strNummer = CType(radcboMitarbeiter.SelectedItem, DataObjects.DataObjectMitarbeiter).Nummer
                     _ListProjektDaten = PlanData.ProjektData.GetDataUrlKalender(strNummer, CInt(radcboKalenderjahr.SelectedItem), "")
+                    _ListProjektDatenNummer = strNummer
                 Else
                     _ListProjektDaten = PlanData.ProjektData.GetDataUrlKalender(String.Empty, CInt(radcboKalenderjahr.SelectedItem), "")
+                    _ListProjektDatenNummer = String.Empty
                 End If
 
                 If strMessage <> String.Empty Then
@@ -663,8 +667,8 @@ Public Class Urlaubsplaner
                 End While
             Next
             ' Wage value conflicts end the check with True. Otherwise the function returns False,
-            ' whether or not project conflicts were listed. After an exception it also returns
-            ' False, once the error has been shown.
+            ' whether or not project conflicts were listed. After an exception it returns True,
+            ' once the error has been shown.
             If intCount > 0 Then
                 ' --- wenn Konflikte in der Lohwert-Erfassung aufgetreten sind, weitere Pruefungen hier abbrechen
                 Return True
@@ -698,8 +702,8 @@ Public Class Urlaubsplaner
                                 Dim objStdPrj As DataObjects.DataObjectProjektStandard = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = objData.StdPrjIndex)
                                 If Not IsNothing(objStdPrj) Then
                                     pstrKonflikte &= " " & objStdPrj.Bezeichnung
+                                    objMitarbeiter.Projektbezüge.Add(objStdPrj.Bezeichnung)
                                 End If
-                                objMitarbeiter.Projektbezüge.Add(objStdPrj.Bezeichnung)
                             Else
                                 pstrKonflikte &= " Projekt: " & objData.PrjNr
                                 objMitarbeiter.Projektbezüge.Add(objData.PrjNr)
@@ -712,6 +716,7 @@ Public Class Urlaubsplaner
             End If
         Catch ex As Exception
             Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Return True
         End Try
     End Function
 
