@@ -1082,12 +1082,15 @@ Partial Public Class WinPlanerProjekt
                                 Dim strFileZusatzInfo As String = strFile.Substring(0, strFile.Length - strExt.Length) & ".PHOAPP"
                                 If File.Exists(strFileZusatzInfo) Then
                                     Try
-                                        Dim objReader As New StreamReader(strFileZusatzInfo)
-                                        Dim strInfoText As String = objReader.ReadToEnd
-                                        txtFileZusatzInfo.Text = strInfoText.Trim
-                                        txtFileZusatzInfo.Tag = strFileZusatzInfo
-                                        objReader.Close()
+                                        Using objReader As New StreamReader(strFileZusatzInfo)
+                                            Dim strInfoText As String = objReader.ReadToEnd
+                                            txtFileZusatzInfo.Text = strInfoText.Trim
+                                            txtFileZusatzInfo.Tag = strFileZusatzInfo
+                                        End Using
                                     Catch ex As Exception
+                                        txtFileZusatzInfo.Text = String.Empty
+                                        txtFileZusatzInfo.Tag = Nothing
+                                        Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
                                     End Try
                                     Exit For
                                 Else
@@ -1188,7 +1191,8 @@ Partial Public Class WinPlanerProjekt
                 Dim objProjektStd As DataObjects.DataObjectProjektStandard = DirectCast(objCombobox.SelectedItem, DataObjects.DataObjectProjektStandard)
 
                 ' Picking the Standardprojekt the row already has counts as no change, so the
-                ' hours are cleared at the check below unless they were carried over.
+                ' hours stay as they are. On a change they are cleared at the check below unless
+                ' they were carried over.
                 Dim bolProjektWechsel As Boolean = IIf(objProjektPosition.StdPrjIndex = objProjektStd.StdPrjIndex, False, True)
                 Dim bolLohnartAvailable As Boolean = False
 
@@ -1211,7 +1215,7 @@ Partial Public Class WinPlanerProjekt
                     End If
                 End If
 
-                If bolLohnartAvailable = False Then
+                If bolProjektWechsel = True And bolLohnartAvailable = False Then
                     objProjektPosition.Stunden = 0
                 End If
 
@@ -1404,6 +1408,12 @@ Partial Public Class WinPlanerProjekt
 
         Try
 
+            If Not IsNothing(Me._medSprachnotiz) Then
+                RemoveHandler Me._medSprachnotiz.MediaEnded, AddressOf Event_MediaEnded
+                Me._medSprachnotiz.Stop()
+                Me._medSprachnotiz.Close()
+            End If
+
             Me._medSprachnotiz = New MediaPlayer
 
             With Me._medSprachnotiz
@@ -1471,8 +1481,11 @@ Partial Public Class WinPlanerProjekt
         ' The Tag is the .PHOAPP path set when the page changed. Without it nothing is written.
         If Not IsNothing(DirectCast(sender, System.Windows.Controls.TextBox).Tag) Then
             If DirectCast(sender, System.Windows.Controls.TextBox).Text.Trim <> _strZusatzText Then
-                Me.WriteFile(pstrFileName:=CStr(DirectCast(sender, System.Windows.Controls.TextBox).Tag), pstrContent:=DirectCast(sender, System.Windows.Controls.TextBox).Text.Trim,
-                                          pstrError:="")
+                Dim strError As String = ""
+                If Not Me.WriteFile(pstrFileName:=CStr(DirectCast(sender, System.Windows.Controls.TextBox).Tag), pstrContent:=DirectCast(sender, System.Windows.Controls.TextBox).Text.Trim,
+                                          pstrError:=strError) Then
+                    MessageBox.Show("Die Zusatzinformation konnte nicht gespeichert werden: " & strError, "Zusatzinformation speichern...", MessageBoxButton.OK, MessageBoxImage.Error)
+                End If
             End If
         End If
 
@@ -1678,12 +1691,16 @@ Partial Public Class WinPlanerProjekt
                     Else
                         Me.Cursor = Cursors.Wait
                         ' For past days only the saved weather text is shown. The rows for the
-                        ' live forecast are collapsed to height 0.
+                        ' live forecast are collapsed to height 0; for later days they get their
+                        ' heights from the XAML back.
                         If AppSettings.SelectedDate < Date.Today Then
                             rowHeaderAktWetter.Height = New GridLength(0)
                             rowAktWetter.Height = New GridLength(0)
                             rowHeaderGespeichertWetter.Height = New GridLength(50)
                         ElseIf Not IsNothing(objProjekt) Then
+                            rowHeaderAktWetter.Height = New GridLength(37)
+                            rowAktWetter.Height = GridLength.Auto
+                            rowHeaderGespeichertWetter.Height = New GridLength(37)
                             ' Awaited on the UI thread. The cursor is reset further down only
                             ' after the forecast has arrived.
                             Dim lstWetterbericht As List(Of DataObjects.DataObjectWetterbericht) = Await AppSettings.Wetterbericht.GetWeatherAsync(objProjekt.PLZ, objProjekt.LKZ)
