@@ -262,8 +262,9 @@ Partial Public Class Main
             Dim bolBcKurzKopieren As Boolean = False
             If Not String.IsNullOrEmpty(AppSettings.BauleiterNummer) Then
                 Dim objMitarbeiter As DataObjectMitarbeiter = AppSettings.Mitarbeiter.Find(Function(fc As DataObjectMitarbeiter) fc.Nummer = AppSettings.BauleiterNummer)
+                Dim strBauleiterName As String = If(IsNothing(objMitarbeiter), AppSettings.BauleiterNummer, objMitarbeiter.Name1)
                 Dim strMessage As String = "Wie wollen Sie weiter vorgehen?" & vbNewLine &
-                    "[Ja] => nur Projekte des Bauleiters: " & objMitarbeiter.Name1 & " kopieren, oder... " & vbNewLine &
+                    "[Ja] => nur Projekte des Bauleiters: " & strBauleiterName & " kopieren, oder... " & vbNewLine &
                     "[Nein] => alle Projekte aus der akt. Tagesplanung kopieren?"
                 Dim msgResult As MessageBoxResult = MessageBox.Show(Me, strMessage, "Tagesplanung kopieren...", MessageBoxButton.YesNo, MessageBoxImage.Question)
                 If msgResult = MessageBoxResult.Yes Then
@@ -272,7 +273,7 @@ Partial Public Class Main
                     ' holds no project other than "99999999".
                     Dim objProjektExist As DataObjectProjekt = AppSettings.Projekte.Find(Function(fc As DataObjectProjekt) fc.PrjNr <> "99999999")
                     If IsNothing(objProjektExist) Then
-                        MessageBox.Show(Me, "Für Bauleiter: " & objMitarbeiter.Name1 & " sind in der akt. Tagespalnung keine Projekte.", "Tagesplanung kopieren...", MessageBoxButton.OK, MessageBoxImage.Information)
+                        MessageBox.Show(Me, "Für Bauleiter: " & strBauleiterName & " sind in der akt. Tagespalnung keine Projekte.", "Tagesplanung kopieren...", MessageBoxButton.OK, MessageBoxImage.Information)
                         Exit Sub
                     End If
                 End If
