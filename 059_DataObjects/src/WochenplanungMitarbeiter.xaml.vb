@@ -168,9 +168,7 @@ Public Class WochenplanungMitarbeiter
                         If objPrj.ItemsSource.Count > 0 Then
                             ' prüfen, ob der Termin zu diesem Projekt vorhande ist
                             For Each objPosition In objPrj.ItemsSource
-                                If objPosition.Datum <> datAppStart Then
-                                    Exit For
-                                Else
+                                If objPosition.Datum = datAppStart Then
                                     blnTerminExists = True
                                     Exit For
                                 End If
@@ -179,6 +177,7 @@ Public Class WochenplanungMitarbeiter
                         If blnTerminExists Then Exit For
                     End If
                 Next
+                If Not blnTerminExists Then objPrj = Nothing
 
                 ' Projektdetails anzeigen
                 If Not IsNothing(objPrj) Then
@@ -666,7 +665,7 @@ Public Class WochenplanungMitarbeiter
                                         Dim blnOK As Boolean = True
                                         If objProj.ItemsSource.Count > 0 Then
                                             For Each objProjektPos In objProj.ItemsSource
-                                                If objProjektPos.FM_Index = objTarget.FM_Index Then
+                                                If objProjektPos.FM_Index = objFahrMasch.FM_Index Then
                                                     blnOK = False
                                                     Exit For
                                                 End If
