@@ -92,7 +92,7 @@ Partial Public Class WochenplanungProjekt
                     End If
                 Next
 
-                If Not IsNothing(xNew) Then
+                If xTagFound Then
                     ' The same width of 225 goes to every position, the header column and the
                     ' restore value, so that they line up.
                     Dim xColHeaderWidth As Integer = 225
@@ -411,7 +411,7 @@ Partial Public Class WochenplanungProjekt
                             Dim xMitExist As Boolean = True
                             If xNew.ItemsSource.Count > 0 Then
                                 For Each xMitItem As DataObjectProjektPosition In xNew.ItemsSource
-                                    If xMitItem.FM_Index = xFM.FM_Index Then
+                                    If xMitItem.FM_Index = xItem.FM_Index Then
                                         xMitExist = False
                                         Exit For
                                     End If
