@@ -594,7 +594,7 @@ Public Class XML
                 With xmlwrt
                     ' Schreiben des XMLs mit StartDocument
                     .WriteStartDocument()
-                    .WriteComment("Datenaufbereitung für das Bautagebuch (" & Date.Today.ToString("dd.MM.yyyy, HH:mm") & ")")
+                    .WriteComment("Datenaufbereitung für das Bautagebuch (" & Date.Now.ToString("dd.MM.yyyy, HH:mm") & ")")
 
                     .WriteStartElement("PdfFileContent")
 
@@ -2534,13 +2534,13 @@ Public Class XML
                             Dim strBaustelle As String = String.Empty
                             Dim dsAdresse = ProjektData.GetAdressdatenProjektVelveLor(prj.PrjNr, prj.Reparatur)
                             If dsAdresse.Tables(0).Rows.Count > 0 Then
-                                ' BAdresse takes precedence when present. "»" characters and line
-                                ' feeds are removed from it.
+                                ' BAdresse takes precedence when present. "»" characters are removed
+                                ' from it, line breaks become spaces and lone line feeds are removed.
                                 If Not IsDBNull(dsAdresse.Tables(0).Rows(0).Item("BAdresse")) Then
                                     strBaustelle = DataAccess.CStr(dsAdresse.Tables(0).Rows(0).Item("BAdresse"))
                                     strBaustelle = strBaustelle.Replace("»", Space(0))
-                                    strBaustelle = strBaustelle.Replace(vbLf, Space(0))
                                     strBaustelle = strBaustelle.Replace(vbCrLf, Space(1))
+                                    strBaustelle = strBaustelle.Replace(vbLf, Space(0))
                                 End If
 
                                 ' The fallback applies when BAdresse is null or empty: "<HStraße>,
