@@ -74,9 +74,9 @@ Partial Public Class Jahresübersicht
 
             Dim pDatum = pDatumVon
             Dim pFeiertag As CommonPlanBZP.DataObjects.DataObjectFeiertag
-            ' Holidays are checked first. A holiday gets a 24-hour entry and advances one day, so
-            ' a Saturday holiday gets no 48-hour weekend entry, and the Sunday after it is marked
-            ' only if it is itself a holiday.
+            ' Holidays are checked first. A holiday gets a 24-hour entry and advances one day; a
+            ' Saturday holiday gets a 48-hour entry and advances two days, so the Sunday after it
+            ' is marked as well.
             While pDatum <= pDatumBis
 
                 pFeiertag = Nothing
@@ -90,11 +90,11 @@ Partial Public Class Jahresübersicht
                 If Not IsNothing(pFeiertag) Then
                     Dim Newitem As New Item() With {
                         .DatumVon = pDatum,
-                        .Dauer = New TimeSpan(24, 0, 0),
+                        .Dauer = New TimeSpan(If(Weekday(pDatum) = vbSaturday, 48, 24), 0, 0),
                         .ZIndex = 100
                     }
                     pItems.Add(Newitem)
-                    pDatum = DateAdd(DateInterval.Day, 1, pDatum)
+                    pDatum = DateAdd(DateInterval.Day, If(Weekday(pDatum) = vbSaturday, 2, 1), pDatum)
                     Continue While
                 End If
 

@@ -130,16 +130,16 @@ Public Class Jahresübersicht
                 If Not IsNothing(res) Then
                     currentAnnotation = New Item() With {
                         .DatumVon = currentDate,
-                        .Dauer = New TimeSpan(24, 0, 0),
+                        .Dauer = New TimeSpan(If(Weekday(currentDate) = 7, 48, 24), 0, 0),
                         .ZIndex = 100
                             }
                     result.Add(currentAnnotation)
 
-                    currentDate = DateAdd(DateInterval.Day, 1, currentDate)
+                    currentDate = DateAdd(DateInterval.Day, If(Weekday(currentDate) = 7, 2, 1), currentDate)
                 Else
                     ' With the default first day (Sunday), 7 is Saturday, and one 48-hour
                     ' annotation covers Saturday and Sunday. A holiday on a Saturday takes the
-                    ' branch above and gets only 24 hours, so the following Sunday is not marked.
+                    ' branch above, which gives it 48 hours as well.
                     If Weekday(currentDate) = 7 Then
                         currentAnnotation = New Item() With {
                             .DatumVon = currentDate,

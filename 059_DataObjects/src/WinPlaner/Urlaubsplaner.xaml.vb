@@ -724,9 +724,9 @@ Public Class Urlaubsplaner
     ''' Erzeugt eine Liste der Annotationen
     ''' </summary>
     Private Function CreateAnnotationsSource() As List(Of Item)
-        ' Builds the grey marks for the year overview. Holidays get 24 hours. Saturdays get 48
-        ' hours, covering the weekend, and the loop then jumps two days. PeriodStart and PeriodEnd
-        ' must already be set, as SetDataJahresübersicht does before calling this.
+        ' Builds the grey marks for the year overview. Holidays get 24 hours. Saturdays, holiday or
+        ' not, get 48 hours, covering the weekend, and the loop then jumps two days. PeriodStart and
+        ' PeriodEnd must already be set, as SetDataJahresübersicht does before calling this.
         Try
             Dim listAnnotations As New List(Of Item)()
 
@@ -742,8 +742,8 @@ Public Class Urlaubsplaner
 
                 If Not IsNothing(objFT) Then
                     ' --- Feiertag
-                    listAnnotations.Add(New Item() With {.DatumVon = CDate(startDate), .Dauer = New TimeSpan(24, 0, 0), .ZIndex = 100})
-                    startDate = DateAdd(DateInterval.Day, 1, startDate)
+                    listAnnotations.Add(New Item() With {.DatumVon = CDate(startDate), .Dauer = New TimeSpan(If(Weekday(startDate) = FirstDayOfWeek.Saturday, 48, 24), 0, 0), .ZIndex = 100})
+                    startDate = DateAdd(DateInterval.Day, If(Weekday(startDate) = FirstDayOfWeek.Saturday, 2, 1), startDate)
                 Else
                     If Weekday(startDate) = FirstDayOfWeek.Saturday Then
                         ' -- Wochenende
