@@ -86,6 +86,7 @@ Public Class AuswertungAuslastung
       End If
 
     Catch ex As Exception
+      Me.Cursor = Nothing
       Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
     End Try
   End Sub
