@@ -138,11 +138,12 @@ Partial Public Class ProjektData
 
     Public Shared Sub InsertResourcen(pBauphase As CommonPlanBZP.DataObjects.Bauphase, pdatStart As DateTime, pdatEnde As DateTime, ByRef pstrError As String)
 
+        Dim gCn As SqlClient.SqlConnection = Nothing
+
         Try
 
             Dim strSqlInsert As String
             Dim command As SqlClient.SqlCommand
-            Dim gCn As SqlClient.SqlConnection
 
             gCn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             gCn.Open()
@@ -185,6 +186,10 @@ Partial Public Class ProjektData
             ' The loop runs without a transaction, so days inserted before an exception remain.
             ' pstrError is only written on failure, so callers must clear it beforehand.
             pstrError = ex.Message.ToString()
+        Finally
+            If Not IsNothing(gCn) Then
+                gCn.Close()
+            End If
         End Try
 
     End Sub
@@ -195,13 +200,14 @@ Partial Public Class ProjektData
     ''' </summary>
     Public Shared Function CheckGerüstPlanung(pdatStichtag As DateTime, ByRef pstrError As String) As List(Of CommonPlanBZP.DataObjects.Bauphase)
 
+        Dim sqlCnSource As SqlClient.SqlConnection = Nothing
+
         Try
 
             Dim strSQL As String
             Dim command As SqlClient.SqlCommand
             Dim MasterDataSet As DataSet
             Dim DtA As SqlClient.SqlDataAdapter
-            Dim sqlCnSource As SqlClient.SqlConnection
 
             strSQL = "SELECT * FROM Plan_BZP_Bauphasen WHERE Gerüst = 'TRUE'"
 
@@ -286,7 +292,7 @@ Partial Public Class ProjektData
             End If
 
             If lisGerüste.Count > 0 Then
-                lisGerüste = lisGerüste.OrderByDescending(Function(f) f.Beginn).ToList
+                lisGerüste = lisGerüste.OrderByDescending(Function(f) f.GerüstStichtag).ToList
             End If
 
             Return lisGerüste
@@ -295,6 +301,10 @@ Partial Public Class ProjektData
             ' On an exception, pstrError holds the message and the function returns Nothing
             ' instead of a list.
             pstrError = ex.Message.ToString()
+        Finally
+            If Not IsNothing(sqlCnSource) Then
+                sqlCnSource.Close()
+            End If
         End Try
 
     End Function
@@ -304,8 +314,9 @@ Partial Public Class ProjektData
     ''' marker InsertResourcen also uses. Only rows still carrying the given Nummer are changed.
     ''' </summary>
     Public Shared Sub ConvertToVorplanung(pConvertList As List(Of MitarbeiterZuordnung.RegisterFehlzeitenMitarbeiter), ByRef pstrError As String)
+        Dim sqlCnSource As SqlClient.SqlConnection = Nothing
         Try
-            Dim sqlCnSource = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlCnSource = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
 
             sqlCnSource.Open()
 
@@ -328,6 +339,10 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             pstrError = ex.Message.ToString()
+        Finally
+            If Not IsNothing(sqlCnSource) Then
+                sqlCnSource.Close()
+            End If
         End Try
 
     End Sub
