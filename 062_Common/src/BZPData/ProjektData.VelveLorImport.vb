@@ -26,6 +26,7 @@ Partial Public Class ProjektData
         Dim strSQL As String = ""
         Dim bolSelectOk As Boolean = False
         Dim bolInsertOk As Boolean = False
+        Dim cnDB As SqlConnection = Nothing
 
         Try
 
@@ -43,7 +44,7 @@ Partial Public Class ProjektData
                 dblArbeitsstd += objPos.ArbeitsStd
             Next
 
-            Dim cnDB As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            cnDB = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             ' Reparatur is part of the key, so the same PrjNr can exist once as a repair order and
             ' once as a project.
             Dim cmdDB As New SqlCommand("SELECT * FROM Plan_BZP_Projekte " &
@@ -261,6 +262,7 @@ Partial Public Class ProjektData
             pstrErrorText = pstrErrorText & "Select: " & strTextSelect & vbNewLine
             Dim strTextInsert As String = If(bolInsertOk, "ok", "error")
             pstrErrorText = pstrErrorText & "Insert " & strTextInsert & vbNewLine
+            If cnDB IsNot Nothing Then cnDB.Close()
 
             Return False
         End Try
