@@ -17,9 +17,10 @@ Partial Public Class ProjektData
           ByVal pstrNummer As String,
           ByVal pintFMIndex As Integer)
         Dim intRecordsAffected As Integer = 0
+        Dim objConnection As SqlConnection = Nothing
         Try
 
-            Dim objConnection As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            objConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             objConnection.Open()
             Dim objCommand As New SqlCommand()
             objCommand.Connection = objConnection
@@ -70,6 +71,8 @@ Partial Public Class ProjektData
         Catch ex As Exception
             ' Errors are shown to the user and not passed on to the caller.
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If objConnection IsNot Nothing Then objConnection.Dispose()
         End Try
 
     End Function
@@ -79,6 +82,7 @@ Partial Public Class ProjektData
                                          Optional pbolDeleteBauphasen As Boolean = True, Optional pbolDeleteProjektdaten As Boolean = True) As Boolean
 
         Dim intRecordsAffected As Integer = 0
+        Dim objConnection As SqlConnection = Nothing
         Try
             ' The booked wage check runs only when the project itself is deleted. Deleting only
             ' phases or planning data skips it.
@@ -130,7 +134,7 @@ Partial Public Class ProjektData
                 End If
             End If
 
-            Dim objConnection As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            objConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             objConnection.Open()
 
             Dim SQL As String
@@ -175,6 +179,8 @@ Partial Public Class ProjektData
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             Return False
+        Finally
+            If objConnection IsNot Nothing Then objConnection.Dispose()
         End Try
 
     End Function
@@ -225,8 +231,9 @@ Partial Public Class ProjektData
             sql += " WHERE PrjNr = @PrjNr"
         End If
 
+        Dim objConnection As SqlConnection = Nothing
         Try
-            Dim objConnection As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            objConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim objCmd As New SqlCommand(sql, objConnection)
             If Not IsNothing(pstrPrjNr) Then objCmd.Parameters.AddWithValue("@PrjNr", pstrPrjNr)
             Dim da As New SqlDataAdapter
@@ -249,6 +256,8 @@ Partial Public Class ProjektData
         Catch ex As Exception
             pbolHasResult = False
             Return Nothing
+        Finally
+            If objConnection IsNot Nothing Then objConnection.Dispose()
         End Try
     End Function
 
