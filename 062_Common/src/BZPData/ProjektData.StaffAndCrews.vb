@@ -19,7 +19,7 @@ Namespace BZPData
 
             Dim mySQL As String = "SELECT * FROM Plan_BZP_Projekte"
             Dim myDataSet As New DataSet
-            Dim con As SqlConnection
+            Dim con As SqlConnection = Nothing
             Dim com As SqlCommand
             Dim dA As SqlDataAdapter
 
@@ -63,6 +63,10 @@ Namespace BZPData
                 ' Any error gives an empty list, so callers cannot tell a failure from "no site
                 ' managers".
                 Return New List(Of Bauleiter)
+            Finally
+                If con IsNot Nothing AndAlso con.State = ConnectionState.Open Then
+                    con.Close()
+                End If
             End Try
 
         End Function
@@ -241,10 +245,13 @@ Namespace BZPData
                 ' All three tables are read on one connection, which is closed before any objects
                 ' are built.
                 con.Open()
-                daKolonne.Fill(myDataSet)
-                daMA.Fill(myMADataset)
-                daKolMA.Fill(myKolMADataset)
-                con.Close()
+                Try
+                    daKolonne.Fill(myDataSet)
+                    daMA.Fill(myMADataset)
+                    daKolMA.Fill(myKolMADataset)
+                Finally
+                    con.Close()
+                End Try
                 con = Nothing
 
 
@@ -316,6 +323,7 @@ Namespace BZPData
                 Return myList
 
             Catch ex As Exception
+                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
                 Return New List(Of Kolonne)
             End Try
 
@@ -386,8 +394,12 @@ Namespace BZPData
                 dA.SelectCommand = com
 
                 Dim myDataSet As New DataSet
-                Dim iRowsZaehler As Integer = dA.Fill(myDataSet)
-                con.Close()
+                Dim iRowsZaehler As Integer
+                Try
+                    iRowsZaehler = dA.Fill(myDataSet)
+                Finally
+                    con.Close()
+                End Try
                 con = Nothing
 
                 If iRowsZaehler > 0 Then
@@ -482,6 +494,7 @@ Namespace BZPData
                         ' becomes "(A) OR (B) ". An empty filter is left unchanged.
                         strFilter = strFilter.Substring(0, strFilter.Length - 3)
                     End If
+                    If strFilter.Length = 0 Then Return 0
 
                     'SQL-Statement für Lohnwerte-Tabelle
                     Dim strSQLNK As String = "SELECT MitarbeiterRecNr FROM Nachka_Lohnwerte where " & strFilter
