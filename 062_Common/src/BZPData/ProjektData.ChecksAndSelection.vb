@@ -74,8 +74,9 @@ Partial Public Class ProjektData
                     End If
                 Next
                 ' This cuts the trailing " OR " (4 characters) left by the last condition and
-                ' closes the bracket opened after the date filter.
-                strSQL = strSQL.Substring(0, strSQL.Length - 4) & ")"
+                ' closes the bracket opened after the date filter. Without any condition the
+                ' bracket holds "1 = 0", so no wage row is read.
+                strSQL = If(strSQL.EndsWith(" OR "), strSQL.Substring(0, strSQL.Length - 4), strSQL & "1 = 0") & ")"
                 sqlCmd = New SqlCommand(strSQL, sqlConn)
                 sqlCmd.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, ""))
                 sqlAdapter = New SqlDataAdapter
@@ -166,6 +167,7 @@ Partial Public Class ProjektData
                     Continue For
                 End If
             Next
+            Return True
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         Finally
@@ -180,10 +182,10 @@ Partial Public Class ProjektData
     ''' Reads Soll_StdProjekt from the first result row only. No row or a NULL value gives 0.
     ''' </summary>
     Public Shared Function GetDataSollStundenProjektergebnis(ByRef pstrPrjNr As String) As Double
+        Dim sqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
         Try
             Dim dblSollStundenProjektergebnis As Double = 0
 
-            Dim sqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCmd As New SqlCommand("SELECT * FROM Projek_Projektergebnis WHERE PrjNr = @PrjNr", sqlConn)
             sqlCmd.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, ""))
             Dim sqlAdapter As New SqlDataAdapter
@@ -206,6 +208,8 @@ Partial Public Class ProjektData
             Return Math.Round(dblSollStundenProjektergebnis, 0)
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+        Finally
+            If sqlConn IsNot Nothing Then sqlConn.Close()
         End Try
     End Function
     ''' <summary>
@@ -274,12 +278,12 @@ Partial Public Class ProjektData
     ''' "Projektbezeichnung (Kunde)" im Normalfall<br/>
     ''' </returns>
     Public Shared Function GetDataResourceVerplantZeitraum(ByRef pstrErrorText As String, pintFMIndex As Integer, pBauphaseZiel As Bauphase) As String
+        Dim sqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
         Try
             Dim strSQL As String = "SELECT * FROM Plan_ProjektDaten WHERE " &
                                        "(FM_Index = " & pintFMIndex.ToString & ") " &
                                        "AND (Datum >= '" & pBauphaseZiel.Beginn.ToString("dd.MM.yyyy") & "' AND Datum <= '" & pBauphaseZiel.Ende.ToString("dd.MM.yyyy") & "')"
             Dim DatSet As New DataSet
-            Dim sqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
 
             Dim sqlCmd As New SqlCommand(strSQL, sqlConn)
             Dim sqlAdapter As New SqlDataAdapter
@@ -295,7 +299,7 @@ Partial Public Class ProjektData
                 For Each objRow As DataRow In DatSet.Tables(0).Rows
                     ' A match on the target phase's URL wins over every other result, even when
                     ' the first row belongs to the standard project.
-                    If objRow!BZPGUID = pBauphaseZiel.URL Then
+                    If Not IsDBNull(objRow!BZPGUID) AndAlso objRow!BZPGUID = pBauphaseZiel.URL Then
                         Return "InvalidResource"
                     End If
                 Next
@@ -312,6 +316,7 @@ Partial Public Class ProjektData
                             Return objProjektAuswahl.PrjBezeichnung & " (" & objProjektAuswahl.Kunde & ")"
                         End If
                     Next
+                    Return ""
                 End If
             Else
                 Return ""
@@ -319,6 +324,8 @@ Partial Public Class ProjektData
         Catch ex As Exception
             pstrErrorText = ex.Message
             Return ""
+        Finally
+            If sqlConn IsNot Nothing Then sqlConn.Close()
         End Try
     End Function
 
@@ -329,8 +336,8 @@ Partial Public Class ProjektData
         Dim objListRetData As New List(Of DataObjects.ProjektRechnung)
         Dim strSQL As String = "SELECT Datum, RechnungsNr, Rechnungsart, Nettobetrag FROM Rechaus_Rechnungen WHERE RepPrjNr = @PrjNr ORDER BY Datum"
         Dim DatSet As New DataSet
+        Dim sqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
         Try
-            Dim sqlConn As New SqlConnection(AppSettings.ConnectionString_SQLClient)
 
             Dim sqlCmd As New SqlCommand(strSQL, sqlConn)
             sqlCmd.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, ""))
@@ -361,9 +368,11 @@ Partial Public Class ProjektData
             Return objListRetData
 
         Catch ex As Exception
-            ' Errors are not shown. An empty list therefore means either no invoices or a failed
-            ' read.
+            ' Errors are shown in a message, and an empty list is returned.
+            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
             Return New List(Of DataObjects.ProjektRechnung)
+        Finally
+            If sqlConn IsNot Nothing Then sqlConn.Close()
         End Try
 
     End Function
