@@ -31,9 +31,10 @@ Partial Public Class ProjektData
          strSql = ("SELECT DISTINCT Name FROM Plan_BZP_ProjekteVorDefiniert ORDER BY Name")
       End If
 
+      Dim connection As SqlClient.SqlConnection = Nothing
       Try
 
-         Dim connection As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+         connection = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
          Dim command As New SqlClient.SqlCommand(strSql, connection)
          ' Nothing becomes an empty string so the parameter always carries a value; the names-only
          ' query does not reference it.
@@ -59,6 +60,7 @@ Partial Public Class ProjektData
 
       Catch ex As Exception
          pstrErrorText = ex.Message
+         If connection IsNot Nothing Then connection.Close()
          Return New List(Of DataObjects.ProjektBaustein)
       End Try
 
@@ -189,7 +191,7 @@ Partial Public Class ProjektData
                   If String.IsNullOrEmpty(strBemerkung) Then
                      strBemerkung = "ohne BL-Zuordnung"
                   End If
-                  Dim strURL As String = CType(IIf(IsDBNull(datRow("Kunde")), False, datRow("Kunde")), String)
+                  Dim strURL As String = CType(IIf(IsDBNull(datRow("Kunde")), "", datRow("Kunde")), String)
                   Dim bolReperatur As Boolean = CBool(IIf(IsDBNull(datRow("Reparatur")), False, datRow("Reparatur")))
                   Dim strPrjBez As String = CStr(IIf(IsDBNull(datRow("Bezeichnung")), "", datRow("Bezeichnung")))
 
@@ -222,7 +224,7 @@ Partial Public Class ProjektData
                            pA.BauphaseFirst = datRow("Beginn")
                         End If
                         If pA.BauphaseLast = New Date(2000, 1, 1) Then
-                           pA.BauphaseLast = datRow("Beginn")
+                           pA.BauphaseLast = DateBauphaseEnde(CDate(datRow("Beginn")), CInt(datRow("Dauer")), CBool(IIf(IsDBNull(datRow("SamstagArbeit")), False, datRow("SamstagArbeit"))))
                         Else
                            Dim datBauphaseEnde As Date = DateBauphaseEnde(CDate(datRow("Beginn")), CInt(datRow("Dauer")), CBool(IIf(IsDBNull(datRow("SamstagArbeit")), False, datRow("SamstagArbeit"))))
                            If datBauphaseEnde > pA.BauphaseLast Then
@@ -242,6 +244,7 @@ Partial Public Class ProjektData
 
       Catch ex As Exception
          pstrErrorText = ex.Message
+         connection.Close()
          Return New List(Of Bauphase)
       End Try
       connection.Close()
@@ -307,10 +310,11 @@ Partial Public Class ProjektData
          Dim listOfFollowingBauphasen As New List(Of Bauphase)
          ' Successors are collected only when the changed phase itself has a predecessor. The walk
          ' stops at a missing successor, at the changed phase itself, or at a phase whose GUID
-         ' equals the one just added.
+         ' equals one already added.
          If pBauphaseBeforeChanged.VorgängerBauphase >= 1 Then
 
-            Dim FollowingBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(p) p.VorgängerBauphase = pBauphaseBeforeChanged.Bauphase)
+            Dim FollowingBauphase As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(p) p.VorgängerBauphase = pBauphaseBeforeChanged.Bauphase And
+                                    p.PrjNr = pBauphaseBeforeChanged.PrjNr)
 
             If Not IsNothing(FollowingBauphase) AndAlso Not String.Equals(FollowingBauphase.BZPGUID, pBauphaseBeforeChanged.BZPGUID) Then
                listOfFollowingBauphasen.Add(FollowingBauphase)
@@ -322,7 +326,8 @@ Partial Public Class ProjektData
 
                   If Not IsNothing(FollowingBauphase) AndAlso
                      Not String.Equals(FollowingBauphase.BZPGUID, pBauphaseBeforeChanged.BZPGUID) AndAlso
-                     Not String.Equals(FollowingBauphase.BZPGUID, previousBauphase.BZPGUID) Then
+                     Not String.Equals(FollowingBauphase.BZPGUID, previousBauphase.BZPGUID) AndAlso
+                     Not listOfFollowingBauphasen.Exists(Function(b) String.Equals(b.BZPGUID, FollowingBauphase.BZPGUID)) Then
                      listOfFollowingBauphasen.Add(FollowingBauphase)
                   Else
                      Exit Do
