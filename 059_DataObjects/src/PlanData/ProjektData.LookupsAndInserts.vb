@@ -316,9 +316,9 @@ Partial Public Class ProjektData
         Dim strSql As String = ""
 
         strSql = "SELECT MAX(RecordNr) as RecordNrMax FROM SMitarb_Stammdaten"
+        Dim SQLConnection As New SqlConnection(AppSettings.ConnectionString_SQLClient)
 
         Try
-            Dim SQLConnection As New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim SQLCommand As New SqlCommand(strSql, SQLConnection)
             Dim adapter As New SqlDataAdapter
 
@@ -337,6 +337,7 @@ Partial Public Class ProjektData
                 Return 0
             End If
         Catch exc As Exception
+            If SQLConnection IsNot Nothing Then SQLConnection.Dispose()
             Return 0
         End Try
     End Function

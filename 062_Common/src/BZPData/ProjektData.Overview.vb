@@ -61,12 +61,14 @@ Namespace BZPData
 
                         '' prüfe auf gültigen Bauphasen-Datensatz
                         Dim objBauphase As Bauphase
+                        Dim strGruppenFilter As String = String.Empty
 
                         If String.IsNullOrEmpty(strBZPGUID) Then
 
                             Dim dtmBZPDatum As Date = CDate(RowView("Datum"))
                             Dim strPrjNr As String = CStr(RowView("PrjNr"))
                             Dim bolReparatur As Boolean = CBool(RowView("Reparatur"))
+                            strGruppenFilter = " OR (Datum = '" & dtmBZPDatum.ToString("dd.MM.yyyy") & "' AND PrjNr = '" & strPrjNr & "' AND Reparatur = " & IIf(bolReparatur, "'TRUE'", "'FALSE'") & " AND (BZPGUID IS NULL OR BZPGUID = ''))"
 
                             '' Index für Datensatz wie bei den anderen suchen (Gruppe Datum und PrjNr)
                             Dim RowViewBauphasen() As DataRow = ObjektDataSet.Tables(0).Select("Datum = '" & dtmBZPDatum.ToString("dd.MM.yyyy") & "' AND PrjNr = '" & strPrjNr & "' AND Reparatur = " & IIf(bolReparatur, "'TRUE'", "'FALSE'") & " AND BZPGUID IS NOT NULL AND BZPGUID <> ''")
@@ -159,7 +161,7 @@ Namespace BZPData
                         If IsNothing(objBauphase) Then
 
                             '' Bauphasendatensatz und Ressourcen-Datensätze zusammenführen
-                            Dim RowViewBauphasen() As DataRow = ObjektDataSet.Tables(0).Select("BZPGUID = '" & strBZPGUID & "'")
+                            Dim RowViewBauphasen() As DataRow = ObjektDataSet.Tables(0).Select("BZPGUID = '" & strBZPGUID & "'" & strGruppenFilter)
 
                             ' The Select returns every row of this phase, and at least the current
                             ' one, since its id was set above. Begin and end are read from the
@@ -591,10 +593,10 @@ Namespace BZPData
             Dim strSql As String = ""
 
             strSql = "SELECT MAX(RecordNr) as RecordNrMax FROM SMitarb_Stammdaten"
+            Dim ObjektSqlConnection As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
 
             Try
 
-                Dim ObjektSqlConnection As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
                 Dim ObjektSqlCommand As SqlCommand = New SqlCommand(strSql, ObjektSqlConnection)
 
                 Dim SqlDataAdapter As SqlDataAdapter = New SqlDataAdapter()
@@ -617,6 +619,7 @@ Namespace BZPData
 
             Catch EX As Exception
 
+                If ObjektSqlConnection IsNot Nothing Then ObjektSqlConnection.Dispose()
                 Return 0
 
             End Try
