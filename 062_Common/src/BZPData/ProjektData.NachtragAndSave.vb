@@ -198,6 +198,9 @@ Partial Public Class ProjektData
                     ' The new phase follows the last non-repair phase. Its start is the first
                     ' working day after that phase ends.
                     Dim lngBauphase = GetDataBauphaseLast(pstrPrjNr, False)
+                    ' Without a phase to follow there is no start day; the key is not recorded
+                    ' and stays open for the next check.
+                    If IsNothing(lngBauphase) Then Continue For
                     Dim dtmBeginn = DateTimeFunctions.DateBauphaseEnde(lngBauphase.Beginn, lngBauphase.Dauer, AppSettings.EinstellungenFirma.SamstagArbeit)
 
                     If Not IsNothing(lngBauphase) Then
@@ -405,9 +408,8 @@ Partial Public Class ProjektData
                     strNachtragsSchüssel = oDs.Tables(0).Rows(0)("NachtragSchlüssel")
                 End If
                 For Each Schlüssel In pstrNachtragSchlüsselVelveLor
-                    ' This is a plain substring test on the semicolon list. A key that occurs
-                    ' inside a longer recorded key counts as recorded.
-                    If Not strNachtragsSchüssel.Contains(Schlüssel) Then
+                    ' Each entry of the semicolon list is compared as a whole key.
+                    If Array.IndexOf(strNachtragsSchüssel.Split(CChar(";")), Schlüssel) < 0 Then
                         lstResult.Add(Schlüssel)
                     End If
                 Next
