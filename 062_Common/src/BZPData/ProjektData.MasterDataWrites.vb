@@ -13,41 +13,47 @@ Partial Public Class ProjektData
 
     ''' <summary>
     ''' Replaces the whole Plan_KOLONNE table with AppSettings.Kolonnen. An empty list leaves the
-    ''' table empty. Only index and both names are written, so other columns of the old rows are not
-    ''' kept.
+    ''' table empty. Only index, both names and colour are written, so other columns of the old rows
+    ''' are not kept.
     ''' </summary>
     Public Shared Function SetDataKolonne()
+        Dim sqlConn As SqlConnection = Nothing
         Try
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
+            Dim sqlTrans As SqlTransaction = sqlConn.BeginTransaction()
             ' Deleting first means the loop writes the current list rather than merging it with
-            ' stored rows. An error during the loop leaves only the rows inserted so far.
+            ' stored rows. An error during the loop rolls back the delete and the rows inserted so far.
             Dim SQLStr As String = "DELETE FROM Plan_KOLONNE"
-            Dim SqlComm As SqlCommand = New SqlCommand(SQLStr, sqlConn)
+            Dim SqlComm As SqlCommand = New SqlCommand(SQLStr, sqlConn, sqlTrans)
             Dim retVal As Integer = SqlComm.ExecuteNonQuery()
 
             For Each objKolonne As Kolonne In AppSettings.Kolonnen
-                SQLStr = "INSERT INTO Plan_KOLONNE (KO_INDEX, BEZEICHNUNG, KURZBEZEICHNUNG) VALUES (@KO_Index, @Bezeichnung, @KurzBezeichnung) "
-                SqlComm = New SqlCommand(SQLStr, sqlConn)
+                SQLStr = "INSERT INTO Plan_KOLONNE (KO_INDEX, BEZEICHNUNG, KURZBEZEICHNUNG, Farbe) VALUES (@KO_Index, @Bezeichnung, @KurzBezeichnung, @Farbe) "
+                SqlComm = New SqlCommand(SQLStr, sqlConn, sqlTrans)
                 SqlComm.Parameters.AddWithValue("@KO_Index", objKolonne.KO_Index)
                 SqlComm.Parameters.AddWithValue("@Bezeichnung", If(objKolonne.Bezeichnung, String.Empty))
                 SqlComm.Parameters.AddWithValue("@KurzBezeichnung", If(objKolonne.KurzBezeichnung, String.Empty))
+                SqlComm.Parameters.AddWithValue("@Farbe", If(objKolonne.MediaColor.ToString, String.Empty))
                 retVal = SqlComm.ExecuteNonQuery()
             Next
 
+            sqlTrans.Commit()
             sqlConn.Close()
             sqlConn = Nothing
 
         Catch ex As Exception
             ' Errors are only shown, not rethrown, so the caller cannot tell a failed save from a
             ' successful one.
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Function
 
     Public Shared Sub DeleteFahrzeugMaschine(pintFMIndex As Integer)
+        Dim sqlConn As SqlConnection = Nothing
         Try
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             Dim strSQL As String = "DELETE FROM Plan_Fahrzeuge_Maschinen WHERE FM_Index = " & pintFMIndex.ToString
             Dim SqlComm As SqlCommand = New SqlCommand(strSQL, sqlConn)
@@ -63,13 +69,15 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub DeleteProjektart(pintPAIndex As Integer)
+        Dim sqlConn As SqlConnection = Nothing
         Try
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             Dim strSQL As String = "DELETE FROM Projek_Arten WHERE PA_Index = " & pintPAIndex.ToString
             Dim SqlComm As SqlCommand = New SqlCommand(strSQL, sqlConn)
@@ -85,13 +93,15 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub DeleteMitarbeiter(pstrNummer As String)
+        Dim sqlConn As SqlConnection = Nothing
         Try
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             Dim strSQL As String = "DELETE FROM SMitarb_Stammdaten WHERE Nummer = @Nummer"
             Dim SqlComm As SqlCommand = New SqlCommand(strSQL, sqlConn)
@@ -110,13 +120,15 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub DeleteKolonne(pintKOIndex As Integer)
+        Dim sqlConn As SqlConnection = Nothing
         Try
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             Dim strSQL As String = "DELETE FROM Plan_Kolonne WHERE KO_Index = " & pintKOIndex.ToString
             Dim SqlComm As SqlCommand = New SqlCommand(strSQL, sqlConn)
@@ -131,17 +143,19 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub InsertFahrzeugMaschine(pFahrzeugMaschine As FahrzeugMaschine)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
             ' The cleaned name is written back to the passed object, so the caller sees the stored
             ' value.
             pFahrzeugMaschine.Bezeichnung = RemoveSonderzeichen(pFahrzeugMaschine.Bezeichnung)
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
 
             ' Anzeigen is stored as the text 'true' or 'false'.
@@ -155,15 +169,17 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub InsertProjektart(pProjektart As ProjektArt)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
             pProjektart.Bezeichnung = RemoveSonderzeichen(pProjektart.Bezeichnung)
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             Dim strFarbe As String = pProjektart.MediaColor.ToString
             strSQL = "INSERT INTO Projek_Arten (PA_Index, Bezeichnung, Farbe) VALUES (@PA_Index, @Bezeichnung, @Farbe)"
@@ -177,6 +193,7 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
@@ -188,9 +205,10 @@ Partial Public Class ProjektData
     ''' start at 0. Rows written before an error stay in place.
     ''' </summary>
     Public Shared Sub InsertBauphasen(pBauphasen As List(Of CommonPlanBZP.DataObjects.Bauphase))
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             For Each objBauphase In pBauphasen
                 Dim strGUID As String = Guid.NewGuid.ToString
@@ -216,7 +234,7 @@ Partial Public Class ProjektData
                 Dim retval = SqlComm.ExecuteNonQuery
 
                 'Mitarbeiter(innen) Nachkalkulation hinzufügen
-                Dim strNum() As String = objBauphase.MitarbeiterNachkalk.Split(";")
+                Dim strNum() As String = If(objBauphase.MitarbeiterNachkalk, String.Empty).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
                 For Each item In strNum
                     ' Each booking gets its own GUID, while strGUID from the phase is shared by
                     ' all bookings of that phase.
@@ -242,6 +260,7 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
@@ -251,9 +270,10 @@ Partial Public Class ProjektData
     ''' always start as 'true'.
     ''' </summary>
     Public Shared Sub InsertMitarbeiter(pMitarbeiter As Mitarbeiter)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             ' Reading Value here, before the insert, means a missing entry date throws into the
             ' catch before any row is written.
@@ -272,6 +292,7 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
@@ -281,9 +302,10 @@ Partial Public Class ProjektData
     ''' loop keeps the crew row and the members written before it.
     ''' </summary>
     Public Shared Sub InsertKolonne(pKolonne As Kolonne)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             pKolonne.Bezeichnung = RemoveSonderzeichen(pKolonne.Bezeichnung)
             pKolonne.KurzBezeichnung = RemoveSonderzeichen(pKolonne.KurzBezeichnung)
@@ -310,14 +332,16 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub UpateFahrzeugMaschine(pFahrzeugMaschine As FahrzeugMaschine)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             strSQL = "UPDATE Plan_Fahrzeuge_Maschinen SET Bezeichnung = @Bezeichnung, Anzeigen = '" & IIf(pFahrzeugMaschine.Anzeigen, "true", "false") & "' WHERE FM_Index = @FM_Index"
             Dim SqlComm As SqlCommand = New SqlCommand(strSQL, sqlConn)
@@ -329,6 +353,7 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
@@ -337,11 +362,12 @@ Partial Public Class ProjektData
     ''' The member list is replaced, not merged. Members no longer checked lose their row.
     ''' </summary>
     Public Shared Sub UpateKolonne(pKolonne As Kolonne)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
             Dim strFarbe As String = pKolonne.MediaColor.ToString
 
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             strSQL = "UPDATE Plan_Kolonne SET Bezeichnung = @Bezeichnung, Kurzbezeichnung = @KurzBezeichnung, Farbe = @Farbe WHERE KO_Index = @KO_Index"
             Dim SqlComm As SqlCommand = New SqlCommand(strSQL, sqlConn)
@@ -371,14 +397,16 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
 
     Public Shared Sub UpateProjektArt(pProjektArt As ProjektArt)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             Dim strFarbe As String = pProjektArt.MediaColor.ToString
             strSQL = "UPDATE Projek_Arten SET Bezeichnung = @Bezeichnung, Farbe = @Farbe WHERE PA_Index = @PA_Index"
@@ -392,6 +420,7 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub
@@ -402,9 +431,10 @@ Partial Public Class ProjektData
     ''' clears the column to NULL.
     ''' </summary>
     Public Shared Sub UpdateMitarbeiter(pMitarbeiter As Mitarbeiter)
+        Dim sqlConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim sqlConn As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            sqlConn = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             sqlConn.Open()
             ' Parameters are added while the text is built, and CommandText and Connection are
             ' attached only after the last clause.
@@ -451,6 +481,7 @@ Partial Public Class ProjektData
             sqlConn = Nothing
 
         Catch ex As Exception
+            If sqlConn IsNot Nothing Then sqlConn.Close()
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
         End Try
     End Sub

@@ -852,9 +852,8 @@ Public Class PlanBZPData
       CommandP.ExecuteNonQuery()
 
       ' Projektdaten anlegen
-      Dim arrMitarb As String() = Bauph.MitarbeiterNachkalk.Split(";"c)
-      ' An empty MitarbeiterNachkalk still gives one entry, so one row with an empty Nummer is
-      ' inserted. Nothing throws here, after the phase row has already been written.
+      ' Empty entries are skipped, so an empty or missing MitarbeiterNachkalk inserts no row.
+      Dim arrMitarb As String() = If(Bauph.MitarbeiterNachkalk, "").Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
       For Each strMA In arrMitarb
         Guid = System.Guid.NewGuid
         Dim NewGuid As String = Guid.ToString()
