@@ -30,8 +30,9 @@ Namespace BZPData
 										 Optional pbolSetVorplanungMitarbeiter As Boolean = True,
 										Optional pdsPlanProjektdatenRestore As DataSet = Nothing)
 
+			Dim sqlConnection1 As SqlConnection = Nothing
 			Try
-				Dim sqlConnection1 As SqlConnection = New SqlConnection(connectionString:=AppSettings.ConnectionString_SQLClient)
+				sqlConnection1 = New SqlConnection(connectionString:=AppSettings.ConnectionString_SQLClient)
 				Dim cmd As SqlCommand
 				Dim sqlInsert1, sqlDelete1, sqlInsert2, sqlDelete2 As String
 				Dim boolReparatur As Boolean = pBauphase.Reparatur
@@ -188,6 +189,7 @@ Namespace BZPData
 			Catch Ex As Exception
 				' Each statement commits on its own. After an error the days already written stay
 				' in the table, and the caller only sees the dialog.
+				If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()
 				CdMsgBox.ShowErr(Ex)
 			End Try
 
@@ -216,6 +218,7 @@ Namespace BZPData
 		Public Shared Sub SetDataResourcen(pstrProjektNr As String, pResourcenZuordnungItems As List(Of ResourcenZuordnungItem),
 										   pbolReparatur As Boolean)
 
+			Dim sqlConnection1 As SqlConnection = Nothing
 			Try
 				Dim strInfoMaMehfachVerplanung As String = ""
 				Dim intZ As Integer = 0
@@ -224,7 +227,7 @@ Namespace BZPData
 				' checks see the other projects as they stand.
 				Dim ds As DataSet = PlanBZPData.GetDataProjektDatenZeitraum(strBezMehrfachVerplanung, "", False, Date.MinValue, Date.MinValue, False, True)
 
-				Dim sqlConnection1 As SqlConnection = New SqlConnection(connectionString:=AppSettings.ConnectionString_SQLClient)
+				sqlConnection1 = New SqlConnection(connectionString:=AppSettings.ConnectionString_SQLClient)
 				' All rows of the project with the same Reparatur flag are replaced. Rows with the
 				' other flag are kept.
 				Dim sqlDelete1 As String = "DELETE FROM Plan_ProjektDaten WHERE (PrjNr = @PrjNr AND Reparatur = '" & pbolReparatur.ToString & "')"
@@ -371,6 +374,7 @@ Namespace BZPData
 				End If
 
 			Catch Ex As Exception
+				If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()
 				CdMsgBox.ShowErr(Ex)
 			End Try
 
@@ -426,9 +430,10 @@ Namespace BZPData
 		''' <remarks></remarks>
 		Public Shared Function UpdateProjektImportWinPlanerFahrzeugZuordnung(pstrProtokoll As List(Of String))
 
+			Dim sqlConnection1 As SqlConnection = Nothing
 			Try
 
-				Dim sqlConnection1 As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+				sqlConnection1 = New SqlConnection(AppSettings.ConnectionString_SQLClient)
 				sqlConnection1.Open()
 
 				For Each sitem As String In pstrProtokoll
@@ -460,6 +465,7 @@ Namespace BZPData
 				sqlConnection1 = Nothing
 
 			Catch Ex As Exception
+				If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()
 				CdMsgBox.ShowErr(Ex)
 			End Try
 
@@ -473,9 +479,10 @@ Namespace BZPData
 		''' <remarks></remarks>
 		Public Shared Function UpdateProjektImportWinPlanerMitarbeiterZuordnung(pstrProtokoll As List(Of String))
 
+			Dim sqlConnection1 As SqlConnection = Nothing
 			Try
 
-				Dim sqlConnection1 As SqlConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
+				sqlConnection1 = New SqlConnection(AppSettings.ConnectionString_SQLClient)
 				sqlConnection1.Open()
 
 				For Each sitem As String In pstrProtokoll
@@ -503,6 +510,7 @@ Namespace BZPData
 				sqlConnection1 = Nothing
 
 			Catch Ex As Exception
+				If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()
 				CdMsgBox.ShowErr(Ex)
 			End Try
 
@@ -650,6 +658,7 @@ Namespace BZPData
 				Return dsItems
 
 			Catch Ex As Exception
+				If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()
 				pstrErrorText = Ex.Message
 				Return Nothing
 			End Try
