@@ -18,11 +18,11 @@ Partial Public Class ProjektData
     ''' </summary>
     Public Shared Function GetResourcesMitarbeiterFromNummer(ByVal pstrNummer As String) As Integer
 
-
+        Dim SQLConn As SqlClient.SqlConnection = Nothing
         Try
             Dim strSQL As String = "SELECT * FROM Plan_ProjektDaten WHERE Nummer = @Nummer"
             Dim dsProjekt As New DataSet
-            Dim SQLConn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCmd As New SqlClient.SqlCommand(strSQL, SQLConn)
             ' A Nothing argument becomes an empty string, so rows whose column is NULL never
             ' match.
@@ -39,6 +39,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConn IsNot Nothing Then SQLConn.Dispose()
         End Try
 
     End Function
@@ -51,10 +53,11 @@ Partial Public Class ProjektData
     Public Shared Function GetResourcesFahrzeugeMaschinenFromBZPGUID(ByVal pstrBZPGUID As String) As List(Of Integer)
 
         Dim intTyp As Integer = 0
+        Dim SQLConn As SqlClient.SqlConnection = Nothing
         Try
             Dim strSQL As String = "SELECT * FROM Plan_ProjektDaten WHERE BZPGUID = @BZPGUID AND Typ <> " & intTyp.ToString & " AND PlanerEdit IS NULL"
             Dim dsProjekt As New DataSet
-            Dim SQLConn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCmd As New SqlClient.SqlCommand(strSQL, SQLConn)
             sqlCmd.Parameters.AddWithValue("@BZPGUID", If(pstrBZPGUID, String.Empty))
             Dim dataAdapter As New SqlClient.SqlDataAdapter
@@ -81,6 +84,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConn IsNot Nothing Then SQLConn.Dispose()
         End Try
 
     End Function
@@ -92,11 +97,12 @@ Partial Public Class ProjektData
     Public Shared Function GetResourcesMitarbeiterFromBZPGUID(ByVal pstrBZPGUID As String) As List(Of String)
 
         Dim intTyp As Integer = 0
+        Dim SQLConn As SqlClient.SqlConnection = Nothing
         Try
 
             Dim strSQL As String = "SELECT * FROM Plan_ProjektDaten WHERE BZPGUID = @BZPGUID AND Typ = " & intTyp.ToString & " ORDER BY Datum"
             Dim dsProjekt As New DataSet
-            Dim SQLConn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCmd As New SqlClient.SqlCommand(strSQL, SQLConn)
             sqlCmd.Parameters.AddWithValue("@BZPGUID", If(pstrBZPGUID, String.Empty))
             Dim dataAdapter As New SqlClient.SqlDataAdapter
@@ -111,7 +117,7 @@ Partial Public Class ProjektData
 
             Dim arrPlanMitarbeiter As New List(Of String)
             For Each row As DataRow In dsProjekt.Tables(0).Rows
-                If Not String.IsNullOrEmpty(row("Nummer")) Then
+                If Not IsDBNull(row("Nummer")) AndAlso Not String.IsNullOrEmpty(row("Nummer")) Then
                     arrPlanMitarbeiter.Add(row("Nummer"))
                 End If
             Next
@@ -120,6 +126,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConn IsNot Nothing Then SQLConn.Dispose()
         End Try
 
     End Function
@@ -129,9 +137,10 @@ Partial Public Class ProjektData
     ''' with no free placeholder on their date change nothing and raise no error.
     ''' </summary>
     Public Shared Function RestoreProjektdatenFromBZPGUID(ByVal pstrBZPGUID As String, ByVal pdsRestorePlanProjekdaten As DataSet) As Boolean
+        Dim instance As SqlConnection = Nothing
         Try
 
-            Dim instance As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            instance = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCmd As SqlCommand
             Dim sqlCmdText As String
             Dim rows As Integer = 0
@@ -181,6 +190,8 @@ Partial Public Class ProjektData
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             Return False
+        Finally
+            If instance IsNot Nothing Then instance.Dispose()
         End Try
     End Function
 
@@ -189,13 +200,14 @@ Partial Public Class ProjektData
     ''' member per placeholder and day, in the order of AppSettings.KolonnenMitarbeiter.
     ''' </summary>
     Public Shared Function RestoreKolonneMitarbeiterAfterChanged(ByVal pbpSelected As CommonPlanBZP.DataObjects.Bauphase) As Boolean
+        Dim instance As SqlConnection = Nothing
         Try
 
             ' Kolonenmidt finden
             Dim ko_Index As Integer = pbpSelected.KO_Index
             Dim strBZPGUID As String = pbpSelected.BZPGUID
 
-            Dim instance As New SqlConnection(AppSettings.ConnectionString_SQLClient)
+            instance = New SqlConnection(AppSettings.ConnectionString_SQLClient)
             instance.Open()
 
             ' Kolonnenmitarbeiter aus der entsprechenden Kolonne abrufen
@@ -265,11 +277,14 @@ Partial Public Class ProjektData
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             Return False
+        Finally
+            If instance IsNot Nothing Then instance.Dispose()
         End Try
     End Function
 
     Public Shared Function GetProjektdatenFromBZPGUID(ByVal pstrBZPGUID As String, Optional ByVal pbolVorplanung As Boolean = False) As DataSet
         Dim intTyp As Integer = 0
+        Dim SQLConn As SqlClient.SqlConnection = Nothing
         Try
             Dim strSQL As String = "SELECT * FROM Plan_ProjektDaten WHERE BZPGUID = @BZPGUID AND Typ = " & intTyp.ToString
             ' '9999' placeholder rows are returned only for pre-planning.
@@ -279,7 +294,7 @@ Partial Public Class ProjektData
             ' Sortierung nach Datum, damit beim Runterrechnen immer die Anz. Tage richtig festgestellt werden kann
             strSQL &= " ORDER BY Datum"
             Dim dsProjekt As New DataSet
-            Dim SQLConn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             Dim sqlCmd As New SqlClient.SqlCommand(strSQL, SQLConn)
             sqlCmd.Parameters.AddWithValue("@BZPGUID", If(pstrBZPGUID, String.Empty))
             Dim dataAdapter As New SqlClient.SqlDataAdapter
@@ -295,6 +310,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConn IsNot Nothing Then SQLConn.Dispose()
         End Try
 
     End Function
@@ -302,9 +319,10 @@ Partial Public Class ProjektData
 #End Region
 
     Public Shared Sub CheckProjekteSchlussRechnung(ByRef ProjekteToCheck As List(Of DataObjects.ProjektAuswahl))
+        Dim SQLConn As SqlClient.SqlConnection = Nothing
         Try
             Dim dsProjektStatus As New DataSet
-            Dim SQLConn As New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
+            SQLConn = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
             ' All project statuses are loaded once and then matched in memory for every project.
             Dim sqlCmd As New SqlClient.SqlCommand("SELECT PrjNr, Status FROM Projek_Vormaske", SQLConn)
             Dim dataAdapter As New SqlClient.SqlDataAdapter
@@ -329,7 +347,7 @@ Partial Public Class ProjektData
                     projekt.SelectAll = "kein Velvelor-Projekt."
                 Else
                     ' If the Status is empty, Aktiviert keeps whatever value the caller set.
-                    If Not String.IsNullOrEmpty(PrjStat(0)("Status")) Then
+                    If Not IsDBNull(PrjStat(0)("Status")) AndAlso Not String.IsNullOrEmpty(PrjStat(0)("Status")) Then
                         Dim strStatus As String = CStr(PrjStat(0)("Status"))
                         If Not String.IsNullOrEmpty(strStatus) Then
                             If strStatus.Contains("|") Then
@@ -355,6 +373,8 @@ Partial Public Class ProjektData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+        Finally
+            If SQLConn IsNot Nothing Then SQLConn.Dispose()
         End Try
     End Sub
 
@@ -406,7 +426,7 @@ Partial Public Class ProjektData
 
             ' Check Mitarbeiter
             For Each ro As DataRow In dsPlan_Projektdaten.Tables(0).Rows
-                Dim strNummer As String = CStr(ro("Nummer"))
+                Dim strNummer As String = If(IsDBNull(ro("Nummer")), String.Empty, CStr(ro("Nummer")))
 
                 ' '9999' is the placeholder number and is never treated as invalid.
                 If Not String.IsNullOrEmpty(strNummer) AndAlso strNummer <> "9999" Then
@@ -541,9 +561,9 @@ Partial Public Class ProjektData
 
     Public Shared Function ConvertDateForSQL(ByVal pdatConvert As Date) As String
         Try
-            ' Gives day/month/year with no leading zeros, so day 5 of month 3 becomes "#5/3/"
+            ' Gives month/day/year with no leading zeros, so day 5 of month 3 becomes "#3/5/"
             ' followed by the year and "#". After an error it returns Nothing.
-            Return "#" & DatePart(DateInterval.Day, pdatConvert).ToString & "/" & DatePart(DateInterval.Month, pdatConvert).ToString & "/" & DatePart(DateInterval.Year, pdatConvert).ToString & "#"
+            Return "#" & DatePart(DateInterval.Month, pdatConvert).ToString & "/" & DatePart(DateInterval.Day, pdatConvert).ToString & "/" & DatePart(DateInterval.Year, pdatConvert).ToString & "#"
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
