@@ -154,9 +154,10 @@ Partial Public Class BauphaseDetail
                 ' skips every write below, but the dialog still closes, with HasChanges False.
                 If _InsertNew = True Then
                     If isChanged = True Then
+                        Dim checkBeginn As Date = CDate(If(raddtpBeginn.SelectedDate, _BauPhase.Beginn))
                         If Not BZPData.ProjektData.BauphaseChanged(_BauPhase,
-                                                                   raddtpBeginn.DisplayDate,
-                                                                   DateTimeFunctions.DateBauphaseEnde(raddtpBeginn.DisplayDate, radnumDauer.Value, _BauPhase.SamstagArbeit)) Then
+                                                                   checkBeginn,
+                                                                   DateTimeFunctions.DateBauphaseEnde(checkBeginn, radnumDauer.Value, _BauPhase.SamstagArbeit)) Then
                             HaveChanges = False
                             _HasChanges = False
                         End If
