@@ -180,9 +180,9 @@ Partial Public Class BauphaseSplit
 
                 '----> get new BauphasenID
                 Dim lngneuBauphasenID As Integer = 0
-                ' The new number is one above the highest among entries sharing pBauphase's URL,
-                ' or 1 if none do.
-                Dim lstTmp As List(Of CommonPlanBZP.DataObjects.Bauphase) = ProjektÜbersichtBauphasen.FindAll(Function(bp) bp.URL = pBauphase.URL)
+                ' The new number is one above the highest among entries sharing pBauphase's
+                ' project and Reparatur flag, or 1 if none do.
+                Dim lstTmp As List(Of CommonPlanBZP.DataObjects.Bauphase) = ProjektÜbersichtBauphasen.FindAll(Function(bp) bp.PrjNr = pBauphase.PrjNr AndAlso bp.Reparatur = pBauphase.Reparatur)
                 For Each bptmp As CommonPlanBZP.DataObjects.Bauphase In lstTmp
                     If bptmp.Bauphase > lngneuBauphasenID Then lngneuBauphasenID = bptmp.Bauphase
                 Next
@@ -254,6 +254,7 @@ Partial Public Class BauphaseSplit
             Loop
             '-------> update Saftblatt bis Unterbrechung Ende 1. Teil
             _BauPhase.Dauer = lngNewDauer
+            _BauPhase.Ende = DateTimeFunctions.DateBauphaseEnde(_BauPhase.Beginn, lngNewDauer, _BauPhase.SamstagArbeit)
             Dim strUnterbGUID As String = ""
             If String.IsNullOrEmpty(_BauPhase.UnterbrechungGUID) Then
                 strUnterbGUID = Guid.NewGuid.ToString
@@ -289,6 +290,7 @@ Partial Public Class BauphaseSplit
             ' calendar days, then moved from Saturday or Sunday to Monday; e.g. Monday + 2 + 1
             ' gives Thursday. The second part takes the remaining days, e.g. 10 - 2 = 8.
             newBauphase.Dauer = lngDauer - lngNewDauer
+            newBauphase.SamstagArbeit = _BauPhase.SamstagArbeit
             newBauphase.Ende = DateTimeFunctions.DateBauphaseEnde(datTmp, newBauphase.Dauer, newBauphase.SamstagArbeit)
             ' _BauPhase.Bezeichnung already carries the "-1" suffix here, so the note and the
             ' predecessor name point to the first part.
@@ -328,7 +330,8 @@ Partial Public Class BauphaseSplit
             Next
 
         Catch ex As Exception
-            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            ' The OK handler shows the error and keeps the dialog open, so HasChanges stays False.
+            Throw
         End Try
     End Sub
 
