@@ -9,7 +9,7 @@ Public Class FileHelper
 
   Public Shared Function AppendAllLines(filePath As String, lines As List(Of String)) As Boolean
     Try
-      Dim strTextBlock As String = String.Join(vbNewLine, lines.ToArray())
+      Dim strTextBlock As String = String.Join("", lines.ConvertAll(Function(l) l & vbNewLine).ToArray())
       System.IO.File.AppendAllText(filePath, strTextBlock)
       Return True
     Catch ex As Exception
@@ -126,10 +126,10 @@ Public Class FileHelper
       For Each folderPath As String In listFolderPaths
         Dim lastAccessDate As Date = Directory.GetLastWriteTime(folderPath)
         If lastAccessDate < minFolderAccessDate Then
-          FileHelper.SetFileAttributeReadOnly(folderPath, False)
-          Dim listFilePaths As IEnumerable(Of String) = Directory.EnumerateFiles(folderPath)
+          FileHelper.ClearReadOnlyAttribute(folderPath)
+          Dim listFilePaths As IEnumerable(Of String) = Directory.EnumerateFileSystemEntries(folderPath, "*", SearchOption.AllDirectories)
           For Each filePath As String In listFilePaths
-            FileHelper.SetFileAttributeReadOnly(filePath, False)
+            FileHelper.ClearReadOnlyAttribute(filePath)
           Next
           If Not FileHelper.DeleteDirectory(folderPath, True) Then strUnableToDeleteFolders &= folderPath & "|"
         End If
@@ -324,6 +324,13 @@ Public Class FileHelper
       Return False
     End Try
   End Function
+
+  Private Shared Sub ClearReadOnlyAttribute(ByVal path As String)
+    Try
+      File.SetAttributes(path, File.GetAttributes(path) And Not FileAttributes.ReadOnly)
+    Catch ex As Exception
+    End Try
+  End Sub
 
 End Class
 
