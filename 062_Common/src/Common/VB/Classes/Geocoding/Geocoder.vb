@@ -35,7 +35,7 @@ Namespace Common.VB.Classes.Geocoding
             Dim filtered As List(Of GoogleAddress) = addresses.OfType(Of GoogleAddress).ToList
             ' This is lazy: the country check runs when the caller enumerates the result.
             addresses = filtered.Where(
-                Function(adr) _validCountries.Contains(adr(GoogleAddressType.Country).ShortName))
+                Function(adr) _validCountries.Contains(adr(GoogleAddressType.Country)?.ShortName))
             Return addresses
         End Function
 

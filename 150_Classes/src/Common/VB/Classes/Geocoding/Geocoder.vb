@@ -23,7 +23,7 @@ Public Class Geocoder
         Dim googleAddresses = addresses.OfType(Of Global.Geocoding.Google.GoogleAddress)().ToList()
         ' Where is lazy, so the country check runs only when the caller enumerates the copied
         ' list.
-        addresses = googleAddresses.Where(Function(adr) _validCountries.Contains(adr(Global.Geocoding.Google.GoogleAddressType.Country).ShortName))
+        addresses = googleAddresses.Where(Function(adr) _validCountries.Contains(adr(Global.Geocoding.Google.GoogleAddressType.Country)?.ShortName))
         Return addresses
     End Function
     Public Async Function GeocodeAsync(address As String) As Task(Of IEnumerable(Of Global.Geocoding.Address)) Implements Global.Geocoding.IGeocoder.GeocodeAsync
