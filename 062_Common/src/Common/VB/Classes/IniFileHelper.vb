@@ -123,9 +123,11 @@ Public Class IniFileHelper
           Dim idxGleichheit = strEintrag.IndexOf("=")
           If idxGleichheit >= 0 Then
             ' Mid is 1-based. For "Key=Val", idxGleichheit is 3, Left gives "Key" and Mid(…, 5)
-            ' gives "Val". A key that appears twice makes Add throw, so the catch returns an empty
-            ' dictionary.
-            dic.Add(Left(strEintrag, idxGleichheit), Mid(strEintrag, idxGleichheit + 2))
+            ' gives "Val". For a key that appears twice, the first occurrence is kept.
+            Dim strSchluessel = Left(strEintrag, idxGleichheit)
+            If Not dic.ContainsKey(strSchluessel) Then
+              dic.Add(strSchluessel, Mid(strEintrag, idxGleichheit + 2))
+            End If
           End If
         Next
       End If
