@@ -303,6 +303,7 @@ Public Class PathHelper
       If (result = DialogResult.OK) Then
          strResult = ofdLoad.FileNames()
       End If
+      ofdLoad.Dispose()
       Return strResult
    End Function
 
@@ -349,6 +350,7 @@ Public Class PathHelper
       If result = DialogResult.OK Then
          strResult = fbdLoad.SelectedPath()
       End If
+      fbdLoad.Dispose()
       Return strResult
    End Function
 
@@ -414,6 +416,7 @@ Public Class PathHelper
       If (result = DialogResult.OK) Then
          strResult = sfdSave.FileName()
       End If
+      sfdSave.Dispose()
       Return strResult
    End Function
 

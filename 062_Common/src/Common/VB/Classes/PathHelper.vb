@@ -284,14 +284,17 @@ Namespace Common.VB.Classes
 			insScope.Options.Impersonation = Management.ImpersonationLevel.Impersonate
 			insScope.Options.EnablePrivileges = True
 
-			Dim insSearch As New Management.ManagementObjectSearcher(insScope, query)
+			Using insSearch As New Management.ManagementObjectSearcher(insScope, query)
+			Using colResults As Management.ManagementObjectCollection = insSearch.Get
 
-			For Each objManagement As Management.ManagementObject In insSearch.Get
+			For Each objManagement As Management.ManagementObject In colResults
 
 				' Keys use the default comparer, so lookups are case-sensitive: "z:" does not find
 				' "Z:".
 				dictMappings.Add(objManagement.Item("DeviceID").ToString, objManagement.Item("ProviderName").ToString)
 			Next
+			End Using
+			End Using
 
 			dictResult = dictMappings
 			Return dictResult
@@ -525,7 +528,7 @@ Namespace Common.VB.Classes
 			' Cancelling returns this empty array, never Nothing.
 			Dim strResult(-1) As String
 
-			Dim dlgBrowser As New Windows.Forms.OpenFileDialog
+			Using dlgBrowser As New Windows.Forms.OpenFileDialog
 
 			With dlgBrowser
 
@@ -557,6 +560,7 @@ Namespace Common.VB.Classes
 
 				End If
 			End With
+			End Using
 
 			Return strResult
 
@@ -606,7 +610,7 @@ Namespace Common.VB.Classes
 			' Cancelling returns "".
 			Dim strResult As String = ""
 
-			Dim dlgBrowser As New Windows.Forms.FolderBrowserDialog
+			Using dlgBrowser As New Windows.Forms.FolderBrowserDialog
 
 			With dlgBrowser
 
@@ -635,6 +639,7 @@ Namespace Common.VB.Classes
 
 				End If
 			End With
+			End Using
 
 
 			Return strResult
@@ -730,7 +735,7 @@ Namespace Common.VB.Classes
 			' Cancelling returns "".
 			Dim strResult As String = ""
 
-			Dim dlgBrowser As New Windows.Forms.SaveFileDialog
+			Using dlgBrowser As New Windows.Forms.SaveFileDialog
 
 			With dlgBrowser
 
@@ -762,6 +767,7 @@ Namespace Common.VB.Classes
 
 				End If
 			End With
+			End Using
 
 
 			Return strResult
