@@ -205,7 +205,7 @@ Public Class RadGridViewViewState
             Else
                 ' The direction is stored as the integer value of ListSortDirection: 0 ascending,
                 ' 1 descending.
-                ColumnSettings(intReihe).SortDirection = CInt(CType(view.SortDescriptors, Collection(Of ISortDescriptor))( _
+                ColumnSettings(intReihe).SortDirection = CInt(CType(view.SortDescriptors, Global.System.Collections.IEnumerable).OfType(Of ColumnSortDescriptor)().ElementAt( _
                                                                                ColumnSettings(intReihe). _
                                                                                    SortOrder).SortDirection)
             End If

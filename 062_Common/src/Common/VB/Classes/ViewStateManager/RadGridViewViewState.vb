@@ -249,10 +249,10 @@ Namespace Common.VB.Classes.ViewStateManager
                 Else
                     ' ListSortDirection gives 0 for Ascending and 1 for Descending, the values
                     ' MapToView casts back.
-                    ColumnSettings(iOrd).SortDirection = CType(GridView.SortDescriptors(ColumnSettings(iOrd).SortOrder).SortDirection, Integer)
+                    ColumnSettings(iOrd).SortDirection = CType(GridView.SortDescriptors.OfType(Of ColumnSortDescriptor).ElementAt(ColumnSettings(iOrd).SortOrder).SortDirection, Integer)
                 End If
                 For iGrpDesc = 0 To GridView.GroupDescriptors.OfType(Of ColumnGroupDescriptor).Count - 1
-                    Dim cgd = DirectCast(GridView.GroupDescriptors(iGrpDesc), ColumnGroupDescriptor)
+                    Dim cgd = GridView.GroupDescriptors.OfType(Of ColumnGroupDescriptor).ElementAt(iGrpDesc)
                     ' Group columns are matched by header text, not by reference, so columns that
                     ' share a header all get the same group order.
                     If cgd.Column.Header.ToString = gridViewColumns(iOrd).Header.ToString Then
@@ -331,6 +331,7 @@ Namespace Common.VB.Classes.ViewStateManager
                     GridView.GroupDescriptors.Clear()
                 End If
                 For Each cSet As ColumnSetting In cSetList
+                    If cSet.ColumnIndex >= GridView.Columns.Count Then Continue For
                     Dim Col As GridViewColumn = GridView.Columns(cSet.ColumnIndex)
                     Dim sortDir As System.ComponentModel.ListSortDirection
                     ' Any value other than 0 or 1, such as the -1 that MapFromView stores for an
@@ -393,13 +394,13 @@ Namespace Common.VB.Classes.ViewStateManager
                 RegData.Add(GotData)
 
                 GotData = ""
-                If IsColSortEnabled Then
+                If IsGroupPanelSaveEnabled Then
                     GotData = String.Join(" ", ColumnSettings.Select(Function(cs) cs.ColumnGroupDescriptorOrder.ToString))
                 End If
                 RegData.Add(GotData)
 
                 GotData = ""
-                If IsColSortEnabled Then
+                If IsGroupPanelSaveEnabled Then
                     GotData = String.Join(" ", ColumnSettings.Select(Function(cs) cs.ColumnGroupDescriptorSortDirection.ToString))
                 End If
                 RegData.Add(GotData)
