@@ -46,8 +46,8 @@ Namespace Common.VB.Classes.WeatherForecast
             Try
                 Dim strIconUri = String.Format("pack://application:,,,/{0}/{1}.png", _WeatherIconsFolderPath, pstrIconId)
                 Dim resInfo = System.Windows.Application.GetResourceStream(New Uri(strIconUri))
-                Using ms As New MemoryStream()
-                    resInfo.Stream.CopyTo(ms)
+                Using resStream = resInfo.Stream, ms As New MemoryStream()
+                    resStream.CopyTo(ms)
                     Return ms.ToArray()
                 End Using
             Catch ex As Exception
@@ -78,7 +78,7 @@ Namespace Common.VB.Classes.WeatherForecast
             }
 
             Try
-                Dim wClient = New WebClient() With {.Encoding = Encoding.UTF8}
+                Using wClient = New WebClient() With {.Encoding = Encoding.UTF8}
 
                 ' ToString uses the current culture, so a decimal comma is turned into a dot, e.g.
                 ' "48,137" and "11,575" become "48.137 11.575".
@@ -208,6 +208,7 @@ Namespace Common.VB.Classes.WeatherForecast
                 retValue.WeatherInfos = lstWeatherInfos
 
                 Return retValue
+                End Using
 
             Catch ex As Exception
                 ' The URL is appended, and it is empty if the exception came before the URL was

@@ -37,8 +37,8 @@ Namespace Common.VB.Classes.WeatherForecast
                 '"pack://application:,,,/[ASSEMBLY NAME];component/[PATH TO RESOURCES]",
                 '(ASSEMBLY NAME) + ";component" + (PATH TO RESOURCES) + (RESOURCE NAME)
 
-                Using _MS As New MemoryStream()
-                    _resStrInfo.Stream.CopyTo(_MS)
+                Using _resStream = _resStrInfo.Stream, _MS As New MemoryStream()
+                    _resStream.CopyTo(_MS)
                     Return _MS.ToArray()
                 End Using
             Catch ex As Exception
