@@ -252,6 +252,7 @@ Public Class FindListUserControlViewModel
 			_Items = value
 			' Dropping the view makes ItemsQCV build a new one over the new items on next access.
 			_ItemsQCV = Nothing
+			_TextSearchFilterDescriptor = Nothing
 			_SelectedItem = Nothing
 			OnPropertyChanged(ItemsPropertyName)
 			OnPropertyChanged(IsTextSearchLockedPropertyName)
