@@ -23,6 +23,8 @@ Public Class DragDropDataConverter
             If state.DestinationSlots.Count > 0 Then
                 state.DestinationSlots(0).Start = New Date(DatePart(DateInterval.Year, state.DestinationSlots(0).Start), DatePart(DateInterval.Month, state.DestinationSlots(0).Start), DatePart(DateInterval.Day, state.DestinationSlots(0).Start), 0, 0, 0)
                 state.DestinationSlots(0).[End] = DateAdd(DateInterval.Day, 1, state.DestinationSlots(0).Start)
+            Else
+                Return False
             End If
 
             Dim objApp As Appointment = CType(CType(state.DestinationSlots(0), Telerik.Windows.Controls.ScheduleView.DragDropSlot).Appointment, Appointment)
