@@ -51,7 +51,7 @@ Public Class CustomDragDropBehavior
                 ' cannot make a later in-schedule move look like a grid drop.
                 AppSettings.DropEventFromDataGrid = False
 
-                If Not IsNothing(Main.DropFahrzeugMaschine) And DirectCast(My.Application.MainWindow, Main).radtabitmFahrzeuge.IsSelected Or DirectCast(My.Application.MainWindow, Main).radtabitmGeräte.IsSelected Then
+                If Not IsNothing(Main.DropFahrzeugMaschine) And (DirectCast(My.Application.MainWindow, Main).radtabitmFahrzeuge.IsSelected Or DirectCast(My.Application.MainWindow, Main).radtabitmGeräte.IsSelected) Then
                     lngProjektart = 1
                 ElseIf Not IsNothing(Main.DropProjektArt) And DirectCast(My.Application.MainWindow, Main).radtabitmProjektarten.IsSelected Then
                     lngProjektart = 2
