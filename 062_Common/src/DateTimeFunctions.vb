@@ -18,7 +18,7 @@ Public Class DateTimeFunctions
 				' The weekend handling depends on the weekday of the start date, not of the
 				' current date. A weekday start skips Saturday (unless Saturday work is wanted)
 				' and Sunday.
-				If Weekday(pdatBeginn) <> vbSaturday AndAlso Not Weekday(pdatBeginn) = vbSaturday Then
+				If Weekday(pdatBeginn) <> vbSaturday AndAlso Not Weekday(pdatBeginn) = vbSunday Then
 					If Weekday(lDatBauphaseEnde) = vbSaturday Then
 						If pbolSamstagArbeit Then
 						Else
