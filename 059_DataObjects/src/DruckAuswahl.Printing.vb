@@ -302,6 +302,7 @@ Partial Public Class DruckAuswahl
                         End If
                         Me.Cursor = Nothing
                         .Show()
+                        Try
                         If AuswertungFehlzeitenJahresübersicht.DataSource.Count > 0 Then
                             Dim reportHeader As String = "Fehlzeiten-Jahresübersicht " & selectedJahr.ToString() & " für: " & CType(radcboMitarbeiter.SelectedItem, DataObjectMitarbeiter).Name1
                             If StdPrjIndexChanged = 0 Then
@@ -320,7 +321,9 @@ Partial Public Class DruckAuswahl
                             frmAbwesenheitJahresübersicht.LayoutRoot.ExportToImage(pngFilePath, New System.Windows.Media.Imaging.JpegBitmapEncoder())
                             XML.WriteXMLFile_AbwesenheitJahresübersicht(xmlFileName, pngFilePath, reportHeader)
                         End If
+                        Finally
                         .Close()
+                        End Try
                         ' With no data the branch ends here, so WinReport is not started.
                         If AuswertungFehlzeitenJahresübersicht.DataSource.Count = 0 Then Return
                     End With

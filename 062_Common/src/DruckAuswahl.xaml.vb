@@ -126,6 +126,7 @@ Public Class DruckAuswahl
                         CType(My.Application.MainWindow, Main).Kolonnenplanung.grdcolPrjAuswahl.Width = New GridLength(0)
                     End If
 
+                    Try
                     For i = 0 To intPrintSeiten - 1
                         ' The type is removed, refilled and added again instead of only editing
                         ' its Resources. Remove and Add on the ObservableCollection raise
@@ -164,6 +165,7 @@ Public Class DruckAuswahl
                         grdPrintFrame.ExportToImage(strPngPfad, New JpegBitmapEncoder())
                         lstPngPfad.Add(strPngPfad)
                     Next
+                    Finally
                     ' The width is restored only when a non-zero width was saved.
                     If AppSettings.EinstellungenFirma.AnsichtDefaultEnum = XBZPEinstellungen.EnumPlanungsAnsicht.Kolonnenplanung AndAlso dblPrjAuswahlWidth > 0 Then
                         'Originalzustand wieder herstellen
@@ -188,6 +190,8 @@ Public Class DruckAuswahl
                         CType(My.Application.MainWindow, Main).Kolonnenplanung.grdKolonnenplanung.UpdateLayout()
                     End If
 
+
+                    End Try
 
                     ' Enum value 0 gives "Projektübersicht" and any other value gives
                     ' "Kolonnenübersicht". The end date is the start plus VisibleDays - 1. For
@@ -225,6 +229,7 @@ Public Class DruckAuswahl
                         End If
 
                         .Show()
+                        Try
 
                         ' Images and XML are written only when data exists. With no data the
                         ' window is closed and the sub exits, so WinReport is not started.
@@ -236,7 +241,9 @@ Public Class DruckAuswahl
                             XMLData.WriteXMLFile_Auslastung(strExportXMLFileName, strExportImageFileName)
                         End If
 
+                        Finally
                         .Close()
+                        End Try
                         If AuswertungAuslastung.DataSource.Count = 0 Then Exit Sub
                     End With
 
