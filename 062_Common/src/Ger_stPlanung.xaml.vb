@@ -144,15 +144,11 @@ Public Class GerüstPlanung
                     datNewGerüstStichtag = DateAdd(DateInterval.Day, 1, datNewGerüstStichtag)
                     i += 1
 
-                    ' With Sunday as the first day, 7 is Saturday and jumps to Monday. 1 is Sunday
-                    ' and moves one day.
-                    If Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = 7 Then
-                        datNewGerüstStichtag = DateAdd(DateInterval.Day, 2, datNewGerüstStichtag)
-                    ElseIf Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = 1 Then
+                    ' With Sunday as the first day, 7 is Saturday and 1 is Sunday. Saturdays,
+                    ' Sundays and holidays are skipped until a working day is reached.
+                    While Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = 7 OrElse Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = 1 OrElse PlanBZPData.IsFeiertag(datNewGerüstStichtag)
                         datNewGerüstStichtag = DateAdd(DateInterval.Day, 1, datNewGerüstStichtag)
-                    ElseIf PlanBZPData.IsFeiertag(datNewGerüstStichtag) Then
-                        datNewGerüstStichtag = DateAdd(DateInterval.Day, 1, datNewGerüstStichtag)
-                    End If
+                    End While
                 End While
                 If MessageBox.Show("Bauphase: " & úrsprünglicheBauphase.URL & " bis: " & datNewGerüstStichtag.ToString("dd.MM.yyyy") & " verlängern?", "Projekt: " & úrsprünglicheBauphase.PrjNr & " (" & úrsprünglicheBauphase.URL & ")", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                     úrsprünglicheBauphase.GerüstStichtag = datNewGerüstStichtag
@@ -225,11 +221,11 @@ Public Class GerüstPlanung
 
                         If Not IsNothing(TmpBauphase) Then
                             TmpBauphase.GerüstStichtag = úrsprünglicheBauphase.GerüstStichtag
+                            ' Books from the day after the date shown when the drop-down opened up to
+                            ' the picked date.
+                            ProjektData.InsertResourcen(TmpBauphase, DateAdd(DateInterval.Day, 1, _datGerüstStichtagBefore), datNewGerüstStichtag, "")
+                            Refresh = True
                         End If
-                        ' Books from the day after the date shown when the drop-down opened up to
-                        ' the picked date.
-                        ProjektData.InsertResourcen(TmpBauphase, DateAdd(DateInterval.Day, 1, _datGerüstStichtagBefore), datNewGerüstStichtag, "")
-                        Refresh = True
                     End If
 
                 End If
