@@ -218,6 +218,23 @@ namespace CS.Tests.WinPlanerTests
             Assert.Empty(ProjektData.GetDataLohnwerteKomfort("1001", Tag, Tag, "104", ref fehler));
         }
 
+        [Fact]
+        public void Hours_saved_on_the_repair_order_of_a_project_leave_the_hours_of_the_project_on_that_day()
+        {
+            // Huber on project 1001 and on its repair order 1001 the same day: 7.5 hours on the one, 2 on the other
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Reihenfolge) VALUES ('10', 'Lohn', 1)");
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            DataObjectProjekt Projekt(bool reparatur, double stunden) => new DataObjectProjekt { PrjNr = "1001", Reparatur = reparatur,
+                ItemsSource = new List<DataObjectProjektPosition> { new DataObjectProjektPosition { Typ = 0, Nummer = "104", VM = true, NM = true,
+                    StdLohnart = new List<DataObjectLohnart> { new DataObjectLohnart { RecordNr = Planer.Lohnarten.Single().RecordNr, Stunden = stunden } } } } };
+            Planer.Projekte = new List<DataObjectProjekt> { Projekt(false, 7.5), Projekt(true, 2) };
+            // the hours dialog's OK on each of the two tiles (ProjektStdErfassung)
+            ProjektData.SetDataProjektLohnwerte("1001", false, Tag);
+            ProjektData.SetDataProjektLohnwerte("1001", true, Tag);
+            Assert.Equal(7.5, Convert.ToDouble(Scalar("SELECT SUM(Stunden_1) FROM Nachka_Lohnwerte WHERE Reparatur = 0")));
+            Assert.Equal(2.0, Convert.ToDouble(Scalar("SELECT SUM(Stunden_1) FROM Nachka_Lohnwerte WHERE Reparatur = 1")));
+        }
+
         // the preset (Vorbelegung) of the winter: 8 hours on weekdays, booked to wage type 10
         static void PresetHours()
         {
