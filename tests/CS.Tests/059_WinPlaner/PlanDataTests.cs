@@ -235,6 +235,21 @@ namespace CS.Tests.WinPlanerTests
             Assert.Equal(2.0, Convert.ToDouble(Scalar("SELECT SUM(Stunden_1) FROM Nachka_Lohnwerte WHERE Reparatur = 1")));
         }
 
+        [Fact]
+        public void The_monthly_work_time_record_shows_the_vacation_day_of_an_employee()
+        {
+            var err = "";
+            Planer.ProjektListStandard = ProjektData.GetDataProjektAuswahlStandard(ref err);
+            Planer.Feiertage = new List<CommonPlanBZP.DataObjects.DataObjectFeiertag>();
+            Planer.Lohnarten = ProjektData.GetDataLohnarten();
+            // Huber worked 8 hours on Tuesday 10.03.2026 and is on vacation on Friday 13.03.
+            Execute("INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, Reparatur, LohnartRecNr_1, Stunden_1, Stunden_2, Stunden_3, Stunden_4, " +
+                "Stunden_5, Stunden_6, Stunden_7, Stunden_8, Stunden_9, Stunden_10) VALUES ('10.03.2026', '1001', 1, 0, 1, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0)");
+            ProjektData.InsertFehlzeitMitarbeiter(new DataObjectProjektStandard { StdPrjIndex = 1001 }, new DateTime(2026, 3, 13), new DateTime(2026, 3, 13), "104", "", false);
+            var tag = Assert.Single(ProjektData.GetDataReportDokumentationArbeitszeit(new DateTime(2026, 3, 1), null), t => t.Tag == 13);
+            Assert.Equal("URL", tag.StdPrj);
+        }
+
         // the preset (Vorbelegung) of the winter: 8 hours on weekdays, booked to wage type 10
         static void PresetHours()
         {
