@@ -1,6 +1,7 @@
 // WinBZP (062): the phases of a project as the planner saves them (ProjektData.SetDataProjekt rewrites
 // Plan_BZP_Bauphasen and the daily rows from AppSettings.ProjektÜbersichtBauphasen), deleted (the list entry and its
-// resources, then saved), and the VelveLor import's phases (positions summed per phase), on the SQL Server stand-in.
+// resources, then saved), the VelveLor import's phases (positions summed per phase) and the supplement (Nachtrag) keys
+// still without a phase, on the SQL Server stand-in.
 // The split lives in the BauphaseSplit window, which Mono can't load (WPF). 062 is referenced under an alias.
 extern alias WinBZP;
 using System;
@@ -82,6 +83,14 @@ namespace CS.Tests.WinBZPTests
         static Bauphase Phase(string prjNr, int nr, string bez, int dauer) =>
             new Bauphase { PrjNr = prjNr, Bauphase = nr, Bezeichnung = bez, Beginn = Montag, Dauer = dauer, MitarbeiterAnzahl = 2, Aufwand = 2 * dauer,
                            URL = Guid.NewGuid().ToString(), MitarbeiterNachkalk = "", Bemerkung = "", UnterbrechungGUID = "" };
+
+        [Fact]
+        public void A_supplement_key_within_a_longer_recorded_key_is_still_open()
+        {
+            Execute("INSERT INTO Plan_BZP_Projekte (PrjNr, PrjBezeichnung, Aktiviert, Reparatur, NachtragSchlüssel) VALUES ('3001', 'Neubau', 1, 0, 'N10;N2')");
+            var offen = ProjektData.CheckNachtrag(false, "3001", new List<string> { "N1", "N2" });
+            Assert.Equal(new[] { "N1" }, offen);
+        }
 
         [Fact]
         public void VelveLor_positions_are_summed_per_phase_for_the_import()
