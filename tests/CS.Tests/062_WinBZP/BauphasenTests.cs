@@ -1,7 +1,7 @@
 // WinBZP (062): the phases of a project as the planner saves them (ProjektData.SetDataProjekt rewrites
 // Plan_BZP_Bauphasen and the daily rows from AppSettings.ProjektÜbersichtBauphasen), deleted (the list entry and its
-// resources, then saved), the VelveLor import's phases (positions summed per phase) and the supplement (Nachtrag) keys
-// still without a phase, on the SQL Server stand-in.
+// resources, then saved), the VelveLor import's phases (positions summed per phase), the supplement (Nachtrag) keys
+// still without a phase and the final-invoice check of the projects' status, on the SQL Server stand-in.
 // The split lives in the BauphaseSplit window, which Mono can't load (WPF). 062 is referenced under an alias.
 extern alias WinBZP;
 using System;
@@ -108,6 +108,17 @@ namespace CS.Tests.WinBZPTests
             Assert.Equal(3, positionen[0].Dauer);          // 5 days for 2 persons, rounded up
             Assert.Equal("01.01;01.02", positionen[0].Positionen);
             Assert.Equal(new[] { "N1" }, nachtraege);
+        }
+
+        [Fact]
+        public void Final_invoice_check_keeps_going_past_a_project_without_status()
+        {
+            Execute("INSERT INTO Projek_Vormaske (PrjNr, Status) VALUES ('3001', NULL)");
+            Execute("INSERT INTO Projek_Vormaske (PrjNr, Status) VALUES ('3002', 'Schlußrechnung gedruckt|12.03.2026')");
+            Execute("INSERT INTO Projek_Vormaske (PrjNr, Status) VALUES ('3003', 'offen')");
+            var projekte = new[] { "3001", "3002", "3003" }.Select(nr => new WinBZP::DataObjects.ProjektAuswahl { PrjNr = nr }).ToList();
+            ProjektData.CheckProjekteSchlussRechnung(ref projekte);
+            Assert.Equal(new[] { "3001", "3003" }, projekte.Select(p => p.PrjNr));
         }
     }
 }
