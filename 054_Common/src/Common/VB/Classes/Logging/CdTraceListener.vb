@@ -106,7 +106,10 @@ Namespace Common.VB.Classes.Logging
                         ' C:\Logs\app.log is backed up as C:\Logs\app.bak.log, and an older backup
                         ' is overwritten.
                         Dim strBACK As String = System.IO.Path.GetDirectoryName(strFileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(strFileName) & ".bak" & System.IO.Path.GetExtension(strFileName)
-                        System.IO.File.Copy(strFileName, strBACK, True)
+                        Using objSource As New FileStream(strFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
+                              objTarget As New FileStream(strBACK, FileMode.Create, FileAccess.Write)
+                            objSource.CopyTo(objTarget)
+                        End Using
                         fileStream.Close()
                         ' Create truncates the file to zero length, so the notice below becomes
                         ' its first entry.

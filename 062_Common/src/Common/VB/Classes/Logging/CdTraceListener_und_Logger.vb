@@ -91,7 +91,10 @@ Namespace Common.VB.Classes.Logging
           ' For C:\Log\trace.xml the copy is C:\Log\trace.bak.xml. Only one copy is kept, and each
           ' rollover overwrites it.
           Dim backupFileName As String = Path.GetDirectoryName(strCurDateiname) & "\" & Path.GetFileNameWithoutExtension(strCurDateiname) & ".bak" & Path.GetExtension(strCurDateiname)
-          File.Copy(strCurDateiname, backupFileName, True)
+          Using objSource As New FileStream(strCurDateiname, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
+                objTarget As New FileStream(backupFileName, FileMode.Create, FileAccess.Write)
+            objSource.CopyTo(objTarget)
+          End Using
           fs.Close()
 
           ' FileMode.Create truncates the file to zero length.
