@@ -27,7 +27,7 @@ Namespace Common.VB.ExtensionMethods
         Public Function AsDictionary(Of T)(this As T, Optional bindingAttr As BindingFlags = BindingFlags.[Public] Or BindingFlags.Instance Or BindingFlags.DeclaredOnly) As Dictionary(Of String, Object)
             Return GetType(T) _
                    .GetProperties(bindingAttr) _
-                   .Where(Function(propInfo) propInfo.CanRead) _
+                   .Where(Function(propInfo) propInfo.CanRead AndAlso propInfo.GetIndexParameters().Length = 0) _
                    .ToDictionary(Of String, Object)(Function(propInfo) propInfo.Name,
                                                     Function(propInfo) propInfo.GetValue(this, Nothing),
                                                     StringComparer.InvariantCultureIgnoreCase)
