@@ -69,8 +69,8 @@ Namespace Common.UserControls.FindListUserControl
       ' list as it first appears.
       Me.VM.IsViewLoaded = True
       '-- add columns/sort descriptors from view model to grid
-      Me.VM.Columns.ForEach(Sub(c) Me.radgrdListPosition.Columns.Add(c))
-      Me.VM.ColumnSortDescriptors.ForEach(Sub(csd) Me.radgrdListPosition.SortDescriptors.Add(csd))
+      Me.VM.Columns.ForEach(Sub(c) If Not Me.radgrdListPosition.Columns.Contains(c) Then Me.radgrdListPosition.Columns.Add(c))
+      Me.VM.ColumnSortDescriptors.ForEach(Sub(csd) If Not Me.radgrdListPosition.SortDescriptors.Contains(csd) Then Me.radgrdListPosition.SortDescriptors.Add(csd))
       Me.VM.ApplySearchTerm()
       Me.txtSuchbegriff.Focus()
       Me.txtSuchbegriff.SelectAll()
