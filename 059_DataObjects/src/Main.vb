@@ -331,20 +331,7 @@ Partial Public Class Main
                         ' Only the first returned project is inserted.
                         PlanBZPData.InsertProjektVelveLor(mlstDOProjekte(0), 0, "", "", 0.0, Nothing, False)
                         '*** Projektliste aktualisieren
-                        mstrErrProjekt = ""
-                        ' After an insert, the list is reloaded, sorted by project number
-                        ' descending, and the grid is rebound. The grid shows only entries that
-                        ' are not work orders. If the reload fails, the previous list stays.
-                        Dim mlstProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProjekt, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
-                        If Not String.IsNullOrEmpty(mstrErrProjekt) Then
-                            Dim mstrMsg As String = "Fehler beim Aktualisieren der Projektliste."
-                            CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErrProjekt, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
-                        Else
-                            AppSettings.ProjektList = mlstProjektList
-                            '*** und sortieren
-                            AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
-                            radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
-                        End If
+                        ProjektListeAktualisieren()
                     End If
                 End If
                 DragDropActions.SelectProjektAndScrollIntoView(AppSettings.PrjNrVelveLor, AppSettings.PrjRepVelveLor)
@@ -354,17 +341,7 @@ Partial Public Class Main
             ' list is reloaded only when the import reports that something was imported.
             If ImportXML.StartImportXML((From p As DataObjects.DataObjectProjekt In AppSettings.ProjektList Select (If(p.Reparatur, "R", "P") & p.PrjNr)).ToList) Then
                 '*** wenn Projekt importiert wurde, Projektliste aktualisieren
-                Dim mstrErrProj As String = ""
-                Dim mlstProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProj, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
-                If Not String.IsNullOrEmpty(mstrErrProj) Then
-                    Dim mstrMsg As String = "Fehler beim Aktualisieren der Projektliste."
-                    CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErrProj, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
-                Else
-                    AppSettings.ProjektList = mlstProjektList
-                    '*** und sortieren
-                    AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
-                    radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
-                End If
+                ProjektListeAktualisieren()
             End If
 
             '*** Als erstes den Parameter AppSettings.BauleiterNummer richtig stellen!
@@ -390,6 +367,23 @@ Partial Public Class Main
                 Application.Current.Shutdown()
             End If
         End Try
+    End Sub
+
+    ' After an insert or an import, the list is reloaded, sorted by project number descending,
+    ' and the grid is rebound. The grid shows only entries that are not work orders. If the
+    ' reload fails, the error is shown and the previous list stays.
+    Private Sub ProjektListeAktualisieren()
+        Dim mstrErrProj As String = ""
+        Dim mlstProjektList = PlanData.ProjektData.GetDataProjektAuswahl(mstrErrProj, True, AppSettings.Einstellungen.Global.BilderAnzahlAnzeigen)
+        If Not String.IsNullOrEmpty(mstrErrProj) Then
+            Dim mstrMsg As String = "Fehler beim Aktualisieren der Projektliste."
+            CdMsgBox.ShowMsg(mstrMsg, "Fehlermeldung", mstrMsg & ControlChars.NewLine & ControlChars.NewLine & mstrErrProj, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+        Else
+            AppSettings.ProjektList = mlstProjektList
+            '*** und sortieren
+            AppSettings.ProjektList.Sort(AddressOf DataObjects.DataObjectProjekt.SortProjekteByPrjNrDesc)
+            radgrdProjekte.ItemsSource = AppSettings.ProjektList.FindAll(Function(f) Not f.Arbeitsauftrag)
+        End If
     End Sub
 
     Private Function GetAccessWinArchivDMS() As Boolean
