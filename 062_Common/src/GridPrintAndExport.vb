@@ -42,6 +42,7 @@ Public Class GridPrintAndExport
 
     Private Sub OnPropertyChanged(propertyName As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+        RaiseEvent PropertyChanged1(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
     Private _printCommand As PrintCommand = Nothing
@@ -139,6 +140,7 @@ Public Class GridPrintAndExport
                     '---- 20.02.2023
                     RaiseEvent Busy(True, EventArgs.Empty)
                     Dim document As RadDocument = CreateDocument(_GridToPrintOrExport)
+                    If document Is Nothing Then Exit Sub
                     With document
                         ' Layout must be paged, measured and arranged before the PDF provider
                         ' writes it, so that the document is split into sized pages.
@@ -198,13 +200,16 @@ Public Class GridPrintAndExport
 
             Dim parentGrid As Grid = radGrid.ParentOfType(Of Grid)()
             If parentGrid IsNot Nothing Then
-                If parentGrid.FindName(richTextBox.Name) Is Nothing Then
+                Dim existingBox As RadRichTextBox = parentGrid.Children.OfType(Of RadRichTextBox)().FirstOrDefault(Function(b As RadRichTextBox) b.Name = richTextBox.Name)
+                If existingBox Is Nothing Then
                     parentGrid.Children.Add(richTextBox)
                     richTextBox.ApplyTemplate()
+                Else
+                    richTextBox = existingBox
                 End If
             End If
 
-            richTextBox.Dispatcher.BeginInvoke(Sub() richTextBox.Document = CreateDocument(radGrid))
+            richTextBox.Document = CreateDocument(radGrid)
             richTextBox.Print("MyDocument")
 
         Catch ex As Exception
