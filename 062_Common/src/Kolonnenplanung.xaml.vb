@@ -194,7 +194,7 @@ Partial Public Class Kolonnenplanung
             ' The appointment is taken from the view's current selection, not from the event
             ' arguments.
             Dim objApp As Appointment = CType(CType(sender, RadScheduleView).SelectedAppointment, Appointment)
-            Dim x As CommonPlanBZP.DataObjects.Bauphase = ProjektÜbersichtBauphasen.Find(Function(fc) (fc.URL = objApp.Url))
+            Dim x As CommonPlanBZP.DataObjects.Bauphase = If(IsNothing(objApp), Nothing, ProjektÜbersichtBauphasen.Find(Function(fc) (fc.URL = objApp.Url)))
             If Not IsNothing(x) Then
                 ' Unlike AppointmentEditing, phases not created in crew planning are refused here
                 ' without a message.
