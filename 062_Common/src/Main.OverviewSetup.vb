@@ -101,7 +101,7 @@ Partial Public Class Main
                 ' The current date only changes when the target day lies outside the visible
                 ' range, so a view already showing it keeps its position.
                 If dateScheduleViewCurrentDate < radSchedProjektÜbersicht.VisibleRange.Start Or
-                    dateScheduleViewCurrentDate > radSchedProjektÜbersicht.VisibleRange.End Then
+                    dateScheduleViewCurrentDate >= radSchedProjektÜbersicht.VisibleRange.End Then
 
                     radSchedProjektÜbersicht.CurrentDate = dateScheduleViewCurrentDate
                 End If
