@@ -352,10 +352,11 @@ Partial Public Class Main
                 .DbConnection = pDbConnection
                 .ShowDialog()
             End With
-            pDbConnection.Close()
         Catch ex As Exception
             MessageBox.Show(owner:=Me, messageBoxText:="Fehler: " & ex.Message & " in Modul:Main.Event_radmnuitmInfo2_Click()", caption:="Fehlermeldung...",
                             button:=MessageBoxButton.OK, icon:=MessageBoxImage.Error)
+        Finally
+            If Not IsNothing(pDbConnection) Then pDbConnection.Close()
         End Try
     End Sub
 
