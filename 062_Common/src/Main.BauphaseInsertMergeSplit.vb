@@ -119,6 +119,7 @@ Partial Public Class Main
                                     dauer = 1
                                 End If
                             End If
+                            datEndNew = DateTimeFunctions.DateBauphaseEnde(datStartNew, dauer, False)
                         End If
                     Else
                         Exit Sub
