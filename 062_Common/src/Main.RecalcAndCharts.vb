@@ -58,17 +58,16 @@ Partial Public Class Main
 											tmpDate = Today
 										End If
 										' Saturday moves on two days and Sunday one, so both land
-										' on Monday. The holiday check runs only when the date was
-										' not a weekend day.
+										' on Monday. The holiday check then runs on the resulting
+										' date.
 										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = 7 Then
 											tmpDate = DateAdd(DateInterval.Day, 2, tmpDate)
 										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = 1 Then
 											tmpDate = DateAdd(DateInterval.Day, 1, tmpDate)
-										Else
-											Dim strFeiertagBezeichnung As String = ""
-											If PlanBZPData.IsFeiertag(tmpDate, strFeiertagBezeichnung) Then
-												tmpDate = BZPData.ProjektData.GetArbeitsTagNachFeiertag(tmpDate)
-											End If
+										End If
+										Dim strFeiertagBezeichnung As String = ""
+										If PlanBZPData.IsFeiertag(tmpDate, strFeiertagBezeichnung) Then
+											tmpDate = BZPData.ProjektData.GetArbeitsTagNachFeiertag(tmpDate)
 										End If
 										Exit For
 									End If
@@ -195,8 +194,8 @@ Partial Public Class Main
 			Dim datAktuell As Date
 			For Each bp As Bauphase In AppSettings.ProjektÜbersichtBauphasen
 				' alle Bauphasen prüfen
-				If (bp.Beginn >= datFirstMonatDate) And (bp.Beginn <= datSub6MonateEnd) Then
-					datAktuell = bp.Beginn
+				If (bp.Ende >= datFirstMonatDate) And (bp.Beginn <= datSub6MonateEnd) Then
+					datAktuell = If(bp.Beginn < datFirstMonatDate, datFirstMonatDate, bp.Beginn)
 					Do While datAktuell <= bp.Ende
 						If Not Weekday(datAktuell, FirstDayOfWeek.Sunday) = 7 AndAlso Not Weekday(datAktuell, FirstDayOfWeek.Sunday) = 1 AndAlso Not PlanBZPData.IsFeiertag(datAktuell, "") Then
 							Dim intMonatNumber As Integer = DatePart(DateInterval.Month, datAktuell, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
@@ -425,7 +424,7 @@ Partial Public Class Main
 			' Start the time-consuming operation
 			If Not bw Is Nothing Then CommonPlanBZP.Classes.FusionManager.SynchroVelvelorNachkalkulation()
 		Catch ex As Exception
-			MessageBox.Show(Me, "Fehler: " & ex.Message & " in Modul:Main.bw_DoWork", "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error)
+			Me.Dispatcher.Invoke(New Action(Sub() MessageBox.Show(Me, "Fehler: " & ex.Message & " in Modul:Main.bw_DoWork", "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error)))
 		End Try
 	End Sub
 
