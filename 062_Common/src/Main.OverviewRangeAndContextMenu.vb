@@ -67,7 +67,7 @@ Partial Public Class Main
 
                     ' The first appointment's first resource name is the key the overview is
                     ' reloaded with. Without a first appointment nothing is reloaded.
-                    If Not IsNothing(CType(radSchedProjektÜbersicht, RadScheduleView).AppointmentsSource(0)) Then
+                    If Not IsNothing(CType(radSchedProjektÜbersicht, RadScheduleView).AppointmentsSource?.Cast(Of Object)().FirstOrDefault()) Then
                         Dim aAppointmen As Telerik.Windows.Controls.ScheduleView.Appointment = CType(radSchedProjektÜbersicht, RadScheduleView).AppointmentsSource(0)
                         Dim aPrjFirmLoc As String = aAppointmen.Resources(0).DisplayName
                         SetDataProjektÜbersicht(aPrjFirmLoc, True, radSchedProjektÜbersicht.CurrentDate, False)
@@ -146,6 +146,7 @@ Partial Public Class Main
             End If
 
             radmnuPrjÜbersichtHinzufügen.IsEnabled = True
+            radmnuArbZeitVelvelorReset.IsEnabled = True
             radmnuWinPlan.IsEnabled = True
             radmnuProjektArtReset.IsEnabled = True
 
@@ -372,11 +373,11 @@ Partial Public Class Main
                         Else
                             Dim frmPosition As New ImportPositionManuell
                             With frmPosition
-                                ' Converts to a whole number with banker's rounding, then adds one
-                                ' for any remainder of 8 hours. Example: 20 h gives 2.5, rounded
-                                ' to 2, remainder 4, so 3; Arbeitstage is 2.5. With 16 h the
+                                ' Takes the whole part of the days, then adds one
+                                ' for any remainder of 8 hours. Example: 20 h gives 2.5, whole
+                                ' part 2, remainder 4, so 3; Arbeitstage is 2.5. With 16 h the
                                 ' result is 2.
-                                Dim _intAnzahlMonteure As Integer = CType(aBauphase.ArbeitsStd / 8, Integer)
+                                Dim _intAnzahlMonteure As Integer = CType(Math.Floor(aBauphase.ArbeitsStd / 8), Integer)
                                 If aBauphase.ArbeitsStd Mod 8 > 0 Then
                                     _intAnzahlMonteure += 1
                                 End If
