@@ -61,11 +61,10 @@ Partial Public Class Main
 
                 If Not IsNothing(dtoBauphaseUrl) Then
                     bolReparatur = dtoBauphaseUrl.Reparatur
-                    ' With a URL, the list holds every phase that has the same Reparatur flag as
-                    ' the clicked phase, not only the phases of its project.
+                    ' With a URL, the list holds only the clicked phase.
                     lstProjektArten = AppSettings.ProjektÜbersichtBauphasen.FindAll(
                             Function(m As CommonPlanBZP.DataObjects.Bauphase)
-                                Return m.Reparatur = bolReparatur
+                                Return m.URL = pstrURL
                             End Function)
                 End If
 
@@ -114,7 +113,7 @@ Partial Public Class Main
 
                     dtoBauphase = AppSettings.ProjektÜbersichtBauphasen.Find(
                             Function(m As CommonPlanBZP.DataObjects.Bauphase)
-                                Return m.PrjNr = element.PrjNr
+                                Return m Is element
                             End Function)
                     ' PA_Index 0 marks a phase with no project type assigned. The edit dialog only
                     ' offers types above 0.
