@@ -75,14 +75,13 @@ Partial Public Class Main
 
             'Besteht ein Arbeitsauftrag?
             If AppSettings.WinGALLENEXLizenziert Then
-                ' Appointments that belong to work orders are matched by Equals against the edited
-                ' appointment. These are only checked when WinGALLENEX is licensed.
-                If Not IsNothing(AppSettings.ArbeitsauftraegeTermine.Find(Function(termin) app.Equals(termin))) Then
+                ' Appointments that belong to work orders are matched by their GUID against the
+                ' edited appointment's URL. These are only checked when WinGALLENEX is licensed.
+                If Not IsNothing(AppSettings.ArbeitsauftraegeTermine.Find(Function(termin) termin.ArbAufTerminGUID = app.Url)) Then
                     MessageBox.Show("die Korrektur von Arbeitsaufträgen ist nicht zulässig", _
                                    "Prüfe Arbeitsaufträge...", _
                                    MessageBoxButton.OK, MessageBoxImage.Information)
                     bolResetAppointment = True
-                    Exit Sub
                 End If
             End If
 
@@ -94,13 +93,13 @@ Partial Public Class Main
                 Then
                 'Vergleich des Beginns bzw. Ende mit der Original-Bauphase
                 'Keine Veränderung gegenüber der originalen Bauphase -> raus :
-                If Not BZPData.ProjektData.BauphaseChanged(Bauphase, app.Start, app.End) Then bolResetAppointment = True
+                If IsNothing(Bauphase) OrElse Not BZPData.ProjektData.BauphaseChanged(Bauphase, app.Start, app.End) Then bolResetAppointment = True
             End If
 
             'ggf. Kalender- Eintrag löschen und neu aufziehen...
             If bolResetAppointment Then
                 ' The reload keeps the currently shown date, so the view does not jump.
-                SetDataProjektÜbersicht(Bauphase.PrjNr, True, radSchedProjektÜbersicht.CurrentDate, False)
+                SetDataProjektÜbersicht(If(Bauphase?.PrjNr, ""), True, radSchedProjektÜbersicht.CurrentDate, False)
                 Exit Sub
             End If
 
