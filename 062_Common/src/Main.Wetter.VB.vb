@@ -35,6 +35,7 @@ Partial Class Main
             Me.Cursor = Nothing
 
         Catch ex As Exception
+            Me.Cursor = Nothing
             MessageBox.Show(Me, "Fehler: " & ex.Message & " in Modul:Main.Event_radSchedProjektÜbersicht_Loaded()", "Fehlermeldung...",
                             MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
