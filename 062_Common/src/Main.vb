@@ -324,6 +324,7 @@ Partial Public Class Main
                     If Not String.IsNullOrEmpty(svcDokuMan.LastError) Then
                         Dim strShortMsg As String = "Die Schnittstelle zu WinArchivDMS konnte nicht initialisiert werden."
                         Common.VB.Dialogs.CdMsgBox.ShowMsg(strShortMsg, "Fehlermeldung", strShortMsg & vbNewLine & vbNewLine & svcDokuMan.LastError, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                        System.Windows.Application.Current.Shutdown()
                         Exit Sub
                     End If
                 End If
