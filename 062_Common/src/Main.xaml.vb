@@ -372,8 +372,6 @@ Partial Public Class Main
 
                 Next
 
-                intMitarbeiteranzahl = AppSettings.Mitarbeiter.Count
-
             End If
 
             Dim listMitarbeiterAuslastungTage As New List(Of MitarbeiterAuslastungDatum)
@@ -442,7 +440,7 @@ Partial Public Class Main
                                         'Erfassung bei mehrfacheinsatz
                                         Dim bAddMehrfacheinsatz As Boolean = True
                                         If Not String.IsNullOrEmpty(az.MitarbeiterMehrfachzuordnung) Then
-                                            If az.MitarbeiterMehrfachzuordnung.ToString.Contains(strPersNr) Then
+                                            If Array.IndexOf(az.MitarbeiterMehrfachzuordnung.ToString.Split(";"c), strPersNr) >= 0 Then
                                                 bAddMehrfacheinsatz = False
                                             End If
                                         End If
