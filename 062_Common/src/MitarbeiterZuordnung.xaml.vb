@@ -341,6 +341,7 @@ Public Class MitarbeiterZuordnung
                 ' Without a saved list, one "9999" entry per planned employee is created. For
                 ' example, 3 planned give "9999;9999;9999". The separator after the last entry is
                 ' then removed.
+                _BauphaseSelected.MitarbeiterNachkalk = ""
                 For i As Integer = 1 To _BauphaseSelected.MitarbeiterAnzahl
                     _BauphaseSelected.MitarbeiterNachkalk += "9999;"
                 Next
