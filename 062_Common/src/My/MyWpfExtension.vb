@@ -112,7 +112,11 @@ Namespace My
 
                     ' The window's constructor runs here on the calling thread. The New constraint
                     ' on T is what allows this parameterless construction.
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     ' An existing instance is handed back unchanged, so each thread holds at most
                     ' one default instance per window type.
