@@ -125,7 +125,7 @@ Public Class ProjektAuswahl
                     Exit Sub
                 End If
                 'dann muss ein Eintrag angelegt werden
-                CommonPlanBZP.Classes.PlanBZPData.InsertNewProjekt(e.PromptResult.Trim, "???", "", "", "", "", "", "", CBool(""), -1, CStr(False), CStr(0), 0.0, Nothing, False)
+                CommonPlanBZP.Classes.PlanBZPData.InsertNewProjekt(e.PromptResult.Trim, "???", "", "", "", "", "", "", True, -1, CStr(False), CStr(0), 0.0, Nothing, False)
                 ' The new number is returned exactly as a grid selection would be.
                 _PrjNrSelected = e.PromptResult.Trim
                 Me.Close()
