@@ -241,9 +241,9 @@ Public Class ResourcenZuordnung
         Dim Datum As Date = CDate(row("Datum"))
         Dim URL As String = row("BZPGUID")
         For Each RessourcenItem In _ResourcenZuordnungItems
-          ' Rows are matched by date only, so every phase row on that date receives the
-          ' assignment.
-          If RessourcenItem.Datum = Datum Then
+          ' Rows are matched by date and phase, so only the row of the phase on that date
+          ' receives the assignment.
+          If RessourcenItem.Datum = Datum AndAlso RessourcenItem.BZPGUID = URL Then
             Select Case CInt(row("Typ"))
               Case 0  'Mitarbeiter
                 Dim strNummer As String = row("Nummer")
@@ -417,12 +417,14 @@ Public Class ResourcenZuordnung
 
                   ' A fresh collection is built so the target row does not share ResItem instances
                   ' with the source. It also gets IDParent set to the target row's ID.
-                  Dim NewCollectionMitarbeiter As List(Of ResItem) = GetNewMitarbeiterCollection(ResItem.ID, Nothing)
+                  Dim NewCollectionMitarbeiter As List(Of ResItem) = GetNewMitarbeiterCollection(ResItem.ID, ResItem.Datum)
                   'neue Auswahlstati einlesen
                   For i As Integer = 0 To ResItems.Count - 1
-                    ' Selections are carried over by list position, not by Nummer.
+                    ' Selections are carried over by Nummer, not by list position.
                     If ResItems(i).IsChecked = True Then
-                      NewCollectionMitarbeiter(i).IsChecked = True
+                      Dim strNummer As String = ResItems(i).Nummer
+                      Dim Ziel As ResItem = NewCollectionMitarbeiter.Find(Function(fc) fc.Nummer = strNummer)
+                      If Not IsNothing(Ziel) Then Ziel.IsChecked = True
                     End If
                   Next
                   ResItem.ResItemsMitarbeiter = NewCollectionMitarbeiter
@@ -681,9 +683,9 @@ Public Class ResourcenZuordnung
                                    "Prüfe Mitarbeiterzuordnungen...", MessageBoxButton.OKCancel, MessageBoxImage.Information) <> MessageBoxResult.OK Then
                   CType(sender, RadNumericUpDown).Value = 0
                 Else
-                  ' On OK the named selection is replaced by an empty, unfiltered employee list.
-                  ' The number just entered is kept.
-                  ResItem.ResItemsMitarbeiter = GetNewMitarbeiterCollection(ResItem.ID, Nothing)
+                  ' On OK the named selection is replaced by an empty employee list for the row's
+                  ' date. The number just entered is kept.
+                  ResItem.ResItemsMitarbeiter = GetNewMitarbeiterCollection(ResItem.ID, ResItem.Datum)
                   radgrdResourcen.Rebind()
                 End If
               End If
