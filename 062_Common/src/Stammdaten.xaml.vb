@@ -206,6 +206,7 @@ Public Class Stammdaten
             If pintTyp = 0 Or pintTyp = 0 Then
                 If _StammMitarbeiter.Count = 0 Then
                     txbMitarbeiterInfo.Text = "keine Mitarbeiter..."
+                    txbMitarbeiterList.Text = ""
                 Else
                     txbMitarbeiterInfo.Text = _StammMitarbeiter.Count.ToString & " Mitarbeiter..."
                     txbMitarbeiterList.Text = ""
@@ -224,6 +225,7 @@ Public Class Stammdaten
             If pintTyp = 0 Or pintTyp = 1 Then
                 If _StammFahrzeuge.Count = 0 Then
                     txbFahrzeugInfo.Text = "keine Fahrzeuge..."
+                    txbFahrzeugList.Text = ""
                 Else
                     txbFahrzeugInfo.Text = _StammFahrzeuge.Count.ToString & " Fahrzeuge..."
                     txbFahrzeugList.Text = ""
@@ -242,6 +244,7 @@ Public Class Stammdaten
             If pintTyp = 0 Or pintTyp = 2 Then
                 If _StammMaschinen.Count = 0 Then
                     txbMaschinenInfo.Text = "keine Geräte..."
+                    txbMaschinenList.Text = ""
                 Else
                     txbMaschinenInfo.Text = _StammMaschinen.Count.ToString & " Geräte..."
                     txbMaschinenList.Text = ""
@@ -260,6 +263,7 @@ Public Class Stammdaten
             If pintTyp = 0 Or pintTyp = 4 Then
                 If _StammKolonnen.Count = 0 Then
                     txbKolonneInfo.Text = "keine Kolonnen..."
+                    txbKolonneList.Text = ""
                 Else
                     txbKolonneInfo.Text = _StammKolonnen.Count.ToString & " Kolonnen..."
                     txbKolonneList.Text = ""
@@ -278,6 +282,7 @@ Public Class Stammdaten
             If pintTyp = 0 Or pintTyp = 3 Then
                 If _StammProjektarten.Count = 0 Then
                     txbProjektArtInfo.Text = "keine Projektarten..."
+                    txbProjektArtList.Text = ""
                 Else
                     txbProjektArtInfo.Text = _StammProjektarten.Count.ToString & " Projektarten..."
                     txbProjektArtList.Text = ""
@@ -1216,6 +1221,7 @@ Public Class Stammdaten
     Private Sub Event_radmnuFahrzeugEdit_Click(sender As Object, e As RadRoutedEventArgs)
         Try
             If Not IsNothing(radgrdFahrzeug.SelectedItem) Then
+                _Modus = ModusTyp.Edit
                 SelectRowAndOpenDetails(radgrdFahrzeug)
             End If
 
@@ -1227,6 +1233,7 @@ Public Class Stammdaten
     Private Sub Event_radmnuMaschineEdit_Click(sender As Object, e As RadRoutedEventArgs)
         Try
             If Not IsNothing(radgrdMaschine.SelectedItem) Then
+                _Modus = ModusTyp.Edit
                 SelectRowAndOpenDetails(radgrdMaschine)
             End If
 
@@ -1238,6 +1245,7 @@ Public Class Stammdaten
     Private Sub Event_radmnuProjektArtEdit_Click(sender As Object, e As RadRoutedEventArgs)
         Try
             If Not IsNothing(radgrdProjektArt.SelectedItem) Then
+                _Modus = ModusTyp.Edit
                 SelectRowAndOpenDetails(radgrdProjektArt)
             End If
 
@@ -1249,6 +1257,7 @@ Public Class Stammdaten
     Private Sub Event_radmnuMitarbeiterEdit_Click(sender As Object, e As RadRoutedEventArgs)
         Try
             If Not IsNothing(radgrdMitarbeiter.SelectedItem) Then
+                _Modus = ModusTyp.Edit
                 SelectRowAndOpenDetailsMitarbeiter()
             End If
 
@@ -1260,6 +1269,7 @@ Public Class Stammdaten
     Private Sub Event_radmnuKolonneEdit_Click(sender As Object, e As RadRoutedEventArgs)
         Try
             If Not IsNothing(radgrdKolonne.SelectedItem) Then
+                _Modus = ModusTyp.Edit
                 SelectRowAndOpenDetails(radgrdKolonne)
             End If
 
@@ -1325,6 +1335,7 @@ Public Class Stammdaten
 
     Private Sub Event_radmnuFahrzeugAdd_Click(sender As Object, e As RadRoutedEventArgs)
         Try
+            _Modus = ModusTyp.Insert
             FahrzeugMaschineInsert(1)
 
         Catch ex As Exception
@@ -1334,6 +1345,7 @@ Public Class Stammdaten
 
     Private Sub Event_radmnuMaschineAdd_Click(sender As Object, e As RadRoutedEventArgs)
         Try
+            _Modus = ModusTyp.Insert
             FahrzeugMaschineInsert(2)
 
         Catch ex As Exception
@@ -1394,6 +1406,7 @@ Public Class Stammdaten
 
     Private Sub Event_radmnuProjektartAdd_Click(sender As Object, e As RadRoutedEventArgs)
         Try
+            _Modus = ModusTyp.Insert
             ProjektArtInsert()
 
         Catch ex As Exception
@@ -1403,6 +1416,7 @@ Public Class Stammdaten
 
     Private Sub Event_radmnuMitarbeiterAdd_Click(sender As Object, e As RadRoutedEventArgs)
         Try
+            _Modus = ModusTyp.Insert
             MitarbeiterInsert()
 
         Catch ex As Exception
