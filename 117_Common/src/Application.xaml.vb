@@ -142,7 +142,7 @@ Class Application
         }
         ' Entity Framework connection string: the SQL part holds semicolons, so it is wrapped in
         ' quotes, written as doubled quotes inside the interpolated string.
-        Dokumentenmanagement.Utils.CodexSSt.ConnectionString = $"metadata=res://*/DB.Model.csdl|res://*/DB.Model.ssdl|res://*/DB.Model.msl;provider=System.Data.SqlClient;provider connection string=""{connectionStringBuilder.ConnectionString};App=EntityFramework"""
+        Dokumentenmanagement.Utils.CodexSSt.ConnectionString = $"metadata=res://*/DB.Model.csdl|res://*/DB.Model.ssdl|res://*/DB.Model.msl;provider=System.Data.SqlClient;provider connection string=""{connectionStringBuilder.ConnectionString.Replace("""", """""")};App=EntityFramework"""
 
         'allgemeine Einstellungen
         Dokumentenmanagement.Utils.CodexSSt.FirmenNr = AppSettings.Instance.FirmenNr

@@ -861,7 +861,7 @@ Public Class DokumentenmanagementImpl
             ' This wraps the SQL connection string in an Entity Framework entity connection
             ' string. The metadata parts name the DB.Model resources, and the provider part is
             ' quoted, with App=EntityFramework appended.
-            CodexSSt.ConnectionString = String.Format("metadata=res://*/DB.Model.csdl|res://*/DB.Model.ssdl|res://*/DB.Model.msl;provider=System.Data.SqlClient;provider connection string=""{0};App=EntityFramework""", sbCS.ConnectionString)
+            CodexSSt.ConnectionString = String.Format("metadata=res://*/DB.Model.csdl|res://*/DB.Model.ssdl|res://*/DB.Model.msl;provider=System.Data.SqlClient;provider connection string=""{0};App=EntityFramework""", sbCS.ConnectionString.Replace("""", """"""))
 
             Dim da As New Common.VB.Classes.DataAccess() With {
                     .DBType = Common.VB.Classes.DataAccess.EnumDBType.SQL,
