@@ -57,7 +57,9 @@ Namespace ViewModels
             Set(ByVal value As Artikel)
                 ' An empty property name tells bindings that every property of this view model may
                 ' have changed.
+                If _Model IsNot Nothing Then RemoveHandler DirectCast(_Model, Common.Classes.PropertyChangedBase).PropertyChanged, AddressOf Evt_Model_PropertyChanged
                 _Model = value
+                If _Model IsNot Nothing Then AddHandler DirectCast(_Model, Common.Classes.PropertyChangedBase).PropertyChanged, AddressOf Evt_Model_PropertyChanged
                 OnPropertyChanged("")
             End Set
         End Property
@@ -178,7 +180,7 @@ Namespace ViewModels
             MyBase.New()
             Me._Model = pModel
             ' Artikel must derive from PropertyChangedBase, or DirectCast throws. The handler is
-            ' attached only here, to the model given to the constructor.
+            ' attached here and moved to any model later assigned to the Model property.
             AddHandler DirectCast(Me._Model, Common.Classes.PropertyChangedBase).PropertyChanged, AddressOf Evt_Model_PropertyChanged
         End Sub
 
