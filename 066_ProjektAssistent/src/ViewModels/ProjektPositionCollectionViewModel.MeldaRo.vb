@@ -347,8 +347,10 @@ Public Class ProjektPositionCollectionViewModel
                 ppvmTarget = New ProjektPositionViewModel(New ProjektPosition With {.PosArtEnum = ProjektPosition.EnumPositionArt.Neu})
                 ppvmTarget.IsDropTarget = True
             End If
+            Dim intAltIndex As Integer = ProjektPositionen.IndexOf(ppvmTarget)
             ' For a newly created target Remove finds nothing and only returns False.
             ProjektPositionen.Remove(ppvmTarget)
+            If intAltIndex >= 0 AndAlso intAltIndex < intIndex Then intIndex -= 1
             ProjektPositionen.Insert(intIndex, ppvmTarget)
             OnPropertyChanged(DropTargetPropertyName)
         Catch ex As Exception
