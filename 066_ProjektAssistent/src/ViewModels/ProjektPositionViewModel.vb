@@ -120,7 +120,13 @@ Public Class ProjektPositionViewModel
 			Return _Model
 		End Get
 		Set(value As ProjektPosition)
+			If _Model IsNot Nothing Then
+				RemoveHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
+			End If
 			_Model = value
+			If _Model IsNot Nothing Then
+				AddHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
+			End If
 			Me.OnPropertyChanged("")
 		End Set
 	End Property
