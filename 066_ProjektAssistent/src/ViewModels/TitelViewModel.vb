@@ -19,7 +19,9 @@ Namespace ViewModels
 				Return _Model
 			End Get
 			Set(value As Titel)
+				If _Model IsNot Nothing Then RemoveHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
 				_Model = value
+				If _Model IsNot Nothing Then AddHandler _Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
 				' The empty name refreshes all bindings, including DisplayName, which is derived
 				' from the model.
 				Me.OnPropertyChanged("")
