@@ -337,7 +337,9 @@ Public Class WLGruppeViewModel
             SelChangMsg = New SelectionChangingMessage(Of WLGruppe)(Me, old, [new])
             Messaging.Messenger.Default.Send(SelChangMsg, ViewModelId)
             If Not SelChangMsg.Cancel Then
+                RemoveHandler Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
                 Model = pWLGruppe
+                AddHandler Model.PropertyChanged, AddressOf Evt_Model_PropertyChanged
             End If
 
         Catch ex As Exception
