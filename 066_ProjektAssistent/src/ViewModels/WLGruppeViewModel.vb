@@ -33,7 +33,7 @@ Class WLGruppeViewModel
 
                 With Me._wlVM
                     ' Unregister all events I register to
-                    Call Messenger.Default.Unregister(Of CloseMessage)(Me._wlVM)
+                    Call Messenger.Default.Unregister(Of CloseMessage)(Me)
 
                     Call Messenger.Default.Unregister(Me._wlVM.ViewSource)
                 End With
