@@ -16,6 +16,8 @@ Partial Public Class Main
 
     Inherits System.Windows.Window
 
+    Private _startAbgebrochen As Boolean = False
+
 #Region "Fenster-Anweisungen, Windows-Commands und Public-Funktionen"
 
     Public Sub New()
@@ -172,6 +174,7 @@ Partial Public Class Main
         Try
             '' Alle Controls auf dem Main-Window initialisieren
             InitControls()
+            If _startAbgebrochen Then Return
             '' Das Window auf feste Breite und 90% der Screen-Höhe bringen und im Mittelpunkt (bezogen auf den Screen) positionieren
             ResizeScreen()
             '' Logic starten
@@ -461,6 +464,7 @@ Partial Public Class Main
             ' Parameters are read here, before Start runs, because Start and the save both branch
             ' on AppSettings.RTF_Id.
             If (Not GetCommandLineArgs(System.Environment.GetCommandLineArgs)) Then ' Holen / Prüfen der Command-Line-Args
+                _startAbgebrochen = True
                 My.Application.Shutdown(-1) ' Fehler
             End If
 
