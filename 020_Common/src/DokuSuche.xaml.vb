@@ -571,7 +571,7 @@ Public Class DokuSuche
             scope.Options.EnablePrivileges = True
             Dim searcher As New ManagementObjectSearcher(scope, query)
             For Each obj As ManagementObject In searcher.Get()
-                driveMap.Add(obj("DeviceID").ToString().ToUpper(), obj("ProviderName").ToString())
+                If obj("ProviderName") IsNot Nothing Then driveMap.Add(obj("DeviceID").ToString().ToUpper(), obj("ProviderName").ToString())
             Next
 
             Dim root As String = strPath.Substring(0, 2)

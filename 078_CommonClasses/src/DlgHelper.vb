@@ -19,6 +19,7 @@ Public Class PathHelper
 
         Try
             If String.IsNullOrEmpty(pstrPath) Then Exit Try
+            If Mid(pstrPath, 2, 1) <> ":" Then Exit Try
 
             Dim strAppFilePath = pstrAppFilePath
 
@@ -192,7 +193,7 @@ Public Class PathHelper
         search = New ManagementObjectSearcher(scope, query)
         '### If its Logical Network Drive
         For Each obj In search.Get
-            disks.Add(obj("DeviceID").ToString(), obj("ProviderName").ToString())
+            If obj("ProviderName") IsNot Nothing Then disks.Add(obj("DeviceID").ToString(), obj("ProviderName").ToString())
         Next
         dic = disks
         Return dic

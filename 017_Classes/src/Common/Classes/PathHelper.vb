@@ -89,7 +89,7 @@ Public Class PathHelper
 				Using disks As ManagementObjectCollection = search.Get
 					For Each disk As ManagementObject In disks
 						Try
-							drive_paths.Add(disk("DeviceID").ToString, disk("ProviderName").ToString)
+							If disk("ProviderName") IsNot Nothing Then drive_paths.Add(disk("DeviceID").ToString, disk("ProviderName").ToString)
 						Finally
 							disk.Dispose()
 						End Try

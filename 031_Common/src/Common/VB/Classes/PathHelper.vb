@@ -19,10 +19,11 @@ Public Class PathHelper
    Public Shared Function ChangeDrive(pstrPath As String, pbolChangeUNCPath As Boolean, Optional pstrAppFilePath As String = "") As String
       ' Swaps only the drive letter of pstrPath for the letter the application runs from. Example:
       ' "C:\Data\x.txt" with the app at "D:\App\a.exe" gives "D:\Data\x.txt". Any failure,
-      ' including an empty path, returns pstrPath unchanged.
+      ' including an empty path or one without a drive letter, returns pstrPath unchanged.
       Dim strResult As String = pstrPath
       Try
          If String.IsNullOrEmpty(pstrPath) Then Exit Try
+         If Microsoft.VisualBasic.Mid(pstrPath, 2, 1) <> ":" Then Exit Try
 
          Dim strThisAppPath = pstrAppFilePath
          If String.IsNullOrEmpty(strThisAppPath) Then
@@ -55,8 +56,7 @@ Public Class PathHelper
             strDriveLetter = Microsoft.VisualBasic.Left(strThisAppPath, 1)
          End If
 
-         ' Mid from position 2 keeps everything after the first character, so pstrPath must begin
-         ' with a drive letter.
+         ' Mid from position 2 keeps everything after the drive letter.
          strResult = strDriveLetter & Microsoft.VisualBasic.Mid(pstrPath, 2)
 
       Catch ex As Exception
@@ -159,7 +159,7 @@ Public Class PathHelper
       Using lsearcher As New ManagementObjectSearcher(lscope, ltyQueryObj), lcolDisks As ManagementObjectCollection = lsearcher.Get
          For Each mgmtObj As ManagementObject In lcolDisks
             Using mgmtObj
-               dicMappings.Add(mgmtObj("DeviceID").ToString, mgmtObj("ProviderName").ToString)
+               If mgmtObj("ProviderName") IsNot Nothing Then dicMappings.Add(mgmtObj("DeviceID").ToString, mgmtObj("ProviderName").ToString)
             End Using
          Next
       End Using
