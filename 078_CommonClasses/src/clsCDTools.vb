@@ -180,7 +180,7 @@ Public Class clsCdTools
                 ' The key is opened writable because a missing value may be written back below.
                 myReg = Registry.CurrentUser.OpenSubKey(SubKeyName, True)
             Case eReg.LocaleMachine
-                myReg = Registry.LocalMachine.OpenSubKey(SubKeyName, True)
+                myReg = Registry.LocalMachine.OpenSubKey(SubKeyName, Me.MyKeyAnlegen)
         End Select
         ' A missing key is created even when KeyAnlegenWennNichtVorhanden is False. That flag only
         ' decides whether the value is written.
@@ -203,30 +203,32 @@ Public Class clsCdTools
             End If
         Next
 
-        If found = True Then
-            ' A stored value that cannot be converted to the default's type raises an exception to
-            ' the caller.
-            Select Case myRegType.Name
-                Case "String"
-                    regKeyLesen = CType(myReg.GetValue(ValueName, DefaultValue), String)
-
-                Case "Int16", "Int32", "Integer"
-                    regKeyLesen = CType(myReg.GetValue(ValueName, DefaultValue), Integer)
-            End Select
-        Else
-            If Me.MyKeyAnlegen = True Then
+        Try
+            If found = True Then
+                ' A stored value that cannot be converted to the default's type raises an exception to
+                ' the caller.
                 Select Case myRegType.Name
                     Case "String"
-                        myReg.SetValue(ValueName, CType(DefaultValue, String))
-                    Case "Int16", "Int32", "Integer"
-                        myReg.SetValue(ValueName, CType(DefaultValue, Integer))
-                End Select
-            End If
-            ' The default is returned whether or not it was stored.
-            regKeyLesen = DefaultValue
-        End If
+                        regKeyLesen = CType(myReg.GetValue(ValueName, DefaultValue), String)
 
-        myReg.Close()
+                    Case "Int16", "Int32", "Integer"
+                        regKeyLesen = CType(myReg.GetValue(ValueName, DefaultValue), Integer)
+                End Select
+            Else
+                If Me.MyKeyAnlegen = True Then
+                    Select Case myRegType.Name
+                        Case "String"
+                            myReg.SetValue(ValueName, CType(DefaultValue, String))
+                        Case "Int16", "Int32", "Integer"
+                            myReg.SetValue(ValueName, CType(DefaultValue, Integer))
+                    End Select
+                End If
+                ' The default is returned whether or not it was stored.
+                regKeyLesen = DefaultValue
+            End If
+        Finally
+            myReg.Close()
+        End Try
 
     End Function
 
@@ -334,6 +336,7 @@ Public Class clsCdTools
             Catch ex As Exception
 
             End Try
+            myReg.Close()
         End If
 
     End Sub
@@ -411,6 +414,7 @@ Public Class clsCdTools
                     MyForm.WindowState = FormWindowState.Normal
                 End If
             End If
+            mReg.Close()
         Else
             If DefaultFound = True Then
                 MyForm.Height = defHeight
@@ -446,6 +450,7 @@ Public Class clsCdTools
         mReg.SetValue("Height", MyForm.Height)
         mReg.SetValue("Width", MyForm.Width)
         mReg.SetValue("State", CType(MyForm.WindowState, Integer))
+        mReg.Close()
     End Sub
 
     ''' <summary>
