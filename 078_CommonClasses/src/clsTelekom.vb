@@ -154,7 +154,7 @@ Public Class clsTelekom
     ' Zeichenketten formatieren
 
     <DllImport("Tfd.dll", EntryPoint:="TBFormatAsAddress")> _
-    Public Shared Function TBFormatAsAddress(ByVal hTBRecord As Integer, ByVal strAddress As String, _
+    Public Shared Function TBFormatAsAddress(ByVal hTBRecord As Integer, ByVal strAddress As System.Text.StringBuilder, _
     ByVal cbAddress As Integer, ByVal bWithRufnummer As Integer, ByVal bWithInternetAddress As Integer, _
     ByVal bWithName As Integer, ByVal bOnlyName As Integer) As Integer
     End Function
@@ -164,7 +164,7 @@ Public Class clsTelekom
     ''' page.
     ''' </summary>
     <DllImport("Tfd.dll", EntryPoint:="TBFormatAsListEntry")> _
-    Public Shared Function TBFormatAsListEntry(ByVal hTBRecord As Integer, ByVal strAddress As String, _
+    Public Shared Function TBFormatAsListEntry(ByVal hTBRecord As Integer, ByVal strAddress As System.Text.StringBuilder, _
     ByVal cbAddress As Integer, ByVal cSeparator As Byte, ByVal bWithRufnummer As Integer, ByVal bWithInternetAddress As Integer, _
     ByVal bWithName As Integer, ByVal bOnlyName As Integer) As Integer
     End Function
@@ -182,7 +182,7 @@ Public Class clsTelekom
 
     <DllImport("Tfd.dll", EntryPoint:="TBGetAreaCodeEntry")> _
     Public Shared Function TBGetAreaCodeEntry(ByVal hPhonebook As Integer, _
-    ByVal ulAreaCodeType As Integer, ByVal ulIndexAreaCode As Integer, ByVal strEntry As String, _
+    ByVal ulAreaCodeType As Integer, ByVal ulIndexAreaCode As Integer, ByVal strEntry As System.Text.StringBuilder, _
     ByVal cbEntry As Integer) As Integer
     End Function
 
@@ -195,7 +195,7 @@ Public Class clsTelekom
 
     <DllImport("Tfd.dll", EntryPoint:="TBGetZipCodeEntry")> _
     Public Shared Function TBGetZipCodeEntry(ByVal hPhonebook As Integer, _
-    ByVal ulZipCodeType As Integer, ByVal ulIndexZipCode As Integer, ByVal strEntry As String, _
+    ByVal ulZipCodeType As Integer, ByVal ulIndexZipCode As Integer, ByVal strEntry As System.Text.StringBuilder, _
     ByVal cbEntry As Integer) As Integer
     End Function
 #End Region
