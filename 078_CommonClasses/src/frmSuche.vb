@@ -44,6 +44,7 @@ Public Class frmSuche
 
         Me.Cursor = Cursors.WaitCursor
         Adressen = New Collection
+        grdAdressen.DataSource = Nothing
 
         TempPath = PathHelper.GetTempPath()
 
@@ -53,6 +54,9 @@ Public Class frmSuche
         End If
         ErrMsg = New Text.StringBuilder(255)
         Lizenzen = 0
+        If hPhonebook Then
+            clsTelekom.TBExit(hPhonebook)
+        End If
         hPhonebook = clsTelekom.TBInitEx("", TempPath, TempPath, Lizenzen, ErrMsg, 255)
 
         ' A nonzero handle means success. Any error text is still shown below, even when a handle
@@ -386,8 +390,8 @@ Public Class frmSuche
 
                 If rcRecord Then
                     clsTelekom.TBReleaseHandle(rcRecord)
-                    clsTelekom.TBReleaseHandle(hResult)
                 End If
+                clsTelekom.TBReleaseHandle(hResult)
 
                 If Adressen.Count > 0 Then
                     grdAdressen.Focus()
@@ -438,7 +442,7 @@ Public Class frmSuche
         End If
 
         If MyExpanded Then
-            btnExpand_Click(btnExpand, New EventArgs)
+            btnStandard_Click(btnStandard, New EventArgs)
         End If
 
         MyTools.FormPositionSpeichern(Me)
@@ -475,42 +479,45 @@ Public Class frmSuche
         WDLogFile = WDTempPath & "\Telefonbuch" & WDThreadID & ".log"
         ' The file is opened for appending and written in the system's default ANSI code page.
         WDWriteFile = New IO.StreamWriter(WDLogFile, True, System.Text.Encoding.Default)
-        ' + 1 because the Collection is 1-based while grid row indexes start at 0.
-        With CType(Adressen(grdAdressen.SelectedRows(0).Index + 1), clsAnschluss)
-            WDWriteFile.WriteLine(.Nachname)
-            WDWriteFile.WriteLine(.Vorname)
-            WDWriteFile.WriteLine(.Namenszusatz)
-            WDWriteFile.WriteLine(.Beruf)
+        Try
+            ' + 1 because the Collection is 1-based while grid row indexes start at 0.
+            With CType(Adressen(grdAdressen.SelectedRows(0).Index + 1), clsAnschluss)
+                WDWriteFile.WriteLine(.Nachname)
+                WDWriteFile.WriteLine(.Vorname)
+                WDWriteFile.WriteLine(.Namenszusatz)
+                WDWriteFile.WriteLine(.Beruf)
 
-            WDWriteFile.WriteLine(.Verbindungswort12)
-            WDWriteFile.WriteLine(.Nachname2)
-            WDWriteFile.WriteLine(.Vorname2)
-            WDWriteFile.WriteLine(.Namenszusatz2)
-            WDWriteFile.WriteLine(.Beruf2)
-            WDWriteFile.WriteLine(.Verbindungswort23)
-            WDWriteFile.WriteLine(.Nachname3)
-            WDWriteFile.WriteLine(.Vorname3)
-            WDWriteFile.WriteLine(.Namenszusatz3)
-            WDWriteFile.WriteLine(.Beruf3)
+                WDWriteFile.WriteLine(.Verbindungswort12)
+                WDWriteFile.WriteLine(.Nachname2)
+                WDWriteFile.WriteLine(.Vorname2)
+                WDWriteFile.WriteLine(.Namenszusatz2)
+                WDWriteFile.WriteLine(.Beruf2)
+                WDWriteFile.WriteLine(.Verbindungswort23)
+                WDWriteFile.WriteLine(.Nachname3)
+                WDWriteFile.WriteLine(.Vorname3)
+                WDWriteFile.WriteLine(.Namenszusatz3)
+                WDWriteFile.WriteLine(.Beruf3)
 
-            WDWriteFile.WriteLine(.WeitererText)
-            WDWriteFile.WriteLine(.Strasse)
-            WDWriteFile.WriteLine(.Hausnummer)
-            WDWriteFile.WriteLine(.PLZ)
-            WDWriteFile.WriteLine(.Ort)
-            WDWriteFile.WriteLine(.Vorwahl)
-            WDWriteFile.WriteLine(.Rufnummer)
-            WDWriteFile.WriteLine(.Vorwahl2)
-            WDWriteFile.WriteLine(.Rufnummer2)
-            WDWriteFile.WriteLine(.VorwahlFax)
-            WDWriteFile.WriteLine(.Faxnummer)
-            WDWriteFile.WriteLine(.VorwahlMobil)
-            WDWriteFile.WriteLine(.Mobilnummer)
-            WDWriteFile.WriteLine(.Mail)
-            WDWriteFile.WriteLine(.Homepage)
-        End With
-        WDWriteFile.Flush()
-        WDWriteFile.Close()
+                WDWriteFile.WriteLine(.WeitererText)
+                WDWriteFile.WriteLine(.Strasse)
+                WDWriteFile.WriteLine(.Hausnummer)
+                WDWriteFile.WriteLine(.PLZ)
+                WDWriteFile.WriteLine(.Ort)
+                WDWriteFile.WriteLine(.Vorwahl)
+                WDWriteFile.WriteLine(.Rufnummer)
+                WDWriteFile.WriteLine(.Vorwahl2)
+                WDWriteFile.WriteLine(.Rufnummer2)
+                WDWriteFile.WriteLine(.VorwahlFax)
+                WDWriteFile.WriteLine(.Faxnummer)
+                WDWriteFile.WriteLine(.VorwahlMobil)
+                WDWriteFile.WriteLine(.Mobilnummer)
+                WDWriteFile.WriteLine(.Mail)
+                WDWriteFile.WriteLine(.Homepage)
+            End With
+            WDWriteFile.Flush()
+        Finally
+            WDWriteFile.Close()
+        End Try
 
         Me.Close()
     End Sub
