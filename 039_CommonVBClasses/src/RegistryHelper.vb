@@ -111,9 +111,9 @@ Private Shared Sub DelRegValue(ByVal penuRegHive As RegistryHive,
 Try
 Using objRegKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
 	' Opened writable because DeleteValue needs write access. A missing subkey
-	' yields Nothing, and the call below then throws, which the flag handles like
-	' any other error.
+	' yields Nothing: there is nothing to delete.
 	Using objSubKey As RegistryKey = objRegKey.OpenSubKey(pstrSubKey, True)
+		If IsNothing(objSubKey) Then Exit Try
 		' False makes a missing value a no-op.
 		objSubKey.DeleteValue(pstrValueName, False)
 		objSubKey.Close()

@@ -86,6 +86,9 @@ Public Class RegistryHelper
 			Using rootKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
 				' Opened writable because DeleteValue needs write access.
 				Using sub2Key As RegistryKey = rootKey.OpenSubKey(pstrSubKey, True)
+					If IsNothing(sub2Key) Then
+						Exit Try
+					End If
 					' False means a missing value is not an error.
 					sub2Key.DeleteValue(pstrValueName, False)
 					sub2Key.Close()

@@ -61,6 +61,7 @@ Public Class RegistryHelper
             Using BaseKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
                 ' Opened writable because DeleteValue needs write access.
                 Using SubKey As RegistryKey = BaseKey.OpenSubKey(pstrSubKey, True)
+                    If IsNothing(SubKey) Then Exit Try
                     Call SubKey.DeleteValue(pstrValueName, False)
                     SubKey.Close()
                 End Using

@@ -60,9 +60,9 @@ Public Class RegistryHelper
                                    ByVal pbolThrowException As Boolean)
         Try
             Using objHiveKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
-                ' The key is opened writable. A missing value is ignored, and a missing subkey
-                ' ends up in the Catch block like any other error.
+                ' The key is opened writable. A missing value or a missing subkey is ignored.
                 Using objKey As RegistryKey = objHiveKey.OpenSubKey(pstrSubKey, True)
+                    If IsNothing(objKey) Then Exit Try
                     objKey.DeleteValue(pstrValueName, False)
                     objKey.Close()
                 End Using

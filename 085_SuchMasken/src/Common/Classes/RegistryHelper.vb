@@ -44,9 +44,9 @@ Public Class RegistryHelper
     Try
       Using oHKLM = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
         ' Opened writable because DeleteValue needs write access. A missing subkey yields Nothing
-        ' here, and the resulting error lands in the Catch, so it is silent unless
-        ' pbolThrowException is set.
+        ' here: there is nothing to delete.
         Using oKey = oHKLM.OpenSubKey(pstrSubKey, True)
+          If IsNothing(oKey) Then Exit Try
           ' Passing False means a missing value is not an error.
           oKey.DeleteValue(pstrValueName, False)
           oKey.Close()

@@ -43,9 +43,10 @@ Public Class RegistryHelper
       Try
          Dim oRegHive As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
          Using oRegHive
-            ' Opened writable for the deletion. A missing key leaves oRegKey as Nothing, so the
-            ' next call throws; a missing value is ignored.
+            ' Opened writable for the deletion. A missing key (oRegKey Nothing) or a missing value
+            ' is ignored.
             Dim oRegKey As RegistryKey = oRegHive.OpenSubKey(pstrSubKey, True)
+            If IsNothing(oRegKey) Then Exit Try
             Using oRegKey
                oRegKey.DeleteValue(pstrValueName, False)
                oRegKey.Close()

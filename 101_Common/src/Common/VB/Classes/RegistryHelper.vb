@@ -47,9 +47,9 @@ Public Class RegistryHelper
 
             Using rkBaseKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
                 ' Opened writable because deleting a value needs write access. A missing subkey
-                ' gives Nothing here, and the resulting exception is swallowed unless the flag is
-                ' set.
+                ' gives Nothing here: there is nothing to delete.
                 Using rkSubKey As RegistryKey = rkBaseKey.OpenSubKey(pstrSubKey, True)
+                    If IsNothing(rkSubKey) Then Exit Try
 
                     ' False means a missing value is not an error.
                     rkSubKey.DeleteValue(pstrValueName, False)

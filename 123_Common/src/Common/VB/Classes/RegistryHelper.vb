@@ -44,9 +44,9 @@ Public Class RegistryHelper
         Try
             Using lActRegHiveKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
 
-                ' Opened writable. A missing key yields Nothing, and the next line then throws;
-                ' that failure surfaces only when pbolThrowException is True.
+                ' Opened writable. A missing key yields Nothing: there is nothing to delete.
                 Using lActRegSubKey = lActRegHiveKey.OpenSubKey(pstrSubKey, True)
+                    If IsNothing(lActRegSubKey) Then Exit Try
                     ' False means a missing value is not an error.
                     lActRegSubKey.DeleteValue(pstrValueName, False)
                     lActRegSubKey.Close()

@@ -48,9 +48,10 @@ Namespace Common.VB.Classes
     Private Shared Sub DelRegValue(penuRegHive As RegistryHive, penuRegView As RegistryView, pstrSubKey As String, pstrValueName As String, pbolThrowException As Boolean)
       Try
         Using baseKey As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
-          ' Opened writable because DeleteValue needs write access. A missing subkey gives Nothing
-          ' and the next line then throws; the caller sees that only with pbolThrowException set.
+          ' Opened writable because DeleteValue needs write access. A missing subkey gives Nothing:
+          ' there is nothing to delete.
           Using subKey As RegistryKey = baseKey.OpenSubKey(pstrSubKey, True)
+            If IsNothing(subKey) Then Exit Try
             ' False: a value that is already absent is not an error.
             subKey.DeleteValue(pstrValueName, False)
             subKey.Close()

@@ -90,6 +90,7 @@ Namespace Common.VB.Classes
         Using oRegKeyBase As RegistryKey = RegistryKey.OpenBaseKey(penuRegHive, penuRegView)
           ' Subschlüssel aufmachen
           Using oRegKey As RegistryKey = oRegKeyBase.OpenSubKey(pstrSubKey, True)
+            If IsNothing(oRegKey) Then Exit Try
             ' With False, a missing value is ignored. The subkey is opened writable because
             ' deleting a value needs write access.
             oRegKey.DeleteValue(pstrValueName, False)
