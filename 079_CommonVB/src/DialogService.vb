@@ -57,7 +57,7 @@ Public Class DialogService
 
 		strMsg += ErrorHelper.GetErrMsg(pEx, True)
 
-		Return ShowMsg(strMsg, "Fehlermeldung", MsgButton.OK, MsgImage.Error)
+		Return ShowMsg(strMsg, "Fehlermeldung", penuButton, MsgImage.Error)
 
 	End Function
 
