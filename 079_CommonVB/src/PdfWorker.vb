@@ -144,9 +144,17 @@ Public Class PdfWorker
 
         ' FileMode.CreateNew throws if pstrPdfFilePath already exists, so a merge never overwrites
         ' an existing file.
-        newDoc.Save(New FileStream(pstrPdfFilePath, FileMode.CreateNew, FileAccess.Write))
+        Dim outputStream As New FileStream(pstrPdfFilePath, FileMode.CreateNew, FileAccess.Write)
+
+        newDoc.Save(outputStream)
 
         newDoc.Close(True)
+
+        outputStream.Close()
+
+        For Each objStream As FileStream In arrFileStreams
+            objStream.Close()
+        Next
 
     End Sub
 
@@ -162,75 +170,93 @@ Public Class PdfWorker
 
         With lstAttachmentFileNames
 
-            For Each strFilePath As String In lstAttachmentFileNames
+            Dim lstAttachmentStreams As New List(Of FileStream)
 
-                ' Missing files are skipped. An unsupported extension throws before doc.Save, so
-                ' no attachment from this call reaches the file.
-                If File.Exists(strFilePath) Then
+            Try
 
-                    Dim strMimeType As String
+                For Each strFilePath As String In lstAttachmentFileNames
 
-                    Dim fileStream As New FileStream(strFilePath, FileMode.Open, FileAccess.Read)
+                    ' Missing files are skipped. An unsupported extension throws before doc.Save, so
+                    ' no attachment from this call reaches the file.
+                    If File.Exists(strFilePath) Then
 
-                    Dim attachment As New PdfAttachment(Path.GetFileName(strFilePath), fileStream)
+                        Dim strMimeType As String
 
-                    attachment.ModificationDate = DateTime.Now
-                    attachment.Description = ""
-                    attachment.FileName = Path.GetFileName(strFilePath)
+                        Dim fileStream As New FileStream(strFilePath, FileMode.Open, FileAccess.Read)
 
-                    Select Case UCase(Path.GetExtension(strFilePath))
+                        lstAttachmentStreams.Add(fileStream)
 
-                        Case ".PDF"
+                        Dim attachment As New PdfAttachment(Path.GetFileName(strFilePath), fileStream)
 
-                            strMimeType = "application/pdf"
+                        attachment.ModificationDate = DateTime.Now
+                        attachment.Description = ""
+                        attachment.FileName = Path.GetFileName(strFilePath)
 
-                        Case ".JPG", ".JPEG"
+                        Select Case UCase(Path.GetExtension(strFilePath))
 
-                            strMimeType = "image/jpeg"
+                            Case ".PDF"
 
-                        Case ".PNG"
+                                strMimeType = "application/pdf"
 
-                            strMimeType = "image/png"
+                            Case ".JPG", ".JPEG"
 
-                        Case ".CSV"
+                                strMimeType = "image/jpeg"
 
-                            strMimeType = "text/csv"
+                            Case ".PNG"
 
-                        Case ".XLS", ".XLSX"
+                                strMimeType = "image/png"
 
-                            strMimeType = "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet"
+                            Case ".CSV"
 
-                        Case ".ODS"
+                                strMimeType = "text/csv"
 
-                            strMimeType = "application/vnd.oasis.opendocument.spreadsheet"
+                            Case ".XLS"
 
-                        Case Else
+                                strMimeType = "application/vnd.ms-excel"
 
-                            Throw New NotSupportedException("Das Dateiformat des Anhangs " & Path.GetFileName(strFilePath) & " wird nicht unterstützt.")
+                            Case ".XLSX"
 
-                    End Select
+                                strMimeType = "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet"
 
-                    attachment.MimeType = strMimeType
+                            Case ".ODS"
 
-                    attachment.Relationship = PdfAttachmentRelationship.Unspecified
+                                strMimeType = "application/vnd.oasis.opendocument.spreadsheet"
 
-                    ' Falls keine Anhänge existieren, erzeuge eine Anhangsliste
-                    If doc.Attachments Is Nothing Then
+                            Case Else
 
-                        doc.CreateAttachment()
+                                Throw New NotSupportedException("Das Dateiformat des Anhangs " & Path.GetFileName(strFilePath) & " wird nicht unterstützt.")
+
+                        End Select
+
+                        attachment.MimeType = strMimeType
+
+                        attachment.Relationship = PdfAttachmentRelationship.Unspecified
+
+                        ' Falls keine Anhänge existieren, erzeuge eine Anhangsliste
+                        If doc.Attachments Is Nothing Then
+
+                            doc.CreateAttachment()
+
+                        End If
+
+                        doc.Attachments.Add(attachment)
 
                     End If
 
-                    doc.Attachments.Add(attachment)
+                Next
 
-                End If
+                ' The document is saved back over the input path.
+                doc.Save(pstrPdfFilePath)
 
-            Next
+            Finally
 
-            ' The document is saved back over the input path.
-            doc.Save(pstrPdfFilePath)
+                doc.Close(True)
 
-            doc.Close(True)
+                For Each objStream As FileStream In lstAttachmentStreams
+                    objStream.Close()
+                Next
+
+            End Try
 
         End With
 
@@ -310,6 +336,8 @@ Public Class PdfWorker
 
         Dim lstAdditionalAttachmentFilesPath As List(Of String)
 
+        Dim lstAttachmentStreams As New List(Of FileStream)
+
         Dim loadedDoc As New PdfLoadedDocument(pstrPdfFilePath)
 
         ' The pages are appended into a new PDF/A-3B document because PDF/A-3 allows embedded
@@ -353,6 +381,8 @@ Public Class PdfWorker
 
                 Dim fileStream As New FileStream(strFilePath, FileMode.Open, FileAccess.Read)
 
+                lstAttachmentStreams.Add(fileStream)
+
                 Dim objAttachment As New PdfAttachment(Path.GetFileName(strFilePath), fileStream)
 
                 With objAttachment
@@ -381,7 +411,11 @@ Public Class PdfWorker
 
                             strMimeType = "text/csv"
 
-                        Case ".XLS", ".XLSX"
+                        Case ".XLS"
+
+                            strMimeType = "application/vnd.ms-excel"
+
+                        Case ".XLSX"
 
                             strMimeType = "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet"
 
@@ -411,6 +445,14 @@ Public Class PdfWorker
         pdfDoc.Save(Path.Combine(Path.GetDirectoryName(pstrPdfFilePath), "output.pdf"))
 
         pdfDoc.Close(True)
+
+        loadedDoc.Close(True)
+
+        zugFerdStream.Close()
+
+        For Each objStream As FileStream In lstAttachmentStreams
+            objStream.Close()
+        Next
 
         ' The result is saved to output.pdf beside the source and then copied over the source with
         ' overwrite. The source is replaced only after saving succeeded, and output.pdf remains
