@@ -596,7 +596,7 @@ Friend Module Program
 			strStep = "Prüfen der Parameter"
 			' With no names given, the list is every *.pdf file in InputDirectory, in the order
 			' GetFiles returns them, which is not guaranteed.
-			If IsNothing(parrPdfFileNames) Or (parrPdfFileNames.Length = 0) Then parrPdfFileNames = IO.Directory.GetFiles(pstrInputDirectory, searchPattern:="*.pdf")
+			If IsNothing(parrPdfFileNames) Or (parrPdfFileNames.Length = 0) Then parrPdfFileNames = If(String.IsNullOrWhiteSpace(pstrInputDirectory), New String() {}, Array.ConvertAll(Of String, String)(IO.Directory.GetFiles(pstrInputDirectory, searchPattern:="*.pdf"), Function(strFile) IO.Path.GetFileName(strFile)))
 			For Each strPdfFileName As String In parrPdfFileNames
 				' Every file is checked before merging starts, so one missing file aborts the
 				' whole run before anything is merged.
@@ -643,7 +643,7 @@ Friend Module Program
 			' The target folder is the folder of the output file: "Output/merged.pdf" gives
 			' "Output".
 			strStep = $"Erstellen des Ausgabeverzeichnisses {strOutputDirectory}"
-			If Not IO.Directory.Exists(strOutputDirectory) Then
+			If Not String.IsNullOrEmpty(strOutputDirectory) AndAlso Not IO.Directory.Exists(strOutputDirectory) Then
 				IO.Directory.CreateDirectory(strOutputDirectory)
 			End If
 
