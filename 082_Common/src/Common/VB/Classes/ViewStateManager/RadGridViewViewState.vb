@@ -322,13 +322,13 @@ Namespace Common.VB.Classes.ViewStateManager
 				listColumnSettings.Add(settingString)
 
 				settingString = ""
-				If Me.IsColSortEnabled Then
+				If Me.IsGroupPanelSaveEnabled Then
 					settingString = String.Join(" ", ColumnSettings.Select(Function(cs) (cs.ColumnGroupDescriptorOrder).ToString))
 				End If
 				listColumnSettings.Add(settingString)
 
 				settingString = ""
-				If Me.IsColSortEnabled Then
+				If Me.IsGroupPanelSaveEnabled Then
 					settingString = String.Join(" ", ColumnSettings.Select(Function(cs) (cs.ColumnGroupDescriptorSortDirection).ToString))
 				End If
 				listColumnSettings.Add(settingString)
