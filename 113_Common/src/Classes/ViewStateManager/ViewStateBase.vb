@@ -98,10 +98,10 @@ Namespace Classes.ViewStateManager
       ControlParts = Me.ControlName.Split("."c)
       TargetElement = pParentView
       For Each ControlPart In ControlParts
-        ' A segment that is not found yields Nothing. A following segment would then fail on it,
-        ' and the last one returns Nothing to the caller. The cast requires each named object to
-        ' be a FrameworkElement.
+        ' A segment that is not found yields Nothing, which is returned to the caller. The cast
+        ' requires each named object to be a FrameworkElement.
         TargetElement = CType(TargetElement.FindName(ControlPart), System.Windows.FrameworkElement)
+        If TargetElement Is Nothing Then Exit For
       Next
 
       Return TargetElement

@@ -115,6 +115,7 @@ Namespace Common.VB.Classes.ViewStateManager
                 ' DirectCast throws InvalidCastException when a name resolves to an object that is
                 ' not a FrameworkElement; a name that is not found yields Nothing.
                 objRet = DirectCast(objRet.FindName(strName), FrameworkElement)
+                If objRet Is Nothing Then Exit For
             Next
             Return objRet
         End Function

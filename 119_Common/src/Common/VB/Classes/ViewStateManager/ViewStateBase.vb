@@ -95,12 +95,12 @@ Namespace Common.VB.Classes.ViewStateManager
         ''' </remarks>
         Protected Function FindControl(pParentView As FrameworkElement) As FrameworkElement
             ' Each dotted segment is looked up in the name scope of the element found before it.
-            ' If a middle segment is not found, the next lookup fails on Nothing. If only the last
-            ' segment is missing, Nothing is returned. ControlName must not be Nothing.
+            ' If any segment is not found, Nothing is returned. ControlName must not be Nothing.
             Dim _rCtlNames() As String = Me.ControlName.Split(New Char() {"."c})
             Dim _rParent As FrameworkElement = pParentView
             For Each strControlName In _rCtlNames
                 _rParent = DirectCast(_rParent.FindName(strControlName), FrameworkElement)
+                If _rParent Is Nothing Then Exit For
             Next
             Return _rParent
         End Function
