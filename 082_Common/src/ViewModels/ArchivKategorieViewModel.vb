@@ -13,7 +13,7 @@ Public Class ArchivKategorieViewModel
 #Region "Constants"
 
 	Public Const BezeichnungPropertyName As String = "Bezeichnung"
-	Public Const IconPropertyName As String = "Icon"
+	Public Const IconPropertyName As String = "IconPath"
 	Public Const ReihenfolgePropertyName As String = "Reihenfolge"
 	Public Const TypPropertyName As String = "Typ"
 
