@@ -91,7 +91,7 @@ Public Class FindListUserControl
 
         ' Die Spalten dynamisch zum RadGridView hinzufügen
         VM.Columns.ForEach(Sub(c As GridViewDataColumn)
-                               radgrdListPosition.Columns.Add(c)
+                               If Not radgrdListPosition.Columns.Contains(c) Then radgrdListPosition.Columns.Add(c)
                            End Sub)
 
         ' Die aktuellen Sortierungen im VM setzen die SortDescriptor der Datenquelle
@@ -99,7 +99,7 @@ Public Class FindListUserControl
                                              ' Sort descriptors refer to columns, so the columns
                                              ' are added first. Searching runs last so
                                              ' highlighting covers the finished column set.
-                                             radgrdListPosition.SortDescriptors.Add(csd)
+                                             If Not radgrdListPosition.SortDescriptors.Contains(csd) Then radgrdListPosition.SortDescriptors.Add(csd)
                                          End Sub)
 
         ' Die Suchwörter in den Spalten markieren

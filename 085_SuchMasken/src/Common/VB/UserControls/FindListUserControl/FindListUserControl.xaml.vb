@@ -74,11 +74,11 @@ Partial Public Class FindListUserControl
     ' Columns and sorting come from the VM and are added to the grid only once the control has
     ' loaded.
     VM.Columns.ForEach(Sub(c)
-                         radgrdListPosition.Columns.Add(c)
+                         If Not radgrdListPosition.Columns.Contains(c) Then radgrdListPosition.Columns.Add(c)
                        End Sub)
 
     VM.ColumnSortDescriptors.ForEach(Sub(csd)
-                                       radgrdListPosition.SortDescriptors.Add(csd)
+                                       If Not radgrdListPosition.SortDescriptors.Contains(csd) Then radgrdListPosition.SortDescriptors.Add(csd)
                                      End Sub)
 
     VM.ApplySearchTerm()
