@@ -1188,7 +1188,7 @@ Namespace SuchMasken.Classes
                     New Common.VB.UserControls.FindListUserControl.FieldInfo With {
                         .FieldName = "HTelefon1", .Header = "Tel. 1", .IsReadOnly = True, .IsSortable = True, .IsVisible = True, .Width = New GridViewLength(186)},
                     New Common.VB.UserControls.FindListUserControl.FieldInfo With {
-                        .FieldName = "HTelefon2", .Header = "Tel. 2", .IsReadOnly = True, .IsSortable = True, .IsVisible = True, .Width = New GridViewLength(90)},
+                        .FieldName = "HTelefon2", .Header = "Tel. 2", .IsReadOnly = True, .IsSortable = True, .IsVisible = False, .IsFilterActive = False, .Width = New GridViewLength(90)},
                     New Common.VB.UserControls.FindListUserControl.FieldInfo With {
                         .FieldName = "HMobil", .Header = "Mobil 1", .IsReadOnly = True, .IsSortable = True, .IsVisible = False, .IsFilterActive = False, .Width = New GridViewLength(88)},
                     New Common.VB.UserControls.FindListUserControl.FieldInfo With {
