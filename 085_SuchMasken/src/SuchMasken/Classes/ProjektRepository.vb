@@ -138,7 +138,7 @@ Public Class ProjektRepository
             Dim lstSearchTerms As List(Of String) = (If(pstrPosBezSearchTerm, "")).Split(" ").ToList()
 
             ' alles Leerzeichen vorne und hinten abschneiden und die leeren Strings sowie NULL Strings entfernen
-            lstSearchTerms.ForEach(Sub(strSearchTerm) strSearchTerm.Trim())
+            lstSearchTerms = lstSearchTerms.Select(Function(strSearchTerm) strSearchTerm.Trim()).ToList()
             ' Splitting on single spaces yields empty entries for leading, trailing or doubled
             ' spaces. Dropping them keeps a like '%%' condition out of the query.
             lstSearchTerms = lstSearchTerms.Where(Function(strSearchTerm) (Not String.IsNullOrEmpty(strSearchTerm))).ToList()
