@@ -95,7 +95,7 @@ Namespace SuchMasken.Classes
             Try
 
                 Dim lstPosBezSearchTerm As List(Of String) = If(pstrPosBezSearchTerm, "").Split(Chr(32)).ToList
-                lstPosBezSearchTerm.ForEach(Sub(strSearchTerm) strSearchTerm.Trim())
+                lstPosBezSearchTerm = lstPosBezSearchTerm.Select(Function(strSearchTerm) strSearchTerm.Trim()).ToList
                 ' Splitting on single spaces leaves empty entries for repeated spaces. For
                 ' example, "a  b" gives "a", "", "b". Those entries are dropped here.
                 lstPosBezSearchTerm = lstPosBezSearchTerm.Where(Function(strSearchTerm) Not String.IsNullOrEmpty(strSearchTerm)).ToList
