@@ -192,10 +192,10 @@ Public Class AdressSucheErweitertViewModel
                             strTemp = adr.AdressgruppeKuerzel & adr.KundenNr
                         End If
                         Me.APSucheVM.KundenNr = strTemp
-                        ' Clears the contact selection so that a contact of the previous address
-                        ' is not attached to the new one.
-                        Me.APSucheVM.FindListVM.SelectedItem = Nothing
                     End If
+                    ' Clears the contact selection so that a contact of the previous address
+                    ' is not attached to the new one.
+                    Me.APSucheVM.FindListVM.SelectedItem = Nothing
                 Case "SearchTermApplied"
                     If Me.AdressSucheVM.ExtraSettingsVM.APSuche Then
                         'Die Suche wird ausgeführt, indem der SearchTerm der APSucheVM auf den SearchTermApplied 
