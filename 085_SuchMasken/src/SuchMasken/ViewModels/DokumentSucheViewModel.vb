@@ -571,8 +571,9 @@ Public Class DokumentSucheViewModel
                     Dispatcher.BeginInvoke(
                         Sub()
 
-                            ' Dokumente is never cleared here, so each load appends to what an
+                            ' Dokumente is cleared first, so each load replaces what an
                             ' earlier load left in the list.
+                            Dokumente.Clear()
                             Dokumente.AddRange(t.Result)
                             FindListVM.Items = Dokumente
                             ' Called after Items is set, because the filter is only attached to
