@@ -232,7 +232,7 @@ Namespace Classes
                             intIndexLine = lisEinFirmenAdresse.FindIndex(Function(str As String) str.StartsWith("Strasse="))
                             blnDataFound = True
                         End If
-                        If Zeile.Contains("Ort") Then
+                        If Zeile.StartsWith("Ort=") Then
                             intIndexLine = lisEinFirmenAdresse.FindIndex(Function(str As String) str.StartsWith("Ort="))
                             blnDataFound = True
                         End If
@@ -666,7 +666,7 @@ Namespace Classes
                         xeFirmAdresse.Add(New XElement("Strasse", strDaten))
                     End If
                     ' Daten extrahieren - Ort
-                    If Zeile.Contains("Ort") Then
+                    If Zeile.StartsWith("Ort=") Then
                         strDaten = Zeile.Substring(Zeile.IndexOf("=") + 1)
                         xeFirmAdresse.Add(New XElement("Ort", strDaten))
                     End If
