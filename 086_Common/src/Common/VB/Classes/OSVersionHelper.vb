@@ -170,10 +170,10 @@ Namespace Common.VB.Classes
                                 Case 0 'Windows 2000
                                     If pudtVersionInfoEx.wProductType = VER_NT_WORKSTATION Then
                                         retVersion = "Windows 2000 Professional"
-                                    ElseIf (pudtVersionInfoEx.wSuiteMask And VER_SUITE_ENTERPRISE) = VER_SUITE_ENTERPRISE Then
-                                        retVersion = "Windows 2000 Advanced Server"
                                     ElseIf (pudtVersionInfoEx.wSuiteMask And VER_SUITE_DATACENTER) = VER_SUITE_DATACENTER Then
                                         retVersion = "Windows 2000 Datacenter Server"
+                                    ElseIf (pudtVersionInfoEx.wSuiteMask And VER_SUITE_ENTERPRISE) = VER_SUITE_ENTERPRISE Then
+                                        retVersion = "Windows 2000 Advanced Server"
                                     Else
                                         retVersion = "Windows 2000 Server"
                                     End If
@@ -201,7 +201,7 @@ Namespace Common.VB.Classes
 
                         Case 6 'Windows Vista, Windows Server 2008, Windows 7, Windows Server 2008 R2, Windows 8, or Windows Server 2012
 
-                            ' There is no Case for minor 3 or above, so the name stays "" and only
+                            ' There is no Case for minor 4 or above, so the name stays "" and only
                             ' the build and service-pack text are returned.
                             Select Case pudtVersionInfoEx.dwMinorVersion
                                 Case 0 ' Vista
@@ -221,6 +221,12 @@ Namespace Common.VB.Classes
                                         retVersion = "Windows 8"
                                     Else
                                         retVersion = "Windows Server 2012"
+                                    End If
+                                Case 3 ' Windows 8.1
+                                    If pudtVersionInfoEx.wProductType = VER_NT_WORKSTATION Then
+                                        retVersion = "Windows 8.1"
+                                    Else
+                                        retVersion = "Windows Server 2012 R2"
                                     End If
                             End Select
 
@@ -242,12 +248,16 @@ Namespace Common.VB.Classes
         End Function
 
         ''' <summary>
-        ''' True only when IsWow64Process reports this process running under WOW64, that is a 32-bit
-        ''' process on 64-bit Windows. False when the export is missing or the call fails.
+        ''' True when this is a 64-bit process, or when IsWow64Process reports this process running
+        ''' under WOW64, that is a 32-bit process on 64-bit Windows. Otherwise False when the export
+        ''' is missing or the call fails.
         ''' </summary>
         Public Shared Function Is64BitOS() As Boolean
 
             Dim bolIs64BitOperatingSystem As Boolean = False
+
+            ' A 64-bit process can only run on 64-bit Windows.
+            If IntPtr.Size = 8 Then Return True
 
             'MSDN:   
             'The IsWow64Process function is not necessarily present in all versions of Windows. 
