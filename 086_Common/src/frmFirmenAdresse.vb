@@ -112,6 +112,7 @@ Public Class frmFirmenAdresse
                                 errProv.GetError(txtPLZ) & vbNewLine &
                                 errProv.GetError(txtOrt) & vbNewLine &
                                 errProv.GetError(txtEMail), "Bitte prüfen Sie die Eingaben")
+            cmdFertig.Enabled = False
             Exit Sub
         End If
         ' Weiter is enabled only when the check finds no error.
