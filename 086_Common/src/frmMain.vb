@@ -238,9 +238,10 @@ Partial Class frmMain
             ' Status is Fertig.
             FormHide(Me)
             ''Neue Form erzeugen
-            Dim fPA As New frmPfadAuswahl
-            ''und anzeigen
-            fPA.ShowDialog(Me)
+            Using fPA As New frmPfadAuswahl
+                ''und anzeigen
+                fPA.ShowDialog(Me)
+            End Using
             ''Wenn aktuelle Form komplett ausgeführt, dann gleich das Fenster schliessen, ansonsten zurück zu aktueller Form
             If AppSettings.Status = AppSettings.EnumSetupStatus.Fertig Then
                 ''Aktuelle Form schliessen

@@ -382,8 +382,9 @@ Friend Class frmStart
             ' This form is hidden while frmMain runs modally, then closed if the status is still
             ' Install, otherwise shown again.
             FormHide(Me)
-            Dim fifrmVelvelorSetup As New frmMain
-            fifrmVelvelorSetup.ShowDialog(Me)
+            Using fifrmVelvelorSetup As New frmMain
+                fifrmVelvelorSetup.ShowDialog(Me)
+            End Using
 
             If AppSettings.Status = AppSettings.EnumSetupStatus.Install Then
                 Me.Close()
