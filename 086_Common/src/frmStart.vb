@@ -72,9 +72,10 @@ Friend Class frmStart
             If blnPruefeSetup Then
                 MsgBox("Sie müssen den PC neu starten, um das Setup durchführen zu können." & vbCrLf & _
                        "Starten Sie danach das Setup erneut", MsgBoxStyle.OkOnly, "Setup erfordert Neu-Start")
-                ' Application.Exit does not leave this handler, so the logging setup and
-                ' command-line parsing below still run before the form closes.
+                ' Application.Exit does not leave this handler, so the handler returns here
+                ' explicitly.
                 Application.Exit()
+                Exit Sub
             ElseIf blnRegKeysOK = False Then
                 MsgBox("Sie können das Setup nicht ausführen." & vbCrLf & _
                        "Folgende RegKeys konnten nicht gesetzt werden: " & strRegKeysOK & vbCrLf & _
@@ -83,6 +84,7 @@ Friend Class frmStart
                        "Telefon: 01234/567890" & vbCrLf & _
                        "Fax: 01234/567891", MsgBoxStyle.OkOnly, "Setup")
                 Application.Exit()
+                Exit Sub
             End If
 
             ' Logging starts only after the registry step, so messages before this point do not
