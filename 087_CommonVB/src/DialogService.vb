@@ -52,7 +52,7 @@ Public Class DialogService
         End If
         strErrorMsg &= ErrorHelper.GetErrMsg(pEx, True)
 
-        Return ShowMsg(strErrorMsg, "Fehlermeldung", MsgButton.OK, MsgImage.[Error])
+        Return ShowMsg(strErrorMsg, "Fehlermeldung", penuButton, MsgImage.[Error])
 
     End Function
 
