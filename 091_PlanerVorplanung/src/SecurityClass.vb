@@ -123,7 +123,7 @@ Public Class SecurityClass
 
                 ' Paths from the registry always end in "\" so callers can append file names
                 ' directly.
-                If WDPath.Substring(WDPath.Length - 1) <> "\" Then WDPath = WDPath + "\"
+                If WDPath.Length > 0 AndAlso WDPath.Substring(WDPath.Length - 1) <> "\" Then WDPath = WDPath + "\"
             End If
             Return WDPath
         End Get
@@ -137,7 +137,7 @@ Public Class SecurityClass
                 If (PLPath = "") Then
                 End If
 
-                If PLPath.Substring(PLPath.Length - 1) <> "\" Then PLPath = PLPath + "\"
+                If PLPath.Length > 0 AndAlso PLPath.Substring(PLPath.Length - 1) <> "\" Then PLPath = PLPath + "\"
             End If
             Return PLPath
         End Get
@@ -238,9 +238,10 @@ End Property
             Do While (Not strLine Is Nothing)
                 If strLine.ToUpper = "[" + Application.ToUpper + "]" Then
                     strLine = myStream.ReadLine()
-                    ' This scan does not stop at the next section header, so the same key
-                    ' further down the file also matches.
+                    ' This scan stops at the next section header, so the same key
+                    ' further down the file does not match.
                     Do While Not strLine Is Nothing
+                        If strLine.StartsWith("[") Then Exit Do
                         ' The key must be followed directly by "=" and compares
                         ' case-insensitively. A line with an empty value is skipped, because
                         ' the line must be longer than the key plus "=".
@@ -269,6 +270,7 @@ End Property
         ' A missing value gives "".
         myKey = Registry.LocalMachine.CreateSubKey("Software\Codex\Pfade")
         ReturnValue = myKey.GetValue(KeyName, "").ToString
+        myKey.Close()
         Return ReturnValue
     End Function
 
