@@ -508,7 +508,7 @@ JumpBack:
             End If
 
         Catch ex As Exception
-
+            Me.Cursor = Cursors.Default
         End Try
     End Sub
 
@@ -572,8 +572,14 @@ JumpBack:
     <DispId(1)> _
     Public Sub ShowMe()
         ' ShowDialog blocks the caller until the form is hidden, which both Closing and HideMe do.
-        ' The wait cursor set here is reset at the end of Load.
+        ' The wait cursor set here is reset at the end of Load, or below when the form was
+        ' loaded before and Load does not run again.
         Me.Cursor = Cursors.WaitCursor
+        If Me.IsHandleCreated Then
+            InitializeSchedule()
+            PlanungLesen()
+            Me.Cursor = Cursors.Default
+        End If
         Me.WindowState = FormWindowState.Maximized
         Me.ShowDialog()
     End Sub
