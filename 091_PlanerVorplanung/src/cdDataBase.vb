@@ -201,10 +201,10 @@ Public Class cdDataBase
     Public Sub closeCurrentEditTable()
 
         Try
-            myEditDASql.Dispose()
-            myEditDAJet.Dispose()
-            myEditConJET.Close()
-            myCurrentEditTable.Dispose()
+            If Not (myEditDASql Is Nothing) Then myEditDASql.Dispose()
+            If Not (myEditDAJet Is Nothing) Then myEditDAJet.Dispose()
+            If Not (myEditConJET Is Nothing) Then myEditConJET.Close()
+            If Not (myCurrentEditTable Is Nothing) Then myCurrentEditTable.Dispose()
         Catch ex As Exception
 
         End Try
@@ -222,6 +222,7 @@ Public Class cdDataBase
                 Try
                     Dim builder As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(myEditDAJet)
                     myEditDAJet.Update(myCurrentEditTable)
+                    myCurrentEditTable.Clear()
                     myEditDAJet.Fill(myCurrentEditTable)
                 Catch Ex As Exception
                     ret = False
@@ -343,6 +344,8 @@ Public Class cdDataBase
                         dbJetConnection.Close()
                     End If
                 Catch Ex As Exception
+                    dbJetConnection.Close()
+                    MessageBox.Show("Die Daten konnten nicht gelesen werden." & vbCrLf & Ex.Message, "Fehler beim Lesen der Daten (JET)")
                     createNewDataTable = Nothing
                 End Try
 
@@ -365,6 +368,7 @@ Public Class cdDataBase
                         myAdapter.Dispose()
                     End If
                 Catch Ex As Exception
+                    MessageBox.Show("Die Daten konnten nicht gelesen werden." & vbCrLf & Ex.Message, "Fehler beim Lesen der Daten (SQL)")
                     createNewDataTable = Nothing
                 End Try
 
@@ -395,6 +399,8 @@ Public Class cdDataBase
                     myAdapter.Dispose()
                     dbJetConnection.Close()
                 Catch Ex As Exception
+                    dbJetConnection.Close()
+                    MessageBox.Show("Die Werte in Tabelle " & Tabelle & " konnten nicht geschrieben werden." & vbCrLf & Ex.Message, "Fehler beim Speichern der Daten (JET)")
                     updateDataTable = 0
                 End Try
             Case SecurityClass.eDatabaseType.SQL
@@ -435,6 +441,8 @@ Public Class cdDataBase
                     wdExecuteScalar = myCommand.ExecuteScalar
                     If Not keepCurrentAdapter Then dbJetConnection.Close()
                 Catch Ex As Exception
+                    If Not keepCurrentAdapter Then dbJetConnection.Close()
+                    MessageBox.Show("Die Abfrage auf Tabelle " & Tabelle & " ist fehlgeschlagen." & vbCrLf & Ex.Message, "Fehler beim Lesen der Daten (JET)")
                     wdExecuteScalar = Nothing
                 End Try
             Case SecurityClass.eDatabaseType.SQL
@@ -473,6 +481,7 @@ Public Class cdDataBase
                     wdExecuteDelete = myCommand.ExecuteNonQuery
                     If Not keepCurrentAdapter Then dbJetConnection.Close()
                 Catch Ex As Exception
+                    If Not keepCurrentAdapter Then dbJetConnection.Close()
                     wdExecuteDelete = -1
                 End Try
             Case SecurityClass.eDatabaseType.SQL
@@ -604,8 +613,9 @@ Public Class cdDataBase
             myVelvelorFirma.Dispose()
             MyAdapterFirma.Fill(myVelvelorFirma)
         Catch Ex As Exception
-
+            MessageBox.Show("Die Firmentabelle konnte nicht gelesen werden: " + Ex.Message + vbCrLf + strFile)
         End Try
+        dbJetConnection.Close()
         getVelvelorFirmaJet = myVelvelorFirma
 
     End Function
