@@ -316,7 +316,11 @@ Public Class AppSettings
                             .KalkKosten = 0,
                             .ProduktivStunden = 0
                         }
-                        repoBWA.Insert(BWAMonat, String.Empty)
+                        Dim insertMsg As String = String.Empty
+                        repoBWA.Insert(BWAMonat, insertMsg)
+                        If Not String.IsNullOrEmpty(insertMsg) Then
+                            MessageBox.Show(insertMsg, "Fehler beim Anlegen der BWA-Daten...", MessageBoxButton.OK, MessageBoxImage.Error)
+                        End If
                         Changed = True
                     End If
 
@@ -463,7 +467,11 @@ Public Class AppSettings
 
                         For Each calcPara As CalcParaStdVerSatz In BWAUpdate.ListCalcParaStdVerSatz
                             Dim repoLohnKalkProjekt As New LohnKalkProjektRepository(Application.DataAccess)
-                            Dim LohnKalkProjekt = repoLohnKalkProjekt.GetDefaultLohngruppeByPrjNr(calcPara.PrjNr, msg)
+                            Dim msgLohn As String = String.Empty
+                            Dim LohnKalkProjekt = repoLohnKalkProjekt.GetDefaultLohngruppeByPrjNr(calcPara.PrjNr, msgLohn)
+                            If Not String.IsNullOrEmpty(msgLohn) Then
+                                MessageBox.Show(msgLohn, "Fehler beim Laden der Lohngruppe...", MessageBoxButton.OK, MessageBoxImage.Error)
+                            End If
                             If Not IsNothing(LohnKalkProjekt) Then
                                 ' Rate with surcharges compounded: profit is applied to wage plus
                                 ' overhead. Example: BezLohn 40, Gemeinkosten 20, Gewinn 10 gives
@@ -614,6 +622,9 @@ Public Class AppSettings
                 Dim msg As String = String.Empty
                 Dim repo As New DataClasses.PrjVormaskeRepository(Application.DataAccess)
                 _BauleiterVelvelor = repo.GetVormaskeDistinctField("Sachbearbeiter", msg)
+                If Not String.IsNullOrEmpty(msg) Then
+                    MessageBox.Show(msg, "Fehler beim Laden der Bauleiter...", MessageBoxButton.OK, MessageBoxImage.Error)
+                End If
                 ' Index 0 is the "all" entry, so real values start at index 1.
                 _BauleiterVelvelor.Insert(0, "alle Bauleiter...")
             End If
@@ -632,6 +643,9 @@ Public Class AppSettings
                 Dim msg As String = String.Empty
                 Dim repo As New DataClasses.PrjVormaskeRepository(Application.DataAccess)
                 _ProjektartVelvelor = repo.GetVormaskeDistinctField("Projektart", msg)
+                If Not String.IsNullOrEmpty(msg) Then
+                    MessageBox.Show(msg, "Fehler beim Laden der Projektarten...", MessageBoxButton.OK, MessageBoxImage.Error)
+                End If
                 ' Index 0 is the "all" entry, so real values start at index 1.
                 _ProjektartVelvelor.Insert(0, "alle Projektarten...")
             End If
