@@ -64,8 +64,8 @@ Class Application
 
     ''' <summary>
     ''' Order matters: arguments, then DataAccess, then licence, then companies. Each failure
-    ''' returns early. The Finally block still runs, so the program always ends with exit code -1,
-    ''' including after Main is closed normally.
+    ''' returns early. The Finally block still runs, so the program ends with exit code -1 after an
+    ''' early return or error, and with 0 after Main is closed normally.
     ''' </summary>
     Private Sub Application_Startup(sender As Object, e As StartupEventArgs) Handles Me.Startup
 
@@ -85,6 +85,7 @@ Class Application
             Dim frmMain As New Main
             ' Modal, so Startup does not continue until the main window is closed.
             frmMain.ShowDialog()
+            exitCode = 0
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
