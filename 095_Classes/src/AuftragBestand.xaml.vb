@@ -24,6 +24,7 @@ Public Class AuftragBestand
 
    Private Sub Event_AuftragBestand_UnLoaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded
       Try
+         RemoveHandler Main.MandantenWechsel, AddressOf Initialize
       Catch ex As Exception
          CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
       End Try
@@ -156,7 +157,14 @@ Public Class AuftragBestand
             ' Fetched for all status projects, so results for projects removed by the filters find
             ' no item and are skipped below.
             projekte = RepoPrj.GetByPrjNrList(liste, SQL)
-            For Each p As Projektergebnis In projekte
+            If Not String.IsNullOrEmpty(SQL) Then
+               MessageBox.Show("Fehler beim Laden der Projekt-Daten." & vbCrLf & SQL, "Fehlermeldung",
+                                   MessageBoxButton.OK, MessageBoxImage.Error)
+               AppSettings.AuftragBestand = New List(Of Classes.DataClasses.AuftragBestand)
+               Exit Sub
+            End If
+            ' Nothing without an error means no project has a result row yet.
+            For Each p As Projektergebnis In If(projekte, New List(Of Projektergebnis))
                ' das entsprechende Element aufsuchen
                Dim item As Classes.DataClasses.AuftragBestand = AppSettings.AuftragBestand.Find(Function(fc) fc.PrjNr = p.PrjNr)
                If Not IsNothing(item) Then
