@@ -197,7 +197,7 @@ Partial Public Class BWAuswertung
             If Not IsNothing(radgrdBWA.ItemsSource) Then
                 ' Unsaved edits would otherwise be lost without warning when the control is
                 ' unloaded.
-                If CheckChanges() Then
+                If Not AppSettings.DemoModus AndAlso CheckChanges() Then
                     If MessageBox.Show("Sie haben Änderungen vorgenommen." + vbCrLf _
                                        + "Sollen diese jetzt gespeichert werden?",
                                        "prüfe BWA-Daten...",
