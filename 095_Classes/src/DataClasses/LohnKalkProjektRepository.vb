@@ -143,6 +143,7 @@ Public Class LohnKalkProjektRepository
     KalkProjekt.Gewinn = DataAccess.CDbl(pDataReader(Me.TableAlias & "Gewinn"))
     KalkProjekt.Nummer = DataAccess.CInt(pDataReader(Me.TableAlias & "Nummer"))
     KalkProjekt.PrjNr = DataAccess.CStr(pDataReader(Me.TableAlias & "PrjNr"))
+    KalkProjekt.VerLohn = DataAccess.CDbl(pDataReader(Me.TableAlias & "VerLohn"))
 
     Return KalkProjekt
   End Function
@@ -157,6 +158,7 @@ Public Class LohnKalkProjektRepository
     dicParams.Add("Gewinn", pEntity.Gewinn)
     dicParams.Add("Nummer", pEntity.Nummer)
     dicParams.Add("PrjNr", pEntity.PrjNr)
+    dicParams.Add("VerLohn", pEntity.VerLohn)
 
     Return dicParams
   End Function
@@ -257,6 +259,9 @@ Public Class LohnKalkProjektRepository
         strSql = strSql & Me.TableAlias & ".[PrjNr] = @PrjNr" & i.ToString & " or "
         dicParams.Add("PrjNr" & i.ToString, prjnr)
       Next
+      If i = 0 Then
+        Return New List(Of LohnKalkProjekt)
+      End If
       ' Cuts off the last " or " (four characters) and closes the bracket.
       strSql = strSql.Substring(0, strSql.Length - 4) & ")"
 
