@@ -412,6 +412,8 @@ Namespace DataClasses
                 strSQLUpdateString &= " where ([Nummer] = @Nummer" & If(pEntity.Nummer = 0, " or [Nummer] is null)", ")")
                 strSQLUpdateString &= " and ([PrjNr] = @PrjNr" & If(String.IsNullOrEmpty(pEntity.PrjNr), " or [PrjNr] is null)", ")")
                 Dim dicParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
+                dicParams("Nummer") = pEntity.Nummer
+                dicParams("PrjNr") = pEntity.PrjNr
                 DA.DBNonQuery(DBName, strSQLUpdateString, dicParams)
             Catch ex As Exception
                 prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
