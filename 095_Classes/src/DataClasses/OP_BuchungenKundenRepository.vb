@@ -231,7 +231,7 @@ Public Class OP_BuchungenKundenRepository
                 dict.Add("ProjektNr" + i.ToString, strPrjNr)
             Next
             ' Strips the trailing " or " (four characters) and closes the bracket.
-            strAddSQL = strAddSQL.Substring(0, strAddSQL.Length - 4) + ")"
+            strAddSQL = If(i = 0, "where (1 = 0)", strAddSQL.Substring(0, strAddSQL.Length - 4) + ")")
 
             Dim _lst = GetList(strAddSQL, dict, prefstrErrMsg)
             ' Returns Nothing rather than an empty list when no rows match or GetList fails.
