@@ -695,7 +695,7 @@ Namespace DataClasses
             Next
 
             ' untere if-Vareiable muss die Anzahl Leerzeichen mit zu Stringlength rechnen, sonst fehler
-            If plisStatusFilter.Count > 0 Then strSQL = strSQL.Substring(0, strSQL.Length - 4) + ")"
+            If plisStatusFilter.Count > 0 Then strSQL = strSQL.Substring(0, strSQL.Length - 4) + ")" Else strSQL += "1=1)"
 
             Dim booFirstPrjNr As Boolean = False
             If Not IsNothing(plisPrjNrFilter) Then
@@ -744,10 +744,10 @@ Namespace DataClasses
 
             Dim strList As List(Of String)
             Dim DT As New List(Of String)
-            ' The field name goes into the SQL unbracketed, and the check above is what limits it
+            ' The field name goes into the SQL in brackets, and the check above is what limits it
             ' to DBColumns. Names from DBColumns2 are therefore rejected, since this query reads
             ' only Vormaske.
-            Dim strSQL As String = "select distinct " + pstrDistinctFieldName + " FROM " + DA.GetTableName(DBName, TableName) + " order by " + pstrDistinctFieldName
+            Dim strSQL As String = "select distinct [" + pstrDistinctFieldName + "] FROM " + DA.GetTableName(DBName, TableName) + " order by [" + pstrDistinctFieldName + "]"
             Dim DS As DataSet = DA.DBSelectDS(DBName, strSQL, Nothing)
             For Each DR As DataRow In DS.Tables(0).Rows
                ' Empty and whitespace-only values are skipped. Non-blank values are added as
