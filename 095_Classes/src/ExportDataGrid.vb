@@ -57,27 +57,29 @@ Public Class ExportDataGrid
                 End If
 
 
-                Using stream As Stream = dlgSaveFile.OpenFile()
+                Try
+                    Using stream As Stream = dlgSaveFile.OpenFile()
 
-                    pradgrdExportDataGrid.ExportToXlsx(stream, New GridViewDocumentExportOptions With {
-                                                       .AutoFitColumnsWidth = True,
-                                                       .ShowColumnFooters = pbolShowColumnFooters,
-                                                       .ShowColumnHeaders = pbolShowColumnHeaders,
-                                                       .ShowGroupFooters = pbolShowGroupFooters
-                                                           })
+                        pradgrdExportDataGrid.ExportToXlsx(stream, New GridViewDocumentExportOptions With {
+                                                           .AutoFitColumnsWidth = True,
+                                                           .ShowColumnFooters = pbolShowColumnFooters,
+                                                           .ShowColumnHeaders = pbolShowColumnHeaders,
+                                                           .ShowGroupFooters = pbolShowGroupFooters
+                                                               })
 
-                End Using
-
-                If pbolRestoreColumnHeaders Then
-                    ' Die Spaltenheader wieder auf den Original Text zurücksetzen
-                    Dim fc As Integer = 0
-                    For Each objActColumn As GridViewDataColumn In pradgrdExportDataGrid.Columns
-                        ' Restoring by index assumes the columns keep the same order and count as
-                        ' when their headers were saved above.
-                        objActColumn.Header = lstColumnHeaderTexts(fc)
-                        fc += 1
-                    Next
-                End If
+                    End Using
+                Finally
+                    If pbolRestoreColumnHeaders Then
+                        ' Die Spaltenheader wieder auf den Original Text zurücksetzen
+                        Dim fc As Integer = 0
+                        For Each objActColumn As GridViewDataColumn In pradgrdExportDataGrid.Columns
+                            ' Restoring by index assumes the columns keep the same order and count as
+                            ' when their headers were saved above.
+                            objActColumn.Header = lstColumnHeaderTexts(fc)
+                            fc += 1
+                        Next
+                    End If
+                End Try
                 Return True
             End If
             Return False
