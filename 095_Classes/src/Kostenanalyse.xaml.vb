@@ -405,6 +405,8 @@ Public Class Kostenanalyse
                 lstErgebnis = repErgebnis.GetByPrjNrList(lstNr, strFehler)
                 If String.IsNullOrEmpty(strFehler) AndAlso Not IsNothing(lstErgebnis) Then
                     dblIstStunden += lstErgebnis(0).Ist_StdProjekt
+                ElseIf Not String.IsNullOrEmpty(strFehler) Then
+                    MessageBox.Show("Fehler beim Laden des Projektergebnisses." & vbCrLf & strFehler, "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
                 End If
             Next
             Classes.AppSettings.StundenProjektergebnis = Convert.ToInt32(dblIstStunden)
@@ -655,6 +657,9 @@ Public Class Kostenanalyse
                         End If
                         For Each bwaMonat As Classes.DataClasses.BWA In lstBWA
                             bwaMonat.StdUeberschussberechnungList = GetUeberschussGutStunden(bwaMonat.Monat, bwaMonat.Jahr)
+                            If IsNothing(bwaMonat.StdUeberschussberechnungList) Then
+                                bwaMonat.StdUeberschussberechnungList = New List(Of Classes.DataClasses.StdUeberschussBerechnung)
+                            End If
                             ' Surplus per month is the sum of the projects' Differenz times that
                             ' month's mean hourly rate, rounded to cents. Each pass of the month
                             ' loop recomputes every row collected so far, not only the row just
@@ -738,7 +743,11 @@ Public Class Kostenanalyse
             Dim repErgebnis As New Classes.DataClasses.ProjektergebnisRepository(Application.DataAccess)
             Dim strFehler As String = String.Empty
             Dim lstErgebnis As List(Of Classes.DataClasses.Projektergebnis) = repErgebnis.GetByPrjNrList(lstPrjNr, strFehler)
-            ' strFehler is not checked. A Nothing result leaves every IstStdPrjErg at 0.
+            If Not String.IsNullOrEmpty(strFehler) Then
+                MessageBox.Show("Fehler beim Laden des Projektergebnisses." & vbCrLf & strFehler, "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
+                Return Nothing
+            End If
+            ' Nothing here means no result rows and leaves every IstStdPrjErg at 0.
             If Not IsNothing(lstErgebnis) Then
                 For Each ergebnis As Classes.DataClasses.Projektergebnis In lstErgebnis
                     Dim ueberschuss As Classes.DataClasses.StdUeberschussBerechnung = lstUeberschuss.Find(Function(fc) fc.PrjNr = ergebnis.PrjNr)
