@@ -61,7 +61,8 @@ Public Class ProjektAuswerter
         Dim repPE As New DataClasses.ProjektergebnisRepository(Application.DataAccess)
         'Achtung NUR neueste Datensätze holen
         Dim lisProjEr As List(Of DataClasses.Projektergebnis) = repPE.GetByPrjNrList(lisPrjNr, "")
-        For Each projer In lisProjEr
+        ' Nothing when no project has a result row (or the list is empty).
+        For Each projer In If(lisProjEr, New List(Of DataClasses.Projektergebnis))
             ' Only the first project object with a given PrjNr receives the result values.
             Dim projekt As DataClasses.Projektauswertung = plisProjekte.FirstOrDefault(Function(o) o.PrjNr = projer.PrjNr)
             If Not IsNothing(projekt) Then
@@ -135,7 +136,11 @@ Public Class ProjektAuswerter
             whereStr = whereStr & "PrjNr = @PrjNr" & count.ToString & " and (Reparatur = 0 or Reparatur is null) or "
             params.Add("PrjNr" & count.ToString, prjnr)
         Next
-        whereStr = whereStr.Substring(0, whereStr.Length - 4) & ")"
+        If count > 0 Then
+            whereStr = whereStr.Substring(0, whereStr.Length - 4) & ")"
+        Else
+            whereStr = whereStr & "1 = 0)"
+        End If
         'Lohn
         Dim LohnwerteAusConfirmed As List(Of DataClasses.Nachka_Lohnwert) = DataClasses.Nachka_Lohnwert.GetLohnwerte(Application.DataAccess, whereStr, params, "TblLW")
         'alle confirmed Lohnwert auswerten
