@@ -186,6 +186,7 @@ Public Class Kostenanalyse
             raddtpEnde.DisplayDateStart = New Date(1989, 1, 1)
             raddtpEnde.DisplayDateEnd = New Date(DatePart(DateInterval.Year, Date.Today), 12, 31)
             ' A mandant change clears all results through Initialize.
+            RemoveHandler Main.MandantenWechsel, AddressOf Initialize
             AddHandler Main.MandantenWechsel, AddressOf Initialize
             SetHeaderErtragBerechnungStunden()
         Catch ex As Exception

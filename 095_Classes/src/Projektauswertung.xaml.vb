@@ -440,6 +440,7 @@ Partial Public Class Projektauswertung
             Me.raddtpEnde.DisplayDateEnd = New Date(DatePart(DateInterval.Year, Date.Today), 12, 31)
 
             ' A tenant change clears the grid and charts but keeps the chosen dates.
+            RemoveHandler Main.MandantenWechsel, AddressOf Me.Initialize
             AddHandler Main.MandantenWechsel, AddressOf Me.Initialize
             Me.SetModus()
 

@@ -716,6 +716,7 @@ Public Class ProjekteAktuell
     Private Sub InitControls()
         Try
             ' On a tenant change the grid is only emptied. Data reloads on OK or refresh.
+            RemoveHandler Main.MandantenWechsel, AddressOf Initialize
             AddHandler Main.MandantenWechsel, AddressOf Initialize
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
