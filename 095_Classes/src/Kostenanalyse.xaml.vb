@@ -56,6 +56,7 @@ Public Class Kostenanalyse
         Try
             InitControls()
             ' Other code triggers a reload of this view through Main.SetKostenanalyseData.
+            RemoveHandler Main.SetKostenanalyseData, AddressOf RefreshData
             AddHandler Main.SetKostenanalyseData, AddressOf RefreshData
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)

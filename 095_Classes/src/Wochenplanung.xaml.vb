@@ -135,6 +135,7 @@ Partial Public Class Wochenplanung
         Try
             ' RefreshData runs each time Main raises SetWochenplanDataData, using the week
             ' currently in the picker.
+            RemoveHandler Main.SetWochenplanDataData, AddressOf RefreshData
             AddHandler Main.SetWochenplanDataData, AddressOf RefreshData
             InitControls()
         Catch ex As Exception
