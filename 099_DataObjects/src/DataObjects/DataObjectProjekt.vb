@@ -30,9 +30,9 @@ Public Class DataObjectProjekt
     Public Shared Function SortProjekteByPrjNr(item1 As DataObjectProjekt,
                                                item2 As DataObjectProjekt) As Integer
 
-        Dim retVal As Integer = item1.PrjNr.CompareTo(item2.PrjStart)
-        If retVal > 0 Then
-            retVal = item1.PrjNr.CompareTo(item2.PrjNr)
+        Dim retVal As Integer = item1.PrjNr.CompareTo(item2.PrjNr)
+        If retVal = 0 Then
+            retVal = Nullable.Compare(item1.PrjStart, item2.PrjStart)
         End If
 
         Return retVal
