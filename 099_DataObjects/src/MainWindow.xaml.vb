@@ -164,6 +164,7 @@ Public Class MainWindow
       Me.Cursor = Nothing
 
     Catch ex As Exception
+      Me.Cursor = Nothing
       CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
     End Try
@@ -416,6 +417,7 @@ Public Class MainWindow
               Dim strImgPfad As String = "/WinPlanerInfoboard;component/Graphics/vehicle_32.png"
               imgVehicle.Stretch = Stretch.Uniform
               imgVehicle.Source = New BitmapImage(New Uri(strImgPfad, UriKind.Relative))
+              spsText.Children.Add(imgVehicle)
               spsText.Children.Add(New TextBlock With {.Text = strText, .Margin = New Thickness(5, 0, 0, 0)})
               Dim rlbit = New RadListBoxItem()
               Select Case intTime
@@ -452,6 +454,7 @@ Public Class MainWindow
               Dim strImgPfad As String = "/WinPlanerInfoboard;component/Graphics/excavator_32.png"
               imgVehicle.Stretch = Stretch.Uniform
               imgVehicle.Source = New BitmapImage(New Uri(strImgPfad, UriKind.Relative))
+              spsText.Children.Add(imgVehicle)
               spsText.Children.Add(New TextBlock With {.Text = strText, .Margin = New Thickness(5, 0, 0, 0)})
               Dim rlbit = New RadListBoxItem()
               Select Case intTime
@@ -489,6 +492,7 @@ Public Class MainWindow
       Me.Cursor = Nothing
 
     Catch ex As Exception
+      Me.Cursor = Nothing
       CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
     End Try
 
@@ -617,6 +621,9 @@ Public Class MainWindow
 
       Dim strMessage As String = String.Empty
       AppSettings.ProjektListStandard = PlanData.GetDataProjektAuswahlStandard(strMessage)
+      If Not String.IsNullOrEmpty(strMessage) Then
+        CdMsgBox.ShowMsg("Fehler beim Laden der Standardprojekte.", "Fehlermeldung", "Fehler beim Laden der Standardprojekte." & vbNewLine & vbNewLine & strMessage, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+      End If
 
       'Definition der verwendeten Farben festlegen
       borDauer1.Background = Settings.scbDauerGT
