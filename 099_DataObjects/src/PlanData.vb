@@ -97,9 +97,12 @@ Public Class PlanData
             Dim cmd_ As New SqlCommand(Sql_, conn_)
             Dim da_ = New SqlDataAdapter()
             conn_.Open()
-            da_.SelectCommand = cmd_
-            da_.Fill(DataDs_)
-            conn_.Close()
+            Try
+                da_.SelectCommand = cmd_
+                da_.Fill(DataDs_)
+            Finally
+                conn_.Close()
+            End Try
             conn_ = Nothing
             '
             For Each row_ As DataRow In DataDs_.Tables(0).Rows
@@ -116,6 +119,7 @@ Public Class PlanData
             Next
             Return FMList_
         Catch ex As Exception
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             Return New List(Of DataObjectFahrzeugMaschine)
         End Try
 
@@ -133,9 +137,12 @@ Public Class PlanData
             Dim cmd_ As New SqlCommand(sql_, conn_)
             Dim da_ As New SqlDataAdapter
             conn_.Open()
-            da_.SelectCommand = cmd_
-            da_.Fill(ds_)
-            conn_.Close()
+            Try
+                da_.SelectCommand = cmd_
+                da_.Fill(ds_)
+            Finally
+                conn_.Close()
+            End Try
             conn_ = Nothing
 
             For Each datarow_ As DataRow In ds_.Tables(0).Rows
@@ -218,9 +225,12 @@ Public Class PlanData
             cmd_.Parameters.AddRange(prjParams_.ToArray())
             Dim da_ As New SqlDataAdapter
             conn_.Open()
-            da_.SelectCommand = cmd_
-            da_.Fill(ds)
-            conn_.Close()
+            Try
+                da_.SelectCommand = cmd_
+                da_.Fill(ds)
+            Finally
+                conn_.Close()
+            End Try
             conn_ = Nothing
             '
             For Each row_ As DataRow In ds.Tables(0).Rows
@@ -239,6 +249,7 @@ Public Class PlanData
             Next
             Return Projekte_
         Catch ex As Exception
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             Return New List(Of DataObjectProjektdaten)
         End Try
     End Function
@@ -257,9 +268,12 @@ Public Class PlanData
             cmd_.Parameters.AddWithValue("@Nummer", If(AppSettings.BauleiterNummer, String.Empty))
             Dim da_ As New SqlDataAdapter
             conn_.Open()
-            da_.SelectCommand = cmd_
-            da_.Fill(DataDataset_)
-            conn_.Close()
+            Try
+                da_.SelectCommand = cmd_
+                da_.Fill(DataDataset_)
+            Finally
+                conn_.Close()
+            End Try
             conn_ = Nothing
             For Each row_ As DataRow In DataDataset_.Tables(0).Rows
                 Dim PrjNr_ As String = CStr(row_("PrjNr"))
@@ -272,6 +286,7 @@ Public Class PlanData
             Next
             Return DataList_
         Catch ex As Exception
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             Return New List(Of String)
         End Try
     End Function
@@ -326,9 +341,12 @@ Public Class PlanData
                 cmd_.Parameters.AddRange(prjParams_.ToArray())
                 Dim da_ As New SqlDataAdapter
                 conn_.Open()
-                da_.SelectCommand = cmd_
-                da_.Fill(ds_)
-                conn_.Close()
+                Try
+                    da_.SelectCommand = cmd_
+                    da_.Fill(ds_)
+                Finally
+                    conn_.Close()
+                End Try
                 conn_ = Nothing
                 '---
                 For Each datarow_ As DataRow In ds_.Tables(0).Rows
@@ -345,21 +363,23 @@ Public Class PlanData
             'Zusatz Info Infoboard
             DataDataset_ = GetDataProjektePlanZusatzInfo(CDate(AppSettings.SelectedDate.ToString("dd.MM.yyyy")))
             '
-            For Each prjdata_ As DataObjects.DataObjectProjekt In ProjektList_
-                ' Only the first matching info row is used.
-                Dim ZusatzInfoRows_ = DataDataset_.Tables(0).Select("PrjNr = '" & prjdata_.PrjNr & "'")
-                If ZusatzInfoRows_.Length > 0 Then
-                    Try
-                        If Not IsDBNull(ZusatzInfoRows_(0)("ZusatzInfoboard")) Then
-                            prjdata_.ZusatzInfoboard = CStr(ZusatzInfoRows_(0)("ZusatzInfoboard"))
-                        End If
-                    Catch exarg As ArgumentException
-                        ' An ArgumentException while reading the row stops the whole loop.
-                        ' Projects after this one keep an empty ZusatzInfoboard.
-                        Exit For
-                    End Try
-                End If
-            Next
+            If Not IsNothing(DataDataset_) Then
+                For Each prjdata_ As DataObjects.DataObjectProjekt In ProjektList_
+                    ' Only the first matching info row is used.
+                    Dim ZusatzInfoRows_ = DataDataset_.Tables(0).Select("PrjNr = '" & prjdata_.PrjNr & "'")
+                    If ZusatzInfoRows_.Length > 0 Then
+                        Try
+                            If Not IsDBNull(ZusatzInfoRows_(0)("ZusatzInfoboard")) Then
+                                prjdata_.ZusatzInfoboard = CStr(ZusatzInfoRows_(0)("ZusatzInfoboard"))
+                            End If
+                        Catch exarg As ArgumentException
+                            ' An ArgumentException while reading the row stops the whole loop.
+                            ' Projects after this one keep an empty ZusatzInfoboard.
+                            Exit For
+                        End Try
+                    End If
+                Next
+            End If
             'PrjStart
             Dim dsStart_ = GetDataProjekteStart(AppSettings.SelectedDate, "")
             For Each prjdata_ As DataObjects.DataObjectProjekt In ProjektList_
@@ -420,9 +440,13 @@ Public Class PlanData
                         cmd_.Parameters.AddRange(vormaskenParams_.ToArray())
                         Dim da_ As New SqlDataAdapter
                         conn_.Open()
-                        da_.SelectCommand = cmd_
-                        Dim intFillCount_ = da_.Fill(ds_)
-                        conn_.Close()
+                        Dim intFillCount_ As Integer
+                        Try
+                            da_.SelectCommand = cmd_
+                            intFillCount_ = da_.Fill(ds_)
+                        Finally
+                            conn_.Close()
+                        End Try
                         conn_ = Nothing
                         If intFillCount_ > 0 Then
                             For Each datarow_ As DataRow In ds_.Tables(0).Rows
@@ -515,9 +539,12 @@ Public Class PlanData
             cmd_.Parameters.AddWithValue("@Datum", pdatDatum.ToString("dd.MM.yyyy"))
             Dim da_ As New SqlDataAdapter
             conn_.Open()
-            da_.SelectCommand = cmd_
-            da_.Fill(ds_)
-            conn_.Close()
+            Try
+                da_.SelectCommand = cmd_
+                da_.Fill(ds_)
+            Finally
+                conn_.Close()
+            End Try
             conn_ = Nothing
 
             Return ds_
@@ -559,7 +586,7 @@ Public Class PlanData
             End Select
         Catch ex As Exception
             Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
-            Return "unbekannte Resource (Typ:" & pintTyp.ToString & ", Nummer = " & pstrNummer & ", "
+            Return "unbekannte Resource (Typ:" & pintTyp.ToString & ", Nummer = " & pstrNummer & ", FM_Index = " & pintFMIndex.ToString & ")"
         End Try
     End Function
 
