@@ -151,9 +151,10 @@ Partial Public Class MainWindow : Inherits System.Windows.Window
     End Function
 
     Private Sub MainWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+        Dim result As MessageBoxResult = MessageBoxResult.None
         Try
             If VM.GeaenderteEinstellungen.Count > 0 Then
-                Dim result As MessageBoxResult = MessageBox.Show("Wollen Sie die Änderungen an den Einstellungen speichern?", "Frage", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
+                result = MessageBox.Show("Wollen Sie die Änderungen an den Einstellungen speichern?", "Frage", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
                 If result = MessageBoxResult.Cancel Then
                     e.Cancel = True
                 ElseIf result = MessageBoxResult.Yes Then
@@ -165,8 +166,11 @@ Partial Public Class MainWindow : Inherits System.Windows.Window
             End If
 
         Catch ex As Exception
-            ' After an exception, e.Cancel keeps whatever value it had, so the window usually
-            ' closes anyway.
+            ' An exception during a requested save cancels the close so the unsaved values are
+            ' not lost.
+            If result = MessageBoxResult.Yes Then
+                e.Cancel = True
+            End If
             MessageBox.Show(Common.VB.Classes.ErrorHelper.GetErrMsg(ex, True), "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
 
         End Try
