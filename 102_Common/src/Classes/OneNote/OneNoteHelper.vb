@@ -117,7 +117,7 @@ Namespace Classes.OneNote
                 ' Each line becomes its own OE paragraph. The text goes into CDATA, so it is not
                 ' XML-escaped.
                 For Each txt As String In arrText
-                    strTextXML &= "    <one:OE alignment=""left""><one:T><![CDATA[" & txt & "]]></one:T></one:OE>" & vbCrLf
+                    strTextXML &= "    <one:OE alignment=""left""><one:T><![CDATA[" & txt.Replace("]]>", "]]]]><![CDATA[>") & "]]></one:T></one:OE>" & vbCrLf
                 Next
 
                 strTextXML &= "  </one:OEChildren>" & vbCrLf
