@@ -190,7 +190,8 @@ Public NotInheritable Class ViewStateManagerClientBehavior
                                             e As EventArgs)
             ' A Static local in an instance method is kept per helper. It holds the state seen
             ' before the current change, so going from Maximized to Minimized records Maximized.
-            Static eCurrentWindowState As WindowState = WindowState.Normal
+            ' It starts with the state SourceInitialized kept before its minimize.
+            Static eCurrentWindowState As WindowState = Me._WindowStateBeforeMinimize
             Try
                 Dim oWindow As Window = DirectCast(sender, Window)
                 Common.Classes.Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & Me.AssociatedObject.GetType().Name & ".Evt_Window_StateChanged: " & oWindow.WindowState.ToString, TraceEventType.Verbose, "")

@@ -172,7 +172,7 @@ Namespace Common.VB.AttachedProperties
 
 				' This Static local belongs to this helper instance. It holds the previous state,
 				' so minimizing remembers the state in effect before it, e.g. Maximized.
-				Static windowStateBeforeStateChanged As WindowState = WindowState.Normal
+				Static windowStateBeforeStateChanged As WindowState = _WindowStateBeforeMinimize
 				Try
 
 					Dim wnd As Window = sender
