@@ -64,7 +64,7 @@ Class BindingReflector
                                                         GetType(Common.Classes.BindingReflector), _
                                                         New FrameworkPropertyMetadata() With _
                                                             {
-                                                                .BindsTwoWayByDefault = False, _
+                                                                .BindsTwoWayByDefault = True, _
                                                                 .DefaultUpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged} _
                                                             )
     End Sub

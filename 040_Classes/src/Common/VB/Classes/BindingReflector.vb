@@ -21,7 +21,7 @@ Class BindingReflector
 		 , GetType(BindingReflector) _
 		 , New FrameworkPropertyMetadata() With _
 		 {
-			  .BindsTwoWayByDefault = False,
+			  .BindsTwoWayByDefault = True,
 			  .DefaultUpdateSourceTrigger = System.Windows.Data.UpdateSourceTrigger.PropertyChanged
 		 })
 

@@ -13,8 +13,8 @@ Namespace Common.VB.Classes
         Shared Sub New()
             Dim metaSource As FrameworkPropertyMetadata = New FrameworkPropertyMetadata()
             metaSource.DefaultUpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged
-            ' Neither property binds two-way by default, so a binding that must write back needs
-            ' Mode=TwoWay set explicitly.
+            ' Source does not bind two-way by default; Target does, so the value it receives
+            ' reaches its bound source.
             metaSource.BindsTwoWayByDefault = False
             ' Only Source has a callback. A change to Target is never copied back to Source.
             metaSource.PropertyChangedCallback = New PropertyChangedCallback(AddressOf OnSourceChanged)
@@ -24,7 +24,7 @@ Namespace Common.VB.Classes
                                                          metaSource)
             Dim metaTarget As FrameworkPropertyMetadata = New FrameworkPropertyMetadata()
             metaTarget.DefaultUpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged
-            metaTarget.BindsTwoWayByDefault = False
+            metaTarget.BindsTwoWayByDefault = True
             TargetProperty = DependencyProperty.Register("Target", GetType(Object), GetType(BindingReflector), metaTarget)
         End Sub
 
