@@ -174,7 +174,13 @@ Namespace Common.Classes
                             ' The timeout is converted from seconds to milliseconds, e.g. 30
                             ' becomes 30000. Values must stay below 2147484 so the product fits in
                             ' an Integer.
-                            objProcess.WaitForExit(pintTimeOut_sec * 1000)
+                            If Not objProcess.WaitForExit(pintTimeOut_sec * 1000) Then
+                                ' The process is still running when the timeout elapses, so it has no exit code yet.
+                                prefintOutExitCode = -1
+                                prefstrErrMsg = "Das folgende Programm wurde nicht innerhalb von " & pintTimeOut_sec.ToString() & _
+                                                " Sekunden beendet:" & vbCrLf & pstrFileName & vbCrLf
+                                Exit Sub
+                            End If
                         Else
                             objProcess.WaitForExit()
                         End If

@@ -103,15 +103,18 @@ Public Class ProcessHelper
             ' Auf Beendigung warten
             If pbolWaitForExit Then
                If pintTimeOut_sec > 0 Then
-                  prcStart.WaitForExit(pintTimeOut_sec * 1000)
+                  If Not prcStart.WaitForExit(pintTimeOut_sec * 1000) Then
+                     ' Still running after the timeout, so there is no exit code yet.
+                     prefintOutExitCode = -1
+                     prefstrErrMsg = "Das folgende Programm wurde nicht innerhalb von " & pintTimeOut_sec.ToString() & " Sekunden beendet:" & vbNewLine & pstrFileName & vbNewLine
+                     Exit Sub
+                  End If
                Else
                   prcStart.WaitForExit()
                End If
             End If
 
-            ' The exit code is 0 whenever no waiting was requested. If the timeout elapses first,
-            ' reading ExitCode throws because the process is still running, and the catch reports
-            ' -1.
+            ' The exit code is 0 whenever no waiting was requested.
             prefintOutExitCode = If(pbolWaitForExit, prcStart.ExitCode, 0)
             prefstrErrMsg = String.Empty
          End Using
