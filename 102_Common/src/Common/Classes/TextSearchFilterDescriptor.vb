@@ -140,9 +140,9 @@ Namespace Common.Classes
                               ).Split(New Char() {" "c}).ToList())
 
             ' Alle Suchbegriffe trimmen
-            SearchTerms.ForEach(Sub(strSearchTerm As String)
-                                    strSearchTerm.Trim()
-                                End Sub)
+            SearchTerms = SearchTerms.Select(Function(strSearchTerm As String)
+                                                 Return strSearchTerm.Trim()
+                                             End Function).ToList()
 
             ' Leere Suchbegriffe entfernen
             SearchTerms = SearchTerms.Where(Function(strSearchTerm As String)
