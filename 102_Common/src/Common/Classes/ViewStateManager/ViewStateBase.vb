@@ -83,6 +83,7 @@ Public MustInherit Class ViewStateBase
 
         For Each ControlToken As String In ControlNameTokens
             sourceControl = CType(sourceControl.FindName(ControlToken), FrameworkElement)
+            If sourceControl Is Nothing Then Exit For
         Next
 
         Return sourceControl
