@@ -209,7 +209,7 @@ Namespace Common.UserControls.HighlightingTextBlock
                 Dim strToHighlight As String() = Me.HighlightText.Split(New Char() {" "c})
                 Dim oListOfStrings = strToHighlight.ToList
 
-                oListOfStrings.ForEach(Sub(strSearchTerm) strSearchTerm.Trim())
+                oListOfStrings = oListOfStrings.Select(Function(strSearchTerm) strSearchTerm.Trim()).ToList
                 ' Drops the empty entries that repeated spaces produce, e.g. "a  b" splits into
                 ' "a", "", "b".
                 oListOfStrings = oListOfStrings.Where(Function(strSearchTerm) Not String.IsNullOrEmpty(strSearchTerm)).ToList
