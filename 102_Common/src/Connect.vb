@@ -39,6 +39,9 @@ Public Class Connect
     'In diesem Object wird die Erzeugung der Notiz-Kopie abgefangen, bis sie komplett erzeugt ist.
     Private _LockNoteCreationComplete As New AutoResetEvent(False)
 
+    'Wird gesetzt, wenn LeereNotizSeitenLoeschen die Löschung der Notiz-Datei eingeleitet hat.
+    Private _NotizDateiLoeschungGeplant As Boolean = False
+
 #End Region
 
 #Region "Ribbon-Buttons: Enabled"
@@ -149,11 +152,11 @@ Public Class Connect
             '-----------------------------------------------
             ' Notiz-Buch auch in WinArchivDMS speichern.
             '-----------------------------------------------
-            If File.Exists(AppSettings.NotizDatei) Then
+            If File.Exists(AppSettings.NotizDatei) AndAlso Not _NotizDateiLoeschungGeplant Then
 
                 ' Same module check as in OnConnection, where DokuMan is only created when this
                 ' module is active.
-                If AppSettings.Lizenzierung.IstModulAktiviert(1500) Then
+                If AppSettings.DokuMan IsNot Nothing AndAlso AppSettings.Lizenzierung.IstModulAktiviert(1500) Then
 
                     '*****************************************************************************
                     '* Das One-File nach WinArchivDMS kopieren.                                  *
@@ -190,7 +193,7 @@ Public Class Connect
             '* Daher werden diese mit unveränderbaren Standard-Werten einitialisiert,    *
             '* da sie danach außerhalb des BIN-Ordners nicht mehr zur Verfügung stehen.  *
             '*****************************************************************************
-            GetAppSettings(application, addInInst)
+            If Not GetAppSettings(application, addInInst) Then Return
 
             '*****************************************************************************
             '* Lizenz überprüfen.                                                        *
@@ -262,6 +265,9 @@ Public Class Connect
 
         Catch ex As Exception
             MessageBox.Show(AppSettings.OneNoteWin32Window, "Fehler in Connect.OnConnection:" & vbNewLine & ex.Message, "Fehlermeldung...", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            ' Loaded while OneNote already runs: OneNote then calls no OnStartupComplete.
+            If connectMode = Extensibility.ext_ConnectMode.ext_cm_AfterStartup Then OnStartupComplete(custom)
         End Try
 
     End Sub
@@ -883,6 +889,7 @@ Public Class Connect
     ''' <remarks></remarks>
     Private Sub LeereNotizSeitenLoeschen(ByVal pstrNotizDateiPfad As String)
 
+        _NotizDateiLoeschungGeplant = False
         Try
             If Not File.Exists(pstrNotizDateiPfad) Then
                 Exit Sub
@@ -919,6 +926,7 @@ Public Class Connect
                 If lisNotizSeiten.Count <= 0 Then
                     ' The page-level XML is passed on. NotizDateiLoeschenAsync reads both the
                     ' section ID and the file path from it.
+                    _NotizDateiLoeschungGeplant = True
                     NotizDateiLoeschenAsync(strNotizSectionXML)
                 End If
 
@@ -1163,6 +1171,7 @@ Public Class Connect
 
             'Das Bild in die aktuelle Seite einfügen.
             Dim strText As String = Classes.OneNote.OneNoteHelper.CreateImageXML(image, True, rectSelection.X, rectSelection.Y + 10, 0, 0)
+            image.Dispose()
             Dim xmlNewOutline As XElement = XElement.Parse(strText)
             ' This is the same partial page XML as in AdresseEinfuegen. Only the new outline is
             ' sent, so the rest of the page stays as it is.
