@@ -409,10 +409,13 @@ Namespace Common.VB.Data.Repositories
             Try
                 Dim lstrSQL As String = Me.SQLUpdateString
                 ' Index 0 also matches rows whose FM_Index is null. The clause reads @FM_Index, so
-                ' that parameter must be in the dictionary that CreateParamsDictFromEntity
-                ' returns.
+                ' that parameter is added below when the filter leaves it out of the dictionary
+                ' that CreateParamsDictFromEntity returns.
                 lstrSQL = lstrSQL & " where ([FM_Index] = @FM_Index" & If(pEntity.FM_Index = 0, " or [FM_Index] is null)", ")")
                 Dim ldicParams As Dictionary(Of String, Object) = Me.CreateParamsDictFromEntity(pEntity)
+                If Not ldicParams.ContainsKey("FM_Index") Then
+                    ldicParams.Add("FM_Index", pEntity.FM_Index)
+                End If
                 Me.DA.DBNonQuery(DBName, lstrSQL, ldicParams)
             Catch ex As Exception
                 prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
