@@ -657,33 +657,33 @@ Namespace Common.VB.Data.Repositories
                 ' Extension columns. For a project without an extension row the left join delivers
                 ' DBNull in these positions.
                 i = arrColumnNames.IndexOf(TableAlias2 & "RecordNr2")
-                If i >= 0 Then .RecordNr2 = CInt(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .RecordNr2 = CInt(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "PrjNr2")
-                If i >= 0 Then .PrjNr2 = CStr(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .PrjNr2 = CStr(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "Synchronisierung")
-                If i >= 0 Then .Synchronisierung = CBool(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .Synchronisierung = CBool(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "IstSynchronisiert")
-                If i >= 0 Then .IstSynchronisiert = CBool(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .IstSynchronisiert = CBool(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "HEMail")
-                If i >= 0 Then .HEMail = CStr(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .HEMail = CStr(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "HMobil2")
-                If i >= 0 Then .HMobil2 = CStr(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .HMobil2 = CStr(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "WartungPrjNr")
-                If i >= 0 Then .WartungPrjNr = CStr(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .WartungPrjNr = CStr(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "WartungsProjekt")
-                If i >= 0 Then .WartungsProjekt = CBool(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .WartungsProjekt = CBool(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "WartungsIntervall")
-                If i >= 0 Then .WartungsIntervall = CInt(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .WartungsIntervall = CInt(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "WartungsErinnerungTageVor")
-                If i >= 0 Then .WartungsErinnerungTageVor = CInt(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .WartungsErinnerungTageVor = CInt(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "WartungFolgeDatum")
-                If i >= 0 Then .WartungFolgeDatum = CDate(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .WartungFolgeDatum = CDate(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "WartungAuftrNr")
-                If i >= 0 Then .WartungAuftrNr = CStr(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .WartungAuftrNr = CStr(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "ArbAufDruckDatum")
-                If i >= 0 Then .ArbAufDruckDatum = CDate(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .ArbAufDruckDatum = CDate(pDataReader(i))
                 i = arrColumnNames.IndexOf(TableAlias2 & "VarPrjSpez")
-                If i >= 0 Then .VarPrjSpez = CBool(pDataReader(i))
+                If i >= 0 AndAlso Not IsDBNull(pDataReader(i)) Then .VarPrjSpez = CBool(pDataReader(i))
 
             End With
 
@@ -1159,27 +1159,29 @@ Namespace Common.VB.Data.Repositories
 
                 ' An extension row with this PrjNr2 may already exist. It is then updated instead
                 ' of a second row being inserted.
-                strSQL = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
-                dicParams.Clear()
-                dicParams.Add("PrjNr", pEntity.PrjRepNr)
-                Dim intCount As Integer = DataAccess.CInt(DA.DBScalar(DBName, strSQL, dicParams))
-                If intCount > 0 Then
-                    strSQL = SQLUpdateString2
-                    strSQL &= " where [PrjNr2] = @PrjNr"
-                    dicParams = CreateParamsDictFromEntity2(pEntity)
-                    ' The where parameter @PrjNr is taken from PrjRepNr. The @PrjNr2 value in the
-                    ' set list comes from the entity's own PrjNr2 property, so the two need not be
-                    ' equal.
+                If CreateParamsDictFromEntity2(pEntity).Keys.Any(Function(k) k <> "RecordNr2") Then
+                    strSQL = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
+                    dicParams.Clear()
                     dicParams.Add("PrjNr", pEntity.PrjRepNr)
-                    'RecordNr nicht ausgeben
-                    dicParams.Remove("RecordNr2")
-                    DA.DBNonQuery(DBName, strSQL, dicParams)
-                Else
-                    strSQL = SQLInsertString2
-                    dicParams = CreateParamsDictFromEntity2(pEntity)
-                    'RecordNr nicht ausgeben
-                    dicParams.Remove("RecordNr2")
-                    DA.DBNonQuery(DBName, strSQL, dicParams)
+                    Dim intCount As Integer = DataAccess.CInt(DA.DBScalar(DBName, strSQL, dicParams))
+                    If intCount > 0 Then
+                        strSQL = SQLUpdateString2
+                        strSQL &= " where [PrjNr2] = @PrjNr"
+                        dicParams = CreateParamsDictFromEntity2(pEntity)
+                        ' The where parameter @PrjNr is taken from PrjRepNr. The @PrjNr2 value in the
+                        ' set list comes from the entity's own PrjNr2 property, so the two need not be
+                        ' equal.
+                        dicParams.Add("PrjNr", pEntity.PrjRepNr)
+                        'RecordNr nicht ausgeben
+                        dicParams.Remove("RecordNr2")
+                        DA.DBNonQuery(DBName, strSQL, dicParams)
+                    Else
+                        strSQL = SQLInsertString2
+                        dicParams = CreateParamsDictFromEntity2(pEntity)
+                        'RecordNr nicht ausgeben
+                        dicParams.Remove("RecordNr2")
+                        DA.DBNonQuery(DBName, strSQL, dicParams)
+                    End If
                 End If
 
                 ' Record numbers are read back by PrjNr, so PrjNr is taken to identify one main
@@ -1232,24 +1234,26 @@ Namespace Common.VB.Data.Repositories
                     ' A missing extension row is created here. A project read through the left
                     ' join without extension data therefore gets one on its first update. The
                     ' extension row is found by PrjRepNr, not by RecordNr2.
-                    strSQL = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
-                    dicParams.Clear()
-                    dicParams.Add("PrjNr", pEntity.PrjRepNr)
-                    intCount = DataAccess.CInt(DA.DBScalar(DBName, strSQL, dicParams))
-                    If intCount > 0 Then
-                        strSQL = SQLUpdateString2
-                        strSQL &= " where [PrjNr2] = @PrjNr"
-                        dicParams = CreateParamsDictFromEntity2(pEntity)
+                    If CreateParamsDictFromEntity2(pEntity).Keys.Any(Function(k) k <> "RecordNr2") Then
+                        strSQL = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
+                        dicParams.Clear()
                         dicParams.Add("PrjNr", pEntity.PrjRepNr)
-                        'RecordNr nicht ausgeben
-                        dicParams.Remove("RecordNr2")
-                        DA.DBNonQuery(DBName, strSQL, dicParams)
-                    Else
-                        strSQL = SQLInsertString2
-                        dicParams = CreateParamsDictFromEntity2(pEntity)
-                        'RecordNr nicht ausgeben
-                        dicParams.Remove("RecordNr2")
-                        DA.DBNonQuery(DBName, strSQL, dicParams)
+                        intCount = DataAccess.CInt(DA.DBScalar(DBName, strSQL, dicParams))
+                        If intCount > 0 Then
+                            strSQL = SQLUpdateString2
+                            strSQL &= " where [PrjNr2] = @PrjNr"
+                            dicParams = CreateParamsDictFromEntity2(pEntity)
+                            dicParams.Add("PrjNr", pEntity.PrjRepNr)
+                            'RecordNr nicht ausgeben
+                            dicParams.Remove("RecordNr2")
+                            DA.DBNonQuery(DBName, strSQL, dicParams)
+                        Else
+                            strSQL = SQLInsertString2
+                            dicParams = CreateParamsDictFromEntity2(pEntity)
+                            'RecordNr nicht ausgeben
+                            dicParams.Remove("RecordNr2")
+                            DA.DBNonQuery(DBName, strSQL, dicParams)
+                        End If
                     End If
                 End If
 

@@ -1763,31 +1763,33 @@ Namespace Common.VB.Data.Repositories
 
                 ' An existing secondary row for this project number is updated instead of adding a
                 ' second row with the same link value.
-                sql = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
-                dic.Clear()
-                dic.Add("PrjNr", pEntity.PrjRepNr)
-                Dim Count2 As Integer = DataAccess.CInt(DA.DBScalar(DBName, sql, dic))
-
-                If Count2 > 0 Then ' später sowieso UPDATE 
-                    sql = SQLUpdateString2
-                    sql &= " where [PrjNr2] = @PrjNr"
-                    dic = CreateParamsDictFromEntity2(pEntity)
-                    ' PrjNr is added after all set parameters because the where clause comes last
-                    ' in the statement. It is a separate name from PrjNr2, so the link value in
-                    ' the where clause and the PrjNr2 column in the set list are bound
-                    ' independently.
+                If CreateParamsDictFromEntity2(pEntity).Keys.Any(Function(k) k <> "RecordNr2") Then
+                    sql = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
+                    dic.Clear()
                     dic.Add("PrjNr", pEntity.PrjRepNr)
-                    dic.Remove("RecordNr2")
-                    DA.DBNonQuery(DBName, sql, dic)
-                Else
-                    sql = SQLInsertString2
-                    dic = CreateParamsDictFromEntity2(pEntity)
-                    dic.Remove("RecordNr2")
-                    ' The inserted secondary row takes its link value from the entity's PrjNr2,
-                    ' not from PrjRepNr. PrjNr2 must equal the project number before Insert is
-                    ' called. Otherwise the read-back of RecordNr2 below looks under PrjRepNr and
-                    ' does not find this row.
-                    DA.DBNonQuery(DBName, sql, dic)
+                    Dim Count2 As Integer = DataAccess.CInt(DA.DBScalar(DBName, sql, dic))
+
+                    If Count2 > 0 Then ' später sowieso UPDATE 
+                        sql = SQLUpdateString2
+                        sql &= " where [PrjNr2] = @PrjNr"
+                        dic = CreateParamsDictFromEntity2(pEntity)
+                        ' PrjNr is added after all set parameters because the where clause comes last
+                        ' in the statement. It is a separate name from PrjNr2, so the link value in
+                        ' the where clause and the PrjNr2 column in the set list are bound
+                        ' independently.
+                        dic.Add("PrjNr", pEntity.PrjRepNr)
+                        dic.Remove("RecordNr2")
+                        DA.DBNonQuery(DBName, sql, dic)
+                    Else
+                        sql = SQLInsertString2
+                        dic = CreateParamsDictFromEntity2(pEntity)
+                        dic.Remove("RecordNr2")
+                        ' The inserted secondary row takes its link value from the entity's PrjNr2,
+                        ' not from PrjRepNr. PrjNr2 must equal the project number before Insert is
+                        ' called. Otherwise the read-back of RecordNr2 below looks under PrjRepNr and
+                        ' does not find this row.
+                        DA.DBNonQuery(DBName, sql, dic)
+                    End If
                 End If
 
                 sql = "select RecordNr from " & DA.GetTableName(DBName, TableName) & " where PrjNr = @PrjNr"
@@ -1843,29 +1845,31 @@ Namespace Common.VB.Data.Repositories
                     ' A missing secondary row is created here. After an update every existing main
                     ' record that was found also has a secondary row under PrjRepNr, provided
                     ' PrjNr2 holds the same number.
-                    sql = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
-                    dic.Clear()
-                    dic.Add("PrjNr", pEntity.PrjRepNr)
-                    Dim Count2 As Integer = DataAccess.CInt(DA.DBScalar(DBName, sql, dic))
-                    If Count2 > 0 Then
-                        sql = SQLUpdateString2
-                        sql &= " where [PrjNr2] = @PrjNr"
-                        dic = CreateParamsDictFromEntity2(pEntity)
-                        ' Same ordering as in Insert: the set parameters come first and the where
-                        ' parameter @PrjNr comes last. @PrjNr carries PrjRepNr, and @PrjNr2
-                        ' carries the entity's PrjNr2.
+                    If CreateParamsDictFromEntity2(pEntity).Keys.Any(Function(k) k <> "RecordNr2") Then
+                        sql = "select count(*) from " & DA.GetTableName(DBName, TableName2) & " where PrjNr2 = @PrjNr"
+                        dic.Clear()
                         dic.Add("PrjNr", pEntity.PrjRepNr)
-                        dic.Remove("RecordNr2")
-                        DA.DBNonQuery(DBName, sql, dic)
-                    Else
-                        sql = SQLInsertString2
-                        ' The new secondary row takes its link value from the entity's PrjNr2, not
-                        ' from PrjRepNr. The caller must set PrjNr2 to the project number.
-                        ' Otherwise the row is stored under another number, and the next Update or
-                        ' Insert will not find it by PrjRepNr.
-                        dic = CreateParamsDictFromEntity2(pEntity)
-                        dic.Remove("RecordNr2")
-                        DA.DBNonQuery(DBName, sql, dic)
+                        Dim Count2 As Integer = DataAccess.CInt(DA.DBScalar(DBName, sql, dic))
+                        If Count2 > 0 Then
+                            sql = SQLUpdateString2
+                            sql &= " where [PrjNr2] = @PrjNr"
+                            dic = CreateParamsDictFromEntity2(pEntity)
+                            ' Same ordering as in Insert: the set parameters come first and the where
+                            ' parameter @PrjNr comes last. @PrjNr carries PrjRepNr, and @PrjNr2
+                            ' carries the entity's PrjNr2.
+                            dic.Add("PrjNr", pEntity.PrjRepNr)
+                            dic.Remove("RecordNr2")
+                            DA.DBNonQuery(DBName, sql, dic)
+                        Else
+                            sql = SQLInsertString2
+                            ' The new secondary row takes its link value from the entity's PrjNr2, not
+                            ' from PrjRepNr. The caller must set PrjNr2 to the project number.
+                            ' Otherwise the row is stored under another number, and the next Update or
+                            ' Insert will not find it by PrjRepNr.
+                            dic = CreateParamsDictFromEntity2(pEntity)
+                            dic.Remove("RecordNr2")
+                            DA.DBNonQuery(DBName, sql, dic)
+                        End If
                     End If
 
                 End If
