@@ -57,7 +57,9 @@ Public Class IniFileReader
 	Public Shared Function WriteIni(ByVal filename As String, ByVal application As String, ByVal key As String, ByVal value As String) As Boolean
 
 		Try
-			WritePrivateProfileString(application, key, value, filename)
+			If (WritePrivateProfileString(application, key, value, filename) And &HFFFFFFFFL) = 0 Then
+				Return False
+			End If
 
 		Catch ex As Exception
 			Return False
