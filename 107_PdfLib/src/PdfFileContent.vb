@@ -134,6 +134,7 @@ Public Class PdfFileContent
 
         Dim pdfR As iTextSharp.text.pdf.PdfReader = Nothing
         Dim pdfSt As iTextSharp.text.pdf.PdfStamper = Nothing
+        Dim fsTarget As System.IO.FileStream = Nothing
         Try
             '---------Create template directory in TEMP if not exists---------
             Dim strTemplateDirFullPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, "PdfLib")
@@ -164,7 +165,8 @@ Public Class PdfFileContent
 
             'To avoid error, open pdfR and pdfSt in separate lines
             pdfR = New iTextSharp.text.pdf.PdfReader(pstrTemplatePDFFilePath)
-            pdfSt = New iTextSharp.text.pdf.PdfStamper(pdfR, New System.IO.FileStream(strTargetPDFPathTemp, IO.FileMode.Append))
+            fsTarget = New System.IO.FileStream(strTargetPDFPathTemp, IO.FileMode.Append)
+            pdfSt = New iTextSharp.text.pdf.PdfStamper(pdfR, fsTarget)
 
 
             For Each ffc As FormFieldContent In Me.FormFields
@@ -211,6 +213,9 @@ Public Class PdfFileContent
             End If
             If Not IsNothing(pdfSt) Then
                 pdfSt.Close()
+            End If
+            If Not IsNothing(fsTarget) Then
+                fsTarget.Close()
             End If
         End Try
     End Sub
