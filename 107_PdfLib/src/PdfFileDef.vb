@@ -22,6 +22,7 @@ Public Class PdfFileDef
     Public Shared Sub MergePdfs(ByVal pInPdfs As List(Of String),
                                 ByVal pstrOutPdf As String)
         Dim pdfDoc As Document = Nothing
+        Dim readers As New List(Of PdfReader)
         Try
 
             Dim pdfCpy As PdfCopy = Nothing
@@ -29,6 +30,7 @@ Public Class PdfFileDef
 
             For i = 0 To pInPdfs.Count - 1
                 Dim pdfR As New PdfReader(pInPdfs(i))
+                readers.Add(pdfR)
                 pdfR.ConsolidateNamedDestinations()
 
                 ' get the number of pages of the file
@@ -61,9 +63,15 @@ Public Class PdfFileDef
         Catch ex As Exception
             Throw New Exception(ex.Message & " in: PdfFileDef.MergePdfs", ex)
         Finally
-            If pdfDoc IsNot Nothing Then
-                pdfDoc.Close()
-            End If
+            Try
+                If pdfDoc IsNot Nothing Then
+                    pdfDoc.Close()
+                End If
+            Finally
+                For Each r As PdfReader In readers
+                    r.Close()
+                Next
+            End Try
         End Try
     End Sub
     Public Sub ReadPdfFile(ByVal pstrPdfFilePath As String)
