@@ -146,6 +146,7 @@ Public Class DataAccess
         _Password = String.Empty
         _DatabasePath = String.Empty
         _DBType = EnumDBType.Undefined
+        _ConnectionString = String.Empty
         _FirmenNr = 0
         ' 30 seconds is the default connect timeout for SQL Server connections.
         _SQLConnectTimeout_sec = 30
@@ -174,11 +175,12 @@ Public Class DataAccess
         Me._Password = sourceObj._Password
         Me._DatabasePath = sourceObj._DatabasePath
         Me._DBType = sourceObj._DBType
+        Me._ConnectionString = sourceObj._ConnectionString
         Me._FirmenNr = sourceObj._FirmenNr
         Me._SQLConnectTimeout_sec = sourceObj._SQLConnectTimeout_sec
-        Me._JETDBConDict.Clear()
+        Me.DisposeAllJETDBConnections()
         For Each kvp As KeyValuePair(Of String, OleDbConnection) In sourceObj._JETDBConDict
-            Me._JETDBConDict(kvp.Key) = kvp.Value
+            Me._JETDBConDict(kvp.Key) = New OleDbConnection(kvp.Value.ConnectionString)
         Next
         Me._JETDBPathsDict.Clear()
         For Each kvp As KeyValuePair(Of String, String) In sourceObj._JETDBPathsDict
