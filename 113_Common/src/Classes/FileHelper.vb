@@ -20,10 +20,24 @@ Public Class FileHelper
     Public Shared Function AppendAllLines(filePath As String, lines As List(Of String)) As Boolean
 
         Try
-            ' Lines are joined with CRLF and no trailing line break is written, so the next call
-            ' continues on the last line. AppendAllText creates a missing file. A Nothing list
+            ' Lines are joined with CRLF and each written line ends with a line break, so the next
+            ' call starts on a new line. A line break is put in front when the existing file does
+            ' not end with one. AppendAllText creates a missing file. A Nothing list
             ' ends in the catch and returns False.
             Dim text As String = String.Join("" & vbCrLf & "", lines.ToArray())
+            If lines.Count > 0 Then
+                text &= vbCrLf
+                If System.IO.File.Exists(filePath) Then
+                    Using fs As New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                        If fs.Length > 0 Then
+                            fs.Seek(-1, SeekOrigin.End)
+                            If fs.ReadByte() <> 10 Then
+                                text = vbCrLf & text
+                            End If
+                        End If
+                    End Using
+                End If
+            End If
             System.IO.File.AppendAllText(filePath, text)
             Return True
 
