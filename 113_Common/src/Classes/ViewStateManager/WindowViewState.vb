@@ -78,30 +78,36 @@ Namespace Classes.ViewStateManager
       WindowWidth = SourceWindow.Width
       WindowTop = SourceWindow.Top
       WindowLeft = SourceWindow.Left
-      WindowState = SourceWindow.WindowState
+      If SourceWindow.WindowState = Windows.WindowState.Minimized Then
+        WindowState = Windows.WindowState.Normal
+      Else
+        WindowState = SourceWindow.WindowState
+      End If
     End Sub
 
     Private Sub MoveIntoView()
       Dim VirtualHeight = Windows.SystemParameters.VirtualScreenHeight
       Dim VirtualWidth = Windows.SystemParameters.VirtualScreenWidth
+      Dim VirtualTop = Windows.SystemParameters.VirtualScreenTop
+      Dim VirtualLeft = Windows.SystemParameters.VirtualScreenLeft
 
       ' The window is pulled back once more than half of it lies past the virtual screen. For
       ' example, with height 1080, top 900 and window height 400, 900 + 200 > 1080 sets top to
       ' 680.
-      If WindowTop + (WindowHeight / 2) > VirtualHeight Then
-        WindowTop = VirtualHeight - WindowHeight
+      If WindowTop + (WindowHeight / 2) > VirtualTop + VirtualHeight Then
+        WindowTop = VirtualTop + VirtualHeight - WindowHeight
       End If
-      If WindowLeft + (WindowWidth / 2) > VirtualWidth Then
-        WindowLeft = VirtualWidth - WindowWidth
+      If WindowLeft + (WindowWidth / 2) > VirtualLeft + VirtualWidth Then
+        WindowLeft = VirtualLeft + VirtualWidth - WindowWidth
       End If
 
 
-      ' Applied last, so the top-left corner is never placed at a negative coordinate.
-      If WindowTop < 0 Then
-        WindowTop = 0
+      ' Applied last, so the top-left corner is never placed before the virtual screen's origin.
+      If WindowTop < VirtualTop Then
+        WindowTop = VirtualTop
       End If
-      If WindowLeft < 0 Then
-        WindowLeft = 0
+      If WindowLeft < VirtualLeft Then
+        WindowLeft = VirtualLeft
       End If
     End Sub
 
