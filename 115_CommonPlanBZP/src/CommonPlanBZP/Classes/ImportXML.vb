@@ -133,9 +133,8 @@ Namespace CommonPlanBZP.Classes
 
 						If fileListe.Extension.Length = 4 AndAlso fileListe.Name.Length = 14 Then
 							' RES_988888.xml
-							ImportBauphasenXML(fileListe.FullName, pPrjRepNrListe)
+							If ImportBauphasenXML(fileListe.FullName, pPrjRepNrListe) Then bolRet = True
 							File.Delete(fileListe.FullName)
-							bolRet = True
 						End If
 					Next
 				End If
