@@ -137,7 +137,7 @@ Public Class PlanBZPData
                   Dim strPrjPlan As String = LohnPrjNr & "|" & TaskDatum & "|" & MANummer
 
                   ' Projekt bereits auf der Liste?
-                  If IsNothing(PrjPlanList.Find(Function(x As String) x.Contains(strPrjPlan))) Then
+                  If IsNothing(PrjPlanList.Find(Function(x As String) x = strPrjPlan)) Then
 
                     ' Projekt der Liste hinzufügen
                     Dim NewGuid As String = System.Guid.NewGuid.ToString
@@ -814,6 +814,7 @@ Public Class PlanBZPData
     Dim BZPGUID As String
 
     ConnectionP.Open()
+    Try
 
     For Each Bauph In pBauphasen
 
@@ -873,7 +874,9 @@ Public Class PlanBZPData
 
     Next
 
-    ConnectionP.Close()
+    Finally
+      ConnectionP.Close()
+    End Try
 
   End Sub
 
@@ -1051,10 +1054,10 @@ Public Class PlanBZPData
     End If
 
     If pintPAIndex >= 0 Then
-      strSQL = "UPDATE Plan_BZP_Bauphasen SET PA_Index = " & pintPAIndex.ToString & " WHERE PrjNr = @PrjNrAlt"
-      strSQL = strSQL & " AND (Reparatur = '" & pbolReparaturAlt.ToString & "'" & If(pbolReparaturAlt = False, " OR Reparatur IS NULL", "") & ")"
+      strSQL = "UPDATE Plan_BZP_Bauphasen SET PA_Index = " & pintPAIndex.ToString & " WHERE PrjNr = @PrjNr"
+      strSQL = strSQL & " AND (Reparatur = '" & pbolReparatur.ToString & "'" & If(pbolReparatur = False, " OR Reparatur IS NULL", "") & ")"
       Dim CommandPD As SqlCommand = New SqlCommand(strSQL, ConnectionP)
-      CommandPD.Parameters.AddWithValue("@PrjNrAlt", If(pstrPrjNrAlt, ""))
+      CommandPD.Parameters.AddWithValue("@PrjNr", If(pstrPrjNr, ""))
       CommandPD.ExecuteNonQuery()
     End If
 
