@@ -75,6 +75,10 @@ Namespace CommonPlanBZP.Views
             'DB muss geprüft werden...
             Dim strMsg As String = ""
             Dim listPrj As List(Of DataObjectProjektPlanBZP) = PlanBZPData.GetDataProjektPlanBZP(strMsg, Nothing, strPrjNr, boolReparatur)
+            If Not String.IsNullOrEmpty(strMsg) Then
+              MessageBox.Show(strMsg, "Prüfe Projekt...", MessageBoxButton.OK, MessageBoxImage.Warning)
+              Exit Sub
+            End If
             Dim objPrjCheck As DataObjectProjektPlanBZP = Nothing
             If Not IsNothing(listPrj) Then
               If listPrj.Count > 0 Then objPrjCheck = listPrj(0)
