@@ -104,7 +104,7 @@ Class Application
                 Dim guids = String.Join(";", übernommeneDokumenteGuid)
 
                 Dim exPath = System.IO.Path.GetDirectoryName(AppSettings.Instance.SuchergebnisDateipfad)
-                If Not IO.Directory.Exists(exPath) Then
+                If Not String.IsNullOrEmpty(exPath) AndAlso Not IO.Directory.Exists(exPath) Then
                     IO.Directory.CreateDirectory(exPath)
                 End If
                 IO.File.WriteAllText(AppSettings.Instance.SuchergebnisDateipfad, guids)
