@@ -3,14 +3,24 @@ Namespace Common.VB.Classes
 Public Class FileHelper
 
   ''' <summary>
-  ''' Lines are joined with CRLF and no trailing line break is written, so text added by a later
-  ''' call continues the last line. A missing file is created.
+  ''' Lines are joined with CRLF and each ends with a line break; a missing break at the end of the
+  ''' existing file is added first, so each call starts on a line of its own. A missing file is created.
   ''' </summary>
   Public Shared Function AppendAllLines(filePath As String,
                                         lines As List(Of String)) As Boolean
     Try
       Dim strLines As String = String.Join(vbCrLf, lines.ToArray())
-
+      If lines.Count > 0 Then
+        strLines &= vbCrLf
+        If File.Exists(filePath) Then
+          Using fs As New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            If fs.Length > 0 Then
+              fs.Seek(-1, SeekOrigin.End)
+              If fs.ReadByte() <> 10 Then strLines = vbCrLf & strLines
+            End If
+          End Using
+        End If
+      End If
       File.AppendAllText(filePath, strLines)
       Return True
 

@@ -11,10 +11,21 @@ Namespace Common.VB.Classes
 		Public Shared Function AppendAllLines(filePath As String, lines As List(Of String)) As Boolean
 
 			Try
-				' Lines are joined with CRLF and no trailing line break, so the next append
-				' continues on the last line. For example, "a" and "b" append "a" CRLF "b". A
-				' missing file is created.
+				' Lines are joined with CRLF and each ends with a line break; a missing break at the
+				' end of the existing file is added first, so the next append starts on a new line.
+				' For example, "a" and "b" append "a" CRLF "b" CRLF. A missing file is created.
 				Dim content As String = String.Join(ControlChars.CrLf, lines.ToArray)
+				If lines.Count > 0 Then
+					content &= ControlChars.CrLf
+					If IO.File.Exists(filePath) Then
+						Using fs As New IO.FileStream(filePath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+							If fs.Length > 0 Then
+								fs.Seek(-1, IO.SeekOrigin.End)
+								If fs.ReadByte() <> 10 Then content = ControlChars.CrLf & content
+							End If
+						End Using
+					End If
+				End If
 				IO.File.AppendAllText(filePath, content)
 				Return True
 			Catch ex As Exception
@@ -176,7 +187,10 @@ Namespace Common.VB.Classes
 				For Each folder In allFolders
 					' Age is the last write time of the folder itself, not of its contents.
 					If IO.Directory.GetLastWriteTime(folder) < maxFolderAgeDateTime Then
-						FileHelper.SetFileAttributeReadOnly(folder, False)
+						Try
+							IO.File.SetAttributes(folder, IO.File.GetAttributes(folder) And Not IO.FileAttributes.ReadOnly)
+						Catch ex As Exception
+						End Try
 						' Only files directly in the folder get ReadOnly cleared. A read-only file
 						' in a deeper subfolder can make the recursive delete fail, and the folder
 						' is then listed as failed.

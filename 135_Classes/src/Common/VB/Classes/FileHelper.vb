@@ -233,7 +233,10 @@ Namespace Common.VB.Classes
 
                     ' für das Löschen nur nötig ReadOnly zurücksetzen, Dateien mit anderen Attributen werden nicht gelöscht
                     If Directory.GetLastWriteTime(filePath) < cutOff Then
-                        SetFileAttributeReadOnly(filePath, False)
+                        Try
+                            File.SetAttributes(filePath, File.GetAttributes(filePath) And Not FileAttributes.ReadOnly)
+                        Catch ex As Exception
+                        End Try
                         ' Dateien des zu löschenden Verzeichnisses samt Unterverzeichnissen
                         Dim zuLoeschendeDateien As IEnumerable(Of String) = Directory.EnumerateFiles(filePath, "*", SearchOption.AllDirectories)
                         For Each dateiPfad As String In zuLoeschendeDateien
