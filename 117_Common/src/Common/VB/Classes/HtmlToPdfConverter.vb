@@ -70,10 +70,13 @@ Namespace Common.VB.Classes
 
 			' Convert the HTML into the PDF document
 			Dim pdfDocument = htmlConverter.Convert(inHtmlFilePath)
-			' Save the PDF document
-			pdfDocument.Save(outPdfFilePath)
-			' Close the PDF document
-			pdfDocument.Close(True)
+			Try
+				' Save the PDF document
+				pdfDocument.Save(outPdfFilePath)
+			Finally
+				' Close the PDF document
+				pdfDocument.Close(True)
+			End Try
 		End Sub
 
 	End Class
