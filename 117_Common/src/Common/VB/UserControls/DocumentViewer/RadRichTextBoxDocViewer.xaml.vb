@@ -68,9 +68,9 @@ Public Class RadRichTextBoxDocViewer
     End Function
 
     Public Sub CloseDoc() Implements IDocViewer.CloseDoc
-        ' Replaces the document with one imported by the HTML provider instead of setting Nothing.
+        ' Replaces the document with a new empty one instead of setting Nothing.
         ' The same collect, finalize, collect sequence follows.
-        RadRichTextBox.Document = (New HtmlFormatProvider).Import("about:blank") : GC.Collect() : GC.WaitForPendingFinalizers() : GC.Collect()
+        RadRichTextBox.Document = New RadDocument() : GC.Collect() : GC.WaitForPendingFinalizers() : GC.Collect()
     End Sub
 
     Public Sub FindText(pstrSearchTerm As String) Implements IDocViewer.FindText
@@ -97,8 +97,8 @@ Public Class RadRichTextBoxDocViewer
             ' One page height plus a 20 unit gap, scaled to screen units. Example: (1123 + 20) *
             ' 0.5 = 571.5.
             Case Is = DocumentLayoutMode.Paged : RadRichTextBox.ScrollToVerticalOffset(RadRichTextBox.VerticalOffset + (RadRichTextBox.Document.SectionDefaultPageSize.Height + 20) * RadRichTextBox.ScaleFactor.Height)
-            ' Flow has no pages, so one viewport height divided by the scale is used as the step.
-            Case Else : RadRichTextBox.ScrollToVerticalOffset(RadRichTextBox.VerticalOffset + RadRichTextBox.ActualHeight / RadRichTextBox.ScaleFactor.Height)
+            ' Flow has no pages, so one viewport height in screen units is used as the step.
+            Case Else : RadRichTextBox.ScrollToVerticalOffset(RadRichTextBox.VerticalOffset + RadRichTextBox.ActualHeight)
         End Select
     End Sub
 
@@ -106,7 +106,7 @@ Public Class RadRichTextBoxDocViewer
         Select Case RadRichTextBox.LayoutMode
             ' Mirrors GoToNextPage with the same step sizes.
             Case Is = DocumentLayoutMode.Paged : RadRichTextBox.ScrollToVerticalOffset(RadRichTextBox.VerticalOffset - (RadRichTextBox.Document.SectionDefaultPageSize.Height + 20) * RadRichTextBox.ScaleFactor.Height)
-            Case Else : RadRichTextBox.ScrollToVerticalOffset(RadRichTextBox.VerticalOffset - RadRichTextBox.ActualHeight / RadRichTextBox.ScaleFactor.Height)
+            Case Else : RadRichTextBox.ScrollToVerticalOffset(RadRichTextBox.VerticalOffset - RadRichTextBox.ActualHeight)
         End Select
     End Sub
 
