@@ -130,8 +130,8 @@ Public Class TXDocViewer
 
                 Dim dblZoomFactor As Double
                 ' E.g. ActualWidth 1017, scroll bar width 17, page width 8.5 inches: 100 * 1000 /
-                ' 108.5 ≈ 921.7.
-                dblZoomFactor = 100 * (TXControl.ActualWidth - SystemParameters.VerticalScrollBarWidth) / (pobjSecFormat.PageSize.Width + 100)
+                ' (8.5 * 96) ≈ 122.5.
+                dblZoomFactor = 100 * (TXControl.ActualWidth - SystemParameters.VerticalScrollBarWidth) / (pobjSecFormat.PageSize.Width * 96)
                 TXControl.ZoomFactor = dblZoomFactor
 
                 TXControl.PageUnit = penuPageUnit
