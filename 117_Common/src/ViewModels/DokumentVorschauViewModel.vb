@@ -109,6 +109,7 @@ Public Class DokumentVorschauViewModel
             _Dokument = value
             OnPropertyChanged(DokumentPropertyName)
             RemoveHandler DocumentUpdated, loHandler
+            loResetEvent.Dispose()
 
         End Set
     End Property
