@@ -188,6 +188,7 @@ Public Class DokuManAPIAufrufe
                         Dim dokumente As DokumentList = Me.DokuMan.GetDokumenteBySQL(CStr(dict.Item("sqlCond")), CBool(dict.Item("volltextEinlesen")), CBool(dict.Item("ordnerPfadErmitteln")))
                         If Not String.IsNullOrEmpty(DokuMan.LastError) Then
                             MessageBox.Show(DokuMan.LastError, "WinArchivDMS - Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
+                            Return
                         End If
                         Dim msg As String = $"{dokumente.Count.ToString} Dokumente gefunden."
                         MessageBox.Show(msg, "WinArchivDMS - GetDokumenteBySQL", MessageBoxButton.OK, MessageBoxImage.Information)
