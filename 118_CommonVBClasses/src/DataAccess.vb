@@ -54,10 +54,13 @@ Public Class DataAccess
                 Dim intNumberOfRecordsAffected As Integer
 
                 mySQLConnection = New SqlConnection(GetDatabaseConnectionString())
-                mySQLConnection.Open()
-                mySQLCommand = New SqlCommand(pstrSQL, mySQLConnection)
-                intNumberOfRecordsAffected = mySQLCommand.ExecuteNonQuery()
-                mySQLConnection.Close()
+                Try
+                    mySQLConnection.Open()
+                    mySQLCommand = New SqlCommand(pstrSQL, mySQLConnection)
+                    intNumberOfRecordsAffected = mySQLCommand.ExecuteNonQuery()
+                Finally
+                    mySQLConnection.Close()
+                End Try
                 mySQLConnection = Nothing
             End If
 
@@ -158,10 +161,13 @@ Public Class DataAccess
                 myOLEConnection = New OleDb.OleDbConnection(GetDatabaseConnectionString("CDFIRMEN"))
                 myCommand = New OleDb.OleDbCommand(pstrSQL, myOLEConnection)
                 myAdapter = New OleDb.OleDbDataAdapter()
-                myOLEConnection.Open()
-                myAdapter.SelectCommand = myCommand
-                myAdapter.Fill(returnDs)
-                myOLEConnection.Close()
+                Try
+                    myOLEConnection.Open()
+                    myAdapter.SelectCommand = myCommand
+                    myAdapter.Fill(returnDs)
+                Finally
+                    myOLEConnection.Close()
+                End Try
             ElseIf gboUseSQL = (AppSettings.DatabaseTyp = AppSettings.eDatabaseTypen.SQL) Then
                 Dim mySQLConnection As SqlClient.SqlConnection
                 Dim mySQLCommand As SqlClient.SqlCommand
@@ -170,10 +176,13 @@ Public Class DataAccess
                 mySQLConnection = New SqlConnection(GetDatabaseConnectionString())
                 mySQLCommand = New SqlCommand(pstrSQL, mySQLConnection)
                 mySQLDataAdapter = New SqlDataAdapter()
-                mySQLConnection.Open()
-                mySQLDataAdapter.SelectCommand = mySQLCommand
-                mySQLDataAdapter.Fill(returnDs)
-                mySQLConnection.Close()
+                Try
+                    mySQLConnection.Open()
+                    mySQLDataAdapter.SelectCommand = mySQLCommand
+                    mySQLDataAdapter.Fill(returnDs)
+                Finally
+                    mySQLConnection.Close()
+                End Try
             End If
 
             dsDataset = returnDs
@@ -218,10 +227,13 @@ Public Class DataAccess
                 myOLEConnection = New OleDb.OleDbConnection(GetDatabaseConnectionString(strDatabase))
                 myCommand = New OleDb.OleDbCommand(pstrSQL, myOLEConnection)
                 myAdapter = New OleDb.OleDbDataAdapter()
-                myOLEConnection.Open()
-                myAdapter.SelectCommand = myCommand
-                myAdapter.Fill(returnDs)
-                myOLEConnection.Close()
+                Try
+                    myOLEConnection.Open()
+                    myAdapter.SelectCommand = myCommand
+                    myAdapter.Fill(returnDs)
+                Finally
+                    myOLEConnection.Close()
+                End Try
                 myOLEConnection = Nothing
             ElseIf gboUseSQL = (AppSettings.DatabaseTyp = AppSettings.eDatabaseTypen.SQL) Then
                 Dim mySQLConnection As SqlClient.SqlConnection
@@ -231,10 +243,13 @@ Public Class DataAccess
                 mySQLConnection = New SqlConnection(GetDatabaseConnectionString())
                 mySQLCommand = New SqlCommand(pstrSQL, mySQLConnection)
                 mySQLDataAdapter = New SqlDataAdapter()
-                mySQLConnection.Open()
-                mySQLDataAdapter.SelectCommand = mySQLCommand
-                mySQLDataAdapter.Fill(returnDs)
-                mySQLConnection.Close()
+                Try
+                    mySQLConnection.Open()
+                    mySQLDataAdapter.SelectCommand = mySQLCommand
+                    mySQLDataAdapter.Fill(returnDs)
+                Finally
+                    mySQLConnection.Close()
+                End Try
                 mySQLConnection = Nothing
             End If
 
@@ -279,10 +294,13 @@ Public Class DataAccess
                 myOLEConnection = New OleDb.OleDbConnection(GetDatabaseConnectionString(strDatabase))
                 myCommand = New OleDb.OleDbCommand(pstrSQL, myOLEConnection)
                 myAdapter = New OleDb.OleDbDataAdapter()
-                myOLEConnection.Open()
-                myAdapter.SelectCommand = myCommand
-                myAdapter.Fill(returnDs)
-                myOLEConnection.Close()
+                Try
+                    myOLEConnection.Open()
+                    myAdapter.SelectCommand = myCommand
+                    myAdapter.Fill(returnDs)
+                Finally
+                    myOLEConnection.Close()
+                End Try
             ElseIf gboUseSQL = (AppSettings.DatabaseTyp = AppSettings.eDatabaseTypen.SQL) Then
                 Dim mySQLConnection As SqlClient.SqlConnection
                 Dim mySQLCommand As SqlClient.SqlCommand
@@ -291,10 +309,13 @@ Public Class DataAccess
                 mySQLConnection = New SqlConnection(GetDatabaseConnectionString())
                 mySQLCommand = New SqlCommand(pstrSQL, mySQLConnection)
                 mySQLDataAdapter = New SqlDataAdapter()
-                mySQLConnection.Open()
-                mySQLDataAdapter.SelectCommand = mySQLCommand
-                mySQLDataAdapter.Fill(returnDs)
-                mySQLConnection.Close()
+                Try
+                    mySQLConnection.Open()
+                    mySQLDataAdapter.SelectCommand = mySQLCommand
+                    mySQLDataAdapter.Fill(returnDs)
+                Finally
+                    mySQLConnection.Close()
+                End Try
             End If
 
             dsDataset = returnDs
@@ -341,10 +362,13 @@ Public Class DataAccess
                     oleComm = New OleDb.OleDbCommand(strSQL, oleConn)
                     oleAdap = New OleDb.OleDbDataAdapter
 
-                    oleConn.Open()
-                    oleAdap.SelectCommand = oleComm
-                    oleAdap.Fill(oleDS)
-                    oleConn.Close()
+                    Try
+                        oleConn.Open()
+                        oleAdap.SelectCommand = oleComm
+                        oleAdap.Fill(oleDS)
+                    Finally
+                        oleConn.Close()
+                    End Try
                     oleConn = Nothing
 
                     Dim strPfad As String = String.Empty
