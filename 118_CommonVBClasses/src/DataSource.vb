@@ -209,8 +209,11 @@ Friend Class DataSource
                     OleDBCmd.Parameters.AddWithValue("?", If(pDataRTFText.Suchbegriff, String.Empty))
                 End If
 
-                OleDBCmd.ExecuteNonQuery()
-                objconn.Close()
+                Try
+                    OleDBCmd.ExecuteNonQuery()
+                Finally
+                    objconn.Close()
+                End Try
                 objconn = Nothing
             ElseIf AppSettings.DatabaseTyp = AppSettings.eDatabaseTypen.SQL Then
                 Dim Sqlconn As SqlClient.SqlConnection = New SqlClient.SqlConnection(DataAccess.GetDatabaseConnectionString(Nothing))
@@ -235,7 +238,7 @@ Friend Class DataSource
                                 strSelect = "UPDATE " & strTable & "_Vormaske SET " & strColumn & " =  @strAnschreibenSchlusstextAngebot WHERE PrjNr = @strPrjNr"
                             End If
                         Case "BESTELLUNG"
-                            strSelect = "UPDATE " & strTable & "_Vormaske SET " & strColumn & " =  @strAnschreibenSchlusstextAngebot WHERE BestellNr = @strPrjNr"
+                            strSelect = "UPDATE " & strTable & "_Vormaske SET " & strColumn & "Suchbegriff = @strAnschreibenSchlusstextAngebot, " & strColumn & " =  @strAnschreibenSchlusstextAngebot WHERE BestellNr = @strPrjNr"
                         Case "PROJEKTNACHTRAG"
                             strSelect = "UPDATE " & strTable & "_Nachtrag SET " & strColumn & " =  @strAnschreibenSchlusstextAngebot WHERE PrjNr = @strPrjNr AND NachtragNr=" & AppSettings.NachtragNr.ToString
                         Case "REPARATUR"
@@ -277,8 +280,11 @@ Friend Class DataSource
                     Sqlcmd.Parameters.AddWithValue("@strSuchbegriff", If(pDataRTFText.Suchbegriff, String.Empty))
                 End If
 
-                Sqlcmd.ExecuteNonQuery()
-                Sqlconn.Close()
+                Try
+                    Sqlcmd.ExecuteNonQuery()
+                Finally
+                    Sqlconn.Close()
+                End Try
                 Sqlconn = Nothing
             End If
         Catch ex As Exception
@@ -634,7 +640,8 @@ Friend Class DataSource
                     ' front, separated by "|". SetDataAnschreibenSchlusstext writes "1|key|rtf"
                     ' for project and supplement texts and "key|rtf" for repair and subcontractor
                     ' texts. With more than two parts the key is element 1 and everything after it
-                    ' is joined back with "|". With exactly two parts the key is element 0.
+                    ' is joined back with "|", except for repair and subcontractor texts, whose key
+                    ' is always element 0. With exactly two parts the key is element 0.
                     ' Example: "1|Standard|{\rtf1 ...}" gives the key "Standard" and the RTF after
                     ' the second bar.
                     If strRTFText.Contains("|") Then
@@ -642,7 +649,7 @@ Friend Class DataSource
                         Dim arrSplit() As String = strRTFText.Split("|"c)
 
                         If arrSplit.Length >= 2 Then
-                            If arrSplit.Length > 2 Then
+                            If arrSplit.Length > 2 AndAlso AppSettings.Quelle <> "REPARATUR" AndAlso AppSettings.Kategorie <> "SUBUNTERNEHMER" Then
                                 strSuchbegriff = arrSplit(1)
                                 strRTFText2 = String.Join("|", arrSplit.Skip(2))
                             Else
@@ -916,8 +923,11 @@ Friend Class DataSource
                             OleDBCmd.Parameters.AddWithValue("?", AppSettings.NachtragNr)
                     End Select
 
-                    OleDBCmd.ExecuteNonQuery()
-                    objconn.Close()
+                    Try
+                        OleDBCmd.ExecuteNonQuery()
+                    Finally
+                        objconn.Close()
+                    End Try
                     objconn = Nothing
                 Else
                     Dim strTable As String = String.Empty
@@ -965,19 +975,22 @@ Friend Class DataSource
                     ' statements run without a transaction, so a failing insert leaves the key
                     ' deleted.
                     objconn.Open()
-                    OleDBCmd = New OleDb.OleDbCommand(strSelect, objconn)
-                    OleDBCmd.Parameters.AddWithValue("?", If(pDataRTFText.Suchbegriff, String.Empty))
-                    OleDBCmd.ExecuteNonQuery()
+                    Try
+                        OleDBCmd = New OleDb.OleDbCommand(strSelect, objconn)
+                        OleDBCmd.Parameters.AddWithValue("?", If(pDataRTFText.Suchbegriff, String.Empty))
+                        OleDBCmd.ExecuteNonQuery()
 
-                    ' The INSERT text uses @ names, but OleDb binds by position, so the key must
-                    ' be added before the text to match the column list.
-                    OleDBCmd = New OleDb.OleDbCommand(strTextNeu, objconn)
+                        ' The INSERT text uses @ names, but OleDb binds by position, so the key must
+                        ' be added before the text to match the column list.
+                        OleDBCmd = New OleDb.OleDbCommand(strTextNeu, objconn)
 
-                    OleDBCmd.Parameters.AddWithValue("?", strSuchbegriff)
-                    OleDBCmd.Parameters.AddWithValue("?", strRTFText)
+                        OleDBCmd.Parameters.AddWithValue("?", strSuchbegriff)
+                        OleDBCmd.Parameters.AddWithValue("?", strRTFText)
 
-                    OleDBCmd.ExecuteNonQuery()
-                    objconn.Close()
+                        OleDBCmd.ExecuteNonQuery()
+                    Finally
+                        objconn.Close()
+                    End Try
                     objconn = Nothing
                 End If
 
@@ -1046,8 +1059,11 @@ Friend Class DataSource
                     If AppSettings.StartTyp = "ANSCHREIBENSUB" Or AppSettings.StartTyp = "SCHLUSSTEXTSUB" Then
                         SqlCmd.Parameters.AddWithValue("@strSubunternehmerNr", AppSettings.SubunternehmerNr)
                     End If
-                    SqlCmd.ExecuteNonQuery()
-                    Sqlconn.Close()
+                    Try
+                        SqlCmd.ExecuteNonQuery()
+                    Finally
+                        Sqlconn.Close()
+                    End Try
                     Sqlconn = Nothing
                 Else
                     ' SQL table names carry the source prefix. Repair and order sources have only
@@ -1096,19 +1112,21 @@ Friend Class DataSource
 
                     Sqlconn.Open()
 
+                    Try
+                        SqlCmd = New SqlClient.SqlCommand(strSelect, Sqlconn)
+                        ' The old key is taken from pDataRTFText.Suchbegriff with Nothing turned into
+                        ' "", while the insert uses strSuchbegriff, which may be the placeholder.
+                        SqlCmd.Parameters.AddWithValue("@strSuchbegriffAlt", If(pDataRTFText.Suchbegriff, String.Empty))
+                        SqlCmd.ExecuteNonQuery()
 
-                    SqlCmd = New SqlClient.SqlCommand(strSelect, Sqlconn)
-                    ' The old key is taken from pDataRTFText.Suchbegriff with Nothing turned into
-                    ' "", while the insert uses strSuchbegriff, which may be the placeholder.
-                    SqlCmd.Parameters.AddWithValue("@strSuchbegriffAlt", If(pDataRTFText.Suchbegriff, String.Empty))
-                    SqlCmd.ExecuteNonQuery()
+                        SqlCmd = New SqlClient.SqlCommand(strTextNeu, Sqlconn)
+                        SqlCmd.Parameters.AddWithValue("@strSuchbegriff", strSuchbegriff)
+                        SqlCmd.Parameters.AddWithValue("@strRTFText", strRTFText)
 
-                    SqlCmd = New SqlClient.SqlCommand(strTextNeu, Sqlconn)
-                    SqlCmd.Parameters.AddWithValue("@strSuchbegriff", strSuchbegriff)
-                    SqlCmd.Parameters.AddWithValue("@strRTFText", strRTFText)
-
-                    SqlCmd.ExecuteNonQuery()
-                    Sqlconn.Close()
+                        SqlCmd.ExecuteNonQuery()
+                    Finally
+                        Sqlconn.Close()
+                    End Try
                     Sqlconn = Nothing
 
                 End If
