@@ -202,8 +202,8 @@ Partial Public Class Main
                         'Wertzuweisung bereinigen (Anführungszeichen, ...)
                         AppSettings.SubunternehmerNr = arg.Substring(arg.IndexOf("=") + 1).Trim
 
-                    ' An empty value gives 0. A non-numeric value makes CInt throw, which ends the
-                    ' loop in the catch below and skips the validation.
+                    ' An empty value gives 0. A non-numeric value makes CInt throw, and the catch
+                    ' below ends the program.
                     Case arg.Trim.ToUpper.StartsWith("NACHTRAGNR")
                         'Wertzuweisung bereinigen (Anführungszeichen, ...)
                         If arg.Substring(arg.IndexOf("=") + 1).Trim.Length = 0 Then AppSettings.NachtragNr = 0 Else AppSettings.NachtragNr = CInt(arg.Substring(arg.IndexOf("=") + 1).Trim)
@@ -261,6 +261,7 @@ Partial Public Class Main
 
         Catch ex As Exception
             MessageBox.Show("Fehler: " & ex.Message & " in Modul:Main.GetCommandLineArgs()", "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error)
+            End
         End Try
     End Sub
 
@@ -691,7 +692,7 @@ Partial Public Class Main
             ''Wörterbuchmeldung
             With stpWörterbuchLaden
                 .Visibility = If(pbolShow, Visibility.Visible, Visibility.Collapsed)
-                .Dispatcher.Invoke(New CrossAppDomainDelegate(AddressOf RefreshHyperlinks), Windows.Threading.DispatcherPriority.Background, Nothing)
+                .Dispatcher.Invoke(New CrossAppDomainDelegate(AddressOf RefreshWörterbuchLaden), Windows.Threading.DispatcherPriority.Background, Nothing)
             End With
 
         Catch ex As Exception
@@ -1289,6 +1290,7 @@ Partial Public Class Main
             ' type.
             AppSettings.DefaultText = Nothing
             TXControlMain.Text = String.Empty
+            _DocumentChanged = False
 
             '1. Start des Dokuments definieren
             Select Case True
@@ -1471,10 +1473,13 @@ Partial Public Class Main
             If _DocumentChanged Then
                 If e.RemovedItems.Count > 0 Then
                     remText = CType(e.RemovedItems(0), RTFText)
-                    ' Offers to save the text being left before the list is reloaded. The result
-                    ' is not checked, so the new selection goes ahead whether the user saved,
-                    ' discarded or the save failed.
-                    DocumentChanged(remText)
+                    ' Offers to save the text being left before the list is reloaded. When the
+                    ' save fails, the previous text stays selected; otherwise the new selection
+                    ' goes ahead.
+                    If DocumentChanged(remText) = EnumDocumentChanged.Error Then
+                        radcboSuchbegriff.SelectedItem = remText
+                        Exit Try
+                    End If
                     ' After the reload the combo shows a freshly fetched list, so the added item
                     ' from the event args is looked up again in it below.
                     GetSuchbegriffe(AppSettings.StartTyp)
