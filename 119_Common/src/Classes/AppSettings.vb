@@ -51,7 +51,9 @@ Namespace Classes
 				Try
 					' A missing registry key leaves OpenSubKey returning Nothing, so GetValue
 					' throws; that exception is caught and yields "".
-					Return Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Codex\Velvelor").GetValue("AppMail")
+					Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Codex\Velvelor")
+						Return key.GetValue("AppMail")
+					End Using
 				Catch ex As Exception
 					Return ""
 				End Try
