@@ -138,11 +138,14 @@ Public Class DataSource
 
             Dim sqlAdap As New SqlDataAdapter
 
-            If myCon.State <> ConnectionState.Open Then myCon.Open()
-            sqlAdap.SelectCommand = sqlCom
-            sqlAdap.Fill(_dbData)
-
-            myCon.Close()
+            Try
+                If myCon.State <> ConnectionState.Open Then myCon.Open()
+                sqlAdap.SelectCommand = sqlCom
+                sqlAdap.Fill(_dbData)
+            Finally
+                myCon.Close()
+                myCon.Dispose()
+            End Try
             myCon = Nothing
 
             For Each _dbDataRow As DataRow In _dbData.Tables(0).Rows
@@ -1377,7 +1380,7 @@ Public Class DataSource
                             ' Mahngebühren is read ordered by Stufe, and row n-1 is taken as the
                             ' fee row of level n. The table must therefore hold one row per level
                             ' starting at level 1, with no gaps.
-                            Select Case _dbMahngebuehr.Tables(0).Rows.Count >= intNeueMahnstufe
+                            Select Case intNeueMahnstufe > 0 AndAlso _dbMahngebuehr.Tables(0).Rows.Count >= intNeueMahnstufe
                                 Case True
                                     'es gibt eine Mahngebühr für die neue Mahnstufe --> wenn letzte Mahnung älter als der Zeitraum der Stufe, dann eine neue schreiben
                                     datMahndatum = If(DataAccess.CDate(_dbDataRow_single("Mahndatum")), New Date(1900, 1, 1))
@@ -1462,6 +1465,8 @@ Public Class DataSource
 
                 Dim list = liste.Liste.ToList
                 list.Sort(AddressOf Buchung.SortOPDataByFälligkeit)
+                liste.Liste.Clear()
+                list.ForEach(Sub(b) liste.Liste.Add(b))
 
                 _dbData = Nothing
                 _dbMahngebuehr = Nothing
@@ -1558,11 +1563,14 @@ Public Class DataSource
 
             Dim sqlAdap As New SqlDataAdapter
 
-            myCon.Open()
-            sqlAdap.SelectCommand = sqlCom
-            sqlAdap.Fill(_dbData)
-
-            myCon.Close()
+            Try
+                myCon.Open()
+                sqlAdap.SelectCommand = sqlCom
+                sqlAdap.Fill(_dbData)
+            Finally
+                myCon.Close()
+                myCon.Dispose()
+            End Try
             myCon = Nothing
 
             For Each _dbDataRow As DataRow In _dbData.Tables(0).Rows
@@ -1905,11 +1913,14 @@ Public Class DataSource
 
             Next
 
+            Dim listSortiert = liste.Liste.ToList()
             If pbolWartungenLaden Then
-                liste.Liste.ToList().Sort(AddressOf Projekt.CompareByWartungPrjNr)
+                listSortiert.Sort(AddressOf Projekt.CompareByWartungPrjNr)
             Else
-                liste.Liste.ToList().Sort(AddressOf Projekt.CompareByPrjNr)
+                listSortiert.Sort(AddressOf Projekt.CompareByPrjNr)
             End If
+            liste.Liste.Clear()
+            listSortiert.ForEach(Sub(p) liste.Liste.Add(p))
 
             _dbData = Nothing
 
@@ -1949,8 +1960,8 @@ Public Class DataSource
             End If
 
             ' The Wiedervorlage numbers must be read before the DELETE, because that delete
-            ' removes the very rows they come from. Reparatur NULL or 0 counts as a project, 1 as
-            ' a repair.
+            ' removes the very rows they come from. Reparatur NULL or 0 counts as a project, any
+            ' other value as a repair.
             Dim strSQL1 As String = "SELECT DISTINCT ProjektNr FROM " & _dataAccess.GetTableName("Tat", "Erinnerungen") & strSQL & " AND Erinnerungsart = 1 AND (Reparatur IS NULL OR Reparatur = 0)"
             Dim _dbData As DataSet
             _dbData = _dataAccess.DBSelectDS("Tat", strSQL1, colParameters)
@@ -1959,7 +1970,7 @@ Public Class DataSource
                 listPrjNrs.Add(DataAccess.CStr(_dbDataRow("ProjektNr")))
             Next
 
-            strSQL1 = "SELECT DISTINCT ProjektNr FROM " & _dataAccess.GetTableName("Tat", "Erinnerungen") & strSQL & " AND Erinnerungsart = 1  AND Reparatur = 1"
+            strSQL1 = "SELECT DISTINCT ProjektNr FROM " & _dataAccess.GetTableName("Tat", "Erinnerungen") & strSQL & " AND Erinnerungsart = 1  AND Reparatur <> 0"
             _dbData = _dataAccess.DBSelectDS("Tat", strSQL1, colParameters)
             Dim listRepNrs As New List(Of String)
             For Each _dbDataRow As DataRow In _dbData.Tables(0).Rows
