@@ -431,9 +431,9 @@ Public Class Geburtstag
         txt = Xml.XmlConvert.ToString(VorschauTageGeburtstag)
         xelem.Add(New XElement("VorschauTageGeburtstag", txt))
 
-        ' Kunde must be set before export: unlike Adresse, this line has no Nothing check and
-        ' throws NullReferenceException without a customer.
-        xelem.Add(Kunde.ToXElem("Kunde"))
+        ' Employees' birthdays have no customer: an empty Kunde element is written, so readers
+        ' always find one.
+        xelem.Add(If(Kunde, New Kunde).ToXElem("Kunde"))
 
         Return xelem
     End Function
