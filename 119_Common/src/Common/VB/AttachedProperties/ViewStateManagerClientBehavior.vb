@@ -129,7 +129,8 @@ Public NotInheritable Class ViewStateManagerClientBehavior
         Private Sub Evt_Window_StateChanged(sender As Object, e As EventArgs)
             ' A Static local in an instance method is kept per helper. It holds the state before
             ' the current change, so Maximized followed by Minimized remembers Maximized.
-            Static _wsBefore As WindowState = WindowState.Normal
+            ' It starts with the state SourceInitialized kept before its minimize.
+            Static _wsBefore As WindowState = _WindowStateBeforeMinimize
             Try
                 Dim window As Window = CType(sender, Window)
                 Logging.Logger.WriteEntry("ViewStateManagerClientBehavior: " & AssociatedObject.GetType.Name & ".Evt_Window_StateChanged: " & window.WindowState.ToString, System.Diagnostics.TraceEventType.Verbose, "")
