@@ -11,10 +11,10 @@ Namespace Common.VB.Classes
             Dim lDatum As Date
             Dim ldatVal As String = ""
             If Date.TryParse(pstrDatIn, lDatum) Then
-                ' Builds "#dd/MM/yyyy#" from the parsed date, e.g. 5 March 2024 gives
-                ' "#05/03/2024#". Input is parsed with the current culture; unparsable input gives
+                ' Builds "#MM/dd/yyyy#" from the parsed date, e.g. 5 March 2024 gives
+                ' "#03/05/2024#". Input is parsed with the current culture; unparsable input gives
                 ' "".
-                ldatVal = "#" & DatePart(DateInterval.Day, lDatum).ToString("00") & "/" & DatePart(DateInterval.Month, lDatum).ToString("00") & "/" & DatePart(DateInterval.Year, lDatum).ToString("0000") & "#"
+                ldatVal = "#" & DatePart(DateInterval.Month, lDatum).ToString("00") & "/" & DatePart(DateInterval.Day, lDatum).ToString("00") & "/" & DatePart(DateInterval.Year, lDatum).ToString("0000") & "#"
             End If
             Return ldatVal
         End Function
@@ -56,8 +56,10 @@ Namespace Common.VB.Classes
             ' new year.
             Dim lintKW As Integer = DatePart(DateInterval.WeekOfYear, pdatDatum, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays)
             If lintKW = 53 Then
-                ' The year compared against JahreMit53KW is the plain calendar year of the date.
+                ' The year compared against JahreMit53KW is the calendar year of the date, or the
+                ' previous year for January dates.
                 Dim lintTMPYear As Integer = DatePart(DateInterval.Year, pdatDatum, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                If DatePart(DateInterval.Month, pdatDatum) = 1 Then lintTMPYear -= 1
                 'sofern das Jahr keine 53. KW hat, springt er auf die 1. KW.
                 If Array.IndexOf(DateTimeFunctions.JahreMit53KW, lintTMPYear) < 0 Then lintKW = 1
             End If
@@ -171,7 +173,7 @@ Namespace Common.VB.Classes
                 lintHours = Math.Abs(lintHours)
             End If
             Dim lintMinutes As Integer = Math.Abs(ltspValue.Minutes)
-            Return lintHours.ToString & ":" & lintMinutes.ToString("00")
+            Return If(pbolMinusSign AndAlso lintHours = 0 AndAlso ltspValue.Ticks < 0, "-", "") & lintHours.ToString & ":" & lintMinutes.ToString("00")
         End Function
 
         Public Shared Function ConvertHoursToHHMMTimeSpan(ByVal pdblHours As Double) As TimeSpan
