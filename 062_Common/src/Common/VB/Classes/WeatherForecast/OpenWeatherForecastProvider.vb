@@ -129,7 +129,7 @@ Namespace Common.VB.Classes.WeatherForecast
                 ' Die Zeitverschiebung zur UTC-Zeit in Sekunden ist ein Bestandteil der Antwort
                 If Not IsNothing(forecastResponse?.List) Then
 
-                    Dim nUtcTimeOffsetSec As Integer = forecastResponse.City?.Timezone
+                    Dim nUtcTimeOffsetSec As Integer = If(forecastResponse.City?.Timezone, 0)
 
                     For Each forecast In forecastResponse.List
                         If (IsNothing(forecast)) Then

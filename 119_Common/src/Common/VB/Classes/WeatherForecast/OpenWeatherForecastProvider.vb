@@ -137,7 +137,7 @@ Public Class OpenWeatherForecastProvider
             End If
 
             ' A missing timezone becomes 0.
-            Dim intUtcTimeOffset As Integer = dayForecast.City?.Timezone
+            Dim intUtcTimeOffset As Integer = If(dayForecast.City?.Timezone, 0)
             For Each dayForecastSpecific In dayForecast.List
 
                 If IsNothing(dayForecastSpecific) Then
