@@ -96,10 +96,10 @@ Public Class TeltaLiaCloudGlobalSynchro
             Return _SynchronisiertAm
         End Get
         Set(ByVal value As Date?)
-            ' If either side is Nothing, the comparison yields Nothing, which reads as False here.
-            ' So assigning Nothing always notifies, even when the field already is Nothing, while
-            ' two equal dates do not.
-            If Not (value = _SynchronisiertAm).GetValueOrDefault() Then
+            ' Nullable.Equals treats two Nothing values as equal and Nothing against a date as different.
+            ' So assigning Nothing notifies only when the field holds a date, and
+            ' two equal dates do not notify.
+            If Not Nullable.Equals(value, _SynchronisiertAm) Then
                 _SynchronisiertAm = value
                 OnPropertyChanged(SynchronisiertAmPropertyName)
             End If

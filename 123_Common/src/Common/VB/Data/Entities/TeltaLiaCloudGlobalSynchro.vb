@@ -106,10 +106,9 @@ Namespace Common.VB.Data.Entities
                 Return _SynchronisiertAm
             End Get
             Set(ByVal value As Nullable(Of Date))
-                ' If either side is Nothing, the comparison yields Nothing and GetValueOrDefault
-                ' gives False. So setting Nothing over Nothing still stores it and raises the
-                ' event.
-                If Not (value = _SynchronisiertAm).GetValueOrDefault() Then
+                ' Nullable.Equals treats two Nothing values as equal, so setting Nothing over
+                ' Nothing raises no event.
+                If Not Nullable.Equals(value, _SynchronisiertAm) Then
                     _SynchronisiertAm = value
                     OnPropertyChanged(SynchronisiertAmPropertyName)
                 End If
