@@ -25,7 +25,7 @@ Namespace UserControls
         ''' Shared by all four toolbar buttons. The sender decides the new date, and any other
         ''' sender keeps the current one.
         ''' </summary>
-        Private Sub Event_radbtnAnsichtPrevNextToday_Click(sender As Object, e As RoutedEventArgs)
+        Private Async Sub Event_radbtnAnsichtPrevNextToday_Click(sender As Object, e As RoutedEventArgs)
             Try
                 Dim neuDatum = radschedAbwesenheit.CurrentDate
 
@@ -49,7 +49,7 @@ Namespace UserControls
                 End Select
 
                 ' The absences are reloaded for the new date before the view is moved to it.
-                DirectCast(Application.Current.MainWindow, Windows.MainWindow).AbwesenheitenAktualisierenAsync(neuDatum, True, True)
+                Await DirectCast(Application.Current.MainWindow, Windows.MainWindow).AbwesenheitenAktualisierenAsync(neuDatum, True, True)
 
                 radschedAbwesenheit.CurrentDate = neuDatum
 
