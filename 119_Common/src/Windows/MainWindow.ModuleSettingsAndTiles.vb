@@ -182,9 +182,9 @@ Partial Public Class MainWindow
 
             Me.radlstAbwesenheit.Items.Clear()
             For Each itmTermin As Classes.Termin In Classes.AppSettings.AbwesenheitDataContext.Liste
-                ' This compares the full DateTime with today at 00:00. An EndeZeit with a time of
-                ' day is not counted as today.
-                If itmTermin.EndeZeit = Date.Today Then Call Me.radlstAbwesenheit.Items.Add(New RadListBoxItem With {.Content = itmTermin.GroupName & " (" & itmTermin.Bezeichnung & ")"})
+                ' This compares the date part of EndeZeit with today, so any time of day on
+                ' today counts.
+                If itmTermin.EndeZeit.Date = Date.Today Then Call Me.radlstAbwesenheit.Items.Add(New RadListBoxItem With {.Content = itmTermin.GroupName & " (" & itmTermin.Bezeichnung & ")"})
             Next
 
             ' The label counts only the entries listed for today, not the whole Liste.
