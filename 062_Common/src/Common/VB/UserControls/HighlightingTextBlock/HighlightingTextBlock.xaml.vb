@@ -283,7 +283,7 @@ Namespace Common.VB.UserControls.HighlightingTextBlock
 							new_run.Text = text_builder.ToString
 
 							' Evaluate if text is highlight. If true, highlight text else set text back to original text.
-							new_run.Foreground = If(highlighted, HighlightBrush, TextBlock.Foreground)
+							new_run.Foreground = If(highlighted AndAlso HighlightBrush IsNot Nothing, HighlightBrush, TextBlock.Foreground)
 							' Plain runs also copy the TextBlock's values at build time.
 							new_run.FontWeight = If(highlighted, HighlightFontWeight, TextBlock.FontWeight)
 

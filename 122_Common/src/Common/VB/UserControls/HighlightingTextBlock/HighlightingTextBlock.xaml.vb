@@ -299,7 +299,7 @@ Partial Public Class HighlightingTextBlock
                         ' rebuild.
                         Dim newInline = New Run() With {
                             .Text = stringBuilder.ToString(),
-                            .Foreground = If(boldFlag, Me.HighlightBrush, Me.TextBlock.Foreground),
+                            .Foreground = If(boldFlag AndAlso Me.HighlightBrush IsNot Nothing, Me.HighlightBrush, Me.TextBlock.Foreground),
                             .FontWeight = If(boldFlag, Me.HighlightFontWeight, Me.TextBlock.FontWeight),
                             .Tag = boldFlag
                         }
