@@ -190,6 +190,7 @@ Public Class GPSTracking
 
             Me.Cursor = Nothing
         Catch ex As Exception
+            Me.Cursor = Nothing
             CdMsgBox.ShowErr(ex)
         End Try
 
@@ -245,6 +246,7 @@ Public Class GPSTracking
             Me.stpErgebnis.Visibility = Visibility.Visible
 
         Catch ex As Exception
+            Me.Cursor = Nothing
             CdMsgBox.ShowErr(ex)
         End Try
 
@@ -372,6 +374,7 @@ Public Class GPSTracking
             Me.routeProvider.CalculateRouteAsync(request)
 
         Catch ex As Exception
+            Me.Cursor = Nothing
             CdMsgBox.ShowErr(ex)
         End Try
 
@@ -433,6 +436,7 @@ Public Class GPSTracking
     End Function
 #End Region
     Private Sub Evt_CalculateRouteError(ByVal sender As Object, ByVal e As BingRestCalculateRouteErrorEventArgs)
+        Me.Cursor = Nothing
         CdMsgBox.ShowErr(e.Error)
     End Sub
 
