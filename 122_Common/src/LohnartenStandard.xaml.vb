@@ -129,9 +129,17 @@ Public Class LohnartenStandard
 
                     If SynchroData.SetDataLohnartenVelveLorWebserverNeu(LohnartNummer, lohnartNeu.txtBezeichnung.Text.Trim(), Pause, Me.LohnartSelected, IsDefault) Then
                         ' Both lists are reloaded after creating, so later duplicate checks and
-                        ' the combo box see the new entry.
+                        ' all combo boxes see the new entry.
                         Me._LohnartenWebServer = SynchroData.GetDataLohnartenWebServer()
                         Me._LohnartenVelveLor = SynchroData.GetDataLohnarten(0)
+
+                        For Each cbo In {Me.radcboLohnartStandard, Me.radcboLohnartPause, Me.radcboLohnartFahrzeit, Me.radcboLohnartSchlechtwetter}
+                            Dim altLohnart As Lohnart = CType(cbo.SelectedItem, Lohnart)
+                            cbo.ItemsSource = Me._LohnartenWebServer
+                            If Not IsNothing(altLohnart) Then
+                                cbo.SelectedItem = Me._LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.Nummer = altLohnart.Nummer)
+                            End If
+                        Next
 
                         Select Case True
                             Case sender Is Me.radbtnLohnartStdNeu
