@@ -523,7 +523,7 @@ Public Class ViewModelProjektÜbersicht
                                 Dim strBauleiter As String = AppSettings.GetBauleiterFromProjektAuswahl(Bauphase.PrjNr, Bauphase.Reparatur, Nothing)
                                 Dim appointment As New Controls.ScheduleView.Appointment()
                                 With appointment
-                                    If Bauphase.Reparatur = True Then
+                                    If Bauphase.Reparatur = True Or (Bauphase.Reparatur = False And Bauphase.Sonderfall = 1) Then
                                         appointment.Resources.Add(New Resource(_ResNameReparatur, "Projekt"))
                                     Else
                                         appointment.Resources.Add(New Resource(Bauphase.PrjNr, "Projekt"))
