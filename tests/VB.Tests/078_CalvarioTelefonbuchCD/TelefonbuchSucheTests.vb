@@ -69,8 +69,13 @@ Public Class TelefonbuchSucheTests
                      Ctl(Of Button)(frm, "btnUmkreis").PerformClick()
                      Assert.Equal("Hauptstr.", Ctl(Of TextBox)(frm, "txtUmkreisStrasse").Text)
                      Assert.Equal({"Mayer Hans", "Mayer Petra Dr."}, Rows(frm).Select(Function(r) r.Split(","c)(0)))
+
+                     ' a radius search whose street is not found leaves no rows of the last one to pick
+                     Ctl(Of TextBox)(frm, "txtUmkreisStrasse").Text = "Nirgendwo"
+                     Ctl(Of Button)(frm, "btnUmkreis").PerformClick()
+                     Assert.Empty(Rows(frm))
                  End Sub)
-        Assert.Empty(_Messages)
+        Assert.Equal({"Die Strasse/PLZ für die Umkreissuche konnte nicht gefunden werden. Bitte korrigieren Sie die Eingaben."}, _Messages)
     End Sub
 
     <Fact>
