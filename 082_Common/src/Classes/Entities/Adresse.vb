@@ -463,9 +463,9 @@ Public Class Adresse
         Dim resstr = ""
         Select Case True
             Case (Left(pstrBriefAnsprech, 4) = "Herr" Or Left(pstrBriefAnsprech, 3) = "Hr.")
-                ' Mid from position 6 drops the first five characters. Example: "Herr Meier" gives
+                ' The title "Herr " or "Hr. " is dropped. Example: "Herr Meier" and "Hr. Meier" give
                 ' "Sehr geehrter Herr Meier, ".
-                resstr = "Sehr geehrter Herr " + Mid(pstrBriefAnsprech, 6) + ", "
+                resstr = "Sehr geehrter Herr " + Mid(pstrBriefAnsprech, If(Left(pstrBriefAnsprech, 3) = "Hr.", 5, 6)) + ", "
             Case (Left(pstrBriefAnsprech, 4) = "Frau" Or Left(pstrBriefAnsprech, 3) = "Fr.")
                 ' The whole text is kept after "Sehr geehrte". Example: "Frau Meier" gives "Sehr
                 ' geehrte Frau Meier, ".
