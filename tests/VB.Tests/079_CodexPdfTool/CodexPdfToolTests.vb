@@ -34,6 +34,17 @@ Namespace CodexPdfTool
         End Sub
 
         <Fact>
+        Public Sub Merge_AllPdfsOfARelativeInputDirectory()
+            Dim strCwd = Environment.CurrentDirectory
+            Environment.CurrentDirectory = Dir
+            Try
+                Assert.Equal(0, Run("Action=Merge", "PdfFilePath=" & Path.Combine(_tmp, "alle.pdf"), "InputDirectory=079_CodexPdfTool"))
+            Finally
+                Environment.CurrentDirectory = strCwd
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AddAttachments_ThenExportAttachments_ByName()
             Dim strPdf = Path.Combine(_tmp, "mit.pdf")
             File.Copy(Path.Combine(Data, "eins.pdf"), strPdf)
