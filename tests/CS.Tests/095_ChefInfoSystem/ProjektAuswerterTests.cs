@@ -80,6 +80,19 @@ namespace CS.Tests.ChefInfoSystemTests
         }
 
         [Fact]
+        public void Evaluation_of_a_project_without_result_row_still_sums_its_wages()
+        {
+            Execute("INSERT INTO Nachka_Lohnarten (Nummer, Bezeichnung, Faktor, StundenNichtRechnen) VALUES ('1', 'Normal', 100, 0)");
+            Execute("INSERT INTO Nachka_Lohnwerte (Datum, PrjNr, MitarbeiterRecNr, LohnartRecNr_1, Stunden_1) VALUES ('2026-05-10', '1002', 1, 1, 4)");
+
+            var projekt = new Auswertung { PrjNr = "1002" };
+            ProjektAuswerter.ProjekteAuswerten(new List<Auswertung> { projekt }, false);
+
+            Assert.Equal(0, projekt.StundenIst);
+            Assert.Equal(4, projekt.Lohnwerte);
+        }
+
+        [Fact]
         public void BWA_keeps_twelve_months_with_the_hours_and_mean_rate_of_the_current_one()
         {
             string monat = System.DateTime.Today.ToString("yyyy-MM-01");
