@@ -271,7 +271,7 @@ Public Class FindListUserControlViewModel
 			' When grouped, the rows are flattened out of the groups in group order.
 			If Not IsNothing(ItemsQCV.Groups) AndAlso ItemsQCV.Groups.Count > 0 Then
 				Dim listOfGroups = ItemsQCV.Groups.OfType(Of QueryableCollectionViewGroup).ToList()
-				Dim listOfItems = listOfGroups.SelectMany(Function(g As QueryableCollectionViewGroup) g.Items).OfType(Of Object)().ToList()
+				Dim listOfItems = listOfGroups.SelectMany(Function(g As QueryableCollectionViewGroup) GroupRows(g)).ToList()
 				Return listOfItems
 			End If
 			Return ItemsQCV.OfType(Of Object).ToList()
@@ -440,6 +440,13 @@ Public Class FindListUserControlViewModel
 		OnPropertyChanged(SearchTermAppliedPropertyName)
 		OnPropertyChanged(WindowTitlePropertyName)
 	End Sub
+	''' <summary>
+	''' The rows of a group; with grouping by several columns its items are subgroups, whose rows are taken in turn.
+	''' </summary>
+	Private Shared Function GroupRows(ByVal pGroup As QueryableCollectionViewGroup) As IEnumerable(Of Object)
+		If pGroup.HasSubgroups Then Return pGroup.Subgroups.OfType(Of QueryableCollectionViewGroup)().SelectMany(Function(g) GroupRows(g))
+		Return pGroup.Items.OfType(Of Object)()
+	End Function
 	Private Sub CreateColumns()
 		' Rebuilds every column from scratch. The relative binding paths below resolve against the
 		' column's FieldInfo DataContext, while DataMemberBinding reads FieldName from each row

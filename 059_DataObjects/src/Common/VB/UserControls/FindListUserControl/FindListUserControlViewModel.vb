@@ -391,7 +391,7 @@ Namespace Common.VB.UserControls.FindListUserControl
                     ItemsQCV.Refresh()
                     If Not IsNothing(ItemsQCV.Groups) AndAlso ItemsQCV.Groups.Count > 0 Then
                         Dim lstGroups As List(Of QueryableCollectionViewGroup) = ItemsQCV.Groups.OfType(Of QueryableCollectionViewGroup).ToList()
-                        Return lstGroups.SelectMany(Function(g) g.Items).OfType(Of Object).ToList()
+                        Return lstGroups.SelectMany(Function(g) GroupRows(g)).ToList()
                     Else
                         Return ItemsQCV.OfType(Of Object).ToList()
                     End If
@@ -594,6 +594,13 @@ Namespace Common.VB.UserControls.FindListUserControl
             End If
         End Sub
 
+        ''' <summary>
+        ''' The rows of a group; with grouping by several columns its items are subgroups, whose rows are taken in turn.
+        ''' </summary>
+        Private Shared Function GroupRows(ByVal pGroup As QueryableCollectionViewGroup) As IEnumerable(Of Object)
+            If pGroup.HasSubgroups Then Return pGroup.Subgroups.OfType(Of QueryableCollectionViewGroup)().SelectMany(Function(g) GroupRows(g))
+            Return pGroup.Items.OfType(Of Object)()
+        End Function
         Private Sub CreateColumns()
             Columns.Clear()
             For Each column In If(_FieldInfos, New List(Of FieldInfo))

@@ -430,7 +430,7 @@ Namespace Common.VB.UserControls.FindListUserControl
                 ' follows the grouped grid rather than the source list.
                 If Not (IsNothing(ItemsQCV.Groups)) AndAlso ItemsQCV.Groups.Count > 0 Then
                     Dim d As List(Of QueryableCollectionViewGroup) = ItemsQCV.Groups.OfType(Of QueryableCollectionViewGroup).ToList
-                    Return d.SelectMany(Function(g) g.Items).OfType(Of Object).ToList
+                    Return d.SelectMany(Function(g) GroupRows(g)).ToList
                 Else
                     Return ItemsQCV.OfType(Of Object).ToList
                 End If
@@ -695,6 +695,13 @@ Namespace Common.VB.UserControls.FindListUserControl
             If Not (IsNothing(Items)) Then Items.Clear()
         End Sub
 
+        ''' <summary>
+        ''' The rows of a group; with grouping by several columns its items are subgroups, whose rows are taken in turn.
+        ''' </summary>
+        Private Shared Function GroupRows(ByVal pGroup As QueryableCollectionViewGroup) As IEnumerable(Of Object)
+            If pGroup.HasSubgroups Then Return pGroup.Subgroups.OfType(Of QueryableCollectionViewGroup)().SelectMany(Function(g) GroupRows(g))
+            Return pGroup.Items.OfType(Of Object)()
+        End Function
         Private Sub CreateColumns()
             Columns.Clear()
             For Each Fi As FieldInfo In If(_FieldInfos, New List(Of FieldInfo))
