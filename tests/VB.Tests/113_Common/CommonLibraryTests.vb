@@ -13,7 +13,7 @@ Namespace CommonLibrary
 
     ''' <summary>
     ''' The library "Common" (113 with 004): company data through Common.Classes.DataAccess against the SQL Server
-    ''' stand-in (Velvelor&lt;FirmenNr&gt;, tables &lt;DB&gt;_&lt;Table&gt;, parameters), a refused login, and the ini file helper.
+    ''' stand-in (Velvelor&lt;FirmenNr&gt;, tables &lt;DB&gt;_&lt;Table&gt;, parameters), a refused login, the ini file helper, and appending lines to a text file.
     ''' </summary>
     Public Class CommonLibraryTests
         Implements IClassFixture(Of VelvelorFirmaDb)
@@ -55,6 +55,14 @@ Namespace CommonLibrary
             Assert.Equal("127.0.0.1,1433", Global.Common.Classes.IniFileHelper.ReadSection("Version", strIni)("SQLServer"))
             Assert.True(Global.Common.Classes.IniFileHelper.ClearSection("Version", strIni))
             Assert.Equal("leer", Global.Common.Classes.IniFileHelper.ReadFromIni("Version", "SQLServer", "leer", strIni))
+        End Sub
+
+        <Fact>
+        Public Sub FileHelper_AppendAllLines_JedeZeileEigen()
+            Dim strDatei As String = Path.Combine(Path.GetTempPath(), "common-" & Guid.NewGuid().ToString("N") & ".txt")
+            Assert.True(Global.Common.Classes.FileHelper.AppendAllLines(strDatei, New List(Of String) From {"a", "b"}))
+            Assert.True(Global.Common.Classes.FileHelper.AppendAllLines(strDatei, New List(Of String) From {"c"}))
+            Assert.Equal({"a", "b", "c"}, File.ReadAllLines(strDatei))
         End Sub
 
     End Class
