@@ -1,7 +1,8 @@
 // WinBZP (062): the phases of a project as the planner saves them (ProjektData.SetDataProjekt rewrites
 // Plan_BZP_Bauphasen and the daily rows from AppSettings.ProjektÜbersichtBauphasen), deleted (the list entry and its
 // resources, then saved), the VelveLor import's phases (positions summed per phase), the supplement (Nachtrag) keys
-// still without a phase and the final-invoice check of the projects' status, on the SQL Server stand-in.
+// still without a phase, the final-invoice check of the projects' status and a renumbered project's PA index, on the
+// SQL Server stand-in.
 // The split lives in the BauphaseSplit window, which Mono can't load (WPF). 062 is referenced under an alias.
 extern alias WinBZP;
 using System;
@@ -119,6 +120,17 @@ namespace CS.Tests.WinBZPTests
             var projekte = new[] { "3001", "3002", "3003" }.Select(nr => new WinBZP::DataObjects.ProjektAuswahl { PrjNr = nr }).ToList();
             ProjektData.CheckProjekteSchlussRechnung(ref projekte);
             Assert.Equal(new[] { "3001", "3003" }, projekte.Select(p => p.PrjNr));
+        }
+
+        [Fact]
+        public void A_renumbered_project_takes_the_new_PA_index_to_its_phases()
+        {
+            PlanBZPData.InsertNewProjekt("4001", "Neubau", "", "", "", "", "", "", false);
+            PlanBZPData.InsertBauphasen(new List<Bauphase> { Phase("4001", 1, "Rohbau", 5) });
+            PlanBZPData.UpdateProjekt("4001", false, "4002", "Neubau", true, "", "", "", "", "", false, "", "", 3);
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor001")))
+            using (var cmd = new SqlCommand("SELECT PA_Index FROM Plan_BZP_Bauphasen WHERE PrjNr = '4002'", con))
+            { con.Open(); Assert.Equal(3L, Convert.ToInt64(cmd.ExecuteScalar())); }
         }
     }
 }
