@@ -183,6 +183,17 @@ namespace CS.Tests.IxtaRexTests
         }
 
         [Fact]
+        public void Birthday_list_with_an_employee_exports_for_the_print_list()
+        {
+            // employees' birthdays (SMitarb) carry no customer: the print export still writes an empty Kunde
+            var geburtstage = new Geburtstage();
+            geburtstage.Liste.Add(new Geburtstag { Name = "Huber", Datum = new DateTime(1980, 12, 18) });
+            var geburtstag = geburtstage.ToXElem().Element("Geburtstag");
+            Assert.Equal("Huber", geburtstag.Element("Name").Value);
+            Assert.Equal("", geburtstag.Element("Kunde").Element("KundeName1").Value);
+        }
+
+        [Fact]
         public void Invoice_check_reports_a_database_error_and_lists_nothing()
         {
             Execute("DROP TABLE OP_BuchungenLieferanten");
