@@ -183,6 +183,23 @@ namespace CS.Tests.IxtaRexTests
         }
 
         [Fact]
+        public void Open_items_are_listed_latest_due_first_also_with_a_reminder_date_but_no_level()
+        {
+            // the user may open the OP module; one fee level; invoice R2 was reminded once without a level
+            using (var con = new SqlConnection(_sql.ConnectionString("Velvelor")))
+            using (var cmd = new SqlCommand("INSERT INTO Velvelor_Passwd (Nummer, Name, AufrufOP) VALUES (7, 'Huber', 1)", con)) { con.Open(); cmd.ExecuteNonQuery(); }
+            Execute("CREATE TABLE [OP_Mahngebühren] (Stufe int, Zeitraum int)");
+            Execute("INSERT INTO [OP_Mahngebühren] (Stufe, Zeitraum) VALUES (1, 14)");
+            Execute($"INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, RechnungsNr, Betrag, Datum, [Fälligkeit], Buchungsart) VALUES (1, 'P1001', '10001', 'R1', -100, '{Day(-60)}', 10, 'Rechnung')");
+            Execute($"INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, KundenNr, RechnungsNr, Betrag, Datum, [Fälligkeit], Mahndatum, Buchungsart) VALUES (2, 'P1002', '10001', 'R2', -200, '{Day(-40)}', 10, '{Day(-20)}', 'Rechnung')");
+
+            string err = null;
+            var liste = _ds.OPLaden(ref err);
+            Assert.Equal("", err);
+            Assert.Equal(new[] { "R2", "R1" }, liste.Liste.Select(b => b.RechnungsNummer).ToArray());
+        }
+
+        [Fact]
         public void Birthday_list_with_an_employee_exports_for_the_print_list()
         {
             // employees' birthdays (SMitarb) carry no customer: the print export still writes an empty Kunde
