@@ -28,7 +28,7 @@ Public Class Mail
             ' UTF-8 encodes the display names, so names with umlauts survive in the headers.
             Dim objMailFrom As New System.Net.Mail.MailAddress(pstrMailAdressFrom, pstrDisplayNameFrom, System.Text.Encoding.UTF8)
             Dim objMailTo As New System.Net.Mail.MailAddress(pstrMailAdressTo, pstrDisplayNameTo, System.Text.Encoding.UTF8)
-            Dim objMsg As New System.Net.Mail.MailMessage(objMailFrom, objMailTo)
+            Using objMsg As New System.Net.Mail.MailMessage(objMailFrom, objMailTo)
             With objMsg
                 ' The body is sent as plain text, so any markup in pstrBody arrives as literal
                 ' characters.
@@ -42,7 +42,7 @@ Public Class Mail
                     .Attachments.Add(New Attachment(strFile2))
                 End If
             End With
-            Dim client As New SmtpClient(_CodexMailServer)
+            Using client As New SmtpClient(_CodexMailServer)
             Dim MyCredential As New System.Net.NetworkCredential(pstrMailAdressFrom, "<SMTP_PASSWORD>")
             ' This must be set to False before Credentials is assigned. Setting it to True
             ' replaces Credentials with the Windows logon credentials.
@@ -52,6 +52,8 @@ Public Class Mail
 
             client.Send(objMsg)
             MessageBox.Show("Mail mit den Registrierungsdaten wurde erfolgreich versendet.", "Mailversand...", MessageBoxButton.OK, MessageBoxImage.Information)
+            End Using
+            End Using
         Catch ex As Exception
             Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
