@@ -80,9 +80,8 @@ Public Class ProjekteLöschen
     End Sub
     Private Sub SetStatus(Optional ByVal pbolActivated As Boolean = True)
         Try
-            ' The check uses the untrimmed text, so a search of only spaces still enables the grid
-            ' and OK.
-            If String.IsNullOrEmpty(txtSuchbegriff.Text) Then
+            ' The caller decides via pbolActivated whether the grid and OK are enabled.
+            If Not pbolActivated Then
                 radgrdProjekte.Opacity = 0.10
                 radgrdProjekte.IsEnabled = False
                 radbtnOK.IsEnabled = False
