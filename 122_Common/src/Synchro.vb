@@ -110,8 +110,9 @@ Public Class Synchro
                 Dim BImage() As Byte = dstSet.Tables(0).Rows(0)("Image")
                 ' The MemoryStream stays open because GDI+ needs the source stream for the
                 ' lifetime of the Image.
-                Dim objImage As System.Drawing.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(BImage))
-                objImage.Save(pstrFileName)
+                Using objStream As New IO.MemoryStream(BImage), objImage As System.Drawing.Image = System.Drawing.Image.FromStream(objStream)
+                    objImage.Save(pstrFileName)
+                End Using
             End If
             Return True
         Catch ex As Exception
@@ -165,6 +166,7 @@ Public Class Synchro
     Public Shared Sub OnDownloadComplete(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
         Try
             If Not e.Error Is Nothing Then
+                CdMsgBox.ShowErr(e.Error, "", MessageBoxButton.OK)
             End If
             If e.Cancelled Then
             End If
