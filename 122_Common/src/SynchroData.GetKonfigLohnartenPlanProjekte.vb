@@ -219,11 +219,15 @@ Partial Public Class SynchroData
         mycommand.Parameters.AddWithValue("@KundeNr", If(AppSettings.KundeNr, ""))
         Dim myAdapter As SqlDataAdapter = New SqlDataAdapter(mycommand)
         Dim myDs As DataSet = New DataSet
-        Dim count As Int32 = myAdapter.Fill(myDs)
-        ' The connection is closed as soon as the DataSet is filled. The mapping below needs only
-        ' the DataSet.
-        conn.Close()
-        conn = Nothing
+        Dim count As Int32
+        Try
+            count = myAdapter.Fill(myDs)
+        Finally
+            ' The connection is closed as soon as the DataSet is filled. The mapping below needs only
+            ' the DataSet.
+            conn.Close()
+            conn = Nothing
+        End Try
         For Each myrow As DataRow In myDs.Tables(0).Rows
             ' Rows from the web server fill FirmenNr but not RecordNr, Beschreibung or
             ' StundenNichtRechnen. The local list does the opposite.
@@ -272,9 +276,13 @@ Partial Public Class SynchroData
             mycommand.Parameters.AddWithValue("@KundeNr", If(AppSettings.KundeNr, ""))
             Dim myAdapter As SqlDataAdapter = New SqlDataAdapter(mycommand)
             Dim myDs As DataSet = New DataSet
-            Dim count As Int32 = myAdapter.Fill(myDs)
-            conn.Close()
-            conn = Nothing
+            Dim count As Int32
+            Try
+                count = myAdapter.Fill(myDs)
+            Finally
+                conn.Close()
+                conn = Nothing
+            End Try
             For Each myrow As DataRow In myDs.Tables(0).Rows
                 lstMA.Add(New DataObjects.Mitarbeiter() With {
                           .Name1 = DataAccess.CStr(myrow.Item("Name")),
@@ -317,8 +325,12 @@ Partial Public Class SynchroData
                 End If
             Next
             ' Removes the trailing " OR " (4 characters) and closes the bracket. Two dates give
-            ' "WHERE (Datum=@Datum_1 OR Datum=@Datum_2)".
-            strSelect = strSelect.Substring(0, strSelect.Length - 4) & ")"
+            ' "WHERE (Datum=@Datum_1 OR Datum=@Datum_2)". Without any date, no row matches.
+            If i > 0 Then
+                strSelect = strSelect.Substring(0, strSelect.Length - 4) & ")"
+            Else
+                strSelect = strSelect & "1=0)"
+            End If
             myds = AppSettings.DataAccess.DBSelectDS("Plan", strSelect, OpenParams)
             Return myds
         Catch ex As SqlException
@@ -384,6 +396,8 @@ Partial Public Class SynchroData
             ' The trailing " OR " is trimmed only when at least one date condition was added.
             If strSelect.EndsWith("OR ") Then
                 strSelect = strSelect.Substring(0, strSelect.Length - 4) & ")"
+            Else
+                strSelect = strSelect & "1=0)"
             End If
 
             Dim myds As DataSet
