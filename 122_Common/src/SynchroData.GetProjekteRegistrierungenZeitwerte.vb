@@ -95,6 +95,7 @@ Partial Public Class SynchroData
       Return lisProjekte
 
     Catch ex As Exception
+      Logger.WriteEntry(ErrorHelper.GetErrMsg(ex), System.Diagnostics.TraceEventType.Error)
       Return New List(Of Projekt)
     Finally
       If Not IsNothing(connection) AndAlso connection.State = ConnectionState.Open Then
@@ -220,9 +221,12 @@ Partial Public Class SynchroData
     Try
       Dim lisRegis = GetDataRegistrierungWebServer(Nothing)
       Dim lisUniqueDeviceId As New List(Of Registrierung)
+      Dim dicByDeviceId As New Dictionary(Of String, Registrierung)
       For Each objRegis In lisRegis
-        Dim objRegisFind = lisUniqueDeviceId.Find(Function(r) r.GeräteID = objRegis.GeräteID)
+        Dim objRegisFind As Registrierung = Nothing
+        dicByDeviceId.TryGetValue(If(objRegis.GeräteID, ""), objRegisFind)
         If IsNothing(objRegisFind) Then
+          dicByDeviceId(If(objRegis.GeräteID, "")) = objRegis
           objRegis.GeräteID &= $" ({CodexAppCode.GetAppName(objRegis.AppCode)})"
           lisUniqueDeviceId.Add(objRegis)
         Else
