@@ -179,8 +179,9 @@ Partial Public Class SynchroData
     End Function
 
     Public Shared Sub InsertDataKolonneMitarbeiterWebServer(pstrKolonneNew As String)
+        Dim oConn As SqlConnection = Nothing
         Try
-            Dim oConn As New SqlConnection(ConnectionStringWebServer)
+            oConn = New SqlConnection(ConnectionStringWebServer)
             oConn.Open()
 
             Dim strSQL As String = "INSERT INTO Kolonnen (KundeNr, Bezeichnung) " &
@@ -199,6 +200,10 @@ Partial Public Class SynchroData
             ' Errors are shown in a dialog and not passed back. The caller cannot tell whether the
             ' insert happened.
             CdMsgBox.ShowErr(ex)
+        Finally
+            If Not IsNothing(oConn) Then
+                oConn.Dispose()
+            End If
         End Try
     End Sub
 
@@ -373,10 +378,13 @@ Partial Public Class SynchroData
 
             oConn = New SqlConnection(ConnectionStringWebServer)
 
-            oConn.Open()
-            oCmd = New SqlCommand(strSql, oConn)
-            oCmd.ExecuteNonQuery()
-            oConn.Close()
+            Try
+                oConn.Open()
+                oCmd = New SqlCommand(strSql, oConn)
+                oCmd.ExecuteNonQuery()
+            Finally
+                oConn.Close()
+            End Try
             oConn = Nothing
         End If
     End Sub
