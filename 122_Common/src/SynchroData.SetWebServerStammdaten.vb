@@ -261,8 +261,9 @@ Partial Public Class SynchroData
 
    Public Shared Sub SetDataKolonneMitarbeiterWebServer(plngIDKolonne As Long, KolonneMitarbeiter As List(Of DataObjects.Mitarbeiter))
 
+      Dim conn As SqlConnection = Nothing
       Try
-         Dim conn As New SqlConnection(ConnectionStringWebServer)
+         conn = New SqlConnection(ConnectionStringWebServer)
 
          conn.Open()
 
@@ -287,6 +288,7 @@ Partial Public Class SynchroData
          conn = Nothing
 
       Catch ex As Exception
+         If conn IsNot Nothing Then conn.Close()
          CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
       End Try
 
@@ -295,9 +297,10 @@ Partial Public Class SynchroData
    Public Shared Sub SetDataKonfigurationWebServer(pKonfig As TeltaLiaCloudArbeitszeitKonfig)
 
       Dim strUpdate As String = String.Empty
+      Dim conn As SqlConnection = Nothing
 
       Try
-         Dim conn As New SqlConnection(ConnectionStringWebServer)
+         conn = New SqlConnection(ConnectionStringWebServer)
          conn.Open()
 
          ' Only an existing row for KundeNr is updated. If no row exists, nothing is written and
@@ -321,6 +324,7 @@ Partial Public Class SynchroData
          conn = Nothing
 
       Catch ex As Exception
+         If conn IsNot Nothing Then conn.Close()
          CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
       End Try
 
@@ -373,6 +377,7 @@ Partial Public Class SynchroData
    Public Shared Function SetDataLohnartenVelveLorWebserverNeu(pstrNummer As String, pstrBezeichnung As String, pbolStundenNichtRechnen As Boolean, pintLohnartTyp As Integer, pbolIsDefault As Boolean) As Boolean
 
       Dim dict As New Dictionary(Of String, Object)
+      Dim conn As SqlConnection = Nothing
       Try
 
          Dim strsql As String
@@ -411,7 +416,7 @@ Partial Public Class SynchroData
             AppSettings.DataAccess.DBNonQuery("Nachka", strsql, dict)
          Catch ex As Exception
             ' The insert is retried without IsDefault only when Err.Number is 5; any other error
-            ' is swallowed here and the method still goes on to the cloud step.
+            ' is rethrown, so the method returns False and the cloud step is skipped.
             If Err.Number = 5 Then
 
                strsql = "INSERT INTO " & AppSettings.DataAccess.GetTableName("Nachka", "Lohnarten") & " (Nummer, Bezeichnung, Faktor, Festbetrag, ExportLohn, StundenNichtRechnen, Reihenfolge, LohnartTyp) VALUES " &
@@ -428,12 +433,14 @@ Partial Public Class SynchroData
                dict.Add("LohnartTyp", If(pbolIsDefault, 0, pintLohnartTyp))
 
                AppSettings.DataAccess.DBNonQuery("Nachka", strsql, dict)
+            Else
+               Throw
             End If
          End Try
 
          ' The cloud gets the same clearing rules, limited to KundeNr. A failure here returns
          ' False but leaves the local changes already written.
-         Dim conn As New SqlConnection(ConnectionStringWebServer)
+         conn = New SqlConnection(ConnectionStringWebServer)
          conn.Open()
          If pbolIsDefault Then
             strsql = "UPDATE Lohnarten SET IsDefault = 'FALSE' WHERE (KundeNr = @KundeNr)"
@@ -459,6 +466,7 @@ Partial Public Class SynchroData
          Return True
 
       Catch ex As Exception
+         If conn IsNot Nothing Then conn.Close()
          Return False
       End Try
 
@@ -470,9 +478,10 @@ Partial Public Class SynchroData
    Public Shared Sub SetDataPositionsartenWebServer(Positionsarten As List(Of DataObjects.Positionsart))
 
       Dim strUpdate As String = String.Empty
+      Dim conn As SqlConnection = Nothing
 
       Try
-         Dim conn As New SqlConnection(ConnectionStringWebServer)
+         conn = New SqlConnection(ConnectionStringWebServer)
          conn.Open()
 
          For Each objPositionsart In Positionsarten
@@ -509,6 +518,7 @@ Partial Public Class SynchroData
          conn = Nothing
 
       Catch ex As Exception
+         If conn IsNot Nothing Then conn.Close()
          CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
       End Try
    End Sub
