@@ -29,6 +29,7 @@ Partial Public Class SynchroData
                                                                         ByVal pdatSommerEnde As Date) As Boolean
         Dim strSQL As String
         Dim lngMinuten As Long
+        Dim dbConn As SqlConnection = Nothing
 
         Try
             strSQL = "UPDATE Konfiguration SET "
@@ -72,7 +73,7 @@ Partial Public Class SynchroData
             ' passed as a parameter.
             strSQL = strSQL & " WHERE KundeNr = @KundeNr"
 
-            Dim dbConn As New SqlConnection(ConnectionStringWebServer)
+            dbConn = New SqlConnection(ConnectionStringWebServer)
             dbConn.Open()
             Dim dbCmd As New SqlCommand(strSQL, dbConn)
             dbCmd.Parameters.AddWithValue("@KundeNr", Convert.ToString(AppSettings.KundeNr))
@@ -88,6 +89,11 @@ Partial Public Class SynchroData
         Catch ex As Exception
             CdMsgBox.ShowErr(ex)
             Return False
+        Finally
+            If Not IsNothing(dbConn) Then
+                dbConn.Close()
+                dbConn = Nothing
+            End If
         End Try
     End Function
 
@@ -554,9 +560,10 @@ Partial Public Class SynchroData
     End Sub
 
     Public Shared Sub SetLohnartDefault(ByVal pstrLohnartNummerDefault As String)
+        Dim dbConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
-            Dim dbConn As New SqlConnection(ConnectionStringWebServer)
+            dbConn = New SqlConnection(ConnectionStringWebServer)
             dbConn.Open()
 
             ' On the web server, every wage type of the customer except the chosen one loses
@@ -606,15 +613,21 @@ Partial Public Class SynchroData
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex)
+        Finally
+            If Not IsNothing(dbConn) Then
+                dbConn.Close()
+                dbConn = Nothing
+            End If
         End Try
     End Sub
 
     Public Shared Sub SetLohnartStandard(ByVal pstrLohnartNummer As String, ByVal pintTyp As Integer, ByVal pbolWebServer As Boolean)
+        Dim dbConn As SqlConnection = Nothing
         Try
             Dim strSQL As String
             ' Each call updates either the web server or the local table, never both.
             If pbolWebServer Then
-                Dim dbConn As New SqlConnection(ConnectionStringWebServer)
+                dbConn = New SqlConnection(ConnectionStringWebServer)
                 dbConn.Open()
 
                 ' Each type value is held by at most one wage type. The previous holder is cleared
@@ -650,6 +663,11 @@ Partial Public Class SynchroData
             End If
         Catch ex As Exception
             CdMsgBox.ShowErr(ex)
+        Finally
+            If Not IsNothing(dbConn) Then
+                dbConn.Close()
+                dbConn = Nothing
+            End If
         End Try
     End Sub
 
