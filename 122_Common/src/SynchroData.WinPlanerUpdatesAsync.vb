@@ -23,8 +23,9 @@ Partial Public Class SynchroData
     ''' </summary>
     ''' <param name="pStatistik"></param>
     Public Shared Function SetStatistik(pStatistik As List(Of DataObjects.PhotoStatistik)) As Boolean
+        Dim SQLConnection As SqlConnection = Nothing
         Try
-            Dim SQLConnection As SqlConnection = New SqlConnection(ConnectionStringWebServer)
+            SQLConnection = New SqlConnection(ConnectionStringWebServer)
             SQLConnection.Open()
             For Each objPhotoStatistik As PhotoStatistik In pStatistik
                 ' The counter is increased, not replaced. Two list entries for the same device add
@@ -40,6 +41,7 @@ Partial Public Class SynchroData
             SQLConnection = Nothing
             Return True
         Catch ex As Exception
+            If SQLConnection IsNot Nothing Then SQLConnection.Dispose()
             ' Errors are shown to the user and reported only as False.
             CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
             Return False
@@ -115,8 +117,8 @@ Partial Public Class SynchroData
                 ' Only the text up to a further "|" in the remark ends up in the note.
                 strPrjNr = strNotizenText.Split("|"c)(0)
                 strDatum = strNotizenText.Split("|"c)(1)
-                ' Each note gets an import timestamp, so the same remark imported at another
-                ' minute no longer matches the Contains check below.
+                ' Each note gets an import timestamp. The Contains check below compares only the
+                ' remark text, so the same remark imported at another minute still matches.
                 strNotizen = strNotizenText.Split("|"c)(2) & " (" & Date.Now.ToString("dd.MM.yy HH:mm") & ", Import aus Codex ZeitApp)"
 
                 Dim drNotizeExisting = dsNotizen.Tables(0).Select("PrjNr = '" & strPrjNr & "' AND Datum = '" & strDatum & "'")
@@ -137,8 +139,8 @@ Partial Public Class SynchroData
                     End If
                 Else
                     Dim strExisting = drNotizeExisting(0)("Notizen").ToString()
-                    ' The note is already stored in full, so it is not appended a second time.
-                    If strExisting.Contains(strNotizen) Then
+                    ' The remark text is already stored, so it is not appended a second time.
+                    If strExisting.Contains(strNotizenText.Split("|"c)(2)) Then
 
                     Else
 
@@ -186,10 +188,10 @@ Partial Public Class SynchroData
                                                 " AND Nummer = '" & objZeitwert.MitarbeiterNr & "' AND Datum = '" & strDatum & "'")
                     If drExisting.Length = 0 Then         ' Datensatz in Tabelle Plan.Projektdaten fehlt, anlegen
 
-                        ' The key holds no date. Once an employee/project pair has been inserted
-                        ' in this run, it is not inserted again for later entries.
-                        If listZeitNummerPrjNr.IndexOf(objZeitwert.MitarbeiterNr & "|" & objZeitwert.PrjNr) < 0 Then
-                            listZeitNummerPrjNr.Add(objZeitwert.MitarbeiterNr & "|" & objZeitwert.PrjNr)
+                        ' The key holds employee, project and day. Once such a combination has been
+                        ' inserted in this run, it is not inserted again for later entries.
+                        If listZeitNummerPrjNr.IndexOf(objZeitwert.MitarbeiterNr & "|" & objZeitwert.PrjNr & "|" & strDatum) < 0 Then
+                            listZeitNummerPrjNr.Add(objZeitwert.MitarbeiterNr & "|" & objZeitwert.PrjNr & "|" & strDatum)
                             Dim strBZPGUID As String = Guid.NewGuid.ToString()
 
                             Dim parameterValues = New Dictionary(Of String, Object)
