@@ -53,8 +53,9 @@ Partial Public Class SynchroData
     ''' later one fails; the error is shown and False is returned.
     ''' </summary>
     Public Shared Function DeleteBilder(pBilder As List(Of String)) As Boolean
+        Dim conn As SqlConnection = Nothing
         Try
-            Dim conn As New SqlConnection(ConnectionStringWebServer)
+            conn = New SqlConnection(ConnectionStringWebServer)
             conn.Open()
 
             For Each bildID As String In pBilder
@@ -72,6 +73,7 @@ Partial Public Class SynchroData
 
             Return True
         Catch ex As Exception
+            conn?.Close()
             CdMsgBox.ShowErr(ex)
             Return False
         End Try
@@ -82,8 +84,9 @@ Partial Public Class SynchroData
     ''' returned.
     ''' </summary>
     Public Shared Sub DeleteDataKolonneMitarbeiterWebServer(plngIDKolonne As Long)
+        Dim conn As SqlConnection = Nothing
         Try
-            Dim conn As New SqlConnection(ConnectionStringWebServer)
+            conn = New SqlConnection(ConnectionStringWebServer)
             conn.Open()
 
             Dim strSQL As String =
@@ -102,6 +105,7 @@ Partial Public Class SynchroData
             conn.Close()
             conn = Nothing
         Catch ex As Exception
+            conn?.Close()
             CdMsgBox.ShowErr(ex)
         End Try
     End Sub
@@ -359,7 +363,7 @@ Partial Public Class SynchroData
             Next
 
             'Flag ImportAm setzen für importierte Arbeitsnotizen auf Webserver:
-            strSql = "UPDATE Arbeitsnotiz SET ImportAm = '" & Date.Now.ToString() & "' WHERE ("
+            strSql = "UPDATE Arbeitsnotiz SET ImportAm = @ImportAm WHERE ("
             ' Every fetched note is flagged, including notes without text, so the next run
             ' (ImportAm IS NULL) does not import them again.
             For Each row As DataRow In ds.Tables(0).Rows
@@ -370,6 +374,7 @@ Partial Public Class SynchroData
             ' an empty result returned earlier.
             strSql = strSql.Substring(0, strSql.Length - 4) & ")"
             command = New SqlCommand(strSql, conn)
+            command.Parameters.AddWithValue("@ImportAm", Date.Now)
             recCount = command.ExecuteNonQuery()
 
         Catch ex As Exception
@@ -433,11 +438,12 @@ Partial Public Class SynchroData
         Dim ds As New DataSet
 
         prefstrErrMsg = ""
+        Dim conn As SqlConnection = Nothing
         Try
             Dim stpDB As New Stopwatch
 
             'alle Bilder, zu denen die MA-Registrierung vorliegt:
-            Dim conn As New SqlConnection(ConnectionStringWebServer)
+            conn = New SqlConnection(ConnectionStringWebServer)
             conn.Open()
 
             Dim strSql As String = "SELECT Bilder_1.PrjNr, Bilder_1.KundeNr, Bilder_1.Zusatzinfo, Bilder_1.Aufnahme, Bilder_1.BildID, Bilder_1.GeräteID, Bilder_1.Sprachnotiz, "
@@ -461,7 +467,7 @@ Partial Public Class SynchroData
                 ElseIf pstrPrjNr.ToUpper.StartsWith("P") Then
                     pstrPrjNr = pstrPrjNr.Substring(1)
                 End If
-                strSql &= " AND (Bilder_1.PrjNr = @PrjNr AND Bilder_1.Reparatur = " & "'" & If(bolReparatur, "TRUE", "FALSE") & "'" & ")"
+                strSql &= " AND (Bilder_1.PrjNr = @PrjNr AND (Bilder_1.Reparatur = " & "'" & If(bolReparatur, "TRUE", "FALSE") & "'" & If(bolReparatur, "", " OR Bilder_1.Reparatur IS NULL") & "))"
             End If
 
             If Not IsNothing(pstrPhotoSource) Then
@@ -490,6 +496,7 @@ Partial Public Class SynchroData
             ' result or prefstrErrMsg.
             Return ds
         Catch ex As Exception
+            conn?.Close()
             prefstrErrMsg = ex.Message
             Logging.Logger.WriteEntry(ErrorHelper.GetErrMsg(ex))
             Return Nothing
