@@ -198,7 +198,6 @@ Public Class Updater
 
             '------------------------------
             strStep = "Laden der zu löschenden WebProjekte"
-            pProgress.CurrentStep += 1
             pProgress.ProgressMsg2 = String.Format("Schritt {0:D} von {1:D}", Progress.CurrentStep + 1, Progress.StepsCount)
             ' This runs after both passes, so only projects that no company could claim still have
             ' company number 0. Entries with PrjNr "00000000" are never deleted.
@@ -402,6 +401,7 @@ Public Class Updater
             Next
 
         Catch ex As Exception
+            prefstrErrMsg = ErrorHelper.GetErrMsg(ex)
         Finally
             If Not String.IsNullOrEmpty(prefstrErrMsg) And Not String.IsNullOrEmpty(strStep) Then
                 pProgress.ProgressMsg2 = "Fehler beim " & strStep
@@ -478,6 +478,7 @@ Public Class Updater
             Next
 
         Catch ex As Exception
+            prefstrErrMsg = ErrorHelper.GetErrMsg(ex)
         Finally
             If Not String.IsNullOrEmpty(prefstrErrMsg) And Not String.IsNullOrEmpty(strStep) Then
                 pProgress.ProgressMsg2 = "Fehler beim " & strStep
@@ -608,7 +609,7 @@ Public Class Updater
             ' startUpdate = True means this instance only waits for another one, and False means
             ' it runs the pending updates itself. A state other than InProgress always leads to
             ' running them here.
-            If eEinst.UpdateState = EnumPASUpdateState.InProgress Then
+            If Not IsNothing(eEinst) AndAlso eEinst.UpdateState = EnumPASUpdateState.InProgress Then
                 Dim eUpdateState = eEinst.OriginalEinstellungen.FirstOrDefault(Function(ein As Einstellung) String.Equals(ein.Einstellung, "UpdateState"))
                 ' GeändertWer is compared against "Machine\" and "Machine\User". An InProgress
                 ' mark set from a different machine is taken as an update still running there.
@@ -651,6 +652,7 @@ Public Class Updater
                 ' This is enabled before the InProgress mark is written, so every progress change
                 ' from here on lands in record 0, where waiting instances read it.
                 _WriteProgressChangesToDB = True
+                If IsNothing(eEinst) Then eEinst = New XPASGlobalEinstellungen
                 ' The InProgress mark is what makes other instances wait instead of running the
                 ' same migrations at the same time.
                 eEinst.UpdateState = EnumPASUpdateState.InProgress
