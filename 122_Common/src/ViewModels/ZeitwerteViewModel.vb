@@ -18,6 +18,8 @@ Namespace ViewModels
 
         Private ReadOnly _GelöschteZeitwerte As New List(Of ZeitwertViewModel)
 
+        Private ReadOnly _AbonnierteZeitwerte As New List(Of ZeitwertViewModel)
+
         Public ReadOnly Property GelöschteZeitwerte As List(Of ZeitwertViewModel)
             Get
                 Return _GelöschteZeitwerte
@@ -60,16 +62,28 @@ Namespace ViewModels
                         ' twice.
                         RemoveHandler lZeitwertvm.PropertyChanged, AddressOf Evt_Zeitwert_PropertyChanged
                         AddHandler lZeitwertvm.PropertyChanged, AddressOf Evt_Zeitwert_PropertyChanged
+                        If Not _AbonnierteZeitwerte.Contains(lZeitwertvm) Then _AbonnierteZeitwerte.Add(lZeitwertvm)
                     Next
                 End If
 
-                ' Clear raises Reset without OldItems, so entries removed by Clear are neither
-                ' unsubscribed nor recorded in GelöschteZeitwerte.
-                If Not IsNothing(e.OldItems) Then
+                ' Clear raises Reset without OldItems, so entries removed by Clear are found by
+                ' comparing the subscribed entries with the collection.
+                If e.Action = NotifyCollectionChangedAction.Reset Then
+                    For Each lZeitwertvm As ZeitwertViewModel In New List(Of ZeitwertViewModel)(_AbonnierteZeitwerte)
+                        If Not _Zeitwerte.Contains(lZeitwertvm) Then
+                            RemoveHandler lZeitwertvm.PropertyChanged, AddressOf Evt_Zeitwert_PropertyChanged
+                            GelöschteZeitwerte.Add(lZeitwertvm)
+                            _AbonnierteZeitwerte.Remove(lZeitwertvm)
+                        End If
+                    Next
+                End If
+
+                If Not IsNothing(e.OldItems) AndAlso e.Action <> NotifyCollectionChangedAction.Move Then
                     For Each lZeitwertvm As ZeitwertViewModel In e.OldItems
                         RemoveHandler lZeitwertvm.PropertyChanged, AddressOf Evt_Zeitwert_PropertyChanged
                         'Alte Zeitwerte werden zum Löschen vorgemerkt
                         GelöschteZeitwerte.Add(lZeitwertvm)
+                        _AbonnierteZeitwerte.Remove(lZeitwertvm)
                     Next
                 End If
 
