@@ -490,6 +490,11 @@ Public Class ZeitwertAufbereitung
             PrjNrEinstellen(plisZeitwerte, plisMitarbeiter, plisArbeitszeitGruppen, pstrArbeitszeitAppStandardProjekt)
 
             '----------------------------------------------------------------------
+            'Ausfallzeiten (Pausen, Schlechtwetter) abziehen:
+            AktuellerSchritt = "Berechnen der Ausfallzeiten"
+            AusfallzeitenBerechnen(plisZeitwerte, pstrLohnartPausen, pstrLohnartSchlechtwetter, pstrLohnartFahrzeit)
+
+            '----------------------------------------------------------------------
             'Überstunden berechnen:
             AktuellerSchritt = "Berechnen der Überstunden"
             If Not String.IsNullOrEmpty(pstrLohnartÜberstunden) AndAlso
