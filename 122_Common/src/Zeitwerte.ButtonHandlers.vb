@@ -102,11 +102,12 @@ Partial Public Class Zeitwerte
                         ' Importiert Protokoll anzeigen
                         ImportprotokollDrucken(listWerte)
                     Else
-                        ' After a failed import the code still falls through to closing the window
-                        ' once this message is confirmed.
+                        ' After a failed import the window stays open with all changes kept once
+                        ' this message is confirmed.
                         Dim strInfo As String = "Fehler beim Import der Lohnwerte. Bitte Protokolleintrag beachten."
                         MessageBox.Show(strInfo, "Lohnwerte importieren...", MessageBoxButton.OK, MessageBoxImage.Error)
                         ControlFunctions.SetInfoText(strInfo)
+                        Exit Sub
                     End If
                 Else
                     ' Answering No leaves the window open with all changes kept.
@@ -117,7 +118,7 @@ Partial Public Class Zeitwerte
                                 "keine Auswahl...", MessageBoxButton.OK, MessageBoxImage.Information)
                 Exit Sub
             End If
-            ' Reached after an import attempt, and when the list has no rows at all.
+            ' Reached after a successful import, and when the list has no rows at all.
             VM.IsDirty = False
             Me.Close()
         Catch ex As Exception
