@@ -291,9 +291,9 @@ Partial Public Class Zeitwerte
             Dim lstZeitwerteViewModels As New List(Of ViewModels.ZeitwertViewModel)
 
             For Each BuchungsfileZeile In ItemsSource
-                ' This lookup matches on PrjNr alone, so when the list holds both an R and a P
-                ' project with that number, the first one found is used.
-                Dim Projekt As DataObjects.Projekt = lstBuWerteZeitInfo.Find(Function(f) f.PrjNr = BuchungsfileZeile.PrjNr)
+                ' This lookup matches on PrjNr and the repair flag, so an R and a P project with
+                ' the same number are kept apart.
+                Dim Projekt As DataObjects.Projekt = lstBuWerteZeitInfo.Find(Function(f) f.PrjNr = BuchungsfileZeile.PrjNr AndAlso f.Reparatur = BuchungsfileZeile.Reparatur)
                 ' Unknown project, employee or wage type numbers get a stub holding only the
                 ' number, so the view model always receives an object for these three.
                 If IsNothing(Projekt) Then
