@@ -317,11 +317,11 @@ Partial Public Class Kolonnen
 
             Dim MyKolonne As DataObjects.Kolonne = radcboKolonnen.SelectedItem
 
-            ' This has to happen before the selection is cleared below; otherwise the
-            ' SelectionChanged handler would offer to save the crew being deleted.
-            MyKolonne.Changed = False   'bewußt, stets das Löschen erlauben, egal ob Kolonne geändert...
-
             If MessageBox.Show("Wollen Sie die Kolonne: " & MyKolonne.Bezeichnung & " löschen?", "Kolonne löschen...", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
+                ' This has to happen before the selection is cleared below; otherwise the
+                ' SelectionChanged handler would offer to save the crew being deleted.
+                MyKolonne.Changed = False   'bewußt, stets das Löschen erlauben, egal ob Kolonne geändert...
+
                 SynchroData.DeleteDataKolonneMitarbeiterWebServer(MyKolonne.ID_Kolonne)
 
                 Dim lstKolonnen As List(Of DataObjects.Kolonne) = SynchroData.GetDataKolonnenWebServer()
