@@ -1752,6 +1752,11 @@ Namespace Common.VB.Data.Repositories
                 dicEntityParams.ToList.ForEach(Sub(kvp) dicParams.Add(kvp.Key, kvp.Value))
                 dicParams.Add("RecordNr", pEntity.RecordNr)
                 DA.DBNonQuery(DBName, strSQL, dicParams)
+                ' When the filter passes no Vormaske2 column besides RecordNr2, there is nothing
+                ' to write to the second table.
+                Dim dicParams2 As Dictionary(Of String, Object) = CreateParamsDictFromEntity2(pEntity)
+                dicParams2.Remove("RecordNr2")
+                If dicParams2.Count = 0 Then Exit Sub
                 ' Vormaske2 is only touched when the Vormaske row exists. A missing Vormaske2 row
                 ' is created here, so an update can add the second row.
                 strSQL = "select count(*) from " & DA.GetTableName(DBName, TableName2) &
