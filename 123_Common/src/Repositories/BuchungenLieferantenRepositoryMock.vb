@@ -54,7 +54,8 @@ Public Class BuchungenLieferantenRepositoryMock
     End Sub
 
     Public Sub Update(pEntity As BuchungenLieferanten, ByRef prefstrErrMsg As String) Implements IBuchungenLieferantenRepository.Update
-        AllEntities.FindIndex(Function(o) o.BuchungsNr = pEntity.BuchungsNr)
+        Dim intIndex As Integer = AllEntities.FindIndex(Function(o) o.BuchungsNr = pEntity.BuchungsNr)
+        If intIndex >= 0 Then AllEntities(intIndex) = pEntity
     End Sub
 
 End Class
