@@ -78,6 +78,10 @@ Public Class Verbuchen
         Dim pprjRepo As New Common.VB.Data.Repositories.PrjVormaskeRepository(Me._DataAccess)
         Dim pPrjVormaske As Common.VB.Data.Entities.PrjVormaske
         pPrjVormaske = pprjRepo.GetByPrjNr(pstrPrjNr, prefstrErrMsg)
+        If Not String.IsNullOrEmpty(prefstrErrMsg) Then
+            Me.LastError = prefstrErrMsg
+            Return
+        End If
 
         If Not String.Equals("M", pPrjVormaske.HNr) Then
             If pPrjVormaske.HNr.StartsWith("K") Then
