@@ -65,6 +65,7 @@ Public Class Logger
 				lTraceSource = New TraceSource(lstrTraceSourceName)
 				_TraceSourceDict.Add(lstrTraceSourceName, lTraceSource)
 			End If
+			lTraceSource.TraceEvent(penuSeverity, 0, pstrMessage)
 		End SyncLock
 	End Sub
 
