@@ -35,19 +35,21 @@ Public Class Einstellungen
   Private Sub btnUebernehmen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnUebernehmen.Click
 
     Dim strNumber As String
-    strNumber = MyAnrufInfo(lstLines.SelectedIndex)
+    If lstLines.SelectedIndex >= 0 Then
+      strNumber = MyAnrufInfo(lstLines.SelectedIndex)
 
-    MyAnrufInfo.PhoneLineNumber = lstLines.SelectedIndex
-    MyAnrufInfo.Bezeichnung = lstLines.SelectedItem.ToString
+      MyAnrufInfo.PhoneLineNumber = lstLines.SelectedIndex
+      MyAnrufInfo.Bezeichnung = lstLines.SelectedItem.ToString
+    End If
 
     Dim bln As Boolean = False
     ' Values come from MyAnrufInfo as updated by the LostFocus and Click handlers, not from the
-    ' controls. bln is overwritten each time, so the message reflects only the Amtskennziffer
-    ' write.
+    ' controls. bln combines all four writes, so the message reflects whether every write
+    ' succeeded.
     bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "AutoClose", MyAnrufInfo.AutoClose.ToString)
-    bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "TimerClose", MyAnrufInfo.TimerClose.ToString)
-    bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "DefaultPhoneLine", CStr(MyAnrufInfo.PhoneLineNumber))
-    bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "Amtskennziffer", MyAnrufInfo.AmtsKennziffer.ToString)
+    bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "TimerClose", MyAnrufInfo.TimerClose.ToString) And bln
+    bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "DefaultPhoneLine", CStr(MyAnrufInfo.PhoneLineNumber)) And bln
+    bln = MyAnrufInfo.RegistrySchreibenCU("Software\Codex\WinTelefonie", "Amtskennziffer", MyAnrufInfo.AmtsKennziffer.ToString) And bln
 
     If bln Then
       MsgBox("Einstellungen wurden erfolgreich übernommen")
@@ -93,7 +95,7 @@ Public Class Einstellungen
 
     ' The first four characters are the digit slots of the "#### sec" mask; Trim drops unfilled
     ' slots.
-    MyAnrufInfo.TimerClose = Trim(msgtext.Substring(0, 4))
+    MyAnrufInfo.TimerClose = Val(Trim(msgtext.Substring(0, 4)))
 
 
   End Sub
