@@ -119,9 +119,9 @@ Public Class cdDataBase
     Public Sub closeCurrentEditTable()
         Try
 
-            myEditDASql.Dispose()
-            myEditDAJet.Dispose()
-            myEditConJET.Close()
+            If myEditDASql IsNot Nothing Then myEditDASql.Dispose()
+            If myEditDAJet IsNot Nothing Then myEditDAJet.Dispose()
+            If myEditConJET IsNot Nothing Then myEditConJET.Close()
 
             ' SQL gibt es nicht
 
@@ -138,6 +138,7 @@ Public Class cdDataBase
                 Try
                     Dim JetCmdBuiler As New OleDbCommandBuilder(myEditDAJet)
                     myEditDAJet.Update(myCurrentEditTable)
+                    myCurrentEditTable.Clear()
                     myEditDAJet.Fill(myCurrentEditTable)
                 Catch ex As Exception
                     ret = False
@@ -301,7 +302,10 @@ Public Class cdDataBase
                     ad.Dispose()
                     con.Close()
                 Catch Ex As Exception
-
+                    con.Close()
+                    MessageBox.Show("Die Werte in Tabelle " & Tabelle & " konnten nicht geschrieben werden." & vbNewLine & _
+                                    Ex.Message, _
+                    "Fehler beim Speichern der Daten (JET)")
                 End Try
 
             Case AppSettings.eDatabaseType.SQL
@@ -349,6 +353,9 @@ Public Class cdDataBase
                     End If
                 Catch ex As Exception
                     wdExecuteScalar = Nothing
+                    If Not keepCurrentAdapter Then
+                        con.Close()
+                    End If
                 End Try
             Case AppSettings.eDatabaseType.SQL
                 Dim DBbase As String = getDBNameBase(Datenbank)
@@ -388,6 +395,9 @@ Public Class cdDataBase
                         con.Close()
                     End If
                 Catch ex As Exception
+                    If Not keepCurrentAdapter Then
+                        con.Close()
+                    End If
                 End Try
             Case AppSettings.eDatabaseType.SQL
                 Dim DBbase As String = getDBNameBase(Datenbank)
@@ -492,6 +502,8 @@ Public Class cdDataBase
             myVelvelorFirma.Dispose()
             cmd.Fill(myVelvelorFirma)
         Catch ex As Exception
+        Finally
+            con.Close()
         End Try
         Return myVelvelorFirma
     End Function
@@ -675,7 +687,7 @@ Public Class cdDataBase
     Private Function checkFirma() As Boolean
         checkFirma = True
 
-        If MyFirma.Length = 0 Then
+        If String.IsNullOrEmpty(MyFirma) Then
             MessageBox.Show("Bitte wählen Sie ein Firma aus.", _
                             "Firma nicht bekannt", MessageBoxButtons.OK)
             checkFirma = False
