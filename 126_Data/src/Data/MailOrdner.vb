@@ -88,10 +88,10 @@ Namespace Data
                 Return _GeaendertWann
             End Get
             Set
-                ' With a null on either side the comparison yields Nothing, and GetValueOrDefault
-                ' turns that into False. So going from null to a date, from a date to null, or
-                ' from null to null each raise PropertyChanged.
-                If Not (Value = _GeaendertWann).GetValueOrDefault Then
+                ' Nullable.Equals treats two nulls as equal and a null and a date as different,
+                ' so going from null to a date or from a date to null raises PropertyChanged,
+                ' while null to null does not.
+                If Not Nullable.Equals(Value, _GeaendertWann) Then
                     _GeaendertWann = Value
                     OnPropertyChanged(GeaendertWannPropertyName)
                 End If
