@@ -41,6 +41,7 @@ Class MainWindow
 
 			If Not String.IsNullOrEmpty(errMsg) Then
 				MessageBox.Show("Fehler beim Speichern der Artikelpreise in Velvelor" & vbCrLf & vbCrLf & "Details:" & vbCrLf & errMsg, "Fehlermeldung", MessageBoxButton.OK, MessageBoxImage.Error)
+				Return
 			End If
 
 			Me.Close()
@@ -151,7 +152,7 @@ Class MainWindow
 				Next
 			Next
 			' The header shows the name of the first supplier record only.
-			VM.InfoZeile = $"BestellNr.: {Classes.AppSettings.Instance.BestellNr} Lieferant: {Classes.AppSettings.Instance.LieferantNr} {LieferantListe.FirstOrDefault.LieferantName.ToString}"
+			VM.InfoZeile = $"BestellNr.: {Classes.AppSettings.Instance.BestellNr} Lieferant: {Classes.AppSettings.Instance.LieferantNr} {LieferantListe.FirstOrDefault()?.LieferantName?.ToString}"
 
 
 		Catch ex As Exception
