@@ -522,7 +522,11 @@ Class MainWindow
                 ' True starts a new PinLine with the first click; the second click adds the end
                 ' pin to the same line. Index 0 marks a point set by clicking rather than loaded
                 ' from the database.
-                CurrentPinLine = Await CalvobexGoogleMapHelper.AddPinToPinLineAsync(e.Location, isNewMeasure, 0)
+                ' Nothing means the pin could not be added (the helper showed why); the line in
+                ' progress stays, so the next click tries again.
+                Dim addedPinLine As PinLine = Await CalvobexGoogleMapHelper.AddPinToPinLineAsync(e.Location, isNewMeasure, 0)
+                If IsNothing(addedPinLine) Then Exit Sub
+                CurrentPinLine = addedPinLine
 
                 If isNewMeasure = False Then
 

@@ -211,6 +211,7 @@ Namespace Classes.CALVOBEX
 
                 ' create new pin
                 Dim lBallPin As BallPin = Await AddPinAsync(pLocation, PinLineColor, "P" + lintPinIndex.ToString())
+                If lBallPin Is Nothing Then Return Nothing
 
                 If pbolCreateNewPinLine Then
                     PinLines.Add(New PinLine())
@@ -320,7 +321,8 @@ Namespace Classes.CALVOBEX
                     Dim lPin As BallPin = pPinLine.Pins(lintCount)
                     If GetPinIndex(lPin) < 0 Then
                         ' add pin
-                        pPinLine.Pins(lintCount) = Await AddPinAsync(New GeoData.LatLng(lPin.Lat, lPin.Lng), PinLineColor, lPin.Text)
+                        Dim lNewPin As BallPin = Await AddPinAsync(New GeoData.LatLng(lPin.Lat, lPin.Lng), PinLineColor, lPin.Text)
+                        If lNewPin IsNot Nothing Then pPinLine.Pins(lintCount) = lNewPin
                     End If
 
                 Next
