@@ -42,7 +42,7 @@ Public Module FindWorkingDirectory
         intCode += 1
         ' Starts at the assembly's location and climbs parents until one holds exactly one ".git"
         ' subdirectory. The code is 1 plus 100 per step; failing after 5 steps reports 501.
-        dirWork = New DirectoryInfo(Assembly.GetExecutingAssembly().Location)
+        dirWork = New FileInfo(Assembly.GetExecutingAssembly().Location).Directory
         'page--------------------------------------------------------------------------o
 
         If Not dirWork Is Nothing Then
