@@ -57,8 +57,8 @@ Public Class BemassungsLinieRepository
         cmd.CommandType = CommandType.Text
         ' strFromAdr ends inside a WHERE clause, after the company filter and a trailing AND. The
         ' text appended here supplies the remaining conditions.
-        cmd.CommandText = "SELECT COUNT(*)" & Me.strFromAdr
-        cmd.CommandText &= " Kundennr=@Kundennr AND Baustellennr=@Baustellennr"
+        cmd.CommandText = "SELECT *" & Me.strFromAdr
+        cmd.CommandText &= " Kundennr=@Kundennr AND Baustellennr=@Baustellennr)"
         ' setParamNull runs right after each Add, so it works on a parameter that already exists
         ' under that name.
         cmd.Parameters.AddWithValue("@Kundennr", pstrKundennr) : setParamNull("@Kundennr", pstrKundennr)
@@ -109,7 +109,7 @@ Public Class BemassungsLinieRepository
         pModel.Timestamp = Now
 
         Me.DA.RunAktionCommand(Me.cmd, pstrErrMsg)
-        If Not String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
@@ -131,7 +131,7 @@ Public Class BemassungsLinieRepository
         If pModel.RecordNr <= 0 Then Throw New Exception("BemassungsLinieRepository.Update: 'pModel.RecordNr' muss > 0 sein!")
 
         Me.Insert(pModel, pstrErrMsg)
-        If Not String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
@@ -156,11 +156,12 @@ Public Class BemassungsLinieRepository
 
         cmd.CommandType = CommandType.Text
         cmd.CommandText = "DELETE" & Me.strFromAdr
-        cmd.CommandText &= " WHERE (Kundennr=@Kundennr AND Baustellennr=@Baustellennr)"
+        cmd.CommandText &= " Kundennr=@Kundennr AND Baustellennr=@Baustellennr)"
         cmd.Parameters.AddWithValue("@Kundennr", pstrKundennr)
         cmd.Parameters.AddWithValue("@Baustellennr", pintBaustellennr)
 
         Me.DA.RunAktionCommand(Me.cmd, pstrErrMsg)
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
@@ -179,10 +180,11 @@ Public Class BemassungsLinieRepository
 
         cmd.CommandType = CommandType.Text
         cmd.CommandText = "DELETE" & Me.strFromAdr
-        cmd.CommandText &= " WHERE RecordNr=@RecordNr"
+        cmd.CommandText &= " RecordNr=@RecordNr)"
         cmd.Parameters.AddWithValue("@RecordNr", pintRecordNr)
 
         Me.DA.RunAktionCommand(Me.cmd, pstrErrMsg)
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
