@@ -53,9 +53,9 @@ Public Class KundenBildRepository
                                                        pstrDateiname As String,
                                                        ByRef pstrErrMsg As String) As Entities.KundenBild
         cmd.CommandType = CommandType.Text
-        cmd.CommandText = "SELECT COUNT(*)"
+        cmd.CommandText = "SELECT *"
         cmd.CommandText &= Me.strFromAdr
-        cmd.CommandText &= " WHERE Sys_FirmenNr=@Sys_FirmenNr AND Kundennr=@Kundennr AND Baustellennr=@Baustellennr AND Dateiname=@Dateiname"
+        cmd.CommandText &= " Kundennr=@Kundennr AND Baustellennr=@Baustellennr AND Dateiname=@Dateiname)"
         ' Values are bound as parameters, so a file path containing quotes cannot alter the
         ' statement.
         cmd.Parameters.AddWithValue("@Kundennr", pstrKundennr)
@@ -108,7 +108,7 @@ Public Class KundenBildRepository
         pModel.Timestamp = Now
 
         Me.DA.RunAktionCommand(Me.cmd, pstrErrMsg)
-        If Not String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
@@ -130,7 +130,7 @@ Public Class KundenBildRepository
         If pModel.RecordNr <= 0 Then Throw New Exception("KundenBildRepository.Update: 'pModel.RecordNr' muss > 0 sein!")
 
         Me.Insert(pModel, pstrErrMsg)
-        If Not String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
@@ -153,10 +153,11 @@ Public Class KundenBildRepository
         cmd.CommandType = CommandType.Text
         cmd.CommandText = "DELETE"
         cmd.CommandText &= Me.strFromAdr
-        cmd.CommandText &= " WHERE RecordNr=@RecordNr"
+        cmd.CommandText &= " RecordNr=@RecordNr)"
         cmd.Parameters.AddWithValue("@RecordNr", pintRecordNr)
 
         Me.DA.RunAktionCommand(Me.cmd, pstrErrMsg)
+        If String.IsNullOrEmpty(pstrErrMsg) Then Exit Sub
         'page--------------------------------------------------------------------------o
 
         If Len(pstrErrMsg) = 0 Then
