@@ -269,7 +269,13 @@ Class MainWindow
 
             End Using
 
-            Me.imgScreenShot.Source = New BitmapImage(New Uri(tempFile))
+            Dim screenShot As New BitmapImage
+            screenShot.BeginInit()
+            screenShot.CacheOption = BitmapCacheOption.OnLoad
+            screenShot.CreateOptions = BitmapCreateOptions.IgnoreImageCache
+            screenShot.UriSource = New Uri(tempFile)
+            screenShot.EndInit()
+            Me.imgScreenShot.Source = screenShot
             Me.CalvobexGoogleMap.Visibility = Visibility.Collapsed
             Me.imgScreenShot.Visibility = Visibility.Visible
 
@@ -291,10 +297,16 @@ Class MainWindow
             Dim currentBackground As Brush = grdMap.Background
             grdMap.Background = Brushes.White
 
-            'Bild erstellen
-            grdMap.ExportToImage(imageFile, New JpegBitmapEncoder)
+            Try
 
-            grdMap.Background = currentBackground
+                'Bild erstellen
+                grdMap.ExportToImage(imageFile, New JpegBitmapEncoder)
+
+            Finally
+
+                grdMap.Background = currentBackground
+
+            End Try
 
             ' The image is saved before the lines. The window closes only if both succeed;
             ' otherwise it stays open after the error message.
