@@ -161,6 +161,16 @@ Public Class MainWindowViewModel
                 ForEach(Sub(l)
                             Me.Lines.Add(New BemassungsLinieViewModel(l))
                         End Sub)
+            If Not String.IsNullOrEmpty(strErrMsg) Then
+                Dim strMsg As String = "Fehler beim Laden der Bemaßungs-Linien aus der Datenbank"
+                Classes.DialogService.Instance.ShowMsg(strMsg,
+                                     "Fehlermeldung",
+                                     strMsg & vbCrLf & vbCrLf & strErrMsg, "Details",
+                                     MsgButton.OK,
+                                     MsgImage.Error,
+                                     MsgResult.None)
+                Exit Sub
+            End If
         Catch ex As Exception
             Classes.DialogService.Instance.ShowErr(ex, "", MsgButton.OK)
         End Try
