@@ -169,8 +169,8 @@ Namespace Classes
                 ' These names come from DefinePDFFormFieldsPrjRepVor, called above without a
                 ' prefix. The site address and a "Tel.: " line are joined as in the address
                 ' helper.
-                Dim strBauvorhaben As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Adresse")).Value
-                Dim strBauvorhabenTel As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Telefon")).Value
+                Dim strBauvorhaben As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Adresse"))?.Value
+                Dim strBauvorhabenTel As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Telefon"))?.Value
                 If Not String.IsNullOrEmpty(strBauvorhabenTel) Then
                     If Not String.IsNullOrEmpty(strBauvorhaben) Then strBauvorhaben &= vbNewLine
                     strBauvorhaben &= "Tel.: " & strBauvorhabenTel
@@ -643,6 +643,12 @@ Namespace Classes
                     Dim besuchsberichtRepository As New PrjBesuchsberichtRepository(pDA)
                     besuchsbericht = besuchsberichtRepository.GetByPrjNr(pstrPrjRepNr, strErrMsg)
                 End If
+                If Not String.IsNullOrEmpty(strErrMsg) Then
+                    Dim title As String = "Fehler beim Laden der Besuchsbericht-Daten PrjRepNr: " & If(pbolIstReparatur, "R", "P") & pstrPrjRepNr
+                    CdMsgBox.ShowMsg(title, "Fehlermeldung", title & vbNewLine & vbNewLine & strErrMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                    Return New List(Of FormFieldContent)
+                End If
+                If IsNothing(besuchsbericht) Then Return New List(Of FormFieldContent)
                 ' alle Mitarbeiter laden:
                 Dim ma_Repository As New MitarbStammdatenRepository(pDA)
                 Dim mitarbeiters = ma_Repository.GetList(strErrMsg)
@@ -657,8 +663,8 @@ Namespace Classes
 
                 Dim File As New PdfFileContent
                 AddFormFieldValue(File, "Reparatur", If(pbolIstReparatur, "Ja", "Nein"))
-                Dim strBauvorhaben As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Adresse")).Value
-                Dim strBauvorhabenTel As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Telefon")).Value
+                Dim strBauvorhaben As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Adresse"))?.Value
+                Dim strBauvorhabenTel As String = formFields.FirstOrDefault(Function(ff) String.Equals(ff.Name, "Bauvorhaben_Telefon"))?.Value
                 If Not String.IsNullOrEmpty(strBauvorhabenTel) Then
                     If Not String.IsNullOrEmpty(strBauvorhaben) Then strBauvorhaben &= vbNewLine
                     strBauvorhaben &= "Tel.: " & strBauvorhabenTel
@@ -681,6 +687,11 @@ Namespace Classes
                 Dim lstMitarbeiterNames As List(Of String) = (From m In mitarbeiters
                                                               Order By m.Name1
                                                               Select m.Name1).ToList()
+                For i As Integer = 0 To lstMitarbeiterNames.Count - 1
+                    For j As Integer = 0 To lstMitarbeiterNames.Count - 1
+                        File.AddFormFieldOption("Zeitaufwand_Mitarbeiter" & (i + 1).ToString, lstMitarbeiterNames(j), (j + 1).ToString)
+                    Next
+                Next
                 For i As Integer = 0 To lstZeitaufwandMitarbeiter.Count - 1
                     Dim strZeitaufwandMitarbeiter As String = lstZeitaufwandMitarbeiter(i)
                     Dim indexNames As Integer = lstMitarbeiterNames.FindIndex(Function(str) String.Equals(str, strZeitaufwandMitarbeiter, StringComparison.InvariantCultureIgnoreCase))
