@@ -23,8 +23,9 @@ Namespace Classes.Reports.IxtaRex.Classes
             Liste.Clear()
             Dim xeErinnerungen As IEnumerable(Of XElement) = pXElem.Elements()
             For Each xeErinnerung In xeErinnerungen
-                Liste.Add(New Erinnerung)
-                Liste(Liste.Count - 1).FromXElem(xeErinnerung)
+                Dim tErinnerung As New Erinnerung
+                tErinnerung.FromXElem(xeErinnerung)
+                Liste.Add(tErinnerung)
             Next
         End Sub
 
