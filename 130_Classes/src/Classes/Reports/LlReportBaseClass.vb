@@ -323,7 +323,13 @@ Namespace Classes.Reports
                     Case ModusCollection.ModusPrint
                         'Direkte Druckausgabe aller Vorlagen als Batch-Lauf
                         _LL.AutoDestination = LlPrintMode.Normal
-                        _LL.Print()
+                        Try
+                            _LL.Print()
+                        Catch ex As LL_User_Aborted_Exception
+                            ' A cancel in the print options dialog returns Abort.
+                            functionReturnValue = EnumActionResult.Abort
+                            Exit Select
+                        End Try
                         functionReturnValue = EnumActionResult.OkPrinted
                     Case ModusCollection.ModusPrintPreview
                         'Vorschau
@@ -350,6 +356,7 @@ Namespace Classes.Reports
                         'Export
                         'Verzeichnis überprüfen bzw. anlegen
                         Dim strDir As String = IO.Path.GetDirectoryName(ExportFile)
+                        If strDir IsNot Nothing AndAlso strDir.Length = 0 Then strDir = Directory.GetCurrentDirectory()
                         If Not Directory.Exists(strDir) Then
                             ' A failure to create the directory is ignored here. The check below
                             ' decides whether to go on.

@@ -155,6 +155,7 @@ Namespace Classes.Reports
 
                         'Verzeichnis überprüfen bzw. anlegen
                         Dim strDir As String = IO.Path.GetDirectoryName(ExportFile)
+                        If strDir IsNot Nothing AndAlso strDir.Length = 0 Then strDir = Directory.GetCurrentDirectory()
                         If Not Directory.Exists(strDir) Then
                             Try : Directory.CreateDirectory(strDir) : Catch : End Try
                         End If
