@@ -244,7 +244,7 @@ Namespace Classes.Reports
             Dim lstrText As String = "<?xml version=""1.0"" encoding=""utf-8""?>" & ControlChars.NewLine
             lstrText &= "<Report>" & ControlChars.NewLine
             lstrText &= "   <Variablen>" & ControlChars.NewLine
-            lstrText &= "      <PdfDateipfad>" & lstrExportPDFFile & "</PdfDateipfad>" & ControlChars.NewLine
+            lstrText &= "      <PdfDateipfad>" & System.Security.SecurityElement.Escape(lstrExportPDFFile) & "</PdfDateipfad>" & ControlChars.NewLine
             lstrText &= "  </Variablen>" & ControlChars.NewLine
             lstrText &= "</Report>" & ControlChars.NewLine
 
