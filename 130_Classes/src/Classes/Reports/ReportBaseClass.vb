@@ -677,7 +677,7 @@ Public MustInherit Class ReportBaseClass
             If pParamsDict.TryGetValue(ReportBaseClass.ParaModul, strValue) Then Modul = strValue
 
             Modus = ""
-            If pParamsDict.TryGetValue(ReportBaseClass.ParaModus, strValue) Then Modus = strValue
+            If pParamsDict.TryGetValue(ReportBaseClass.ParaModus, strValue) Then Modus = If(GetModusCollectionList.Find(Function(s) UCase(s) = UCase(strValue)), strValue)
             ' The design-always setting turns print preview into design mode only for reports that
             ' support design. Other reports keep preview.
             If AppSettings.Instance.DesignModeAlways AndAlso
@@ -782,7 +782,7 @@ Public MustInherit Class ReportBaseClass
                 strReturn = "Parameter 'Modul' fehlt." & vbCrLf
             ElseIf String.IsNullOrEmpty(Modus) Then
                 strReturn = "Parameter 'Modus' fehlt." & vbCrLf
-            ElseIf GetModusCollectionList.IndexOf(Modus) < 0 Then
+            ElseIf Not GetModusCollectionList.Exists(Function(s) UCase(s) = UCase(Modus)) Then
                 strReturn = "Ungüliger Wert für Parameter 'Modus': " & Modus & vbCrLf
             ElseIf Not GetIsModusSupported(Modus) Then
                 strReturn = "Der Modus """ & Modus & """ wird von diesem Bericht (Modul: " & Modul & ") nicht unterstützt." & vbCrLf
