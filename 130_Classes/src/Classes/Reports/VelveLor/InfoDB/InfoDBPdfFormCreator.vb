@@ -161,7 +161,7 @@ Public Class InfoDBPdfFormCreator
       Dim dblFieldHeight As Double = If(bolMultiColumn, dblWithoutCaptionHeight + dblMultiColumnOffset, dblWithoutCaptionHeight)
       ' A field that would cross pintBottom starts the next column at pintTop. After the last
       ' column, it and all later fields go to the next page.
-      If dblTop > pintBottom - dblFieldHeight Then
+      If dblTop > pintBottom - dblFieldHeight AndAlso dblTop > pintTop Then
         If intCurrentColumnNr < pintColumnCount - 1 Then                    'Neue Spalte
           intCurrentColumnNr += 1
         Else                                                                'Neue Seite
@@ -247,7 +247,7 @@ Public Class InfoDBPdfFormCreator
         End With
       End If
       Dim dblSpace As Double = dblWithoutCaptionHeight + pintRowSpacing
-      If bolMultiColumn Then dblSpace += pFont.Size
+      If bolMultiColumn Then dblSpace += dblMultiColumnOffset
       dblTop += dblSpace
     Next
 
