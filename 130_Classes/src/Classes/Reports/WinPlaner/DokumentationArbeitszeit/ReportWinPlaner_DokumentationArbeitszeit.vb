@@ -284,6 +284,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 					If Not String.IsNullOrEmpty(strErrMsg) Then
 						Dim strMsg = "Fehler beim Laden der Firmen-Daten"
 						CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbNewLine & vbNewLine & strErrMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+						prefbolDataFound = False
 						Return
 					End If
 
@@ -388,6 +389,7 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
 				End Using
 
 			Catch ex As Exception
+				prefbolDataFound = False
 				CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 			End Try
 
