@@ -421,6 +421,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
           If (Not String.IsNullOrEmpty(strErrMsg)) Then
             Dim strMsg As String = "Fehler beim Laden der Firmen-Daten"
             CdMsgBox.ShowMsg(strMsg, "Fehlermeldung", strMsg & vbNewLine & vbNewLine & strErrMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+            prefbolDataFound = False
             Exit Sub
           End If
 
@@ -643,6 +644,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
         End Using
 
       Catch ex As Exception
+        prefbolDataFound = False
         CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
       End Try
 
