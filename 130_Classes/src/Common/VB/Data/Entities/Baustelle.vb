@@ -292,6 +292,7 @@ Public Class Baustelle
             If Not String.Equals(tmp, _Land) Then
                 _Land = tmp
                 OnPropertyChanged(LandPropertyName)
+                OnPropertyChanged(AnschriftPropertyName)
             End If
         End Set
     End Property
