@@ -35,9 +35,11 @@ Public Class InfoDBKonfig
 			' Because the comparison is against the enum's name, assigning the current name again
 			' is a no-op and raises no events.
 			If String.Equals(tmp, _BereichEnum.ToString) Then Return
-			' This TryParse overload is case-sensitive and also accepts numeric text. When parsing
-			' fails it leaves the field at the enum's zero value, and the events below still fire.
-			System.Enum.TryParse(tmp, _BereichEnum)
+			' This TryParse overload ignores case and also accepts numeric text. When parsing
+			' fails the field keeps its value and no events fire.
+			Dim parsedBereich As EnumInfoDBBereich
+			If Not System.Enum.TryParse(tmp, True, parsedBereich) Then Return
+			_BereichEnum = parsedBereich
 			' Both names are raised so that bindings to either the text or the enum property
 			' refresh.
 			OnPropertyChanged(BereichPropertyName)
@@ -88,7 +90,9 @@ Public Class InfoDBKonfig
 		Set(value As String)
 			Dim tmp = Left(If(value, ""), DatentypMaxLen)
 			If String.Equals(tmp, _DatentypEnum.ToString) Then Return
-			System.Enum.TryParse(tmp, _DatentypEnum)
+			Dim parsedDatentyp As EnumInfoDBDatentyp
+			If Not System.Enum.TryParse(tmp, True, parsedDatentyp) Then Return
+			_DatentypEnum = parsedDatentyp
 			OnPropertyChanged(DatentypPropertyName)
 			OnPropertyChanged(DatentypEnumPropertyName)
 		End Set
