@@ -141,8 +141,8 @@ Public Class PrjBesuchsbericht
 	End Property
 
 	''' <summary>
-	''' PrjRepNr stores into _PrjNr and announces the name "PrjNr", so listeners must watch "PrjNr",
-	''' not "PrjRepNr".
+	''' PrjRepNr stores into _PrjNr and announces both the names "PrjNr" and "PrjRepNr", so listeners
+	''' may watch either name.
 	''' </summary>
 	Public Const PrjNrPropertyName As String = "PrjNr"
 	Public Const PrjNrMaxLen As Integer = 8
@@ -154,6 +154,7 @@ Public Class PrjBesuchsbericht
 			If String.Equals(tmp, _PrjNr) Then Return
 			_PrjNr = tmp
 			OnPropertyChanged(PrjNrPropertyName) 
+			OnPropertyChanged("PrjRepNr")
 		End Set
 		Get
 			Return _PrjNr
