@@ -219,7 +219,7 @@ Namespace Common.VB.Data.Entities
                 value = Left(If(value, ""), RepNrMaxLen)
                 If Not String.Equals(value, _RepNr) Then
                     _RepNr = value
-                    OnPropertyChanged(RepNrPropertyName)
+                    OnPropertyChanged("PrjRepNr")
                 End If
             End Set
         End Property
