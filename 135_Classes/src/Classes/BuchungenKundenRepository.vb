@@ -674,6 +674,7 @@ Namespace Classes
 				strSQLUpdate = strSQLUpdate & " where ([BuchungsNr] = @BuchungsNr" & If(pEntity.BuchungsNr = 0, " or [BuchungsNr] is null)", ")")
 
 				Dim dicParams As Dictionary(Of String, Object) = Me.CreateParamsDictFromEntity(pEntity)
+				If dicParams.ContainsKey("BuchungsNr") = False Then dicParams.Add("BuchungsNr", pEntity.BuchungsNr)
 				DA.DBNonQuery(DBName, strSQLUpdate, dicParams)
 			Catch exc As Exception
 				prefstrErrMsg = exc.Message.ToString
