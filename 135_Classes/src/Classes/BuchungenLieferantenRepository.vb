@@ -419,10 +419,11 @@ Public Class BuchungenLieferantenRepository
             Dim strAddSQL As String = "where (" & TableAlias & ".[BuchungsNr]=@BuchungsNr)"
             Dim dicParams As New Dictionary(Of String, Object)
             dicParams.Add("BuchungsNr", plngBuchungsNrBezug)
-            ' GetList returns an empty list when no row matches or the query fails, so (0) throws
-            ' and the Catch turns that into this method's message. Any message GetList had set is
-            ' replaced, and Nothing is returned. When several rows match, only the first is used.
-            rEntity = GetList(strAddSQL, dicParams, prefstrErrMsg)(0)
+            ' GetList returns an empty list when no row matches or the query fails. Then Nothing is
+            ' returned, and GetList's message tells a failure from no match. When several rows
+            ' match, only the first is used.
+            Dim lstEntities As List(Of BuchungenLieferanten) = GetList(strAddSQL, dicParams, prefstrErrMsg)
+            If lstEntities.Count > 0 Then rEntity = lstEntities(0)
         Catch ex As Exception
             prefstrErrMsg = ex.Message.ToString()
         End Try
