@@ -533,10 +533,9 @@ Public Class BuchungsStapelZusatz
                 Dim xmlFiles = IO.Directory.EnumerateFiles(strPfad, "*.xml")
                 Dim allFiles = pdfFiles.Concat(xmlFiles)
                 For Each filename In allFiles
-                    ' Contains tests substrings against the full path, folder included. "RNr12" is
-                    ' therefore also found inside "RNr123", and which file comes first depends on
-                    ' enumeration order.
-                    If filename.Contains("RNr" & pstrRechNr) And filename.Contains(pstrPrjNr) Then
+                    ' Only the file name is tested, not the folder. The invoice number must not be
+                    ' followed by a further digit, so "RNr12" is not found inside "RNr123".
+                    If EnthaeltNummer(IO.Path.GetFileName(filename), "RNr" & pstrRechNr) And IO.Path.GetFileName(filename).Contains(pstrPrjNr) Then
                         strDateiNameBeleg = New IO.FileInfo(filename).Name.ToString
                         Exit For
                     End If
@@ -561,7 +560,7 @@ Public Class BuchungsStapelZusatz
                 For Each filename In allFiles
                     ' Supplier files must carry both the "RNr" and the "LiefNr" prefix. Customer
                     ' files need only the bare project number.
-                    If filename.Contains("RNr" & pstrRechNr) And filename.Contains("LiefNr" & pstrLieferantNr) Then
+                    If EnthaeltNummer(IO.Path.GetFileName(filename), "RNr" & pstrRechNr) And filename.Contains("LiefNr" & pstrLieferantNr) Then
                         strDateiNameBeleg = New IO.FileInfo(filename).Name.ToString
                         Exit For
                     End If
@@ -571,6 +570,19 @@ Public Class BuchungsStapelZusatz
             Return strDateiNameBeleg
         End Get
     End Property
+
+    ''' <summary>
+    ''' True if pstrTeil occurs in pstrName and is not directly followed by a digit.
+    ''' </summary>
+    Private Shared Function EnthaeltNummer(pstrName As String, pstrTeil As String) As Boolean
+        Dim intPos As Integer = pstrName.IndexOf(pstrTeil, StringComparison.Ordinal)
+        While intPos >= 0
+            Dim intEnde As Integer = intPos + pstrTeil.Length
+            If intEnde >= pstrName.Length OrElse Not Char.IsDigit(pstrName(intEnde)) Then Return True
+            intPos = pstrName.IndexOf(pstrTeil, intPos + 1, StringComparison.Ordinal)
+        End While
+        Return False
+    End Function
 
     ''' <summary>
     ''' Each of the listed characters is replaced one for one, so the length stays the same. An
