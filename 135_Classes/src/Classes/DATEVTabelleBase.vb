@@ -124,7 +124,7 @@ Namespace Classes
                         ' e.g. 1234.5 with NKS 2 gives "1.234,50" before both marks are replaced
                         ' with the table's own.
                         strResult = dblValue.ToString(strValueFormatCode, objCultureInfo)
-                        strResult = strResult.Replace(".", Me.TausenderPunkt).Replace(",", Me.DezimalPunkt)
+                        strResult = strResult.Replace(".", vbNullChar).Replace(",", Me.DezimalPunkt).Replace(vbNullChar, Me.TausenderPunkt)
                     End If
                     strReturnValue = strResult
 
