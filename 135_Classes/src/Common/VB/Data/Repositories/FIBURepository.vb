@@ -633,10 +633,12 @@ Public Class FIBURepository
         prefstrErrMsg = ""
         Try
             Dim strSQL As String = SQLUpdateString
-            ' @KundenNr fills both the SET list and this WHERE clause, so Update always writes
-            ' back the key it matched on. A key cannot be changed through this method.
+            ' @KundenNr fills this WHERE clause and, when PropertiesFilter allows it, the SET list,
+            ' so Update only ever writes back the key it matched on. A key cannot be changed
+            ' through this method.
             strSQL &= " where ([KundenNr] = @KundenNr" & If(String.IsNullOrEmpty(pEntity.KundenNr), " or [KundenNr] is null)", ")")
             Dim dicParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
+            If Not dicParams.ContainsKey("KundenNr") Then dicParams.Add("KundenNr", pEntity.KundenNr)
             DA.DBNonQuery(DBName, strSQL, dicParams)
         Catch ex As Exception
             prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
