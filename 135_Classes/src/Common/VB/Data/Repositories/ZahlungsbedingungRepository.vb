@@ -337,11 +337,12 @@ Namespace Common.VB.Data.Repositories
 			Try
 				Dim strSQL = SQLUpdateString
 				' The SQL has no where clause of its own, so this is appended on every call.
-				' @Nummer comes from CreateParamsDictFromEntity, which only adds it when the
-				' filter is empty or contains "Nummer".
+				' @Nummer comes from CreateParamsDictFromEntity, or is added below when the
+				' filter leaves "Nummer" out.
 				strSQL &= " where ([Nummer] = @Nummer" & If(pEntity.Nummer = 0, " or [Nummer] is null)", ")")
 
 				Dim dicParams = CreateParamsDictFromEntity(pEntity)
+				If Not dicParams.ContainsKey("Nummer") Then dicParams.Add("Nummer", pEntity.Nummer)
 
 				DA.DBNonQuery(DBName, strSQL, dicParams)
 			Catch ex As Exception
