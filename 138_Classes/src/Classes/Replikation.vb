@@ -73,6 +73,7 @@ Public Class Replikation
             Dim mvarConnection As New SqlConnection
             mvarConnection.ConnectionString = "Data Source=" & pstrServer & "; Initial catalog =" & pstrDatenbank & "; Integrated Security=False; User ID =" & pstrUser & "; Password=" & pstrPasswort
 
+            Using mvarConnection
             Dim strSQL As String = "sp_helpmergearticle"
 
             Dim mvarCommand As New SqlCommand(strSQL, mvarConnection)
@@ -99,6 +100,7 @@ Public Class Replikation
             End Using
 
             mvarConnection.Close()
+            End Using
             GetTabellenRepliziert = mvarListe
 
         Catch ex As Exception
@@ -124,6 +126,7 @@ Public Class Replikation
             Dim mvarCommand As New SqlCommand
             mvarCommand.Connection = mvarConnection
 
+            Using mvarConnection
             mvarConnection.Open()
 
             ' GetSchema restrictions are catalog, schema, table name and table type. Index 2 stays
@@ -153,6 +156,7 @@ Public Class Replikation
 
             mvarConnection.Close()
             GetAlleTabellenInDB = mvarListe
+            End Using
         Catch ex As Exception
 
 
@@ -175,6 +179,7 @@ Public Class Replikation
             Dim mvarCommand As New SqlCommand
             mvarCommand.Connection = mvarConnection
 
+            Using mvarConnection
             mvarConnection.Open()
 
             Dim mvarRestrictions(3) As String
@@ -199,6 +204,7 @@ Public Class Replikation
 
             mvarConnection.Close()
             GetAlleSichtenInDB = mvarListe
+            End Using
         Catch ex As Exception
 
             _logger.LogError(Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False))
@@ -222,6 +228,7 @@ Public Class Replikation
             Dim mvarConnection As New SqlConnection
 
             mvarConnection.ConnectionString = "Data Source=" & pstrServer & "; Initial catalog =" & pstrDatenbank & "; Integrated Security=False; User ID =" & pstrUser & "; Password=" & pstrPasswort
+            Using mvarConnection
             mvarConnection.Open()
 
             'Snapshot erzeugen
@@ -238,6 +245,7 @@ Public Class Replikation
             End Using
 
             mvarConnection.Close()
+            End Using
             ErzeugeNeuenSnapshot = True
 
         Catch ex As Exception
@@ -259,6 +267,7 @@ Public Class Replikation
 
             Dim mvarConnection As New SqlConnection
             mvarConnection.ConnectionString = "Data Source=" & pstrServer & "; Initial catalog =" & pstrDatenbank & "; Integrated Security=False; User ID =" & pstrUser & "; Password=" & pstrPasswort
+            Using mvarConnection
             mvarConnection.Open()
 
             ' Both force flags are 1, so the drop goes ahead even when a snapshot or subscriptions
@@ -273,6 +282,7 @@ Public Class Replikation
                 mvarCommand.Parameters.AddWithValue("@article", If(pstrTabelle, String.Empty))
                 mvarCommand.ExecuteNonQuery()
 
+            End Using
             End Using
 
         Catch ex As Exception
@@ -295,9 +305,16 @@ Public Class Replikation
         mvarConnection.Open()
 
         Dim strSql As String = String.Empty
-        ' The check runs on a second connection with the same string. If it fails it returns
-        ' False, and the table is then added with manual identity ranges.
-        If TableHasIdentityColumn(mvarConnectionString, pstrTabelle) Then
+        ' The check runs on a second connection with the same string. If it fails the error is
+        ' logged there and the table is not added.
+        Dim blnIdentity As Boolean
+        Try
+            blnIdentity = TableHasIdentityColumn(mvarConnectionString, pstrTabelle)
+        Catch
+            mvarConnection.Close()
+            Return
+        End Try
+        If blnIdentity Then
             ' Automatic identity ranges: the publisher gets blocks of 100000 values and each
             ' subscriber 10000. A new range is assigned at 80 percent use, which is after 8000 of
             ' a subscriber's 10000 values.
@@ -329,8 +346,8 @@ Public Class Replikation
     End Sub
 
     ''' <summary>
-    ''' True when any column of the table reports an identity type. Errors are logged and give
-    ''' False.
+    ''' True when any column of the table reports an identity type. Errors are logged and
+    ''' passed on to the caller.
     ''' </summary>
     Private Function TableHasIdentityColumn(pstrConnectionString As String, pstrTableName As String) As Boolean
 
@@ -370,6 +387,9 @@ Public Class Replikation
         Catch ex As Exception
 
             _logger.LogError(Common.VB.Classes.ErrorHelper.GetErrMsg(ex, False))
+            Throw
+        Finally
+            mvarConnection.Close()
         End Try
 
     End Function
