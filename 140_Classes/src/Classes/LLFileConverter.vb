@@ -16,18 +16,24 @@ Namespace Classes
         strPDFParams &= "PDF.Conformance=pdfa3u"
       End If
       Dim ofrPrev As New evrilix.Reporting.PreviewFile(pstrLLFilePath)
-      ofrPrev.ConvertTo(pstrPDFFilePath, "PDF;" & strPDFParams)
-      ofrPrev.Close()
-      ofrPrev.Dispose()
-      ofrPrev = Nothing
+      Try
+        ofrPrev.ConvertTo(pstrPDFFilePath, "PDF;" & strPDFParams)
+      Finally
+        ofrPrev.Close()
+        ofrPrev.Dispose()
+        ofrPrev = Nothing
+      End Try
     End Sub
 
     Public Shared Sub ConvertLLToTextFile(ByVal pstrLLFilePath As String, pstrTextFilePath As String)
       Dim ofrPrev As New evrilix.Reporting.PreviewFile(pstrLLFilePath)
-      ofrPrev.ConvertTo(pstrTextFilePath, "TXT")
-      ofrPrev.Close()
-      ofrPrev.Dispose()
-      ofrPrev = Nothing
+      Try
+        ofrPrev.ConvertTo(pstrTextFilePath, "TXT")
+      Finally
+        ofrPrev.Close()
+        ofrPrev.Dispose()
+        ofrPrev = Nothing
+      End Try
     End Sub
 
 #End Region ' Methods
