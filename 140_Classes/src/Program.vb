@@ -35,13 +35,13 @@ Module Program
       ' conversion starts.
       If String.IsNullOrEmpty(AppSettings.PDFFilePath) = False Then
         strOutputDir = Path.GetDirectoryName(AppSettings.PDFFilePath)
-        If Directory.Exists(strOutputDir) = False Then
+        If String.IsNullOrEmpty(strOutputDir) = False AndAlso Directory.Exists(strOutputDir) = False Then
           Directory.CreateDirectory(strOutputDir)
         End If
       End If
       If String.IsNullOrEmpty(AppSettings.TextFilePath) = False Then
         strOutputDir = Path.GetDirectoryName(AppSettings.TextFilePath)
-        If Directory.Exists(strOutputDir) = False Then
+        If String.IsNullOrEmpty(strOutputDir) = False AndAlso Directory.Exists(strOutputDir) = False Then
           Directory.CreateDirectory(strOutputDir)
         End If
       End If
