@@ -47,6 +47,7 @@ Module Program
             Next
             ' Taken before composing, so the source file is opened under its decomposed name.
             Dim strNFDFileName As String = Encoding.UTF8.GetString(byFileName)
+            Dim liDropIdx As New List(Of Integer)
             ' Starting at 1 keeps a - 1 valid for reading the base letter.
             For a As Integer = 1 To byFileName.Count - 2
                 If byFileName(a) = 204 And
@@ -79,6 +80,7 @@ Module Program
                             byFileName(a) = 156
 
                     End Select
+                    If byFileName(a - 1) = 195 Then liDropIdx.Add(a + 1)
 
                 End If
             Next
@@ -86,7 +88,9 @@ Module Program
             liCharBytes = byFileName.ToList
             ' Composing rewrites only the letter and the first diaeresis byte, so the leftover
             ' second byte is dropped here, one byte less per umlaut.
-            liCharBytes.RemoveAll(Function(b As Byte) b = 136)
+            For i As Integer = liDropIdx.Count - 1 To 0 Step -1
+                liCharBytes.RemoveAt(liDropIdx(i))
+            Next
             byFileName = liCharBytes.ToArray
             Dim strDestFileName As String = Encoding.UTF8.GetString(byFileName)
             ' Does nothing when the folder already exists.
