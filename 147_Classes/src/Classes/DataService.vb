@@ -8,12 +8,11 @@ Public Class DataService
 
     Public Function GetDMSEinst(pintBenutzerNr As Integer, ByRef prefstrErrMsg As String) As Common.VB.Data.Entities.XWinArchivDMSGlobalEinstellungen
         Dim objRepo As New Common.VB.Data.Repositories.XWinArchivDMSGlobalEinstellungenRepository(_DA)
-        Dim strErrMsg As String = ""
 
         ' The caller's error message variable goes straight to the repository by reference.
         Dim result = objRepo.Get(pintBenutzerNr, prefstrErrMsg)
 
-        If Not String.IsNullOrEmpty(strErrMsg) Then Return Nothing
+        If Not String.IsNullOrEmpty(prefstrErrMsg) Then Return Nothing
         ' When nothing is stored for the user, callers get an empty settings object.
         If result Is Nothing Then Return New Common.VB.Data.Entities.XWinArchivDMSGlobalEinstellungen
         Return result
