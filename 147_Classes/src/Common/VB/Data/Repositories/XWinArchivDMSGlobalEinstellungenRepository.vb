@@ -494,12 +494,11 @@ Public Class XWinArchivDMSGlobalEinstellungenRepository
                     l.OriginalEinstellungen.Add(dokumentenAnsichtenEinstellung)
                     ' Each ";" segment is split at its first "=", so "A=1;B=x=y" gives A→"1" and
                     ' B→"x=y". A segment without "=", such as the empty one after a trailing ";",
-                    ' makes Substring(0, -1) throw. Get then returns Nothing with an error
-                    ' message. An empty value is skipped entirely and leaves the collection as the
-                    ' new object has it.
+                    ' is skipped, so the remaining settings still load. An empty value is skipped
+                    ' entirely and leaves the collection as the new object has it.
                     If Not String.IsNullOrEmpty(dokumentenAnsichtenEinstellung.Wert) Then
                         'Key Value Paare händisch lesen
-                        dokumentenAnsichtenEinstellung.Wert.Split(";"c).ToList().ForEach(
+                        dokumentenAnsichtenEinstellung.Wert.Split(";"c).Where(Function(s) s.Contains("=")).ToList().ForEach(
                             Sub(s) l.DokumentenAnsichten.Add(s.Substring(0, s.IndexOf("=")), s.Substring(s.IndexOf("=") + 1)))
                     End If
                 End If
@@ -567,8 +566,8 @@ Public Class XWinArchivDMSGlobalEinstellungenRepository
             Return l
 
         Catch ex As Exception
-            ' Exceptions, such as the one from the view split above, become text here, and the
-            ' partly filled object is dropped.
+            ' Exceptions from any of the steps above become text here, and the partly filled
+            ' object is dropped.
             prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
             Return Nothing
         End Try
