@@ -21,6 +21,7 @@ Class Application
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+            Shutdown()
         End Try
     End Sub
 
