@@ -45,7 +45,7 @@ Public Class DragDropDataConverter
             Dim tSlot = TryCast(state.DestinationSlots.FirstOrDefault(), DragDropSlot)
             If Not IsNothing(tSlot) Then
                 ' nur, wenn das Ziel eine Appointment-Textzelle ist 
-                If TypeOf tSlot.Resources(tSlot.Resources.Count - 1) Is Resource Then
+                If tSlot.Resources.Count > 0 AndAlso TypeOf tSlot.Resources(tSlot.Resources.Count - 1) Is Resource Then
                     Dim tResource As Resource = CType(tSlot.Resources(tSlot.Resources.Count - 1), Resource)
                     ' Drops onto the "Mitarbeiter" resource are refused with a message, and
                     ' nothing is saved.
@@ -68,6 +68,7 @@ Public Class DragDropDataConverter
                     ' match, nothing is saved.
                     Dim tTermin As ArbAufTermin = AppData.Termine.Find(Function(fc) fc.ArbAufTerminGUID = tArbeitsauftragGUI)
                     If Not IsNothing(tTermin) Then
+                        Dim tAltDatumZeit = tTermin.DatumZeit
                         tTermin.DatumZeit = tPlanungsSlot.Start
                         Dim tMsg As String = String.Empty
                         Dim tRepo As ArbAufTerminRepository = New ArbAufTerminRepository(AppSettings.DataAccess)
@@ -76,6 +77,7 @@ Public Class DragDropDataConverter
                         tRepo.Update(tTermin, tMsg)
 
                         If Not String.IsNullOrEmpty(tMsg) Then
+                            tTermin.DatumZeit = tAltDatumZeit
                             CdMsgBox.ShowMsg(tMsg, "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error)
                         Else
                             RaiseEvent RefreshAfterDragDrop(tTermin, EventArgs.Empty)
@@ -87,10 +89,11 @@ Public Class DragDropDataConverter
                 If Not IsNothing(Main.DropDokuments) Then
 
                     tAnzeigeName = CType(Main.DropDokuments(0), ViewModels.ArbeitsauftragViewModel).AuftragKey
-                    If tSlot.Resources.Count > 0 Then
+                    Dim tZielSlot As Slot = state.DestinationSlots.FirstOrDefault()
+                    If Not IsNothing(tZielSlot) AndAlso tZielSlot.Resources.Count > 0 Then
                         ' The event sender is the target day with the time stripped. Handlers
                         ' receive only the date, not the orders.
-                        Dim tDatum As Date = New Date(DatePart(DateInterval.Year, tSlot.Start), DatePart(DateInterval.Month, tSlot.Start), DatePart(DateInterval.Day, tSlot.Start))
+                        Dim tDatum As Date = New Date(DatePart(DateInterval.Year, tZielSlot.Start), DatePart(DateInterval.Month, tZielSlot.Start), DatePart(DateInterval.Day, tZielSlot.Start))
                         RaiseEvent UpdateAfterDragDrop(tDatum, EventArgs.Empty)
                         ' Clearing DropDokuments makes the next drop count as a move again.
                         Main.DropDokuments = Nothing
