@@ -258,7 +258,7 @@ Namespace Classes
 
       loc = Await SearchLocationAsync(searchQuery)
 
-      If loc.Latitude > 0 And loc.Longitude > 0 Then
+      If loc.Latitude <> 0 Or loc.Longitude <> 0 Then
         _LocationsCache.TryAdd(searchQuery, loc)
       End If
 
@@ -295,7 +295,7 @@ Namespace Classes
                 Return False
             End If
 
-            If location.Latitude > 0 And location.Longitude > 0 Then
+            If location.Latitude <> 0 Or location.Longitude <> 0 Then
                 Dim oPin As New MapPinPoint
                 oPin.SetValue(MapLayer.LocationProperty, location)
                 oPin.ToolTip = pstrAdresse
