@@ -443,6 +443,7 @@ Namespace Common.VB.Data.Repositories
                 ' updated.
                 Dim strSQL As String = SQLUpdateString & " where ([GUID] = @GUID" & If(String.IsNullOrEmpty(pEntity.GUID), " or [GUID] is null)", ")")
                 Dim dicParams As Dictionary(Of String, Object) = CreateParamsDictFromEntity(pEntity)
+                If Not dicParams.ContainsKey("GUID") Then dicParams.Add("GUID", pEntity.GUID)
                 DA.DBNonQuery(DBName, strSQL, dicParams)
 
             Catch ex As Exception
