@@ -343,6 +343,10 @@ Partial Public Class Main
                     Dim itm As Common.VB.Data.Entities.PlanProjektdaten = lstData.Find(Function(f) f.Nummer = nummer)
                     If Not IsNothing(itm) Then
                         prep.Delete(itm.GUID, strErr)
+                        If Not String.IsNullOrEmpty(strErr) Then
+                            CdMsgBox.ShowMsg(strErr, "Fehler...", MessageBoxButton.OK, MessageBoxImage.Error)
+                            Continue For
+                        End If
                     End If
                 End If
                 If itmChanged.IsSelected Then
