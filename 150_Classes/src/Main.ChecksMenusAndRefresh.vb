@@ -221,6 +221,9 @@ Partial Public Class Main
                                         Dim stderror As String = String.Empty
                                         Dim daoAT As New ArbAufTerminRepository(AppSettings.DataAccess)
                                         daoAT.Update(lenTerm, stderror)
+                                        If Not String.IsNullOrEmpty(stderror) Then
+                                            CdMsgBox.ShowMsg(stderror, "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
+                                        End If
 
                                         termRefresh = True
                                     End If
