@@ -130,9 +130,17 @@ Partial Public Class Main
                     ' The item stays disabled after the map opens, since a second open would throw
                     ' while _KarteWnd is set.
                     radmnuitmMap.IsEnabled = False
-                    Await OpenAdressenKarteAsync()
-                    SetInfoText("")
-                    Me.Cursor = Nothing
+                    Try
+                        Await OpenAdressenKarteAsync()
+                    Catch
+                        If _KarteWnd Is Nothing Then
+                            radmnuitmMap.IsEnabled = True
+                        End If
+                        Throw
+                    Finally
+                        SetInfoText("")
+                        Me.Cursor = Nothing
+                    End Try
             End Select
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
