@@ -141,9 +141,10 @@ Partial Public Class Main
                             If Not String.IsNullOrEmpty(strErr) Then
                                 CdMsgBox.ShowMsg("Rubrik-Änderung für Auftrag: " & oArbAuf.AuftragKey & " fehlgeschlagen!", "Rubrik-Änderung...",
                                                  strErr, "Details:", Windows.MessageBoxButton.OK, MessageBoxImage.Error)
+                            Else
+                                'UI-Ansicht aktualisieren:
+                                oArbAuf.Rubrik = oZielRubrik
                             End If
-                            'UI-Ansicht aktualisieren:
-                            oArbAuf.Rubrik = oZielRubrik
                         End With
 
                         'UI-Ansicht aktualisieren:
@@ -231,10 +232,11 @@ Partial Public Class Main
                                 & oArbAuf.Dokument?.AuftragKey & "(" & oArbAuf.Dokument?.Schlagworte & ")" & vbCrLf _
                                 & "auf storniert ändern?",
                                 "Storno Arbeitsaufträge... ", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
-                ' A failed status change is reported, but the steps below still run.
+                ' A failed status change is reported, and the steps below are skipped.
                 If Not AppSettings.DokuMan.DokumentDatenAktualisieren(oArbAuf.DokumentGUID, "storniert") Then
                     CdMsgBox.ShowMsg("Statusänderung für Auftrag: " & oArbAuf.AuftragKey & " fehlgeschlagen!", "Statusänderung...",
                                      AppSettings.DokuMan.LastError, "Details:", Windows.MessageBoxButton.OK, MessageBoxImage.Error)
+                    Exit Try
                 End If
                 ' Deleting appointments is only offered when Dokument is loaded. Planned
                 ' appointments of an order without Dokument are kept.
