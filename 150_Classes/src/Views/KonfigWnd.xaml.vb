@@ -154,7 +154,7 @@ Public Class KonfigWnd
     Private Sub Evt_OnPromptClosedRubrikAdd(ByVal sender As Object, ByVal e As WindowClosedEventArgs)
         Try
             ' A cancelled or empty prompt adds nothing.
-            If Not e.PromptResult Is Nothing AndAlso e.PromptResult <> String.Empty Then
+            If Not e.PromptResult Is Nothing AndAlso e.PromptResult.Trim <> String.Empty Then
                 Dim lstrRubrikName As String = e.PromptResult.Trim
                 ' The duplicate check ignores case, so "Büro" and "BÜRO" count as the same name.
                 Dim lobjRubrikSelected As RubrikViewModel = AppData.Rubriken.Find(Function(lobjRubrik As RubrikViewModel) lobjRubrik.Bezeichnung.ToUpper = lstrRubrikName.ToUpper)
@@ -165,6 +165,7 @@ Public Class KonfigWnd
                     ' gives its RecordNr, which is used to select it.
                     Dim lstrRubrikGUID As String = Guid.NewGuid.ToString
                     lobjKonfigRepo.Insert(New ArbAufRubrik With {.Bezeichnung = e.PromptResult.Trim, .ArbAufRubrikGUID = lstrRubrikGUID, .Farbe = "#FF0070C0"}, lstrErrMessage)
+                    If Not String.IsNullOrEmpty(lstrErrMessage) Then Throw New Exception(lstrErrMessage)
                     Dim lobjNewRubrik As ArbAufRubrik = lobjKonfigRepo.GetByArbAufRubrikGUID(lstrRubrikGUID, lstrErrMessage)
                     RefreshRubriken(lobjNewRubrik.RecordNr)
                 Else
@@ -203,6 +204,7 @@ Public Class KonfigWnd
                 Dim lobjKonfigRepo As New ArbAufRubrikRepository(AppSettings.DataAccess)
                 Dim lstrErrMessage As String = String.Empty
                 lobjKonfigRepo.Delete(lobjRubrikVM.RecordNr, lstrErrMessage)
+                If Not String.IsNullOrEmpty(lstrErrMessage) Then Throw New Exception(lstrErrMessage)
                 RefreshRubriken()
             End If
         Catch ex As Exception
@@ -222,6 +224,7 @@ Public Class KonfigWnd
             Dim lobjRubrik As ArbAufRubrik = lobjRubrikVM.Model
             Dim lstrErrMessage As String = String.Empty
             lobjKonfigRepo.Update(lobjRubrik, lstrErrMessage)
+            If Not String.IsNullOrEmpty(lstrErrMessage) Then Throw New Exception(lstrErrMessage)
             AppData.Rubriken = Nothing
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
