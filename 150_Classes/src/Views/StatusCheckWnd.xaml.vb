@@ -128,6 +128,7 @@ Public Class StatusCheckWnd
             Dim status As String = String.Empty
             Dim repo = New Common.VB.Data.Repositories.ArbAufTerminRepository(Classes.AppSettings.DataAccess)
             repo.Insert(newRecord, status)
+            If String.IsNullOrEmpty(status) Then Classes.AppData.Termine.Add(newRecord)
 
             ' The row stays in the grid; only this flag reports the insert to the caller.
             Me.RecordsCopiedToday = True
