@@ -374,7 +374,14 @@ Public Class frmReplikation
                     ' gets a range of 100000 values, each subscriber 10000, and a new range is
                     ' assigned at 80 percent use, that is after about 8000 values. Tables without
                     ' an identity column use 'Manual'.
-                    If TableHasIdentityColumn(treTable.Name) Then
+                    Dim blnIdentity As Boolean
+                    Try
+                        blnIdentity = TableHasIdentityColumn(treTable.Name)
+                    Catch tn1ex As Exception
+                        pdicAddErrorTables(treTable.Name) = tn1ex.Message
+                        Continue For
+                    End Try
+                    If blnIdentity Then
                         strTableCreateSQL = "exec sp_addmergearticle @publication = @publication" _
                               & ", @article = @article" _
                               & ", @source_owner = 'dbo'" _
@@ -462,7 +469,14 @@ Public Class frmReplikation
                 If Not pdicDropErrorViews.Keys.Contains(treView.Name) Then
                     Dim strSQL As String = ""
                     ' Views get the same identity check through sp_columns as tables.
-                    If TableHasIdentityColumn(treView.Name) Then
+                    Dim blnIdentity As Boolean
+                    Try
+                        blnIdentity = TableHasIdentityColumn(treView.Name)
+                    Catch tn1ex As Exception
+                        pdicAddErrorViews(treView.Name) = tn1ex.Message
+                        Continue For
+                    End Try
+                    If blnIdentity Then
                         strSQL = "exec sp_addmergearticle @publication = @publication" _
                               & ", @article = @article" _
                               & ", @source_owner = 'dbo'" _
@@ -827,8 +841,7 @@ Public Class frmReplikation
 
     ''' <summary>
     ''' True if sp_columns reports a column whose TYPE_NAME contains IDENTITY, for example "int
-    ''' identity". On an error the message is shown and False is returned, which leads to 'Manual'
-    ''' range management.
+    ''' identity". An error reaches the caller, which lists the object under the add errors.
     ''' </summary>
     Private Function TableHasIdentityColumn(pstrTableName As String) As Boolean
         Dim blnReturn As Boolean = False
@@ -860,10 +873,8 @@ Public Class frmReplikation
                     Loop
                 End If
             End Using
+        Finally
             conDB.Close()
-
-        Catch ex As Exception
-            CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
         Return blnReturn
