@@ -162,5 +162,46 @@ namespace CS.Tests.PhotoAppSynchro
             Assert.Equal("Normalstunden", _hosts.Scalar("EvdaVelCloud", "SELECT Bezeichnung FROM Lohnarten WHERE KundeNr = '4711' AND Nummer = '10'"));
             Assert.Contains("Lohnart: Überstunden (20) wurde angelegt.", protokoll);
         }
+
+        static Common.VB.Data.Entities.Zeitwert Zw(string prjNr, string mitarbeiterNr, DateTime beginn, string bemerkung = null) =>
+            new Common.VB.Data.Entities.Zeitwert { PrjNr = prjNr, MitarbeiterNr = mitarbeiterNr, Beginn = beginn, Bemerkung = bemerkung };
+
+        /// <summary>
+        /// After the import of working times (Zeitwerte, SQL): one employee on one project on two days gets a planning row
+        /// (Plan_Projektdaten) for each day, in the German date format the program runs with.
+        /// </summary>
+        [Fact]
+        public void SynchroProjekteWinPlaner_WritesAPlanRowForEachDay()
+        {
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                App::SynchroData.SynchroProjekteWinPlaner(new List<Common.VB.Data.Entities.Zeitwert> {
+                    Zw("2001", "7", new DateTime(2026, 3, 2, 7, 0, 0)), Zw("2001", "7", new DateTime(2026, 3, 3, 7, 0, 0)) });
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+            Assert.Equal(2, Convert.ToInt32(_hosts.Scalar("Velvelor001", "SELECT COUNT(*) FROM Plan_Projektdaten WHERE PrjNr = '2001' AND Nummer = '7'")));
+        }
+
+        /// <summary>
+        /// A remark of a working time that an earlier import already put into the day's planning note (with that import's
+        /// time stamp) is not appended to the note again.
+        /// </summary>
+        [Fact]
+        public void SynchroNotizenWinPlaner_KeepsARemarkImportedBeforeOnce()
+        {
+            const string notiz = "Material fehlt (04.03.26 16:00, Import aus Codex ZeitApp)";
+            _hosts.Execute("Velvelor001", "INSERT INTO Plan_Zusatz_Info (Datum, PrjNr, Notizen) VALUES ('2026-03-04', '2002', '" + notiz + "')");
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                App::SynchroData.SynchroNotizenWinPlaner(new List<Common.VB.Data.Entities.Zeitwert> {
+                    Zw("2002", "7", new DateTime(2026, 3, 4, 7, 0, 0), "Material fehlt") });
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+            Assert.Equal(notiz, _hosts.Scalar("Velvelor001", "SELECT Notizen FROM Plan_Zusatz_Info WHERE PrjNr = '2002'"));
+        }
     }
 }
