@@ -147,6 +147,23 @@ namespace CS.Tests.PhotoAppSynchro
         }
 
         /// <summary>
+        /// Preparing the downloaded times (ControlFunctions' "Aufbereiten der Zeitwerte"): a break booked with the break
+        /// wage type and a "-" activity is taken off the employee's normal booking of that project and day.
+        /// </summary>
+        [Fact]
+        public void ZeitwerteAufbereiten_TakesTheBreakOffTheNormalBooking()
+        {
+            var normal = new Common.VB.Data.Entities.Zeitwert { PrjNr = "1001", MitarbeiterNr = "7", LohnartNr = "10", Beginn = new DateTime(2026, 3, 2, 7, 0, 0), Ende = new DateTime(2026, 3, 2, 16, 0, 0) };
+            var pause = new Common.VB.Data.Entities.Zeitwert { PrjNr = "1001", MitarbeiterNr = "7", LohnartNr = "20", Tätigkeit = "-Pause", Beginn = new DateTime(2026, 3, 2, 12, 0, 0), Ende = new DateTime(2026, 3, 2, 12, 30, 0) };
+            string err = "";
+            App::ZeitwertAufbereitung.ZeitwerteAufbereiten(new Common.VB.Data.Entities.TeltaLiaCloudArbeitszeitKonfig(), new List<Common.VB.Data.Entities.Zeitwert> { normal, pause },
+                new List<Common.VB.Data.Entities.Mitarbeiter>(), new List<Common.VB.Data.Entities.ArbeitszeitGruppe>(), "10", "20", "30", "40", "", "", ref err);
+            Assert.Equal("", err);
+            Assert.Equal(8.5, normal.Arbeitszeit, 3);
+            Assert.Equal(0.5, pause.Arbeitszeit, 3);
+        }
+
+        /// <summary>
         /// Upload of the wage types (AKTION=72, behind its app licence check): the company's wage types replace the
         /// customer's rows in the cloud; exit code 6000 and a protocol line each.
         /// </summary>
