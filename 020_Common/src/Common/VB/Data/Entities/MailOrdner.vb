@@ -132,9 +132,9 @@ Namespace Common.VB.Data.Entities
                 Return _GeaendertWann
             End Get
             Set(value As Nullable(Of Date))
-                ' A Nothing on either side makes the comparison Nothing, so setting Nothing always
-                ' notifies, even if the value already was Nothing.
-                If Not (value = _GeaendertWann).GetValueOrDefault() Then
+                ' Nullable.Equals treats two Nothings as equal, so setting Nothing again does not
+                ' notify.
+                If Not Nullable.Equals(value, _GeaendertWann) Then
                     _GeaendertWann = value
                     OnPropertyChanged(GeaendertWannPropertyName)
                 End If
