@@ -414,10 +414,9 @@ Namespace Common.VB.Data.Entities
                 Return _Geburtstag
             End Get
             Set(value As Date?)
-                ' When either side is Nothing, the lifted comparison yields Nothing, which If
-                ' treats as false. So clearing an already empty date still raises a notification,
-                ' and clearing a set date is never skipped.
-                If value = _Geburtstag Then
+                ' Nullable.Equals treats two Nothing values as equal, so clearing an already empty
+                ' date stays silent, and clearing a set date is never skipped.
+                If Nullable.Equals(value, _Geburtstag) Then
                     Return
                 End If
                 _Geburtstag = value

@@ -247,10 +247,10 @@ Public Class Ansprechpartner
         End Get
         Set(ByVal value As Date?)
 
-            ' With Nothing on either side the comparison yields Nothing, which GetValueOrDefault
-            ' turns into False. Setting or clearing the date therefore always counts as a change,
-            ' and so does assigning Nothing while the value is already Nothing.
-            If Not (value = _Geburtstag).GetValueOrDefault() Then
+            ' Nullable.Equals treats two Nothing values as equal. Setting or clearing the date
+            ' counts as a change, while assigning Nothing while the value is already Nothing
+            ' stays silent.
+            If Not Nullable.Equals(value, _Geburtstag) Then
                 _Geburtstag = value
                 OnPropertyChanged(GeburtstagPropertyName)
             End If
