@@ -99,6 +99,41 @@ namespace CS.Tests.WinReportTests
         }
 
         [Fact]
+        public void ModusE_in_lower_case_exports_like_upper_case()
+        {
+            var xml = Path.Combine(_dir, "geraete.xml");
+            File.WriteAllText(xml, "<Report><Variablen><Firma>Muster Bau GmbH</Firma></Variablen>" +
+                "<Geraet><Nummer>G-100</Nummer><Bezeichnung>Rüttelplatte</Bezeichnung></Geraet></Report>");
+            var lst = Path.Combine(_dir, "Barcodeliste.lst");
+            File.WriteAllText(lst, "layout");
+            var pdf = Path.Combine(_dir, "geraete.pdf");
+
+            var (exit, err) = Run("Modul=4002", "Modus=e", "FirmenNr=1", "ReportFile=" + lst, "XML=" + xml, "ExportFile=" + pdf, "ExportFileFormat=PDF");
+
+            Assert.True(exit == 0, err);
+            Assert.True(File.Exists(pdf));
+        }
+
+        [Fact]
+        public void ModusE_writes_an_export_file_named_without_a_folder_into_the_working_folder()
+        {
+            var xml = Path.Combine(_dir, "geraete.xml");
+            File.WriteAllText(xml, "<Report><Variablen><Firma>Muster Bau GmbH</Firma></Variablen>" +
+                "<Geraet><Nummer>G-100</Nummer><Bezeichnung>Rüttelplatte</Bezeichnung></Geraet></Report>");
+            var lst = Path.Combine(_dir, "Barcodeliste.lst");
+            File.WriteAllText(lst, "layout");
+            var cwd = Environment.CurrentDirectory;
+            Environment.CurrentDirectory = _dir;
+            try
+            {
+                var (exit, err) = Run("Modul=4002", "Modus=E", "FirmenNr=1", "ReportFile=" + lst, "XML=" + xml, "ExportFile=geraete.pdf", "ExportFileFormat=PDF");
+                Assert.True(exit == 0, err);
+            }
+            finally { Environment.CurrentDirectory = cwd; }
+            Assert.True(File.Exists(Path.Combine(_dir, "geraete.pdf")));
+        }
+
+        [Fact]
         public void A_missing_required_parameter_or_an_unknown_format_gives_its_message()
         {
             var lst = Path.Combine(_dir, "Barcodeliste.lst");
