@@ -989,11 +989,12 @@ Namespace Classes
 
                                         ' DatevSkontoKonto2 is split the same way as Datevkonto2:
                                         ' the last four characters are the account, any leading
-                                        ' part is the booking key.
+                                        ' part is the booking key. Without a referenced invoice
+                                        ' the account is taken as empty.
                                         Select Case True
-                                            Case String.IsNullOrEmpty(Bln.DatevSkontoKonto2)
+                                            Case IsNothing(Bln) OrElse String.IsNullOrEmpty(Bln.DatevSkontoKonto2)
                                                 ' Auslesen Gegenkonto
-                                                RestSchKaufVKonto = Bln.DatevSkontoKonto2
+                                                RestSchKaufVKonto = If(IsNothing(Bln), "", Bln.DatevSkontoKonto2)
                                                 BuchSchluessel = ""
                                             Case Bln.DatevSkontoKonto2.Length = 4
                                                 ' Auslesen Gegenkonto
