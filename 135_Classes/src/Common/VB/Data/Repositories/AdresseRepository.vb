@@ -664,25 +664,21 @@ Namespace Common.VB.Data.Repositories
 
     Public Function GetListByKundenNrRangeAndGeaendertZeitraum(pstrKundenNrVon As String, pstrKundenNrbis As String, pdtGeaendertVon As Date, pdtGeaendertBis As Date, ByRef prefstrErrMsg As String) As List(Of Adresse)
       Dim Adressen As List(Of Adresse)
-      Dim lngGeaendertVon As String
-      Dim lngGeaendertBis As String
       Dim AddSQL As String
       Dim Params As Dictionary(Of String, Object)
 
       prefstrErrMsg = ""
 
       Try
-        ' GeändertWann is read into the entity as a string, and the bounds are likewise sent as
-        ' text in the current culture's format.
-        lngGeaendertVon = pdtGeaendertVon.ToString
-        lngGeaendertBis = pdtGeaendertBis.ToString
+        ' GeändertWann is read into the entity as a string, while the bounds are sent as date
+        ' values.
         AddSQL = "where (" & TableAlias & ".[KundenNr]>=@KundenNrVon AND " & TableAlias & ".[KundenNr]<=@KundenNrBis)"
         AddSQL = AddSQL & " AND (" & TableAlias & ".[GeändertWann]>=@GeaendertVon AND " & TableAlias & ".[GeändertWann]<=@GeaendertBis)"
         Params = New Dictionary(Of String, Object)
         Params.Add("KundenNrVon", pstrKundenNrVon)
         Params.Add("KundenNrBis", pstrKundenNrbis)
-        Params.Add("GeaendertVon", lngGeaendertVon)
-        Params.Add("GeaendertBis", lngGeaendertBis)
+        Params.Add("GeaendertVon", pdtGeaendertVon)
+        Params.Add("GeaendertBis", pdtGeaendertBis)
         Adressen = GetList(AddSQL, Params, prefstrErrMsg, 0)
 
       Catch ex As Exception
@@ -958,7 +954,7 @@ Namespace Common.VB.Data.Repositories
 
       ' The found name is cut to the prefix length and upper-cased before the compare. For prefix
       ' "SCH" and Name1 "Schmidt" this gives "SCH", so the range matches.
-      Select Case Left(objAdresse.Name1.ToUpper, 1)
+      Select Case If(AdresseConfig.FesterNummernkreis, "", Left(objAdresse.Name1.ToUpper, 1))
         Case "Ä"
           lngKundenNrBuchstabe = "A"
         Case "Ö"
