@@ -181,6 +181,36 @@ Namespace DATEV
         End Sub
 
         <Fact>
+        Public Sub Buchungsstapel_MitBelegen_DocumentOfALongerInvoiceNumberIsNotLinked()
+            ' the folder of the export holds only the document of invoice 20260010, none of 2026001
+            Dim strOrdner = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(strOrdner)
+            File.WriteAllText(Path.Combine(strOrdner, "RNr20260010.pdf"), "")
+            Dim strDatei = Path.Combine(strOrdner, "bs.csv")
+            Try
+                Run(strDatei, _Buchungsstapel.Select(Function(a) a.Replace("MitBelegen=0", "MitBelegen=1")).Concat({"AdressArt=Kunde", "BeiSchlussRechnungNurRestbetrag=0",
+                    "BuchungstypUebergabe=0", "AusgabeBemerkung=0", "BeiZahlungTRKundenkontoStattErloese=0"}).ToArray())
+                Dim z = File.ReadAllText(strDatei).Split({vbCrLf}, StringSplitOptions.None)
+                Assert.StartsWith("1234,50;""H"";", z(2))
+                Assert.DoesNotContain("RNr20260010", z(2))
+            Finally
+                Directory.Delete(strOrdner, True)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub Buchungsstapel_Lieferanten_PaymentWithoutReference_SkontoFromTheInvoiceOfItsNumber()
+            ' the payment names no booking (BuchungsNrBezug 0): its invoice is found by supplier and invoice number
+            _db.Execute("INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, LieferantName, RechnungsNr, Betrag, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug, Datevkonto, Datevkonto2, DatevSkontoKonto2) VALUES (10, '0070001', 'Holz Maier AG', 'R-5000', -1000, 19, '03.08.2026', 'Rechnung', '', 0, 3400, '3400', '3736');" &
+                        "INSERT INTO OP_BuchungenLieferanten (BuchungsNr, LieferantNr, LieferantName, RechnungsNr, Betrag, Skonto, MWST, Datum, Buchungsart, Bank, BuchungsNrBezug, Datevkonto, Datevkonto2) VALUES (11, '0070001', 'Holz Maier AG', 'R-5000', 1000, 2, 19, '13.08.2026', 'Zahlung', 'SSK', 0, 3400, '3400')")
+
+            Dim l = Export(_Buchungsstapel.Select(Function(a) a.Replace(".11.2026", ".08.2026")).Concat({"AdressArt=Lieferant", "GegenkontoStattLieferantenNr=0"}).ToArray())
+            Assert.Equal(5, l.Length)
+            Assert.StartsWith("980,00;""H"";"""";;;"""";1200;70001;", l(3))
+            Assert.StartsWith("20,00;""H"";"""";;;"""";3736;70001;", l(4))
+        End Sub
+
+        <Fact>
         Public Sub MissingArgument_MessageOnStandardErrorAsWorded_NoFile()
             Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
             Dim strAusgabe = Run(strDatei, "Tabelle=Buchungsstapel")
