@@ -11,7 +11,7 @@ Namespace LLToPDFConverter
         Private ReadOnly _dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ll" & Guid.NewGuid().ToString("N"))).FullName
 
         Private Function Run(ByRef strOutput As String, ParamArray args As String()) As Integer
-            Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "LLToPDFConverter.exe") & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+            Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "LLToPDFConverter.exe") & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {.UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = _dir}
             Dim p = Process.Start(psi)
             strOutput = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
@@ -30,6 +30,17 @@ Namespace LLToPDFConverter
                 Assert.Equal({"Rechnung 4711Müller Bau", "Summe 399,00 €"}, pdf.GetPages().Select(Function(p) p.Text))
             End Using
             Assert.Equal(File.ReadAllText(strLL), File.ReadAllText(Path.Combine(_dir, "txt", "r.txt")))
+        End Sub
+
+        <Fact>
+        Public Sub BareOutputFileName_IsWrittenToTheWorkingFolder()
+            Dim strLL = Path.Combine(_dir, "rechnung.ll")
+            File.WriteAllText(strLL, "Rechnung 4711" & vbLf)
+            Dim strOut = ""
+
+            Assert.Equal(0, Run(strOut, "LLFilePath=" & strLL, "TextFilePath=r.txt"))
+
+            Assert.Equal(File.ReadAllText(strLL), File.ReadAllText(Path.Combine(_dir, "r.txt")))
         End Sub
 
         <Theory>
