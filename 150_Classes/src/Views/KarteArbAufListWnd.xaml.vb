@@ -175,9 +175,8 @@ Partial Public Class KarteArbAufListWnd
             Dim lisMapPinPoints As New List(Of MapPinPointSpecial)
             For Each objAdresse As AdresseKarteViewModel In pAdressen
 
-                ' Pins are only created when both latitude and longitude are greater than zero, so
-                ' an address at 0,0, west of Greenwich or south of the equator gets no pin at all.
-                If objAdresse.Location.Latitude > 0 And objAdresse.Location.Longitude > 0 Then
+                ' Pins are only created for a found location, so an address at 0,0 gets no pin at all.
+                If objAdresse.Location.Latitude <> 0 Or objAdresse.Location.Longitude <> 0 Then
 
                     Dim brushColor As Media.SolidColorBrush
                     Dim imgSource As Media.Imaging.BitmapImage
