@@ -9,7 +9,7 @@ using Xunit;
 namespace CS.Tests.CalvarioGAEB
 {
     /// <summary>
-    /// Job 2 of 023: GaebService.ConvertGaeb with quantity takeoffs gives a REB file whose takeoff rows continue after
+    /// GaebService.ConvertGaeb with quantity takeoffs gives a REB file whose takeoff rows continue after
     /// the last row address of the previous export.
     /// </summary>
     public class GaebServiceTests : IDisposable

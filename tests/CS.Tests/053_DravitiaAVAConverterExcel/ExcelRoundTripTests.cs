@@ -9,7 +9,7 @@ using static CS.Tests.DravitiaAVAIO.AvaJsonRoundTripTests;
 namespace CS.Tests.DravitiaAVAConverterExcel
 {
     /// <summary>
-    /// Job 4 of 053: AVA project (read from a REB file by 069) → Excel workbook → project.
+    /// AVA project (read from a REB file by 069) → Excel workbook → project.
     /// </summary>
     public class ExcelRoundTripTests
     {

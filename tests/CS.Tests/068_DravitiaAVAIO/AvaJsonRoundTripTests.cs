@@ -11,7 +11,7 @@ using static CS.Tests.DravitiaREB.RebProjectRoundTripTests;
 namespace CS.Tests.DravitiaAVAIO
 {
     /// <summary>
-    /// Job 4 of 068: AVA project (read from a REB file by 069) → JSON → project, same positions.
+    /// AVA project (read from a REB file by 069) → JSON → project, same positions.
     /// </summary>
     public class AvaJsonRoundTripTests
     {

@@ -9,7 +9,7 @@ using Xunit;
 namespace CS.Tests.DravitiaREB
 {
     /// <summary>
-    /// Job 3 of 069: a REB DA11 file → AVA project (046 formulas and address references) → REB file.
+    /// A REB DA11 file → AVA project (046 formulas and address references) → REB file.
     /// </summary>
     public class RebProjectRoundTripTests
     {

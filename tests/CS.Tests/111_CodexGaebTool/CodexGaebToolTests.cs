@@ -8,7 +8,7 @@ using Xunit;
 namespace CS.Tests.CodexGaebTool
 {
     /// <summary>
-    /// Job 1 of 111: the console program converts a REB DA11 file to X31 with takeoffs and prints the row addresses
+    /// The console program converts a REB DA11 file to X31 with takeoffs and prints the row addresses
     /// of the result, and a GAEB XML file with formatted group labels to an offer; its exit codes (1 success, 3 command
     /// line error).
     /// </summary>

@@ -62,7 +62,7 @@ namespace CS.Tests.GoogleMapsBemassung
             Assert.Single(repo.GetListByKundenNrBaustellenNr("10001", 3, ref err));
         }
 
-        // Job 7 as MainWindow joins it: the site's lines read on Loaded, the second click's pin line P1-P2 becomes a new
+        // As MainWindow joins it: the site's lines read on Loaded, the second click's pin line P1-P2 becomes a new
         // line, "Löschen" flags a stored one, "Übernehmen" saves the picture and the lines.
         [Fact]
         public void MeasuredLine_FromTwoPins_SavedWithThePicture()

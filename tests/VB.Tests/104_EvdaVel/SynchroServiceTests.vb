@@ -60,7 +60,7 @@ Namespace EvdaVel
         Private Shared ReadOnly NullDatum As New Date(1899, 12, 30)
 
         ''' <summary>
-        ''' Job 2 as the COM host runs it: every call that needs the app licence stops at the check (the customer has no
+        ''' As the COM host runs it: every call that needs the app licence stops at the check (the customer has no
         ''' transmit record here, so the checker refuses to start); nothing reaches the cloud or the synchro entries.
         ''' </summary>
         <Fact>
@@ -84,7 +84,7 @@ Namespace EvdaVel
         End Sub
 
         ''' <summary>
-        ''' Job 2 behind the licence check: the synchro entries as activation writes them, the synchronizers that
+        ''' Behind the licence check: the synchro entries as activation writes them, the synchronizers that
         ''' synchronisation runs (project, positions, work progress, both ways), then deactivation through the factory.
         ''' </summary>
         <Fact>
@@ -128,7 +128,7 @@ Namespace EvdaVel
         End Sub
 
         ''' <summary>
-        ''' Job 2's uploads behind the licence check, step by step as SynchroService runs them once the check has passed:
+        ''' The uploads behind the licence check, step by step as SynchroService runs them once the check has passed:
         ''' articles/services of a group, the views and the day planning (only plans of a project known to the cloud and
         ''' with an employee or a vehicle go up).
         ''' </summary>
