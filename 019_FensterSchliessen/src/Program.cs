@@ -22,7 +22,7 @@ namespace FensterSchliessen
                 int loopTo = Information.UBound(pCmdLineArgs, 1);
                 for (int pass = 0; pass <= loopTo; pass++)
                 {
-                    string strPairText = Conversions.ToString(pCmdLineArgs[pass]);
+                    string strPairText = pCmdLineArgs[pass];
                     int intIndex = strPairText.IndexOf("=");
                     // An argument without "=" becomes a name with an empty value, e.g. "Force"
                     // gives Force="".
@@ -44,7 +44,7 @@ namespace FensterSchliessen
 
                 AppSettings.Force = null;
                 if (dicPairs.TryGetValue("Force", out strValue))
-                    AppSettings.Force = Conversions.ToBoolean(string.Equals(strValue, "1"));
+                    AppSettings.Force = string.Equals(strValue, "1");
                 if (Information.IsNothing(AppSettings.Force))
                 {
                     Interaction.MsgBox("Parameter 'Force' fehlt.", MsgBoxStyle.Critical, "Parameter-Prüfung");
@@ -56,8 +56,7 @@ namespace FensterSchliessen
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                Interaction.MsgBox("Fehler: " + ex2.Message + " in Modul:Program.GetAppSettings()", MsgBoxStyle.Critical, "Fehlermeldung...");
+                Interaction.MsgBox("Fehler: " + ex.Message + " in Modul:Program.GetAppSettings()", MsgBoxStyle.Critical, "Fehlermeldung...");
                 ProjectData.ClearProjectError();
             }
 
@@ -95,8 +94,7 @@ namespace FensterSchliessen
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                Interaction.MsgBox("Fehler: " + ex2.Message + " in Modul:Program.Main()", MsgBoxStyle.Critical, "Fehlermeldung...");
+                Interaction.MsgBox("Fehler: " + ex.Message + " in Modul:Program.Main()", MsgBoxStyle.Critical, "Fehlermeldung...");
                 ProjectData.ClearProjectError();
             }
 

@@ -75,12 +75,11 @@ namespace FensterSchliessen.Common.Classes
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
                 // When exceptions are suppressed the result stays -1, or keeps the value already
                 // returned by a deeper retry.
                 if (pbolThrowException)
                 {
-                    throw new Exception(ex2.Message, ex2);
+                    throw new Exception(ex.Message, ex);
                 }
                 ProjectData.ClearProjectError();
             }
@@ -108,10 +107,9 @@ namespace FensterSchliessen.Common.Classes
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
                 if (pbolThrowException)
                 {
-                    throw new Exception(ex2.Message, ex2);
+                    throw new Exception(ex.Message, ex);
                 }
                 ProjectData.ClearProjectError();
             }
@@ -159,11 +157,10 @@ namespace FensterSchliessen.Common.Classes
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                strErrMsg = strErrMsg + "\r\nDetails:\r\n" + ex2.Message;
+                strErrMsg = strErrMsg + "\r\nDetails:\r\n" + ex.Message;
                 if (pbolThrowException)
                 {
-                    throw new Exception(strErrMsg, ex2);
+                    throw new Exception(strErrMsg, ex);
                 }
                 ProjectData.ClearProjectError();
             }
