@@ -26,8 +26,8 @@ namespace FensterSchliessen.Common.Classes
         /// </summary>
         public static bool CloseProcessMainWindows(string pstrProcessName, bool pbolThrowException)
         {
-            int num = CloseProcessMainWindows(pstrProcessName, pbolThrowException, 1);
-            return num == 0;
+            int intReturnCode = CloseProcessMainWindows(pstrProcessName, pbolThrowException, 1);
+            return intReturnCode == 0;
         }
 
         private static int CloseProcessMainWindows(string pstrProcessName, bool pbolThrowException, int pintRecursionDepth)
@@ -46,21 +46,21 @@ namespace FensterSchliessen.Common.Classes
                     return intReturnCode;
                 }
 
-                Process[] rcols = Process.GetProcessesByName(pstrProcessName);
+                Process[] rprocs = Process.GetProcessesByName(pstrProcessName);
                 // Success is only reported once no process with this name remains, so a window
                 // that closes but leaves its process running keeps the loop going.
-                if (rcols.Count() == 0)
+                if (rprocs.Count() == 0)
                 {
                     intReturnCode = 0;
                     return intReturnCode;
                 }
 
-                foreach (Process rcol in rcols)
+                foreach (Process rproc in rprocs)
                 {
                     // CloseMainWindow returns false when the process has no main window or the
                     // message could not be posted; one such process ends the whole attempt with
                     // -3.
-                    if (!rcol.CloseMainWindow())
+                    if (!rproc.CloseMainWindow())
                     {
                         intReturnCode = -3;
                         return intReturnCode;
@@ -93,13 +93,13 @@ namespace FensterSchliessen.Common.Classes
 
             try
             {
-                Process[] rcols = Process.GetProcessesByName(pstrProcessName);
+                Process[] rprocs = Process.GetProcessesByName(pstrProcessName);
 
-                foreach (Process rcol in rcols)
+                foreach (Process rproc in rprocs)
                 {
                     // Kill on a process that already exited throws, which stops the loop and
                     // leaves any remaining instances running.
-                    rcol.Kill();
+                    rproc.Kill();
                 }
 
                 bolSuccess = true;
