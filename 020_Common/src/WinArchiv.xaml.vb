@@ -95,8 +95,7 @@ Partial Public Class Main
             End Select
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -153,8 +152,7 @@ Partial Public Class Main
             End If
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         Finally
             Me.Cursor = Nothing
@@ -172,8 +170,7 @@ Partial Public Class Main
             End If
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -201,8 +198,7 @@ Partial Public Class Main
             End If
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -219,8 +215,7 @@ Partial Public Class Main
             e.Handled = True
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -298,8 +293,7 @@ Partial Public Class Main
             e.Handled = True
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -322,8 +316,7 @@ Partial Public Class Main
             Me.SetData("")
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -345,8 +338,7 @@ Partial Public Class Main
                                            "P" & PrjRepÜbersichtHelper.PrjRepNr))
 
         Catch ex As Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -368,8 +360,7 @@ Partial Public Class Main
                                            "R" & PrjRepÜbersichtHelper.PrjRepNr))
 
         Catch ex As Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -478,8 +469,7 @@ Partial Public Class Main
             End Select
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -491,8 +481,7 @@ Partial Public Class Main
             Me.WindowState = WindowState.Maximized
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -582,8 +571,7 @@ Partial Public Class Main
             Me.borContent.Child = _DokumentUserCtrl
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -618,8 +606,7 @@ Partial Public Class Main
             Me.borContent.Child = _BesuchUserCtrl
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -659,8 +646,7 @@ Partial Public Class Main
             Me.borContent.Child = _PhotoViewer
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         Finally
             ' The info panel is hidden in Finally, so it also disappears when loading fails.
             Me.InfoPanel(String.Empty, False)
@@ -693,8 +679,7 @@ Partial Public Class Main
             Me.borContent.Child = _BriefeUserCtrl
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -728,8 +713,7 @@ Partial Public Class Main
             Me.borContent.Child = _DokumentUserCtrl
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
 
         End Try
 
@@ -762,8 +746,7 @@ Partial Public Class Main
             Me.borContent.Child = _DokumentUserCtrl
 
         Catch ex As System.Exception
-            Dim oex As Exception = ex
-            Common.VB.Dialogs.CdMsgBox.ShowErr(oex, "", MessageBoxButton.OK)
+            Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
         End Try
 
     End Sub
