@@ -180,11 +180,11 @@ Partial Public Class Main
         Try
             Dim tvi As RadTreeViewItem = TryCast(sender, RadTreeViewItem)
             If Not IsNothing(tvi) Then
-                Dim tmp As String = CType(tvi.Tag, String)
+                Dim strGuid As String = CType(tvi.Tag, String)
                 ' The member is matched by comparing the Tag strings of the tree items, and the
                 ' first match wins. Tags therefore need to be unique across ArchivMembers.
-                Dim ArchivMember As ArchivMember = AppSettings.ArchivMembers.FirstOrDefault(Function(tvi2)
-                                                                                                Return tvi2.GUID = tmp
+                Dim ArchivMember As ArchivMember = AppSettings.ArchivMembers.FirstOrDefault(Function(member)
+                                                                                                Return member.GUID = strGuid
                                                                                             End Function)
 
                 ' The overview helper is updated before SetTreeViewData runs, so everything it
