@@ -277,45 +277,45 @@ Partial Public Class BereichSuche
         Static Adressen As New Dictionary(Of Int32, List(Of KundeAdresse))
 
         Try
-            Dim lst As New List(Of Integer)
+            Dim lstAdressArten As New List(Of Integer)
 
             If _BereichMaster = GlobalSettings.BereichMaster.Alle Then
-                lst.Add(GlobalSettings.BereichMaster.Kunde)
-                lst.Add(GlobalSettings.BereichMaster.Lieferant)
-                lst.Add(GlobalSettings.BereichMaster.Interessent)
-                lst.Add(GlobalSettings.BereichMaster.Architekt)
-                lst.Add(GlobalSettings.BereichMaster.Sonstige)
+                lstAdressArten.Add(GlobalSettings.BereichMaster.Kunde)
+                lstAdressArten.Add(GlobalSettings.BereichMaster.Lieferant)
+                lstAdressArten.Add(GlobalSettings.BereichMaster.Interessent)
+                lstAdressArten.Add(GlobalSettings.BereichMaster.Architekt)
+                lstAdressArten.Add(GlobalSettings.BereichMaster.Sonstige)
             Else
-                lst.Add(_BereichMaster)
+                lstAdressArten.Add(_BereichMaster)
             End If
 
-            Dim lst2 As New List(Of WinArchivData.KundeAdresse)
-            For Each AdressArt As Integer In lst
-                Dim lst3 As List(Of KundeAdresse) = Nothing
+            Dim lstAlleAdressen As New List(Of WinArchivData.KundeAdresse)
+            For Each AdressArt As Integer In lstAdressArten
+                Dim lstGruppenAdressen As List(Of KundeAdresse) = Nothing
 
-                If Adressen.TryGetValue(AdressArt, lst3) = False Then
+                If Adressen.TryGetValue(AdressArt, lstGruppenAdressen) = False Then
                     Dim Err As String = ""
 
                     ' Only single groups reach this call, because "Alle" was expanded above.
                     ' Convert would return an empty code for "Alle".
-                    lst3 = WinArchivData.ProjektData.GetDataKundenLieferantInteressentAdressen(Convert(AdressArt), Err, "")
+                    lstGruppenAdressen = WinArchivData.ProjektData.GetDataKundenLieferantInteressentAdressen(Convert(AdressArt), Err, "")
 
                     ' A load error or a missing list closes the whole dialog. Cancel keeps its
                     ' default True, so the caller sees a cancel.
-                    If (Not String.IsNullOrEmpty(Err)) Or (IsNothing(lst3)) Then
+                    If (Not String.IsNullOrEmpty(Err)) Or (IsNothing(lstGruppenAdressen)) Then
                         MessageBox.Show("Kundendaten konnten nicht geladen werden." & vbNewLine & "Fehler: " & Err, "Fehler beim Datenzugriff...", MessageBoxButton.OK, MessageBoxImage.Error)
                         Me.Close()
                         Exit Sub
                     End If
 
-                    Adressen(AdressArt) = lst3
+                    Adressen(AdressArt) = lstGruppenAdressen
                 End If
                 ' The results go into a fresh list each time, so the cached per-group lists are
                 ' never combined or changed in place.
-                lst2.AddRange(lst3)
+                lstAlleAdressen.AddRange(lstGruppenAdressen)
             Next
 
-            radgrdAdressen.ItemsSource = lst2
+            radgrdAdressen.ItemsSource = lstAlleAdressen
 
         Catch ex As Exception
             Call Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
