@@ -658,24 +658,24 @@ Public Class frmMain
     End Sub
 
     Private Sub AnruflisteGridEinAusblenden()
-        Dim intFormHeight As Double = 0
+        Dim dblFormHeight As Double = 0
         If _AppSettings.Einstellungen.AnruflisteAnzeigen Then
             ' With the grid shown, the stored height is applied first. The form is then grown to
             ' at least grid top plus login panel plus 150 DIPs so that some rows are visible.
-            intFormHeight = gridAnrufliste.Top + panAnmeldeInfo.Height + PixelHelper.PixelsToDipsY(150)
+            dblFormHeight = gridAnrufliste.Top + panAnmeldeInfo.Height + PixelHelper.PixelsToDipsY(150)
             Dim strFormWindow As String = _AppSettings.Einstellungen.FrmMain_Window
             If Not String.IsNullOrEmpty(strFormWindow) Then
                 Dim strValues() As String = strFormWindow.Split()
                 Me.Height = strValues(3)
             End If
-            If CInt(intFormHeight) > Me.Height Then
-                Me.Height = intFormHeight
+            If CInt(dblFormHeight) > Me.Height Then
+                Me.Height = dblFormHeight
             End If
             gridAnrufliste.Visible = True
         Else
             ' With the grid hidden, the form shrinks to grid top plus login panel plus 50 DIPs.
-            intFormHeight = gridAnrufliste.Top + panAnmeldeInfo.Height + PixelHelper.PixelsToDipsY(50)
-            Me.Height = intFormHeight
+            dblFormHeight = gridAnrufliste.Top + panAnmeldeInfo.Height + PixelHelper.PixelsToDipsY(50)
+            Me.Height = dblFormHeight
             gridAnrufliste.Visible = False
         End If
     End Sub
