@@ -101,9 +101,8 @@ Public Class ArtikelStammdaten
         Set(ByVal value As String)
             ' A Nothing value becomes "" before cutting, so the field never holds Nothing. Left
             ' keeps at most 15 characters and returns shorter strings unchanged. For example, a
-            ' 20-character input keeps characters 1 to 15. The 15 is a literal equal to
-            ' Alternativ_ArtikelnummerMaxLen, so the two must be changed together.
-            Dim newLeft = Left(If(value, ""), 15)
+            ' 20-character input keeps characters 1 to 15.
+            Dim newLeft = Left(If(value, ""), Alternativ_ArtikelnummerMaxLen)
             ' Comparing after truncation means that re-setting a long value whose first 15
             ' characters match the stored text raises no event. String.Equals is ordinal and
             ' case-sensitive, so "ab" replacing "AB" does raise one.
@@ -159,8 +158,7 @@ Public Class ArtikelStammdaten
             Return _AngelegtWer
         End Get
         Set(ByVal value As String)
-            ' The 50 here must stay equal to AngelegtWerMaxLen.
-            Dim newLeft = Left(If(value, ""), 50)
+            Dim newLeft = Left(If(value, ""), AngelegtWerMaxLen)
             If String.Equals(newLeft, _AngelegtWer) Then Return
             _AngelegtWer = newLeft
 
@@ -176,9 +174,8 @@ Public Class ArtikelStammdaten
             Return _ArtikelNr
         End Get
         Set(ByVal value As String)
-            ' The 20 here must stay equal to ArtikelNrMaxLen. For example, a 24-character article
-            ' number is stored as its first 20 characters.
-            Dim newLeft = Left(If(value, ""), 20)
+            ' For example, a 24-character article number is stored as its first 20 characters.
+            Dim newLeft = Left(If(value, ""), ArtikelNrMaxLen)
             If String.Equals(newLeft, _ArtikelNr) Then Return
             _ArtikelNr = newLeft
 
@@ -258,8 +255,7 @@ Public Class ArtikelStammdaten
             Return _EANNummer
         End Get
         Set(ByVal value As String)
-            ' The 20 here must stay equal to EANNummerMaxLen.
-            Dim newLeft = Left(If(value, ""), 20)
+            Dim newLeft = Left(If(value, ""), EANNummerMaxLen)
             If String.Equals(newLeft, _EANNummer) Then Return
             _EANNummer = newLeft
 
@@ -275,9 +271,8 @@ Public Class ArtikelStammdaten
             Return _EAN_Nummer
         End Get
         Set(ByVal value As String)
-            ' EAN_Nummer is a separate field from EANNummer, holding at most 3 characters. The 3
-            ' must stay equal to EAN_NummerMaxLen.
-            Dim newLeft = Left(If(value, ""), 3)
+            ' EAN_Nummer is a separate field from EANNummer, holding at most 3 characters.
+            Dim newLeft = Left(If(value, ""), EAN_NummerMaxLen)
             If String.Equals(newLeft, _EAN_Nummer) Then Return
             _EAN_Nummer = newLeft
 
@@ -311,8 +306,7 @@ Public Class ArtikelStammdaten
             Return _Erlöskonto
         End Get
         Set(ByVal value As String)
-            ' The 50 here must stay equal to ErlöskontoMaxLen.
-            Dim newLeft = Left(If(value, ""), 50)
+            Dim newLeft = Left(If(value, ""), ErlöskontoMaxLen)
             If String.Equals(newLeft, _Erlöskonto) Then Return
             _Erlöskonto = newLeft
 
@@ -328,9 +322,8 @@ Public Class ArtikelStammdaten
             Return _Erstellerkürzel
         End Get
         Set(ByVal value As String)
-            ' The 4 here must stay equal to ErstellerkürzelMaxLen. For example, a 6-character
-            ' input keeps characters 1 to 4.
-            Dim newLeft = Left(If(value, ""), 4)
+            ' For example, a 6-character input keeps characters 1 to 4.
+            Dim newLeft = Left(If(value, ""), ErstellerkürzelMaxLen)
             If String.Equals(newLeft, _Erstellerkürzel) Then Return
             _Erstellerkürzel = newLeft
 
@@ -374,8 +367,7 @@ Public Class ArtikelStammdaten
             Return _GeändertWer
         End Get
         Set(ByVal value As String)
-            ' The 50 here must stay equal to GeändertWerMaxLen.
-            Dim newLeft = Left(If(value, ""), 50)
+            Dim newLeft = Left(If(value, ""), GeändertWerMaxLen)
             If String.Equals(newLeft, _GeändertWer) Then Return
             _GeändertWer = newLeft
 
@@ -462,8 +454,7 @@ Public Class ArtikelStammdaten
             Return _Katalogseite
         End Get
         Set(ByVal value As String)
-            ' The 8 here must stay equal to KatalogseiteMaxLen.
-            Dim newLeft = Left(If(value, ""), 8)
+            Dim newLeft = Left(If(value, ""), KatalogseiteMaxLen)
             If String.Equals(newLeft, _Katalogseite) Then Return
             _Katalogseite = newLeft
 
@@ -606,7 +597,7 @@ Public Class ArtikelStammdaten
         Set(ByVal value As String)
             ' A one-character field. Any longer input keeps only its first character, and "" stays
             ' "".
-            Dim newLeft = Left(If(value, ""), 1)
+            Dim newLeft = Left(If(value, ""), LieferkennzeichenMaxLen)
             If String.Equals(newLeft, _Lieferkennzeichen) Then Return
             _Lieferkennzeichen = newLeft
 
@@ -622,9 +613,8 @@ Public Class ArtikelStammdaten
             Return _ListenPreis
         End Get
         Set(ByVal value As String)
-            ' ListenPreis is a one-character String, not a number. The 1 must stay equal to
-            ' ListenPreisMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            ' ListenPreis is a one-character String, not a number.
+            Dim newLeft = Left(If(value, ""), ListenPreisMaxLen)
             If String.Equals(newLeft, _ListenPreis) Then Return
             _ListenPreis = newLeft
 
@@ -668,8 +658,7 @@ Public Class ArtikelStammdaten
             Return _LVNr
         End Get
         Set(ByVal value As String)
-            ' The 3 here must stay equal to LVNrMaxLen.
-            Dim newLeft = Left(If(value, ""), 3)
+            Dim newLeft = Left(If(value, ""), LVNrMaxLen)
             If String.Equals(newLeft, _LVNr) Then Return
             _LVNr = newLeft
 
@@ -685,8 +674,7 @@ Public Class ArtikelStammdaten
             Return _MatchCode
         End Get
         Set(ByVal value As String)
-            ' The 15 here must stay equal to MatchCodeMaxLen.
-            Dim newLeft = Left(If(value, ""), 15)
+            Dim newLeft = Left(If(value, ""), MatchCodeMaxLen)
             If String.Equals(newLeft, _MatchCode) Then Return
             _MatchCode = newLeft
 
@@ -702,8 +690,7 @@ Public Class ArtikelStammdaten
             Return _Materialauflistung
         End Get
         Set(ByVal value As String)
-            ' The 1 here must stay equal to MaterialauflistungMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            Dim newLeft = Left(If(value, ""), MaterialauflistungMaxLen)
             If String.Equals(newLeft, _Materialauflistung) Then Return
             _Materialauflistung = newLeft
 
@@ -733,8 +720,7 @@ Public Class ArtikelStammdaten
             Return _Mengeneinheit
         End Get
         Set(ByVal value As String)
-            ' The 10 here must stay equal to MengeneinheitMaxLen.
-            Dim newLeft = Left(If(value, ""), 10)
+            Dim newLeft = Left(If(value, ""), MengeneinheitMaxLen)
             If String.Equals(newLeft, _Mengeneinheit) Then Return
             _Mengeneinheit = newLeft
 
@@ -764,8 +750,8 @@ Public Class ArtikelStammdaten
             Return _MWSt
         End Get
         Set(ByVal value As String)
-            ' A one-character String. The 1 must stay equal to MWStMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            ' A one-character String.
+            Dim newLeft = Left(If(value, ""), MWStMaxLen)
             If String.Equals(newLeft, _MWSt) Then Return
             _MWSt = newLeft
 
@@ -841,8 +827,7 @@ Public Class ArtikelStammdaten
             Return _Provision
         End Get
         Set(ByVal value As String)
-            ' The 1 here must stay equal to ProvisionMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            Dim newLeft = Left(If(value, ""), ProvisionMaxLen)
             If String.Equals(newLeft, _Provision) Then Return
             _Provision = newLeft
 
@@ -888,8 +873,7 @@ Public Class ArtikelStammdaten
             Return _Rabattgruppe
         End Get
         Set(ByVal value As String)
-            ' The 5 here must stay equal to RabattgruppeMaxLen.
-            Dim newLeft = Left(If(value, ""), 5)
+            Dim newLeft = Left(If(value, ""), RabattgruppeMaxLen)
             If String.Equals(newLeft, _Rabattgruppe) Then Return
             _Rabattgruppe = newLeft
 
@@ -1037,8 +1021,7 @@ Public Class ArtikelStammdaten
             Return _VerschnittBezeichnung
         End Get
         Set(ByVal value As String)
-            ' The 20 here must stay equal to VerschnittBezeichnungMaxLen.
-            Dim newLeft = Left(If(value, ""), 20)
+            Dim newLeft = Left(If(value, ""), VerschnittBezeichnungMaxLen)
             If String.Equals(newLeft, _VerschnittBezeichnung) Then Return
             _VerschnittBezeichnung = newLeft
 
@@ -1054,8 +1037,7 @@ Public Class ArtikelStammdaten
             Return _Verwaltung
         End Get
         Set(ByVal value As String)
-            ' The 1 here must stay equal to VerwaltungMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            Dim newLeft = Left(If(value, ""), VerwaltungMaxLen)
             If String.Equals(newLeft, _Verwaltung) Then Return
             _Verwaltung = newLeft
 
@@ -1071,8 +1053,7 @@ Public Class ArtikelStammdaten
             Return _DatanormSatzArt
         End Get
         Set(ByVal value As String)
-            ' The 1 here must stay equal to DatanormSatzArtMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            Dim newLeft = Left(If(value, ""), DatanormSatzArtMaxLen)
             If String.Equals(newLeft, _DatanormSatzArt) Then Return
             _DatanormSatzArt = newLeft
 
@@ -1088,8 +1069,7 @@ Public Class ArtikelStammdaten
             Return _Warengruppe
         End Get
         Set(ByVal value As String)
-            ' The 10 here must stay equal to WarengruppeMaxLen.
-            Dim newLeft = Left(If(value, ""), 10)
+            Dim newLeft = Left(If(value, ""), WarengruppeMaxLen)
             If String.Equals(newLeft, _Warengruppe) Then Return
             _Warengruppe = newLeft
 
@@ -1119,8 +1099,7 @@ Public Class ArtikelStammdaten
             Return _W_Gruppe
         End Get
         Set(ByVal value As String)
-            ' The 20 here must stay equal to W_GruppeMaxLen.
-            Dim newLeft = Left(If(value, ""), 20)
+            Dim newLeft = Left(If(value, ""), W_GruppeMaxLen)
             If String.Equals(newLeft, _W_Gruppe) Then Return
             _W_Gruppe = newLeft
 
@@ -1136,8 +1115,7 @@ Public Class ArtikelStammdaten
             Return _ZuAbKalkulation
         End Get
         Set(ByVal value As String)
-            ' The 1 here must stay equal to ZuAbKalkulationMaxLen.
-            Dim newLeft = Left(If(value, ""), 1)
+            Dim newLeft = Left(If(value, ""), ZuAbKalkulationMaxLen)
             If String.Equals(newLeft, _ZuAbKalkulation) Then Return
             _ZuAbKalkulation = newLeft
 
