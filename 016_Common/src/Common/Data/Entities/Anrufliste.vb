@@ -33,11 +33,6 @@ Public Class Anrufliste
         End Set
     End Property
 
-    ''' <summary>
-    ''' The setter below repeats 36 as a literal instead of using this constant, so both must be
-    ''' changed together. The same holds for every other MaxLen constant whose setter uses a
-    ''' literal.
-    ''' </summary>
     Public Const AnruflisteGUIDMaxLen As Integer = 36
     Public Const AnruflisteGUIDPropertyName As String = "AnruflisteGUID"
     Dim _AnruflisteGUID As String = ""
@@ -50,7 +45,7 @@ Public Class Anrufliste
             ' first 36, so a 40-character input stores only its first 36. Trimming happens before
             ' the comparison, so an input that differs only after character 36 counts as unchanged
             ' and raises nothing.
-            Dim temp = Left(If(value, ""), 36)
+            Dim temp = Left(If(value, ""), AnruflisteGUIDMaxLen)
             ' String.Equals compares ordinally, so a change in letter case alone counts as a
             ' change and raises the event.
             If String.Equals(temp, _AnruflisteGUID) Then
@@ -121,7 +116,7 @@ Public Class Anrufliste
             Return _BearbeitetVon
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 100)
+            Dim temp = Left(If(value, ""), BearbeitetVonMaxLen)
             If String.Equals(temp, _BearbeitetVon) Then
                 Return
             End If
@@ -131,7 +126,7 @@ Public Class Anrufliste
     End Property
 
     ''' <summary>
-    ''' This limit belongs to Benutzer below, whose setter trims to the same 50.
+    ''' This limit belongs to Benutzer below, whose setter trims to it.
     ''' </summary>
     Public Const BenutzerMaxLen As Integer = 50
     Public Const BenutzerNrRueckrufPropertyName As String = "BenutzerNrRueckruf"
@@ -173,7 +168,7 @@ Public Class Anrufliste
             Return _Benutzer
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 50)
+            Dim temp = Left(If(value, ""), BenutzerMaxLen)
             If String.Equals(temp, _Benutzer) Then
                 Return
             End If
@@ -190,7 +185,7 @@ Public Class Anrufliste
             Return _CallGUID
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 36)
+            Dim temp = Left(If(value, ""), CallGUIDMaxLen)
             If String.Equals(temp, _CallGUID) Then
                 Return
             End If
@@ -255,7 +250,7 @@ Public Class Anrufliste
             Return _ErstelltVon
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 100)
+            Dim temp = Left(If(value, ""), ErstelltVonMaxLen)
             If String.Equals(temp, _ErstelltVon) Then
                 Return
             End If
@@ -275,7 +270,7 @@ Public Class Anrufliste
             Return _KundenArt
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 1)
+            Dim temp = Left(If(value, ""), KundenArtMaxLen)
             If String.Equals(temp, _KundenArt) Then
                 Return
             End If
@@ -311,7 +306,7 @@ Public Class Anrufliste
             Return _KundenNr
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 7)
+            Dim temp = Left(If(value, ""), KundenNrMaxLen)
             If String.Equals(temp, _KundenNr) Then
                 Return
             End If
@@ -345,7 +340,7 @@ Public Class Anrufliste
             Return _ProjektNr
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 8)
+            Dim temp = Left(If(value, ""), ProjektNrMaxLen)
             If String.Equals(temp, _ProjektNr) Then
                 Return
             End If
@@ -378,7 +373,7 @@ Public Class Anrufliste
             Return _ReparaturNr
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 8)
+            Dim temp = Left(If(value, ""), ReparaturNrMaxLen)
             If String.Equals(temp, _ReparaturNr) Then
                 Return
             End If
@@ -395,7 +390,7 @@ Public Class Anrufliste
             Return _Status
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 50)
+            Dim temp = Left(If(value, ""), StatusMaxLen)
             If String.Equals(temp, _Status) Then
                 Return
             End If
@@ -413,7 +408,7 @@ Public Class Anrufliste
         End Get
         Set(ByVal value As String)
             ' A 25-character number keeps only its first 20 characters.
-            Dim temp = Left(If(value, ""), 20)
+            Dim temp = Left(If(value, ""), TelefonNummerMaxLen)
             If String.Equals(temp, _TelefonNummer) Then
                 Return
             End If
@@ -430,7 +425,7 @@ Public Class Anrufliste
             Return _TelNrBenutzer
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 20)
+            Dim temp = Left(If(value, ""), TelNrBenutzerMaxLen)
             If String.Equals(temp, _TelNrBenutzer) Then
                 Return
             End If
@@ -447,7 +442,7 @@ Public Class Anrufliste
             Return _Titel
         End Get
         Set(ByVal value As String)
-            Dim temp = Left(If(value, ""), 50)
+            Dim temp = Left(If(value, ""), TitelMaxLen)
             If String.Equals(temp, _Titel) Then
                 Return
             End If
