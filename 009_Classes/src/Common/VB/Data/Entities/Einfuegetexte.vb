@@ -58,9 +58,7 @@ Namespace Common.VB.Data.Entities
 				Return _DatanormSatzArt
 			End Get
 			Set(value As String)
-				' The length here is the literal 1, not DatanormSatzArtMaxLen, so changing that
-				' constant does not change this setter.
-				Dim strValue As String = Left(If(value, ""), 1)
+				Dim strValue As String = Left(If(value, ""), DatanormSatzArtMaxLen)
 				If Not String.Equals(strValue, _DatanormSatzArt) Then
 					_DatanormSatzArt = strValue
 					OnPropertyChanged(DatanormSatzArtPropertyName)
@@ -171,9 +169,7 @@ Namespace Common.VB.Data.Entities
 				Return _LieferantNr
 			End Get
 			Set(value As String)
-				' This uses the literal 7, not LieferantNrMaxLen, so that constant does not govern
-				' this setter.
-				Dim strValue As String = Left(If(value, ""), 7)
+				Dim strValue As String = Left(If(value, ""), LieferantNrMaxLen)
 				If Not String.Equals(strValue, _LieferantNr) Then
 					_LieferantNr = strValue
 					OnPropertyChanged(LieferantNrPropertyName)
