@@ -117,19 +117,19 @@ Class OeNormImpExp
 
 
         Select Case pMwmOnrmXmlPos.wType
-            Case 1
+            Case MWMONRMXML_TYP_LV
                 ' ONORM_TYPE_LV
-            Case 2
+            Case MWMONRMXML_TYP_HG
                 enumPositionArt = Classes.DataClasses.Projek_Position2.EnumPositionArt.POSITION_GEWERK
-            Case 3
+            Case MWMONRMXML_TYP_OG
                 enumPositionArt = Classes.DataClasses.Projek_Position2.EnumPositionArt.POSITION_LOS
-            Case 4
+            Case MWMONRMXML_TYP_LG
                 enumPositionArt = Classes.DataClasses.Projek_Position2.EnumPositionArt.POSITION_TITEL
-            Case 5
+            Case MWMONRMXML_TYP_ULG
                 enumPositionArt = Classes.DataClasses.Projek_Position2.EnumPositionArt.POSITION_KURZTEXT
-            Case 7
+            Case MWMONRMXML_TYP_GRUNDTEXT
                 ' ONORM_TYPE_GRTXT
-            Case 6, 8, 9
+            Case MWMONRMXML_TYP_UNGETEILTEPOS, MWMONRMXML_TYP_FOLGEPOS, MWMONRMXML_TYP_POS
                 ' For types 6, 8 and 9, wPosArt 0 gives a standard position and any other value
                 ' gives a calculation position.
                 enumPositionArt = If(pMwmOnrmXmlPos.wPosArt = 0, Classes.DataClasses.Projek_Position2.EnumPositionArt.POSITION_STANDARD, Classes.DataClasses.Projek_Position2.EnumPositionArt.POSITION_KALKULATION)
@@ -278,23 +278,23 @@ Class OeNormImpExp
         Dim rvStrOenormTyp As String
 
         Select Case pintXMLPosTyp
-            Case 1
+            Case MWMONRMXML_TYP_LV
                 rvStrOenormTyp = "LV"
-            Case 2
+            Case MWMONRMXML_TYP_HG
                 rvStrOenormTyp = "HG"
-            Case 3
+            Case MWMONRMXML_TYP_OG
                 rvStrOenormTyp = "OG"
-            Case 4
+            Case MWMONRMXML_TYP_LG
                 rvStrOenormTyp = "LG"
-            Case 5
+            Case MWMONRMXML_TYP_ULG
                 rvStrOenormTyp = "ULG"
-            Case 6
+            Case MWMONRMXML_TYP_UNGETEILTEPOS
                 rvStrOenormTyp = "UNGETEILTEPOS"
-            Case 7
+            Case MWMONRMXML_TYP_GRUNDTEXT
                 rvStrOenormTyp = "GRUNDTEXT"
-            Case 8
+            Case MWMONRMXML_TYP_FOLGEPOS
                 rvStrOenormTyp = "FOLGEPOS"
-            Case 9
+            Case MWMONRMXML_TYP_POS
                 rvStrOenormTyp = "POS"
             Case Else
                 rvStrOenormTyp = "NICHT_DEF"
@@ -310,15 +310,15 @@ Class OeNormImpExp
         Dim rvStrOenormTyp As String
 
         Select Case pintXMLPosArt
-            Case 0
+            Case MWMONRMXML_POSART_NOTDEFINED
                 rvStrOenormTyp = "NOTDEFINED"
-            Case 1
+            Case MWMONRMXML_POSART_NORMAL
                 rvStrOenormTyp = "NORMAL"
-            Case 2
+            Case MWMONRMXML_POSART_NORMAL_VARIANTE
                 rvStrOenormTyp = "NORMAL_VARIANTE"
-            Case 3
+            Case MWMONRMXML_POSART_WAHL
                 rvStrOenormTyp = "WAHL"
-            Case 4
+            Case MWMONRMXML_POSART_EVENTUAL
                 rvStrOenormTyp = "EVENTUAL"
             Case Else
                 rvStrOenormTyp = "NICHT_DEF"
@@ -511,15 +511,15 @@ Class OeNormXMLPos
         Get
             Dim objPos As MwmOnrmXml.MwmOnrmXmlPosition = Me.Pos
 
-            Return objPos.wType = 1 Or
-                objPos.wType = 2 Or
-                objPos.wType = 3 Or
-                objPos.wType = 4 Or
-                objPos.wType = 5 Or
-                objPos.wType = 7 Or
-                (objPos.wType = 6 And ((objPos.wPosArt <> 0) = True)) Or
-                (objPos.wType = 8 And ((objPos.wPosArt <> 0) = True)) Or
-                (objPos.wType = 9 And ((objPos.wPosArt <> 0) = True))
+            Return objPos.wType = MWMONRMXML_TYP_LV Or
+                objPos.wType = MWMONRMXML_TYP_HG Or
+                objPos.wType = MWMONRMXML_TYP_OG Or
+                objPos.wType = MWMONRMXML_TYP_LG Or
+                objPos.wType = MWMONRMXML_TYP_ULG Or
+                objPos.wType = MWMONRMXML_TYP_GRUNDTEXT Or
+                (objPos.wType = MWMONRMXML_TYP_UNGETEILTEPOS And ((objPos.wPosArt <> 0) = True)) Or
+                (objPos.wType = MWMONRMXML_TYP_FOLGEPOS And ((objPos.wPosArt <> 0) = True)) Or
+                (objPos.wType = MWMONRMXML_TYP_POS And ((objPos.wPosArt <> 0) = True))
         End Get
     End Property
 
@@ -631,13 +631,13 @@ Class OeNormXMLPos
         Dim rvGrundTextPos As OeNormXMLPos = Nothing
         Dim objCurrentPos As OeNormXMLPos = Me
 
-        Do While IsNothing(objCurrentPos) = False AndAlso objCurrentPos.Pos.wType = 8
+        Do While IsNothing(objCurrentPos) = False AndAlso objCurrentPos.Pos.wType = MWMONRMXML_TYP_FOLGEPOS
             objCurrentPos = objCurrentPos.Prev
         Loop
 
         If IsNothing(objCurrentPos) Then Return Nothing
 
-        If objCurrentPos.Pos.wType = 7 Then
+        If objCurrentPos.Pos.wType = MWMONRMXML_TYP_GRUNDTEXT Then
             ' Grundtext
             rvGrundTextPos = objCurrentPos
         End If
