@@ -43,11 +43,11 @@ Public Class PhotoViewerViewModel
         Get
             ' Page 2 with 60 photos gives 25 * 2 + 1 = 51, and 51 + 24 = 75 is capped to the
             ' total, so the result reads "51 bis 60 (insgesamt: 60)".
-            Dim Au As Integer = NumPhotosPerPage * PageIndex + 1
+            Dim Von As Integer = NumPhotosPerPage * PageIndex + 1
             Dim Gesamt As Integer = PhotosSorted.Count
-            Dim Bis As Integer = Au + NumPhotosPerPage - 1
+            Dim Bis As Integer = Von + NumPhotosPerPage - 1
             If Bis > Gesamt Then Bis = Gesamt
-            Return " Bildbereich " & Au.ToString & " bis " & Bis.ToString & " (insgesamt: " & Gesamt.ToString & ")"
+            Return " Bildbereich " & Von.ToString & " bis " & Bis.ToString & " (insgesamt: " & Gesamt.ToString & ")"
         End Get
     End Property
 
