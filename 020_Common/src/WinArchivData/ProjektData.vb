@@ -238,11 +238,11 @@ Public Class ProjektData
             ' The number has a type letter followed by the number: "K1234" gives type "K" and
             ' number "1234". The number part stays a string.
             Dim strKundIntLieferA As String = Left(pstrKundenNr, 1)
-            Dim intKundNr As String = Mid(pstrKundenNr, 2)
+            Dim strKundNr As String = Mid(pstrKundenNr, 2)
             ' Only a leading "R" marks a repair. Any other prefix is treated as a project number
             ' after its first character is dropped.
             Dim bolIstReparatur As Boolean = (Left(pstrPrjRepNr, 1) = "R")
-            Dim intPrjRepNr As String = Mid(pstrPrjRepNr, 2)
+            Dim strPrjRepNr As String = Mid(pstrPrjRepNr, 2)
             Dim lisRes As IEnumerable(Of Anrufliste)
             Dim da As New AnruflisteRepository(AppSettings.DataAccess)
 
@@ -250,12 +250,12 @@ Public Class ProjektData
             ' those linked to neither a project nor a repair are kept, in memory.
             If String.IsNullOrEmpty(pstrPrjRepNr) Then
                 ' select where ProjektNr/ReparaturNr=NULL
-                lisRes = da.GetListByKundenNr(intKundNr, strKundIntLieferA, prefstrErrorText, 0) _
+                lisRes = da.GetListByKundenNr(strKundNr, strKundIntLieferA, prefstrErrorText, 0) _
                     .Where(Function(al) String.IsNullOrEmpty(al.ProjektNr) And String.IsNullOrEmpty(al.ReparaturNr))
             ElseIf bolIstReparatur Then
-                lisRes = da.GetListByReparaturNr(intPrjRepNr, prefstrErrorText, 0)
+                lisRes = da.GetListByReparaturNr(strPrjRepNr, prefstrErrorText, 0)
             Else
-                lisRes = da.GetListByProjektNr(intPrjRepNr, prefstrErrorText, 0)
+                lisRes = da.GetListByProjektNr(strPrjRepNr, prefstrErrorText, 0)
             End If
 
             ' This check must follow the repository call, because the repository reports errors
@@ -454,7 +454,7 @@ Public Class ProjektData
             If Not String.IsNullOrEmpty(pstrKundenNr) Then
                 ' look in Notizen (what is the comment for this image)
                 Dim strTyp As String = Left(pstrKundenNr, 1)
-                Dim intKundNr As String = Mid(pstrKundenNr, 2)
+                Dim strKundNr As String = Mid(pstrKundenNr, 2)
                 Dim strDbName As String = ""
                 Select Case strTyp
                     Case "K" : strDbName = "SKunde"
@@ -466,7 +466,7 @@ Public Class ProjektData
                 strSql = "select * from " + AppSettings.DataAccess.GetTableName(strDbName, "Bilder") + " where KundenNr=@KundenNr and Notizen"
                 strSql += " like @Notizen"
 
-                dic.Add("KundenNr", intKundNr)
+                dic.Add("KundenNr", strKundNr)
                 ' The search text matches anywhere in the note. An empty search text matches every
                 ' non-NULL note.
                 dic.Add("Notizen", "%" + pstrSearchSubString + "%")
