@@ -114,7 +114,7 @@ Module Program
                             .DBType = Common.VB.Classes.DataAccess.EnumDBType.JET
                     End Select
                 End If
-                If .DBType = 0 Then
+                If .DBType = Common.VB.Classes.DataAccess.EnumDBType.Undefined Then
                     ' Kein DBType vorhanden
                     Common.VB.Dialogs.CdMsgBox.ShowMsg("Parameter 'DBType' fehlt.",
                                                        "Parameter-Prüfung",
