@@ -766,9 +766,9 @@ Public Class SQLDBInterface
                             If intNummer > 0 Then
                                 Dim intTyp As Integer = 0
                                 If intNummer >= Fahrzeuge_Index_Min AndAlso intNummer <= Fahrzeuge_Index_Max Then
-                                    intTyp = 1
+                                    intTyp = ResourceTyp.Fahrzeug
                                 ElseIf intNummer >= Maschinen_Index_Min AndAlso intNummer <= Maschinen_Index_Max Then
-                                    intTyp = 2
+                                    intTyp = ResourceTyp.Maschine
                                 End If
                                 Dim strSQL2 As String = $"insert into Plan_Projektdaten (GUID, PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, BZPGUID, Reparatur) values ('{Guid.NewGuid.ToString}', @PrjNr, '{BPDatum.ToString("dd.MM.yyyy")}', {intNummer.ToString}, '', 3, 'false', 'false', 'true', 'true', {intTyp.ToString}, '{BPGUID}', '{If(DBCast.CBool(dsBPPrj.Tables(0).Rows(r).Item("Reparatur")) = True, "true", "false")}')"
                                 Dim comm2 As New SqlCommand(strSQL2, connMitarbeiter)
