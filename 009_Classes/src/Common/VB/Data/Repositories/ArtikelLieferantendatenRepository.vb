@@ -358,8 +358,7 @@ Namespace Common.VB.Data.Repositories
 		End Function
 
 		Public Function GetList(ByRef prefstrErrMsg As String) As List(Of ArtikelLieferantendaten)
-			Dim lstEntities As List(Of ArtikelLieferantendaten) = GetList("", Nothing, prefstrErrMsg)
-			Return lstEntities
+			Return GetList("", Nothing, prefstrErrMsg)
 		End Function
 
 		Public Sub Insert(pEntity As ArtikelLieferantendaten, ByRef prefstrErrMsg As String)

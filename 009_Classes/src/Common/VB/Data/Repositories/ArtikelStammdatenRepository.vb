@@ -843,8 +843,7 @@ Namespace Common.VB.Data.Repositories
         ''' Returns every row of the table, with the columns allowed by PropertiesFilter.
         ''' </summary>
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of ArtikelStammdaten)
-            Dim lstRetVal As List(Of ArtikelStammdaten) = GetList("", Nothing, prefstrErrMsg)
-            Return lstRetVal
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         ''' <summary>

@@ -241,8 +241,7 @@ Namespace Common.VB.Data.Repositories
         End Function
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.Einfuegetexte)
-            Dim listToReturn = GetList(String.Empty, Nothing, prefstrErrMsg)
-            Return listToReturn
+            Return GetList(String.Empty, Nothing, prefstrErrMsg)
         End Function
         Public Sub Insert(pEntity As Entities.Einfuegetexte, ByRef prefstrErrMsg As String)
             prefstrErrMsg = ""

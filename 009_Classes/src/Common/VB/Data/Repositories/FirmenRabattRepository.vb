@@ -201,8 +201,7 @@ Namespace Common.VB.Data.Repositories
             Return listToReturn
         End Function
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.FirmenRabatt)
-            Dim listToReturn = GetList(String.Empty, Nothing, prefstrErrMsg)
-            Return listToReturn
+            Return GetList(String.Empty, Nothing, prefstrErrMsg)
         End Function
         Public Sub Insert(pEntity As Entities.FirmenRabatt, ByRef prefstrErrMsg As String)
             prefstrErrMsg = ""
