@@ -184,8 +184,7 @@ Public Class AufmassPosViewModel
 
 #Region "Methods"
     Public Function DeleteFromDB(ByVal pDA As DataAccess) As Boolean
-        Dim bolReturn As Boolean = Me.Projek_AufmassPosition.DeleteFromDB(pDA, Me.ProjektPosViewModel.MainWindowViewModel.ProjekDBName)
-        Return bolReturn
+        Return Me.Projek_AufmassPosition.DeleteFromDB(pDA, Me.ProjektPosViewModel.MainWindowViewModel.ProjekDBName)
     End Function
 
     ''' <summary>

@@ -109,8 +109,7 @@ Public Class AufmassViewModel
     ''' AufmassPosViewModel.InsertToDB calls this while the sheet's RecordNr is not yet positive.
     ''' </summary>
     Public Function InsertToDB(ByVal pDA As DataAccess) As Boolean
-        Dim bolReturn As Boolean = Me.Projek_Aufmass.InsertToDB(pDA, Me.MainWindowViewModel.ProjekDBName)
-        Return bolReturn
+        Return Me.Projek_Aufmass.InsertToDB(pDA, Me.MainWindowViewModel.ProjekDBName)
     End Function
 
     Private Sub OnPropertyChanged(ByVal pstrPropertyName As String)

@@ -78,8 +78,7 @@ Namespace Classes.ViewModels
                 ' The sum is rounded to MainWindowViewModel.Nachkommastellen with halves going
                 ' away from zero, so with 2 places 0.125 becomes 0.13, not 0.12. The value is
                 ' never stored; bindings learn of changes only through the handlers below.
-                Dim dblReturnValue As Double = Math.Round(GetAufmassPosMengenSumme, MainWindowViewModel.Nachkommastellen, MidpointRounding.AwayFromZero)
-                Return dblReturnValue
+                Return Math.Round(GetAufmassPosMengenSumme, MainWindowViewModel.Nachkommastellen, MidpointRounding.AwayFromZero)
             End Get
         End Property
 
