@@ -147,8 +147,7 @@ Public Module AlvaRiaModel
         ' The export and import paths continue counting from this step.
         Progress.CurrentStep = 2
         Dim cTabellenFabrik = New Classes.TabellenFabrik(AppSettings.DataAccess, AppSettings.KundenNrNachSachkonto, AppSettings.KundenNrVon, AppSettings.KundenNrBis, AppSettings.Datum_von, AppSettings.Datum_bis, AppSettings.BezeichnungBuchungsstapel, AppSettings.Kostenstelle1, AppSettings.Kostenstelle2, AppSettings.Buchungstext, AppSettings.ZahlungExportieren, AppSettings.GutschriftExportieren, AppSettings.ZahlungKontoGegenkontoTauschen, AppSettings.RechGutschriftKontoGegenkontoTauschen, AppSettings.BeiSchlussRechnungNurRestbetrag, AppSettings.GegenkontoStattLieferantenNr, AppSettings.StandardBankkonto, AppSettings.KundenNrSachkontoAuffuellen, AppSettings.BuchungstypUebergabe, AppSettings.NurGeänderteAdressenAusgeben, AppSettings.LetztesExportDatum, AppSettings.MitBelegen, AppSettings.Festschreibung)
-        Dim TABELLE = cTabellenFabrik.TabelleErstellen(AppSettings.Tabelle, AppSettings.AdressArt)
-        Return TABELLE
+        Return cTabellenFabrik.TabelleErstellen(AppSettings.Tabelle, AppSettings.AdressArt)
     End Function
 
     Public Function ExecuteExport() As AlvaRiaResult
