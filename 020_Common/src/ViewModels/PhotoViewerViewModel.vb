@@ -128,8 +128,7 @@ Public Class PhotoViewerViewModel
             Me.PhotosQCV.Refresh()
             If Not IsNothing(Me.PhotosQCV.Groups) AndAlso Me.PhotosQCV.Groups.Count > 0 Then
                 Dim groups = Me.PhotosQCV.Groups.OfType(Of QueryableCollectionViewGroup)().ToList
-                Dim docuInfos As List(Of DocuInfo) = groups.SelectMany(Function(g) g.Items.OfType(Of DocuInfo)()).ToList
-                Return docuInfos
+                Return groups.SelectMany(Function(g) g.Items.OfType(Of DocuInfo)()).ToList
             Else
                 Return PhotosQCV.OfType(Of DocuInfo)().ToList
             End If
