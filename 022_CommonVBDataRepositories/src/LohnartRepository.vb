@@ -384,8 +384,7 @@ Public Class LohnartRepository
 
   Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Lohnart)
     ' No extra clause and no parameters, so this returns every row.
-    Dim lst = Me.GetList("", Nothing, prefstrErrMsg)
-    Return lst
+    Return Me.GetList("", Nothing, prefstrErrMsg)
   End Function
 
   Public Sub Insert(pEntity As Lohnart, ByRef prefstrErrMsg As String)

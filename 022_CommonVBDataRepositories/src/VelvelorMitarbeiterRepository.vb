@@ -766,8 +766,7 @@ Public Class VelvelorMitarbeiterRepository
 	Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Mitarbeiter)
 		' Passing no WHERE text and no parameters loads every row. It uses the current filter
 		' for the columns.
-		Dim lstEntities As List(Of Mitarbeiter) = Me.GetList("", Nothing, prefstrErrMsg)
-		Return lstEntities
+		Return Me.GetList("", Nothing, prefstrErrMsg)
 	End Function
 
 	''' <summary>

@@ -365,8 +365,7 @@ Public Class XVelvelorGlobalSichtRepository
 
 	Public Function GetList(ByRef prefstrErrMsg As String) As List(Of XVelvelorGlobalSicht)
 		' Passing Nothing as parameters with no extra SQL selects every row.
-		Dim lobjResult As List(Of XVelvelorGlobalSicht) = GetList("", Nothing, prefstrErrMsg)
-		Return lobjResult
+		Return GetList("", Nothing, prefstrErrMsg)
 	End Function
 
 	Public Sub Insert(pEntity As XVelvelorGlobalSicht, ByRef prefstrErrMsg As String)
