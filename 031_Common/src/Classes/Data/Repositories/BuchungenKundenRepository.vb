@@ -373,8 +373,7 @@ Namespace Classes.Data.Repositories
         ''' No where clause and no parameters, so every row of the table is returned.
         ''' </summary>
         Public Function GetList(ByRef prefstrErrMsg As String) As Generic.List(Of Entities.BuchungenKunden)
-            Dim result As Generic.List(Of Entities.BuchungenKunden) = GetList("", Nothing, prefstrErrMsg)
-            Return result
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
         ''' <summary>
         ''' Finds bookings of one Buchungsart for a customer, project and invoice number.

@@ -451,8 +451,7 @@ Public Class VelvelorPasswdRepository
         Return result
     End Function
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Data.Entities.VelvelorPasswd)
-        Dim result As List(Of Data.Entities.VelvelorPasswd) = GetList("", Nothing, prefstrErrMsg)
-        Return result
+        Return GetList("", Nothing, prefstrErrMsg)
     End Function
 
     Public Sub Insert(ByVal pEntity As Data.Entities.VelvelorPasswd, ByRef prefstrErrMsg As String)
