@@ -136,10 +136,10 @@ Partial Public Class AuslagernMulti
         If IsNothing(radacbFilterProjekt.SelectedItem) AndAlso Not IsNothing(selMitarbeiter) AndAlso Me.raddtpAusgabe.SelectedDate.HasValue Then
             Dim MitarbeiterNr As String = selMitarbeiter.Nummer
 
-            Dim tmp = Classes.ProjektData.GetDataBezügeMitarbeiterWinPlaner(MitarbeiterNr, Me.raddtpAusgabe.SelectedDate.Value)
-            If Not IsNothing(tmp) Then
+            Dim PlanPrjNr = Classes.ProjektData.GetDataBezügeMitarbeiterWinPlaner(MitarbeiterNr, Me.raddtpAusgabe.SelectedDate.Value)
+            If Not IsNothing(PlanPrjNr) Then
                 ' If the planned project number is not in the loaded list, nothing is proposed.
-                Dim selProjekt As Projekt = Classes.ProjektData.Projekte.Find(Function(fc) fc.PrjNr = tmp)
+                Dim selProjekt As Projekt = Classes.ProjektData.Projekte.Find(Function(fc) fc.PrjNr = PlanPrjNr)
 
                 If Not IsNothing(selProjekt) Then
                     Dim display As String = "Mitarbeiter: " & selMitarbeiter.Name1 & " wurde im WinPlaner am " & Me.raddtpAusgabe.SelectedDate.Value.ToString("dd.MM.yy") & " das Projekt: " & selProjekt.PrjNr

@@ -12,9 +12,9 @@ Public Class NoWorkSlotGeräte
     ''' Overridden so a copy keeps the NoWorkSlotGeräte type instead of becoming a plain Slot.
     ''' </summary>
     Public Overrides Function Copy() As Slot
-        Dim copy__1 As New NoWorkSlotGeräte(Start, [End])
-        copy__1.CopyFrom(Me)
-        Return copy__1
+        Dim slotCopy As New NoWorkSlotGeräte(Start, [End])
+        slotCopy.CopyFrom(Me)
+        Return slotCopy
     End Function
 
 End Class
