@@ -131,8 +131,7 @@ Public Class GeräteVerwaltung
             Return _PrjNr
         End Get
         Set(ByVal value As String)
-            ' The literal 8 equals PrjNrMaxLen, so the two must stay in step.
-            Dim new_PrjNr = Left(If(value, ""), 8)
+            Dim new_PrjNr = Left(If(value, ""), PrjNrMaxLen)
             If String.Equals(new_PrjNr, _PrjNr) Then Return
             _PrjNr = new_PrjNr
             OnPropertyChanged(PrjNrPropertyName)

@@ -30,9 +30,8 @@ Public Class Mitarbeiter
             Return _Nummer
         End Get
         Set(ByVal value As String)
-            ' The literal 4 equals NummerMaxLen, so the two must stay in step. For example,
-            ' "12345" is stored as "1234".
-            Dim new_Nummer = Left(If(value, ""), 4)
+            ' For example, "12345" is stored as "1234".
+            Dim new_Nummer = Left(If(value, ""), NummerMaxLen)
             If String.Equals(new_Nummer, _Nummer) Then Return
             _Nummer = new_Nummer
             OnPropertyChanged(NummerPropertyName)
