@@ -185,7 +185,7 @@ Namespace Common.VB.Data.Entities
                 Return _Abteilung1
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, Abteilung1MaxLen)
                 If Not String.Equals(effectiveValue, _Abteilung1) Then
                     _Abteilung1 = effectiveValue
                     OnPropertyChanged(Abteilung1PropertyName)
@@ -198,7 +198,7 @@ Namespace Common.VB.Data.Entities
                 Return _Abteilung2
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, Abteilung2MaxLen)
                 If Not String.Equals(effectiveValue, _Abteilung2) Then
                     _Abteilung2 = effectiveValue
                     OnPropertyChanged(Abteilung2PropertyName)
@@ -211,7 +211,7 @@ Namespace Common.VB.Data.Entities
                 Return _Abteilung3
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, Abteilung3MaxLen)
                 If Not String.Equals(effectiveValue, _Abteilung3) Then
                     _Abteilung3 = effectiveValue
                     OnPropertyChanged(Abteilung3PropertyName)
@@ -236,7 +236,7 @@ Namespace Common.VB.Data.Entities
                 Return _AngelegtWann
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 10)
+                Dim effectiveValue As String = Left(value, AngelegtWannMaxLen)
                 If Not String.Equals(effectiveValue, _AngelegtWann) Then
                     _AngelegtWann = effectiveValue
                     OnPropertyChanged(AngelegtWannPropertyName)
@@ -249,7 +249,7 @@ Namespace Common.VB.Data.Entities
                 Return _AngelegtWer
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, AngelegtWerMaxLen)
                 If Not String.Equals(effectiveValue, _AngelegtWer) Then
                     _AngelegtWer = effectiveValue
                     OnPropertyChanged(AngelegtWerPropertyName)
@@ -682,7 +682,7 @@ Namespace Common.VB.Data.Entities
                 Return _eMail
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, eMailMaxLen)
                 If Not String.Equals(effectiveValue, _eMail) Then
                     _eMail = effectiveValue
                     OnPropertyChanged(eMailPropertyName)
@@ -695,7 +695,7 @@ Namespace Common.VB.Data.Entities
                 Return _Fax
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, FaxMaxLen)
                 If Not String.Equals(effectiveValue, _Fax) Then
                     _Fax = effectiveValue
                     OnPropertyChanged(FaxPropertyName)
@@ -708,7 +708,7 @@ Namespace Common.VB.Data.Entities
                 Return _FIBUKonto
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 10)
+                Dim effectiveValue As String = Left(value, FIBUKontoMaxLen)
                 If Not String.Equals(effectiveValue, _FIBUKonto) Then
                     _FIBUKonto = effectiveValue
                     OnPropertyChanged(FIBUKontoPropertyName)
@@ -745,7 +745,7 @@ Namespace Common.VB.Data.Entities
                 Return _GeändertWann
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 10)
+                Dim effectiveValue As String = Left(value, GeändertWannMaxLen)
                 If Not String.Equals(effectiveValue, _GeändertWann) Then
                     _GeändertWann = effectiveValue
                     OnPropertyChanged(GeändertWannPropertyName)
@@ -758,7 +758,7 @@ Namespace Common.VB.Data.Entities
                 Return _GeändertWer
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, GeändertWerMaxLen)
                 If Not String.Equals(effectiveValue, _GeändertWer) Then
                     _GeändertWer = effectiveValue
                     OnPropertyChanged(GeändertWerPropertyName)
@@ -771,7 +771,7 @@ Namespace Common.VB.Data.Entities
                 Return _Handy
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, HandyMaxLen)
                 If Not String.Equals(effectiveValue, _Handy) Then
                     _Handy = effectiveValue
                     OnPropertyChanged(HandyPropertyName)
@@ -784,7 +784,7 @@ Namespace Common.VB.Data.Entities
                 Return _Homepage
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, HomepageMaxLen)
                 If Not String.Equals(effectiveValue, _Homepage) Then
                     _Homepage = effectiveValue
                     OnPropertyChanged(HomepagePropertyName)
@@ -809,7 +809,7 @@ Namespace Common.VB.Data.Entities
                 Return _Kurzzeichen
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 10)
+                Dim effectiveValue As String = Left(value, KurzzeichenMaxLen)
                 If Not String.Equals(effectiveValue, _Kurzzeichen) Then
                     _Kurzzeichen = effectiveValue
                     OnPropertyChanged(KurzzeichenPropertyName)
@@ -859,7 +859,7 @@ Namespace Common.VB.Data.Entities
                 Return _MitarbeiterNr
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 4)
+                Dim effectiveValue As String = Left(value, MitarbeiterNrMaxLen)
                 If Not String.Equals(effectiveValue, _MitarbeiterNr) Then
                     _MitarbeiterNr = effectiveValue
                     OnPropertyChanged(MitarbeiterNrPropertyName)
@@ -872,7 +872,7 @@ Namespace Common.VB.Data.Entities
                 Return _Name
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, NameMaxLen)
                 If Not String.Equals(effectiveValue, _Name) Then
                     _Name = effectiveValue
                     OnPropertyChanged(NamePropertyName)
@@ -897,7 +897,7 @@ Namespace Common.VB.Data.Entities
                 Return _Passwd
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 10)
+                Dim effectiveValue As String = Left(value, PasswdMaxLen)
                 If Not String.Equals(effectiveValue, _Passwd) Then
                     _Passwd = effectiveValue
                     OnPropertyChanged(PasswdPropertyName)
@@ -935,7 +935,7 @@ Namespace Common.VB.Data.Entities
                 Return _SQLPasswd
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, SQLPasswdMaxLen)
                 If Not String.Equals(effectiveValue, _SQLPasswd) Then
                     _SQLPasswd = effectiveValue
                     OnPropertyChanged(SQLPasswdPropertyName)
@@ -948,7 +948,7 @@ Namespace Common.VB.Data.Entities
                 Return _SQLUser
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, SQLUserMaxLen)
                 If Not String.Equals(effectiveValue, _SQLUser) Then
                     _SQLUser = effectiveValue
                     OnPropertyChanged(SQLUserPropertyName)
@@ -973,7 +973,7 @@ Namespace Common.VB.Data.Entities
                 Return _Tel
             End Get
             Set(value As String)
-                Dim effectiveValue As String = Left(value, 50)
+                Dim effectiveValue As String = Left(value, TelMaxLen)
                 If Not String.Equals(effectiveValue, _Tel) Then
                     _Tel = effectiveValue
                     OnPropertyChanged(TelPropertyName)
