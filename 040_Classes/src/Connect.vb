@@ -79,9 +79,7 @@ Partial Public Class Connect
 
   Public Function GetCustomUI(ByVal RibbonID As String) As String Implements IRibbonExtensibility.GetCustomUI
 
-    Dim strCustomUI As String = My.Resources.CustomUI
-
-    Return strCustomUI
+    Return My.Resources.CustomUI
 
   End Function
 

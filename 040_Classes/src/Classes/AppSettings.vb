@@ -70,8 +70,7 @@ Namespace Classes
         ''' </summary>
         Public Shared ReadOnly Property AdressArt As EnumAdressgruppe
             Get
-                Dim enuAdressGruppe As EnumAdressgruppe = Adresse.GetAdressgruppe(Left(GetDocVar(DOCVAR_KUNDENNR), 1))
-                Return enuAdressGruppe
+                Return Adresse.GetAdressgruppe(Left(GetDocVar(DOCVAR_KUNDENNR), 1))
             End Get
         End Property
 
@@ -167,15 +166,13 @@ Namespace Classes
 
         Public Shared ReadOnly Property ProjektNr As String
             Get
-                Dim strProjektNr As String = Mid(GetDocVar(DOCVAR_PROJEKTNR), 2)
-                Return strProjektNr
+                Return Mid(GetDocVar(DOCVAR_PROJEKTNR), 2)
             End Get
         End Property
 
         Public Shared ReadOnly Property Reparatur As Boolean
             Get
-                Dim blnReparatur As Boolean = Left(GetDocVar(DOCVAR_PROJEKTNR), 1) = "R"
-                Return blnReparatur
+                Return Left(GetDocVar(DOCVAR_PROJEKTNR), 1) = "R"
             End Get
         End Property
 
@@ -271,8 +268,7 @@ Namespace Classes
         ''' </summary>
         Public Shared ReadOnly Property WordWin32Window As IWin32Window
             Get
-                Dim objWin32Window As IWin32Window = New Win32WindowWrapper(WordWindowHandle)
-                Return objWin32Window
+                Return New Win32WindowWrapper(WordWindowHandle)
             End Get
         End Property
 

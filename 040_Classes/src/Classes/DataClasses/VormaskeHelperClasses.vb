@@ -63,10 +63,9 @@ Namespace Classes.DataClasses
         End Sub
 
         Private Shared Function GetSQLReadString(pDA As DataAccess) As String
-            Dim strSQL As String = "SELECT RecordNr, KundenNr, KundenArt, KundenAdr, Datum, Uhrzeit, Titel, Tätigkeit, ReparaturNr, " & _
+            Return "SELECT RecordNr, KundenNr, KundenArt, KundenAdr, Datum, Uhrzeit, Titel, Tätigkeit, ReparaturNr, " & _
                 "ReparaturSuchwort, ProjektNr, ProjektSuchwort, Mitarbeiter" & _
                 " FROM " & pDA.GetTableName(Tat_Taetigkeiten.DBNAME, Tat_Taetigkeiten.TABLENAME)
-            Return strSQL
         End Function
 
         Private Function InitByDataRow(ByVal pRow As DataRow, ByRef prefstrErrMsg As String) As Boolean

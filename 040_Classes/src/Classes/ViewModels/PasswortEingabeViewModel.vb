@@ -29,9 +29,7 @@ Namespace Classes.ViewModels
 
         Public ReadOnly Property Benutzer As VelvelorPasswd
             Get
-                Dim pResult = WDBenutzerListe.FirstOrDefault(Function(b) b.Passwd = Passwort)
-
-                Return pResult
+                Return WDBenutzerListe.FirstOrDefault(Function(b) b.Passwd = Passwort)
             End Get
         End Property
         Public Property DialogResult As Boolean?
