@@ -247,9 +247,9 @@ Public Class Vormaske
             ds = pDA.DBSelectDS(GetDBName(pbolReparatur), sqlSelect, Nothing)
             Dim tmpList As List(Of Vormaske) = New List(Of Vormaske)
             For Each row As DataRow In ds.Tables(0).Rows
-                Dim onj As New Vormaske
-                If Not onj.InitByDataRow(row, pbolReparatur, prefErrMsg) Then Exit Try
-                tmpList.Add(onj)
+                Dim objVormaske As New Vormaske
+                If Not objVormaske.InitByDataRow(row, pbolReparatur, prefErrMsg) Then Exit Try
+                tmpList.Add(objVormaske)
             Next
             retList = tmpList
 
