@@ -125,41 +125,41 @@ Public Class DokuManService
         Dim datei As String = ""
         Try
             Dim error_Message = "Fehler beim Neu-Abspeichern des Dokuments mit der GUID " & dokumentGUID
-            Dim result_1 = GetDokumentByGUID(dokumentGUID)
-            If (result_1.Result <> DokuManServiceResult.ResultCode.OK) Then
+            Dim resultDokument = GetDokumentByGUID(dokumentGUID)
+            If (resultDokument.Result <> DokuManServiceResult.ResultCode.OK) Then
                 Return New DokuManServiceResult(DokuManServiceResult.ResultCode.Error) With {
-                        .Message = $"{error_Message}: {result_1.Message}",
-                        .Details = result_1.Details
+                        .Message = $"{error_Message}: {resultDokument.Message}",
+                        .Details = resultDokument.Details
                     }
             End If
-            Dim dokument_1 = result_1.PayLoad
+            Dim dokument = resultDokument.PayLoad
 
             ' Cancel, not Error, separates a missing document from a failed call.
-            If (IsNothing(dokument_1)) Then
+            If (IsNothing(dokument)) Then
                 Return New DokuManServiceResult(DokuManServiceResult.ResultCode.Cancel) With {
                         .Message = error_Message,
                         .Details = $"Das Dokument mit der GUID {dokumentGUID} wurde nicht in der Datenbank gefunden"
                     }
             End If
 
-            Dim result_2 = GetDokumentDatei(dokumentGUID)
-            If (result_2.Result <> DokuManServiceResult.ResultCode.OK) Then
+            Dim resultDatei = GetDokumentDatei(dokumentGUID)
+            If (resultDatei.Result <> DokuManServiceResult.ResultCode.OK) Then
                 Return New DokuManServiceResult(DokuManServiceResult.ResultCode.Error) With {
-                        .Message = $"{error_Message}: {result_2.Message}",
-                        .Details = result_2.Details
+                        .Message = $"{error_Message}: {resultDatei.Message}",
+                        .Details = resultDatei.Details
                     }
             End If
-            datei = result_2.PayLoad
+            datei = resultDatei.PayLoad
 
 
             ' Passed as False here, unlike the default True of DokumentDateiAustauschen.
             Dim checkoutStatusPruefen As Boolean = False
             ' The stored Filename is passed, so the document keeps its name.
-            Dim result_3 = DokumentDateiAustauschen(dokumentGUID, datei, dokument_1.Filename, checkoutStatusPruefen)
-            If (result_3.Result <> DokuManServiceResult.ResultCode.OK) Then
+            Dim resultAustauschen = DokumentDateiAustauschen(dokumentGUID, datei, dokument.Filename, checkoutStatusPruefen)
+            If (resultAustauschen.Result <> DokuManServiceResult.ResultCode.OK) Then
                 Return New DokuManServiceResult(DokuManServiceResult.ResultCode.Error) With {
-                        .Message = $"{error_Message}: {result_3.Message}",
-                        .Details = result_3.Details
+                        .Message = $"{error_Message}: {resultAustauschen.Message}",
+                        .Details = resultAustauschen.Details
                     }
             End If
 
