@@ -254,8 +254,7 @@ Namespace Repositories
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of ArtikelBild) Implements IArtikelBildRepository.GetList
 
             ' No extra SQL and no parameters, so every row is returned.
-            Dim pResult As List(Of ArtikelBild) = GetList("", Nothing, prefstrErrMsg)
-            Return pResult
+            Return GetList("", Nothing, prefstrErrMsg)
 
         End Function
 

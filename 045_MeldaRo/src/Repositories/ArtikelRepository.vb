@@ -644,9 +644,7 @@ Namespace Repositories
 
         Public Function GetList(pbolRhflgBenutzerSpez As Boolean, pintBenutzerNr As Integer, ByRef prefstrErrMsg As String) As List(Of Artikel) Implements IArtikelRepository.GetList
             ' An empty addition and no parameters select every article.
-            Dim llstEntities = GetList("", Nothing, pbolRhflgBenutzerSpez, pintBenutzerNr, prefstrErrMsg)
-
-            Return llstEntities
+            Return GetList("", Nothing, pbolRhflgBenutzerSpez, pintBenutzerNr, prefstrErrMsg)
         End Function
 
         Public Function GetListByWarengruppe(pstrWarengruppe As String, pbolRhflgBenutzerSpez As Boolean, pintBenutzerNr As Integer, ByRef prefstrErrMsg As String) As List(Of Artikel) Implements IArtikelRepository.GetListByWarengruppe

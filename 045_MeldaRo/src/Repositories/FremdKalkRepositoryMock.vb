@@ -48,8 +48,7 @@ Namespace Repositories
         ''' <param name="pintNummer"></param>
         ''' <returns>FremdKalk</returns>
         Public Function GetByNummer(pintNummer As Integer, ByRef prefstrErrMsg As String) As Entities.FremdKalk Implements IFremdKalkRepository.GetByNummer
-            Dim objResult As Entities.FremdKalk = AllEntities.FirstOrDefault(Function(o) o.Nummer = pintNummer)
-            Return objResult
+            Return AllEntities.FirstOrDefault(Function(o) o.Nummer = pintNummer)
         End Function
 
         ''' <summary>

@@ -197,9 +197,7 @@ Namespace Repositories
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of LeistungBild) Implements ILeistungBildRepository.GetList
             ' An empty clause and no parameters select every row.
-            Dim tmpList As List(Of LeistungBild) = GetList("", Nothing, prefstrErrMsg)
-
-            Return tmpList
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         Public Function GetListByLeistNr(pstrLeistNr As String, ByRef prefstrErrMsg As String) As List(Of LeistungBild) Implements ILeistungBildRepository.GetListByLeistNr

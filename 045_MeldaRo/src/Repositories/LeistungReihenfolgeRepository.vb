@@ -276,9 +276,7 @@ Namespace Repositories
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of LeistungReihenfolge) Implements ILeistungReihenfolgeRepository.GetList
             ' An empty filter with no parameters reads the whole table.
-            Dim theList As List(Of LeistungReihenfolge) = GetList("", Nothing, prefstrErrMsg)
-
-            Return theList
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         Public Sub Insert(pEntity As LeistungReihenfolge, ByRef prefstrErrMsg As String) Implements ILeistungReihenfolgeRepository.Insert

@@ -717,8 +717,7 @@ Public Class LeistungRepository
     ''' columns come from user 0.
     ''' </summary>
     Public Function GetList(pbolRhflgBenutzerSpez As Boolean, pintBenutzerNr As Integer, ByRef prefstrErrMsg As String) As System.Collections.Generic.List(Of Entities.Leistung) Implements ILeistungRepository.GetList
-        Dim colLst As List(Of Entities.Leistung) = Me.GetList("", Nothing, pbolRhflgBenutzerSpez, pintBenutzerNr, prefstrErrMsg)
-        Return colLst
+        Return Me.GetList("", Nothing, pbolRhflgBenutzerSpez, pintBenutzerNr, prefstrErrMsg)
     End Function
 
     ''' <summary>

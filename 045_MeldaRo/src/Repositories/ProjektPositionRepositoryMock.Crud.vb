@@ -25,26 +25,21 @@ Namespace Repositories
 
         Public Function GetByPrjNrSchluesselVariante(pstrPrjNr As String, pstrSchluessel As String, pintVariante As Integer, ByRef prefstrErrMsg As String) As ProjektPosition Implements IProjektPositionRepository.GetByPrjNrSchluesselVariante
             ' Returns the first match in list order, or Nothing if there is none.
-            Dim res = AllEntities.FirstOrDefault(Function(o) String.Equals(o.PrjNr, pstrPrjNr, StringComparison.InvariantCultureIgnoreCase) And
+            Return AllEntities.FirstOrDefault(Function(o) String.Equals(o.PrjNr, pstrPrjNr, StringComparison.InvariantCultureIgnoreCase) And
                                         String.Equals(o.Schluessel, pstrSchluessel, StringComparison.InvariantCultureIgnoreCase) And
                                         o.Variante = pintVariante)
-
-            Return res
         End Function
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of ProjektPosition) Implements IProjektPositionRepository.GetList
             ' Hands out the backing list itself, so callers that add to or remove from it change
             ' the stored items.
-            Dim res As List(Of ProjektPosition) = AllEntities
-            Return res
+            Return AllEntities
         End Function
 
         Public Function GetListByPrjNr(pstrPrjNr As String, pintVariante As Integer, ByRef prefstrErrMsg As String) As List(Of ProjektPosition) Implements IProjektPositionRepository.GetListByPrjNr
             ' OrderBy is stable, so items with equal LfdNr keep their insertion order.
-            Dim res = AllEntities.Where(Function(o) String.Equals(o.PrjNr, pstrPrjNr, StringComparison.InvariantCultureIgnoreCase) And
+            Return AllEntities.Where(Function(o) String.Equals(o.PrjNr, pstrPrjNr, StringComparison.InvariantCultureIgnoreCase) And
                                         o.Variante = pintVariante).OrderBy(Function(o) o.LfdNr).ToList()
-
-            Return res
         End Function
 
         Public Sub Insert(pEntity As ProjektPosition, ByRef prefstrErrMsg As String) Implements IProjektPositionRepository.Insert
