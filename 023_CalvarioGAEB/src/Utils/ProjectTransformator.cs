@@ -137,12 +137,12 @@ namespace Calvario.GAEB.Utils
         /// </summary>
         private PartyInformation GetOrInsertBidder()
         {
-            var prp = _project.ServiceSpecifications.First();
-            if (prp.Bidder == default)
+            var serviceSpecification = _project.ServiceSpecifications.First();
+            if (serviceSpecification.Bidder == default)
             {
-                prp.Bidder = new PartyInformation();
+                serviceSpecification.Bidder = new PartyInformation();
             }
-            return prp.Bidder;
+            return serviceSpecification.Bidder;
         }
 
         public ProjectTransformator SetBidderName(string bidderName)
