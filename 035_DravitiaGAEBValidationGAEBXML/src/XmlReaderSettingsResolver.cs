@@ -447,8 +447,8 @@ namespace Dravitia.GAEB.Validation.GAEBXML
                             case GAEB_XML_DataExchangePhase.DP50:
                                 // The 3.3 set uses underscore delimiters like the 2012-01 set. A
                                 // bare "50" would also match "50.1" and "50.2" names.
-                                string de = "_50_";
-                                resourcePaths = resourcePaths.Where(x => x.Contains(de)).ToList();
+                                string dataExchangePhaseString3 = "_50_";
+                                resourcePaths = resourcePaths.Where(x => x.Contains(dataExchangePhaseString3)).ToList();
                                 break;
 
                             case GAEB_XML_DataExchangePhase.DP51:
