@@ -60,8 +60,7 @@ namespace WinMailPro.Service
                 SaveAllDelimiters(delimitersTmp);
                 var selectedDelimiters = new List<string> { "Velvelor" };
                 SaveSelectedDelimiters(selectedDelimiters);
-                var everyThingIsSelected = new List<string> { "Velvelor" };
-                return everyThingIsSelected;
+                return new List<string> { "Velvelor" };
             }
             else
             {
