@@ -149,10 +149,10 @@ namespace Calvario.ERechnungKonverter
                 if (sb.Length>0)
                 {
                     Logger.LogDebug(sb.ToString(), MethodBase.GetCurrentMethod().Name);
-                    String stu = sb.ToString().Split('\r')[0].Split(' ')[2].Replace("\"", "");
-                    String[] parts = stu.Split('.');
-                    double dou = double.Parse(parts.Length > 1 ? parts[0] + "." + parts[1] : parts[0], System.Globalization.CultureInfo.InvariantCulture);
-                    if (dou >= 11)
+                    String versionText = sb.ToString().Split('\r')[0].Split(' ')[2].Replace("\"", "");
+                    String[] parts = versionText.Split('.');
+                    double version = double.Parse(parts.Length > 1 ? parts[0] + "." + parts[1] : parts[0], System.Globalization.CultureInfo.InvariantCulture);
+                    if (version >= 11)
                     {
                         return true;
                     }

@@ -247,7 +247,7 @@ namespace Calvario.ERechnungKonverter
                 // The transform runs whatever validation said in the ZUGFeRD branch, as long as
                 // the result was not NotValid. The output is an .stdxml file in OutputFolder named
                 // after the input PDF.
-                string output1 = RunJava($@"-cp saxon-he-12.5.jar net.sf.saxon.Transform -s:""{zugFeRDFilePath}"" -xsl:{Path.Combine("xsl", outputType + ".xsl")} -o:""{outputFile}""", AppDataPath.Value + "\\converter").Result;
+                string transformOutput = RunJava($@"-cp saxon-he-12.5.jar net.sf.saxon.Transform -s:""{zugFeRDFilePath}"" -xsl:{Path.Combine("xsl", outputType + ".xsl")} -o:""{outputFile}""", AppDataPath.Value + "\\converter").Result;
                 result.OutputFiles.Add(outputFile);
 
                 ZUGFeRDWorker.ReportProgress(90, result.InputFile);
