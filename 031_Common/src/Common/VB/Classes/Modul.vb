@@ -241,7 +241,7 @@ Public Class Modul
             Case EnumModul.WinControl : lstrProgramFileName = "Geräteverwaltung.exe"
             Case EnumModul.WinBarcode : lstrProgramFileName = "WinBarcode.exe"
             Case EnumModul.WinTelefoniePlus : lstrProgramFileName = "WinTelefoniePlus.exe"
-                'LTC-1794 ModulEnum: WinArchivDMS hinzugefügt
+                'ModulEnum: WinArchivDMS hinzugefügt
             Case EnumModul.WinArchivDMS : lstrProgramFileName = "WinArchivDMS.exe"
                 'ModulEnum: WinGALLENEX hinzugefügt
             Case EnumModul.WinGALLENEX : lstrProgramFileName = "WinGALLENEX.exe"
@@ -276,7 +276,7 @@ Public Class Modul
             Case EnumModul.WinControl : lstrProgramFolder = "WinControl"
             Case EnumModul.WinBarcode : lstrProgramFolder = "WinBarcode"
             Case EnumModul.WinTelefoniePlus : lstrProgramFolder = "WinTelefoniePlus"
-                'LTC-1794 ModulEnum: WinArchivDMS hinzugefügt
+                'ModulEnum: WinArchivDMS hinzugefügt
             Case EnumModul.WinArchivDMS : lstrProgramFolder = "WinArchivDMS"
                 'ModulEnum: WinGALLENEX hinzugefügt
             Case EnumModul.WinGALLENEX : lstrProgramFolder = "WinGALLENEX"
@@ -308,7 +308,7 @@ Public Class Modul
             Case EnumModul.WinControl : lstrProgramName = "WinControl"
             Case EnumModul.WinBarcode : lstrProgramName = "WinBarcode"
             Case EnumModul.WinTelefoniePlus : lstrProgramName = "WinTelefoniePlus"
-                'LTC-1794 ModulEnum: WinArchivDMS hinzugefügt
+                'ModulEnum: WinArchivDMS hinzugefügt
             Case EnumModul.WinArchivDMS : lstrProgramName = "WinArchivDMS"
                 'ModulEnum: WinGALLENEX hinzugefügt
             Case EnumModul.WinGALLENEX : lstrProgramName = "WinGALLENEX"
@@ -338,9 +338,9 @@ Public Class Modul
             Case EnumModul.WinFotoPlus : lstrSetupIniFileName = "cdSetupWinFoto.ini"
             Case EnumModul.WinBZP : lstrSetupIniFileName = "cdSetupWinBZP.ini"
             Case EnumModul.WinControl : lstrSetupIniFileName = "cdSetupWinControl.ini"
-                'LTC-1641 Programm WinBarcode hinzufügen
+                'Programm WinBarcode hinzufügen
             Case EnumModul.WinBarcode : lstrSetupIniFileName = "cdSetupWinBarcode.ini"
-                'LTC-1654 Neues Programm WinTelefoniePlus hinzufügen
+                'Neues Programm WinTelefoniePlus hinzufügen
             Case EnumModul.WinTelefoniePlus : lstrSetupIniFileName = "cdSetupWinTelefoniePlus.ini"
                 'ModulEnum: WinGALLENEX hinzugefügt
             Case EnumModul.WinGALLENEX : lstrSetupIniFileName = "cdSetupWinGALLENEX.ini"
