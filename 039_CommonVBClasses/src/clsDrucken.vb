@@ -382,21 +382,21 @@ Public Class clsDrucken
     ''' a read error returns what was collected, "" if nothing.
     ''' </summary>
     Public Function ReadListenIni(ByVal FileName As String, ByVal Application As String) As String
-        Dim strD As String = ""
+        Dim strValues As String = ""
         Try
             Dim sr As New System.IO.StreamReader(FileName)
             Dim line As String = sr.ReadLine
-            Dim lmsg As String = Application.ToUpper
+            Dim strSection As String = Application.ToUpper
 
             While Not line Is Nothing
                 ' The header must match the whole line, so leading or trailing spaces prevent a
                 ' match.
-                If line.ToUpper = "[" & lmsg & "]" Then
+                If line.ToUpper = "[" & strSection & "]" Then
                     line = sr.ReadLine
                     While Not line Is Nothing
                         ' A line without "=" is taken whole, since IndexOf gives -1 and the
                         ' substring starts at 0. A blank line adds an empty entry.
-                        strD = strD & line.Substring(line.IndexOf("=") + 1) & ";"
+                        strValues = strValues & line.Substring(line.IndexOf("=") + 1) & ";"
                         line = sr.ReadLine
                         ' A section ends at the next line starting with "[" or at end of file.
                         If line IsNot Nothing AndAlso line.StartsWith("[") Then Exit While
@@ -411,7 +411,7 @@ Public Class clsDrucken
         Catch ex As System.IO.FileNotFoundException
         Catch ex As Exception
         End Try
-        Return strD
+        Return strValues
 
     End Function
 
