@@ -89,8 +89,8 @@ Public Class frmMain
             Dim invoices As Data.Invoice() = (From i In Me._Kernel.Get(Of IInvoiceRepository).GetAll Where i.Buchungsdatum >= Me.dtDateFrom.Value And i.Buchungsdatum <= Me.dtDateTo.Value).ToArray
             Me.WriteObjectToFile(invoices, Path.Combine(dest, "04_GDPDU_Abfrage_Ausgangsrechnungen.csv"))
 
-            Dim creditNoty As Data.CreditNote() = (From c In Me._Kernel.Get(Of ICreditNoteRepository).GetAll Where c.Buchungsdatum >= Me.dtDateFrom.Value And c.Buchungsdatum <= Me.dtDateTo.Value).ToArray
-            Me.WriteObjectToFile(creditNoty, Path.Combine(dest, "05_GDPDU_Abfrage_Ausgangsgutschriften.csv"))
+            Dim creditNotes As Data.CreditNote() = (From c In Me._Kernel.Get(Of ICreditNoteRepository).GetAll Where c.Buchungsdatum >= Me.dtDateFrom.Value And c.Buchungsdatum <= Me.dtDateTo.Value).ToArray
+            Me.WriteObjectToFile(creditNotes, Path.Combine(dest, "05_GDPDU_Abfrage_Ausgangsgutschriften.csv"))
 
             'Create Index-File
             Me.CreateIndexFile(dest, Me.txtFirmenName.Text, Me.txtOrt.Text, Me.txtKommentar.Text)
