@@ -226,12 +226,12 @@ Public Class ProjektData
 
       Dim intIndex As Integer = 0
       For Each objDataRow As DataRow In objDataSet.Tables(0).Rows
-        Dim blnInRere As Boolean = True
+        Dim blnNichtAusgetreten As Boolean = True
         ' Uns interessieren nur Mitarbeiter, die noch nicht ausgetreten sind, auch nicht in Zukunft
         If Not IsDBNull(objDataRow("DatumAustritt")) AndAlso CDate(objDataRow("DatumAustritt")) < Date.Today Then
-          blnInRere = False
+          blnNichtAusgetreten = False
         End If
-        If blnInRere Then
+        If blnNichtAusgetreten Then
           intIndex += 1
           Dim objMitarbeiter As New DataObjects.Mitarbeiter
           InitDataObjectByDataRow(objMitarbeiter, objDataRow)
