@@ -361,14 +361,14 @@ Namespace Classes.DataClasses
                 Dim lstReturn As New List(Of VormaskeBild)
 
                 For Each row In ds.Tables(0).Rows
-                    Dim odaer As New VormaskeBild
+                    Dim objVormaskeBild As New VormaskeBild
 
                     ' Exit Function returns the empty list created at the start, not the rows read
                     ' so far. The caller gets either all rows or none, and in the second case the
                     ' message is set.
-                    If Not odaer.InitByDataRow(row, pbolIstReparatur, prefstrErrMsg) Then Exit Function
+                    If Not objVormaskeBild.InitByDataRow(row, pbolIstReparatur, prefstrErrMsg) Then Exit Function
 
-                    lstReturn.Add(odaer)
+                    lstReturn.Add(objVormaskeBild)
                 Next
 
                 Return lstReturn
