@@ -39,7 +39,7 @@ Partial Public Class HelperFunctions
             ' This is the parent folder of the local path, with a trailing backslash, e.g.
             ' "C:\Prog\Velvelor" gives "C:\Prog\". A path without any backslash makes LastIndexOf
             ' return -1, Substring throws, and the Catch returns an empty list.
-            Dim pstrVelvelorLokalMote As String = pstrVelvelorPfadLokal.Substring(0, pstrVelvelorPfadLokal.LastIndexOf("\")) & "\"
+            Dim strVelvelorLokalParentPfad As String = pstrVelvelorPfadLokal.Substring(0, pstrVelvelorPfadLokal.LastIndexOf("\")) & "\"
             ' From here on the path has exactly one trailing backslash, e.g. "C:\Prog\Velvelor\\"
             ' becomes "C:\Prog\Velvelor\". Every helper below receives this form.
             pstrVelvelorPfadLokal = pstrVelvelorPfadLokal & "\"
