@@ -131,7 +131,7 @@ Public Class Modul
     End Function
 
     Public Shared Function GetIstHauptModul(ByVal penuModulEnum As EnumModul) As Boolean
-        If penuModulEnum = 0 Then Return False
+        If penuModulEnum = EnumModul.Unbekannt Then Return False
         Return (penuModulEnum Mod 100) = 0
     End Function
 
