@@ -327,7 +327,7 @@ Public Class WochenplanungMitarbeiter
                 Dim action = CType(sender, WoPlAction)
 
                 Select Case action.Action
-                    Case 1 ' MitarbeiterProjekt
+                    Case WoPlAction.Actions.InsertProjekt ' MitarbeiterProjekt
 
                         If action.Source = "WochenplanMitarbeiter" Then
 
@@ -433,7 +433,7 @@ Public Class WochenplanungMitarbeiter
 
                     ' This adds an empty standard project for the source's PrjStart to the
                     ' in-memory list only; nothing is saved until an employee is dropped on it.
-                    Case 2 ' MitarbeiterProjektAuswahl
+                    Case WoPlAction.Actions.InsertStandardProjekt ' MitarbeiterProjektAuswahl
 
                         If action.Source = "WochenplanMitarbeiter" Then
 
@@ -454,7 +454,7 @@ Public Class WochenplanungMitarbeiter
 
                     ' Content1 is Nothing when the drop hit a day without an entry. In that case a
                     ' standard project for the drop date in Content3 is created in memory.
-                    Case 3 ' MitarbeitContainerDrop
+                    Case WoPlAction.Actions.InsertMA ' MitarbeitContainerDrop
 
                         If action.Source = "WochenplanMitarbeiter" Then
 
@@ -618,7 +618,7 @@ Public Class WochenplanungMitarbeiter
 
                         End If
 
-                    Case 4 ' DropFahrzeugMaschineMitarbeiter
+                    Case WoPlAction.Actions.InsertFzMs ' DropFahrzeugMaschineMitarbeiter
 
                         If action.Source = "WochenplanMitarbeiter" Then
                             Dim lstProjektSource As List(Of DataObjects.DataObjectProjekt) = CType(action.Content1, List(Of DataObjects.DataObjectProjekt))
@@ -744,7 +744,7 @@ Public Class WochenplanungMitarbeiter
 
                         End If
 
-                    Case 5 ' VerlagerungMitarbeiter
+                    Case WoPlAction.Actions.MoveProject ' VerlagerungMitarbeiter
 
                         If action.Source = "WochenplanMitarbeiter" Then
                             Dim strGUID = DirectCast(action.Content1, String)
