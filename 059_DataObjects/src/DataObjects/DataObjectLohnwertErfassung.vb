@@ -482,7 +482,7 @@ Public Class DataObjectLohnwertErfassung
 
             objDiag.ShowDialog()
 
-            If objDiag.DialogResult = 0 Then
+            If objDiag.DialogResult = KorrekturKommtGehtZeit.DialogResultValue.Cancel Then
                 If pintChanged = 1 Then
                     If _ZeitKommtMerker.HasValue Then
                         Dim dtm As New DateTime(_ZeitKommt.Value.Year, _ZeitKommt.Value.Month, _ZeitKommt.Value.Day, _ZeitKommtMerker.Value.Hour, _ZeitKommtMerker.Value.Minute, 0)
@@ -498,7 +498,7 @@ Public Class DataObjectLohnwertErfassung
                         _IgnoreChanges = False
                     End If
                 End If
-            ElseIf objDiag.DialogResult = 1 Then
+            ElseIf objDiag.DialogResult = KorrekturKommtGehtZeit.DialogResultValue.StundenGesamtChanged Then
                 dbLStd = Math.Round(dbLStd, 2)
                 ' hier Stundenverteilung festlegen - die erste verbuchte Lohnart übernimmt die Differenz
                 For Each lArt In StundenLohnartVerbucht
@@ -510,7 +510,7 @@ Public Class DataObjectLohnwertErfassung
                 StundenGesamt = dbLStd
                 StundenGesamtHHMM = ConvertHoursToHHMMDate(dbLStd)
 
-            ElseIf objDiag.DialogResult = 2 Then
+            ElseIf objDiag.DialogResult = KorrekturKommtGehtZeit.DialogResultValue.KommtGehtChanged Then
                 ' Both times are set without reopening the dialog. The setters only set Changed,
                 ' so the bindings are notified explicitly afterwards.
                 _IgnoreChanges = True
