@@ -31,7 +31,7 @@ Partial Public Class Main
             ' 1 is the day plan, 2 the weekly plan by project and 3 the weekly plan by employee.
             ' Any other value changes nothing.
             Select Case pintActViewPlanung
-                Case 1
+                Case ViewPlanung.Tagesplan
                     stpViewTagesplan.Visibility = Windows.Visibility.Visible
                     stpViewWochenplan.Visibility = Windows.Visibility.Collapsed
                     radtabPlanung.Visibility = Windows.Visibility.Visible
@@ -64,19 +64,19 @@ Partial Public Class Main
                         rowNotizen.Height = New GridLength(0) ' keine Anzeige von Notizen in der Tagesplanung
                     End If
 
-                Case 2, 3
+                Case ViewPlanung.WochenplanProjekt, ViewPlanung.WochenplanMitarbeiter
                     stpViewTagesplan.Visibility = Windows.Visibility.Collapsed
                     stpViewWochenplan.Visibility = Windows.Visibility.Visible
 
                     radtabPlanung.Visibility = Windows.Visibility.Collapsed
 
-                    If pintActViewPlanung = 2 Then
+                    If pintActViewPlanung = ViewPlanung.WochenplanProjekt Then
                         grdWochenplanungMitarbeiter.Visibility = Windows.Visibility.Collapsed
                         grdWochenplanungProjekt.Visibility = Windows.Visibility.Visible
                         ucWochenplanungProjekt.VisibilityChangedToWeekView = True
                         ucWochenplanungProjekt.Refresh = False
 
-                    ElseIf pintActViewPlanung = 3 Then
+                    ElseIf pintActViewPlanung = ViewPlanung.WochenplanMitarbeiter Then
                         grdWochenplanungProjekt.Visibility = Windows.Visibility.Collapsed
                         grdWochenplanungMitarbeiter.Visibility = Windows.Visibility.Visible
                         ucWochenplanungMitarbeiter.VisibilityChangedToWeekView = True

@@ -599,11 +599,11 @@ Partial Public Class Main
                 ' 3 the week view by staff. Any other RadButton does nothing.
                 Select Case True
                     Case sender Is radbtnSwitchTag
-                        SwitchView(1)
+                        SwitchView(ViewPlanung.Tagesplan)
                     Case sender Is radbtnSwitchWocheProjekt
-                        SwitchView(2)
+                        SwitchView(ViewPlanung.WochenplanProjekt)
                     Case sender Is radbtnSwitchWocheMitarbeiter
-                        SwitchView(3)
+                        SwitchView(ViewPlanung.WochenplanMitarbeiter)
                 End Select
 
             End If
