@@ -308,9 +308,9 @@ Public Class ProjektStdErfassung
       Dim objRow As GridViewRow = TryCast(Me.radgrdArbeitszeitenProjekt. _
           ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)
       If Not IsNothing(objRow) Then objEnum = objRow.DetailsVisibility
-      ' Visibility.Visible is 0, so an open detail is left as it is. A Nothing visibility makes
+      ' An open (Visible) detail is left as it is. A Nothing visibility makes
       ' the comparison Nothing, which If treats as False, so the detail gets opened.
-      If objEnum = 0 Then
+      If objEnum = Visibility.Visible Then
         Exit Sub
       End If
       ' Falls das Detail nicht offen ist öffnen wir über unser Unterprogramm
@@ -368,7 +368,7 @@ Public Class ProjektStdErfassung
             Dim objEnum As Visibility? = _
               (TryCast(Me.radgrdArbeitszeitenProjekt. _
                 ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)).DetailsVisibility
-            If objEnum = 0 Then
+            If objEnum = Visibility.Visible Then
               Exit Sub
             End If
             ' Falls das Detail nicht offen ist öffnen wir über unser Unterprogramm
@@ -525,7 +525,7 @@ Public Class ProjektStdErfassung
         Dim objRow As GridViewRow = TryCast(Me.radgrdArbeitszeitenProjekt. _
             ItemContainerGenerator.ContainerFromItem(Me.radgrdArbeitszeitenProjekt.SelectedItem), GridViewRow)
         If Not IsNothing(objRow) Then objEnum = objRow.DetailsVisibility
-        If objEnum = 0 Then
+        If objEnum = Visibility.Visible Then
           Exit Sub
         End If
         ' Falls das Detail nicht offen ist öffnen wir über unser Unterprogramm
