@@ -236,7 +236,7 @@ Public Class DragDropActions
 
 
                         ' The activity check and the last-staff check apply only to staff (Typ 0).
-                        If objProjektPosition.Typ = 0 Then
+                        If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                             'Typ Mensch -> verschieben checken
                             'Standardprojekt löschen zulässig
                             If objPrjFrom.PrjNr = "99999999" And objPrjTo.PrjNr <> "99999999" Then
@@ -255,7 +255,7 @@ Public Class DragDropActions
 
                             'letzten Mitarbeiter in Standardprojekt sichern
                             'wenn letzter BL/TL dann verschieben verbieten
-                            If objPrjFrom.ItemsSource.FindAll(Function(fc) fc.Typ = 0).Count = 1 Then
+                            If objPrjFrom.ItemsSource.FindAll(Function(fc) fc.Typ = Settings.PositionTyp.Mitarbeiter).Count = 1 Then
                                 ' The last staff position may not leave a project that still holds
                                 ' other positions. One staff member plus two vehicles blocks the
                                 ' move, while a project whose only position is that staff member
@@ -329,11 +329,11 @@ Public Class DragDropActions
                     ' Staff lose the site manager/team leader controls when moved into the
                     ' standard project and get them back when moved out of it. Vehicles and
                     ' machines keep their setting.
-                    If objSourceProjektPosition.Typ = 0 AndAlso
+                    If objSourceProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter AndAlso
                         objSourceProjektPosition.IsBLTLVisible = True AndAlso
                         objPrjTo.PrjNr = "99999999" Then
                         objSourceProjektPosition.IsBLTLVisible = False
-                    ElseIf objSourceProjektPosition.Typ = 0 AndAlso
+                    ElseIf objSourceProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter AndAlso
                         objSourceProjektPosition.IsBLTLVisible = False AndAlso
                         IsNothing(objPrjFrom) = False AndAlso
                         objPrjFrom.PrjNr = "99999999" Then
@@ -343,14 +343,14 @@ Public Class DragDropActions
                     ' These three blocks exclude one another. Staff in the standard project get
                     ' standard index 1000, and vehicles and machines get 1004. A real project
                     ' resets the position to index 0, selected index -1 and no list.
-                    If objSourceProjektPosition.PrjNr = "99999999" AndAlso objSourceProjektPosition.Typ = 0 Then
+                    If objSourceProjektPosition.PrjNr = "99999999" AndAlso objSourceProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                         'StdPrjIndex zurücksetzen, falls Stdprojekt
                         objSourceProjektPosition.StdPrjIndex = 1000
                         objSourceProjektPosition.StdPrjBezeichnung = AppSettings.GetStdProjektBezeichnung(1000, "", "")
                         objSourceProjektPosition.ProjektStandardSelectedIndex = DataObjectProjektStandard.GetSelectedIndexProjektStandard(1000)
                         objSourceProjektPosition.ProjekteStandard = AppSettings.ProjektListStandard
                     End If
-                    If objSourceProjektPosition.PrjNr = "99999999" AndAlso (objSourceProjektPosition.Typ = 1 Or objSourceProjektPosition.Typ = 2) Then
+                    If objSourceProjektPosition.PrjNr = "99999999" AndAlso (objSourceProjektPosition.Typ = Settings.PositionTyp.Fahrzeug Or objSourceProjektPosition.Typ = Settings.PositionTyp.Maschine) Then
                         'Standard Bezeichnung für Fahrzeug/Maschinen im STANDARDPROJEKT eintragen
                         'StdPrjIndex zurücksetzen, falls Stdprojekt
                         objSourceProjektPosition.StdPrjIndex = 1004
@@ -379,7 +379,7 @@ Public Class DragDropActions
                     Dim bolStundenDeleted As Boolean = False
 
                     'Mitarbeiter von Standardprojekt in Kundenprojekt verschieben -> Lohnwerte löschen
-                    If objSourceProjektPosition.PrjNr = "99999999" And objSourceProjektPosition.Typ = 0 Then
+                    If objSourceProjektPosition.PrjNr = "99999999" And objSourceProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                         'vorher zugeordnete Stunden löschen
                         For Each objLohnarten In objSourceProjektPosition.StdLohnart
                             ' Moving into the standard project clears all hours in memory,
@@ -840,7 +840,7 @@ Public Class DragDropActions
                     For Each objprjFzg As DataObjectProjekt In AppSettings.Projekte
                         For Each objItem In objprjFzg.ItemsSource
                             'ist das Fahrzeug schon in einem anderen echten Projekt aufgeführt
-                            If objItem.Typ = 1 Or objItem.Typ = 2 Then
+                            If objItem.Typ = Settings.PositionTyp.Fahrzeug Or objItem.Typ = Settings.PositionTyp.Maschine Then
                                 If objItem.Name = strPlantafel Then
                                     If objprjFzg.PrjNr = objFahrzeugMaschine.Projektzuordnung And objprjFzg.Reparatur = objFahrzeugMaschine.ProjektzuordnungReparatur Then
                                         bolCheckMehrfachVorhanden = True
@@ -923,7 +923,7 @@ Public Class DragDropActions
                                                                                                             .Name = objMaFahrer.Name1,
                                                                                                             .NM = True, .Nummer = objMaFahrer.Nummer, .PrjNr = objFahrzeugMaschine.Projektzuordnung,
                                                                                                             .Stunden = 0, .StdLohnart = DataObjectLohnart.GetNewLohnartenInstance(True),
-                                                                                                            .TL = False, .Typ = 0, .VM = True})
+                                                                                                            .TL = False, .Typ = Settings.PositionTyp.Mitarbeiter, .VM = True})
                                             End If
                                         Else
                                             MessageBox.Show("dem Fahrzeug: " & objFzgFahrer.Bezeichnung & " wurde in den Stammdaten der Mitarbeiter: " & If(IsNothing(objMaFahrer), objFzgFahrer.FahrerNummer, objMaFahrer.Name1) &
@@ -934,7 +934,7 @@ Public Class DragDropActions
                                     End If
                                 End If
                                 'TL in Projekt vorhanden?
-                                Dim objFzgTL = objPrj2.ItemsSource.Find(Function(fc) fc.Typ = 0)
+                                Dim objFzgTL = objPrj2.ItemsSource.Find(Function(fc) fc.Typ = Settings.PositionTyp.Mitarbeiter)
                                 ' This check runs only after the driver step, so a driver just
                                 ' added counts as staff. Otherwise a "Vorplanung" row with Nummer
                                 ' "9999" is added, which keeps a staff row beside the vehicle.
@@ -946,7 +946,7 @@ Public Class DragDropActions
                                                                                                 .Image = "", .IsBLTLVisible = True,
                                                                                                 .Name = "Vorplanung", .NM = True, .Nummer = "9999", .PrjNr = objFahrzeugMaschine.Projektzuordnung,
                                                                                                 .Stunden = 0, .StdLohnart = DataObjectLohnart.GetNewLohnartenInstance(True),
-                                                                                                .TL = False, .Typ = 0,
+                                                                                                .TL = False, .Typ = Settings.PositionTyp.Mitarbeiter,
                                                                                                 .VM = True})
                                 End If
                             End If
@@ -992,10 +992,10 @@ Public Class DragDropActions
                             'wenn letzter BL/TL werden die Lohnarten zurückgesetzt und die Position als Vorplanung erhalten
                             'Löschung für folgende Auswertungen ausstauschen: TR504, TR003, TR503
                             Dim bolLoeschung As Boolean = True
-                            If objItem.Typ = 0 Then
+                            If objItem.Typ = Settings.PositionTyp.Mitarbeiter Then
                                 'Mitarbeiter: Bauleiter oder Teamleader ist letzter Mitarbeiter!
-                                Dim lstMitarbeiter As List(Of DataObjectProjektPosition) = objPrj.ItemsSource.FindAll(Function(fc) fc.Typ = 0)
-                                Dim lstProjektPosition = objPrj.ItemsSource.FindAll(Function(fc) fc.Typ = 1 Or fc.Typ = 2)
+                                Dim lstMitarbeiter As List(Of DataObjectProjektPosition) = objPrj.ItemsSource.FindAll(Function(fc) fc.Typ = Settings.PositionTyp.Mitarbeiter)
+                                Dim lstProjektPosition = objPrj.ItemsSource.FindAll(Function(fc) fc.Typ = Settings.PositionTyp.Fahrzeug Or fc.Typ = Settings.PositionTyp.Maschine)
                                 ' With one staff position and at least one vehicle or machine, the
                                 ' staff row is kept rather than removed. It becomes the
                                 ' "Vorplanung" placeholder with fresh wage types and zero hours;
@@ -1204,7 +1204,7 @@ Public Class DragDropActions
                     ' copy list and are not counted.
                     For Each objPos In objPrj.ItemsSource
                         'nur Mitarbeiter kann in diesem Falle hier ausgewertet werden
-                        If objPos.Typ = 0 Then
+                        If objPos.Typ = Settings.PositionTyp.Mitarbeiter Then
                             'in der AllMitarbeiterListe checken
                             Dim objMitarbeiter = lstAllMitarbeiter.Find(Function(f) f.Nummer = objPos.Nummer)
                             If IsNothing(objMitarbeiter) = False Then

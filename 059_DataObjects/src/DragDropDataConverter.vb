@@ -123,7 +123,7 @@ Public Class DragDropDataConverter
                                 For Each pos In ItemProjekt.ItemsSource
                                     ' Only Typ 0 positions count in the duplicate check, and they
                                     ' are matched by display name.
-                                    If pos.Typ = 0 Then
+                                    If pos.Typ = Settings.PositionTyp.Mitarbeiter Then
                                         If pos.Name = ms.ToString Then
                                             MessageBox.Show("Projekt: " + PrjNr + " wurde bereits Mitarbeiter: " + ms.ToString + " zugeordnet.", "Prüfe Projektzuordnung...", MessageBoxButton.OK, MessageBoxImage.Information)
                                             Return
@@ -144,7 +144,7 @@ Public Class DragDropDataConverter
                                                                     .StdLohnart = DataObjects.DataObjectLohnart.GetNewLohnartenInstance(True, False),
                                                                     .Stunden = 0,
                                                                     .TL = False,
-                                                                    .Typ = 0,
+                                                                    .Typ = Settings.PositionTyp.Mitarbeiter,
                                                                     .VM = True,
                                                                     .ColBez1 = My.Settings.ProjektColHeader1,
                                                                     .ColBez2 = My.Settings.ProjektColHeader2})
@@ -169,7 +169,7 @@ Public Class DragDropDataConverter
                                                   .StdLohnart = DataObjects.DataObjectLohnart.GetNewLohnartenInstance(True, False),
                                                   .Stunden = 0,
                                                   .TL = False,
-                                                  .Typ = 0,
+                                                  .Typ = Settings.PositionTyp.Mitarbeiter,
                                                     .VM = True,
                                                     .ColBez1 = My.Settings.ProjektColHeader1,
                                                   .ColBez2 = My.Settings.ProjektColHeader2})

@@ -119,7 +119,7 @@ Public Class DragDropDataConverterWochenplan
                         If Not IsNothing(myWoPlMAStandardPrjListItem) Then
                             ' Rejects the drop if the day's standard entry already holds a Typ 0
                             ' position with this employee's Nummer.
-                            If Not IsNothing(myWoPlMAStandardPrjListItem.ItemsSource.Find(Function(f As DataObjectProjektPosition) (CBool(f.Typ = 0 And f.Nummer = myDropObjMA.Nummer)))) Then
+                            If Not IsNothing(myWoPlMAStandardPrjListItem.ItemsSource.Find(Function(f As DataObjectProjektPosition) (CBool(f.Typ = Settings.PositionTyp.Mitarbeiter And f.Nummer = myDropObjMA.Nummer)))) Then
                                 Return
                             End If
                         End If
@@ -227,7 +227,7 @@ Public Class DragDropDataConverterWochenplan
                                 ' Collects every project where the employee has a Typ 0 position
                                 ' dated exactly on the slot start, which is midnight after
                                 ' CanDrop.
-                                Dim myWoPlPrjMAListItem As DataObjectProjektPosition = foundMyPrjs.ItemsSource.Find(Function(f As DataObjectProjektPosition) (CBool(f.Typ = 0 And f.Nummer = myDropObjMA.Nummer And f.Datum = dtmDropObjStart)))
+                                Dim myWoPlPrjMAListItem As DataObjectProjektPosition = foundMyPrjs.ItemsSource.Find(Function(f As DataObjectProjektPosition) (CBool(f.Typ = Settings.PositionTyp.Mitarbeiter And f.Nummer = myDropObjMA.Nummer And f.Datum = dtmDropObjStart)))
                                 If Not IsNothing(myWoPlPrjMAListItem) Then
                                     ' A light copy for the selection dialog. PrjNr and Reparatur
                                     ' come from the position, not from the list entry.
@@ -358,7 +358,7 @@ Public Class DragDropDataConverterWochenplan
                             For Each fc As DataObjectProjektPosition In myPrjLohn
                                 ' Any Typ 0 position of the project entry with hours booked blocks
                                 ' the move, whichever employee it belongs to.
-                                If fc.Typ = 0 And fc.Stunden > 0 Then 'Lohnwerte aus der Nachkalkulation...
+                                If fc.Typ = Settings.PositionTyp.Mitarbeiter And fc.Stunden > 0 Then 'Lohnwerte aus der Nachkalkulation...
                                     MessageBox.Show($"Das Verlagern des Projekts: {myProject.PrjNr} ist ungültig da am: {dtmSourceSlotStartDate.ToString("dd.MM.yyyy")} bereits Lohnwerte verbucht wurden.", "prüfe Lohnwerte aus der Nachkalkulation...", MessageBoxButton.OK, MessageBoxImage.Information)
                                     Return
                                 End If

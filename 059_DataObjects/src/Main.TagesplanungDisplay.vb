@@ -302,7 +302,7 @@ Partial Public Class Main
 
                         ' Only the first position with a BZP GUID and Typ 0 is looked up, so at
                         ' most one GUID is removed here.
-                        Dim projektPos As DataObjects.DataObjectProjektPosition = pProjekt.ItemsSource.Find(Function(j) j.BZPGUID <> String.Empty And j.Typ = 0)
+                        Dim projektPos As DataObjects.DataObjectProjektPosition = pProjekt.ItemsSource.Find(Function(j) j.BZPGUID <> String.Empty And j.Typ = Settings.PositionTyp.Mitarbeiter)
                         If IsNothing(projektPos) = False Then
                             Dim intRueckgabe As Integer = BZPInterface.BZPGUID_Delete(projektPos.BZPGUID)
                         End If

@@ -386,7 +386,7 @@ Public Class ProjektAnsicht
                     If Not IsNothing(objPrj) AndAlso Not IsNothing(objPrj.ItemsSource) Then
                         ' Positions with Typ 0 are listed as staff. An empty match gives "0
                         ' Mitarb." and a bare "Mitarbeiter:" heading.
-                        Dim lstMembers As List(Of DataObjectProjektPosition) = objPrj.ItemsSource.FindAll(Function(f) f.Typ = 0)
+                        Dim lstMembers As List(Of DataObjectProjektPosition) = objPrj.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter)
                         If Not IsNothing(lstMembers) Then
 
                             strMemberName = "Mitarbeiter:"

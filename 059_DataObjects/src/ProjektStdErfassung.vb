@@ -129,7 +129,7 @@ Public Class ProjektStdErfassung
             If radArbStdAlle.IsChecked Then
               ' The copy to all employees only reaches positions with Typ 0 whose Nummer is not
               ' "9999".
-              If objProjektPosition.Typ = 0 AndAlso objProjektPosition.Nummer <> "9999" Then
+              If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter AndAlso objProjektPosition.Nummer <> "9999" Then
                 ' A position with any row imported from the time-tracking app is left untouched
                 ' and listed in the message instead. Hours may come either from the app or from
                 ' this dialog, not both.
@@ -468,7 +468,7 @@ Public Class ProjektStdErfassung
                     If blnCheckOK Then
                       ' The "9999" test reads each target's Nummer, so positions with that Nummer
                       ' are never overwritten.
-                      If objProjektPos IsNot objPrjPos AndAlso objProjektPos.Typ = 0 AndAlso objProjektPos.Nummer <> "9999" Then
+                      If objProjektPos IsNot objPrjPos AndAlso objProjektPos.Typ = Settings.PositionTyp.Mitarbeiter AndAlso objProjektPos.Nummer <> "9999" Then
                         ' The copy goes by index. Every target position needs at least as many
                         ' wage-type rows as the source, in the same order.
                         For intZeile As Integer = 0 To colOldValues.Count - 1

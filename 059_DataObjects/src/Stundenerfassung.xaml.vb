@@ -1200,7 +1200,7 @@ Public Class Stundenerfassung
                         .StdLohnart = DataObjectLohnart.GetNewLohnartenInstance(True, False)
                         .Stunden = 0
                         .TL = False
-                        .Typ = 0
+                        .Typ = Settings.PositionTyp.Mitarbeiter
                         .VM = True
                     End With
                     lstPositionen.Add(objPositionNew)

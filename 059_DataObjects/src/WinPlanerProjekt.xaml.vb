@@ -379,7 +379,7 @@ Partial Public Class WinPlanerProjekt
                         strType = "Fahrzeug"
                 End Select
 
-                If objProjektPosition.Typ = 0 Then
+                If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                     Dim singStundengesamt As Single = 0.0
                     ' Sums the hours of every Lohnart on the row. Example: 2.5 h + 5.0 h gives
                     ' 7.50, so the employee is not removed and the message shows the total.
@@ -436,7 +436,7 @@ Partial Public Class WinPlanerProjekt
                                 ' is then refreshed from outside, and the method returns without
                                 ' raising PositionDelete.
                                 PlanData.ProjektData.DeleteStdPrjResourceZeitraum(objProjektPosition.Nummer, objProjektPosition.FM_Index, objProjektPosition.StdPrjIndex, datStart, datEnde)
-                                If objProjektPosition.Typ = 0 Then
+                                If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                                     Dim intLoschanzahl As Integer = PlanData.ProjektData.DeleteLohnwerteMitarbeiterProjektDatumSelektiv(objProjektPosition.Nummer, objProjektPosition.PrjNr, objProjektPosition.ProjektzuordnungReparatur, datStart, datEnde)
                                     If intLoschanzahl > 0 Then
                                         MessageBox.Show("Für diesen Zeitraum " & IIf(intLoschanzahl = 1, "lag eine Buchung", "lagen " & intLoschanzahl.ToString & " Buchungen") & " in der Nachkalkuation vor." & ControlChars.NewLine & "Diese wurden ebenfalls gelöscht.", "Prüfe Lohnwerte aus der Nachkalkulaton...", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -513,7 +513,7 @@ Partial Public Class WinPlanerProjekt
                     For Each objProjektPosition As DataObjects.DataObjectProjektPosition In objProjekt.ItemsSource
                         ' Project mode lists only employees (type 0) and leaves out rows whose
                         ' Nummer is "9999". If none are left, the dialog does not open.
-                        If objProjektPosition.Typ = 0 And objProjektPosition.Nummer <> "9999" Then
+                        If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter And objProjektPosition.Nummer <> "9999" Then
                             objProjektMitarbeiterList.Add(objProjektPosition)
                         End If
                     Next
@@ -1219,7 +1219,7 @@ Partial Public Class WinPlanerProjekt
                     objProjektPosition.Stunden = 0
                 End If
 
-                If objProjektPosition.Typ = 0 Then
+                If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                     Dim strLANummer As String = objProjektStd.LA_Nummer
                     If strLANummer <> String.Empty Then
 
@@ -1273,7 +1273,7 @@ Partial Public Class WinPlanerProjekt
                 objProjektPosition.StdPrjBezeichnung = AppSettings.GetStdProjektBezeichnung(objProjektStd.StdPrjIndex, "", "")
 
                 objProjektPosition.ProjektStandardSelectedIndex = DataObjects.DataObjectProjektStandard.GetSelectedIndexProjektStandard(objProjektStd.StdPrjIndex)
-                If objProjektPosition.Typ = 0 Then
+                If objProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                     If objProjektStd.GültigMitarbeiter = False Then
                         'Auswahl ist hiermit nicht zulässig!
                         MessageBox.Show("Ungültige Auswahl: " & objProjektStd.Bezeichnung & ".", "prüfe Auswahl...", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -1284,7 +1284,7 @@ Partial Public Class WinPlanerProjekt
                         objProjektPosition.StdPrjBezeichnung = AppSettings.GetStdProjektBezeichnung(1000, "", "")
                         objProjektPosition.ProjektStandardSelectedIndex = DataObjects.DataObjectProjektStandard.GetSelectedIndexProjektStandard(1000)
                     End If
-                ElseIf objProjektPosition.Typ = 1 Or objProjektPosition.Typ = 2 Then
+                ElseIf objProjektPosition.Typ = Settings.PositionTyp.Fahrzeug Or objProjektPosition.Typ = Settings.PositionTyp.Maschine Then
                     If objProjektStd.GültigFahrzeugGerät = False Then
                         'Auswahl ist hiermit nicht zulässig!
                         MessageBox.Show("Ungültige Auswahl: " & objProjektStd.Bezeichnung & ".", "prüfe Auswahl...", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -1563,7 +1563,7 @@ Partial Public Class WinPlanerProjekt
         If Not IsNothing(radlstProjekt.SelectedItem) Then
 
             Dim objProjektposition As DataObjects.DataObjectProjektPosition = DirectCast(radlstProjekt.SelectedItem, DataObjects.DataObjectProjektPosition)
-            If objProjektposition.Typ = 1 Or objProjektposition.Typ = 2 Then
+            If objProjektposition.Typ = Settings.PositionTyp.Fahrzeug Or objProjektposition.Typ = Settings.PositionTyp.Maschine Then
                 radmnuitmFZGerätZuordnen.IsEnabled = True
                 With radcalFahrzeugPlanungBis
                     .DisplayDate = AppSettings.SelectedDate
@@ -1591,9 +1591,9 @@ Partial Public Class WinPlanerProjekt
             If Not IsNothing(radlstProjekt.SelectedItem) Then
                 Dim objProjektposition As DataObjects.DataObjectProjektPosition = DirectCast(radlstProjekt.SelectedItem, DataObjects.DataObjectProjektPosition)
                 strMsg = "Zuordnung: "
-                If objProjektposition.Typ = 1 Then
+                If objProjektposition.Typ = Settings.PositionTyp.Fahrzeug Then
                     strMsg = "Fahrzeug: "
-                ElseIf objProjektposition.Typ = 2 Then
+                ElseIf objProjektposition.Typ = Settings.PositionTyp.Maschine Then
                     strMsg = "Gerät: "
                 End If
                 strMsg &= objProjektposition.Name & ControlChars.NewLine & " für Projekt: " & IIf(objProjektposition.PrjNr = "99999999", "Standardprojekt", objProjektposition.PrjNr) & " bis einschl. " & radcalFahrzeugPlanungBis.SelectedDate.Value.ToString("dd.MM.yy") & " zuordnen?"

@@ -354,7 +354,7 @@ Public Class WochenplanungMitarbeiter
                             End If
 
                             ' prüfen, ob der Mitarbeiter bereits diesem Projekt zugeordnet ist 
-                            Dim objMitarb = objProj.ItemsSource.Find(Function(f) f.Typ = 0 And f.Nummer = objTarget.Nummer)
+                            Dim objMitarb = objProj.ItemsSource.Find(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter And f.Nummer = objTarget.Nummer)
                             ' An employee already on this project gets no second position, and the
                             ' drop ends without saving or refreshing.
                             If Not IsNothing(objMitarb) Then Exit Sub
@@ -404,7 +404,7 @@ Public Class WochenplanungMitarbeiter
                                          .StdLohnart = objLohnarten,
                                          .Stunden = 0,
                                          .TL = False,
-                                         .Typ = 0,
+                                         .Typ = Settings.PositionTyp.Mitarbeiter,
                                          .VM = True
                                          })
                             End With
@@ -500,7 +500,7 @@ Public Class WochenplanungMitarbeiter
                                         For Each objPos In objProjektWoPl.ItemsSource
                                             ' An employee who is already on this project at this
                                             ' date is skipped without asking.
-                                            If objPos.Typ = 0 And (objPos.Nummer = objTargetItem.Nummer) Then
+                                            If objPos.Typ = Settings.PositionTyp.Mitarbeiter And (objPos.Nummer = objTargetItem.Nummer) Then
                                                 blnMoveMitarbeiter = False
                                                 Exit For
                                             End If
@@ -517,7 +517,7 @@ Public Class WochenplanungMitarbeiter
                                         ' holds no matching position, as checked above.
                                         If lstProjektWoPl.Count > 0 Then
                                             For Each objProjektInList In lstProjektWoPl
-                                                Dim objPos = objProjektInList.ItemsSource.Find(Function(f) f.Typ = 0 And (f.Nummer = objTargetItem.Nummer))
+                                                Dim objPos = objProjektInList.ItemsSource.Find(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter And (f.Nummer = objTargetItem.Nummer))
                                                 If Not IsNothing(objPos) Then
                                                     Dim dlgrResult = MessageBox.Show(objTargetItem.Name1 & " wurde bereits dem Projekt: " & If(objPos.PrjNr = "99999999", "Standardprojekt", objPos.PrjNr) & " zugeordnet." & vbCrLf & "Mitarbeiter dennoch übernehmen?", "prüfe Mitarbeiterzuordnung...", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
                                                     ' Yes stops asking and adds the employee. No marks
@@ -577,13 +577,13 @@ Public Class WochenplanungMitarbeiter
                                                      .StdLohnart = objLohnarten,
                                                      .Stunden = 0,
                                                      .TL = False,
-                                                     .Typ = 0,
+                                                     .Typ = Settings.PositionTyp.Mitarbeiter,
                                                      .VM = True
                                                  })
                                             End With
 
                                             ' Position "Mitarbeiter in diesem Tag" entfernen, da obsolet
-                                            Dim objPosMitarbInDay = objProjektWoPl.ItemsSource.Find(Function(f) f.Typ = 0 And f.Nummer = "9999")
+                                            Dim objPosMitarbInDay = objProjektWoPl.ItemsSource.Find(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter And f.Nummer = "9999")
 
                                             ' The "9999" position is found by number with Typ 0,
                                             ' and only the first match is removed.
@@ -764,7 +764,7 @@ Public Class WochenplanungMitarbeiter
                                     ' Only the other employee positions (Typ 0) of the same
                                     ' project can move along; vehicles and machines stay on their
                                     ' date.
-                                    Dim lstSourceGleichProjekt = objProj.ItemsSource.FindAll(Function(f) f.GUID <> strGUID And f.Typ = 0)
+                                    Dim lstSourceGleichProjekt = objProj.ItemsSource.FindAll(Function(f) f.GUID <> strGUID And f.Typ = Settings.PositionTyp.Mitarbeiter)
 
                                     lstGUID.Add(strGUID)
 
@@ -1036,7 +1036,7 @@ Public Class WochenplanungMitarbeiter
                 Dim objProj = WochenplanungList.Find(Function(f) f.PrjNr = strPrjNr And f.Reparatur = blnProjekt And f.PrjStart.Value = datStart)
 
                 If Not IsNothing(objProj) Then
-                    Dim lstSourceGleichProjekt = objProj.ItemsSource.FindAll(Function(f) f.Typ = 0)
+                    Dim lstSourceGleichProjekt = objProj.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter)
 
                     ' The user is asked only when more than one employee position (Typ 0) exists.
                     ' With zero or one, the whole entry goes to ProjektDeleteWithFeedback with the

@@ -293,7 +293,7 @@ Partial Public Class WochenplanungProjekt
                             Dim xMitExist As Boolean = True
                             If xNew.ItemsSource.Count > 0 Then
                                 For Each xMitItem As DataObjectProjektPosition In xNew.ItemsSource
-                                    If xMitItem.Typ = 0 And xMitItem.Nummer = xItem.Nummer Then
+                                    If xMitItem.Typ = Settings.PositionTyp.Mitarbeiter And xMitItem.Nummer = xItem.Nummer Then
                                         xMitExist = False
                                         Exit For
                                     End If
@@ -305,7 +305,7 @@ Partial Public Class WochenplanungProjekt
                             Dim xList As List(Of DataObjectProjekt) = WochenplanungList.FindAll(Function(a As DataObjectProjekt) a.PrjStart = xProjekt.PrjStart.Value)
                             If xList.Count > 0 Then
                                 For Each xPrj As DataObjectProjekt In xList
-                                    Dim xFound As DataObjectProjektPosition = xPrj.ItemsSource.Find(Function(f As DataObjectProjektPosition) f.Typ = 0 And f.Nummer = xItem.Nummer)
+                                    Dim xFound As DataObjectProjektPosition = xPrj.ItemsSource.Find(Function(f As DataObjectProjektPosition) f.Typ = Settings.PositionTyp.Mitarbeiter And f.Nummer = xItem.Nummer)
                                     If Not IsNothing(xFound) Then
                                         Dim xResult As MessageBoxResult = MessageBox.Show(xItem.Name1 & " wurde bereits dem Projekt: " & If(xFound.PrjNr = "99999999", "Standardprojekt", xFound.PrjNr) & " zugeordnet." & vbCrLf & "Mitarbeiter dennoch übernehmen?", "prüfe Mitarbeiterzuordnung...", MessageBoxButton.YesNoCancel, MessageBoxImage.Question)
                                         ' Yes accepts this employee and checks no further
@@ -348,10 +348,10 @@ Partial Public Class WochenplanungProjekt
                                 xProjektStandardIndex = DataObjectProjektStandard.GetSelectedIndexProjektStandard(xKoID)
                             End If
 
-                            xNew.ItemsSource.Add(New DataObjectProjektPosition With {.BL = False, .GUID = Guid.NewGuid.ToString, .Datum = xProjekt.PrjStart.Value, .FM_Index = 0, .NM = True, .Name = xItem.Name1, .Nummer = xItem.Nummer, .PrjNr = xProjekt.PrjNr, .ProjekteStandard = If(xNew.PrjNr = "99999999", AppSettings.ProjektListStandard, Nothing), .ProjektStandardSelectedIndex = xProjektStandardIndex, .StdPrjIndex = xKoID, .StdPrjBezeichnung = xStdCheckBezeichnung, .StdLohnart = xLohnarten, .Stunden = 0, .TL = False, .Typ = 0, .VM = True})
+                            xNew.ItemsSource.Add(New DataObjectProjektPosition With {.BL = False, .GUID = Guid.NewGuid.ToString, .Datum = xProjekt.PrjStart.Value, .FM_Index = 0, .NM = True, .Name = xItem.Name1, .Nummer = xItem.Nummer, .PrjNr = xProjekt.PrjNr, .ProjekteStandard = If(xNew.PrjNr = "99999999", AppSettings.ProjektListStandard, Nothing), .ProjektStandardSelectedIndex = xProjektStandardIndex, .StdPrjIndex = xKoID, .StdPrjBezeichnung = xStdCheckBezeichnung, .StdLohnart = xLohnarten, .Stunden = 0, .TL = False, .Typ = Settings.PositionTyp.Mitarbeiter, .VM = True})
 
                             'Firma RE löschen... 
-                            Dim xFirma = xNew.ItemsSource.Find(Function(f As DataObjectProjektPosition) f.Typ = 0 And f.Nummer = "9999")
+                            Dim xFirma = xNew.ItemsSource.Find(Function(f As DataObjectProjektPosition) f.Typ = Settings.PositionTyp.Mitarbeiter And f.Nummer = "9999")
                             If Not IsNothing(xFirma) Then xNew.ItemsSource.Remove(xFirma)
 
                             'ein Projekt (nur eins) mit den Mitarbeitern, die ihm zugeordnet wurden...

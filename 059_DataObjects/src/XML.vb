@@ -252,11 +252,11 @@ Public Class XML
                                 End If
                                 ' Positions taken from the standard project carry no BL or TL, so
                                 ' those employees are written with the default flag values.
-                                If Item.Typ = 0 Then
+                                If Item.Typ = Settings.PositionTyp.Mitarbeiter Then
                                     lisMA.Add(New DataObjectProjektPosition With {.PrjNr = strStdPrjBezeichnung, .Name = Item.Name, .Nummer = Item.Nummer, .VM = Item.VM, .NM = Item.NM})
-                                ElseIf Item.Typ = 1 Then
+                                ElseIf Item.Typ = Settings.PositionTyp.Fahrzeug Then
                                     lisVF.Add(New DataObjectProjektPosition With {.PrjNr = strStdPrjBezeichnung, .Name = Item.Name, .VM = Item.VM, .NM = Item.NM})
-                                ElseIf Item.Typ = 2 Then
+                                ElseIf Item.Typ = Settings.PositionTyp.Maschine Then
                                     lisVF.Add(New DataObjectProjektPosition With {.PrjNr = strStdPrjBezeichnung, .Name = Item.Name, .VM = Item.VM, .NM = Item.NM})
                                 End If
                             Next
@@ -319,12 +319,12 @@ Public Class XML
                                 ' Items of a regular project whose own PrjNr is 99999999 are left
                                 ' out of this project's lists.
                                 If itm.PrjNr <> "99999999" Then
-                                    If itm.Typ = 0 Then
+                                    If itm.Typ = Settings.PositionTyp.Mitarbeiter Then
                                         Dim strname = itm.Name
                                         lisMA.Add(New DataObjectProjektPosition With {.PrjNr = strPrjNr, .Name = strname, .Nummer = itm.Nummer, .VM = itm.VM, .NM = itm.NM, .BL = itm.BL, .TL = itm.TL})
-                                    ElseIf itm.Typ = 1 Then
+                                    ElseIf itm.Typ = Settings.PositionTyp.Fahrzeug Then
                                         lisVF.Add(New DataObjectProjektPosition With {.PrjNr = strPrjNr, .Name = itm.Name, .VM = itm.VM, .NM = itm.NM})
-                                    ElseIf itm.Typ = 2 Then
+                                    ElseIf itm.Typ = Settings.PositionTyp.Maschine Then
                                         lisVF.Add(New DataObjectProjektPosition With {.PrjNr = strPrjNr, .Name = itm.Name, .VM = itm.VM, .NM = itm.NM})
                                     End If
                                 End If
@@ -567,7 +567,7 @@ Public Class XML
             Dim strFahrzeuge = String.Empty
             ' Typ 1 positions fill Fahrzeuge and Typ 2 positions fill Geraete. Each name is
             ' followed by a line break, the last one included.
-            Dim fzgs = pProjekt.ItemsSource.FindAll(Function(fc) fc.Typ = 1)
+            Dim fzgs = pProjekt.ItemsSource.FindAll(Function(fc) fc.Typ = Settings.PositionTyp.Fahrzeug)
             If fzgs.Count > 0 Then
                 For Each fzg In fzgs
                     strFahrzeuge &= fzg.Name & vbCrLf
@@ -575,7 +575,7 @@ Public Class XML
             End If
 
             Dim strGeräte = String.Empty
-            fzgs = pProjekt.ItemsSource.FindAll(Function(fc) fc.Typ = 2)
+            fzgs = pProjekt.ItemsSource.FindAll(Function(fc) fc.Typ = Settings.PositionTyp.Maschine)
             If fzgs.Count > 0 Then
                 For Each fzg In fzgs
                     strGeräte &= fzg.Name & vbCrLf
@@ -967,7 +967,7 @@ Public Class XML
                     Dim lisMitarbZeit As New List(Of String)
 
                     For Each itm In pProjekt.ItemsSource
-                        If itm.Typ = 0 AndAlso itm.Nummer <> "9999" Then ' Mitarbeiter aus dem Plan
+                        If itm.Typ = Settings.PositionTyp.Mitarbeiter AndAlso itm.Nummer <> "9999" Then ' Mitarbeiter aus dem Plan
                             ' Gesamtzeit hier ermitteln, um Stunden nur 1 x je Mitarbeiter zu berücksichtigen
                             ' ----------------------------------------------------------------------------------
                             Dim index = AppSettings.Mitarbeiter.FindIndex(Function(ma) ma.Nummer = itm.Nummer)
@@ -2622,7 +2622,7 @@ Public Class XML
 
                             ' Loop through all projects to output tblPlan (Mitarbeiter) data.
                             For Each pos In prj.ItemsSource
-                                If pos.Typ = 0 Then ' 0 = MA
+                                If pos.Typ = Settings.PositionTyp.Mitarbeiter Then ' 0 = MA
                                     .WriteStartElement("Mitarbeiter")
 
                                     .WriteStartElement("Datum")
@@ -2648,7 +2648,7 @@ Public Class XML
                             Dim bolBlank = False
                             For Each pos In prj.ItemsSource
                                 ' Typ 1 and Typ 2 positions both become Fahrzeug elements.
-                                If pos.Typ = 1 Or pos.Typ = 2 Then  ' 1 = Fahrzeug, 2 = Geräte
+                                If pos.Typ = Settings.PositionTyp.Fahrzeug Or pos.Typ = Settings.PositionTyp.Maschine Then  ' 1 = Fahrzeug, 2 = Geräte
                                     bolBlank = True
                                     .WriteStartElement("Fahrzeug")
 

@@ -237,7 +237,7 @@ Public Class StyleSelectorDummies : Inherits StyleSelector
       ' ends in the Catch, and Nothing is returned.
       Dim slot As DataObjects.DataObjectProjektPosition = item
 
-      If slot.Typ = 0 Then
+      If slot.Typ = Settings.PositionTyp.Mitarbeiter Then
         ' The Nummer 9999 check comes first, so such a row gets Gainsboro on Navy regardless of
         ' BL.
         If slot.Nummer = "9999" Then
@@ -330,7 +330,7 @@ Public Class StyleSelectorBL : Inherits StyleSelector
 
       ' Only Typ 0 cells are coloured; BL = False still gets an explicit colorTransparent
       ' background, while other types get no background setter.
-      If slot.Typ = 0 Then
+      If slot.Typ = Settings.PositionTyp.Mitarbeiter Then
         If slot.BL Then
           styBackground.Setters.Add(New System.Windows.Setter(System.Windows.Controls.Control.BackgroundProperty, colorBL))
         Else
@@ -448,7 +448,7 @@ Public Class StyleSelectorStd : Inherits StyleSelector
 
 
     Dim slot As DataObjects.DataObjectProjektPosition = item
-    If slot.Typ = 0 Then
+    If slot.Typ = Settings.PositionTyp.Mitarbeiter Then
       styBackground.Setters.Add(New System.Windows.Setter(System.Windows.Controls.Control.ForegroundProperty, New System.Windows.Media.SolidColorBrush(Settings.colorDefault)))
     Else
       styBackground.Setters.Add(New System.Windows.Setter(System.Windows.Controls.Control.ForegroundProperty, New System.Windows.Media.SolidColorBrush(Settings.colorTransparent)))
@@ -477,7 +477,7 @@ Public Class StyleSelectorStdEdit : Inherits StyleSelector
     Dim slot As DataObjects.DataObjectProjektPosition = item
     ' Cells whose Typ is not 0 are collapsed, so they take no layout space rather than just being
     ' invisible.
-    If slot.Typ = 0 Then
+    If slot.Typ = Settings.PositionTyp.Mitarbeiter Then
       styBackground.Setters.Add(New System.Windows.Setter(System.Windows.Controls.Control.VisibilityProperty, Visibility.Visible))
     Else
       styBackground.Setters.Add(New System.Windows.Setter(System.Windows.Controls.Control.VisibilityProperty, Visibility.Collapsed))

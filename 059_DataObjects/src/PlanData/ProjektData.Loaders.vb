@@ -262,7 +262,7 @@ Partial Public Class ProjektData
                     For Each dop As DataObjectProjektPosition In pr.ItemsSource
 
                         ' --- nur reine Mitarbeiter
-                        If dop.Typ = 0 Then
+                        If dop.Typ = Settings.PositionTyp.Mitarbeiter Then
 
                             ' --- reset
                             dop.Stunden = 0
@@ -338,7 +338,7 @@ Partial Public Class ProjektData
                     For Each dom As DataObjectProjektPosition In pr.ItemsSource
 
                         ' --- nur reine Mitarbeiter und nicht "Hilfskolonne/ Sozialzeiten" #9999#
-                        If dom.Typ = 0 AndAlso dom.Nummer <> "9999" Then
+                        If dom.Typ = Settings.PositionTyp.Mitarbeiter AndAlso dom.Nummer <> "9999" Then
 
                             ' --- reset
                             dom.Stunden = 0

@@ -398,7 +398,7 @@ Partial Public Class ProjektData
 
             For Each objDataObjectProjektPosition As DataObjectProjektPosition In pStdProjekt.ItemsSource
 
-                If objDataObjectProjektPosition.Typ = 0 Then
+                If objDataObjectProjektPosition.Typ = Settings.PositionTyp.Mitarbeiter Then
                     If listMitarbeiter.IndexOf(objDataObjectProjektPosition.Nummer) < 0 Then
                         listMitarbeiter.Add(objDataObjectProjektPosition.Nummer)
                     End If
@@ -408,7 +408,7 @@ Partial Public Class ProjektData
             For Each strMitarbeiter As String In listMitarbeiter
 
                 Dim listPositionen As List(Of DataObjectProjektPosition) _
-                    = pStdProjekt.ItemsSource.FindAll(Function(x) x.Typ = 0 AndAlso x.Nummer = strMitarbeiter)
+                    = pStdProjekt.ItemsSource.FindAll(Function(x) x.Typ = Settings.PositionTyp.Mitarbeiter AndAlso x.Nummer = strMitarbeiter)
 
                 Dim listPositionenRemove As New List(Of DataObjectProjektPosition)
 

@@ -190,13 +190,13 @@ Public Class ViewModelWochenplanungMitarbeiter
                 For Each pos As DataObjectProjektPosition In MitarbeiterWoche.ItemsSource
                     ' Typ 1 positions are vehicles and Typ 2 equipment; every Typ 0 position gets
                     ' its own appointment listing all of them.
-                    Dim lstFahrzeuge As List(Of DataObjectProjektPosition) = MitarbeiterWoche.ItemsSource.FindAll(Function(f As DataObjectProjektPosition) f.Typ = 1)
-                    Dim lstGeräte As List(Of DataObjectProjektPosition) = MitarbeiterWoche.ItemsSource.FindAll(Function(f As DataObjectProjektPosition) f.Typ = 2)
+                    Dim lstFahrzeuge As List(Of DataObjectProjektPosition) = MitarbeiterWoche.ItemsSource.FindAll(Function(f As DataObjectProjektPosition) f.Typ = Settings.PositionTyp.Fahrzeug)
+                    Dim lstGeräte As List(Of DataObjectProjektPosition) = MitarbeiterWoche.ItemsSource.FindAll(Function(f As DataObjectProjektPosition) f.Typ = Settings.PositionTyp.Maschine)
 
                     Dim intAnzFahrzeuge As Integer = If(IsNothing(lstFahrzeuge), 0, lstFahrzeuge.Count)
                     Dim intAnzGeräte As Integer = If(IsNothing(lstGeräte), 0, lstGeräte.Count)
 
-                    If pos.Typ = 0 Then 'Mitarbeiter
+                    If pos.Typ = Settings.PositionTyp.Mitarbeiter Then 'Mitarbeiter
 
                         Dim ptAppointment As Telerik.Windows.Controls.ScheduleView.Appointment = New Telerik.Windows.Controls.ScheduleView.Appointment
                         With ptAppointment

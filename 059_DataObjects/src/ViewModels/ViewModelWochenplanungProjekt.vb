@@ -239,9 +239,9 @@ Namespace ViewModels
 
                     Dim plVormittag As Boolean = False
                     Dim plNachmittag As Boolean = False
-                    Dim intAnzMitarbeiter As Integer = dopt.ItemsSource.FindAll(Function(f) f.Typ = 0).Count
-                    Dim intAnzFahrzeuge As Integer = dopt.ItemsSource.FindAll(Function(f) f.Typ = 1).Count
-                    Dim intAnzGeräte As Integer = dopt.ItemsSource.FindAll(Function(f) f.Typ = 2).Count
+                    Dim intAnzMitarbeiter As Integer = dopt.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Mitarbeiter).Count
+                    Dim intAnzFahrzeuge As Integer = dopt.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Fahrzeug).Count
+                    Dim intAnzGeräte As Integer = dopt.ItemsSource.FindAll(Function(f) f.Typ = Settings.PositionTyp.Maschine).Count
 
                     Dim dtPrjStart As Date = dopt.PrjStart
                     ' index numbers the site manager, the technical lead and the staff in one
@@ -302,7 +302,7 @@ Namespace ViewModels
                     For Each dopPos As DataObjectProjektPosition In dopt.ItemsSource
                         ' BL and TL positions of type 0 fall through both branches because they
                         ' were listed above, but their VM and NM flags still count below.
-                        If Not dopPos.BL And Not dopPos.TL And dopPos.Typ = 0 Then
+                        If Not dopPos.BL And Not dopPos.TL And dopPos.Typ = Settings.PositionTyp.Mitarbeiter Then
                             ' Mitarbeiter, BL und TL raus
                             strBL_TL_Zusatztext = If(dopPos.Stunden > 0, " (" & dopPos.StundenHHMM & " Std.)", String.Empty)
                             ' Only a half-day assignment gets a marker; both halves or neither
