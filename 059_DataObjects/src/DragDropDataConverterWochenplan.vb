@@ -58,10 +58,10 @@ Public Class DragDropDataConverterWochenplan
             If (False = My.Settings.ArbeitFeiertagZulassen) AndAlso PlanBZPData.IsFeiertag(dtmDropSlotDate, strFeiertag) Then
                 Common.VB.Dialogs.CdMsgBox.ShowMsg($"Bei dem ausgewählten Tag handelt es sich um einen Feiertag ({strFeiertag}).{vbNewLine}Die Bearbeitung an Feiertagen ist lt. Einstellung in der Konfiguration nicht erlaubt. Sie können dies bei Bedarf in der Konfiguration im Menüpunkt [Tagesplanung] ändern.", "prüfe Arbeiten an Feiertagen...", MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.None)
                 Return
-            ElseIf (False = My.Settings.SamstagArbeitstag) AndAlso (DateAndTime.Weekday(dtmDropSlotDate, vbSunday) = 7) Then
+            ElseIf (False = My.Settings.SamstagArbeitstag) AndAlso (DateAndTime.Weekday(dtmDropSlotDate, vbSunday) = FirstDayOfWeek.Saturday) Then
                 Common.VB.Dialogs.CdMsgBox.ShowMsg($"Bei dem ausgewählten Tag handelt es sich um einen Samstag.{vbNewLine}Die Bearbeitung an Samstagen ist lt. Einstellung in der Konfiguration nicht erlaubt. Sie können dies bei Bedarf in der Konfiguration im Menüpunkt [Tagesplanung] ändern.", "prüfe Arbeiten am Wochenende...", MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.None)
                 Return
-            ElseIf (DateAndTime.Weekday(dtmDropSlotDate, vbSunday) = 1) Then
+            ElseIf (DateAndTime.Weekday(dtmDropSlotDate, vbSunday) = FirstDayOfWeek.Sunday) Then
                 Common.VB.Dialogs.CdMsgBox.ShowMsg($"Bei dem ausgewählten Tag handelt es sich um einen Sonntag.{vbNewLine}Die Bearbeitung an Sonntagen ist grundsätzlich nicht erlaubt.", "prüfe Arbeiten am Wochenende...", MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.None)
                 Return
             End If

@@ -415,17 +415,17 @@ Partial Public Class ProjektData
 						' so resources booked on a Sunday are not shown.
 						Select Case Weekday(CDate(rowDaten.Item("Datum")), vbSunday)
 
-							Case 2
+							Case FirstDayOfWeek.Monday
 								p.ResourcenMo.Add(strResource)
-							Case 3
+							Case FirstDayOfWeek.Tuesday
 								p.ResourcenDi.Add(strResource)
-							Case 4
+							Case FirstDayOfWeek.Wednesday
 								p.ResourcenMi.Add(strResource)
-							Case 5
+							Case FirstDayOfWeek.Thursday
 								p.ResourcenDo.Add(strResource)
-							Case 6
+							Case FirstDayOfWeek.Friday
 								p.ResourcenFr.Add(strResource)
-							Case 7
+							Case FirstDayOfWeek.Saturday
 								p.ResourcenSa.Add(strResource)
 						End Select
 

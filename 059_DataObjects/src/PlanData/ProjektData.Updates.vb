@@ -251,7 +251,7 @@ Partial Public Class ProjektData
             For Each myUnterrichtsDate In pdatBlockunterricht
 
                 ' keine Wochenendeneinträge übertragen
-                If Weekday(myUnterrichtsDate, vbSunday) = 1 Then Continue For
+                If Weekday(myUnterrichtsDate, vbSunday) = FirstDayOfWeek.Sunday Then Continue For
                 ' keine Feiertage übertragen
                 If PlanBZPData.IsFeiertag(myUnterrichtsDate, "") Then Continue For
 
@@ -366,7 +366,7 @@ Partial Public Class ProjektData
 
             Dim myUnterrichtsDate As Date = pdatStichtagVon
             While myUnterrichtsDate <= pdatStichtagBis
-                If Weekday(myUnterrichtsDate, vbSunday) <> 1 Then
+                If Weekday(myUnterrichtsDate, vbSunday) <> FirstDayOfWeek.Sunday Then
 
                     ' keine Feiertage und keine Ferien übertragen
                     If Not PlanBZPData.IsFeiertag(myUnterrichtsDate, "") AndAlso IsNothing(myAdresseFerienkalender.Find(Function(fc) fc.DatumVon <= myUnterrichtsDate AndAlso fc.DatumBis >= myUnterrichtsDate)) Then
@@ -380,7 +380,7 @@ Partial Public Class ProjektData
                         ' For example "11|32" gives a morning entry on Mondays and an afternoon
                         ' entry on Wednesdays.
                         Select Case Weekday(myUnterrichtsDate, vbSunday)
-                            Case 2 ' Montag
+                            Case FirstDayOfWeek.Monday ' Montag
                                 If Array.IndexOf(myUnterrichtswochentage, "11") >= 0 And Array.IndexOf(myUnterrichtswochentage, "12") >= 0 Then
                                     Vormittag = True
                                     Nachmittag = True
@@ -389,7 +389,7 @@ Partial Public Class ProjektData
                                 ElseIf Array.IndexOf(myUnterrichtswochentage, "12") >= 0 Then
                                     Nachmittag = True
                                 End If
-                            Case 3 ' Dienstag
+                            Case FirstDayOfWeek.Tuesday ' Dienstag
                                 If Array.IndexOf(myUnterrichtswochentage, "21") >= 0 And Array.IndexOf(myUnterrichtswochentage, "22") >= 0 Then
                                     Vormittag = True
                                     Nachmittag = True
@@ -398,7 +398,7 @@ Partial Public Class ProjektData
                                 ElseIf Array.IndexOf(myUnterrichtswochentage, "22") >= 0 Then
                                     Nachmittag = True
                                 End If
-                            Case 4 ' Mittwoch
+                            Case FirstDayOfWeek.Wednesday ' Mittwoch
                                 If Array.IndexOf(myUnterrichtswochentage, "31") >= 0 And Array.IndexOf(myUnterrichtswochentage, "32") >= 0 Then
                                     Vormittag = True
                                     Nachmittag = True
@@ -407,7 +407,7 @@ Partial Public Class ProjektData
                                 ElseIf Array.IndexOf(myUnterrichtswochentage, "32") >= 0 Then
                                     Nachmittag = True
                                 End If
-                            Case 5 ' Donnerstag
+                            Case FirstDayOfWeek.Thursday ' Donnerstag
                                 If Array.IndexOf(myUnterrichtswochentage, "41") >= 0 And Array.IndexOf(myUnterrichtswochentage, "42") >= 0 Then
                                     Vormittag = True
                                     Nachmittag = True
@@ -416,7 +416,7 @@ Partial Public Class ProjektData
                                 ElseIf Array.IndexOf(myUnterrichtswochentage, "42") >= 0 Then
                                     Nachmittag = True
                                 End If
-                            Case 6 ' Freitag
+                            Case FirstDayOfWeek.Friday ' Freitag
                                 If Array.IndexOf(myUnterrichtswochentage, "51") >= 0 And Array.IndexOf(myUnterrichtswochentage, "52") >= 0 Then
                                     Vormittag = True
                                     Nachmittag = True
@@ -425,7 +425,7 @@ Partial Public Class ProjektData
                                 ElseIf Array.IndexOf(myUnterrichtswochentage, "52") >= 0 Then
                                     Nachmittag = True
                                 End If
-                            Case 7 ' Samstag
+                            Case FirstDayOfWeek.Saturday ' Samstag
                                 If Array.IndexOf(myUnterrichtswochentage, "61") >= 0 And Array.IndexOf(myUnterrichtswochentage, "62") >= 0 Then
                                     Vormittag = True
                                     Nachmittag = True

@@ -35,7 +35,7 @@ Partial Public Class ProjektData
             Do While datDatum <= pdatCopyBis
                 ' With Sunday as first day, Weekday returns 1 for Sunday and 7 for Saturday, so
                 ' weekends get no row.
-                If Weekday(datDatum, FirstDayOfWeek.Sunday) <> 7 AndAlso Weekday(datDatum, FirstDayOfWeek.Sunday) <> 1 Then
+                If Weekday(datDatum, FirstDayOfWeek.Sunday) <> FirstDayOfWeek.Saturday AndAlso Weekday(datDatum, FirstDayOfWeek.Sunday) <> FirstDayOfWeek.Sunday Then
                     Dim f As String = ""
                     ' Public holidays get no row either.
                     If PlanBZPData.IsFeiertag(datDatum, f) = False Then
