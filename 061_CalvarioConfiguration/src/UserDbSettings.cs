@@ -180,8 +180,7 @@ namespace Calvario.Configuration
             {
                 case TypeCode.String:
                     // The stored string is returned unchanged; an empty column reads as "".
-                    var s = (string)settingValue;
-                    value = (TValue)Convert.ChangeType(s, typeof(TValue));
+                    value = (TValue)Convert.ChangeType(settingValue, typeof(TValue));
                     return true;
                 case TypeCode.Int32:
                     var i = 0;
