@@ -113,25 +113,25 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                 lastPosition++;
 
                 // Element type
-                var readContentType = _overviewWorksheet.GetCellValueAsString(lastPosition, 1);
+                var readContentType = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.Type);
 
                 // ItemNumber
-                var readItemNumber = _overviewWorksheet.GetCellValueAsString(lastPosition, 2)?.Trim();
+                var readItemNumber = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.Reference)?.Trim();
 
                 // Quotation Quantity
-                var readQuantity = _overviewWorksheet.GetCellValueAsString(lastPosition, 5);
+                var readQuantity = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.Quantity);
                 if (string.IsNullOrWhiteSpace(readQuantity))
                 {
-                    readQuantity = _overviewWorksheet.GetCellFormula(lastPosition, 5);
+                    readQuantity = _overviewWorksheet.GetCellFormula(lastPosition, (int)ExcelColumns.Quantity);
                 }
 
                 // Price
-                var readUnitPrice = _overviewWorksheet.GetCellValueAsString(lastPosition, 7);
+                var readUnitPrice = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.UnitPrice);
                 if (string.IsNullOrWhiteSpace(readUnitPrice))
                 {
-                    readUnitPrice = _overviewWorksheet.GetCellFormula(lastPosition, 7);
+                    readUnitPrice = _overviewWorksheet.GetCellFormula(lastPosition, (int)ExcelColumns.UnitPrice);
                 }
-                else if (readUnitPrice == "0" && _overviewWorksheet.Cell(lastPosition, 7).HasFormula)
+                else if (readUnitPrice == "0" && _overviewWorksheet.Cell(lastPosition, (int)ExcelColumns.UnitPrice).HasFormula)
                 {
                     // This is the case when the value is not in the calcChain and can not calculated
                     // In that case, the price is left empty to prevent setting it to 0
@@ -139,16 +139,16 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                 }
 
                 // Deduction
-                var deductionFactor = _overviewWorksheet.GetCellValueAsDecimal(lastPosition, 9, abortIfErrorOrMissing: true);
+                var deductionFactor = _overviewWorksheet.GetCellValueAsDecimal(lastPosition, (int)ExcelColumns.Deduction, abortIfErrorOrMissing: true);
                 // Same fallback as the overall tax rate: an unreadable deduction is retried as
                 // displayed text, then as a formula. If nothing evaluates, it stays zero, and zero
                 // means "leave the deduction unchanged" in the Read methods.
                 if (deductionFactor == decimal.Zero)
                 {
-                    var deductionResult = _overviewWorksheet.GetCellValueAsString(lastPosition, 9);
+                    var deductionResult = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.Deduction);
                     if (string.IsNullOrWhiteSpace(deductionResult))
                     {
-                        deductionResult = _overviewWorksheet.GetCellFormula(lastPosition, 9);
+                        deductionResult = _overviewWorksheet.GetCellFormula(lastPosition, (int)ExcelColumns.Deduction);
                     }
                     var deductionCalc = new ServiceSpecificationContents.Calculation { Formula = deductionResult };
                     if (deductionCalc.Valid)
@@ -157,14 +157,14 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                     }
                 }
 
-                var taxRatePercentage = _overviewWorksheet.GetCellValueAsDecimal(lastPosition, 11, abortIfErrorOrMissing: true);
+                var taxRatePercentage = _overviewWorksheet.GetCellValueAsDecimal(lastPosition, (int)ExcelColumns.Vat, abortIfErrorOrMissing: true);
                 // The cached value is read as a whole percentage and scaled down: a cached 19
                 // gives 0.19. Any conversion failure is swallowed, and the next fallback is tried.
                 if (taxRatePercentage == decimal.Zero)
                 {
                     try
                     {
-                        taxRatePercentage = Convert.ToDecimal(_overviewWorksheet.Cell(lastPosition, 11).CachedValue) * 0.01m;
+                        taxRatePercentage = Convert.ToDecimal(_overviewWorksheet.Cell(lastPosition, (int)ExcelColumns.Vat).CachedValue) * 0.01m;
                     }
                     catch { }
                 }
@@ -172,11 +172,11 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                 // Tax percentage might be something like 10.00 %, should be parsed as such
                 if (taxRatePercentage == decimal.Zero)
                 {
-                    var taxRateResult = _overviewWorksheet.GetCellValueAsString(lastPosition, 11);
+                    var taxRateResult = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.Vat);
 
                     if (string.IsNullOrWhiteSpace(taxRateResult))
                     {
-                        taxRateResult = _overviewWorksheet.GetCellFormula(lastPosition, 11);
+                        taxRateResult = _overviewWorksheet.GetCellFormula(lastPosition, (int)ExcelColumns.Vat);
                     }
 
                     var taxRateCalc = new ServiceSpecificationContents.Calculation { Formula = taxRateResult };
@@ -186,7 +186,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                     }
                 }
 
-                var readElementId = _overviewWorksheet.GetCellValueAsString(lastPosition, 13);
+                var readElementId = _overviewWorksheet.GetCellValueAsString(lastPosition, (int)ExcelColumns.Id);
                 // The column values are read before this emptiness check, so even blank rows cost
                 // cell reads. Only column 1, 2 and 13 decide whether a row counts as empty.
                 if (string.IsNullOrWhiteSpace(readItemNumber) && string.IsNullOrWhiteSpace(readElementId) && string.IsNullOrWhiteSpace(readContentType))
@@ -197,7 +197,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
 
                 // Tells a tax rate that was deliberately entered apart from an empty cell. Both
                 // read as zero, but only an entered rate overrides the element's rate.
-                var readTaxRateSet = _overviewWorksheet.HasCellValue(lastPosition, 11, false);
+                var readTaxRateSet = _overviewWorksheet.HasCellValue(lastPosition, (int)ExcelColumns.Vat, false);
                 tenEmptySuccessiveRows = 0;
 
                 var isParsable = Guid.TryParse(readElementId, out var guid);
@@ -314,7 +314,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                     decimal flatTaxValue;
                     try
                     {
-                        var quantityCell = _overviewWorksheet.Cell(lastPosition, 8);
+                        var quantityCell = _overviewWorksheet.Cell(lastPosition, (int)ExcelColumns.TotalPrice);
                         // A formula in the total column is not trusted as a lump sum. It becomes
                         // zero and is evaluated only by the fallback below.
                         if (quantityCell.HasFormula)
@@ -330,11 +330,11 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                     }
                     catch
                     {
-                        flatTaxValue = _overviewWorksheet.GetCellValueAsDecimal(lastPosition, 8, abortIfErrorOrMissing: true);
+                        flatTaxValue = _overviewWorksheet.GetCellValueAsDecimal(lastPosition, (int)ExcelColumns.TotalPrice, abortIfErrorOrMissing: true);
                     }
                     if (flatTaxValue == decimal.Zero)
                     {
-                        var flatTaxResult = _overviewWorksheet.GetCellFormula(lastPosition, 8);
+                        var flatTaxResult = _overviewWorksheet.GetCellFormula(lastPosition, (int)ExcelColumns.TotalPrice);
                         if (!string.IsNullOrWhiteSpace(flatTaxResult))
                         {
                             var flatTaxCalc = new Calculation { Formula = flatTaxResult };
@@ -471,14 +471,14 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
         /// </summary>
         private void TryReadLineAsNewElement(int lineNumber, string itemNumber, string readQuantity, string readUnitPrice, decimal readDeduction, decimal readTaxRate, bool hasReadTaxRate)
         {
-            var type = TypeResolver.GetTypeByDiscriminator(_overviewWorksheet.GetCellValueAsString(lineNumber, 1));
+            var type = TypeResolver.GetTypeByDiscriminator(_overviewWorksheet.GetCellValueAsString(lineNumber, (int)ExcelColumns.Type));
             if (type is null)
             {
                 return;
             }
 
-            var shortText = _overviewWorksheet.GetCellValueAsString(lineNumber, 3);
-            var longText = _overviewWorksheet.GetCellValueAsString(lineNumber, 4);
+            var shortText = _overviewWorksheet.GetCellValueAsString(lineNumber, (int)ExcelColumns.ShortText);
+            var longText = _overviewWorksheet.GetCellValueAsString(lineNumber, (int)ExcelColumns.LongText);
             if (type == typeof(Position))
             {
                 var pos = new Position();
@@ -499,7 +499,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                 {
                     pos.TaxRate = readTaxRate;
                 }
-                var unitTag = _overviewWorksheet.GetCellValueAsString(lineNumber, 6);
+                var unitTag = _overviewWorksheet.GetCellValueAsString(lineNumber, (int)ExcelColumns.UnitTag);
                 pos.UnitTag = unitTag;
                 pos.ShortText = shortText;
                 pos.LongText = longText;
