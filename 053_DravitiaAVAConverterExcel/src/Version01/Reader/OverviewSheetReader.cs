@@ -314,10 +314,10 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                     decimal flatTaxValue;
                     try
                     {
-                        var quantityCell = _overviewWorksheet.Cell(lastPosition, (int)ExcelColumns.TotalPrice);
+                        var totalPriceCell = _overviewWorksheet.Cell(lastPosition, (int)ExcelColumns.TotalPrice);
                         // A formula in the total column is not trusted as a lump sum. It becomes
                         // zero and is evaluated only by the fallback below.
-                        if (quantityCell.HasFormula)
+                        if (totalPriceCell.HasFormula)
                         {
                             // Formulas are not taken as a direct value
                             flatTaxValue = 0;
@@ -325,7 +325,7 @@ namespace Dravitia.AVA.Converter.Excel.Version01.Reader
                         else
                         {
                             // Try parse the value directly from the string
-                            flatTaxValue = Convert.ToDecimal(quantityCell.GetString());
+                            flatTaxValue = Convert.ToDecimal(totalPriceCell.GetString());
                         }
                     }
                     catch
