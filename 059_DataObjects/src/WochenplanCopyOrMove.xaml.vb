@@ -12,7 +12,7 @@ Public Class WochenplanCopyOrMove
     ''' </summary>
     Public Property DialogResult As Integer
 
-    Private Sub Event_radbtnStunden_KommtGeht_Cancel_Click(sender As Object, e As RoutedEventArgs) Handles radbtnMove.Click, radbtnCopy.Click, radbtnCancel.Click
+    Private Sub Event_radbtnMove_Copy_Cancel_Click(sender As Object, e As RoutedEventArgs) Handles radbtnMove.Click, radbtnCopy.Click, radbtnCancel.Click
         Try
 
             ' One handler serves all three buttons; the sender decides the stored value.
@@ -32,6 +32,6 @@ Public Class WochenplanCopyOrMove
         End Try
     End Sub
 
-    Private Sub Event_KorrekturKommtGehtZeit_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
+    Private Sub Event_WochenplanCopyOrMove_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
     End Sub
 End Class
