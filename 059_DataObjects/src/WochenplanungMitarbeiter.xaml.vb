@@ -1018,7 +1018,7 @@ Public Class WochenplanungMitarbeiter
     ''' is found by number, by flag against Reparatur, and by an exact match of PrjStart with the
     ''' appointment start, time of day included.
     ''' </summary>
-    Private Sub Event_radschedMitarbeiterPlanung_AppointmentDeleting(sender As Object, e As AppointmentDeletingEventArgs) Handles radschedWochenplanungMitarbeiter.AppointmentDeleting
+    Private Sub Event_radschedWochenplanungMitarbeiter_AppointmentDeleting(sender As Object, e As AppointmentDeletingEventArgs) Handles radschedWochenplanungMitarbeiter.AppointmentDeleting
         Dim blnDeleteWithDialog As Boolean = True
         Try
             Dim strURL As String = CType(e.Appointment, Appointment).Url

@@ -587,7 +587,7 @@ Partial Public Class WochenplanungProjekt
 #Region "Events radschedWochenplanungProjekt"
 
     'Überprüfung der Übernahme der Zuordnung zu durchgeführten Aktionen im Planprogramm...
-    Private Sub Event_radschedMitarbeiterPlanung_AppointmentDeleting(sender As Object, e As AppointmentDeletingEventArgs) Handles radschedWochenplanungProjekt.AppointmentDeleting
+    Private Sub Event_radschedWochenplanungProjekt_AppointmentDeleting(sender As Object, e As AppointmentDeletingEventArgs) Handles radschedWochenplanungProjekt.AppointmentDeleting
 
         Try
 
@@ -681,7 +681,7 @@ Partial Public Class WochenplanungProjekt
 
     End Sub
 
-    Private Sub Event_radschedWochenplanungMitarbeiter_AppointmentEditing(sender As Object, e As AppointmentEditingEventArgs) Handles radschedWochenplanungProjekt.AppointmentEditing
+    Private Sub Event_radschedWochenplanungProjekt_AppointmentEditing(sender As Object, e As AppointmentEditingEventArgs) Handles radschedWochenplanungProjekt.AppointmentEditing
         ' Inline editing in the scheduler is always refused, so changes go through ProjektEdit or
         ' drag and drop.
         e.Cancel = True
