@@ -239,7 +239,7 @@ Namespace PlanData
         ''' </summary>
         Public Shared Function GetDataReportMitarbeiterübersichtMonat(pdatStart As Date) As List(Of DataObjects.DataObjectMitarbeiterübersichtMonat)
             Dim datEnd As Date = DateAdd(DateInterval.Month, 1, pdatStart)
-            Dim intTyp As Integer = 0
+            Dim intTyp As Integer = Settings.PositionTyp.Mitarbeiter
             ' Days without a plan row show this text.
             Dim strNone As String = "None"
             Dim lstResult As New List(Of DataObjects.DataObjectMitarbeiterübersichtMonat)

@@ -504,17 +504,17 @@ Partial Public Class ProjektData
                                                      ByVal pdatFehlzeitVon As Date, ByVal pdatFehlzeitBis As Date,
                                                      ByVal plngFMIndex As Long)
         Dim strSql As String = String.Empty
-        Dim intTyp As Integer = 0
+        Dim intTyp As Integer = Settings.PositionTyp.Mitarbeiter
         Dim SQLConnection As SqlConnection = Nothing
 
         Try
             ' The vehicle range is checked first. An index outside both ranges is stored with Typ
             ' 0.
             If (plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Fahrzeug) And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Fahrzeug)) Then
-                intTyp = 1
+                intTyp = Settings.PositionTyp.Fahrzeug
             ElseIf plngFMIndex >= PlanBZPData.GetMinFMIndex(ResourceTyp.Maschine) _
                    And plngFMIndex <= PlanBZPData.GetMaxFMIndex(ResourceTyp.Maschine) Then
-                intTyp = 2
+                intTyp = Settings.PositionTyp.Maschine
             End If
 
             SQLConnection = New SqlConnection(AppSettings.ConnectionString_SQLClient)
