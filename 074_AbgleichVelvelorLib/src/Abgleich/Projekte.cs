@@ -59,12 +59,12 @@ namespace AbgleichVelvelor.Lib.Abgleich
                         var dtosChunk = new List<Projek_Vormaske>();
                         localesChunk.ForEach(c => dtosChunk.Add(Utils.Copy.Convert<Data.ModelVelvelorMandant.Projek_Vormaske, Projek_Vormaske>(c)));
 
-                        var res2 = await _swaggerClient.PostProjekteV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr,  dtosChunk);
+                        var result = await _swaggerClient.PostProjekteV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr,  dtosChunk);
                         // The first failing batch stops the run. Batches already posted stay on
                         // the server, because nothing is rolled back.
-                        if (res2 == null || !res2.Success)
+                        if (result == null || !result.Success)
                         {
-                            _logger.Log("Fehler beim Abgleichen der Projekte von Velvelor\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                            _logger.Log("Fehler beim Abgleichen der Projekte von Velvelor\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                             return false;
                         }
 
@@ -87,7 +87,7 @@ namespace AbgleichVelvelor.Lib.Abgleich
         {
             try
             {
-                PostResult? res2;
+                PostResult? result;
                 using(var context = new Data.ModelVelvelorMandant.DBContextVelvelorMandant(_connectionString))
                 {
                     // This takes every project number, not only the changed ones. An empty table
@@ -95,12 +95,12 @@ namespace AbgleichVelvelor.Lib.Abgleich
                     var aktuelleIDs = (from c in context.Projek_Vormaskes
                                        select c.PrjNr).ToList();
 
-                    res2 = await _swaggerClient.PostAktuelleProjekteV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr, aktuelleIDs);
-                    if (res2 != null && res2.Success)
+                    result = await _swaggerClient.PostAktuelleProjekteV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr, aktuelleIDs);
+                    if (result != null && result.Success)
                         return true;
                 }
                 // This is reached only when the call returned null or reported no success.
-                _logger.Log("Fehler beim Löschen der Projekte auf dem Datenserver\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                _logger.Log("Fehler beim Löschen der Projekte auf dem Datenserver\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                 return false;
             }
             catch (Exception ex)

@@ -59,12 +59,12 @@ namespace AbgleichVelvelor.Lib.Abgleich
                         var dtosChunk = new List<Repara_Vormaske>();
                         localesChunk.ForEach(c => dtosChunk.Add(Utils.Copy.Convert<Data.ModelVelvelorMandant.Repara_Vormaske, Repara_Vormaske>(c)));
 
-                        var res2 = await _swaggerClient.PostReparaturenV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr, dtosChunk);
+                        var result = await _swaggerClient.PostReparaturenV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr, dtosChunk);
                         // Stops at the first rejected batch. Earlier batches remain posted, so a
                         // rerun sends them again as long as their date still qualifies.
-                        if (res2 == null || !res2.Success)
+                        if (result == null || !result.Success)
                         {
-                            _logger.Log("Fehler beim Abgleichen der Reparaturen von Velvelor\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                            _logger.Log("Fehler beim Abgleichen der Reparaturen von Velvelor\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                             return false;
                         }
 
@@ -86,18 +86,18 @@ namespace AbgleichVelvelor.Lib.Abgleich
         {
             try
             {
-                PostResult? res2;
+                PostResult? result;
                 using(var context = new Data.ModelVelvelorMandant.DBContextVelvelorMandant(_connectionString))
                 {
                     // This sends all repair numbers in one call, regardless of lastUpdate.
                     var aktuelleIDs = (from c in context.Repara_Vormaskes
                                        select c.RepNr).ToList();
 
-                    res2 = await _swaggerClient.PostAktuelleReparaturenV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr, aktuelleIDs);
-                    if (res2 != null && res2.Success)
+                    result = await _swaggerClient.PostAktuelleReparaturenV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", firmenNr, aktuelleIDs);
+                    if (result != null && result.Success)
                         return true;
                 }
-                _logger.Log("Fehler beim Löschen der Reparaturen auf dem Datenserver\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                _logger.Log("Fehler beim Löschen der Reparaturen auf dem Datenserver\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                 return false;
             }
             catch (Exception ex)

@@ -27,7 +27,7 @@ namespace AbgleichVelvelor.Lib.Abgleich
         {
             try
             {
-                PostResult? res2;
+                PostResult? result;
                 using(var context = new Data.ModelVelvelor.DBContextVelvelor(_connectionString))
                 {
                     // A view with no BearbeitetWann is treated as changed on every run.
@@ -42,11 +42,11 @@ namespace AbgleichVelvelor.Lib.Abgleich
 
                     // All changed views go out in a single call, with no batching and no progress
                     // reporting.
-                    res2 = await _swaggerClient.PostSichtenV1Async(kundeNr, dtos);
-                    if (res2 != null &&  res2.Success)
+                    result = await _swaggerClient.PostSichtenV1Async(kundeNr, dtos);
+                    if (result != null &&  result.Success)
                         return true;
                 }
-                _logger.Log("Fehler beim Abgleichen der Sichten von Velvelor\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                _logger.Log("Fehler beim Abgleichen der Sichten von Velvelor\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                 return false;
             }
             catch (Exception ex)
@@ -60,7 +60,7 @@ namespace AbgleichVelvelor.Lib.Abgleich
         {
             try
             {
-                PostResult? res2;
+                PostResult? result;
                 using(var context = new Data.ModelVelvelor.DBContextVelvelor(_connectionString))
                 {
                     // The key list is built from FirmenNr. Views without a FirmenNr are left out,
@@ -69,12 +69,12 @@ namespace AbgleichVelvelor.Lib.Abgleich
                                   where c.FirmenNr != null
                                   select c.FirmenNr.Value).ToList();
 
-                    res2 = await _swaggerClient.PostAktuelleSichtenV1Async(kundeNr, lokale);
-                    if (res2 != null && res2.Success)
+                    result = await _swaggerClient.PostAktuelleSichtenV1Async(kundeNr, lokale);
+                    if (result != null && result.Success)
                         return true;
                 }
                 // This is reached only when the call returned null or was not successful.
-                _logger.Log("Fehler beim Löschen der Sichten auf dem Datenserver\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                _logger.Log("Fehler beim Löschen der Sichten auf dem Datenserver\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                 return false;
             }
             catch (Exception ex)

@@ -59,12 +59,12 @@ namespace AbgleichVelvelor.Lib.Abgleich
                         var dtosChunk = new List<Lib.XEVDAVELGlobal_Synchro>();
                         localesChunk.ForEach(c => dtosChunk.Add(Utils.Copy.Convert<Data.ModelVelvelor.XEVDAVELGlobal_Synchro, Lib.XEVDAVELGlobal_Synchro>(c)));
 
-                        var res2 = await _swaggerClient.PostSynchrosV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", dtosChunk);
+                        var result = await _swaggerClient.PostSynchrosV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", dtosChunk);
                         // One failed batch ends the run with false. Batches posted before it stay
                         // on the server.
-                        if (res2 == null || !res2.Success)
+                        if (result == null || !result.Success)
                         {
-                            _logger.Log("Fehler beim Abgleichen der Synchro-Einträge von Velvelor\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                            _logger.Log("Fehler beim Abgleichen der Synchro-Einträge von Velvelor\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                             return false;
                         }
 
@@ -86,7 +86,7 @@ namespace AbgleichVelvelor.Lib.Abgleich
         {
             try
             {
-                PostResult? res2;
+                PostResult? result;
                 using(var context = new Data.ModelVelvelor.DBContextVelvelor(_connectionString))
                 {
                     // The key is Bereich, BezugAuf and FirmenNr joined by "|". For example, "P",
@@ -97,11 +97,11 @@ namespace AbgleichVelvelor.Lib.Abgleich
 
                     // No company number is passed, so the list covers the entries of every company
                     // in the table.
-                    res2 = await _swaggerClient.PostAktuelleSynchrosV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", aktuelleIDs);
-                    if (res2 != null && res2.Success )
+                    result = await _swaggerClient.PostAktuelleSynchrosV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", aktuelleIDs);
+                    if (result != null && result.Success )
                         return true;
                 }
-                _logger.Log("Fehler beim Löschen der Synchro-Einträge auf dem Datenserver\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                _logger.Log("Fehler beim Löschen der Synchro-Einträge auf dem Datenserver\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                 return false;
             }
             catch (Exception ex)

@@ -37,11 +37,11 @@ namespace AbgleichVelvelor.Lib.Abgleich
 
                     // Everything is sent in one call, so its success or failure covers all
                     // subcategories at once.
-                    var res2 = await _swaggerClient.PostUnterkategorienV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", dtos);
-                    if (res2 != null && res2.Success)
+                    var result = await _swaggerClient.PostUnterkategorienV1Async(kundeNr, kennungServices, passwordServices, "ABGLEICH", "codex", dtos);
+                    if (result != null && result.Success)
                         return true;
 
-                    _logger.Log("Fehler beim Abgleichen der Unterkategorien zu Velvelor\n" + (res2 == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : res2.Message), Severity.Error);
+                    _logger.Log("Fehler beim Abgleichen der Unterkategorien zu Velvelor\n" + (result == null ? "Der Web-API-Aufruf lieferte kein Ergebnis zurück" : result.Message), Severity.Error);
                     return false;
                 }
             }
