@@ -32,9 +32,7 @@ Public Class AutoCompleteBoxProjektNrProvider
 
 		query = query.Where(Function(p) Not IsNothing(p.PrjNr) AndAlso p.PrjNr.StartsWith(filter))
 
-		Dim result As List(Of String) = (From p In query Select p.PrjNr).ToList()
-
-		Return result
+		Return (From p In query Select p.PrjNr).ToList()
 
 	End Function
 End Class

@@ -783,9 +783,7 @@ Public Class Stammdaten
     Private Function GetNewFMIndex(ByVal pintTyp As Integer) As Long
         Try
             Dim typ As CommonPlanMILALIA.Classes.ResourceTyp = CType(pintTyp, CommonPlanMILALIA.Classes.ResourceTyp)
-            Dim lngFMIndex As Long = CommonPlanBZP.Classes.PlanBZPData.GetNewFMIndex(typ)
-
-            Return lngFMIndex
+            Return CommonPlanBZP.Classes.PlanBZPData.GetNewFMIndex(typ)
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)

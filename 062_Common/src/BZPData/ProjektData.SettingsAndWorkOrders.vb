@@ -91,9 +91,7 @@ Partial Public Class ProjektData
         Try
 
             Dim rep As New Common.VB.Data.Repositories.FirmenAdresseRepository(AppSettings.DataAccess)
-            Dim ent As Common.VB.Data.Entities.FirmenAdresse = rep.Get(prefstrErrMsg)
-
-            Return ent
+            Return rep.Get(prefstrErrMsg)
 
         Catch ex As Exception
             prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
@@ -125,9 +123,7 @@ Partial Public Class ProjektData
         Try
 
             Dim rep As New Common.VB.Data.Repositories.FirmenSonstigesRepository(AppSettings.DataAccess)
-            Dim ent As Common.VB.Data.Entities.FirmenSonstiges = rep.Get(prefstrErrMsg)
-
-            Return ent
+            Return rep.Get(prefstrErrMsg)
 
         Catch ex As Exception
             prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)

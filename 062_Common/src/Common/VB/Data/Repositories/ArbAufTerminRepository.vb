@@ -286,8 +286,7 @@ Namespace Common.VB.Data.Repositories
                     dicParams.Add("DatumBis", pdatDatumBis.Value.Date.AddDays(1))
                     strAddSQL &= " and DatumZeit < @DatumBis"
                 End If
-                Dim lstEntities As List(Of ArbAufTermin) = GetList(strAddSQL, dicParams, prefstrErrMsg)
-                Return lstEntities
+                Return GetList(strAddSQL, dicParams, prefstrErrMsg)
             Catch ex As Exception
                 prefstrErrMsg = ErrorHelper.GetErrMsg(ex, False)
                 Return New List(Of ArbAufTermin)
