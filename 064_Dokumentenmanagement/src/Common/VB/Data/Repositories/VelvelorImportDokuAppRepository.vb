@@ -271,8 +271,7 @@ Namespace Common.VB.Data.Repositories
         End Function
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of VelvelorImportDokuApp)
-            Dim results As List(Of VelvelorImportDokuApp) = GetList("", Nothing, prefstrErrMsg)
-            Return results
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         Public Sub Insert(pEntity As VelvelorImportDokuApp, ByRef prefstrErrMsg As String)
