@@ -78,9 +78,7 @@ Public Class WLGruppeViewModel
 
     Public ReadOnly Property DeleteTooltip As String
         Get
-            Dim result As String = "Gruppe löschen"
-
-            Return result
+            Return "Gruppe löschen"
         End Get
     End Property
 
@@ -98,9 +96,7 @@ Public Class WLGruppeViewModel
 
     Public ReadOnly Property HomeTooltip As String
         Get
-            Dim result As String = "Zurück zum Start"
-
-            Return result
+            Return "Zurück zum Start"
         End Get
     End Property
 
@@ -118,9 +114,7 @@ Public Class WLGruppeViewModel
 
     Public ReadOnly Property InsertTooltip As String
         Get
-            Dim result As String = "neue Gruppe einfügen"
-
-            Return result
+            Return "neue Gruppe einfügen"
         End Get
     End Property
 
