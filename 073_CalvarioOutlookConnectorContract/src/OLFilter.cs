@@ -11,8 +11,7 @@ namespace Calvario.OutlookConnector.Contract.Models
         public static string GetMaxLookBackDateTimeFilter(DateTime maxPointOfTime)
         {
             // With 5 March 2024 this produces [ReceivedTime] >= '05.03.2024'.
-            var filterString = $"[ReceivedTime] >= '{maxPointOfTime.ToString("dd.MM.yyyy")}'";
-            return filterString;
+            return $"[ReceivedTime] >= '{maxPointOfTime.ToString("dd.MM.yyyy")}'";
         }
     }
 }

@@ -15,8 +15,7 @@ namespace Dravitia.REB.Reader
         {
             using (var fileReader = new REBFileReader(rebStream))
             {
-                var parsedFile = await fileReader.ReadFileAsync().ConfigureAwait(false);
-                return parsedFile;
+                return await fileReader.ReadFileAsync().ConfigureAwait(false);
             }
         }
     }
