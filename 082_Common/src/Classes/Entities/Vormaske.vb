@@ -288,8 +288,7 @@ lblExit:
     End Function
 
     Public Shared Function GetDBName(ByVal pbolIstReparatur As Boolean) As String
-        Dim strRet As String = If(pbolIstReparatur, "Repara", "Projek")
-        Return strRet
+        Return If(pbolIstReparatur, "Repara", "Projek")
     End Function
 
     Public Function ReadFromDB(ByVal pDA As DataAccess, ByVal pbolReparatur As Boolean, ByVal pstrPrjNr As String, ByRef prefstrErrMsg As String) As Boolean
@@ -324,8 +323,7 @@ lblExit:
     End Function
 
     Public Shared Function GetDokuFolderName(ByVal pbolIstReparatur As Boolean) As String
-        Dim strRet As String = If(pbolIstReparatur, "Reparatur", "Projekt")
-        Return strRet
+        Return If(pbolIstReparatur, "Reparatur", "Projekt")
     End Function
 
     Public Shared Function GetDokuPathSubDir(ByVal pstrProjektNr As String, ByVal pbolIstReparatur As Boolean, ByVal pstrKundenNr As String, ByVal penuAdressArt As Adresse.EnumAdressArt) As String

@@ -212,8 +212,7 @@ Public Class ArchivKategorieRepository
         End Try
     End Sub
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of ArchivKategorie)
-        Dim _list As List(Of ArchivKategorie) = GetList("", Nothing, prefstrErrMsg)
-        Return _list
+        Return GetList("", Nothing, prefstrErrMsg)
 
     End Function
     Public Sub Delete(pstrKategorieNr As String, ByRef prefstrErrMsg As String)
