@@ -69,25 +69,25 @@ Public Class DayButtonStyleSelector
 						Return SpecialStyleFeiertag
 					End If
 
-					Dim tmp As DataObjects.DataObjectAuswertungAuslastung = AuswertungAuslastung.DataSource.Find(Function(fc As DataObjects.DataObjectAuswertungAuslastung) fc.Datum = datum)
+					Dim tagesAuslastung As DataObjects.DataObjectAuswertungAuslastung = AuswertungAuslastung.DataSource.Find(Function(fc As DataObjects.DataObjectAuswertungAuslastung) fc.Datum = datum)
 
-					If Not IsNothing(tmp) Then
+					If Not IsNothing(tagesAuslastung) Then
 						' Zero workload leaves the day blank and falls through to the base style.
-						If tmp.AuslastungProz = 0 Then
+						If tagesAuslastung.AuslastungProz = 0 Then
 							styleButton.Text = String.Empty
 						Else
 							' Auswertung einsetzen
-							styleButton.Text = tmp.AuslastungProz.ToString
+							styleButton.Text = tagesAuslastung.AuslastungProz.ToString
 
 							' Cases are tested in order and the first true one wins. With
 							' thresholds 50 and 80: 50 gives Stufe1, 75 gives Stufe2, 90 gives
 							' Stufe3.
 							Select Case True
-								Case tmp.AuslastungProz <= AppSettings.EinstellungenFirma.AuslastungWert1
+								Case tagesAuslastung.AuslastungProz <= AppSettings.EinstellungenFirma.AuslastungWert1
 									Return SpecialStyleStufe1
-								Case tmp.AuslastungProz > AppSettings.EinstellungenFirma.AuslastungWert1 And tmp.AuslastungProz <= AppSettings.EinstellungenFirma.AuslastungWert2
+								Case tagesAuslastung.AuslastungProz > AppSettings.EinstellungenFirma.AuslastungWert1 And tagesAuslastung.AuslastungProz <= AppSettings.EinstellungenFirma.AuslastungWert2
 									Return SpecialStyleStufe2
-								Case tmp.AuslastungProz > AppSettings.EinstellungenFirma.AuslastungWert2
+								Case tagesAuslastung.AuslastungProz > AppSettings.EinstellungenFirma.AuslastungWert2
 									Return SpecialStyleStufe3
 							End Select
 						End If

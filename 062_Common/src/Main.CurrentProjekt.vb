@@ -453,8 +453,8 @@ Partial Public Class Main
                     If IsNothing(slot) Then
                         'nichts tun
                     Else
-                        Dim dnDach As VelveLorImport = CType(win, VelveLorImport)
-                        dnDach.raddtpBeginn.SelectedDate = CType(slot, ScheduleView.DateSpan).Start
+                        Dim wndImport As VelveLorImport = CType(win, VelveLorImport)
+                        wndImport.raddtpBeginn.SelectedDate = CType(slot, ScheduleView.DateSpan).Start
                     End If
 
                 End If
