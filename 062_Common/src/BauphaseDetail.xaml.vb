@@ -221,12 +221,12 @@ Partial Public Class BauphaseDetail
                         ' With Sunday as the first day, 7 is Saturday and 1 is Sunday. Saturday
                         ' moves 2 days to Monday unless Saturday work is checked; Sunday moves 1
                         ' day.
-                        If Weekday(raddtpBeginn.SelectedDate, FirstDayOfWeek.Sunday) = 7 Then
+                        If Weekday(raddtpBeginn.SelectedDate, FirstDayOfWeek.Sunday) = vbSaturday Then
                             If chkSamstagArbeit.IsChecked = True Then
                             Else
                                 intCheckDay = 2
                             End If
-                        ElseIf Weekday(raddtpBeginn.SelectedDate, FirstDayOfWeek.Sunday) = 1 Then
+                        ElseIf Weekday(raddtpBeginn.SelectedDate, FirstDayOfWeek.Sunday) = vbSunday Then
                             intCheckDay = 1
                         End If
                         ' The picker date is stored first, so answering No keeps the weekend

@@ -130,9 +130,9 @@ Partial Public Class BauphaseSplit
                         bolFound = True
                     Else
                         'Prüfen ob Beginn Sonntag ist: 
-                        If Weekday(pdatStichtagSplit, FirstDayOfWeek.Sunday) = 1 Then
+                        If Weekday(pdatStichtagSplit, FirstDayOfWeek.Sunday) = vbSunday Then
                             bolFound = True
-                        ElseIf Weekday(pdatStichtagSplit, FirstDayOfWeek.Sunday) = 7 And pBauphase.SamstagArbeit = False Then
+                        ElseIf Weekday(pdatStichtagSplit, FirstDayOfWeek.Sunday) = vbSaturday And pBauphase.SamstagArbeit = False Then
                             bolFound = True
                         End If
                     End If
@@ -154,10 +154,10 @@ Partial Public Class BauphaseSplit
                 ' work gives 5. A split date before Beginn gives 0.
                 Do While datTmp < pdatStichtagSplit
                     If CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(datTmp, strFeiertag) = False Then
-                        If Weekday(datTmp, FirstDayOfWeek.Sunday) = 1 Then
+                        If Weekday(datTmp, FirstDayOfWeek.Sunday) = vbSunday Then
                             '----> logisch, keine Sonntagsarbeit
                             lngOrgArbeitstage = lngOrgArbeitstage + 0
-                        ElseIf Weekday(datTmp, FirstDayOfWeek.Sunday) = 7 Then
+                        ElseIf Weekday(datTmp, FirstDayOfWeek.Sunday) = vbSaturday Then
                             'Bei 7 bedeutet Samstagsarbeit erforderlich!!
                             If pBauphase.SamstagArbeit Then
                                 lngOrgArbeitstage = lngOrgArbeitstage + 1
@@ -246,8 +246,8 @@ Partial Public Class BauphaseSplit
                 ' inclusive. Holidays are not skipped, and Saturdays never count whatever
                 ' SamstagArbeit says. E.g. Beginn Monday, break Wednesday: Tuesday and Wednesday
                 ' give Dauer 2, the two days Monday and Tuesday worked before the break.
-                If Weekday(datTmp, FirstDayOfWeek.Sunday) = 7 Then
-                ElseIf Weekday(datTmp, FirstDayOfWeek.Sunday) = 1 Then
+                If Weekday(datTmp, FirstDayOfWeek.Sunday) = vbSaturday Then
+                ElseIf Weekday(datTmp, FirstDayOfWeek.Sunday) = vbSunday Then
                 Else
                     lngNewDauer = lngNewDauer + 1
                 End If
@@ -283,7 +283,7 @@ Partial Public Class BauphaseSplit
             'Verzug hinzu addieren
             datTmp = DateAdd(DateInterval.Day, CDbl(lngVerzug), datTmp)
             'prüfen ob WE dann + 1 whg.
-            If Weekday(datTmp, FirstDayOfWeek.Sunday) = 7 Then datTmp = DateAdd(DateInterval.Day, 2, datTmp) Else If Weekday(datTmp, FirstDayOfWeek.Sunday) = 1 Then datTmp = DateAdd(DateInterval.Day, 1, datTmp)
+            If Weekday(datTmp, FirstDayOfWeek.Sunday) = vbSaturday Then datTmp = DateAdd(DateInterval.Day, 2, datTmp) Else If Weekday(datTmp, FirstDayOfWeek.Sunday) = vbSunday Then datTmp = DateAdd(DateInterval.Day, 1, datTmp)
             '<------
             newBauphase.Beginn = datTmp
             ' Beginn was set to the first part's Beginn plus its Dauer and the Verzug, all as

@@ -68,7 +68,7 @@ Public Class DateTimeFunctions
 				lintDayCount += 1
 
 				' 7 is Saturday under the default Sunday-first numbering of Weekday.
-				If Weekday(lDatBauphaseEnde) = 7 Then
+				If Weekday(lDatBauphaseEnde) = vbSaturday Then
 					If pbolSamstagArbeit Then
 					Else
 						lDatBauphaseEnde = DateAdd(DateInterval.Day, 2, lDatBauphaseEnde)

@@ -146,7 +146,7 @@ Public Class GerüstPlanung
 
                     ' With Sunday as the first day, 7 is Saturday and 1 is Sunday. Saturdays,
                     ' Sundays and holidays are skipped until a working day is reached.
-                    While Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = 7 OrElse Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = 1 OrElse PlanBZPData.IsFeiertag(datNewGerüstStichtag)
+                    While Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = vbSaturday OrElse Weekday(datNewGerüstStichtag, FirstDayOfWeek.Sunday) = vbSunday OrElse PlanBZPData.IsFeiertag(datNewGerüstStichtag)
                         datNewGerüstStichtag = DateAdd(DateInterval.Day, 1, datNewGerüstStichtag)
                     End While
                 End While

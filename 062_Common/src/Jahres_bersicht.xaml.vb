@@ -130,17 +130,17 @@ Public Class Jahresübersicht
                 If Not IsNothing(res) Then
                     currentAnnotation = New Item() With {
                         .DatumVon = currentDate,
-                        .Dauer = New TimeSpan(If(Weekday(currentDate) = 7, 48, 24), 0, 0),
+                        .Dauer = New TimeSpan(If(Weekday(currentDate) = vbSaturday, 48, 24), 0, 0),
                         .ZIndex = 100
                             }
                     result.Add(currentAnnotation)
 
-                    currentDate = DateAdd(DateInterval.Day, If(Weekday(currentDate) = 7, 2, 1), currentDate)
+                    currentDate = DateAdd(DateInterval.Day, If(Weekday(currentDate) = vbSaturday, 2, 1), currentDate)
                 Else
                     ' With the default first day (Sunday), 7 is Saturday, and one 48-hour
                     ' annotation covers Saturday and Sunday. A holiday on a Saturday takes the
                     ' branch above, which gives it 48 hours as well.
-                    If Weekday(currentDate) = 7 Then
+                    If Weekday(currentDate) = vbSaturday Then
                         currentAnnotation = New Item() With {
                             .DatumVon = currentDate,
                             .Dauer = New TimeSpan(48, 0, 0),

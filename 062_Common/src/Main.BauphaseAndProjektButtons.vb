@@ -412,10 +412,10 @@ Partial Public Class Main
                             ' which moves to Monday.
                             datBeginVon = DateAdd(DateInterval.Day, 1, bauphase2.Ende)
                             ' Wochenende überspringen
-                            If Weekday(datBeginVon, FirstDayOfWeek.Sunday) = 7 Then
+                            If Weekday(datBeginVon, FirstDayOfWeek.Sunday) = vbSaturday Then
                                 ' Samstag => 2 Tage addieren
                                 datBeginVon = DateAdd(DateInterval.Day, 2, datBeginVon)
-                            ElseIf Weekday(datBeginVon, FirstDayOfWeek.Sunday) = 1 Then
+                            ElseIf Weekday(datBeginVon, FirstDayOfWeek.Sunday) = vbSunday Then
                                 ' Sonntag => 1 Tage addieren
                                 datBeginVon = DateAdd(DateInterval.Day, 1, datBeginVon)
                             End If

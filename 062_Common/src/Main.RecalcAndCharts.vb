@@ -60,9 +60,9 @@ Partial Public Class Main
 										' Saturday moves on two days and Sunday one, so both land
 										' on Monday. The holiday check then runs on the resulting
 										' date.
-										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = 7 Then
+										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = vbSaturday Then
 											tmpDate = DateAdd(DateInterval.Day, 2, tmpDate)
-										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = 1 Then
+										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = vbSunday Then
 											tmpDate = DateAdd(DateInterval.Day, 1, tmpDate)
 										End If
 										Dim strFeiertagBezeichnung As String = ""
@@ -90,16 +90,16 @@ Partial Public Class Main
 								For intCount As Integer = 0 To Math.Abs(tmpBphase.Verzug) - 1
 									If tmpBphase.Verzug > 0 Then
 										tmpDate = DateAdd(DateInterval.Day, 1, tmpDate)
-										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = 7 Then
+										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = vbSaturday Then
 											tmpDate = DateAdd(DateInterval.Day, 2, tmpDate)
-										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = 1 Then
+										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = vbSunday Then
 											tmpDate = DateAdd(DateInterval.Day, 1, tmpDate)
 										End If
 									Else
 										tmpDate = DateAdd(DateInterval.Day, -1, tmpDate)
-										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = 7 Then
+										If Weekday(tmpDate, FirstDayOfWeek.Sunday) = vbSaturday Then
 											tmpDate = DateAdd(DateInterval.Day, -1, tmpDate)
-										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = 1 Then
+										ElseIf Weekday(tmpDate, FirstDayOfWeek.Sunday) = vbSunday Then
 											tmpDate = DateAdd(DateInterval.Day, -2, tmpDate)
 										End If
 									End If
@@ -197,7 +197,7 @@ Partial Public Class Main
 				If (bp.Ende >= datFirstMonatDate) And (bp.Beginn <= datSub6MonateEnd) Then
 					datAktuell = If(bp.Beginn < datFirstMonatDate, datFirstMonatDate, bp.Beginn)
 					Do While datAktuell <= bp.Ende
-						If Not Weekday(datAktuell, FirstDayOfWeek.Sunday) = 7 AndAlso Not Weekday(datAktuell, FirstDayOfWeek.Sunday) = 1 AndAlso Not PlanBZPData.IsFeiertag(datAktuell, "") Then
+						If Not Weekday(datAktuell, FirstDayOfWeek.Sunday) = vbSaturday AndAlso Not Weekday(datAktuell, FirstDayOfWeek.Sunday) = vbSunday AndAlso Not PlanBZPData.IsFeiertag(datAktuell, "") Then
 							Dim intMonatNumber As Integer = DatePart(DateInterval.Month, datAktuell, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
 							Dim intMonatIndex As Integer = intMonatNumber - intFirstMonatNumber
 							' Month index wraps at the year end: a first month of Nov (11) and a

@@ -138,7 +138,7 @@ Partial Public Class Main
                                 If Weekday(datTag) <> FirstDayOfWeek.Sunday AndAlso _
                                             PlanBZPData.IsFeiertag(datTag) = False Then
 
-                                    If DateAndTime.Weekday(datTag) = 7 AndAlso AppSettings.EinstellungenFirma.SamstagArbeit = False Then
+                                    If DateAndTime.Weekday(datTag) = vbSaturday AndAlso AppSettings.EinstellungenFirma.SamstagArbeit = False Then
                                     Else
 
                                         Dim fundMA As MitarbeiterAuslastungDatum

@@ -120,9 +120,9 @@ Public Class ResourcenZuordnung
             Dim Feiertagsname As String = ""
 
             'Sonntag
-            If Weekday(Day, FirstDayOfWeek.Sunday) = 1 Then Arbeitstag = False
+            If Weekday(Day, FirstDayOfWeek.Sunday) = vbSunday Then Arbeitstag = False
             'Samstag
-            If Weekday(Day, FirstDayOfWeek.Sunday) = 7 Then If Bauphase.SamstagArbeit = False Then Arbeitstag = False
+            If Weekday(Day, FirstDayOfWeek.Sunday) = vbSaturday Then If Bauphase.SamstagArbeit = False Then Arbeitstag = False
             'Feiertag
             If CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(Day, Feiertagsname) Then Arbeitstag = False
             If Arbeitstag = True Then

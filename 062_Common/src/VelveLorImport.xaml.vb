@@ -388,9 +388,9 @@ Public Class VelveLorImport
             Dim datumstart As Date = Date.Today
             ' A start date that falls on a Saturday moves forward 2 days, and one on a Sunday
             ' moves forward 1 day, so the default start is always a weekday.
-            If Weekday(datumstart) = 7 Then
+            If Weekday(datumstart) = vbSaturday Then
                 datumstart = DateAdd(DateInterval.Day, 2, datumstart)
-            ElseIf Weekday(datumstart) = 1 Then
+            ElseIf Weekday(datumstart) = vbSunday Then
                 datumstart = DateAdd(DateInterval.Day, 1, datumstart)
             End If
             Me.raddtpBeginn.SelectedDate = datumstart
@@ -528,7 +528,7 @@ Public Class VelveLorImport
                 datEndeKalk = datEndeKalk.AddDays(1)
                 ' Weekday uses Sunday as the first day of the week, so 1 is Sunday and 7 is
                 ' Saturday.
-                Dim bolWochenende As Boolean = (Weekday(datEndeKalk) = 7 Or Weekday(datEndeKalk) = 1)
+                Dim bolWochenende As Boolean = (Weekday(datEndeKalk) = vbSaturday Or Weekday(datEndeKalk) = vbSunday)
                 Dim strFeiertag As String = ""
                 If bolWochenende Or CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(datEndeKalk, strFeiertag) Then
 

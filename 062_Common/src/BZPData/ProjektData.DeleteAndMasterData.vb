@@ -198,7 +198,7 @@ Partial Public Class ProjektData
             Do While True
                 datArbeitstag = DateAdd(DateInterval.Day, 1, datArbeitstag)
 
-                If (Weekday(datArbeitstag, FirstDayOfWeek.Sunday) = 7 Or Weekday(datArbeitstag, FirstDayOfWeek.Sunday) = 1) Then
+                If (Weekday(datArbeitstag, FirstDayOfWeek.Sunday) = vbSaturday Or Weekday(datArbeitstag, FirstDayOfWeek.Sunday) = vbSunday) Then
                     ' Saturday or Sunday
                     Continue Do
 

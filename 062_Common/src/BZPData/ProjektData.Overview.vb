@@ -198,13 +198,13 @@ Namespace BZPData
                                 If Not PlanBZPData.IsFeiertag(resDate, strFeiertag) Then
 
 
-                                    If Weekday(dtmDate, FirstDayOfWeek.Sunday) = 7 Then
+                                    If Weekday(dtmDate, FirstDayOfWeek.Sunday) = vbSaturday Then
 
                                         If bolSamstagArbeit Then
                                             intDauer += 1
                                         End If
 
-                                    ElseIf Weekday(dtmDate, FirstDayOfWeek.Sunday) = 1 Then
+                                    ElseIf Weekday(dtmDate, FirstDayOfWeek.Sunday) = vbSunday Then
 
                                     Else
                                         intDauer += 1

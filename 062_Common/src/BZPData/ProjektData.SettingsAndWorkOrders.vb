@@ -153,7 +153,7 @@ Partial Public Class ProjektData
                 ' Weekday uses Sunday as the first day by default, so 1 is Sunday and 7 is
                 ' Saturday. Only weekdays that IsFeiertag does not flag get a row. A
                 ' Monday-to-Sunday range without holidays inserts five rows.
-                If Weekday(datCalcTag) <> 7 AndAlso Weekday(datCalcTag) <> 1 AndAlso Not CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(datCalcTag, "") Then
+                If Weekday(datCalcTag) <> vbSaturday AndAlso Weekday(datCalcTag) <> vbSunday AndAlso Not CommonPlanBZP.Classes.PlanBZPData.IsFeiertag(datCalcTag, "") Then
                     Dim strGUID As String = Guid.NewGuid.ToString
                     ' Each booked day is a fixed pre-planning row: Nummer '9999', Dauer 3, VM and
                     ' NM both set, Typ 0. Booleans are stored as the strings 'TRUE' and 'FALSE'.

@@ -154,7 +154,7 @@ Partial Public Class ProjektData
                                 ' With Sunday as the first day, 7 is Saturday and 1 is Sunday.
                                 ' Both are skipped whatever the SamstagArbeit setting is, and
                                 ' holidays are skipped too.
-                                If Weekday(datTAge, FirstDayOfWeek.Sunday) <> 7 AndAlso Weekday(datTAge, FirstDayOfWeek.Sunday) <> 1 AndAlso Not PlanBZPData.IsFeiertag(datTAge, "") Then
+                                If Weekday(datTAge, FirstDayOfWeek.Sunday) <> vbSaturday AndAlso Weekday(datTAge, FirstDayOfWeek.Sunday) <> vbSunday AndAlso Not PlanBZPData.IsFeiertag(datTAge, "") Then
                                     strSQL = "INSERT INTO Plan_ProjektDaten (GUID, PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, BZPGUID, Reparatur, Bezeichnung, StdPrjIndex) VALUES ('" & Guid.NewGuid.ToString & "', @PrjNr, '" & datTAge.ToString("dd.MM.yyyy") & "', 0, '9999', 3, 'false', 'false', 'true', 'true', " & intFM_Index.ToString & ", '" & strBZPGuid & "', '" & If(pProjektVelvelor.Reparatur, "True", "False") & "', @Bezeichnung, 0)"
                                     cmdDB = New SqlCommand(strSQL, cnDB)
                                     cmdDB.Parameters.AddWithValue("@PrjNr", If(pProjektVelvelor.PrjNr, String.Empty))
@@ -171,9 +171,9 @@ Partial Public Class ProjektData
                         'Bauphasenbeginn für nächste Bauphase = nächster Arbeitstag nach Bauphasenende, Wochenende aussparen
                         dtmBauphasenBeginn = DateBauphaseEnde(dtmBauphasenBeginn, intAnzahlTage, False)   'Bauphasenende
                         dtmBauphasenBeginn = DateAdd(DateInterval.Day, 1, dtmBauphasenBeginn)             'Nächster Tag
-                        If Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = 7 Then               'Wenn Samstag, dann +2 und Sonntag raus
+                        If Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = vbSaturday Then               'Wenn Samstag, dann +2 und Sonntag raus
                             dtmBauphasenBeginn = DateAdd(DateInterval.Day, 2, dtmBauphasenBeginn)
-                        ElseIf Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = 1 Then           'Wenn Sonntag, dann +1
+                        ElseIf Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = vbSunday Then           'Wenn Sonntag, dann +1
                             dtmBauphasenBeginn = DateAdd(DateInterval.Day, 1, dtmBauphasenBeginn)
                         End If
 
@@ -216,7 +216,7 @@ Partial Public Class ProjektData
                             Do Until datTAge > datBauphasenObereGrenze
                                 ' The same weekday and holiday rule applies as for scaffolding:
                                 ' only Monday to Friday non-holidays get rows.
-                                If Weekday(datTAge, FirstDayOfWeek.Sunday) <> 7 AndAlso Weekday(datTAge, FirstDayOfWeek.Sunday) <> 1 AndAlso Not PlanBZPData.IsFeiertag(datTAge, "") Then
+                                If Weekday(datTAge, FirstDayOfWeek.Sunday) <> vbSaturday AndAlso Weekday(datTAge, FirstDayOfWeek.Sunday) <> vbSunday AndAlso Not PlanBZPData.IsFeiertag(datTAge, "") Then
                                     strSQL = "INSERT INTO Plan_ProjektDaten (GUID, PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, BZPGUID, Reparatur, Bezeichnung, StdPrjIndex) VALUES ('" & Guid.NewGuid.ToString & "', @PrjNr, '" & datTAge.ToString("dd.MM.yyyy") & "', 0, '9999', 3, 'false', 'false', 'true', 'true', " & intFM_Index.ToString & ", '" & strBZPGuid & "', '" & If(pProjektVelvelor.Reparatur, "True", "False") & "', @Bezeichnung, 0)"
                                     cmdDB = New SqlCommand(strSQL, cnDB)
                                     cmdDB.Parameters.AddWithValue("@PrjNr", If(pProjektVelvelor.PrjNr, String.Empty))
@@ -233,9 +233,9 @@ Partial Public Class ProjektData
                         'Bauphasenbeginn für nächste Bauphase = nächster Arbeitstag nach Bauphasenende, Wochenende aussparen
                         dtmBauphasenBeginn = DateBauphaseEnde(dtmBauphasenBeginn, intAnzahlTage, False)   'Bauphasenende
                         dtmBauphasenBeginn = DateAdd(DateInterval.Day, 1, dtmBauphasenBeginn)             'Nächster Tag
-                        If Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = 7 Then               'Wenn Samstag, dann +2 und Sonntag raus
+                        If Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = vbSaturday Then               'Wenn Samstag, dann +2 und Sonntag raus
                             dtmBauphasenBeginn = DateAdd(DateInterval.Day, 2, dtmBauphasenBeginn)
-                        ElseIf Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = 1 Then           'Wenn Sonntag, dann +1
+                        ElseIf Weekday(dtmBauphasenBeginn, FirstDayOfWeek.Sunday) = vbSunday Then           'Wenn Sonntag, dann +1
                             dtmBauphasenBeginn = DateAdd(DateInterval.Day, 1, dtmBauphasenBeginn)
                         End If
 
