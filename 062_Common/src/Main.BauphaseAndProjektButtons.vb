@@ -18,27 +18,27 @@ Partial Public Class Main
     ''' <param name="e"></param>
     Private Sub Event_btnBauphaseDelete_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim xn As Telerik.Windows.Controls.ScheduleView.Appointment = Nothing
+            Dim app As Telerik.Windows.Controls.ScheduleView.Appointment = Nothing
             ' The work-order check on Location "ArbAuf" applies only in the standard view. In the
             ' crew view, the selection is taken without it.
             If AppSettings.EinstellungenFirma.AnsichtDefaultEnum = XBZPEinstellungen.EnumPlanungsAnsicht.Standard Then
                 If Not IsNothing(radSchedProjektÜbersicht.SelectedAppointment) Then
-                    xn = CType(radSchedProjektÜbersicht.SelectedAppointment, Appointment)
+                    app = CType(radSchedProjektÜbersicht.SelectedAppointment, Appointment)
                     ' prüfen, ob Bauphase nicht aus WinGALLENEX stammt (Location=ArbAuf), dann Löschen verhindern
-                    If Not IsNothing(xn.Location) AndAlso xn.Location = "ArbAuf" Then
+                    If Not IsNothing(app.Location) AndAlso app.Location = "ArbAuf" Then
                         MessageBox.Show("Diese Funktion ist bei Arbeitsaufträgen (WinGALLENEX) nicht zulässig!", "Prüfe Arbeitsauftrag...", MessageBoxButton.OK, MessageBoxImage.Information)
                         Exit Sub
                     End If
                 End If
             ElseIf AppSettings.EinstellungenFirma.AnsichtDefaultEnum = XBZPEinstellungen.EnumPlanungsAnsicht.Kolonnenplanung Then
                 If Not IsNothing(Kolonnenplanung.radschedKolonnenÜbersicht.SelectedAppointment) Then
-                    xn = CType(Kolonnenplanung.radschedKolonnenÜbersicht.SelectedAppointment, Appointment)
+                    app = CType(Kolonnenplanung.radschedKolonnenÜbersicht.SelectedAppointment, Appointment)
                 End If
             End If
-            If Not IsNothing(xn) Then
+            If Not IsNothing(app) Then
                 ' The selected appointment and its phase share the URL, and this link is the only
                 ' way back from the view to the phase object.
-                Dim b As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(x As Bauphase) x.URL = xn.Url)
+                Dim b As Bauphase = AppSettings.ProjektÜbersichtBauphasen.Find(Function(x As Bauphase) x.URL = app.Url)
                 Dim datBis As Date = Date.Today
                 ' A count above zero means wage values for this project, period and its employees
                 ' are already recorded in the post-calculation. The phase is then locked and is
@@ -48,7 +48,7 @@ Partial Public Class Main
                     MessageBox.Show("Für den betroffenen Zeitraum und die zugeordneten Mitarbeiter wurden für das Projekt: " & b.PrjNr & " bereits Lohnwerte in der Nachkalkulation erfasst." & vbNewLine & "Dadurch dürfen nachträglich keine Änderungen mehr in der Bauphase vorgenommen werden.", "Prüfe Lohnwerte aus der Nachkalkulation", MessageBoxButton.OK, MessageBoxImage.Information)
                 Else
                     ' Bauphase gerät löschen
-                    BauphaseGerätDelete(xn.Url, True, False)
+                    BauphaseGerätDelete(app.Url, True, False)
                 End If
                 ' The click is marked handled only when a phase was selected, whether it was
                 ' deleted or refused.
