@@ -193,10 +193,10 @@ Public Class DruckAuswahl
 
                     End Try
 
-                    ' Enum value 0 gives "Projektübersicht" and any other value gives
+                    ' The standard view gives "Projektübersicht" and any other value gives
                     ' "Kolonnenübersicht". The end date is the start plus VisibleDays - 1. For
                     ' example, a view starting on day 1 with 14 visible days ends on day 14.
-                    Dim strXmlReportTitle As String = (If(CInt(AppSettings.EinstellungenFirma.AnsichtDefaultEnum) = 0, "Projektübersicht", "Kolonnenübersicht")) & " (Zeitraum: " & datStartDate.ToString("dd.MM.yy") & " bis " & DateAdd(DateInterval.Day, (intSichbareTage - 1), datStartDate).ToString("dd.MM.yy") & ")"
+                    Dim strXmlReportTitle As String = (If(AppSettings.EinstellungenFirma.AnsichtDefaultEnum = XBZPEinstellungen.EnumPlanungsAnsicht.Standard, "Projektübersicht", "Kolonnenübersicht")) & " (Zeitraum: " & datStartDate.ToString("dd.MM.yy") & " bis " & DateAdd(DateInterval.Day, (intSichbareTage - 1), datStartDate).ToString("dd.MM.yy") & ")"
                     XMLData.WriteXMLFileScreenshot(strTempFolder & "\ReportProjektÜbersicht.xml", strXmlReportTitle, String.Empty, lstPngPfad)
 
                     '  A4: 1001
