@@ -192,7 +192,7 @@ Public Class Vormaske
         _Bezeichnung = ""
         _Nr = ""
         _Suchbegriff = ""
-        _RecordNr = CInt(0)
+        _RecordNr = 0
         _Status = ""
     End Sub
 
