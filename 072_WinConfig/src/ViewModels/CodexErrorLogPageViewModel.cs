@@ -31,13 +31,13 @@ public partial class CodexErrorLogPageViewModel : ObservableObject
     {
         LoadingErrorlogs = true;
 
-        var responseHisGuti = await this._adminServiceClient.GetAllErrorLogsAsync();
+        var errorLogsResult = await this._adminServiceClient.GetAllErrorLogsAsync();
 
-        if (responseHisGuti.IsSuccess)
+        if (errorLogsResult.IsSuccess)
         {
             // Both fields share one collection, newest report first, so clearing the filter
             // restores this list without reloading.
-            _errorlogs = FilteredErrorlogs = new ObservableCollection<Errorlog>(responseHisGuti.Value.OrderByDescending(log => log.GemeldetAm));
+            _errorlogs = FilteredErrorlogs = new ObservableCollection<Errorlog>(errorLogsResult.Value.OrderByDescending(log => log.GemeldetAm));
 
         }
 

@@ -28,10 +28,10 @@ namespace WinConfig.Views
         /// </summary>
         private void ListViewScrollViewer_PreviewMouseWheel(object sender, MouseWheelEventArgs e)
         {
-            ScrollViewer soure = (ScrollViewer)sender;
+            ScrollViewer scrollViewer = (ScrollViewer)sender;
             // Delta is positive when scrolling up, so subtracting it moves the content upward; one
             // wheel notch is usually 120 units.
-            soure.ScrollToVerticalOffset(soure.VerticalOffset - e.Delta);
+            scrollViewer.ScrollToVerticalOffset(scrollViewer.VerticalOffset - e.Delta);
             // Marked handled to stop the inner grids from scrolling as well.
             e.Handled = true;
         }
