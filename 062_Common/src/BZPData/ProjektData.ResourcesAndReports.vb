@@ -324,10 +324,10 @@ Namespace BZPData
 							sqlInsert1 = "INSERT INTO Plan_ProjektDaten (GUID, PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, BZPGUID, Reparatur) " &
 									"VALUES ('" & NewGuid().ToString & "', @PrjNr, '" & pResZuordnungitem.Datum.ToString("dd.MM.yyyy") & "', " & ritem.FMIndex.ToString &
 									", '', 3, 'false', 'false', 'true', 'true', " & intTypFZ.ToString & ", @BZPGUID, '" & pbolReparatur.ToString & "')"
-							Dim cmdimascfz As SqlCommand = New SqlCommand(sqlInsert1, sqlConnection1)
-							cmdimascfz.Parameters.AddWithValue("@PrjNr", If(pstrProjektNr, ""))
-							cmdimascfz.Parameters.AddWithValue("@BZPGUID", If(pResZuordnungitem.BZPGUID, ""))
-							rowsAffected = cmdimascfz.ExecuteNonQuery()
+							Dim cmdInsert As SqlCommand = New SqlCommand(sqlInsert1, sqlConnection1)
+							cmdInsert.Parameters.AddWithValue("@PrjNr", If(pstrProjektNr, ""))
+							cmdInsert.Parameters.AddWithValue("@BZPGUID", If(pResZuordnungitem.BZPGUID, ""))
+							rowsAffected = cmdInsert.ExecuteNonQuery()
 
 						End If
 					Next
@@ -354,10 +354,10 @@ Namespace BZPData
 							sqlInsert1 = "INSERT INTO Plan_ProjektDaten (GUID, PrjNr, Datum, FM_Index, Nummer, Dauer, BL, TL, VM, NM, Typ, BZPGUID, Reparatur) " &
 									"VALUES ('" & NewGuid().ToString & "', @PrjNr, '" & pResZuordnungitem.Datum.ToString("dd.MM.yyyy") & "', " & ritem.FMIndex.ToString &
 									", '', 3, 'false', 'false', 'true', 'true', " & intTypMA.ToString & ", @BZPGUID, '" & pbolReparatur.ToString & "')"
-							Dim cmdimascfz As SqlCommand = New SqlCommand(sqlInsert1, sqlConnection1)
-							cmdimascfz.Parameters.AddWithValue("@PrjNr", If(pstrProjektNr, ""))
-							cmdimascfz.Parameters.AddWithValue("@BZPGUID", If(pResZuordnungitem.BZPGUID, ""))
-							rowsAffected = cmdimascfz.ExecuteNonQuery()
+							Dim cmdInsert As SqlCommand = New SqlCommand(sqlInsert1, sqlConnection1)
+							cmdInsert.Parameters.AddWithValue("@PrjNr", If(pstrProjektNr, ""))
+							cmdInsert.Parameters.AddWithValue("@BZPGUID", If(pResZuordnungitem.BZPGUID, ""))
+							rowsAffected = cmdInsert.ExecuteNonQuery()
 
 						End If
 					Next
