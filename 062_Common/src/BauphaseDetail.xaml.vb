@@ -446,7 +446,7 @@ Partial Public Class BauphaseDetail
             With radcboVorgänger
                 .Items.Clear()
                 .Items.Add("kein Vorgänger")
-                Dim proppCnt As Integer = 0
+                Dim intVorgängerIndex As Integer = 0
                 For Each myBau In AppSettings.ProjektÜbersichtBauphasen
                     If myBau.PrjNr = _BauPhase.PrjNr Then
                         If (_BauPhase.Reparatur = True And myBau.Reparatur = True) _
@@ -458,7 +458,7 @@ Partial Public Class BauphaseDetail
                                         ' Items.Count - 1 is the index of the entry just added. If
                                         ' the stored predecessor is a scaffold phase or is not
                                         ' found, the index stays 0, which means "kein Vorgänger".
-                                        proppCnt = .Items.Count - 1
+                                        intVorgängerIndex = .Items.Count - 1
                                     End If
                                 End If
                             End If
@@ -468,7 +468,7 @@ Partial Public Class BauphaseDetail
                 ' Setting the index raises SelectionChanged, which runs SetStatusVorgänger. With a
                 ' predecessor selected, that clears the begin date loaded above. With none
                 ' selected, it fills in today only if the date is empty.
-                .SelectedIndex = proppCnt
+                .SelectedIndex = intVorgängerIndex
                 If _BauPhase.Gerüst = True Then
                     .IsEnabled = False
                 End If
