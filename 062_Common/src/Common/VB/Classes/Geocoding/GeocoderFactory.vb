@@ -21,8 +21,7 @@ Namespace Common.VB.Classes.Geocoding
             If Not String.IsNullOrEmpty(pstrPLZ) Then objGoogleGeocoder.ComponentFilters.Add(New GoogleComponentFilter("postal_code", pstrPLZ))
             ' The wrapper still discards results outside its fixed country list, even when this
             ' filter names another country.
-            Dim objGeocoder As New Common.VB.Classes.Geocoding.Geocoder(objGoogleGeocoder)
-            Return objGeocoder
+            Return New Common.VB.Classes.Geocoding.Geocoder(objGoogleGeocoder)
         End Function
 
     End Class
