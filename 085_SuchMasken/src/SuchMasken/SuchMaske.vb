@@ -55,8 +55,7 @@ Public Class SuchMaske
     ''' </summary>
     Public ReadOnly Property LastError As String
         Get
-            Dim strTemp As String = Me._LastError
-            Return strTemp
+            Return Me._LastError
         End Get
     End Property
     Private _LastError As String = String.Empty

@@ -62,11 +62,7 @@ Public MustInherit Class SuchMaskeBase
 	Protected _LastError As String = String.Empty
 	Public ReadOnly Property LastError As String
 		Get
-			Dim strErr As String
-
-			strErr = _LastError
-
-			Return strErr
+			Return _LastError
 		End Get
 	End Property
 
