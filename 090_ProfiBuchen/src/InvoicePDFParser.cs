@@ -262,7 +262,7 @@ namespace ProfiBuchen
         private List<IValue> SearchForRegex(Document document, string regexSearch, string regexValue, int pageNumber = 0, Aspose.Pdf.Rectangle searchOnlyInThisRect = null)
         {
             Logger.Debug(string.Format("SearchForRegEx: {0} Value-RegEx:{1}", regexSearch, regexValue));
-            List<IValue> list = new List<IValue>();
+            List<IValue> values = new List<IValue>();
             try
             {
                 Aspose.Pdf.Text.TextFragmentAbsorber textFragmentAbsorber = new Aspose.Pdf.Text.TextFragmentAbsorber(regexSearch);
@@ -295,16 +295,16 @@ namespace ProfiBuchen
                     {
                         Logger.Debug(string.Format("Found {0} at ({1}/{2},{3}/{4})", textFragment.Text, textFragment.Rectangle.URX, textFragment.Rectangle.URY, textFragment.Rectangle.LLX, textFragment.Rectangle.LLY));
                         IValue value = new IValue();
-                        List<TextForMarkup> list2 = new List<TextForMarkup>();
-                        TextForMarkup value2 = new TextForMarkup
+                        List<TextForMarkup> foundTexts = new List<TextForMarkup>();
+                        TextForMarkup foundText = new TextForMarkup
                         {
                             fragment = textFragment
                         };
-                        list2.Add(value2);
-                        value.FoundTexts = list2;
+                        foundTexts.Add(foundText);
+                        value.FoundTexts = foundTexts;
                         value.Page = textFragment.Page.Number;
                         value.Value = textFragment.Text;
-                        list.Add(value);
+                        values.Add(value);
                     }
                     else
                     {
@@ -316,16 +316,16 @@ namespace ProfiBuchen
                         {
                             Logger.Debug("Found Text: " + textFragment2.Text);
                             IValue value = new IValue();
-                            List<TextForMarkup> list2 = new List<TextForMarkup>();
-                            TextForMarkup value2 = new TextForMarkup
+                            List<TextForMarkup> foundTexts = new List<TextForMarkup>();
+                            TextForMarkup foundText = new TextForMarkup
                             {
                                 fragment = textFragment2
                             };
-                            list2.Add(value2);
-                            value.FoundTexts = list2;
+                            foundTexts.Add(foundText);
+                            value.FoundTexts = foundTexts;
                             value.Page = textFragment2.Page.Number;
                             value.Value = textFragment2.Text;
-                            list.Add(value);
+                            values.Add(value);
                             // Only the first value match per searched phrase is used.
                             break;
                         }
@@ -337,7 +337,7 @@ namespace ProfiBuchen
                 Logger.Error(ex, System.Reflection.MethodBase.GetCurrentMethod().Name);
                 throw ex;
             }
-            return list;
+            return values;
         }
 
         /// <summary>
@@ -352,19 +352,19 @@ namespace ProfiBuchen
             // Tolerance in points added around each search area, set by recognizerLevel: 0 and 3
             // give 3, 1 gives 5, 2 gives 10. Any other level leaves it at 0, so the areas are
             // exactly as tall as the label.
-            int num = 0;
+            int tolerance = 0;
             Logger.Debug(string.Format("Search for: {0} - Level: {1}", regexLabel, recognizerLevel));
             switch (recognizerLevel)
             {
                 case 0:
                 case 3:
-                    num = 3;
+                    tolerance = 3;
                     break;
                 case 1:
-                    num = 5;
+                    tolerance = 5;
                     break;
                 case 2:
-                    num = 10;
+                    tolerance = 10;
                     break;
             }
             try
@@ -386,10 +386,10 @@ namespace ProfiBuchen
                                 // The right area runs from the label's right edge to the page
                                 // edge. It is widened vertically by the tolerance, so slightly
                                 // offset baselines still match.
-                                rectangle = new Aspose.Pdf.Rectangle(textFragmentLabel.Rectangle.URX, textFragmentLabel.Rectangle.LLY - (double)num, textFragmentLabel.Page.Rect.URX, textFragmentLabel.Rectangle.URY + (double)num, true);
+                                rectangle = new Aspose.Pdf.Rectangle(textFragmentLabel.Rectangle.URX, textFragmentLabel.Rectangle.LLY - (double)tolerance, textFragmentLabel.Page.Rect.URX, textFragmentLabel.Rectangle.URY + (double)tolerance, true);
                                 break;
                             case SearchDirection.left:
-                                rectangle = new Aspose.Pdf.Rectangle(textFragmentLabel.Page.Rect.LLX, textFragmentLabel.Rectangle.LLY - (double)num, textFragmentLabel.Rectangle.LLX, textFragmentLabel.Rectangle.URY + (double)num, true);
+                                rectangle = new Aspose.Pdf.Rectangle(textFragmentLabel.Page.Rect.LLX, textFragmentLabel.Rectangle.LLY - (double)tolerance, textFragmentLabel.Rectangle.LLX, textFragmentLabel.Rectangle.URY + (double)tolerance, true);
                                 break;
                             case SearchDirection.bottom:
                                 // The bottom area starts one label width left of the label and
@@ -397,7 +397,7 @@ namespace ProfiBuchen
                                 // heights below the label's bottom edge, plus the tolerance. For
                                 // example, a label 40 wide and 10 high at LLX 100, LLY 500 with
                                 // tolerance 3 gives X 60..220 and Y 467..503.
-                                rectangle = new Aspose.Pdf.Rectangle(textFragmentLabel.Rectangle.LLX - textFragmentLabel.Rectangle.Width, textFragmentLabel.Rectangle.LLY - textFragmentLabel.Rectangle.Height * 3.0 - (double)num, textFragmentLabel.Rectangle.LLX + textFragmentLabel.Rectangle.Width * 3.0, textFragmentLabel.Rectangle.LLY + (double)num, true);
+                                rectangle = new Aspose.Pdf.Rectangle(textFragmentLabel.Rectangle.LLX - textFragmentLabel.Rectangle.Width, textFragmentLabel.Rectangle.LLY - textFragmentLabel.Rectangle.Height * 3.0 - (double)tolerance, textFragmentLabel.Rectangle.LLX + textFragmentLabel.Rectangle.Width * 3.0, textFragmentLabel.Rectangle.LLY + (double)tolerance, true);
                                 break;
                             default:
                                 rectangle = textFragmentLabel.Rectangle;
@@ -432,30 +432,30 @@ namespace ProfiBuchen
                         Aspose.Pdf.Text.TextFragmentAbsorber textFragmentAbsorber3 = new Aspose.Pdf.Text.TextFragmentAbsorber();
                         textFragmentAbsorber3.TextSearchOptions = new Aspose.Pdf.Text.TextSearchOptions(rectangle);
                         document.Pages[textFragmentLabel.Page.Number].Accept(textFragmentAbsorber3);
-                        List<Aspose.Pdf.Text.TextFragment> list = new List<Aspose.Pdf.Text.TextFragment>();
-                        List<Aspose.Pdf.Text.TextFragment> list2 = new List<Aspose.Pdf.Text.TextFragment>();
+                        List<Aspose.Pdf.Text.TextFragment> candidates = new List<Aspose.Pdf.Text.TextFragment>();
+                        List<Aspose.Pdf.Text.TextFragment> textsInArea = new List<Aspose.Pdf.Text.TextFragment>();
                         switch (direction)
                         {
                             case SearchDirection.right:
                                 // Candidates are ordered nearest first for the direction. Right
                                 // sorts by ascending X, left by descending X, and bottom goes top
                                 // line first, then by horizontal distance from the label.
-                                list = (from a in textFragmentAbsorber2.TextFragments
+                                candidates = (from a in textFragmentAbsorber2.TextFragments
                                         where a != null
                                         orderby a.Position.XIndent
                                         select a).ToList();
-                                list2 = (from a in textFragmentAbsorber3.TextFragments
+                                textsInArea = (from a in textFragmentAbsorber3.TextFragments
                                          where a != null
                                          where !string.IsNullOrEmpty(a.Text.Trim())
                                          orderby a.Position.XIndent, a.Position.YIndent descending
                                          select a).ToList();
                                 break;
                             case SearchDirection.left:
-                                list = (from a in textFragmentAbsorber2.TextFragments
+                                candidates = (from a in textFragmentAbsorber2.TextFragments
                                         where a != null
                                         orderby a.Position.XIndent descending
                                         select a).ToList();
-                                list2 = (from a in textFragmentAbsorber3.TextFragments
+                                textsInArea = (from a in textFragmentAbsorber3.TextFragments
                                          where a != null
                                          where !string.IsNullOrEmpty(a.Text.Trim())
                                          orderby a.Position.XIndent descending, a.Position.YIndent descending
@@ -465,23 +465,23 @@ namespace ProfiBuchen
                                 // Y is rounded to 2 decimals, so fragments on the same line
                                 // compare equal and are then ordered by closeness to the label's
                                 // left edge.
-                                list = (from a in textFragmentAbsorber2.TextFragments
+                                candidates = (from a in textFragmentAbsorber2.TextFragments
                                         where a != null
                                         orderby System.Math.Round(a.Position.YIndent, 2) descending, System.Math.Abs(textFragmentLabel.Rectangle.LLX - a.Rectangle.LLX)
                                         select a).ToList();
-                                list2 = (from a in textFragmentAbsorber3.TextFragments
+                                textsInArea = (from a in textFragmentAbsorber3.TextFragments
                                          where a != null
                                          where !string.IsNullOrEmpty(a.Text.Trim())
                                          orderby ((int)System.Math.Abs(textFragmentLabel.Rectangle.LLX - a.Rectangle.LLX), 0), a.Rectangle.URY descending
                                          select a).ToList();
                                 break;
                         }
-                        Logger.Debug(string.Format("Found Fragments: {0} ", string.Join(" | ", list.Select((Aspose.Pdf.Text.TextFragment s) => s.Text))));
-                        Logger.Debug(string.Format("Found Text between: {0} ", string.Join(" | ", list2.Select((Aspose.Pdf.Text.TextFragment s) => s.Text))));
+                        Logger.Debug(string.Format("Found Fragments: {0} ", string.Join(" | ", candidates.Select((Aspose.Pdf.Text.TextFragment s) => s.Text))));
+                        Logger.Debug(string.Format("Found Text between: {0} ", string.Join(" | ", textsInArea.Select((Aspose.Pdf.Text.TextFragment s) => s.Text))));
                         bool valueIsOnSamePosition = false;
                         if (!string.IsNullOrEmpty(regexExkl))
                         {
-                            foreach (Aspose.Pdf.Text.TextFragment item in list2)
+                            foreach (Aspose.Pdf.Text.TextFragment item in textsInArea)
                             {
                                 if (System.Text.RegularExpressions.Regex.Matches(item.Text, regexExkl).Count > 0)
                                 {
@@ -498,70 +498,70 @@ namespace ProfiBuchen
                         {
                             continue;
                         }
-                        foreach (Aspose.Pdf.Text.TextFragment item2 in list)
+                        foreach (Aspose.Pdf.Text.TextFragment candidate in candidates)
                         {
-                            bool flag = true;
+                            bool accepted = true;
                             // Below levels 2 the bottom direction rejects a candidate in three
                             // cases. The first is when the text in the area contains a colon,
                             // which suggests another label. The second is when the first text sits
                             // above the candidate. The third is when the first text is on about
                             // the same line (within 5 points), starts at or left of the label, and
                             // is not the start of the candidate.
-                            if (direction == SearchDirection.bottom && list2.Count > 0 && recognizerLevel < 2)
+                            if (direction == SearchDirection.bottom && textsInArea.Count > 0 && recognizerLevel < 2)
                             {
-                                string text = string.Join("", list2.Select((Aspose.Pdf.Text.TextFragment s) => s.Text));
+                                string text = string.Join("", textsInArea.Select((Aspose.Pdf.Text.TextFragment s) => s.Text));
                                 if (text.Contains(":"))
                                 {
-                                    flag = false;
+                                    accepted = false;
                                 }
-                                if ((int)list2[0].Position.YIndent > (int)item2.Position.YIndent)
+                                if ((int)textsInArea[0].Position.YIndent > (int)candidate.Position.YIndent)
                                 {
-                                    flag = false;
+                                    accepted = false;
                                 }
-                                else if (System.Math.Abs(list2[0].Position.YIndent - item2.Position.YIndent) < 5.0 && (int)list2[0].Position.XIndent <= (int)textFragmentLabel.Position.XIndent && !item2.Text.StartsWith(list2[0].Text))
+                                else if (System.Math.Abs(textsInArea[0].Position.YIndent - candidate.Position.YIndent) < 5.0 && (int)textsInArea[0].Position.XIndent <= (int)textFragmentLabel.Position.XIndent && !candidate.Text.StartsWith(textsInArea[0].Text))
                                 {
-                                    flag = false;
+                                    accepted = false;
                                 }
-                                if (!flag)
+                                if (!accepted)
                                 {
-                                    Logger.Debug(string.Format("Value not ok: {0} ({1})", item2.Text, list2[0].Text));
+                                    Logger.Debug(string.Format("Value not ok: {0} ({1})", candidate.Text, textsInArea[0].Text));
                                 }
                             }
-                            if (!flag)
+                            if (!accepted)
                             {
                                 continue;
                             }
-                            bool flag2 = false;
+                            bool acceptTextWithSpaces = false;
                             // At levels 1 and 2 with spaces allowed, the first text in the area is
                             // tried again with its spaces removed. If it then matches, that whole
                             // text, trimmed, is taken instead of the candidate, so values printed
                             // with spaces such as "12 345" are kept.
-                            if (recognizerLevel > 0 && recognizerLevel != 3 && spaceAllowed && System.Text.RegularExpressions.Regex.Match(list2[0].Text.Replace(" ", ""), regexValue).Success)
+                            if (recognizerLevel > 0 && recognizerLevel != 3 && spaceAllowed && System.Text.RegularExpressions.Regex.Match(textsInArea[0].Text.Replace(" ", ""), regexValue).Success)
                             {
-                                flag2 = true;
+                                acceptTextWithSpaces = true;
                             }
-                            if (flag2)
+                            if (acceptTextWithSpaces)
                             {
-                                Logger.Debug("Found and accept Text with spaces: " + list2[0].Text);
+                                Logger.Debug("Found and accept Text with spaces: " + textsInArea[0].Text);
                                 IValue value = new IValue();
-                                List<TextForMarkup> list3 = new List<TextForMarkup>();
-                                TextForMarkup value2 = new TextForMarkup { fragment = list2[0] };
-                                list3.Add(value2);
-                                value.FoundTexts = list3;
-                                value.Page = list2[0].Page.Number;
-                                value.Value = list2[0].Text.Trim();
+                                List<TextForMarkup> foundTexts = new List<TextForMarkup>();
+                                TextForMarkup foundText = new TextForMarkup { fragment = textsInArea[0] };
+                                foundTexts.Add(foundText);
+                                value.FoundTexts = foundTexts;
+                                value.Page = textsInArea[0].Page.Number;
+                                value.Value = textsInArea[0].Text.Trim();
                                 invoiceValues.Add(value);
                             }
                             else
                             {
-                                Logger.Debug("Found and accept Text: " + item2.Text);
+                                Logger.Debug("Found and accept Text: " + candidate.Text);
                                 IValue value = new IValue();
-                                List<TextForMarkup> list3 = new List<TextForMarkup>();
-                                TextForMarkup value2 = new TextForMarkup { fragment = item2 };
-                                list3.Add(value2);
-                                value.FoundTexts = list3;
-                                value.Page = item2.Page.Number;
-                                value.Value = item2.Text;
+                                List<TextForMarkup> foundTexts = new List<TextForMarkup>();
+                                TextForMarkup foundText = new TextForMarkup { fragment = candidate };
+                                foundTexts.Add(foundText);
+                                value.FoundTexts = foundTexts;
+                                value.Page = candidate.Page.Number;
+                                value.Value = candidate.Text;
                                 invoiceValues.Add(value);
                             }
                             // Below level 2 only the first accepted candidate per label and
@@ -618,10 +618,10 @@ namespace ProfiBuchen
                                                 if (System.Text.RegularExpressions.Regex.Matches(fragment.Text, regexKeyword).Count > 0)
                                                 {
                                                     IValue value = new IValue();
-                                                    List<TextForMarkup> list = new List<TextForMarkup>();
-                                                    TextForMarkup value2 = new TextForMarkup { fragment = frag2 };
-                                                    list.Add(value2);
-                                                    value.FoundTexts = list;
+                                                    List<TextForMarkup> foundTexts = new List<TextForMarkup>();
+                                                    TextForMarkup foundText = new TextForMarkup { fragment = frag2 };
+                                                    foundTexts.Add(foundText);
+                                                    value.FoundTexts = foundTexts;
                                                     value.Page = frag2.Page.Number;
                                                     value.Value = frag2.Text;
                                                     invoiceValues.Add(value);
@@ -635,10 +635,10 @@ namespace ProfiBuchen
                                                 if (System.Text.RegularExpressions.Regex.Matches(fragment.Text, regexKeyword).Count > 0)
                                                 {
                                                     IValue value = new IValue();
-                                                    List<TextForMarkup> list = new List<TextForMarkup>();
-                                                    TextForMarkup value2 = new TextForMarkup { fragment = frag3 };
-                                                    list.Add(value2);
-                                                    value.FoundTexts = list;
+                                                    List<TextForMarkup> foundTexts = new List<TextForMarkup>();
+                                                    TextForMarkup foundText = new TextForMarkup { fragment = frag3 };
+                                                    foundTexts.Add(foundText);
+                                                    value.FoundTexts = foundTexts;
                                                     value.Page = frag3.Page.Number;
                                                     value.Value = frag3.Text;
                                                     invoiceValues.Add(value);
