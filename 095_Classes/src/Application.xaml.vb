@@ -167,7 +167,7 @@ Class Application
                 Exit Try
             End If
 
-            If AppSettings.DBType = 0 Then
+            If AppSettings.DBType = Common.VB.Classes.DataAccess.EnumDBType.Undefined Then
                 MessageBox.Show("Parameter 'DBType' fehlt.", "Parameter-Prüfung", MessageBoxButton.OK, MessageBoxImage.Hand)
                 Exit Try
             End If
@@ -248,7 +248,7 @@ Class Application
             If .FirmenNr = 0 Then Exit Sub
 
             .DBType = AppSettings.DBType
-            If .DBType = 0 Then Exit Sub
+            If .DBType = Common.VB.Classes.DataAccess.EnumDBType.Undefined Then Exit Sub
 
             ' For example, "S:\VelveLor" gives "S:\VelveLor\Daten".
             .DatabasePath = AppSettings.VelvelorPathServer & "\Daten"

@@ -63,9 +63,9 @@ Public Class Main
                         Case "radtabitmProjektauswertung"
                             ' Both evaluation tabs share one event, and the argument (1 or 2)
                             ' tells them apart.
-                            RaiseEvent SetProjektauswertungData(Me, 1)
+                            RaiseEvent SetProjektauswertungData(Me, Classes.AppSettings.ProjektAuswertungModus.ProjektAuswertung)
                         Case "radtabitmProjektartenauswertung"
-                            RaiseEvent SetProjektauswertungData(Me, 2)
+                            RaiseEvent SetProjektauswertungData(Me, Classes.AppSettings.ProjektAuswertungModus.ProjektArtenAuswertung)
                         Case "radtabitmLfdProjekte"
                             RaiseEvent SetProjekteAktuellData(Me, EventArgs.Empty)
                         Case "radtabitmAuftragsbestand"

@@ -207,9 +207,9 @@ Partial Public Class Projektauswertung
             If pbolNoBinding Then
                 Me.radgrdProjektauswertung.ItemsSource = Nothing
                 Me.grdChart.Visibility = Visibility.Collapsed
-            ElseIf Me.Modus = 1 Then
+            ElseIf Me.Modus = Classes.AppSettings.ProjektAuswertungModus.ProjektAuswertung Then
                 Me.radgrdProjektauswertung.ItemsSource = Classes.AppSettings.Projektauswertung
-            ElseIf Me.Modus = 2 Then
+            ElseIf Me.Modus = Classes.AppSettings.ProjektAuswertungModus.ProjektArtenAuswertung Then
                 ' AppSettings.Projektauswertung is replaced by the grouped list before binding.
                 ' The chart loaders read that list, so grouping must come first.
                 Classes.AppSettings.Projektauswertung = Me.FilterProjektarten
@@ -263,13 +263,13 @@ Partial Public Class Projektauswertung
     Private Sub SetModus()
         Try
             Select Case True
-                Case (Me.Modus = 1)
+                Case (Me.Modus = Classes.AppSettings.ProjektAuswertungModus.ProjektAuswertung)
                     ' Mode 1 collapses the chart row, leaving the whole height to the grid.
                     Me.grdrowChart.Height = New GridLength(0, GridUnitType.Pixel)
                     Me.ragdrdcolPrjNr.IsVisible = True
                     Me.ragdrdcolSuchbegriff.IsVisible = True
                     Me.ragdrdcolBauleiter.IsVisible = True
-                Case (Me.Modus = 2)
+                Case (Me.Modus = Classes.AppSettings.ProjektAuswertungModus.ProjektArtenAuswertung)
                     ' Splits the current total height evenly. This relies on ActualHeight, which
                     ' is only filled after layout, so it runs from Loaded.
                     Me.grdrowChart.Height = New GridLength((Me.grdrowDataGrid.ActualHeight + Me.grdrowChart.ActualHeight) / 2, GridUnitType.Pixel)
