@@ -579,7 +579,7 @@ Public Class PlanData
                         FMData_ = AppSettings.Maschinen.Find(Function(d) d.FM_Index = pintFMIndex)
                     End If
                     If Not IsNothing(FMData_) Then
-                        Return CStr(FMData_.Bezeichnung)
+                        Return FMData_.Bezeichnung
                     Else
                         Return CStr(IIf(pintTyp = ResourceTyp.Fahrzeug, "Fahrzeug-?", "Gerät-?"))
                     End If
