@@ -162,12 +162,12 @@ Public Class Vorplanung
 
             ' The range ends six months after that Monday, and PlanungLesen queries both ends
             ' inclusively.
-            Me.mdDatumBis = CDate(Me.mdDatumVon).AddMonths(6)
+            Me.mdDatumBis = Me.mdDatumVon.AddMonths(6)
 
-            .TSDateTimeBeg(0) = CDate(mdDatumVon).ToString
-            .TSDateTimeEnd(0) = CDate(mdDatumBis).ToString
+            .TSDateTimeBeg(0) = mdDatumVon.ToString
+            .TSDateTimeEnd(0) = mdDatumBis.ToString
 
-            .TSDateTimeView(0) = CDate(mdDatumVon).ToString
+            .TSDateTimeView(0) = mdDatumVon.ToString
 
             .NonWorkPeriodAdd(0, 3, 6, _
                         .TSDateTimeBeg(0), _
@@ -271,7 +271,7 @@ Public Class Vorplanung
                         ElseIf DateDiff("d", datEndeSchleife, CDate(DR("DATUM"))) = 2 Then
 
                             ' Wochenende dazwischen? --> Dann nicht einschließen, aber abschneiden
-                            bEinschlusszeitraum = IIf(Weekday(CDate(datEndeSchleife).AddDays(1)) = vbSunday, False, True)
+                            bEinschlusszeitraum = IIf(Weekday(datEndeSchleife.AddDays(1)) = vbSunday, False, True)
 
                         ElseIf DateDiff("d", datEndeSchleife, CDate(DR("DATUM"))) > 2 Then
                             ' Tage dazwischen, wenn einer fehlt wird dieser automatisch raus genommen und in "Löschen" geschoben
@@ -325,7 +325,7 @@ Public Class Vorplanung
 
                         lngMyResult = .AddTimeBlock(.TBMax - 1, _
                                                     .ResMax - 1, _
-                                                    CDate(datVon).ToString, _
+                                                    datVon.ToString, _
                                                     "", _
                                                     varBem, _
                                                     .TBMax - 1, _
