@@ -31,35 +31,35 @@ Namespace SuchMasken.Classes
 			Try
 
 				Dim AnsprechpartnerFieldInfos = New Common.VB.Classes.UserDBSettings(Me.DA, GetDBName(penuSettingsDB), ComputerUser)
-				Dim msnm = New ViewModels.AnsprechpartnerSucheViewModel(DA, AnsprechpartnerFieldInfos, "SuchModul_AnsprechpartnerSuchen", pstrDatenbanken)
+				Dim ansprechpartnerSucheVM = New ViewModels.AnsprechpartnerSucheViewModel(DA, AnsprechpartnerFieldInfos, "SuchModul_AnsprechpartnerSuchen", pstrDatenbanken)
 
-				msnm.FindListVM.SelectionMode = If(pbolMutliSelection, System.Windows.Controls.SelectionMode.Extended, System.Windows.Controls.SelectionMode.Single)
-				msnm.FindListVM.DisplayGrouping = True
-				msnm.FindListVM.DisplayHighlighting = True
-				msnm.FindListVM.HighlightingEnabled = True
-				msnm.FindListVM.SearchAsYouType = True
+				ansprechpartnerSucheVM.FindListVM.SelectionMode = If(pbolMutliSelection, System.Windows.Controls.SelectionMode.Extended, System.Windows.Controls.SelectionMode.Single)
+				ansprechpartnerSucheVM.FindListVM.DisplayGrouping = True
+				ansprechpartnerSucheVM.FindListVM.DisplayHighlighting = True
+				ansprechpartnerSucheVM.FindListVM.HighlightingEnabled = True
+				ansprechpartnerSucheVM.FindListVM.SearchAsYouType = True
 				' The customer key is the group prefix plus the number, the same form used in the
 				' returned IDs.
-				msnm.KundenNr = pstrAdressgruppeKuerzel & pstrKundenNr
+				ansprechpartnerSucheVM.KundenNr = pstrAdressgruppeKuerzel & pstrKundenNr
 				' The current-customer option is only offered when a customer number is given. The
 				' lock is set either way.
-				msnm.ExtraSettingsVM.AktKunde = Not String.IsNullOrEmpty(pstrKundenNr)
-				msnm.ExtraSettingsVM.DisplayAktKunde = Not String.IsNullOrEmpty(pstrKundenNr)
-				msnm.ExtraSettingsVM.IsAktKundeLocked = pbolNurFürAktKunde
+				ansprechpartnerSucheVM.ExtraSettingsVM.AktKunde = Not String.IsNullOrEmpty(pstrKundenNr)
+				ansprechpartnerSucheVM.ExtraSettingsVM.DisplayAktKunde = Not String.IsNullOrEmpty(pstrKundenNr)
+				ansprechpartnerSucheVM.ExtraSettingsVM.IsAktKundeLocked = pbolNurFürAktKunde
 
 				If (Not String.IsNullOrEmpty(pstrSuchbegriff)) Then
-					msnm.FindListVM.SearchTerm = pstrSuchbegriff
+					ansprechpartnerSucheVM.FindListVM.SearchTerm = pstrSuchbegriff
 				Else
 					' With no search term, pbolDirektAnzeigen chooses String.Empty instead of
 					' Nothing. The view model gets these as two different values, so they must not
 					' be merged.
-					msnm.FindListVM.SearchTerm = If(pbolDirektAnzeigen, String.Empty, Nothing)
+					ansprechpartnerSucheVM.FindListVM.SearchTerm = If(pbolDirektAnzeigen, String.Empty, Nothing)
 				End If
 
-				msnm.FindListVM.Title = pstrTitle
-				msnm.LoadItems(True)
+				ansprechpartnerSucheVM.FindListVM.Title = pstrTitle
+				ansprechpartnerSucheVM.LoadItems(True)
 
-				Dim result = ShowSuchMaske(pintHwndParent, msnm, pstrInfotext, Einstellungen.TelerikTheme, pintBenutzerNr, _LastError)
+				Dim result = ShowSuchMaske(pintHwndParent, ansprechpartnerSucheVM, pstrInfotext, Einstellungen.TelerikTheme, pintBenutzerNr, _LastError)
 				' An empty return string does not tell failure from no selection. The caller has
 				' to check _LastError for that.
 				If (Not String.IsNullOrEmpty(_LastError)) Then Return String.Empty
