@@ -523,13 +523,13 @@ Public Class cdDataBase
 
     Private Function getWhereClause(ByVal Bedingung As String) As String
 
-        Dim everClause As String = Trim(Bedingung)
-        If (everClause.Length > 0) Then
-            If (Not everClause.ToUpper.StartsWith("WHERE", StringComparison.Ordinal)) AndAlso (Not everClause.ToUpper.StartsWith("ORDER BY", StringComparison.Ordinal)) Then
-                everClause = "WHERE " + everClause
+        Dim whereClause As String = Trim(Bedingung)
+        If (whereClause.Length > 0) Then
+            If (Not whereClause.ToUpper.StartsWith("WHERE", StringComparison.Ordinal)) AndAlso (Not whereClause.ToUpper.StartsWith("ORDER BY", StringComparison.Ordinal)) Then
+                whereClause = "WHERE " + whereClause
             End If
         End If
-        getWhereClause = everClause
+        getWhereClause = whereClause
 
     End Function
 
