@@ -47,10 +47,10 @@ namespace ProfiBuchen
             {
                 var arg = args[a];
                 var argIndex = arg.IndexOf("=");
-                var argKey = Convert.ToString(argIndex < 0 ? arg : arg.Substring(0, argIndex));
+                var argKey = argIndex < 0 ? arg : arg.Substring(0, argIndex);
                 // Splits at the first '=' only, so a value such as the password may itself contain
                 // '='.
-                var argValue = Convert.ToString(argIndex < 0 ? "" : arg.Substring(argIndex + 1));
+                var argValue = argIndex < 0 ? "" : arg.Substring(argIndex + 1);
                 dicArgs.Add(argKey, argValue);
             }
 
