@@ -83,8 +83,8 @@ namespace CodexSignature
                     // Splits at the first '=' only, so values may contain '=':
                     // "FindTextString=a=b" gives name "FindTextString" and value "a=b". An
                     // argument without '=' becomes a name with an empty value.
-                    string aName = Convert.ToString(indexOfEqualChar < 0 ? item : item.Substring(0, indexOfEqualChar));
-                    string aValue = Convert.ToString(indexOfEqualChar < 0 ? "" : item.Substring(indexOfEqualChar + 1));
+                    string aName = indexOfEqualChar < 0 ? item : item.Substring(0, indexOfEqualChar);
+                    string aValue = indexOfEqualChar < 0 ? "" : item.Substring(indexOfEqualChar + 1);
                     appArgs.Add(aName, aValue);
                 }
 
