@@ -728,8 +728,8 @@ Friend Class DataSource
                 Select Case pstrStatus
                     Case "INSERT"
                         ' Values are embedded as literals with single quotes doubled. A Nothing
-                        ' argument throws on ToString and ends in the error message.
-                        DataAccess.DBInsert("INSERT INTO Projek_Anschreiben (Suchbegriff, Text) VALUES ('" & pstrSuchbegriff.ToString.Replace("'", "''") & "', '" & pstrRTFText.ToString.Replace("'", "''") & "')")
+                        ' argument throws on Replace and ends in the error message.
+                        DataAccess.DBInsert("INSERT INTO Projek_Anschreiben (Suchbegriff, Text) VALUES ('" & pstrSuchbegriff.Replace("'", "''") & "', '" & pstrRTFText.Replace("'", "''") & "')")
                     Case "UPDATE"
                         ' "UPDATE" loads the whole table, edits the matching rows in memory and
                         ' writes the DataSet back. When no key matches, nothing changes and no row
@@ -1151,8 +1151,8 @@ Friend Class DataSource
                 Select Case pstrStatus
                     Case "INSERT"
                         ' Values are embedded as literals with single quotes doubled. A Nothing
-                        ' argument throws on ToString and ends in the error message.
-                        DataAccess.DBInsert("INSERT INTO Projek_Schlußtext (Suchbegriff, Text) VALUES ('" & pstrSuchbegriff.ToString.Replace("'", "''") & "', '" & pstrRTFText.ToString.Replace("'", "''") & "')")
+                        ' argument throws on Replace and ends in the error message.
+                        DataAccess.DBInsert("INSERT INTO Projek_Schlußtext (Suchbegriff, Text) VALUES ('" & pstrSuchbegriff.Replace("'", "''") & "', '" & pstrRTFText.Replace("'", "''") & "')")
                     Case "UPDATE"
                         ' The whole table is loaded, matching rows are edited in memory, and the
                         ' DataSet is written back. When no key matches, nothing changes.

@@ -253,7 +253,7 @@ endOfFunc:
                     Case strArg.Trim.ToUpper.StartsWith("BENUTZERNR=") : strArg = strArg.Trim.Substring(strArg.IndexOf("=") + 1).Trim : Dim intNumber As Integer = 0 : If Integer.TryParse(strArg, intNumber) Then AppSettings.BenutzerNr = intNumber
                     ' The list is separated by semicolons, for example UPDATENR=1.2;1.3. An empty
                     ' value gives an empty list, which Start rejects with 9014.
-                    Case strArg.Trim.ToUpper.StartsWith("UPDATENR=") : strArg = strArg.Trim.Substring(strArg.IndexOf("=") + 1).Trim : If strArg = String.Empty Then AppSettings.UpdateNrListe = New List(Of String) Else AppSettings.UpdateNrListe = CStr(strArg).Split(";").ToList
+                    Case strArg.Trim.ToUpper.StartsWith("UPDATENR=") : strArg = strArg.Trim.Substring(strArg.IndexOf("=") + 1).Trim : If strArg = String.Empty Then AppSettings.UpdateNrListe = New List(Of String) Else AppSettings.UpdateNrListe = strArg.Split(";").ToList
                     Case Else
                 End Select
             Next

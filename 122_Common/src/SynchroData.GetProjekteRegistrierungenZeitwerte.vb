@@ -142,7 +142,7 @@ Partial Public Class SynchroData
           Return 15001
         Else
           pstrXMLContent = ds.Tables(0).Rows(0).Item("XMLContent").ToString()
-          If pstrXMLContent.ToString().Trim() = String.Empty Then
+          If pstrXMLContent.Trim() = String.Empty Then
             Return 15001
           Else
             Return 15000
