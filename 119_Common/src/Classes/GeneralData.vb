@@ -14,16 +14,14 @@ Public Class GeneralData
     ''' </summary>
     Public ReadOnly Property Datum() As String
         Get
-            Dim strRetval As String = Now.ToLongDateString
-            Return strRetval
+            Return Now.ToLongDateString
         End Get
     End Property
 
     Public ReadOnly Property LogoFilename() As String
         Get
             ' Plain concatenation that relies on BaseDirectory ending with a path separator.
-            Dim strRetval As String = System.AppDomain.CurrentDomain.BaseDirectory + "Logo.jpg"
-            Return strRetval
+            Return System.AppDomain.CurrentDomain.BaseDirectory + "Logo.jpg"
         End Get
     End Property
     ''' <summary>
