@@ -400,9 +400,7 @@ Partial Public Class SynchroData
                 strSelect = strSelect & "1=0)"
             End If
 
-            Dim myds As DataSet
-            myds = AppSettings.DataAccess.DBSelectDS("Tat", strSelect, OpenParams)
-            Return myds
+            Return AppSettings.DataAccess.DBSelectDS("Tat", strSelect, OpenParams)
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)

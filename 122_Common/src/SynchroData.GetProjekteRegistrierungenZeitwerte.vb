@@ -302,8 +302,7 @@ Partial Public Class SynchroData
       ' entries are read.
       Dim intFirmenNr = da.GetFirmenNrFromView("Projek")
       Dim rep = New TeltaLiaCloudGlobalSynchroRepository(da)
-      Dim lisTeltaLiaCloudGlobalSynchro = rep.GetListByBereichFirmenNr(EnumBereich.Projekt.ToString(), intFirmenNr, prefstrErrMsg)
-      Return lisTeltaLiaCloudGlobalSynchro
+      Return rep.GetListByBereichFirmenNr(EnumBereich.Projekt.ToString(), intFirmenNr, prefstrErrMsg)
     Catch ex As Exception
       prefstrErrMsg = ErrorHelper.GetErrMsg(ex)
       Return New List(Of TeltaLiaCloudGlobalSynchro)
@@ -321,8 +320,7 @@ Partial Public Class SynchroData
       da.FirmenNr = If(pintFirmenNr = 0, AppSettings.DataAccess.FirmenNr, pintFirmenNr)
       Dim intFirmenNr = da.GetFirmenNrFromView("Repara")
       Dim rep = New TeltaLiaCloudGlobalSynchroRepository(da)
-      Dim lisTeltaLiaCloudGlobalSynchro = rep.GetListByBereichFirmenNr(EnumBereich.Reparatur.ToString(), intFirmenNr, prefstrErrMsg)
-      Return lisTeltaLiaCloudGlobalSynchro
+      Return rep.GetListByBereichFirmenNr(EnumBereich.Reparatur.ToString(), intFirmenNr, prefstrErrMsg)
     Catch ex As Exception
       prefstrErrMsg = ErrorHelper.GetErrMsg(ex)
       Return New List(Of TeltaLiaCloudGlobalSynchro)
