@@ -285,8 +285,7 @@ Namespace Repositories
       Return objResult
     End Function
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Fremdleistung) Implements IFremdleistungRepository.GetList
-      Dim objResult = GetList("", Nothing, prefstrErrMsg)
-      Return objResult
+      Return GetList("", Nothing, prefstrErrMsg)
     End Function
     Public Sub Insert(pEntity As Fremdleistung, ByRef prefstrErrMsg As String) Implements IFremdleistungRepository.Insert
       prefstrErrMsg = ""

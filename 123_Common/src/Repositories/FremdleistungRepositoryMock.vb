@@ -28,18 +28,15 @@ Namespace Repositories
     Public Function GetByRecordNr(pintRecordNr As Integer, ByRef prefstrErrMsg As String) As Fremdleistung Implements IFremdleistungRepository.GetByRecordNr
       ' Returns Nothing when not found. Unlike the database version, 0 does not match anything
       ' else.
-      Dim objResult = AllEntities.FirstOrDefault(Function(o) o.RecordNr = pintRecordNr)
-      Return objResult
+      Return AllEntities.FirstOrDefault(Function(o) o.RecordNr = pintRecordNr)
     End Function
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Fremdleistung) Implements IFremdleistungRepository.GetList
       ' Returns the store itself, so changes by the caller alter the stored data.
-      Dim objResult = AllEntities
-      Return objResult
+      Return AllEntities
     End Function
     Public Function GetList(pstrAddSQL As String, pdicParams As System.Collections.Generic.Dictionary(Of String, Object), ByRef prefstrErrMsg As String) As List(Of Fremdleistung) Implements IFremdleistungRepository.GetList
       ' pstrAddSQL and pdicParams are ignored, and all entities are returned.
-      Dim objResult = AllEntities
-      Return objResult
+      Return AllEntities
     End Function
     Public Sub Insert(pEntity As Fremdleistung, ByRef prefstrErrMsg As String) Implements IFremdleistungRepository.Insert
       ' No RecordNr is assigned and duplicates are accepted.

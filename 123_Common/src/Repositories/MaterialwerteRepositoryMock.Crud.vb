@@ -14,22 +14,19 @@ Partial Public Class MaterialwerteRepositoryMock
 
     Public Function GetByRecordNr(ByVal pintRecordNr As Integer,
                                   ByRef prefstrErrMsg As String) As Entities.Materialwerte Implements Interfaces.IMaterialwerteRepository.GetByRecordNr
-        Dim objToReturn = AllEntities.FirstOrDefault(Function(elem) elem.RecordNr = pintRecordNr)
-        Return objToReturn
+        Return AllEntities.FirstOrDefault(Function(elem) elem.RecordNr = pintRecordNr)
     End Function
 
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.Materialwerte) Implements Interfaces.IMaterialwerteRepository.GetList
         ' This is the store's own list, not a copy. Changes to it by callers change the store.
-        Dim lstToReturn = AllEntities
-        Return lstToReturn
+        Return AllEntities
     End Function
 
     Public Function GetList(ByVal pstrAddSQL As String,
                             ByVal pdicParams As Dictionary(Of String, Object),
                             ByRef prefstrErrMsg As String) As List(Of Entities.Materialwerte) Implements Interfaces.IMaterialwerteRepository.GetList
         ' The SQL text and parameters are not applied. Every record is returned.
-        Dim lstToReturn = AllEntities
-        Return lstToReturn
+        Return AllEntities
     End Function
 
     Public Sub Insert(ByVal pEntity As Entities.Materialwerte,
