@@ -16,7 +16,7 @@ Namespace Windows
 
         Private WithEvents VelveLorClosedTimer As New DispatcherTimer
         Private _WebServerClient As New Common.VB.Classes.WebServerClient
-        Private ff As Boolean
+        Private _DefaultOrderRestored As Boolean
 
 #End Region
 
@@ -277,10 +277,10 @@ Namespace Windows
                 End If
 
                 ' If no module is left visible (all display settings and locks give -1), the
-                ' default order 0 to 8 is saved and the method runs again. Setting ff first stops
-                ' a second reset, so if the lock list still hides every module, the recursion
-                ' ends.
-                If IsNothing(AppSettings.InfoCenterModule.Find(Function(fc) fc.ModulIndex >= 0)) AndAlso ff = False Then
+                ' default order 0 to 8 is saved and the method runs again. Setting _DefaultOrderRestored
+                ' first stops a second reset, so if the lock list still hides every module, the
+                ' recursion ends.
+                If IsNothing(AppSettings.InfoCenterModule.Find(Function(fc) fc.ModulIndex >= 0)) AndAlso _DefaultOrderRestored = False Then
                     AppSettings.Einstellungen.DisplayPrjRep = 0
                     AppSettings.Einstellungen.DisplayWartung = 1
                     AppSettings.Einstellungen.DisplayApps = 2
@@ -293,7 +293,7 @@ Namespace Windows
 
                     AppSettings.Einstellungen.SaveSettings()
 
-                    ff = True
+                    _DefaultOrderRestored = True
 
                     GetModulInfoFromSettings()
                 End If
