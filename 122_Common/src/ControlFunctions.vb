@@ -427,39 +427,39 @@ endOfFunc:
 
                 Case AppSettings.Aktion = "0"
                     SetInfoText("Fehlender Parameter: Aktion")
-                    AppSettings.ApplicationExitCode = 9011
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterAktionNotExist
 
                 ' This action only checks its parameters and returns 21000; no work is done here.
                 Case AppSettings.Aktion = "21"
                     If AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     ElseIf AppSettings.BenutzerNr = 0 Then
                         SetInfoText("Fehlender Parameter: BenutzerNr")
-                        AppSettings.ApplicationExitCode = 9013
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterBenutzerNrNotExist
                     Else
-                        AppSettings.ApplicationExitCode = 21000
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.StartPhotoAppNotifiyIconSuccess
                     End If
 
                 Case AppSettings.Aktion = "99"
-                    AppSettings.ApplicationExitCode = 1005
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.InvalidAction
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & Date.Today.ToString("dd.MM.yy") & " (" & Date.Now.ToString("HH:mm") & " Uhr)" & vbNewLine & "ungültiger Aufruf: Aktion: " & _AktionInvalid
                     Protokoll.WriteProtokoll(strProtokollEintrag)
 
                 Case AppSettings.Aktion = "2"
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Upload Projekte."
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                         strProtokollEintrag &= vbNewLine & "keine Internetverbindung verfügbar."
                     ElseIf String.IsNullOrEmpty(AppSettings.XML) Then
-                        AppSettings.ApplicationExitCode = 9002
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterXMLNotExist
                         SetInfoText("Fehlender Parameter: XML")
                         strProtokollEintrag &= vbNewLine & "fehlende XML-Datei (Übergabeparameter)."
                     ElseIf Not File.Exists(AppSettings.XML) Then
-                        AppSettings.ApplicationExitCode = 9003
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterXMLFileNotExist
                         SetInfoText("XML-Datei: " & AppSettings.XML & " liegt nicht vor!")
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: RegKeyCode"
                     Else
                         SetInfoText("Bitte etwas Geduld, Projekte werden auf den Webserver hochgeladen...")
@@ -474,12 +474,12 @@ endOfFunc:
                     ' written.
                     Dim refProtokollEintrag As New Ref(Of String)(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Download Bilder.")
                     If String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         SetInfoText("Fehlender Parameter: RegKeyCode")
                         refProtokollEintrag.Value &= vbNewLine & "Fehlender Parameter: RegKeyCode"
                     ElseIf AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     Else
                         SetInfoText("Bitte etwas Geduld, Bilder werden transferiert...")
                         StartAktionDownloadBilder(refProtokollEintrag)
@@ -489,12 +489,12 @@ endOfFunc:
                 Case AppSettings.Aktion = "14"
                     Dim refProtokollEintrag As New Ref(Of String)(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Download Dokumente.")
                     If String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         SetInfoText("Fehlender Parameter: RegKeyCode")
                         refProtokollEintrag.Value &= vbNewLine & "Fehlender Parameter: RegKeyCode"
                     ElseIf AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     Else
                         SetInfoText("Bitte etwas Geduld, Dokumente werden transferiert...")
                         Await StartAktionDownloadDokumenteAsync(refProtokollEintrag)
@@ -506,9 +506,9 @@ endOfFunc:
                     Dim strInfoText As String = ""
                     SetInfoText("Bitte etwas Geduld." & vbNewLine & "Lösche den Registrierungsschlüssel...")
                     If StartAktionDeleteRegKeyCode(strInfoText) Then
-                        AppSettings.ApplicationExitCode = 5000
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.RegKeyCodeDeleteSuccess
                     Else
-                        AppSettings.ApplicationExitCode = 5001
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.RegKeyCodeDeleteError
                     End If
                     SetInfoText(strInfoText)
                     Protokoll.WriteProtokoll(strProtokollEintrag & vbNewLine & strInfoText)
@@ -516,13 +516,13 @@ endOfFunc:
                 Case AppSettings.Aktion = "71"
                     Dim refProtokollEintrag As New Ref(Of String)(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Upload Mitarbeiter.")
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                         refProtokollEintrag.Value &= vbNewLine & "keine Internetverbindung verfügbar."
                     ElseIf AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         refProtokollEintrag.Value &= vbNewLine & "fehlender Registrierungsschlüssel."
                     Else
                         SetInfoText("Bitte etwas Geduld, Mitarbeiter werden übertragen...")
@@ -533,13 +533,13 @@ endOfFunc:
                 Case AppSettings.Aktion = "72"
                     Dim refProtokollEintrag As New Ref(Of String)(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Upload Lohnarten.")
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                         refProtokollEintrag.Value &= vbNewLine & "keine Internetverbindung verfügbar."
                     ElseIf AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         refProtokollEintrag.Value &= vbNewLine & "fehlender Registrierungsschlüssel."
                     Else
                         SetInfoText("Bitte etwas Geduld, Lohnarten werden übertragen...")
@@ -551,7 +551,7 @@ endOfFunc:
                     Dim refProtokollEintrag As New Ref(Of String)(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Download Arbeitszeiten und Lohnwerte.")
                     If AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     Else
                         SetInfoText("Bitte etwas Geduld, Arbeitszeiten/Lohnwerte werden transferiert...")
                         Await StartAktionDownloadZeitwerteAsync(refProtokollEintrag)
@@ -566,39 +566,39 @@ endOfFunc:
                 Case AppSettings.Aktion = "9"
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Upload Dokumente."
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                         strProtokollEintrag &= vbNewLine & "keine Internetverbindung verfügbar."
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         SetInfoText("Fehlender Parameter: RegKeyCode")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: RegKeyCode"
                     ElseIf AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     ElseIf String.IsNullOrEmpty(AppSettings.Bezeichnung) Then
-                        AppSettings.ApplicationExitCode = 9006
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterBezeichnungNotExist
                         SetInfoText("Fehlender Parameter: Bezeichnung")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: Bezeichnung"
                     ElseIf String.IsNullOrEmpty(AppSettings.UploadFile) Then
-                        AppSettings.ApplicationExitCode = 9007
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterUploadFileNotExist
                         SetInfoText("Fehlender Parameter: UploadFile")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: UploadFile"
                     ElseIf AppSettings.IsMasterDoku Then
                         StartAktionUploadDokumenteMasterDokument(strProtokollEintrag)
                     ElseIf String.IsNullOrEmpty(AppSettings.PrjNr) Then
-                        AppSettings.ApplicationExitCode = 9005
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterPrjNrNotExist
                         SetInfoText("Fehlender Parameter: PrjNr")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: PrjNr"
                     ElseIf Not AppSettings.PrjNr.ToUpper.StartsWith("P") AndAlso Not AppSettings.PrjNr.ToUpper.StartsWith("R") Then
-                        AppSettings.ApplicationExitCode = 9009
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterPrjNrKennungNotExist
                         SetInfoText("Fehlender Parameter: 'P' bzw. 'R' vor der Projektnummer")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: 'P' bzw. 'R' vor der Projektnummer"
                     ElseIf String.IsNullOrEmpty(AppSettings.Bezeichnung) Then
-                        AppSettings.ApplicationExitCode = 9006
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterBezeichnungNotExist
                         SetInfoText("Fehlender Parameter: Bezeichnung")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: Bezeichnung"
                     ElseIf String.IsNullOrEmpty(AppSettings.UploadFile) Then
-                        AppSettings.ApplicationExitCode = 9007
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterUploadFileNotExist
                         SetInfoText("Fehlender Parameter: UploadFile")
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: UploadFile"
                     Else
@@ -609,7 +609,7 @@ endOfFunc:
                 Case AppSettings.Aktion = "10"
                     If AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     Else
                         Dim frm As New LohnartenStandard
                         frm.ShowDialog()
@@ -617,16 +617,16 @@ endOfFunc:
 
                 Case AppSettings.Aktion = "12"
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
                         SetInfoText("Fehlender Parameter: RegKeyCode")
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                     ElseIf String.IsNullOrEmpty(AppSettings.AppCode) Then
                         SetInfoText("Fehlender Parameter: AppCode")
-                        AppSettings.ApplicationExitCode = 9008
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterAppCodeNotExist
                     ElseIf String.IsNullOrEmpty(AppSettings.XML) Then
                         SetInfoText("Fehlender Parameter: XML")
-                        AppSettings.ApplicationExitCode = 9002
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterXMLNotExist
                     Else
                         SetInfoText("Bitte etwas Geduld, Verbindung zum Webserver wird hergestellt...")
                         StartAktionGetDeviceList(AppSettings.AppCode)
@@ -635,15 +635,15 @@ endOfFunc:
                 Case AppSettings.Aktion = "15"
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Upload Katalog."
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                         strProtokollEintrag &= vbNewLine & "keine Internetverbindung verfügbar."
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
                         SetInfoText("Fehlender Parameter: RegKeyCode")
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         strProtokollEintrag &= vbNewLine & "fehlender Übergabeparameter 'RegKeyCode'."
                     ElseIf String.IsNullOrEmpty(AppSettings.XML) Then
                         SetInfoText("Fehlender Parameter: XML")
-                        AppSettings.ApplicationExitCode = 9002
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterXMLNotExist
                         strProtokollEintrag &= vbNewLine & "fehlender Übergabeparameter 'XML'."
                     Else
                         SetInfoText("Bitte etwas Geduld, Verbindung zum Webserver wird hergestellt...")
@@ -654,14 +654,14 @@ endOfFunc:
                 Case AppSettings.Aktion = "16"
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Download Projektliste von der DachApp."
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
                         SetInfoText("Fehlender Parameter: RegKeyCode")
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         strProtokollEintrag &= vbNewLine & "fehlender Übergabeparameter 'RegKeyCode'."
                     ElseIf String.IsNullOrEmpty(AppSettings.XML) Then
                         SetInfoText("Fehlender Parameter: XML")
-                        AppSettings.ApplicationExitCode = 9002
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterXMLNotExist
                         strProtokollEintrag &= vbNewLine & "fehlender Übergabeparameter 'XML'."
                     Else
                         SetInfoText("Bitte etwas Geduld, Verbindung zum Webserver wird hergestellt...")
@@ -672,21 +672,21 @@ endOfFunc:
                 Case AppSettings.Aktion = "17"
                     Dim refProtokollEintrag As New Ref(Of String)(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Download Projekt von der DachApp.")
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
                         SetInfoText("Fehlender Parameter: RegKeyCode")
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         refProtokollEintrag.Value &= vbNewLine & "fehlender Übergabeparameter 'RegKeyCode'."
                     ElseIf AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     ElseIf String.IsNullOrEmpty(AppSettings.XML) Then
                         SetInfoText("Fehlender Parameter: XML")
-                        AppSettings.ApplicationExitCode = 9002
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterXMLNotExist
                         refProtokollEintrag.Value &= vbNewLine & "fehlender Übergabeparameter 'XML'."
                     ElseIf String.IsNullOrEmpty(AppSettings.PrjNr) Then
                         SetInfoText("Fehlender Parameter: PrjNr")
-                        AppSettings.ApplicationExitCode = 9005
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterPrjNrNotExist
                         refProtokollEintrag.Value &= vbNewLine & "Fehlender Parameter: PrjNr"
                     Else
                         SetInfoText("Bitte etwas Geduld, Verbindung zum Webserver wird hergestellt...")
@@ -704,18 +704,18 @@ endOfFunc:
                 Case AppSettings.Aktion = "18"
                     Dim strProtokollEintrag As String = strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: DachApp-Status setzen."
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
                         SetInfoText("Fehlender Parameter: RegKeyCode")
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                         strProtokollEintrag &= vbNewLine & "fehlender Übergabeparameter 'RegKeyCode'."
                     ElseIf String.IsNullOrEmpty(AppSettings.PrjNr) Then
                         SetInfoText("Fehlender Parameter: PrjNr")
-                        AppSettings.ApplicationExitCode = 9005
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterPrjNrNotExist
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: PrjNr"
                     ElseIf IsNothing(AppSettings.DachAppStatus) Then
                         SetInfoText("Fehlender Parameter: DachAppStatus")
-                        AppSettings.ApplicationExitCode = 9010
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterDachAppStatusNotExist
                         strProtokollEintrag &= vbNewLine & "Fehlender Parameter: DachAppStatus"
                     Else
                         SetInfoText("Bitte etwas Geduld, Verbindung zum Webserver wird hergestellt...")
@@ -725,10 +725,10 @@ endOfFunc:
 
                 Case AppSettings.Aktion = "20"
                     If Not INetConHelper.IsInternetConnectionAvailable Then
-                        AppSettings.ApplicationExitCode = 9999
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.NetWorkNotAvailable
                     ElseIf String.IsNullOrEmpty(AppSettings.RegKeyCode) Then
                         SetInfoText("Fehlender Parameter: RegKeyCode")
-                        AppSettings.ApplicationExitCode = 9004
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterRegKeyCodeNotExist
                     Else
                         StartAktionGetAdresseGPS()
                     End If
@@ -739,13 +739,13 @@ endOfFunc:
                     Protokoll.WriteProtokoll(strTrennlinie & vbNewLine & strDatum & vbNewLine & "Aktion: Perform Update " & If(IsNothing(AppSettings.UpdateNrListe), "", String.Join(", ", AppSettings.UpdateNrListe)) & ".")
                     If AppSettings.FirmenNrFromCmdLine = 0 Then
                         SetInfoText("Fehlender Parameter: FirmenNr")
-                        AppSettings.ApplicationExitCode = 9012
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterFirmenNrNotExist
                     ElseIf AppSettings.BenutzerNr = 0 Then
                         SetInfoText("Fehlender Parameter: BenutzerNr")
-                        AppSettings.ApplicationExitCode = 9013
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterBenutzerNrNotExist
                     ElseIf IsNothing(AppSettings.UpdateNrListe) OrElse AppSettings.UpdateNrListe.Count = 0 Then
                         SetInfoText("Fehlender Parameter: UpdateNr")
-                        AppSettings.ApplicationExitCode = 9014
+                        AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ParameterUpdateNrNotExist
                     Else
                         StartAktionPerformUpdate()
                     End If
@@ -769,23 +769,23 @@ endOfFunc:
             'Exportieren der Projektliste in die XML-Datei
             Dim lstDachAppProjekte As List(Of Projekt) = lst.FindAll(Function(fc) Not fc.DachAppStatus = String.Empty)
             If lstDachAppProjekte.Count = 0 Then
-                AppSettings.ApplicationExitCode = 14001 'in der DachApp liegen keine Projekte vor
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppPrjListNoProjects 'in der DachApp liegen keine Projekte vor
                 pstrProtokollEintrag &= vbNewLine & "es liegen keine Projekte aus der DachApp vor."
                 GoTo endOfSub
             End If
 
             If XML.WriteXMLFile_Projekte(AppSettings.XML, lstDachAppProjekte) Then
-                AppSettings.ApplicationExitCode = 14000 'Projektliste erfolgreich heruntergeladen
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppPrjListSuccess 'Projektliste erfolgreich heruntergeladen
                 pstrProtokollEintrag &= vbNewLine & "Projekte aus der DachApp wurden erfolgreich heruntergeladen."
             Else
-                AppSettings.ApplicationExitCode = 14003 'Fehler beim Erstellen der XML Datei
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppPrjListXMLFailed 'Fehler beim Erstellen der XML Datei
                 pstrProtokollEintrag &= vbNewLine & "Fehler beim Erstellen der XML Datei.."
             End If
 
 endOfSub:
 
         Catch ex As Exception
-            AppSettings.ApplicationExitCode = 14002 'Fehler bei der Projektliste aus der DachApp
+            AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppPrjListFailed 'Fehler bei der Projektliste aus der DachApp
         End Try
 
     End Sub
@@ -862,7 +862,7 @@ endOfSub:
 
             If numRows = 0 Then
                 'keine Bilder
-                AppSettings.ApplicationExitCode = 4002
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.PhotosNotExist
                 SetInfoText("Es liegen derzeit keine neuen Bilder vor.")
                 pRefProtokollEintrag.Value &= vbNewLine & "Ergebnis: Es liegen derzeit keine neuen Bilder vor."
                 GoTo endOfFunc
@@ -1208,7 +1208,7 @@ endOfSub:
             ' 4000 is set even when single pictures failed; those failures appear only in the
             ' protocol. If GetDataBilder reports an error, this line is never reached and the exit
             ' code keeps its previous value.
-            AppSettings.ApplicationExitCode = 4000
+            AppSettings.ApplicationExitCode = AppSettings.ReturnValues.PhotoDownloadSuccess
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex)
@@ -1250,19 +1250,19 @@ endOfFunc:
 
             ' Only the server code 15000 leads to writing the XML file. Any other code is passed
             ' on unchanged as the exit code.
-            If AppSettings.ApplicationExitCode = 15000 Then
+            If AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppXMLContentSuccess Then
                 'XML-Datei erstellen und füllen
                 If Not XML.WriteXMLFile_XMLContent(AppSettings.XML, strXMLContentEncrypt) Then
-                    AppSettings.ApplicationExitCode = 15004 'Fehler beim Schreiben in die XML-Datei
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppXMLContentXMLCreateFailed 'Fehler beim Schreiben in die XML-Datei
                 End If
             End If
 
         Catch ex As Exception
-            AppSettings.ApplicationExitCode = 15003 'Fehler beim Download des XML-Inhalts
+            AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DachAppXMLContentSQLError 'Fehler beim Download des XML-Inhalts
         Finally
             ' This reports the server return code, not the final exit code. When writing the XML
             ' fails (15004), the server code is still 15000 and the line reads as successful.
-            If intRetCode = 15000 Then
+            If intRetCode = AppSettings.ReturnValues.DachAppXMLContentSuccess Then
                 pstrProtokollEintrag &= vbNewLine & "Download des XML-Inhalts war erfolgreich (Rückgabewert: " & intRetCode.ToString & ")"
             Else
                 pstrProtokollEintrag &= vbNewLine & "Download des XML-Inhalts fehlgeschlagen (Rückgabewert: " & intRetCode.ToString & ")"
@@ -1283,7 +1283,7 @@ endOfFunc:
             Dim objTeltaLiaCloudArbeitszeitKonfig As TeltaLiaCloudArbeitszeitKonfig = SynchroData.GetDataArbZeitKonfig(strErrMsg)
             ' A missing configuration gives 12000, the same code as any value other than K or B.
             If IsNothing(objTeltaLiaCloudArbeitszeitKonfig) Then
-                AppSettings.ApplicationExitCode = 12000
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.AdresseUnknown
                 GoTo endOfSub
             End If
 
@@ -1291,11 +1291,11 @@ endOfFunc:
 
             Select Case strErrMsg
                 Case "K"
-                    AppSettings.ApplicationExitCode = 12001
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.AdresseKunde
                 Case "B"
-                    AppSettings.ApplicationExitCode = 12002
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.AdresseBaustelle
                 Case Else
-                    AppSettings.ApplicationExitCode = 12000
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.AdresseUnknown
             End Select
 
 endOfSub:
@@ -1321,12 +1321,12 @@ endOfSub:
             ' An empty result is treated like a failed query (11002).
             If IsNothing(lst) OrElse lst.Count = 0 Then
                 'Fehler bei der Abfrage der GeräteTabelle
-                AppSettings.ApplicationExitCode = 11002
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DeviceListEmpty
             Else
                 If XML.WriteXMLFile_GeräteListe(AppSettings.XML, lst) Then
-                    AppSettings.ApplicationExitCode = 11000     'Geräteinformationen erfolgreich erstellt
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.XMLCreated     'Geräteinformationen erfolgreich erstellt
                 Else
-                    AppSettings.ApplicationExitCode = 11001     'Umsetzungsfehler der einzelnen Tabellenwerte
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.XMLNotCreated     'Umsetzungsfehler der einzelnen Tabellenwerte
                 End If
             End If
 
@@ -1450,10 +1450,10 @@ endOfSub:
             ' The exit code is whatever the synchronisation returned. Only 6000 and 9999 get their
             ' own messages.
             Select Case AppSettings.ApplicationExitCode
-                Case 6000
+                Case AppSettings.ReturnValues.MitarbeiterLohnartUploadSuccess
                     SetInfoText("Upload Mitarbeiter/Lohnarten erfolgreich.")
                     pRefProtokollEintrag.Value &= vbNewLine & "Upload Mitarbeiter erfolgreich abgeschlossen."
-                Case 9999
+                Case AppSettings.ReturnValues.NetWorkNotAvailable
                     SetInfoText("keine Internetverbindung verfügbar.")
                     pRefProtokollEintrag.Value &= vbNewLine & "keine Internetverbindung verfügbar."
                 Case Else
@@ -1489,10 +1489,10 @@ endOfFunc:
             AppSettings.ApplicationExitCode = SynchroData.SetDataSynchronisierungLohnarten(AppSettings.LohnartenStamm, pRefProtokollEintrag.Value)
 
             Select Case AppSettings.ApplicationExitCode
-                Case 6000
+                Case AppSettings.ReturnValues.MitarbeiterLohnartUploadSuccess
                     SetInfoText("Upload Mitarbeiter/Lohnarten erfolgreich.")
                     pRefProtokollEintrag.Value &= vbNewLine & "Upload Lohnarten erfolgreich abgeschlossen."
-                Case 9999
+                Case AppSettings.ReturnValues.NetWorkNotAvailable
                     SetInfoText("keine Internetverbindung verfügbar.")
                     pRefProtokollEintrag.Value &= vbNewLine & "keine Internetverbindung verfügbar."
                 Case Else
@@ -1562,7 +1562,7 @@ endOfFunc:
                 ElseIf intResult = 0 Then
                     ' 6003 is set only when there are no documents. After a successful transfer,
                     ' the exit code is not set here.
-                    AppSettings.ApplicationExitCode = 6003
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DokumenteNotExist
                     strErrMsg = "Es liegen derzeit keine neuen Dokumente vor."
                 Else
                     strErrMsg = intResult.ToString & " Dokument" & If(intResult > 1, "e", "") & " übertragen."
@@ -1578,7 +1578,7 @@ endOfFunc:
                 Dim lstDoku As List(Of DataObjects.Dokument) = SynchroData.GetDataDokumenteWebServer(, True)
 
                 If lstDoku.Count = 0 Then
-                    AppSettings.ApplicationExitCode = 6003 'Es liegen derzeit keine Dokumente vor
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DokumenteNotExist 'Es liegen derzeit keine Dokumente vor
                     SetInfoText("Es liegen derzeit keine neuen Dokumente vor.")
                     pRefProtokollEintrag.Value &= vbNewLine & "Ergebnis: Es liegen derzeit keine neuen Dokumente vor."
                     GoTo endOfFunc
@@ -1944,7 +1944,7 @@ endOfFunc:
 
                 ' An empty import table ends the action with 7002, and the window is not shown.
                 If lstZeitwerte.Count = 0 Then
-                    AppSettings.ApplicationExitCode = 7002
+                    AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ZeitwerteNotExist
                     strInfotext = "Es liegen derzeit keine neuen Zeitwerte vor."
                     SetInfoText(strInfotext)
                     pRefProtokollEintrag.Value &= vbNewLine & strInfotext
@@ -2004,7 +2004,7 @@ endOfFunc:
 
             ' This is reached only when the window was shown. If the window was already open, the
             ' lock was held elsewhere, or any step failed, the exit code is left unchanged.
-            AppSettings.ApplicationExitCode = 7000
+            AppSettings.ApplicationExitCode = AppSettings.ReturnValues.ZeitwerteDownloadSuccess
 
 endOfFunc:
 
@@ -2054,14 +2054,14 @@ endOfFunc:
 
                 ' 6001 means the file was uploaded and registered. Any other code from the
                 ' registration is kept, and 6002 means the upload itself failed.
-                If AppSettings.ApplicationExitCode = 6001 Then
+                If AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DokumentUploadSuccess Then
                     pstrProtokollEintrag &= vbNewLine & "Upload Dokument: " & AppSettings.UploadFile & " erfolgreich abgeschlossen."
                 Else
                     pstrProtokollEintrag &= vbNewLine & "Upload Dokument: " & AppSettings.UploadFile & ": Registierung in Tabelle 'Dokumente' bzw. 'DokumenteRegistierung' ist fehlgeschlagen."
                 End If
 
             Else
-                AppSettings.ApplicationExitCode = 6002
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DokumentUploadFailed
                 pstrProtokollEintrag &= vbNewLine & "Upload Dokument: " & AppSettings.UploadFile & " fehlgeschlagen."
             End If
 
@@ -2086,13 +2086,13 @@ endOfFunc:
             If WebServerClient.UpLoadFile(AppSettings.UploadFile, "ftp://files.example/Dokumente/" & _Dokumentname, "ftp_user", "<FTP_PASSWORD>") Then
                 AppSettings.ApplicationExitCode = SynchroData.SetDataDokument(_Dokumentname, lstdokufilterd)
 
-                If AppSettings.ApplicationExitCode = 6001 Then
+                If AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DokumentUploadSuccess Then
                     pstrProtokollEintrag &= vbNewLine & "Upload Dokument: " & AppSettings.UploadFile & " erfolgreich abgeschlossen."
                 Else
                     pstrProtokollEintrag &= vbNewLine & "Upload Dokument: " & AppSettings.UploadFile & ": Registierung in Tabelle 'Dokumente' bzw. 'DokumenteRegistierung' ist fehlgeschlagen."
                 End If
             Else
-                AppSettings.ApplicationExitCode = 6002
+                AppSettings.ApplicationExitCode = AppSettings.ReturnValues.DokumentUploadFailed
                 pstrProtokollEintrag &= vbNewLine & "Upload Dokument: " & AppSettings.UploadFile & " fehlgeschlagen."
             End If
 
@@ -2113,11 +2113,11 @@ endOfFunc:
             ' for a format error, 13003 for an SQL insert error, and 13004 for an upload error.
             ' Other codes add no protocol line.
             Select Case AppSettings.ApplicationExitCode
-                Case 13001 : pstrProtokollEintrag &= vbNewLine & "Katalog: " & AppSettings.XML & " liegt nicht vor."                            'fehlende Katalogdatei
-                Case 13002 : pstrProtokollEintrag &= vbNewLine & "ungültiges Format der Katalogdatei: " & AppSettings.XML & " (Formatfehler)." 'fehlerhaftes Datenformat
-                Case 13000 : pstrProtokollEintrag &= vbNewLine & "Upload des Kataloges war erfolgreich."                                        'Erfolg
-                Case 13003 : pstrProtokollEintrag &= vbNewLine & "Fehler bei der SQL Aktion(Insert)."                                           'SQL-Fehler
-                Case 13004 : pstrProtokollEintrag &= vbNewLine & "Fehler beim Upload des Kataloges."                                            'Fehler beim Upload
+                Case AppSettings.ReturnValues.KatalogXMLFileNotExist : pstrProtokollEintrag &= vbNewLine & "Katalog: " & AppSettings.XML & " liegt nicht vor."                            'fehlende Katalogdatei
+                Case AppSettings.ReturnValues.KatalogXMLFileFormatError : pstrProtokollEintrag &= vbNewLine & "ungültiges Format der Katalogdatei: " & AppSettings.XML & " (Formatfehler)." 'fehlerhaftes Datenformat
+                Case AppSettings.ReturnValues.KatalogUploadSuccess : pstrProtokollEintrag &= vbNewLine & "Upload des Kataloges war erfolgreich."                                        'Erfolg
+                Case AppSettings.ReturnValues.KatalogSQLError : pstrProtokollEintrag &= vbNewLine & "Fehler bei der SQL Aktion(Insert)."                                           'SQL-Fehler
+                Case AppSettings.ReturnValues.KatalogUploadFailedSonstige : pstrProtokollEintrag &= vbNewLine & "Fehler beim Upload des Kataloges."                                            'Fehler beim Upload
             End Select
 
         Catch ex As Exception
@@ -2135,7 +2135,7 @@ endOfFunc:
             AppSettings.ApplicationExitCode = SynchroData.SetDataSynchronisierungProjekte(AppSettings.XML, pstrProtokollEintrag)
 
             ' 2000 is the only success code; any other value is reported as a failure.
-            If AppSettings.ApplicationExitCode = 2000 Then
+            If AppSettings.ApplicationExitCode = AppSettings.ReturnValues.XMLSuccess Then
                 SetInfoText("Upload der Projekte war erfolgreich.")
                 pstrProtokollEintrag &= vbNewLine & "Upload der Projekte war erfolgreich."
             Else

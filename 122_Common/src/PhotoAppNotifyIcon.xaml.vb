@@ -200,7 +200,7 @@ Public Class PhotoAppNotifyIcon
 
             ' Any result other than 21000 from the first Start closes the window, which ends the
             ' program through the Exit handler. The setup below runs only on that code.
-            If ApplicationExitCode <> 21000 Then
+            If ApplicationExitCode <> AppSettings.ReturnValues.StartPhotoAppNotifiyIconSuccess Then
                 Me.Close()
                 Exit Try
             End If
@@ -746,7 +746,7 @@ Public Class PhotoAppNotifyIcon
             Await ControlFunctions.Start()
 
             ' The employee window opens only when Start leaves ApplicationExitCode at 6000.
-            If ApplicationExitCode <> 6000 Then Exit Try
+            If ApplicationExitCode <> AppSettings.ReturnValues.MitarbeiterLohnartUploadSuccess Then Exit Try
 
             Dim objWindowMitarbeiter = New GerätMitarbeiter()
 
@@ -766,7 +766,7 @@ Public Class PhotoAppNotifyIcon
 
                 ' Lohnarten are uploaded in a second run with Aktion "72". This happens only after
                 ' the employee run ended with 6000 and the licence check passed.
-                If ApplicationExitCode <> 6000 Then Exit Try
+                If ApplicationExitCode <> AppSettings.ReturnValues.MitarbeiterLohnartUploadSuccess Then Exit Try
 
                 Dim result = Await AppLicenseChecker.CheckAppLicenseAsync(AppLicenseCheckMode.CheckAlteAppEinzeln, {"Z", "T", "A"})
 
