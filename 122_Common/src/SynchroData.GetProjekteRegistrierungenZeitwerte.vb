@@ -136,22 +136,22 @@ Partial Public Class SynchroData
 
       ' Fill returns the number of rows added. If several rows match, only the first one is read.
       If intFound = 0 Then
-        Return 15002
+        Return AppSettings.ReturnValues.DachAppXMLContentPrjUnknown
       Else
         If IsDBNull(ds.Tables(0).Rows(0).Item("XMLContent")) Then
-          Return 15001
+          Return AppSettings.ReturnValues.DachAppXMLContentEmpty
         Else
           pstrXMLContent = ds.Tables(0).Rows(0).Item("XMLContent").ToString()
           If pstrXMLContent.Trim() = String.Empty Then
-            Return 15001
+            Return AppSettings.ReturnValues.DachAppXMLContentEmpty
           Else
-            Return 15000
+            Return AppSettings.ReturnValues.DachAppXMLContentSuccess
           End If
         End If
       End If
 
     Catch ex As Exception
-      Return 15003
+      Return AppSettings.ReturnValues.DachAppXMLContentSQLError
     Finally
       If Not IsNothing(connection) AndAlso connection.State = ConnectionState.Open Then
         connection.Close()

@@ -110,7 +110,7 @@ Partial Public Class SynchroData
         Try
             If Not File.Exists(pstrXMLFile) Then
                 pstrProtokollEintrag = pstrProtokollEintrag & vbNewLine & "XML-Datei: " & pstrXMLFile & " existiert nicht."
-                Return 9003
+                Return AppSettings.ReturnValues.ParameterXMLFileNotExist
             End If
 
             Dim dbCmd As SqlCommand
@@ -136,7 +136,7 @@ Partial Public Class SynchroData
 
             Dim lisProjekte As New List(Of DataObjects.Projekt)
             Dim intResult As Integer = XML.ReadXMLProjekte(pstrXMLFile, lisProjekte, False)
-            If intResult = 2000 Then
+            If intResult = AppSettings.ReturnValues.XMLSuccess Then
                 dbConn = New SqlConnection(ConnectionStringWebServer)
                 dbConn.Open()
 
@@ -147,7 +147,7 @@ Partial Public Class SynchroData
                 ' Without a Registrierung row for this RegKeyCode nothing is written. The Finally
                 ' block still closes the connection.
                 If daRegistrierung.Fill(dsRegistrierung) = 0 Then
-                    Return 3001
+                    Return AppSettings.ReturnValues.RegKeyCodeNotExist
                 End If
 
                 dbCmd = New SqlCommand("SELECT * FROM Projekte WHERE KundeNr = @KundeNr", dbConn)
@@ -280,10 +280,10 @@ Partial Public Class SynchroData
         Catch ex As SqlException
             ' There is no transaction, so projects written before the failure stay written. SQL
             ' errors return 1003 without logging, while other errors are logged and return 2002.
-            Return 1003
+            Return AppSettings.ReturnValues.ConnectError
         Catch ex As Exception
             Logger.WriteEntry(ErrorHelper.GetErrMsg(ex), TraceEventType.Error, "")
-            Return 2002
+            Return AppSettings.ReturnValues.UnexpectedError
         Finally
             If Not IsNothing(dbConn) AndAlso dbConn.State = ConnectionState.Open Then
                 dbConn.Close()

@@ -102,17 +102,17 @@ Public Class XML
          Next
 
          ' 2000 means the list was read, 2001 that reading failed.
-         Return 2000
+         Return AppSettings.ReturnValues.XMLSuccess
 
       Catch ex As System.NullReferenceException
-         If pbolFormatOld Then Return 2001
+         If pbolFormatOld Then Return AppSettings.ReturnValues.XMLFormatError
          ' A NullReferenceException here means an element of the new format (Typ, Strasse, PLZ or
          ' Ort) is missing, because Element() then yields Nothing. The file is read again in the
          ' old format, and a second failure returns 2001.
          Return ReadXMLProjekte(pstrXMLFile, pProjekte, True)
 
       Catch ex As Exception
-         Return 2001
+         Return AppSettings.ReturnValues.XMLFormatError
       End Try
 
    End Function
