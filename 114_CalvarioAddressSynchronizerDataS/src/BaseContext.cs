@@ -43,7 +43,7 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
         /// </summary>
         private protected static string ChangePhone(String strPhoneNr)
         {
-            string name = "";
+            string normalizedPhone = "";
             try
             {
                 string strPhone = strPhoneNr;
@@ -88,14 +88,14 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
                         }
                     }
 
-                    name = strPhone;
+                    normalizedPhone = strPhone;
                 }
             }
             catch (Exception ex)
             {
                 Logger.Error(ex, "ChangePhone");
             }
-            return name;
+            return normalizedPhone;
         }
     }
 }
