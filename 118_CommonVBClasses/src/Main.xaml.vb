@@ -530,19 +530,19 @@ Partial Public Class Main
     ''' </summary>
     Private Sub ResizeScreen()
         Try
-            Dim intHeight As Double
-            Dim intWidth As Double
+            Dim dblHeight As Double
+            Dim dblWidth As Double
 
             WindowState = WindowState.Maximized
-            intHeight = Me.ActualHeight
-            intWidth = Me.ActualWidth
+            dblHeight = Me.ActualHeight
+            dblWidth = Me.ActualWidth
 
             Me.Width = 950
             Me.Height = Me.ActualHeight * 0.9
             WindowState = WindowState.Normal
 
-            Left = (intWidth - Me.Width) / 2
-            Top = (intHeight - Me.Height) / 2
+            Left = (dblWidth - Me.Width) / 2
+            Top = (dblHeight - Me.Height) / 2
 
         Catch ex As Exception
             MessageBox.Show("Fehler: " & ex.Message & " in Modul:Main.ResizeScreen()", "Fehlermeldung...", MessageBoxButton.OK, MessageBoxImage.Error)
