@@ -326,20 +326,19 @@ Public Class LohnartenStandard
                 Me.radcboLohnartStandard.SelectedItem = selLohnart
             End If
 
-            ' The numbers 2, 4 and 3 match LohnArtTyp Pause, Fahrzeit and Schlechtwetter. Find
-            ' takes the first match, so if a type occurs more than once, the earliest in the list
-            ' is preselected.
-            selLohnart = Me.LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.LohnartTyp = 2)
+            ' Find takes the first match, so if a type occurs more than once, the earliest in the
+            ' list is preselected.
+            selLohnart = Me.LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.LohnartTyp = LohnArtTyp.Pause)
             If Not IsNothing(selLohnart) Then
                 Me.radcboLohnartPause.SelectedItem = selLohnart
             End If
 
-            selLohnart = Me.LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.LohnartTyp = 4)
+            selLohnart = Me.LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.LohnartTyp = LohnArtTyp.Fahrzeit)
             If Not IsNothing(selLohnart) Then
                 Me.radcboLohnartFahrzeit.SelectedItem = selLohnart
             End If
 
-            selLohnart = Me.LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.LohnartTyp = 3)
+            selLohnart = Me.LohnartenWebServer.Find(Function(fc As DataObjects.Lohnart) fc.LohnartTyp = LohnArtTyp.Schlechtwetter)
             If Not IsNothing(selLohnart) Then
                 Me.radcboLohnartSchlechtwetter.SelectedItem = selLohnart
             End If

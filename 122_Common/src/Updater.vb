@@ -456,7 +456,7 @@ Public Class Updater
                 strStep = $"Speichern der Überstunden-Lohnart zu Firma {sicht.FirmenNr}"
                 pProgress.ProgressMsg2 = $"{strStep} ({pProgress.ProgressPercent:F0} %)"
                 Dim lLohnartenLocal = dicLohnartenLocal(sicht.FirmenNr)
-                Dim eLohnartWebServer = lLohnartenWebServer.FirstOrDefault(Function(la) la.FirmenNr = sicht.FirmenNr And la.LohnartTyp = 5)
+                Dim eLohnartWebServer = lLohnartenWebServer.FirstOrDefault(Function(la) la.FirmenNr = sicht.FirmenNr And la.LohnartTyp = AppSettings.LohnartenStandard.Überstunden)
                 If Not IsNothing(eLohnartWebServer) Then
                     ' Companies without a server entry, or whose server number is not in the local
                     ' list, are skipped but still advance the progress.
