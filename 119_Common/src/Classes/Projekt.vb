@@ -337,11 +337,7 @@ Public Class Projekt
     ''' equal.
     ''' </summary>
     Public Shared Function CompareByPrjNr(x As Projekt, y As Projekt) As Integer
-        Dim intWert As Integer
-
-        intWert = String.Compare(x.PrjNr, y.PrjNr, StringComparison.InvariantCultureIgnoreCase)
-
-        Return intWert
+        Return String.Compare(x.PrjNr, y.PrjNr, StringComparison.InvariantCultureIgnoreCase)
     End Function
     ''' <summary>
     ''' Sorts by WartungPrjNr, then puts the maintenance project before its orders, then sorts by
