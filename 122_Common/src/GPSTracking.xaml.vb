@@ -264,11 +264,8 @@ Public Class GPSTracking
     ''' </summary>
     Private Function SortGPSLocationByDatumZeit(item1 As GPSLocation, item2 As GPSLocation) As Integer
 
-        Dim iSort As Integer
         Try
-            iSort = item1.DatumZeit.CompareTo(item2.DatumZeit)
-
-            Return iSort
+            Return item1.DatumZeit.CompareTo(item2.DatumZeit)
 
         Catch ex As Exception
             CdMsgBox.ShowErr(ex)
