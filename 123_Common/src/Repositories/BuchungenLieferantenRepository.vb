@@ -488,13 +488,9 @@ Namespace Repositories
         End Function
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.BuchungenLieferanten) Implements Interfaces.IBuchungenLieferantenRepository.GetList
-            Dim mList As List(Of Entities.BuchungenLieferanten)
-
             ' An empty fragment and no parameters select every row within the current column
             ' filter.
-            mList = GetList("", Nothing, prefstrErrMsg)
-
-            Return mList
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         ''' <summary>

@@ -388,12 +388,8 @@ Namespace Repositories
         End Function
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Materialwerte) Implements IMaterialwerteRepository.GetList
-            Dim lcolRet As List(Of Materialwerte)
-
             ' With no extra clause and no parameters, all rows of the table are read.
-            lcolRet = GetList("", Nothing, prefstrErrMsg)
-
-            Return lcolRet
+            Return GetList("", Nothing, prefstrErrMsg)
 
         End Function
 
