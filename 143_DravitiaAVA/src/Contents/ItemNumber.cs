@@ -422,7 +422,7 @@ namespace Dravitia.AVA.Contents
                         }
                     }
 
-                    // #2754 - In rare cases, the itemnumber could have 2 different components (an index and something else) and the "something else" got cut off because the schema says index would be that long
+                    // In rare cases, the itemnumber could have 2 different components (an index and something else) and the "something else" got cut off because the schema says index would be that long
                     ItemNumberSchemaTier indexTier = ItemNumberSchema.Tiers.Last();
                     int indexTierLength = indexTier.Length;
                     int lastTierIndex = IdentifiersWriteable.Count - 1;
