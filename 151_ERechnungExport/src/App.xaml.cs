@@ -141,15 +141,15 @@ namespace ERechnungExport
                     DbProvider = DbProvider.SqlServer,
                     DbNo = cmdLineArgs.FirmenNr!,
                 };
-                var customIniSettingsUserDb = new UserDbSettings(dbVerbindung, (int)cmdLineArgs.VelvelorUserID!, SettingsDb.WinArchivScan, UserScope.Mandant);
-                var kundenIniSettingsUserDb = new UserDbSettings(dbVerbindung, (int)cmdLineArgs.VelvelorUserID!, SettingsDb.Velvelor, UserScope.Benutzer);
+                var customIniSettingsUserDb = new UserDbSettings(dbVerbindung, cmdLineArgs.VelvelorUserID!, SettingsDb.WinArchivScan, UserScope.Mandant);
+                var kundenIniSettingsUserDb = new UserDbSettings(dbVerbindung, cmdLineArgs.VelvelorUserID!, SettingsDb.Velvelor, UserScope.Benutzer);
 
                 // If the user number is unknown or the query fails, userName stays null and is
                 // still passed to Init.
                 dbFunc.GetAllUser().TryGetValue(cmdLineArgs.VelvelorUserID, out var userName);
 
                 IDokumentenmanagement dokuMan = DokumentenmanagementFactory.Create();
-                dokuMan.Init(cmdLineArgs.SQLServer!, cmdLineArgs.SQLUser!, cmdLineArgs.SQLPassword!, userName!, (int)cmdLineArgs.VelvelorUserID!, nameof(ERechnungExport));
+                dokuMan.Init(cmdLineArgs.SQLServer!, cmdLineArgs.SQLUser!, cmdLineArgs.SQLPassword!, userName!, cmdLineArgs.VelvelorUserID!, nameof(ERechnungExport));
                 // Init reports failure through LastError rather than by throwing. Any non-empty
                 // text aborts startup through the catch below.
                 if (!String.IsNullOrEmpty(dokuMan.LastError)) throw new Exception($"Die Schnittstelle zu WinArchivDMS konnte nicht initialisiert werden.{dokuMan.LastError}");
@@ -157,7 +157,7 @@ namespace ERechnungExport
                 DialogService dialog = new(null, new MvvmDialogTypeLocator(), null);
 
                 MainWindow oWindow = new();
-                MainVM main = new(dbFunc, (int)cmdLineArgs.VelvelorUserID!, (int)cmdLineArgs.FirmenNr!, iniDateien, customIniSettingsUserDb, kundenIniSettingsUserDb, dokuMan, dialog, cmdLineArgs.Ausgangsrech);
+                MainVM main = new(dbFunc, cmdLineArgs.VelvelorUserID!, cmdLineArgs.FirmenNr!, iniDateien, customIniSettingsUserDb, kundenIniSettingsUserDb, dokuMan, dialog, cmdLineArgs.Ausgangsrech);
 
                 // This runs in the background and its result is discarded; the window does not
                 // wait for it.
