@@ -413,7 +413,7 @@ Public Class clsVelvelor
                 pstrName = pstrName.ToUpper
                 ' With the extended setting, "Schulz" becomes "SCH", "Stein" becomes "ST" and
                 ' "Sommer" becomes "S". Every other name keeps only its first letter.
-                If Microsoft.VisualBasic.Left(pstrName.ToString, 1) = "S" Then
+                If Microsoft.VisualBasic.Left(pstrName, 1) = "S" Then
                     If ErweiterteVorbesetzung Then
                         If Microsoft.VisualBasic.Left(pstrName, 3) = "SCH" Then
                             pstrName = "SCH"
