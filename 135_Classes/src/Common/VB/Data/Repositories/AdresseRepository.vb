@@ -883,7 +883,7 @@ Namespace Common.VB.Data.Repositories
 
       ' Names starting with S may use their own ranges for SCH and ST. For example "Schulz" gets
       ' "SCH" when the extended preset applies, and "S" when it does not.
-      If Left(strKundenNrVorbesetzung.ToString, 1) = "S" Then
+      If Left(strKundenNrVorbesetzung, 1) = "S" Then
         If Not pbolErweiterteVorbesetzung.HasValue Then
           ' Vielleicht ist die erweiterte Vorbesetzung notwendig
           ' Dafür den Begriff in der Adresstabelle suchen.
