@@ -236,20 +236,20 @@ Public Class clsVelvelor
     End Function
 
     Private Function SearchStringTolerant(ByVal Feldname As String) As String
-        Dim dummystr As String
+        Dim strFeldAusdruck As String
 
 
         ' Only the stored value is normalised, by removing spaces, brackets, "-" and "/". A stored
         ' "030 / 12-34" is compared as "0301234". The search number is not normalised the same
         ' way.
-        dummystr = "REPLACE([" + Feldname + "], ' ', '')"
-        dummystr = "REPLACE(" + dummystr + ", '(', '')"
-        dummystr = "REPLACE(" + dummystr + ", ')', '')"
-        dummystr = "REPLACE(" + dummystr + ", '-', '')"
-        dummystr = "REPLACE(" + dummystr + ", '/', '')"
+        strFeldAusdruck = "REPLACE([" + Feldname + "], ' ', '')"
+        strFeldAusdruck = "REPLACE(" + strFeldAusdruck + ", '(', '')"
+        strFeldAusdruck = "REPLACE(" + strFeldAusdruck + ", ')', '')"
+        strFeldAusdruck = "REPLACE(" + strFeldAusdruck + ", '-', '')"
+        strFeldAusdruck = "REPLACE(" + strFeldAusdruck + ", '/', '')"
 
 
-        Return dummystr
+        Return strFeldAusdruck
     End Function
     Public Sub AdresseAnlegen(ByVal pstrKDArt As String)
         Dim WherestrichVelvelor As String
