@@ -90,13 +90,13 @@ Public Class BestellPosLieferViewModel : Inherits PropertyChangedBase
     End Property
 
     Private Sub Evt_BestellLieferanten_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
-        Dim Bla As String = e.PropertyName
+        Dim strPropertyName As String = e.PropertyName
 
 
     End Sub
 
     Private Sub Evt_BestellPositionen_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
-        Dim Bla As String = e.PropertyName
+        Dim strPropertyName As String = e.PropertyName
 
     End Sub
 
