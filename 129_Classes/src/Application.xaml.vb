@@ -64,9 +64,9 @@ Public Class Application
             For i As Integer = 0 To pCmdLineArgs.Length - 1
                 Dim arg As String = pCmdLineArgs(i)
                 Dim findEqual As Integer = arg.IndexOf("=")
-                Dim str1 As String = If(findEqual < 0, arg, arg.Substring(0, findEqual))
-                Dim str2 As String = If(findEqual < 0, "", arg.Substring(findEqual + 1))
-                dctParam.Add(str1, str2)
+                Dim strName As String = If(findEqual < 0, arg, arg.Substring(0, findEqual))
+                Dim strWert As String = If(findEqual < 0, "", arg.Substring(findEqual + 1))
+                dctParam.Add(strName, strWert)
             Next i
             With Classes.AppSettings.Instance
                 ' Set before validation, so the settings are attached even when a later parameter
