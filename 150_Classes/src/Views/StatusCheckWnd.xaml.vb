@@ -69,16 +69,16 @@ Public Class StatusCheckWnd
             ' non-list ItemsSource makes the cast throw, which is reported by the Catch.
             Dim uniqueGuid = DirectCast(sender, Telerik.Windows.Controls.RadButton).Tag.ToString()
 
-            Dim temp = DirectCast(radgrdStatusCheck.ItemsSource, List(Of Classes.StatusCheckItem)).Find(Function(f) f.UniqueGUID = uniqueGuid)
-            If IsNothing(temp) Then Return
+            Dim checkItem = DirectCast(radgrdStatusCheck.ItemsSource, List(Of Classes.StatusCheckItem)).Find(Function(f) f.UniqueGUID = uniqueGuid)
+            If IsNothing(checkItem) Then Return
 
-            Dim result = Common.VB.Dialogs.CdMsgBox.ShowMsg($"Auftrag: {temp.AuftragKey} ({temp.Schlagworte}) am: {temp.DatumNeu.ToString("dd.MM.yy")} löschen?", "Arbeitsauftrag löschen...", MessageBoxButton.YesNo, MessageBoxImage.Information, MessageBoxResult.None)
+            Dim result = Common.VB.Dialogs.CdMsgBox.ShowMsg($"Auftrag: {checkItem.AuftragKey} ({checkItem.Schlagworte}) am: {checkItem.DatumNeu.ToString("dd.MM.yy")} löschen?", "Arbeitsauftrag löschen...", MessageBoxButton.YesNo, MessageBoxImage.Information, MessageBoxResult.None)
             If result <> MessageBoxResult.Yes Then Return
 
             ' The appointment must match on the order GUID and on the exact DatumZeit, time
             ' included. A row whose DatumNeu differs by any time part finds nothing and deletes
             ' nothing.
-            Dim arbauftermin = Classes.AppData.Termine.Find(Function(f) f.ArbeitsauftragGUID = temp.ArbeitsauftragGUID And f.DatumZeit = temp.DatumNeu)
+            Dim arbauftermin = Classes.AppData.Termine.Find(Function(f) f.ArbeitsauftragGUID = checkItem.ArbeitsauftragGUID And f.DatumZeit = checkItem.DatumNeu)
             If IsNothing(arbauftermin) Then Return
 
             Dim status As String = String.Empty
@@ -87,7 +87,7 @@ Public Class StatusCheckWnd
 
             ' The item is removed from the list by hand and the grid rebound, since a plain List
             ' raises no change notice for the grid.
-            DirectCast(radgrdStatusCheck.ItemsSource, List(Of Classes.StatusCheckItem)).Remove(temp)
+            DirectCast(radgrdStatusCheck.ItemsSource, List(Of Classes.StatusCheckItem)).Remove(checkItem)
             radgrdStatusCheck.Rebind()
             ' Tells the caller after closing that stored appointments changed.
             Me.RecordsDeleted = True
@@ -101,21 +101,21 @@ Public Class StatusCheckWnd
         Try
             Dim uniqueGuid = DirectCast(sender, Telerik.Windows.Controls.RadButton).Tag.ToString()
 
-            Dim temp = DirectCast(radgrdStatusCheck.ItemsSource, List(Of Classes.StatusCheckItem)).Find(Function(f) f.UniqueGUID = uniqueGuid)
-            If IsNothing(temp) Then Return
+            Dim checkItem = DirectCast(radgrdStatusCheck.ItemsSource, List(Of Classes.StatusCheckItem)).Find(Function(f) f.UniqueGUID = uniqueGuid)
+            If IsNothing(checkItem) Then Return
 
             ' Compares calendar days only, so an appointment at 14:30 today still counts. An order
             ' gets at most one appointment per day.
-            Dim auftragHeute = Classes.AppData.Termine.Find(Function(f) f.ArbeitsauftragGUID = temp.ArbeitsauftragGUID And f.DatumZeit.ToString("dd.MM.yyyy") = Date.Today.ToString("dd.MM.yyyy"))
+            Dim auftragHeute = Classes.AppData.Termine.Find(Function(f) f.ArbeitsauftragGUID = checkItem.ArbeitsauftragGUID And f.DatumZeit.ToString("dd.MM.yyyy") = Date.Today.ToString("dd.MM.yyyy"))
             If Not IsNothing(auftragHeute) Then
-                Common.VB.Dialogs.CdMsgBox.ShowMsg($"Arbeitsauftrag: {temp.AuftragKey} ({temp.Schlagworte}) wurde bereits am: {Date.Today.ToString("dd.MM.yy")} verplant.", "prüfe Mehrfachzuordnung...", MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.None)
+                Common.VB.Dialogs.CdMsgBox.ShowMsg($"Arbeitsauftrag: {checkItem.AuftragKey} ({checkItem.Schlagworte}) wurde bereits am: {Date.Today.ToString("dd.MM.yy")} verplant.", "prüfe Mehrfachzuordnung...", MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.None)
                 Return
             End If
 
-            Dim result = Common.VB.Dialogs.CdMsgBox.ShowMsg($"Auftrag: {temp.AuftragKey} ({temp.Schlagworte}) zusätzlich heute am: {Date.Today.ToString("dd.MM.yy")} ausführen?", "Arbeitsauftrag löschen...", MessageBoxButton.YesNo, MessageBoxImage.Information, MessageBoxResult.None)
+            Dim result = Common.VB.Dialogs.CdMsgBox.ShowMsg($"Auftrag: {checkItem.AuftragKey} ({checkItem.Schlagworte}) zusätzlich heute am: {Date.Today.ToString("dd.MM.yy")} ausführen?", "Arbeitsauftrag löschen...", MessageBoxButton.YesNo, MessageBoxImage.Information, MessageBoxResult.None)
             If result <> MessageBoxResult.Yes Then Return
 
-            Dim arbauftermin = Classes.AppData.Termine.Find(Function(f) f.ArbeitsauftragGUID = temp.ArbeitsauftragGUID And f.DatumZeit = temp.DatumNeu)
+            Dim arbauftermin = Classes.AppData.Termine.Find(Function(f) f.ArbeitsauftragGUID = checkItem.ArbeitsauftragGUID And f.DatumZeit = checkItem.DatumNeu)
             If IsNothing(arbauftermin) Then Return
 
             ' Only the order GUID is taken from the source appointment. The copy starts at
