@@ -46,9 +46,7 @@ Namespace Classes.Reports
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Overrides Function GetDefaultXML() As String
-            Dim strXML As String = ""
-
-            Return strXML
+            Return ""
         End Function
 
         ''' <summary>

@@ -150,8 +150,7 @@ Public MustInherit Class ReportBaseClass
         Get
             ' Path.Combine does not resolve "..". For example, VelvelorPath "C:\App" gives
             ' "C:\App\..\WinReport\ReportFiles".
-            Dim strPath = IO.Path.Combine(AppSettings.Instance.VelvelorPath & "\..\WinReport", "ReportFiles")
-            Return strPath
+            Return IO.Path.Combine(AppSettings.Instance.VelvelorPath & "\..\WinReport", "ReportFiles")
         End Get
     End Property
 
@@ -159,8 +158,7 @@ Public MustInherit Class ReportBaseClass
         Get
             ' The folder name reuses the value of ParaXML, so it is "XML" below the application
             ' directory.
-            Dim strPath = IO.Path.Combine(Global.My.Application.Info.DirectoryPath, ParaXML)
-            Return strPath
+            Return IO.Path.Combine(Global.My.Application.Info.DirectoryPath, ParaXML)
         End Get
     End Property
 

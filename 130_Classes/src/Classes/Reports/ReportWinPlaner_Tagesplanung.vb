@@ -17,9 +17,7 @@ Namespace Classes.Reports
 
         Public Overrides ReadOnly Property FormulaSection As String
             Get
-                Dim out = "WinPlaner Tagesplanung" & " " & "WinReport" & ModulCollection.ModulWinPlaner_Tagesplanung
-
-                Return out
+                Return "WinPlaner Tagesplanung" & " " & "WinReport" & ModulCollection.ModulWinPlaner_Tagesplanung
             End Get
         End Property
 

@@ -28,8 +28,7 @@ Namespace Classes.Reports.Common
 #End Region
 
         Public Overrides Function GetDefaultReportFile() As String
-            Dim retVal As String = ""
-            Return retVal
+            Return ""
         End Function
 
     End Class
@@ -56,8 +55,7 @@ Namespace Classes.Reports.Common
 #End Region
 
         Public Overrides Function GetDefaultReportFile() As String
-            Dim retVal As String = System.IO.Path.Combine(Me.DefaultReportFilePath, "Common\PDF_A4.lst")
-            Return retVal
+            Return System.IO.Path.Combine(Me.DefaultReportFilePath, "Common\PDF_A4.lst")
         End Function
 
         Public Overrides Function GetDefaultXML() As String
@@ -88,8 +86,7 @@ Namespace Classes.Reports.Common
 #End Region
 
         Public Overrides Function GetDefaultReportFile() As String
-            Dim retVal As String = ""
-            Return retVal
+            Return ""
         End Function
 
 

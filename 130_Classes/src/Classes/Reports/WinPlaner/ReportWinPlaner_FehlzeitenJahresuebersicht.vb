@@ -17,9 +17,7 @@ Namespace Classes.Reports.WinPlaner
         Public Overrides ReadOnly Property FormulaSection As String
             Get
                 ' The section name combines the label with this report's module constant.
-                Dim out = "WinPlaner FehlzeitenJahresuebersicht" & " " & "WinReport" & ModulCollection.ModulWinPlaner_FehlzeitenJahresuebersicht
-
-                Return out
+                Return "WinPlaner FehlzeitenJahresuebersicht" & " " & "WinReport" & ModulCollection.ModulWinPlaner_FehlzeitenJahresuebersicht
             End Get
         End Property
 

@@ -23,9 +23,7 @@ Namespace Classes.Reports.WinPlaner
         ''' </summary>
         Public Overrides ReadOnly Property FormulaSection As String
             Get
-                Dim out = "WinPlaner Zeitverbrauch" & " " & "WinReport" & ModulCollection.ModulWinPlaner_Zeitverbrauch
-
-                Return out
+                Return "WinPlaner Zeitverbrauch" & " " & "WinReport" & ModulCollection.ModulWinPlaner_Zeitverbrauch
             End Get
         End Property
 

@@ -12,9 +12,7 @@ Namespace Classes.Reports.WinPlaner.BildDoku
         Public Overrides ReadOnly Property FormulaSection As String
             Get
                 ' The section name combines the label with this report's module constant.
-                Dim out = "WinPlaner BildDoku_2Bilder" & " " & "WinReport" & ModulCollection.ModulWinPlaner_BildDoku_2Bilder
-
-                Return out
+                Return "WinPlaner BildDoku_2Bilder" & " " & "WinReport" & ModulCollection.ModulWinPlaner_BildDoku_2Bilder
             End Get
         End Property
 

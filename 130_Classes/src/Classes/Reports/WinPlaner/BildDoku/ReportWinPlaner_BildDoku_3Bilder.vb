@@ -12,9 +12,7 @@ Namespace Classes.Reports.WinPlaner.BildDoku
         Public Overrides ReadOnly Property FormulaSection As String
             Get
                 ' The section name combines the label with this report's module constant.
-                Dim out = "WinPlaner BildDoku_3Bilder" & " " & "WinReport" & ModulCollection.ModulWinPlaner_BildDoku_3Bilder
-
-                Return out
+                Return "WinPlaner BildDoku_3Bilder" & " " & "WinReport" & ModulCollection.ModulWinPlaner_BildDoku_3Bilder
             End Get
         End Property
 

@@ -14,9 +14,7 @@ Namespace Classes.Reports.WinPlaner.BildDoku
         ''' </summary>
         Public Overrides ReadOnly Property FormulaSection As String
             Get
-                Dim out = "WinPlaner BildDoku_4Bilder" & " " & "WinReport" & ModulCollection.ModulWinPlaner_BildDoku_4Bilder
-
-                Return out
+                Return "WinPlaner BildDoku_4Bilder" & " " & "WinReport" & ModulCollection.ModulWinPlaner_BildDoku_4Bilder
             End Get
         End Property
 
