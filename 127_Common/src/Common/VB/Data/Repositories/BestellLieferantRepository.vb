@@ -332,8 +332,7 @@ Namespace Common.VB.Data.Repositories
 
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of BestellLieferant)
             ' An empty clause and no parameters return every row.
-            Dim result As List(Of BestellLieferant) = GetList("", Nothing, prefstrErrMsg)
-            Return result
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         Public Sub Insert(ByVal pEntity As BestellLieferant, ByRef prefstrErrMsg As String)
