@@ -341,8 +341,7 @@ Friend Shared ReadOnly Property TableAlias As String
 
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of PrjBesuchsbericht)
         ' No where clause: returns every report, with columns limited by the filter.
-        Dim lstResult As List(Of PrjBesuchsbericht) = GetList("", Nothing, prefstrErrMsg)
-        Return lstResult
+        Return GetList("", Nothing, prefstrErrMsg)
     End Function
 
     Public Sub Insert(pEntity As PrjBesuchsbericht, ByRef prefstrErrMsg As String)

@@ -474,8 +474,7 @@ Public Class BaustelleRepository
 	Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.Baustelle)
 		' An empty filter and Nothing parameters select every row of the table for this
 		' Adressgruppe.
-		Dim lstEntities As List(Of Entities.Baustelle) = Me.GetList("", Nothing, prefstrErrMsg)
-		Return lstEntities
+		Return Me.GetList("", Nothing, prefstrErrMsg)
 	End Function
 
 	Public Sub Insert(pEntity As Entities.Baustelle, ByRef prefstrErrMsg As String)

@@ -388,8 +388,7 @@ Namespace Common.VB.Data.Repositories
         Public Function GetList(ByRef prefstrErrMsg As String) As List(Of RepBesuchsbericht)
             ' An empty extra clause and no parameters read every row, limited to the filtered
             ' columns.
-            Dim RetVal As List(Of RepBesuchsbericht) = GetList("", Nothing, prefstrErrMsg)
-            Return RetVal
+            Return GetList("", Nothing, prefstrErrMsg)
         End Function
 
         ''' <summary>
