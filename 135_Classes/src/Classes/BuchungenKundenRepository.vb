@@ -576,8 +576,7 @@ Namespace Classes
 		End Function
 		Public Function GetList(ByRef prefstrErrMsg As String) As List(Of BuchungenKunden)
 			' With no extra SQL and no parameters, every row of the table is returned.
-			Dim lstResults As List(Of BuchungenKunden) = Me.GetList("", Nothing, prefstrErrMsg)
-			Return lstResults
+			Return Me.GetList("", Nothing, prefstrErrMsg)
 		End Function
 		''' <summary>
 		''' Customer number and date bounds are both inclusive. They are passed to the query as the

@@ -467,8 +467,7 @@ Public Class BuchungenLieferantenRepository
     ''' <returns></returns>
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of BuchungenLieferanten)
         ' Nothing is passed because the unfiltered select uses no parameters.
-        Dim rEntities As List(Of BuchungenLieferanten) = GetList("", Nothing, prefstrErrMsg)
-        Return rEntities
+        Return GetList("", Nothing, prefstrErrMsg)
     End Function
 
     ''' <summary>

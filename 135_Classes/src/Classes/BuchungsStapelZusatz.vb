@@ -592,9 +592,7 @@ Public Class BuchungsStapelZusatz
         Dim strSource As String = pstrSearchText
         'Nicht erlaubte Zeichen nach DATEV ASCII ersetzen
         If Len(pstrReplaceChar) = 0 Then pstrReplaceChar = "_"
-        Dim strResult As String = strSource.Replace("~", pstrReplaceChar).Replace(Chr(34), pstrReplaceChar).Replace("#", pstrReplaceChar).Replace("%", pstrReplaceChar).Replace("&", pstrReplaceChar).Replace("*", pstrReplaceChar).Replace(":", pstrReplaceChar).Replace("<", pstrReplaceChar).Replace(">", pstrReplaceChar).Replace("?", pstrReplaceChar).Replace("/", pstrReplaceChar).Replace("\", pstrReplaceChar).Replace("{", pstrReplaceChar).Replace("|", pstrReplaceChar).Replace("}", pstrReplaceChar)
-
-        Return strResult
+        Return strSource.Replace("~", pstrReplaceChar).Replace(Chr(34), pstrReplaceChar).Replace("#", pstrReplaceChar).Replace("%", pstrReplaceChar).Replace("&", pstrReplaceChar).Replace("*", pstrReplaceChar).Replace(":", pstrReplaceChar).Replace("<", pstrReplaceChar).Replace(">", pstrReplaceChar).Replace("?", pstrReplaceChar).Replace("/", pstrReplaceChar).Replace("\", pstrReplaceChar).Replace("{", pstrReplaceChar).Replace("|", pstrReplaceChar).Replace("}", pstrReplaceChar)
     End Function
 
 #End Region

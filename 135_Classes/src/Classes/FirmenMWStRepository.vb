@@ -215,8 +215,7 @@ Public Class FirmenMWStRepository
     End Function
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of FirmenMWSt)
         ' No filter and no parameters, so every row of the table is returned.
-        Dim result As List(Of FirmenMWSt) = GetList("", Nothing, prefstrErrMsg)
-        Return result
+        Return GetList("", Nothing, prefstrErrMsg)
     End Function
     Public Sub Insert(ByVal pEntity As FirmenMWSt, ByRef prefstrErrMsg As String)
         prefstrErrMsg = ""

@@ -611,8 +611,7 @@ Public Class FIBURepository
     End Function
     Public Function GetList(ByRef prefstrErrMsg As String) As List(Of Entities.FIBU)
         ' With no filter text and no parameters, every row of the table is returned.
-        Dim lisRet As List(Of Entities.FIBU) = Me.GetList("", Nothing, prefstrErrMsg)
-        Return lisRet
+        Return Me.GetList("", Nothing, prefstrErrMsg)
     End Function
 
     ''' <summary>
