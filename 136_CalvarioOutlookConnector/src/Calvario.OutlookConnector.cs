@@ -278,8 +278,7 @@ namespace Calvario.OutlookConnector
 
 		private List<Appointment> GetAppointments(Folder folder, string filter, bool includeRecurrences = true)
 		{
-			List<Appointment> calendarItems = [];
-			return calendarItems;
+			return [];
 		}
 
 		private List<Appointment> GetAppointments(Folder folder, DateTime start, DateTime end)
@@ -418,9 +417,7 @@ namespace Calvario.OutlookConnector
 		{
 			// The pattern is applied unanchored, so it matches anywhere in the subject.
 			var match = Regex.Match(mailItem.Subject, subjectFiltersRegEx);
-			var result = match.Success;
-
-			return result;
+			return match.Success;
 		}
 		public (List<Mail>, List<OCError>) GetFilteredMailsFromFolder(string folderEntryId, TimeSpan lookBackTimeSpan, string subjectFilterRegEx)
 		{
