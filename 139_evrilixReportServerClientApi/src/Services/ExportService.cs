@@ -50,8 +50,7 @@ namespace evrilix.ReportServer.ClientApi.Services
             // ExportResultDto.
             await response.ThrowForHttpErrorAsync();
             var dto = await response.DeserializeTo<ExportResultDto>();
-            var result = new ExportResult(this._client, dto);
-            return result;
+            return new ExportResult(this._client, dto);
         }
 
         public class ExportResultDto
@@ -86,8 +85,7 @@ namespace evrilix.ReportServer.ClientApi.Services
             var request = this._client.CreateRequest(HttpMethod.Get, url).RequireJsonResponse();
             var response = await request.SendAsync();
             await response.ThrowForHttpErrorAsync();
-            var result = await response.DeserializeTo<IEnumerable<ReportDataParameter>>();
-            return result;
+            return await response.DeserializeTo<IEnumerable<ReportDataParameter>>();
         }
 
         /// <summary>
@@ -106,8 +104,7 @@ namespace evrilix.ReportServer.ClientApi.Services
             var request = this._client.CreateRequest(HttpMethod.Get, uri).RequireJsonResponse();
             var response = await request.SendAsync();
             await response.ThrowForHttpErrorAsync();
-            var result = await response.DeserializeTo<IEnumerable<Choice>>();
-            return result;
+            return await response.DeserializeTo<IEnumerable<Choice>>();
         }
     }
 }
