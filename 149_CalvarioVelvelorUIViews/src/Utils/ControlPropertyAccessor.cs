@@ -49,9 +49,7 @@ namespace Calvario.Velvelor.UI.Views.Utils
             {
                 return null;
             }
-            var propertyValue = pInfo.GetValue(ctlFE);
-
-            return propertyValue;
+            return pInfo.GetValue(ctlFE);
         }
 
         /// <summary>

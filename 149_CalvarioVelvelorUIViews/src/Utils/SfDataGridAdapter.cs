@@ -64,8 +64,7 @@ namespace Calvario.Velvelor.UI.Views.Utils
 					int rowIndex = DataRows.IndexOf(gridCellInfo.RowData as DataRow);
 					int colIndex = DataGrid.Columns.IndexOf(gridCellInfo.Column);
 
-					CellCoord focusedCell = new CellCoord(rowIndex, colIndex);
-                    return focusedCell;
+                    return new CellCoord(rowIndex, colIndex);
                 }
                 else
                     return null;
