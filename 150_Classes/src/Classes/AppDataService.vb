@@ -33,8 +33,7 @@ Public Class AppDataService
         Dim arrFields = GetType(ArbAufBearbStatus).GetFields(BindingFlags.Public Or BindingFlags.Static Or BindingFlags.FlattenHierarchy)
         ' Only Const fields are taken (literal, not init-only), so ReadOnly Shared fields are
         ' skipped. Reflection does not guarantee field order, so the list order is not fixed.
-        Dim arr = arrFields.Where(Function(fi) fi.IsLiteral AndAlso Not fi.IsInitOnly).Select(Function(c) CStr(c.GetValue(Nothing))).ToList
-        Return arr
+        Return arrFields.Where(Function(fi) fi.IsLiteral AndAlso Not fi.IsInitOnly).Select(Function(c) CStr(c.GetValue(Nothing))).ToList
     End Function
 
     Public Shared Function GetDmsDokumenteByDokumentGUIDs(
@@ -76,8 +75,7 @@ Public Class AppDataService
         ' Only holidays of the current calendar year are loaded, so dates in other years get none.
         Dim plisResult = Feiertag.GetFeiertage(pFirmenAdresse.NKZ, pFirmenAdresse.Bundesland, pFirmenAdresse.PLZ, Date.Today.Year)
         ' Only name and date are carried over into the data objects.
-        Dim plisResult2 = (From f In plisResult Select New DataObjectFeiertag With {.Bezeichnung = f.Bezeichnung, .Datum = f.Datum}).ToList
-        Return plisResult2
+        Return (From f In plisResult Select New DataObjectFeiertag With {.Bezeichnung = f.Bezeichnung, .Datum = f.Datum}).ToList
 
     End Function
 
