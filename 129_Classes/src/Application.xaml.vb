@@ -170,7 +170,7 @@ Public Class Application
                             .DBType = DataAccess.EnumDBType.JET
                         End If
                     End If
-                    If CInt(.DBType) = 0 Then
+                    If .DBType = DataAccess.EnumDBType.Undefined Then
                         Classes.DialogService.Instance.ShowMsg("Parameter 'DBType' fehlt.",
                                                        "Parameter-Prüfung",
                                                        MsgButton.OK,
