@@ -98,9 +98,8 @@ Public Class BuchungsStapelZusatz
             Dim strBelegFeld2 As String = ""
 
             If Not IsNothing(BuchungsStapelLieferanten.Fälligkeit) Then
-                ' The day count is converted with CInt before being added. A fractional value is
-                ' rounded to whole days.
-                strBelegFeld2 = Format(DateAdd("d", CInt(BuchungsStapelLieferanten.Fälligkeit), BuchungsStapelLieferanten.Datum), "ddMMyy")
+                ' Fälligkeit is a whole number of days, added to Datum.
+                strBelegFeld2 = Format(DateAdd("d", BuchungsStapelLieferanten.Fälligkeit, BuchungsStapelLieferanten.Datum), "ddMMyy")
             Else
                 strBelegFeld2 = Format(BuchungsStapelLieferanten.Datum, "ddMMyy")
             End If
