@@ -466,15 +466,15 @@ Namespace Classes.Reports.WinPlaner.ZollListe
 
             Dim intDeltaSumme As Integer = intDauerSumme - intPauseSumme
 
-            Dim intDauerSummeI As Double = 0  ' Industriezeit
+            Dim dblDauerSummeI As Double = 0  ' Industriezeit
             ' The Industriezeit sums add the unrounded decimal hours, so they can differ slightly
             ' from the minute sums divided by 60.
-            lstZollListenMitarb.ForEach(Sub(zl) intDauerSummeI = intDauerSummeI + zl.Dauer)
+            lstZollListenMitarb.ForEach(Sub(zl) dblDauerSummeI = dblDauerSummeI + zl.Dauer)
 
-            Dim intPauseSummeI As Double = 0  ' Industriezeit
-            lstZollListenMitarb.ForEach(Sub(zl) intPauseSummeI = intPauseSummeI + zl.Pause)
+            Dim dblPauseSummeI As Double = 0  ' Industriezeit
+            lstZollListenMitarb.ForEach(Sub(zl) dblPauseSummeI = dblPauseSummeI + zl.Pause)
 
-            Dim intDeltaSummeI As Double = intDauerSummeI - intPauseSummeI
+            Dim dblDeltaSummeI As Double = dblDauerSummeI - dblPauseSummeI
 
             ' 3.2 Schreiben der Mitarbeiter-Werte in XML
             Dim zlTag As DataObjectZollListe
@@ -522,15 +522,15 @@ Namespace Classes.Reports.WinPlaner.ZollListe
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("DauerSummeIndustriezeit")
-                writer.WriteString(intDauerSummeI.ToString)
+                writer.WriteString(dblDauerSummeI.ToString)
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("PausenSummeIndustriezeit")
-                writer.WriteString(intPauseSummeI.ToString)
+                writer.WriteString(dblPauseSummeI.ToString)
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("DauerDeltaSummeIndustriezeit")
-                writer.WriteString(intDeltaSummeI.ToString)
+                writer.WriteString(dblDeltaSummeI.ToString)
                 writer.WriteEndElement()
 
                 writer.WriteEndElement()  ' Mitarbeiter
@@ -563,7 +563,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
               Dim intPause As Integer = CInt(Math.Round(zlTag.Pause * 60.0, MidpointRounding.AwayFromZero))
               Dim intDelta As Integer = intDauer - intPause
 
-              Dim intDauerI As Double = zlTag.Dauer - zlTag.Pause  ' Industriezeit
+              Dim dblDauerI As Double = zlTag.Dauer - zlTag.Pause  ' Industriezeit
 
               writer.WriteStartElement("Dauer")
               ' Zero values are written as empty elements, so the template shows a blank instead
@@ -621,7 +621,7 @@ Namespace Classes.Reports.WinPlaner.ZollListe
               ' Output is tied to the rounded minute delta, so a day whose delta rounds to 0 min
               ' gets no decimal value either.
               If (intDelta <> 0) Then
-                writer.WriteString(intDauerI.ToString)
+                writer.WriteString(dblDauerI.ToString)
               End If
               writer.WriteEndElement()
 
