@@ -175,14 +175,14 @@ Namespace Classes.Reports.WinPlaner.DokumentationArbeitszeit
                 Dim iMsg As String = ""
                 ' On a load error the user sees the details and gets an empty list. The Finally
                 ' block still closes connections.
-                Dim listFirmaAdresse As FirmenAdresse = repFirma.Get(iMsg)
+                Dim objFirmaAdresse As FirmenAdresse = repFirma.Get(iMsg)
                 If Not String.IsNullOrEmpty(iMsg) Then
                     Dim strErrMsg As String = "Fehler beim Laden der Firmen-Adresse aus der Datenbank"
                     CdMsgBox.ShowMsg(strErrMsg, "Fehlermeldung", strErrMsg & vbNewLine & vbNewLine & iMsg, "Details", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.None)
                     Return result
                 End If
                 ' Holidays are fetched for pintJahr only, which covers any month of that year.
-                Dim ftListe As List(Of Feiertag) = Feiertag.GetFeiertage(listFirmaAdresse.NKZ, listFirmaAdresse.Bundesland, listFirmaAdresse.PLZ, pintJahr)
+                Dim ftListe As List(Of Feiertag) = Feiertag.GetFeiertage(objFirmaAdresse.NKZ, objFirmaAdresse.Bundesland, objFirmaAdresse.PLZ, pintJahr)
                 Dim parrParNachka As New Dictionary(Of String, Object)
                 Dim strTblNachkaLW As String = pDA.GetFullTableName("Nachka", "Lohnwerte")
                 Dim strTblMitarbStamm As String = pDA.GetFullTableName("SMitarb", "Stammdaten")
