@@ -125,10 +125,10 @@ Public Class Feiertag
 
         ' Feiertag zum Datum ermitteln.
         Dim tspJahr = DateSerial(pintJahr + 1, 1, 1) - DateSerial(pintJahr, 1, 1)
-        Dim arrTage As Integer = tspJahr.Days
+        Dim intTage As Integer = tspJahr.Days
         Dim datDatum = DateSerial(pintJahr, 1, 1)
-        ' Index 0 to arrTage-1 covers January 1 to December 31 exactly.
-        For intIndex = 0 To arrTage - 1
+        ' Index 0 to intTage-1 covers January 1 to December 31 exactly.
+        For intIndex = 0 To intTage - 1
             Dim datTag = datDatum.AddDays(intIndex)
 
             ' Feiertag an gegebenem Datum ermitteln.
