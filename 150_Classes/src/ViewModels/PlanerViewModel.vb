@@ -138,24 +138,24 @@ Namespace ViewModels
         Private Sub SetAppointments(ByVal pbolDisplayArbAuf As Boolean, ByVal pbolDisplayMitarbeiter As Boolean)
             Try
                 If pbolDisplayArbAuf Then
-                    Dim lstAppointmentArbAuf As Appointment
+                    Dim lobjAppointmentArbAuf As Appointment
                     For Each lobjArbAufTermin As ArbAufTermin In Classes.AppData.Termine
                         ' The range is always midnight to 23:59 of the same day. The time of day
                         ' is dropped here and only shown in the text below.
-                        lstAppointmentArbAuf = New Appointment() With {.Url = lobjArbAufTermin.ArbAufTerminGUID, .Start = New Date(DatePart(DateInterval.Year, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Month, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Day, lobjArbAufTermin.DatumZeit), 0, 0, 0), .[End] = New Date(DatePart(DateInterval.Year, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Month, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Day, lobjArbAufTermin.DatumZeit), 23, 59, 0), .IsAllDayEvent = True}
+                        lobjAppointmentArbAuf = New Appointment() With {.Url = lobjArbAufTermin.ArbAufTerminGUID, .Start = New Date(DatePart(DateInterval.Year, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Month, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Day, lobjArbAufTermin.DatumZeit), 0, 0, 0), .[End] = New Date(DatePart(DateInterval.Year, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Month, lobjArbAufTermin.DatumZeit), DatePart(DateInterval.Day, lobjArbAufTermin.DatumZeit), 23, 59, 0), .IsAllDayEvent = True}
                         Dim lspeArbAuf = Classes.AppData.Arbeitsauftraege.Find(Function(fc) fc.ArbeitsauftragGUID = lobjArbAufTermin.ArbeitsauftragGUID)
                         ' Appointments whose work order is not found are skipped.
                         If Not IsNothing(lspeArbAuf) Then
                             ' A missing Dokument gives Nothing, which & joins as an empty string.
-                            lstAppointmentArbAuf.Subject = lspeArbAuf.AuftragKey & vbNewLine & lspeArbAuf.Dokument?.Schlagworte
-                            lstAppointmentArbAuf.Body = lspeArbAuf.Dokument?.Schlagworte & vbNewLine & "Status: " & If(String.IsNullOrEmpty(lspeArbAuf.Dokument?.BearbStatus), "-", lspeArbAuf.Dokument?.BearbStatus)
+                            lobjAppointmentArbAuf.Subject = lspeArbAuf.AuftragKey & vbNewLine & lspeArbAuf.Dokument?.Schlagworte
+                            lobjAppointmentArbAuf.Body = lspeArbAuf.Dokument?.Schlagworte & vbNewLine & "Status: " & If(String.IsNullOrEmpty(lspeArbAuf.Dokument?.BearbStatus), "-", lspeArbAuf.Dokument?.BearbStatus)
 
                             ' Only shows a time when the hour is above zero, so 00:30 shows no
                             ' time. Example: 08:15 gives the subject "08:15 Uhr" followed by the
                             ' key line.
                             If DatePart(DateInterval.Hour, lobjArbAufTermin.DatumZeit) > 0 Then
-                                lstAppointmentArbAuf.Subject = lobjArbAufTermin.DatumZeit.ToString("HH:mm") & " Uhr" & vbNewLine & lstAppointmentArbAuf.Subject
-                                lstAppointmentArbAuf.Body &= vbNewLine & "Start: " & lobjArbAufTermin.DatumZeit.ToString("HH:mm") & " Uhr"
+                                lobjAppointmentArbAuf.Subject = lobjArbAufTermin.DatumZeit.ToString("HH:mm") & " Uhr" & vbNewLine & lobjAppointmentArbAuf.Subject
+                                lobjAppointmentArbAuf.Body &= vbNewLine & "Start: " & lobjArbAufTermin.DatumZeit.ToString("HH:mm") & " Uhr"
                             End If
 
                             Dim lstrRubrik As String = "ohne Zuordnung"
@@ -167,25 +167,25 @@ Namespace ViewModels
                                 lobjFarbeRubrik = lspeArbAuf.Rubrik.FarbeBrush
                             End If
 
-                            lstAppointmentArbAuf.Body &= vbNewLine & "Rubrik: " & lstrRubrik
+                            lobjAppointmentArbAuf.Body &= vbNewLine & "Rubrik: " & lstrRubrik
 
-                            lstAppointmentArbAuf.UniqueId = lobjArbAufTermin.ArbAufTerminGUID
-                            lstAppointmentArbAuf.Category = New Category With {.CategoryBrush = lobjFarbeRubrik}
+                            lobjAppointmentArbAuf.UniqueId = lobjArbAufTermin.ArbAufTerminGUID
+                            lobjAppointmentArbAuf.Category = New Category With {.CategoryBrush = lobjFarbeRubrik}
                             ' If neither flag is set, the appointment is added without a resource.
                             If lspeArbAuf.IstArbeitsauftrag Then
-                                lstAppointmentArbAuf.Resources.Add(New Resource(ResourceNameArbAuf, ResourceTypeTerminPlaner))
+                                lobjAppointmentArbAuf.Resources.Add(New Resource(ResourceNameArbAuf, ResourceTypeTerminPlaner))
                             ElseIf lspeArbAuf.IstBesuchsbericht Then
-                                lstAppointmentArbAuf.Resources.Add(New Resource(ResourceNameBesBericht, ResourceTypeTerminPlaner))
+                                lobjAppointmentArbAuf.Resources.Add(New Resource(ResourceNameBesBericht, ResourceTypeTerminPlaner))
                             End If
 
-                            _Appointments.Add(lstAppointmentArbAuf)
+                            _Appointments.Add(lobjAppointmentArbAuf)
                         End If
-                        lstAppointmentArbAuf = Nothing
+                        lobjAppointmentArbAuf = Nothing
                     Next
                 End If
 
                 If pbolDisplayMitarbeiter Then
-                    Dim lstAppointmentMitarbeiter As Appointment
+                    Dim lobjAppointmentMitarbeiter As Appointment
                     For Each Abwesenheit As PlanProjektdaten In Classes.AppData.MitarbeiterAbwesenheiten
 
                         Dim lspeStandardProjekt = Classes.AppData.StandardProjekte.Find(Function(fc) fc.StdPrjIndex = Abwesenheit.StdPrjIndex)
@@ -194,21 +194,21 @@ Namespace ViewModels
                         ' Absences of unknown employees are skipped. Without a matching standard
                         ' project, the subject holds only the name and Body stays Nothing.
                         If Not IsNothing(lspeMA) Then
-                            lstAppointmentMitarbeiter = New Appointment() With {.Url = Nothing, .Start = New Date(DatePart(DateInterval.Year, Abwesenheit.Datum), DatePart(DateInterval.Month, Abwesenheit.Datum), DatePart(DateInterval.Day, Abwesenheit.Datum), 0, 0, 0), .[End] = New Date(DatePart(DateInterval.Year, Abwesenheit.Datum), DatePart(DateInterval.Month, Abwesenheit.Datum), DatePart(DateInterval.Day, Abwesenheit.Datum), 23, 59, 0), .IsAllDayEvent = True, .Subject = lspeMA.Name1, .Body = Nothing}
+                            lobjAppointmentMitarbeiter = New Appointment() With {.Url = Nothing, .Start = New Date(DatePart(DateInterval.Year, Abwesenheit.Datum), DatePart(DateInterval.Month, Abwesenheit.Datum), DatePart(DateInterval.Day, Abwesenheit.Datum), 0, 0, 0), .[End] = New Date(DatePart(DateInterval.Year, Abwesenheit.Datum), DatePart(DateInterval.Month, Abwesenheit.Datum), DatePart(DateInterval.Day, Abwesenheit.Datum), 23, 59, 0), .IsAllDayEvent = True, .Subject = lspeMA.Name1, .Body = Nothing}
                             If Not IsNothing(lspeStandardProjekt) Then
-                                lstAppointmentMitarbeiter.Subject &= vbNewLine & lspeStandardProjekt.KurzBezeichnung
-                                lstAppointmentMitarbeiter.Body = lspeStandardProjekt.KurzBezeichnung & ": " & lspeStandardProjekt.Bezeichnung
+                                lobjAppointmentMitarbeiter.Subject &= vbNewLine & lspeStandardProjekt.KurzBezeichnung
+                                lobjAppointmentMitarbeiter.Body = lspeStandardProjekt.KurzBezeichnung & ": " & lspeStandardProjekt.Bezeichnung
                             End If
                             Dim lobjFarbe As Brush = New SolidColorBrush(Colors.LightSkyBlue)
                             ' A new GUID on every build, so this id is not stable between
                             ' rebuilds.
-                            lstAppointmentMitarbeiter.UniqueId = Guid.NewGuid.ToString()
-                            lstAppointmentMitarbeiter.Category = New Category With {.CategoryBrush = lobjFarbe}
-                            lstAppointmentMitarbeiter.Resources.Add(New Resource(ResourceNameMA, ResourceTypeTerminPlaner))
+                            lobjAppointmentMitarbeiter.UniqueId = Guid.NewGuid.ToString()
+                            lobjAppointmentMitarbeiter.Category = New Category With {.CategoryBrush = lobjFarbe}
+                            lobjAppointmentMitarbeiter.Resources.Add(New Resource(ResourceNameMA, ResourceTypeTerminPlaner))
 
-                            _Appointments.Add(lstAppointmentMitarbeiter)
+                            _Appointments.Add(lobjAppointmentMitarbeiter)
                         End If
-                        lstAppointmentMitarbeiter = Nothing
+                        lobjAppointmentMitarbeiter = Nothing
                     Next
                 End If
 
