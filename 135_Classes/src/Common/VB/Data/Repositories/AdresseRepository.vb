@@ -493,19 +493,19 @@ Namespace Common.VB.Data.Repositories
 
       Else
         ' The flag is passed as True so the internal lookup does not call back into this method.
-        Dim lngFirst As String = NaechsteKundenNrFuerBuchstabeIntern("S", True, prefstrErrMsg)
+        Dim strFirst As String = NaechsteKundenNrFuerBuchstabeIntern("S", True, prefstrErrMsg)
 
         If Not String.IsNullOrEmpty(prefstrErrMsg) Then
           Return False
         End If
 
-        Dim lngFirstItalicS As String = NaechsteKundenNrFuerBuchstabeIntern("SCH", True, prefstrErrMsg)
+        Dim strFirstItalicS As String = NaechsteKundenNrFuerBuchstabeIntern("SCH", True, prefstrErrMsg)
 
         If Not String.IsNullOrEmpty(prefstrErrMsg) Then
           Return False
         End If
 
-        Dim lngFirstItalicT As String = NaechsteKundenNrFuerBuchstabeIntern("ST", True, prefstrErrMsg)
+        Dim strFirstItalicT As String = NaechsteKundenNrFuerBuchstabeIntern("ST", True, prefstrErrMsg)
 
         If Not String.IsNullOrEmpty(prefstrErrMsg) Then
           Return False
@@ -513,7 +513,7 @@ Namespace Common.VB.Data.Repositories
 
         ' If SCH or ST yields a different next number than plain S, those prefixes are kept in
         ' separate ranges.
-        DBVorbesetzungErweitert = lngFirst <> lngFirstItalicS Or lngFirst <> lngFirstItalicT
+        DBVorbesetzungErweitert = strFirst <> strFirstItalicS Or strFirst <> strFirstItalicT
       End If
 
     End Function
@@ -950,24 +950,24 @@ Namespace Common.VB.Data.Repositories
       objAdresse = AdresseList(0)
 
       ' Vorbesetzung aus der KundenNr ermitteln
-      Dim lngKundenNrBuchstabe As String
+      Dim strKundenNrBuchstabe As String
 
       ' The found name is cut to the prefix length and upper-cased before the compare. For prefix
       ' "SCH" and Name1 "Schmidt" this gives "SCH", so the range matches.
       Select Case If(AdresseConfig.FesterNummernkreis, "", Left(objAdresse.Name1.ToUpper, 1))
         Case "Ä"
-          lngKundenNrBuchstabe = "A"
+          strKundenNrBuchstabe = "A"
         Case "Ö"
-          lngKundenNrBuchstabe = "O"
+          strKundenNrBuchstabe = "O"
         Case "Ü"
-          lngKundenNrBuchstabe = "U"
+          strKundenNrBuchstabe = "U"
         Case Else
-          lngKundenNrBuchstabe = Left(objAdresse.Name1.ToUpper, Len(strKundenNrVorbesetzung))
+          strKundenNrBuchstabe = Left(objAdresse.Name1.ToUpper, Len(strKundenNrVorbesetzung))
       End Select
 
       'und wenn vorhandene Vorbesetzung = Vorbesetzung, NKZ ermitteln
       StartKundenNr = ""
-      If String.Equals(lngKundenNrBuchstabe, strKundenNrVorbesetzung) Then
+      If String.Equals(strKundenNrBuchstabe, strKundenNrVorbesetzung) Then
         StartKundenNr = NaechsteKundenNr(objAdresse.KundenNr, prefstrErrMsg)
         If Not String.IsNullOrEmpty(prefstrErrMsg) Then Return String.Empty
       End If
