@@ -12,8 +12,8 @@ Public Class GetKW
 			' Only Mondays are labelled, with the same week rule as GetKWShort. Week 7 gives
 			' "7.KW".
 			If Weekday(datDate) = FirstDayOfWeek.Monday Then
-				Dim intKW = DatePart(DateInterval.WeekOfYear, datDate, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays).ToString
-				Return intKW & ".KW"
+				Dim strKW = DatePart(DateInterval.WeekOfYear, datDate, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays).ToString
+				Return strKW & ".KW"
 			End If
 		End If
 

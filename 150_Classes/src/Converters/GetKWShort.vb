@@ -14,8 +14,8 @@ Public Class GetKWShort
 			If Weekday(datDate) = FirstDayOfWeek.Monday Then
 				' Weeks start on Monday, and week 1 is the first week with at least four days in
 				' the new year. Non-dates, unlike in other converters, give "".
-				Dim intKW = DatePart(DateInterval.WeekOfYear, datDate, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays).ToString
-				Return intKW & "."
+				Dim strKW = DatePart(DateInterval.WeekOfYear, datDate, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays).ToString
+				Return strKW & "."
 			End If
 		End If
 
