@@ -152,23 +152,23 @@ Public Class clsVelvelor
             If pAddressTable.Rows.Count = 0 Then
                 MsgBox("Keine Adressdaten gefunden", MsgBoxStyle.OkOnly, Me.ToString)
             Else
-                Dim dummyAdresse As New strcAdresse
+                Dim objAdresse As New strcAdresse
                 For Each AdrRow In pAddressTable.Rows
-                    dummyAdresse = New strcAdresse()
-                    dummyAdresse.KdNr = AdrRow("Kundennr").ToString()
-                    dummyAdresse.KdArt = strKDArt
-                    dummyAdresse.Name1 = AdrRow("Name1").ToString()
-                    dummyAdresse.Name2 = AdrRow("Name2").ToString()
-                    dummyAdresse.Ort = AdrRow("Ort").ToString
-                    dummyAdresse.PLZ = AdrRow("PLZ1").ToString
-                    dummyAdresse.Strasse = AdrRow("Straße").ToString
-                    dummyAdresse.Telefon = AdrRow("Telefon1").ToString
-                    dummyAdresse.Telefon2 = AdrRow("Telefon2").ToString
-                    dummyAdresse.Mobil1 = AdrRow("Mobil1").ToString
-                    dummyAdresse.Mobil2 = AdrRow("Mobil2").ToString
+                    objAdresse = New strcAdresse()
+                    objAdresse.KdNr = AdrRow("Kundennr").ToString()
+                    objAdresse.KdArt = strKDArt
+                    objAdresse.Name1 = AdrRow("Name1").ToString()
+                    objAdresse.Name2 = AdrRow("Name2").ToString()
+                    objAdresse.Ort = AdrRow("Ort").ToString
+                    objAdresse.PLZ = AdrRow("PLZ1").ToString
+                    objAdresse.Strasse = AdrRow("Straße").ToString
+                    objAdresse.Telefon = AdrRow("Telefon1").ToString
+                    objAdresse.Telefon2 = AdrRow("Telefon2").ToString
+                    objAdresse.Mobil1 = AdrRow("Mobil1").ToString
+                    objAdresse.Mobil2 = AdrRow("Mobil2").ToString
 
                     ' If there are several matching rows, KDAdresse ends up holding the last one.
-                    KDAdresse = dummyAdresse
+                    KDAdresse = objAdresse
                 Next
             End If
         Else
