@@ -52,8 +52,8 @@ namespace Calvobex.GoogleMap
         /// </summary>
         static Map()
         {
-            cloga = new GmapGlobal();
-            cloek = new object();
+            _gmapGlobal = new GmapGlobal();
+            _mapCountLock = new object();
             RegisterRoutedEvents();
         }
 
@@ -202,57 +202,57 @@ namespace Calvobex.GoogleMap
             InitializeComponent();
 
             _webView2.DesignModeForegroundColor = System.Drawing.Color.White;
-            clogf = new Internals.ThreadUtility();
+            _threadUtility = new Internals.ThreadUtility();
 
             // The lock guards the shared instance counter so that two maps constructed on
             // different threads cannot both see zero and install the window hook twice.
-            lock (cloek)
+            lock (_mapCountLock)
             {
                 // Only the first map in the process installs or resumes the window-procedure hook
                 // and starts memory management; later maps only raise the counter.
-                if (clogc == 0)
+                if (_mapCount == 0)
                 {
                     Internals.ThreadUtility.InstallOrResumeHookOnWindowProc();
                     Internals.ThreadUtility.ManageGoogleMapMemory();
                 }
                 // The counter is raised after the one-time setup, so a zero count always means
                 // setup has not yet run for the current set of maps.
-                clogc += 1;
+                _mapCount += 1;
             }
 
             // These handles are stored before the services below are created, because every
-            // service receives clogg and the GetGhandle callback.
-            cloge = GetWebViewHandle;
-            clogg = new WebViewInvoker(this._webView2);
-            clogh = new EvalScriptProcessor(this);
+            // service receives _webViewInvoker and the GetGhandle callback.
+            _getWebViewHandle = GetWebViewHandle;
+            _webViewInvoker = new WebViewInvoker(this._webView2);
+            _evalScriptProcessor = new EvalScriptProcessor(this);
 
             // Starts false on every new instance; the property has a private setter, so only this
             // class can mark the map as initialized.
             IsMapInitialized = false;
 
-            ElevationService = new ElevationService(GetGhandle, clogg);
+            ElevationService = new ElevationService(GetGhandle, _webViewInvoker);
 
             // Subscribed in the constructor, before the control is loaded, so the WebView2
             // initialization completion cannot be missed.
             _webView2.CoreWebView2InitializationCompleted += WebView2_CoreWebView2InitializationCompleted;
 
-            KmlLayerCollection = new KmlLayerCollection(GetGhandle, clogg);
-            DataService = new DataService(GetGhandle, clogg);
+            KmlLayerCollection = new KmlLayerCollection(GetGhandle, _webViewInvoker);
+            DataService = new DataService(GetGhandle, _webViewInvoker);
 
             // Instance handlers are attached to shared, static sources; each map therefore keeps
             // receiving reload and download notifications meant for all maps.
-            cloga.ReloadDone += Map_ReloadDone;
+            _gmapGlobal.ReloadDone += Map_ReloadDone;
             OnWebView2DownloadSucceeded += Map_WebView2DownloadSucceeded;
 
             // The Unloaded handler is registered in the constructor alongside Loaded, pairing
             // setup and teardown for every instance.
             this.Unloaded += Map_Unloaded;
-            FeatureLayerCollection = new FeatureLayerCollection(GetGhandle, clogg);
+            FeatureLayerCollection = new FeatureLayerCollection(GetGhandle, _webViewInvoker);
 
-            Geocoder = new Geocoder(GetGhandle, clogg);
-            PlacesService = new PlacesService(GetGhandle, clogg);
-            GeometryService = new GeometryService(GetGhandle, clogg);
-            DirectionsService = new DirectionsService(GetGhandle, clogg);
+            Geocoder = new Geocoder(GetGhandle, _webViewInvoker);
+            PlacesService = new PlacesService(GetGhandle, _webViewInvoker);
+            GeometryService = new GeometryService(GetGhandle, _webViewInvoker);
+            DirectionsService = new DirectionsService(GetGhandle, _webViewInvoker);
 
             // Loaded is hooked last, after all services exist, so the Loaded handler can rely on
             // every service property being non-null.
@@ -395,13 +395,13 @@ namespace Calvobex.GoogleMap
             // unsubscribe once it has completed the task.
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 // Messages that carry no runtime property are ignored and the handler stays
                 // subscribed, waiting for a later message.
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         // The map type comes back as an integer and is cast straight to
                         // EMapTypeId; a value that is not an int fails the task instead.
@@ -427,7 +427,7 @@ namespace Calvobex.GoogleMap
 
             // The request is a path of the form "000_Map/<method>"; the method segment must match
             // the name the page side expects.
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapTypeIdAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapTypeIdAsync");
 
             return tcs.Task;
         }
@@ -453,7 +453,7 @@ namespace Calvobex.GoogleMap
 
             // The enum is sent as its integer value, so the path carries a number, not the member
             // name.
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapTypeIdAsync/{(int)mapTypeId}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapTypeIdAsync/{(int)mapTypeId}");
 
             return tcs.Task;
         }
@@ -469,11 +469,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is LatLng latLng)
                         {
@@ -489,7 +489,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapCenterAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapCenterAsync");
 
             return tcs.Task;
         }
@@ -510,7 +510,7 @@ namespace Calvobex.GoogleMap
             // Both coordinates use the invariant culture so the decimal separator is always a dot;
             // 48.5 and 2.25 become "48.5,2.25", whereas a comma-decimal culture would yield
             // "48,5,2,25" and break the single comma between lat and lng.
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapCenterAsync/{lat.ToString(CultureInfo.InvariantCulture)},{lng.ToString(CultureInfo.InvariantCulture)}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapCenterAsync/{lat.ToString(CultureInfo.InvariantCulture)},{lng.ToString(CultureInfo.InvariantCulture)}");
 
             return tcs.Task;
         }
@@ -525,11 +525,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is int intValue)
                         {
@@ -545,7 +545,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapZoomAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapZoomAsync");
 
             return tcs.Task;
         }
@@ -563,7 +563,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapZoomAsync/{zoom}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapZoomAsync/{zoom}");
 
             return tcs.Task;
         }
@@ -578,11 +578,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is LatLngBounds latLngBounds)
                         {
@@ -598,7 +598,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapBoundsAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapBoundsAsync");
 
             return tcs.Task;
         }
@@ -614,11 +614,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         // Only a double produces a number; an int reply is not boxed as double and
                         // so falls into the null branch.
@@ -646,7 +646,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapHeadingAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapHeadingAsync");
 
             return tcs.Task;
         }
@@ -666,7 +666,7 @@ namespace Calvobex.GoogleMap
 
             // Invariant culture keeps the dot separator, so 90.5 is sent as "90.5" whatever the
             // thread culture is.
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapHeadingAsync/{heading.ToString(CultureInfo.InvariantCulture)}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapHeadingAsync/{heading.ToString(CultureInfo.InvariantCulture)}");
 
             return tcs.Task;
         }
@@ -681,11 +681,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is double doubleValue)
                         {
@@ -707,7 +707,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapTiltAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapTiltAsync");
 
             return tcs.Task;
         }
@@ -727,7 +727,7 @@ namespace Calvobex.GoogleMap
 
             // Tilt is formatted with the invariant culture for the same separator reason as
             // heading.
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapTiltAsync/{tilt.ToString(CultureInfo.InvariantCulture)}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapTiltAsync/{tilt.ToString(CultureInfo.InvariantCulture)}");
 
             return tcs.Task;
         }
@@ -742,11 +742,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -762,7 +762,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetDisableDefaultUiAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetDisableDefaultUiAsync");
 
             return tcs.Task;
         }
@@ -782,7 +782,7 @@ namespace Calvobex.GoogleMap
 
             // A bool interpolates as "True" or "False", so the path ends in a capitalised word,
             // not 1 or 0.
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetDisableDefaultUiAsync/{disable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetDisableDefaultUiAsync/{disable}");
 
             return tcs.Task;
         }
@@ -794,11 +794,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -814,7 +814,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetDisableDoubleClickZoomAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetDisableDoubleClickZoomAsync");
 
             return tcs.Task;
         }
@@ -832,7 +832,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetDisableDoubleClickZoomAsync/{disable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetDisableDoubleClickZoomAsync/{disable}");
 
             return tcs.Task;
         }
@@ -844,11 +844,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -864,7 +864,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetKeyboardShortcutsEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetKeyboardShortcutsEnableAsync");
 
             return tcs.Task;
         }
@@ -882,7 +882,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetKeyboardShortcutsEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetKeyboardShortcutsEnableAsync/{enable}");
 
             return tcs.Task;
         }
@@ -894,11 +894,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -914,7 +914,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapTypeControlEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetMapTypeControlEnableAsync");
 
             return tcs.Task;
         }
@@ -932,7 +932,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapTypeControlEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetMapTypeControlEnableAsync/{enable}");
 
             return tcs.Task;
         }
@@ -944,11 +944,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -964,7 +964,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetRotateControlEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetRotateControlEnableAsync");
 
             return tcs.Task;
         }
@@ -982,7 +982,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetRotateControlEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetRotateControlEnableAsync/{enable}");
 
             return tcs.Task;
         }
@@ -994,11 +994,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -1014,7 +1014,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetScaleControlEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetScaleControlEnableAsync");
 
             return tcs.Task;
         }
@@ -1032,7 +1032,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetScaleControlEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetScaleControlEnableAsync/{enable}");
 
             return tcs.Task;
         }
@@ -1044,11 +1044,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -1064,7 +1064,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetStreetViewControlEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetStreetViewControlEnableAsync");
 
             return tcs.Task;
         }
@@ -1082,7 +1082,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetStreetViewControlEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetStreetViewControlEnableAsync/{enable}");
 
             return tcs.Task;
         }
@@ -1094,11 +1094,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -1114,7 +1114,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetZoomControlEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetZoomControlEnableAsync");
 
             return tcs.Task;
         }
@@ -1132,7 +1132,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetZoomControlEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetZoomControlEnableAsync/{enable}");
 
             return tcs.Task;
         }
@@ -1144,11 +1144,11 @@ namespace Calvobex.GoogleMap
             EventHandler<OnGmapLoadedEventArgs> OnMessageReceived = null;
             OnMessageReceived = (sender, e) =>
             {
-                var flags = clogg.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
+                var flags = _webViewInvoker.CalleeMethodGenerator.ParseCSharpMethodFlags(e.Message);
                 if (flags.IncludesRuntimeProperty)
                 {
-                    var webRst = clogg.ResultParser.ResolveWebMessage(e.Message);
-                    if (clogg.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
+                    var webRst = _webViewInvoker.ResultParser.ResolveWebMessage(e.Message);
+                    if (_webViewInvoker.DataRetriever.TryGetFrom001_InvokeCallback(webRst, out object value))
                     {
                         if (value is bool boolValue)
                         {
@@ -1164,7 +1164,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetFullScreenControlEnableAsync");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.EnableInvokingScript, "000_Map/GetFullScreenControlEnableAsync");
 
             return tcs.Task;
         }
@@ -1182,7 +1182,7 @@ namespace Calvobex.GoogleMap
 
             OnGmapLoaded += OnMessageReceived;
 
-            cloga.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetFullScreenControlEnableAsync/{enable}");
+            _gmapGlobal.GmapLoaded(this, this._webView2, FeatureFlags.DisableInvokingScript, $"000_Map/SetFullScreenControlEnableAsync/{enable}");
 
             return tcs.Task;
         }

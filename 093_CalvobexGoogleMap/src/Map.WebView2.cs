@@ -21,15 +21,15 @@ namespace Calvobex.GoogleMap
     public partial class Map : UserControl
     {
         /// <summary>The channel of all maps' requests to their pages (Map.Core.cs: GmapLoaded, ReloadDone).</summary>
-        private static readonly GmapGlobal cloga;
-        /// <summary>Guards the count of maps (clogc).</summary>
-        private static readonly object cloek;
-        private static int clogc;
+        private static readonly GmapGlobal _gmapGlobal;
+        /// <summary>Guards the count of maps (_mapCount).</summary>
+        private static readonly object _mapCountLock;
+        private static int _mapCount;
 
-        private Func<IntPtr> cloge;
-        private ThreadUtility clogf;
-        private WebViewInvoker clogg;
-        private EvalScriptProcessor clogh;
+        private Func<IntPtr> _getWebViewHandle;
+        private ThreadUtility _threadUtility;
+        private WebViewInvoker _webViewInvoker;
+        private EvalScriptProcessor _evalScriptProcessor;
         private MapWebView _webViewHost;
         private readonly ProxyCredentials _authenticationCredentials = new ProxyCredentials();
 
@@ -76,9 +76,9 @@ namespace Calvobex.GoogleMap
 
         /// <summary>The same check and runner under the names Map.ViewState.cs uses.</summary>
         private void CheckInitialized() => GetGhandle();
-        private WebViewInvoker _jsInvokeHelper => clogg;
+        private WebViewInvoker _jsInvokeHelper => _webViewInvoker;
         private void InnerCheckMapAvailable() => GetGhandle();
-        private WebViewInvoker _webService => clogg;
+        private WebViewInvoker _webService => _webViewInvoker;
 
         private async void Map_Loaded(object sender, RoutedEventArgs e)
         {
@@ -92,7 +92,7 @@ namespace Calvobex.GoogleMap
         private void Map_Unloaded(object sender, RoutedEventArgs e)
         {
             if (Current == this) Current = null;
-            lock (cloek) clogc -= 1;
+            lock (_mapCountLock) _mapCount -= 1;
         }
 
         private void Map_ReloadDone(object sender, EventArgs e) => OnMapLoaded(sender, null);
