@@ -131,12 +131,12 @@ namespace Calvobex.GoogleMap.Directions
 		/// Rebuilds a route from the serialised text the map page returns; tabs is the nesting
 		/// depth used to split this level's fields.
 		/// </summary>
-		internal DirectionsRoute(string hatir, uint tabs)
+		internal DirectionsRoute(string data, uint tabs)
 		{
 			// The separator for this nesting level is built from the tab count, so the same count
 			// must be passed down consistently or fields will split at the wrong level.
 			string tb = Misc.Utility.GetTabs(tabs);
-			string[] tempS = Misc.Serialiser.Deserialise(hatir, tb);
+			string[] tempS = Misc.Serialiser.Deserialise(data, tb);
 
 			// Each field is optional in the text: a NULL_VALUE entry leaves the member null rather
 			// than empty, so callers must null-check every list and object.

@@ -161,17 +161,17 @@ namespace Calvobex.GoogleMap.Directions
         }
 
         /// <summary>
-        /// Builds a step from a context-delimited string rather than from plain JSON. hatir selects
-        /// the delimiter for this level, and nested values are decoded with hatir + 2 so that their
+        /// Builds a step from a context-delimited string rather than from plain JSON. level selects
+        /// the delimiter for this level, and nested values are decoded with level + 2 so that their
         /// delimiters differ from this level's.
         /// </summary>
-        internal DirectionsStep(string json, uint hatir)
+        internal DirectionsStep(string json, uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
+            string separator = DecodingUtilities.GetNextContext(level);
 
             // Values are read by fixed position. Only slots 0, 2, 4, 5, 6, 9 and 15 to 19 are read
             // here, so the order of the slots must match the encoder.
-            var r = DecodingUtilities.GetContextValues(json, khar);
+            var r = DecodingUtilities.GetContextValues(json, separator);
 
             // Any slot that holds DecodingUtilities.DataNotAvailable leaves its property null, so
             // a caller has to handle null on every property.
@@ -210,11 +210,11 @@ namespace Calvobex.GoogleMap.Directions
             else
                 TravelMode = null;
             if (r[9] != DecodingUtilities.DataNotAvailable)
-                Distance = new Distance(r[9], hatir + 2);
+                Distance = new Distance(r[9], level + 2);
             else
                 Distance = null;
             if (r[17] != DecodingUtilities.DataNotAvailable)
-                Duration = new Duration(r[17], hatir + 2);
+                Duration = new Duration(r[17], level + 2);
             else
                 Duration = null;
             // Nested steps are never decoded here, so Steps is always null after this constructor.
@@ -222,9 +222,9 @@ namespace Calvobex.GoogleMap.Directions
             // Transit and TransitDetails have no else branch, so a missing slot leaves them at
             // their default of null.
             if (r[18] != DecodingUtilities.DataNotAvailable)
-                Transit = new TransitDetails(r[18], hatir + 2);
+                Transit = new TransitDetails(r[18], level + 2);
             if (r[19] != DecodingUtilities.DataNotAvailable)
-                TransitDetails = new TransitDetails(r[19], hatir + 2);
+                TransitDetails = new TransitDetails(r[19], level + 2);
         }
 
         /// <summary>

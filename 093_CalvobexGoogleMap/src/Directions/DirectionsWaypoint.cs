@@ -40,15 +40,15 @@ namespace Calvobex.GoogleMap.Directions
 
         /// <summary>
         /// Writes the location and then the stopover flag, with this level's delimiter between
-        /// them. The location is encoded with hatir + 2 so that its delimiters stay separate.
+        /// them. The location is encoded with level + 2 so that its delimiters stay separate.
         /// </summary>
-        internal override string ToJson(uint hatir)
+        internal override string ToJson(uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
+            string separator = DecodingUtilities.GetNextContext(level);
             // A null Location is written as the literal text "null" so that the stopover flag
             // stays in the second position.
-            string location = Location != null ? Location.ToJson(hatir + 2) : "null";
-            return string.Format("{0}{1}{2}", location, khar, Stopover ? "true" : "false");
+            string location = Location != null ? Location.ToJson(level + 2) : "null";
+            return string.Format("{0}{1}{2}", location, separator, Stopover ? "true" : "false");
         }
     }
 }

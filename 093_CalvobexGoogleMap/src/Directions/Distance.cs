@@ -40,10 +40,10 @@ namespace Calvobex.GoogleMap.Directions
         /// Reads the text from slot 0 and the metre value from slot 2. A missing slot leaves that
         /// property null.
         /// </summary>
-        internal Distance(string json, uint hatir)
+        internal Distance(string json, uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
-            var r = DecodingUtilities.GetContextValues(json, khar);
+            string separator = DecodingUtilities.GetNextContext(level);
+            var r = DecodingUtilities.GetContextValues(json, separator);
 
             if (r[0] != DecodingUtilities.DataNotAvailable)
                 Text = DecodingUtilities.DecodeString(r[0]);

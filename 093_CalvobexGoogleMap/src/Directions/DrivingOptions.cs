@@ -41,14 +41,14 @@ namespace Calvobex.GoogleMap.Directions
         /// Writes DepartureTime first and then, if it is set, the traffic model, each using this
         /// level's delimiter.
         /// </summary>
-        internal override string ToJson(uint hatir)
+        internal override string ToJson(uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
-            string json = DataClientUtilities.EncodeDateTime(DepartureTime, khar);
+            string separator = DecodingUtilities.GetNextContext(level);
+            string json = DataClientUtilities.EncodeDateTime(DepartureTime, separator);
             // When TrafficModel is null the traffic-model field is left out entirely rather than
             // sent empty.
             if (TrafficModel.HasValue)
-                json += DataClientUtilities.EncodeString(TrafficModels.TrafficModelToString(TrafficModel.Value), khar);
+                json += DataClientUtilities.EncodeString(TrafficModels.TrafficModelToString(TrafficModel.Value), separator);
             return json;
         }
     }

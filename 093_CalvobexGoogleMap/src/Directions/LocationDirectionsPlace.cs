@@ -31,11 +31,11 @@ namespace Calvobex.GoogleMap.Directions
         /// Only the LatLng is written. The place type is carried by the base class and is not part
         /// of this text.
         /// </summary>
-        internal override string ToJson(uint hatir)
+        internal override string ToJson(uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
+            string separator = DecodingUtilities.GetNextContext(level);
             // The place is sent as a single coordinate pair using this level's delimiter.
-            return string.Format("{0}", DataClientUtilities.EncodeLatLng(Location, khar));
+            return string.Format("{0}", DataClientUtilities.EncodeLatLng(Location, separator));
         }
     }
 }

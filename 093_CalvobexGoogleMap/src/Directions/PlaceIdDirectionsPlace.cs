@@ -30,11 +30,11 @@ namespace Calvobex.GoogleMap.Directions
         /// <summary>
         /// Only the id string is written. It is passed on without being checked here.
         /// </summary>
-        internal override string ToJson(uint hatir)
+        internal override string ToJson(uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
+            string separator = DecodingUtilities.GetNextContext(level);
             // The id is passed to EncodeString as it is, and null is not handled separately here.
-            return string.Format("{0}", DataClientUtilities.EncodeString(PlaceId, khar));
+            return string.Format("{0}", DataClientUtilities.EncodeString(PlaceId, separator));
         }
     }
 }

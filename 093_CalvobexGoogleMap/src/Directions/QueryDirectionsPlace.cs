@@ -31,11 +31,11 @@ namespace Calvobex.GoogleMap.Directions
         /// Sends the free text as given. Working out which place it means is left to the directions
         /// service.
         /// </summary>
-        internal override string ToJson(uint hatir)
+        internal override string ToJson(uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
+            string separator = DecodingUtilities.GetNextContext(level);
             // Encodes the text as a string field using this level's delimiter.
-            return string.Format("{0}", DataClientUtilities.EncodeString(Query, khar));
+            return string.Format("{0}", DataClientUtilities.EncodeString(Query, separator));
         }
     }
 }

@@ -58,10 +58,10 @@ namespace Calvobex.GoogleMap.Directions
         /// Reads the text from slot 0, the time zone from slot 2 and the DateTime from slot 5. A
         /// missing slot leaves that property null.
         /// </summary>
-        internal Time(string json, uint hatir)
+        internal Time(string json, uint level)
         {
-            string khar = DecodingUtilities.GetNextContext(hatir);
-            var r = DecodingUtilities.GetContextValues(json, khar);
+            string separator = DecodingUtilities.GetNextContext(level);
+            var r = DecodingUtilities.GetContextValues(json, separator);
 
             if (r[0] != DecodingUtilities.DataNotAvailable)
                 Text = DecodingUtilities.DecodeString(r[0]);

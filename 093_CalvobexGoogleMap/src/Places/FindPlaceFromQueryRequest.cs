@@ -51,9 +51,9 @@ namespace Calvobex.GoogleMap.Places
         /// Appends fields, query and an optional locationbias to the base string, each pair ending
         /// in '&amp;'. Nothing is URL-encoded here, so the caller supplies encoded text.
         /// </summary>
-        internal override string Generate(uint hatir)
+        internal override string Generate(uint level)
         {            
-            string result = base.Generate(hatir);
+            string result = base.Generate(level);
 
             string fields = "";
             if (Fields != null)

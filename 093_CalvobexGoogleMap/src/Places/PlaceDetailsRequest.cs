@@ -49,9 +49,9 @@ namespace Calvobex.GoogleMap.Places
         /// without one. Without Region, the placeid pair's trailing '&amp;' is followed directly by
         /// "&amp;fields=", giving an empty "&amp;&amp;".
         /// </summary>
-        internal override string Generate(uint hatir)
+        internal override string Generate(uint level)
         {
-            string result = base.Generate(hatir);
+            string result = base.Generate(level);
 
             result += "placeid=" + PlaceId + '&';
 

@@ -29,17 +29,17 @@ namespace Calvobex.GoogleMap.Places
         }
 
         /// <summary>
-        /// Reads slots 0 and 2 of the decoded response, using the key derived from hatir. Slots
+        /// Reads slots 0 and 2 of the decoded response, using the key derived from level. Slots
         /// equal to HATIRConvert.Empty become null.
         /// </summary>
-        internal PlaceGeometry(string source, uint hatir)
+        internal PlaceGeometry(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(hatir);
-            string[] house = HATIRConvert.MakeHAT(source, key);
+            string key = HATIRConvert.MakeKey(level);
+            string[] parts = HATIRConvert.MakeHAT(source, key);
 
-            Location = (house[0] == HATIRConvert.Empty) ? null : new LatLng(house[0]);
+            Location = (parts[0] == HATIRConvert.Empty) ? null : new LatLng(parts[0]);
 
-            Viewport = (house[2] == HATIRConvert.Empty) ? null : new LatLngBounds(house[2]);
+            Viewport = (parts[2] == HATIRConvert.Empty) ? null : new LatLngBounds(parts[2]);
         }
     }
 }

@@ -37,34 +37,34 @@ namespace Calvobex.GoogleMap.Places
         }
 
         /// <summary>
-        /// Uses slots 0, 2 and 5. Nested lists are read with hatir + 2, so the child key differs
+        /// Uses slots 0, 2 and 5. Nested lists are read with level + 2, so the child key differs
         /// from this level's key.
         /// </summary>
-        internal PlaceOpeningHours(string source, uint hatir)
+        internal PlaceOpeningHours(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(hatir);
-            string[] house = HATIRConvert.MakeHAT(source, key);
+            string key = HATIRConvert.MakeKey(level);
+            string[] parts = HATIRConvert.MakeHAT(source, key);
 
-            if (house[0] != HATIRConvert.Empty)
+            if (parts[0] != HATIRConvert.Empty)
             {
                 // A list is created only when the slot is present, so callers must tell a null
                 // list (absent) from an empty one.
                 Periods = new List<PlaceOpeningHoursPeriod>();
-                HATIRConvert.MakeID(Periods, house[0], hatir + 2);
+                HATIRConvert.MakeID(Periods, parts[0], level + 2);
             }
             else
                 Periods = null;
 
-            if (house[2] != HATIRConvert.Empty)
+            if (parts[2] != HATIRConvert.Empty)
             {
                 WeekdayTexts = new List<string>();
-                HATIRConvert.MakeID(WeekdayTexts, house[2], hatir + 2);
+                HATIRConvert.MakeID(WeekdayTexts, parts[2], level + 2);
             }
             else
                 WeekdayTexts = null;
 
             // IsOpenNow stays null rather than false when the slot is missing.
-            IsOpenNow = (house[5] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToBoolean(house[5]) : default(bool?);
+            IsOpenNow = (parts[5] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToBoolean(parts[5]) : default(bool?);
         }
 
         /// <summary>

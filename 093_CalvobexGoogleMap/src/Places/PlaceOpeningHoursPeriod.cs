@@ -28,16 +28,16 @@ namespace Calvobex.GoogleMap.Places
         }
 
         /// <summary>
-        /// Slot 0 is the opening time and slot 2 the closing time. Both are read with hatir + 2,
+        /// Slot 0 is the opening time and slot 2 the closing time. Both are read with level + 2,
         /// matching the offset the parent uses for its own children.
         /// </summary>
-        internal PlaceOpeningHoursPeriod(string source, uint hatir)
+        internal PlaceOpeningHoursPeriod(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(hatir);
-            string[] house = HATIRConvert.MakeHAT(source, key);
+            string key = HATIRConvert.MakeKey(level);
+            string[] parts = HATIRConvert.MakeHAT(source, key);
 
-            Open = (house[0] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(house[0], hatir + 2);
-            Close = (house[2] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(house[2], hatir + 2);
+            Open = (parts[0] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(parts[0], level + 2);
+            Close = (parts[2] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(parts[2], level + 2);
         }
     }
 }

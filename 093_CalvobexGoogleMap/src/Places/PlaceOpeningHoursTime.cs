@@ -55,16 +55,16 @@ namespace Calvobex.GoogleMap.Places
         /// The slots are not in field order: 0 is Day, 2 Hours, 5 Minutes, 6 Time and 4 NextDate.
         /// Keep this mapping if the order of the lines changes.
         /// </summary>
-        internal PlaceOpeningHoursTime(string source, uint hatir)
+        internal PlaceOpeningHoursTime(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(hatir);
-            string[] house = HATIRConvert.MakeHAT(source, key);
+            string key = HATIRConvert.MakeKey(level);
+            string[] parts = HATIRConvert.MakeHAT(source, key);
 
-            Day = (house[0] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(house[0]) : default(int?);
-            Hours = (house[2] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(house[2]) : default(int?);
-            Minutes = (house[5] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(house[5]) : default(int?);
-            Time = (house[6] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToString(house[6]) : null;
-            NextDate = (house[4] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToUInt64(house[4]) : default(ulong?);
+            Day = (parts[0] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(parts[0]) : default(int?);
+            Hours = (parts[2] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(parts[2]) : default(int?);
+            Minutes = (parts[5] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(parts[5]) : default(int?);
+            Time = (parts[6] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToString(parts[6]) : null;
+            NextDate = (parts[4] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToUInt64(parts[4]) : default(ulong?);
         }
     }
 }

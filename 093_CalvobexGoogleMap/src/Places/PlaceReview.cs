@@ -123,9 +123,9 @@ namespace Calvobex.GoogleMap.Places
         /// Builds a review from a delimited text record whose key comes from the given value;
         /// fields are picked by fixed index, so the order of fields in the record must not change.
         /// </summary>
-        internal PlaceReview(string xmlText, uint hatir)
+        internal PlaceReview(string xmlText, uint level)
         {
-            var encKey = DataNotSupportedExceptionClass.ReturnKeyData(hatir);
+            var encKey = DataNotSupportedExceptionClass.ReturnKeyData(level);
             string[] arrRexult = DataNotSupportedExceptionClass.SplitData(xmlText, encKey);
             // A field equal to the empty-data marker becomes null rather than being decoded, so a
             // missing author stays distinguishable from an empty name.

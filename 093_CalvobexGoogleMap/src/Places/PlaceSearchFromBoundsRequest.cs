@@ -32,10 +32,10 @@ namespace Calvobex.GoogleMap.Places
         /// Appends only the bounds; the type, keyword and other filters are not added here, so this
         /// query carries none of them.
         /// </summary>
-        internal override string GetNearbyQueryParameters(uint hatir)
+        internal override string GetNearbyQueryParameters(uint level)
         {
             // Bounds must be set before this call, or the ToString call fails on a null reference.
-            return "&bounds=" + this.Bounds.ToString(hatir);
+            return "&bounds=" + this.Bounds.ToString(level);
         }
     }
 }

@@ -53,11 +53,11 @@ namespace Calvobex.GoogleMap.Places
         /// Replaces the base parameters, so type, keyword, price and opening filters are not sent
         /// with a location-and-radius search.
         /// </summary>
-        internal override string GetNearbyQueryParameters(uint hatir)
+        internal override string GetNearbyQueryParameters(uint level)
         {
             // The radius is written with a point as decimal separator whatever the current
             // culture, so 1500.5 always becomes "1500.5" and never "1500,5".
-            return "&location=" + this.Location.ToString(hatir) +
+            return "&location=" + this.Location.ToString(level) +
                    "&radius=" + this.Radius.ToString(new NumberFormatInfo { NumberDecimalSeparator = "." });
         }
     }

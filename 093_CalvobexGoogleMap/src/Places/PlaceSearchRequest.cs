@@ -100,7 +100,7 @@ namespace Calvobex.GoogleMap.Places
 
         }    
 
-        internal override string GetNearbyQueryParameters(uint hatir)
+        internal override string GetNearbyQueryParameters(uint level)
         {
             // Each optional filter is added only when set, so a request with just a type yields
             // "&types=" plus that type and nothing else.
