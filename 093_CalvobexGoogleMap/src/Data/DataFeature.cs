@@ -60,18 +60,18 @@ namespace Calvobex.GoogleMap.Data
 
         /// <summary>
         /// Parses a feature from a map reply. Field 0 is the id, field 2 the geometry and field 5
-        /// the properties. Nested values are read with xId + 2, one level deeper than this record.
+        /// the properties. Nested values are read with level + 2, one level deeper than this record.
         /// </summary>
-        internal DataFeature(string geometry, uint xId)
+        internal DataFeature(string data, uint level)
         {
-            string[] strArray = ojgou.closx(geometry, ojgou.closw(xId));
+            string[] strArray = ojgou.closx(data, ojgou.closw(level));
             this.Id = ojgou.clotg(strArray[0]);
-            this.Geometry = strArray[2] == ojgpk.closs ? (Geometry)null : ojgou.cloth(strArray[2], xId + 2U);
+            this.Geometry = strArray[2] == ojgpk.closs ? (Geometry)null : ojgou.cloth(strArray[2], level + 2U);
             this.Properties = new Dictionary<string, string>();
             // Properties stay empty when the reply carries no property field.
             if (strArray[5] == ojgpk.closs)
                 return;
-            ojgou.cloti(this.Properties, strArray[5], xId + 2U);
+            ojgou.cloti(this.Properties, strArray[5], level + 2U);
         }
 
         /// <summary>
@@ -119,9 +119,9 @@ namespace Calvobex.GoogleMap.Data
         /// A null id or geometry is written as the script literal null. Property keys and values
         /// are all written as quoted strings.
         /// </summary>
-        internal override string closy(uint messageId)
+        internal override string ToScriptObject(uint level)
         {
-            return "{ '" + DataFeature.IdKey + "': " + DataFeature.Quote(this.Id) + ", '" + DataFeature.GeometryKey + "': " + (this.Geometry == null ? DataFeature.NullValue : this.Geometry.closy(messageId)) + ", '" + DataFeature.PropertiesKey + "': { " + string.Join(", ", this.Properties.Select(p => DataFeature.Quote(p.Key) + ": " + DataFeature.Quote(p.Value))) + " } }";
+            return "{ '" + DataFeature.IdKey + "': " + DataFeature.Quote(this.Id) + ", '" + DataFeature.GeometryKey + "': " + (this.Geometry == null ? DataFeature.NullValue : this.Geometry.ToScriptObject(level)) + ", '" + DataFeature.PropertiesKey + "': { " + string.Join(", ", this.Properties.Select(p => DataFeature.Quote(p.Key) + ": " + DataFeature.Quote(p.Value))) + " } }";
         }
 
         /// <summary>

@@ -109,16 +109,16 @@ namespace Calvobex.GoogleMap.Directions
         public static void Clear(this Duration duration) { duration.Text = null; duration.Value = null; }
     }
 
-    internal static class clpru
+    internal static class EnumUtils
     {
         /// <summary>The script name of an enum value: its entry in the names (indexed by the enum's number).</summary>
-        internal static string closz(int value, string[] names) => names[value];
+        internal static string ToJavaScript(int value, string[] names) => names[value];
     }
 
-    internal static class clovc
+    internal static class TimeUtils
     {
         /// <summary>A time as a script Date.</summary>
-        internal static string clphu(DateTime time, uint messageId) =>
+        internal static string ToJavaScript(DateTime time, uint level) =>
             "new Date(" + new DateTimeOffset(time.ToUniversalTime()).ToUnixTimeMilliseconds().ToString(CultureInfo.InvariantCulture) + ")";
     }
 }

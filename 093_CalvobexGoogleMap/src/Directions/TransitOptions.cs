@@ -75,9 +75,9 @@ namespace Calvobex.GoogleMap.Directions
         /// Modes are emitted as upper-cased enum names, e.g. a Bus mode becomes 'BUS'. A null Modes
         /// list omits the key, while an empty list writes 'modes': [  ].
         /// </summary>
-        internal override string closy(uint messageId)
+        internal override string ToScriptObject(uint level)
         {
-            return "{ " + (this.ArrivalTime.HasValue ? "'arrivalTime': " + clovc.clphu(this.ArrivalTime.Value, messageId) + ", " : "") + (this.DepartureTime.HasValue ? "'departureTime': " + clovc.clphu(this.DepartureTime.Value, messageId) + ", " : "") + (this.Modes != null ? "'modes': [ " + string.Join(", ", this.Modes.ConvertAll<string>(p => "'" + p.ToString().ToUpperInvariant() + "'")) + " ], " : "") + (this.RoutingPreference.HasValue ? "'routingPreference': '" + TransitUtils.ToJavaScript(this.RoutingPreference.Value) + "'" : "") + " }";
+            return "{ " + (this.ArrivalTime.HasValue ? "'arrivalTime': " + TimeUtils.ToJavaScript(this.ArrivalTime.Value, level) + ", " : "") + (this.DepartureTime.HasValue ? "'departureTime': " + TimeUtils.ToJavaScript(this.DepartureTime.Value, level) + ", " : "") + (this.Modes != null ? "'modes': [ " + string.Join(", ", this.Modes.ConvertAll<string>(p => "'" + p.ToString().ToUpperInvariant() + "'")) + " ], " : "") + (this.RoutingPreference.HasValue ? "'routingPreference': '" + TransitUtils.ToJavaScript(this.RoutingPreference.Value) + "'" : "") + " }";
         }
     }
 }

@@ -41,9 +41,9 @@ namespace Calvobex.GoogleMap.Directions
         /// Reads a stop back from a map reply. Fields 0 and 2 hold the location and name; a field
         /// equal to ojgou.closs leaves that property null.
         /// </summary>
-        internal TransitStop(string icon, uint xId)
+        internal TransitStop(string data, uint level)
         {
-            string[] strArray = ojgou.closx(icon, ojgou.closw(xId));
+            string[] strArray = ojgou.closx(data, ojgou.closw(level));
             this.Location = !(strArray[0] != ojgou.closs) ? (LatLng)null : new LatLng(strArray[0]);
             this.Name = !(strArray[2] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[2]);
         }

@@ -16,7 +16,7 @@ namespace Calvobex.GoogleMap.Directions
 
     internal static string ToJavaScript(ETransitRoutePreference preference)
     {
-      return clpru.closz((int) preference, TransitUtils.RoutePreferenceNames);
+      return EnumUtils.ToJavaScript((int) preference, TransitUtils.RoutePreferenceNames);
     }
 
     /// <summary>

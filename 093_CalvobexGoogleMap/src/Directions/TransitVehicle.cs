@@ -69,9 +69,9 @@ namespace Calvobex.GoogleMap.Directions
         /// Reads a vehicle back from a map reply using fields 0, 2, 5 and 6. A field equal to
         /// ojgou.closs leaves the matching property null instead of being parsed.
         /// </summary>
-        internal TransitVehicle(string icon, uint xId)
+        internal TransitVehicle(string data, uint level)
         {
-            string[] strArray = ojgou.closx(icon, ojgou.closw(xId));
+            string[] strArray = ojgou.closx(data, ojgou.closw(level));
             this.Icon = !(strArray[0] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[0]);
             this.LocalIcon = !(strArray[2] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[2]);
             this.Name = !(strArray[5] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[5]);

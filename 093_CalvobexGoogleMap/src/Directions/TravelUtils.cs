@@ -37,7 +37,7 @@ namespace Calvobex.GoogleMap.Directions
 
     internal static string ToJavaScript(ETravelMode mode)
     {
-      return clpru.closz((int) mode, TravelUtils.Names);
+      return EnumUtils.ToJavaScript((int) mode, TravelUtils.Names);
     }
 
     /// <summary>

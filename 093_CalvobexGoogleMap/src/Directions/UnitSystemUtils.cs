@@ -15,7 +15,7 @@ namespace Calvobex.GoogleMap.Directions
 
     internal static string ToJavaScript(EUnitSystem unitSystem)
     {
-      return clpru.closz((int) unitSystem, UnitSystemUtils.Names);
+      return EnumUtils.ToJavaScript((int) unitSystem, UnitSystemUtils.Names);
     }
 
     /// <summary>

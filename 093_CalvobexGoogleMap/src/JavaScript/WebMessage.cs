@@ -27,7 +27,7 @@ namespace Calvobex.GoogleMap.JavaScript
 
         /// <summary>The value as the page's script takes it.</summary>
         internal virtual string Initialize(uint mapId) =>
-            GetJson(0) ?? GetParams(mapId) ?? ToJson(0) ?? closy(0) ?? ToUrlString(0) ?? ToWebMessage(0) ?? GetMessageString(0)
+            GetJson(0) ?? GetParams(mapId) ?? ToJson(0) ?? ToScriptObject(0) ?? ToUrlString(0) ?? ToWebMessage(0) ?? GetMessageString(0)
             ?? Generate(0) ?? toAttributeCollection(0) ?? GetNearbyQueryParameters(0) ?? ToJson();
 
         /// <summary>The value as the page's script takes it (a request handed to a service).</summary>
@@ -41,7 +41,7 @@ namespace Calvobex.GoogleMap.JavaScript
 
         // The same writer under the names the classes override it by.
         internal virtual string ToJson(uint level) => null;
-        internal virtual string closy(uint level) => null;
+        internal virtual string ToScriptObject(uint level) => null;
         internal virtual string ToUrlString(uint level) => null;
         internal string ToUrlString() => ToUrlString(0) ?? (this is GeoData.Path path ? Features.Collections.PathText.ConvertToString(path) : ToString());
         internal virtual string ToWebMessage(uint level) => null;

@@ -46,7 +46,7 @@ namespace Calvobex.GoogleMap.Places
         /// <summary>
         /// Serializes this request at the given nesting level; the level is passed on unchanged.
         /// </summary>
-        internal override string closy(uint level) =>
+        internal override string ToScriptObject(uint level) =>
           (string)ojgsz.clpts(5585221, null, this, new object[] { level });
     }
 }

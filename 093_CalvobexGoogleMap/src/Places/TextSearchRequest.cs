@@ -53,7 +53,7 @@ namespace Calvobex.GoogleMap.Places
         /// Subclasses override this, so a bounds or radius request does not use this version for
         /// its own serialization.
         /// </summary>
-        internal override string closy(uint level) =>
+        internal override string ToScriptObject(uint level) =>
           (string)ojgsz.clpts(5585794, null, this, new object[] { level });
     }
 }
