@@ -55,19 +55,19 @@ namespace Calvobex.GoogleMap
 namespace Calvobex.GoogleMap
 {
     /// <summary>The page-script layer's text format (Web.DataSerializer) under the names some classes read it by.</summary>
-    internal static class ojgou
+    internal static class TextFormat
     {
-        internal const string closs = Web.DataSerializer.EmptyValue;
-        internal static string closw(uint level) => Web.DataSerializer.GetMemberDelimiter(level);
-        internal static string[] closx(string data, string separator) => Web.DataSerializer.SplitMembers(data, separator);
-        internal static string clotg(string text) => Web.DataSerializer.DecodeString(text);
-        internal static Data.Geometry cloth(string text, uint level) => Data.DataText.ReadGeometry(text, level);
-        internal static void cloti(System.Collections.Generic.Dictionary<string, string> properties, string text, uint level) => Data.DataText.ReadProperties(properties, text, level);
+        internal const string EmptyValue = Web.DataSerializer.EmptyValue;
+        internal static string GetMemberDelimiter(uint level) => Web.DataSerializer.GetMemberDelimiter(level);
+        internal static string[] SplitMembers(string data, string separator) => Web.DataSerializer.SplitMembers(data, separator);
+        internal static string DecodeString(string text) => Web.DataSerializer.DecodeString(text);
+        internal static Data.Geometry ReadGeometry(string text, uint level) => Data.DataText.ReadGeometry(text, level);
+        internal static void ReadProperties(System.Collections.Generic.Dictionary<string, string> properties, string text, uint level) => Data.DataText.ReadProperties(properties, text, level);
     }
 
     internal static class ojgpk
     {
-        internal const string closs = Web.DataSerializer.EmptyValue;
+        internal const string EmptyValue = Web.DataSerializer.EmptyValue;
         internal static readonly HiddenStringTable clptl = new HiddenStringTable();
     }
 }

@@ -64,14 +64,14 @@ namespace Calvobex.GoogleMap.Data
         /// </summary>
         internal DataFeature(string data, uint level)
         {
-            string[] strArray = ojgou.closx(data, ojgou.closw(level));
-            this.Id = ojgou.clotg(strArray[0]);
-            this.Geometry = strArray[2] == ojgpk.closs ? (Geometry)null : ojgou.cloth(strArray[2], level + 2U);
+            string[] strArray = TextFormat.SplitMembers(data, TextFormat.GetMemberDelimiter(level));
+            this.Id = TextFormat.DecodeString(strArray[0]);
+            this.Geometry = strArray[2] == ojgpk.EmptyValue ? (Geometry)null : TextFormat.ReadGeometry(strArray[2], level + 2U);
             this.Properties = new Dictionary<string, string>();
             // Properties stay empty when the reply carries no property field.
-            if (strArray[5] == ojgpk.closs)
+            if (strArray[5] == ojgpk.EmptyValue)
                 return;
-            ojgou.cloti(this.Properties, strArray[5], level + 2U);
+            TextFormat.ReadProperties(this.Properties, strArray[5], level + 2U);
         }
 
         /// <summary>

@@ -39,13 +39,13 @@ namespace Calvobex.GoogleMap.Directions
 
         /// <summary>
         /// Reads a stop back from a map reply. Fields 0 and 2 hold the location and name; a field
-        /// equal to ojgou.closs leaves that property null.
+        /// equal to TextFormat.EmptyValue leaves that property null.
         /// </summary>
         internal TransitStop(string data, uint level)
         {
-            string[] strArray = ojgou.closx(data, ojgou.closw(level));
-            this.Location = !(strArray[0] != ojgou.closs) ? (LatLng)null : new LatLng(strArray[0]);
-            this.Name = !(strArray[2] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[2]);
+            string[] strArray = TextFormat.SplitMembers(data, TextFormat.GetMemberDelimiter(level));
+            this.Location = !(strArray[0] != TextFormat.EmptyValue) ? (LatLng)null : new LatLng(strArray[0]);
+            this.Name = !(strArray[2] != TextFormat.EmptyValue) ? (string)null : TextFormat.DecodeString(strArray[2]);
         }
     }
 }

@@ -67,17 +67,17 @@ namespace Calvobex.GoogleMap.Directions
 
         /// <summary>
         /// Reads a vehicle back from a map reply using fields 0, 2, 5 and 6. A field equal to
-        /// ojgou.closs leaves the matching property null instead of being parsed.
+        /// TextFormat.EmptyValue leaves the matching property null instead of being parsed.
         /// </summary>
         internal TransitVehicle(string data, uint level)
         {
-            string[] strArray = ojgou.closx(data, ojgou.closw(level));
-            this.Icon = !(strArray[0] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[0]);
-            this.LocalIcon = !(strArray[2] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[2]);
-            this.Name = !(strArray[5] != ojgou.closs) ? (string)null : ojgou.clotg(strArray[5]);
+            string[] strArray = TextFormat.SplitMembers(data, TextFormat.GetMemberDelimiter(level));
+            this.Icon = !(strArray[0] != TextFormat.EmptyValue) ? (string)null : TextFormat.DecodeString(strArray[0]);
+            this.LocalIcon = !(strArray[2] != TextFormat.EmptyValue) ? (string)null : TextFormat.DecodeString(strArray[2]);
+            this.Name = !(strArray[5] != TextFormat.EmptyValue) ? (string)null : TextFormat.DecodeString(strArray[5]);
             // Only this field is mapped to an enum. An unknown type name throws from the
             // dictionary lookup in VehicleUtils, so the whole reply fails to load.
-            EVehicleType? nullable = !(strArray[6] != ojgou.closs) ? new EVehicleType?() : new EVehicleType?(VehicleUtils.FromJavaScript(ojgou.clotg(strArray[6])));
+            EVehicleType? nullable = !(strArray[6] != TextFormat.EmptyValue) ? new EVehicleType?() : new EVehicleType?(VehicleUtils.FromJavaScript(TextFormat.DecodeString(strArray[6])));
             this.Type = nullable;
         }
     }

@@ -46,13 +46,13 @@ namespace Calvobex.GoogleMap.Kml
         {
             // The separator is derived from the level, so nested records use a different separator
             // from their parent.
-            var separator = ojgou.closw(level);
-            var parts = ojgou.closx(data, separator);
+            var separator = TextFormat.GetMemberDelimiter(level);
+            var parts = TextFormat.SplitMembers(data, separator);
             // A part equal to the marker value becomes null rather than a string, so Email, Name
             // and Uri may be null here.
-            this.Email = parts[ojgss.clpts(0)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(0)]);
-            this.Name = parts[ojgss.clpts(2)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(2)]);
-            this.Uri = parts[ojgss.clpts(5)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(5)]);
+            this.Email = parts[ojgss.clpts(0)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(0)]);
+            this.Name = parts[ojgss.clpts(2)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(2)]);
+            this.Uri = parts[ojgss.clpts(5)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(5)]);
         }
     }
 }

@@ -74,18 +74,18 @@ namespace Calvobex.GoogleMap.Kml
         /// </summary>
         internal KmlFeatureData(string data, uint level)
         {
-            var separator = ojgou.closw(level);
-            var parts = ojgou.closx(data, separator);
+            var separator = TextFormat.GetMemberDelimiter(level);
+            var parts = TextFormat.SplitMembers(data, separator);
             // The author is nested one step deeper, so its separator comes from the level plus the
             // offset and does not split on this record's separator.
-            this.Author = parts[ojgss.clpts(0)] == ojgou.closs ? null : new KmlAuthor(parts[ojgss.clpts(0)], level + (uint)ojgss.clpts(2));
+            this.Author = parts[ojgss.clpts(0)] == TextFormat.EmptyValue ? null : new KmlAuthor(parts[ojgss.clpts(0)], level + (uint)ojgss.clpts(2));
             // A part equal to the marker value becomes null, so any of these fields, Author
             // included, may be null.
-            this.Description = parts[ojgss.clpts(2)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(2)]);
-            this.Id = parts[ojgss.clpts(5)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(5)]);
-            this.InfoWindowHtml = parts[ojgss.clpts(6)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(6)]);
-            this.Name = parts[ojgss.clpts(4)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(4)]);
-            this.Snippet = parts[ojgss.clpts(15)] == ojgou.closs ? null : ojgou.clotg(parts[ojgss.clpts(15)]);
+            this.Description = parts[ojgss.clpts(2)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(2)]);
+            this.Id = parts[ojgss.clpts(5)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(5)]);
+            this.InfoWindowHtml = parts[ojgss.clpts(6)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(6)]);
+            this.Name = parts[ojgss.clpts(4)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(4)]);
+            this.Snippet = parts[ojgss.clpts(15)] == TextFormat.EmptyValue ? null : TextFormat.DecodeString(parts[ojgss.clpts(15)]);
         }
     }
 }
