@@ -43,7 +43,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             // Runs before any state changes, in every setter, so the layer value and the circles
             // are only touched after this call returns.
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             this.isInspectable = inspectable;
 
@@ -73,7 +73,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="clickable">A boolean value to allow the Layer to be Clickable or not</param>
         public async Task SetClickableAsync(bool clickable)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             this.isClickable = clickable;
 
@@ -98,7 +98,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="doubleClickable">A boolean value to allow the Layer to be DoubleClickable or not</param>
         public async Task SetDoubleClickableAsync(bool doubleClickable)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             this.isDoubleClickable = doubleClickable;
 
@@ -123,7 +123,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="visible">A boolean value to allow the Layer to be Visible or not</param>
         public async Task SetVisibleAsync(bool visible)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             this.isVisible = visible;
 
@@ -148,7 +148,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="zIndex">A integer value to set as the Layer's zIndex value</param>
         public async Task SetZIndexAsync(int zIndex)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             // Negative values are dropped without notice: neither the stored zIndex nor any circle
             // changes, and the method completes normally.
@@ -180,7 +180,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="draggable">A boolean value to allow the Layer to be Draggable or not</param>
         public async Task SetDraggableAsync(bool draggable)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             this.isDraggable = draggable;
 
@@ -205,7 +205,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="editable">A boolean value to allow the Layer to be Editable or not</param>
         public async Task SetEditableAsync(bool editable)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             this.isEditable = editable;
 
@@ -232,12 +232,12 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="displaySettings">A CalvobexCircleDisplaySettings object.</param>
         public async Task SetDisplaySettingsAsync(CircleDisplaySettings displaySettings)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
             // The layer settings are stored first; each circle is then passed null rather than the
             // settings, so the per-circle call works from the stored layer value and this step
             // must stay ahead of the loop.
-            this.cloyt(EFeatureDisplayMode.Standard, displaySettings);
+            this.SetLayerDisplaySettings(EFeatureDisplayMode.Standard, displaySettings);
 
             for (int i = 0; i < this.Collection.Count; i++)
             {
@@ -262,9 +262,9 @@ namespace Calvobex.GoogleMap.FeatureLayers
         /// <param name="displaySettings">A CalvobexCircleDisplaySettings object.</param>
         public async Task SetHighlightDisplaySettingsAsync(CircleDisplaySettings displaySettings)
         {
-            this.clogw.Invoke();
+            this.Initialize.Invoke();
 
-            this.cloyt(EFeatureDisplayMode.Highlight, displaySettings);
+            this.SetLayerDisplaySettings(EFeatureDisplayMode.Highlight, displaySettings);
 
             // Only the Highlight mode is pushed here; circles keep their Standard settings
             // untouched.

@@ -16,10 +16,8 @@ namespace Calvobex.GoogleMap.FeatureLayers
         internal FeatureDisplaySettings GetDefaultDisplaySettings(EFeatureDisplayMode displayMode) => GetDisplaySettings(displayMode);
 
         // The same settings under the names the layers and collections use.
-        internal FeatureDisplaySettings clovc(EFeatureDisplayMode displayMode) => GetDisplaySettings(displayMode);
         internal FeatureDisplaySettings _getDisplaySettings(EFeatureDisplayMode displayMode) => GetDisplaySettings(displayMode);
         internal FeatureDisplaySettings GetLayerDisplaySettings(EFeatureDisplayMode displayMode) => GetDisplaySettings(displayMode);
-        internal void cloyt(EFeatureDisplayMode displayMode, FeatureDisplaySettings settings) => SetDisplaySettings(displayMode, settings);
         internal void CacheDisplaySettings(EFeatureDisplayMode displayMode, FeatureDisplaySettings settings) => SetDisplaySettings(displayMode, settings);
         internal void SetLayerDisplaySettings(EFeatureDisplayMode displayMode, FeatureDisplaySettings settings) => SetDisplaySettings(displayMode, settings);
         internal System.Threading.Tasks.Task SetDisplaySettingAsync(EFeatureDisplayMode displayMode, FeatureDisplaySettings settings)
@@ -40,7 +38,6 @@ namespace Calvobex.GoogleMap.FeatureLayers
         internal void ThrowIfRemoved() => Initialize();
         internal void EnsureValidState() => Initialize();
         internal Action collectionReadyAction => Initialize;
-        internal Action clogw => Initialize;
         internal Action LayerCreatedCallback => Initialize;
         internal Action EnsureFeatureLayerCreated => Initialize;
         internal Action InitializedIndicator => Initialize;
@@ -61,7 +58,6 @@ namespace Calvobex.GoogleMap.FeatureLayers
         internal MapInstance Map => MapInstance;
         internal MapInstance gMapView => MapInstance;
         internal MapInstance ScriptBridge => MapInstance;
-        internal MapInstance cloyu => MapInstance;
         internal MapInstance ScriptExecutor => MapInstance;
         internal MapInstance ScriptRunner => MapInstance;
         internal MapInstance Webview => MapInstance;

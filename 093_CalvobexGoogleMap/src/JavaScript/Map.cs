@@ -43,7 +43,6 @@ namespace Calvobex.GoogleMap.JavaScript
         internal Task<string> ExecuteScriptAsync(string template, params object[] args) => EvaluateScriptAsync(template, args);
 
         // The runner under the names the feature collections call it by: a page function or template and its values.
-        internal Task<string> clort(string function, params object[] args) => EvaluateScriptAsync(function, args);
         internal Task<string> ExecuteFunctionAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);
         internal Task<string> RunScriptAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);
         internal Task<string> ExecuteAsync(string function, params object[] args) => EvaluateScriptAsync(function, args);

@@ -73,7 +73,7 @@ namespace Calvobex.GoogleMap.Features.Collections
         {
             // Every public method calls this on the layer first. The internal Core methods do not
             // call it, so internal callers bypass it.
-            Layer.clogw();
+            Layer.Initialize();
 
             // Add a circle.
             await AddCoreAsync(circle);
@@ -82,14 +82,14 @@ namespace Calvobex.GoogleMap.Features.Collections
         /// <since-version>13.0.0</since-version>
         public async Task AddAsync(Circle circle, EFeatureDisplayMode displayMode, CircleDisplaySettings displaySettings, CircleDisplaySettings highlightDisplaySettings)
         {
-            Layer.clogw();
+            Layer.Initialize();
 
             // The display mode is set before the settings so that AddCoreAsync picks the settings
             // for this mode. A null settings argument for that mode leads AddCoreAsync to use the
             // layer's settings.
             circle.DisplayMode = displayMode;
-            circle.clovd(EFeatureDisplayMode.Normal, displaySettings);
-            circle.clovd(EFeatureDisplayMode.Highlight, highlightDisplaySettings);
+            circle.SetDisplaySettingsInternal(EFeatureDisplayMode.Normal, displaySettings);
+            circle.SetDisplaySettingsInternal(EFeatureDisplayMode.Highlight, highlightDisplaySettings);
 
             // Add a circle.
             await AddCoreAsync(circle);
@@ -98,7 +98,7 @@ namespace Calvobex.GoogleMap.Features.Collections
         /// <since-version>13.0.0</since-version>
         public async Task SetDisplaySettingsAsync(int circleIndex, EFeatureDisplayMode displayMode, CircleDisplaySettings displaySettings)
         {
-            Layer.clogw();
+            Layer.Initialize();
             // Set a display setting.
             await SetDisplaySettingsCoreAsync(circleIndex, displayMode, displaySettings);
         }
@@ -108,7 +108,7 @@ namespace Calvobex.GoogleMap.Features.Collections
         {
             // The settings are stored locally before they are sent. If the script call fails, the
             // circle keeps the new settings even though the map page still shows the old ones.
-            Circles[circleIndex].clovd(displayMode, displaySettings);
+            Circles[circleIndex].SetDisplaySettingsInternal(displayMode, displaySettings);
 
             // Set a display setting.
             await UpdateDisplaySettingsAsync(circleIndex);
@@ -117,7 +117,7 @@ namespace Calvobex.GoogleMap.Features.Collections
         /// <since-version>13.0.0</since-version>
         public async Task SetDisplayModeAsync(int circleIndex, EFeatureDisplayMode displayMode)
         {
-            Layer.clogw();
+            Layer.Initialize();
 
             Circles[circleIndex].DisplayMode = displayMode;
 
@@ -128,63 +128,63 @@ namespace Calvobex.GoogleMap.Features.Collections
         /// <since-version>13.0.0</since-version>
         public async Task SetCenterAsync(int circleIndex, double lat, double lng)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetCenterCoreAsync(circleIndex, lat, lng);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetRadiusAsync(int circleIndex, double radius)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetRadiusCoreAsync(circleIndex, radius);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task RemoveAsync(int circleIndex)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await RemoveCoreAsync(circleIndex);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task RemoveAllAsync()
         {
-            Layer.clogw();
+            Layer.Initialize();
             await RemoveAllCoreAsync();
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetInspectableAsync(int circleIndex, bool inspectable)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetInspectableCoreAsync(circleIndex, inspectable);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetClickableAsync(int circleIndex, bool clickable)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetClickableCoreAsync(circleIndex, clickable);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetDoubleClickableAsync(int circleIndex, bool doubleClickable)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetDoubleClickableCoreAsync(circleIndex, doubleClickable);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetVisibleAsync(int circleIndex, bool visible)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetVisibleCoreAsync(circleIndex, visible);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetZIndexAsync(int circleIndex, int zIndex)
         {
-            Layer.clogw();
+            Layer.Initialize();
 
             // A negative z-index is ignored without an error, and nothing is sent to the map page.
             // Zero is accepted.
@@ -199,14 +199,14 @@ namespace Calvobex.GoogleMap.Features.Collections
         /// <since-version>13.0.0</since-version>
         public async Task SetDraggableAsync(int circleIndex, bool draggable)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetDraggableCoreAsync(circleIndex, draggable);
         }
 
         /// <since-version>13.0.0</since-version>
         public async Task SetEditableAsync(int circleIndex, bool editable)
         {
-            Layer.clogw();
+            Layer.Initialize();
             await SetEditableCoreAsync(circleIndex, editable);
         }
 
@@ -223,7 +223,7 @@ namespace Calvobex.GoogleMap.Features.Collections
             // following the layer.
             if (ds == null)
             {
-                ds = (CircleDisplaySettings)Layer.clovc(circle.DisplayMode);
+                ds = (CircleDisplaySettings)Layer.GetLayerDisplaySettings(circle.DisplayMode);
             }
 
             // Despite the variable name, this first value is the stroke colour. The fill colour is
@@ -250,7 +250,7 @@ namespace Calvobex.GoogleMap.Features.Collections
             // exact order, and on each flag being set from the layer just above. The circle joins
             // the local list only after the await returns. If the script call throws, the list is
             // left unchanged and the indexes stay in step with the map page.
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.add",
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.add",
                 Layer.Id,
                 circle.Center.Lat,
                 circle.Center.Lng,
@@ -275,56 +275,56 @@ namespace Calvobex.GoogleMap.Features.Collections
         {
             // In each of the set methods below, the local field is written only after the script
             // call succeeds. An invalid index reaches the script before the list indexer throws.
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setEditable", Layer.Id, circleIndex, editable);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setEditable", Layer.Id, circleIndex, editable);
 
             Circles[circleIndex].Editable = editable;
         }
 
         internal async Task SetInspectableCoreAsync(int circleIndex, bool inspectable)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setInspectable", Layer.Id, circleIndex, inspectable);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setInspectable", Layer.Id, circleIndex, inspectable);
 
             Circles[circleIndex].Inspectable = inspectable;
         }
 
         internal async Task SetClickableCoreAsync(int circleIndex, bool clickable)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setClickable", Layer.Id, circleIndex, clickable);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setClickable", Layer.Id, circleIndex, clickable);
 
             Circles[circleIndex].Clickable = clickable;
         }
 
         internal async Task SetDoubleClickableCoreAsync(int circleIndex, bool doubleClickable)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setDoubleClickable", Layer.Id, circleIndex, doubleClickable);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setDoubleClickable", Layer.Id, circleIndex, doubleClickable);
 
             Circles[circleIndex].DoubleClickable = doubleClickable;
         }
 
         internal async Task SetVisibleCoreAsync(int circleIndex, bool visible)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setVisible", Layer.Id, circleIndex, visible);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setVisible", Layer.Id, circleIndex, visible);
 
             Circles[circleIndex].Visible = visible;
         }
 
         internal async Task SetZIndexCoreAsync(int circleIndex, int zIndex)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setZIndex", Layer.Id, circleIndex, zIndex);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setZIndex", Layer.Id, circleIndex, zIndex);
 
             Circles[circleIndex].ZIndex = zIndex;
         }
 
         internal async Task SetDraggableCoreAsync(int circleIndex, bool draggable)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setDraggable", Layer.Id, circleIndex, draggable);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setDraggable", Layer.Id, circleIndex, draggable);
 
             Circles[circleIndex].Draggable = draggable;
         }
 
         internal async Task SetCenterCoreAsync(int circleIndex, double lat, double lng)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setCenter", Layer.Id, circleIndex, lat, lng);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setCenter", Layer.Id, circleIndex, lat, lng);
 
             // The center is changed in place on the existing object, so anything else that holds a
             // reference to the same center sees the new position.
@@ -334,7 +334,7 @@ namespace Calvobex.GoogleMap.Features.Collections
 
         internal async Task SetRadiusCoreAsync(int circleIndex, double radius)
         {
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setRadius", Layer.Id, circleIndex, radius);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setRadius", Layer.Id, circleIndex, radius);
 
             Circles[circleIndex].Radius = radius;
         }
@@ -351,7 +351,7 @@ namespace Calvobex.GoogleMap.Features.Collections
 
             if (ds == null)
             {
-                ds = (CircleDisplaySettings)Layer.clovc(circle.DisplayMode);
+                ds = (CircleDisplaySettings)Layer.GetLayerDisplaySettings(circle.DisplayMode);
             }
 
             // This variable holds the stroke colour, and fillColorCss2 holds the fill colour. The
@@ -362,7 +362,7 @@ namespace Calvobex.GoogleMap.Features.Collections
             fillColor = ds.FillColor;
             var fillColorCss2 = fillColor.ToCssColorString();
 
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.setCircleDisplaySettings",
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.setCircleDisplaySettings",
                 Layer.Id,
                 circleIndex,
                 fillColorCss,
@@ -378,7 +378,7 @@ namespace Calvobex.GoogleMap.Features.Collections
             // The index is sent to the script before the local removal. Both sides must shift the
             // later circles down by one, so an index of 3 refers to the old index 4 afterwards.
             // Callers that hold indexes must account for this.
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.remove", Layer.Id, circleIndex);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.remove", Layer.Id, circleIndex);
 
             Circles.RemoveAt(circleIndex);
         }
@@ -388,7 +388,7 @@ namespace Calvobex.GoogleMap.Features.Collections
         {
             // The local list is cleared only after the script confirms. Count then returns 0, and
             // new circles start again at index 0.
-            await Layer.cloyu.clort("calvobex.MapCircleCollection.removeAll", Layer.Id);
+            await Layer.MapInstance.EvaluateScriptAsync("calvobex.MapCircleCollection.removeAll", Layer.Id);
 
             Circles.Clear();
         }

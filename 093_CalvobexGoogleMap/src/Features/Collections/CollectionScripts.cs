@@ -135,7 +135,6 @@ namespace Calvobex.GoogleMap.Features
     internal static class FeatureSettingNames
     {
         // Feature.SetDisplaySettings under the names the collections use.
-        internal static void clovd(this Feature feature, DisplaySettings.EFeatureDisplayMode displayMode, DisplaySettings.FeatureDisplaySettings settings) => feature.SetDisplaySettings(displayMode, settings);
         internal static void SetDisplaySettingsInternal(this Feature feature, DisplaySettings.EFeatureDisplayMode displayMode, DisplaySettings.FeatureDisplaySettings settings) => feature.SetDisplaySettings(displayMode, settings);
     }
 }
