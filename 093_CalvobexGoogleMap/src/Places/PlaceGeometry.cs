@@ -30,16 +30,16 @@ namespace Calvobex.GoogleMap.Places
 
         /// <summary>
         /// Reads slots 0 and 2 of the decoded response, using the key derived from level. Slots
-        /// equal to HATIRConvert.Empty become null.
+        /// equal to ReplyConvert.Empty become null.
         /// </summary>
         internal PlaceGeometry(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(level);
-            string[] parts = HATIRConvert.MakeHAT(source, key);
+            string key = ReplyConvert.GetMemberDelimiter(level);
+            string[] parts = ReplyConvert.SplitMembers(source, key);
 
-            Location = (parts[0] == HATIRConvert.Empty) ? null : new LatLng(parts[0]);
+            Location = (parts[0] == ReplyConvert.Empty) ? null : new LatLng(parts[0]);
 
-            Viewport = (parts[2] == HATIRConvert.Empty) ? null : new LatLngBounds(parts[2]);
+            Viewport = (parts[2] == ReplyConvert.Empty) ? null : new LatLngBounds(parts[2]);
         }
     }
 }

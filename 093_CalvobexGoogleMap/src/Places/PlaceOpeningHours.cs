@@ -42,29 +42,29 @@ namespace Calvobex.GoogleMap.Places
         /// </summary>
         internal PlaceOpeningHours(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(level);
-            string[] parts = HATIRConvert.MakeHAT(source, key);
+            string key = ReplyConvert.GetMemberDelimiter(level);
+            string[] parts = ReplyConvert.SplitMembers(source, key);
 
-            if (parts[0] != HATIRConvert.Empty)
+            if (parts[0] != ReplyConvert.Empty)
             {
                 // A list is created only when the slot is present, so callers must tell a null
                 // list (absent) from an empty one.
                 Periods = new List<PlaceOpeningHoursPeriod>();
-                HATIRConvert.MakeID(Periods, parts[0], level + 2);
+                ReplyConvert.ReadArray(Periods, parts[0], level + 2);
             }
             else
                 Periods = null;
 
-            if (parts[2] != HATIRConvert.Empty)
+            if (parts[2] != ReplyConvert.Empty)
             {
                 WeekdayTexts = new List<string>();
-                HATIRConvert.MakeID(WeekdayTexts, parts[2], level + 2);
+                ReplyConvert.ReadArray(WeekdayTexts, parts[2], level + 2);
             }
             else
                 WeekdayTexts = null;
 
             // IsOpenNow stays null rather than false when the slot is missing.
-            IsOpenNow = (parts[5] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToBoolean(parts[5]) : default(bool?);
+            IsOpenNow = (parts[5] != ReplyConvert.Empty) ? ReplyConvert.Convert_ToBoolean(parts[5]) : default(bool?);
         }
 
         /// <summary>

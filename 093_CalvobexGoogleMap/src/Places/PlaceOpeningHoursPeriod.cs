@@ -33,11 +33,11 @@ namespace Calvobex.GoogleMap.Places
         /// </summary>
         internal PlaceOpeningHoursPeriod(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(level);
-            string[] parts = HATIRConvert.MakeHAT(source, key);
+            string key = ReplyConvert.GetMemberDelimiter(level);
+            string[] parts = ReplyConvert.SplitMembers(source, key);
 
-            Open = (parts[0] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(parts[0], level + 2);
-            Close = (parts[2] == HATIRConvert.Empty) ? null : new PlaceOpeningHoursTime(parts[2], level + 2);
+            Open = (parts[0] == ReplyConvert.Empty) ? null : new PlaceOpeningHoursTime(parts[0], level + 2);
+            Close = (parts[2] == ReplyConvert.Empty) ? null : new PlaceOpeningHoursTime(parts[2], level + 2);
         }
     }
 }

@@ -57,14 +57,14 @@ namespace Calvobex.GoogleMap.Places
         /// </summary>
         internal PlaceOpeningHoursTime(string source, uint level)
         {
-            string key = HATIRConvert.MakeKey(level);
-            string[] parts = HATIRConvert.MakeHAT(source, key);
+            string key = ReplyConvert.GetMemberDelimiter(level);
+            string[] parts = ReplyConvert.SplitMembers(source, key);
 
-            Day = (parts[0] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(parts[0]) : default(int?);
-            Hours = (parts[2] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(parts[2]) : default(int?);
-            Minutes = (parts[5] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToInt32(parts[5]) : default(int?);
-            Time = (parts[6] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToString(parts[6]) : null;
-            NextDate = (parts[4] != HATIRConvert.Empty) ? HATIRConvert.Convert_ToUInt64(parts[4]) : default(ulong?);
+            Day = (parts[0] != ReplyConvert.Empty) ? ReplyConvert.Convert_ToInt32(parts[0]) : default(int?);
+            Hours = (parts[2] != ReplyConvert.Empty) ? ReplyConvert.Convert_ToInt32(parts[2]) : default(int?);
+            Minutes = (parts[5] != ReplyConvert.Empty) ? ReplyConvert.Convert_ToInt32(parts[5]) : default(int?);
+            Time = (parts[6] != ReplyConvert.Empty) ? ReplyConvert.Convert_ToString(parts[6]) : null;
+            NextDate = (parts[4] != ReplyConvert.Empty) ? ReplyConvert.Convert_ToUInt64(parts[4]) : default(ulong?);
         }
     }
 }

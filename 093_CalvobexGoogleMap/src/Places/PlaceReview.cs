@@ -123,42 +123,42 @@ namespace Calvobex.GoogleMap.Places
         /// Builds a review from a delimited text record whose key comes from the given value;
         /// fields are picked by fixed index, so the order of fields in the record must not change.
         /// </summary>
-        internal PlaceReview(string xmlText, uint level)
+        internal PlaceReview(string source, uint level)
         {
-            var encKey = DataNotSupportedExceptionClass.ReturnKeyData(level);
-            string[] arrRexult = DataNotSupportedExceptionClass.SplitData(xmlText, encKey);
+            var separator = ReplyData.ReturnKeyData(level);
+            string[] parts = ReplyData.SplitData(source, separator);
             // A field equal to the empty-data marker becomes null rather than being decoded, so a
             // missing author stays distinguishable from an empty name.
-            AuthorName = arrRexult[0] == DataNotSupportedExceptionClass.EmptyData
+            AuthorName = parts[0] == ReplyData.EmptyData
                 ? null
-                : DataNotSupportedExceptionClass.decryptData(arrRexult[0]);
-            Language = arrRexult[2] == DataNotSupportedExceptionClass.EmptyData
+                : ReplyData.DecodeData(parts[0]);
+            Language = parts[2] == ReplyData.EmptyData
                 ? null
-                : DataNotSupportedExceptionClass.decryptData(arrRexult[2]);
-            ProfilePhotoUrl = arrRexult[5] == DataNotSupportedExceptionClass.EmptyData
+                : ReplyData.DecodeData(parts[2]);
+            ProfilePhotoUrl = parts[5] == ReplyData.EmptyData
                 ? null
-                : DataNotSupportedExceptionClass.decryptData(arrRexult[5]);
-            RelativeTimeDescription = arrRexult[6] == DataNotSupportedExceptionClass.EmptyData
+                : ReplyData.DecodeData(parts[5]);
+            RelativeTimeDescription = parts[6] == ReplyData.EmptyData
                 ? null
-                : DataNotSupportedExceptionClass.decryptData(arrRexult[6]);
+                : ReplyData.DecodeData(parts[6]);
             // The text sits at index 4 and the language at index 2; indices are not in property
             // order, so keep each index paired with its property.
-            Text = arrRexult[4] == DataNotSupportedExceptionClass.EmptyData
+            Text = parts[4] == ReplyData.EmptyData
                 ? null
-                : DataNotSupportedExceptionClass.decryptData(arrRexult[4]);
+                : ReplyData.DecodeData(parts[4]);
             // Time is parsed as an integer rather than decoded as text; a missing value yields
             // null, not zero.
-            Time = arrRexult[15] == DataNotSupportedExceptionClass.EmptyData
+            Time = parts[15] == ReplyData.EmptyData
                 ? (int?)null
-                : DataNotSupportedExceptionClass.ParseIntData(arrRexult[15]);
-            AuthorUrl = arrRexult[16] == DataNotSupportedExceptionClass.EmptyData
+                : ReplyData.ParseIntData(parts[15]);
+            AuthorUrl = parts[16] == ReplyData.EmptyData
                 ? null
-                : DataNotSupportedExceptionClass.decryptData(arrRexult[16]);
+                : ReplyData.DecodeData(parts[16]);
             // Rating is parsed as a double; a missing rating yields null, which callers must treat
             // as "not rated" rather than zero.
-            Rating = arrRexult[9] == DataNotSupportedExceptionClass.EmptyData
+            Rating = parts[9] == ReplyData.EmptyData
                 ? (double?)null
-                : DataNotSupportedExceptionClass.ParseDoubleData(arrRexult[9]);
+                : ReplyData.ParseDoubleData(parts[9]);
         }
         #endregion
     }

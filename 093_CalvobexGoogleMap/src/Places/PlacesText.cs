@@ -19,24 +19,24 @@ namespace Calvobex.GoogleMap.Places
         internal static void process<T>(List<T> list, string text, uint level) => DataSerializer.ReadArray(list, text, level);
     }
 
-    internal static class HATIRConvert
+    internal static class ReplyConvert
     {
         internal const string Empty = DataSerializer.EmptyValue;
-        internal static string MakeKey(uint level) => DataSerializer.GetMemberDelimiter(level);
-        internal static string[] MakeHAT(string source, string key) => DataSerializer.SplitMembers(source, key);
-        internal static void MakeID<T>(List<T> list, string text, uint level) => DataSerializer.ReadArray(list, text, level);
+        internal static string GetMemberDelimiter(uint level) => DataSerializer.GetMemberDelimiter(level);
+        internal static string[] SplitMembers(string source, string key) => DataSerializer.SplitMembers(source, key);
+        internal static void ReadArray<T>(List<T> list, string text, uint level) => DataSerializer.ReadArray(list, text, level);
         internal static bool Convert_ToBoolean(string text) => DataSerializer.ReadBoolean(text);
         internal static int Convert_ToInt32(string text) => int.Parse(text, CultureInfo.InvariantCulture);
         internal static string Convert_ToString(string text) => DataSerializer.DecodeString(text);
         internal static ulong Convert_ToUInt64(string text) => ulong.Parse(text, CultureInfo.InvariantCulture);
     }
 
-    internal static class DataNotSupportedExceptionClass
+    internal static class ReplyData
     {
         internal const string EmptyData = DataSerializer.EmptyValue;
         internal static string ReturnKeyData(uint level) => DataSerializer.GetMemberDelimiter(level);
         internal static string[] SplitData(string text, string key) => DataSerializer.SplitMembers(text, key);
-        internal static string decryptData(string text) => DataSerializer.DecodeString(text);
+        internal static string DecodeData(string text) => DataSerializer.DecodeString(text);
         internal static double ParseDoubleData(string text) => double.Parse(text, CultureInfo.InvariantCulture);
         internal static int ParseIntData(string text) => int.Parse(text, CultureInfo.InvariantCulture);
     }
