@@ -221,7 +221,7 @@ namespace Calvobex.GoogleMap
             }
 
             // These handles are stored before the services below are created, because every
-            // service receives _webViewInvoker and the GetGhandle callback.
+            // service receives _webViewInvoker and the CheckMapInitialized callback.
             _getWebViewHandle = GetWebViewHandle;
             _webViewInvoker = new WebViewInvoker(this._webView2);
             _evalScriptProcessor = new EvalScriptProcessor(this);
@@ -230,14 +230,14 @@ namespace Calvobex.GoogleMap
             // class can mark the map as initialized.
             IsMapInitialized = false;
 
-            ElevationService = new ElevationService(GetGhandle, _webViewInvoker);
+            ElevationService = new ElevationService(CheckMapInitialized, _webViewInvoker);
 
             // Subscribed in the constructor, before the control is loaded, so the WebView2
             // initialization completion cannot be missed.
             _webView2.CoreWebView2InitializationCompleted += WebView2_CoreWebView2InitializationCompleted;
 
-            KmlLayerCollection = new KmlLayerCollection(GetGhandle, _webViewInvoker);
-            DataService = new DataService(GetGhandle, _webViewInvoker);
+            KmlLayerCollection = new KmlLayerCollection(CheckMapInitialized, _webViewInvoker);
+            DataService = new DataService(CheckMapInitialized, _webViewInvoker);
 
             // Instance handlers are attached to shared, static sources; each map therefore keeps
             // receiving reload and download notifications meant for all maps.
@@ -247,12 +247,12 @@ namespace Calvobex.GoogleMap
             // The Unloaded handler is registered in the constructor alongside Loaded, pairing
             // setup and teardown for every instance.
             this.Unloaded += Map_Unloaded;
-            FeatureLayerCollection = new FeatureLayerCollection(GetGhandle, _webViewInvoker);
+            FeatureLayerCollection = new FeatureLayerCollection(CheckMapInitialized, _webViewInvoker);
 
-            Geocoder = new Geocoder(GetGhandle, _webViewInvoker);
-            PlacesService = new PlacesService(GetGhandle, _webViewInvoker);
-            GeometryService = new GeometryService(GetGhandle, _webViewInvoker);
-            DirectionsService = new DirectionsService(GetGhandle, _webViewInvoker);
+            Geocoder = new Geocoder(CheckMapInitialized, _webViewInvoker);
+            PlacesService = new PlacesService(CheckMapInitialized, _webViewInvoker);
+            GeometryService = new GeometryService(CheckMapInitialized, _webViewInvoker);
+            DirectionsService = new DirectionsService(CheckMapInitialized, _webViewInvoker);
 
             // Loaded is hooked last, after all services exist, so the Loaded handler can rely on
             // every service property being non-null.

@@ -34,7 +34,7 @@ namespace Calvobex.GoogleMap
         public double Radius { get; set; }
         public double Altitude { get; set; }
 
-        private void EnsureInitialize() => GetGhandle();
+        private void EnsureInitialize() => CheckMapInitialized();
 
         private void ThrowWebView2SourceInitException() => throw new InvalidOperationException("The map's page is not loaded.");
     }

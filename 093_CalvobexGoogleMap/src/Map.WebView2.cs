@@ -67,7 +67,7 @@ namespace Calvobex.GoogleMap
         }
 
         /// <summary>The check every service and layer runs before it talks to the page.</summary>
-        private void GetGhandle()
+        private void CheckMapInitialized()
         {
             if (!IsMapInitialized) throw new MapNotInitializedException();
         }
@@ -75,9 +75,9 @@ namespace Calvobex.GoogleMap
         private IntPtr GetWebViewHandle() => _webView2.Handle;
 
         /// <summary>The same check and runner under the names Map.ViewState.cs uses.</summary>
-        private void CheckInitialized() => GetGhandle();
+        private void CheckInitialized() => CheckMapInitialized();
         private WebViewInvoker _jsInvokeHelper => _webViewInvoker;
-        private void InnerCheckMapAvailable() => GetGhandle();
+        private void InnerCheckMapAvailable() => CheckMapInitialized();
         private WebViewInvoker _webService => _webViewInvoker;
 
         private async void Map_Loaded(object sender, RoutedEventArgs e)
