@@ -135,87 +135,87 @@ namespace Calvobex.GoogleMap.Directions
 		{
 			// The separator for this nesting level is built from the tab count, so the same count
 			// must be passed down consistently or fields will split at the wrong level.
-			string tb = Misc.Utility.GetTabs(tabs);
-			string[] tempS = Misc.Serialiser.Deserialise(data, tb);
+			string separator = Misc.Utility.GetTabs(tabs);
+			string[] parts = Misc.Serialiser.Deserialise(data, separator);
 
 			// Each field is optional in the text: a NULL_VALUE entry leaves the member null rather
 			// than empty, so callers must null-check every list and object.
-			if (tempS[Misc.Serialiser.INDEX_BOUNDS] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_BOUNDS] != Misc.Serialiser.NULL_VALUE)
 			{
-				_Bounds = new LatLngBounds(tempS[Misc.Serialiser.INDEX_BOUNDS]);
+				_Bounds = new LatLngBounds(parts[Misc.Serialiser.INDEX_BOUNDS]);
 			}
 			else
 			{
 				_Bounds = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_COPYRIGHTS] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_COPYRIGHTS] != Misc.Serialiser.NULL_VALUE)
 			{
 				// Text fields arrive quoted and are stored without the surrounding quotes.
-				_Copyrights = Misc.Utility.TrimQuotes(tempS[Misc.Serialiser.INDEX_COPYRIGHTS]);
+				_Copyrights = Misc.Utility.TrimQuotes(parts[Misc.Serialiser.INDEX_COPYRIGHTS]);
 			}
 			else
 			{
 				_Copyrights = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_LEGS] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_LEGS] != Misc.Serialiser.NULL_VALUE)
 			{
 				_Legs = new List<DirectionsLeg>();
 				// Legs are nested objects, so they are parsed one tab level deeper; the overview
 				// path and waypoint order below are flat values and take no tab depth.
-				Misc.Utility.PopulateList<DirectionsLeg>(_Legs, tempS[Misc.Serialiser.INDEX_LEGS], tabs + Misc.Serialiser.INC_TABS);
+				Misc.Utility.PopulateList<DirectionsLeg>(_Legs, parts[Misc.Serialiser.INDEX_LEGS], tabs + Misc.Serialiser.INC_TABS);
 			}
 			else
 			{
 				_Legs = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_OVERVIEW_PATH] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_OVERVIEW_PATH] != Misc.Serialiser.NULL_VALUE)
 			{
 				_OverviewPath = new List<LatLng>();
-				Misc.Utility.PopulateList<LatLng>(_OverviewPath, tempS[Misc.Serialiser.INDEX_OVERVIEW_PATH]);
+				Misc.Utility.PopulateList<LatLng>(_OverviewPath, parts[Misc.Serialiser.INDEX_OVERVIEW_PATH]);
 			}
 			else
 			{
 				_OverviewPath = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_OVERVIEW_POLYLINE] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_OVERVIEW_POLYLINE] != Misc.Serialiser.NULL_VALUE)
 			{
-				_OverviewPolyline = Misc.Utility.TrimQuotes(tempS[Misc.Serialiser.INDEX_OVERVIEW_POLYLINE]);
+				_OverviewPolyline = Misc.Utility.TrimQuotes(parts[Misc.Serialiser.INDEX_OVERVIEW_POLYLINE]);
 			}
 			else
 			{
 				_OverviewPolyline = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_SUMMARY] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_SUMMARY] != Misc.Serialiser.NULL_VALUE)
 			{
-				_Summary = Misc.Utility.TrimQuotes(tempS[Misc.Serialiser.INDEX_SUMMARY]);
+				_Summary = Misc.Utility.TrimQuotes(parts[Misc.Serialiser.INDEX_SUMMARY]);
 			}
 			else
 			{
 				_Summary = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_WARNINGS] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_WARNINGS] != Misc.Serialiser.NULL_VALUE)
 			{
 				_Warnings = new List<string>();
 				// Warnings are parsed one tab level deeper, like the other nested lists.
-				Misc.Utility.PopulateList<string>(_Warnings, tempS[Misc.Serialiser.INDEX_WARNINGS], tabs + Misc.Serialiser.INC_TABS);
+				Misc.Utility.PopulateList<string>(_Warnings, parts[Misc.Serialiser.INDEX_WARNINGS], tabs + Misc.Serialiser.INC_TABS);
 			}
 			else
 			{
 				_Warnings = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_WAYPOINT_ORDER] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_WAYPOINT_ORDER] != Misc.Serialiser.NULL_VALUE)
 			{
 				_WaypointOrder = new List<int>();
-				Misc.Utility.PopulateList<int>(_WaypointOrder, tempS[Misc.Serialiser.INDEX_WAYPOINT_ORDER]);
+				Misc.Utility.PopulateList<int>(_WaypointOrder, parts[Misc.Serialiser.INDEX_WAYPOINT_ORDER]);
 			}
 			else
 			{
 				_WaypointOrder = null;
 			}
-			if (tempS[Misc.Serialiser.INDEX_FARE] != Misc.Serialiser.NULL_VALUE)
+			if (parts[Misc.Serialiser.INDEX_FARE] != Misc.Serialiser.NULL_VALUE)
 			{
 				// The fare is a nested object and is parsed one tab level deeper.
-				_Fare = new TransitFare(tempS[Misc.Serialiser.INDEX_FARE], tabs + Misc.Serialiser.INC_TABS);
+				_Fare = new TransitFare(parts[Misc.Serialiser.INDEX_FARE], tabs + Misc.Serialiser.INC_TABS);
 			}
 			else
 			{
