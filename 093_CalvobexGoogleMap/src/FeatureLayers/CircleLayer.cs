@@ -223,7 +223,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             // The cast assumes the base layer holds CircleDisplaySettings here, which the
             // constructor supplies.
-            return (CircleDisplaySettings)this.clogt;
+            return (CircleDisplaySettings)this._displaySettings;
         }
 
         /// <summary>
@@ -253,7 +253,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
         {
             // Same cast as the standard settings; the constructor passes a CircleDisplaySettings
             // for the highlighted style too.
-            return (CircleDisplaySettings)this.clogu;
+            return (CircleDisplaySettings)this._highlightDisplaySettings;
         }
 
         /// <summary>

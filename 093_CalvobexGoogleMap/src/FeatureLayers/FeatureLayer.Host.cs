@@ -25,8 +25,6 @@ namespace Calvobex.GoogleMap.FeatureLayers
             SetDisplaySettings(displayMode, settings);
             return System.Threading.Tasks.Task.CompletedTask;
         }
-        internal FeatureDisplaySettings clogu => GetDisplaySettings();
-        internal FeatureDisplaySettings clogt => GetHighlightDisplaySettings();
         internal FeatureDisplaySettings _displaySettings => GetDisplaySettings();
         internal FeatureDisplaySettings _highlightDisplaySettings => GetHighlightDisplaySettings();
         internal FeatureDisplaySettings displaySettings { get => GetDisplaySettings(); set => SetDisplaySettings(EFeatureDisplayMode.Normal, value); }
