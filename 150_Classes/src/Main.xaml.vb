@@ -99,7 +99,7 @@ Partial Public Class Main
                     oArbAuf.Rubrik = oZielRubrik
                 End With
             Next
-            'Task 1348: Refresh muss auch Anpassungen in einem anderen Fenster aktualisieren:
+            'Refresh muss auch Anpassungen in einem anderen Fenster aktualisieren:
             Refresh()
 
         Catch ex As Exception
@@ -202,7 +202,7 @@ Partial Public Class Main
                     CType(oArbAuf, ViewModels.ArbeitsauftragViewModel).Dokument.BearbStatus = pstrZielBearbStatus
                 End If
             Next
-            'Task 1348: Refresh muss auch Anpassungen in einem anderen Fenster aktualisieren:
+            'Refresh muss auch Anpassungen in einem anderen Fenster aktualisieren:
             Refresh()
 
         Catch ex As Exception
