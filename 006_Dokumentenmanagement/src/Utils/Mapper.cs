@@ -92,10 +92,9 @@ namespace Dokumentenmanagement.Utils
             if (objFrom == null) { throw new ArgumentNullException(nameof(objFrom)); }
             if (objTo == null) { throw new ArgumentNullException(nameof(objTo)); }
             Dictionary<string, object> propertyValues = new Dictionary<string, object>();
-            // Goes through a dictionary so the source can be any type, anonymous types included;
-            // the bindingAttr argument is not passed on, the default flags are always used.
-            Map(objFrom, propertyValues, BindingFlags.Instance | BindingFlags.Public | BindingFlags.DeclaredOnly);//objFrom could be anonymous type
-            Map(propertyValues, objTo, BindingFlags.Instance | BindingFlags.Public | BindingFlags.DeclaredOnly);
+            // Goes through a dictionary so the source can be any type, anonymous types included.
+            Map(objFrom, propertyValues, bindingAttr);//objFrom could be anonymous type
+            Map(propertyValues, objTo, bindingAttr);
         }
     }
 }

@@ -34,5 +34,16 @@ namespace CS.Tests.DMS
             Assert.Equal(("neu", "geprüft", "I90"), (gespeichert.Bezeichnung, gespeichert.Schlagworte, gespeichert.KategorieCodexID));
             Assert.Equal("Inhalt", System.IO.File.ReadAllText(_f.Dms.GetDokumentDatei(guid)));
         }
+
+        class Basis { public string Name { get; set; } }
+        class Abgeleitet : Basis { public int Nr { get; set; } }
+
+        [Fact]
+        public void Mapper_OhneDeclaredOnly_KopiertAuchGeerbteEigenschaften()
+        {
+            var ziel = new Abgeleitet();
+            Mapper.Map(new Abgeleitet { Name = "A", Nr = 1 }, ziel, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public);
+            Assert.Equal(("A", 1), (ziel.Name, ziel.Nr));
+        }
     }
 }
