@@ -55,4 +55,14 @@ public class TexteTests : IClassFixture<TexteTests.FirmaDb>
         Assert.Equal(Rtf, texte[1].RTFText);
         Assert.Equal("1001", AppSettings.KundeNr);
     }
+
+    /// <summary>A picture inserted into the text is first cut down to at most 450 x 450, as Main does.</summary>
+    [Fact]
+    public void InsertedPicture_IsResizedWithinWidthAndHeight()
+    {
+        var quelle = Path.Combine(_db.DataFolder, "hoch.png");
+        using (var bild = new System.Drawing.Bitmap(900, 1800)) bild.Save(quelle, System.Drawing.Imaging.ImageFormat.Png);
+        var ziel = global::Common.VB.Classes.ImageHelper.ResizeImage(quelle, Path.Combine(_db.DataFolder, "klein.jpg"), 450, 450, System.Drawing.Imaging.ImageFormat.Jpeg);
+        using (var klein = new System.Drawing.Bitmap(ziel)) Assert.Equal("225x450", klein.Width + "x" + klein.Height);
+    }
 }

@@ -150,12 +150,12 @@ Namespace Common.VB.Classes
             Using bm As New Bitmap(pstrSrcImage)
                 ' Skalierungsverhältnis ermitteln
                 Dim dblRatio As Double = 0.0R
-                ' The width limit wins: the height is only checked when the width fits, and a
-                ' limit of 0 or less means no limit. An image of 4000 x 3000 with a max width of
-                ' 1000 gives ratio 0.25 and 1000 x 750.
+                ' The smaller ratio of both limits wins, and a limit of 0 or less means no limit.
+                ' An image of 4000 x 3000 with a max width of 1000 gives ratio 0.25 and 1000 x 750.
                 If pintMaxWidth > 0 And bm.Width > pintMaxWidth Then
                     dblRatio = pintMaxWidth / bm.Width
-                ElseIf pintMaxHeight > 0 And bm.Height > pintMaxHeight Then
+                End If
+                If pintMaxHeight > 0 And bm.Height * If(dblRatio = 0.0R, 1.0R, dblRatio) > pintMaxHeight Then
                     dblRatio = pintMaxHeight / bm.Height
                 End If
 
