@@ -180,7 +180,7 @@ Partial Public Class HelperFunctions
                 Dim oAC As DirectorySecurity = New DirectorySecurity
 
                 oAC.AddAccessRule(New FileSystemAccessRule(New SecurityIdentifier(WellKnownSidType.AuthenticatedUserSid, Nothing),
-                                                            FileSystemRights.FullControl,
+                                                            FileSystemRights.Modify,
                                                             InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit,
                                                             PropagationFlags.None,
                                                             AccessControlType.Allow))
