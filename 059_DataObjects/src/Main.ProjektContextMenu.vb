@@ -23,15 +23,19 @@ Partial Public Class Main
 
 #Region "Kontextmenü Projekte"
 
-    Private Sub radmnuitmBearbeiten_Click(sender As Object, e As EventArgs) Handles radmnuitmEdit.Click
-        Call ProjektDelete(sender, e)
+    ''' <summary>
+    ''' The menu's edit and delete items are handled by Event_radmnuitmProjektContextMenu_Click,
+    ''' which opens the edit dialog or asks before deleting; these two are not wired to them.
+    ''' </summary>
+    Private Sub radmnuitmBearbeiten_Click(sender As Object, e As EventArgs)
+        Call ProjektBearbeiten()
     End Sub
 
     ''' <summary>
     ''' The context menu item is passed on as sender, so ProjektDelete sees the menu item rather
     ''' than the grid row it was opened on.
     ''' </summary>
-    Private Sub radmnuitmLöschen_Click(sender As Object, e As EventArgs) Handles radmnuitmDelete.Click
+    Private Sub radmnuitmLöschen_Click(sender As Object, e As EventArgs)
         ProjektDelete(sender, e)
     End Sub
 
