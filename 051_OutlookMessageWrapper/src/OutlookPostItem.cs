@@ -309,7 +309,7 @@ namespace OutlookMessageWrapper
 
         public override void Display(object Modal = null)
         {
-            Item.Display();
+            Item.Display(Modal);
         }
 
         /// <summary>
