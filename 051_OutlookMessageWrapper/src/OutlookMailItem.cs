@@ -339,13 +339,9 @@ namespace OutlookMessageWrapper
             this.Item.Delete();
         }
 
-        /// <summary>
-        /// The Modal argument is accepted for signature compatibility but the call always displays
-        /// the item non-modally, whatever is passed.
-        /// </summary>
         public override void Display(object Modal = null)
         {
-            this.Item.Display();
+            this.Item.Display(Modal);
         }
 
         /// <summary>
