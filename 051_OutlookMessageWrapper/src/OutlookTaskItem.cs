@@ -746,12 +746,9 @@ namespace OutlookMessageWrapper
             Item.Delete();
         }
 
-        /// <summary>
-        /// The Modal argument is accepted to match the base signature but is not passed on.
-        /// </summary>
         public override void Display(object Modal = null)
         {
-            ((_TaskItem)Item).Display();
+            ((_TaskItem)Item).Display(Modal);
         }
 
         public override Conversation GetConversation()
