@@ -166,18 +166,7 @@ Public Class Jahresübersicht
         Try
             'jahresübersicht neu erstellen
             If Not IsNothing(_JahresübersichtItems) Then
-                Dim datum As Date = DateTimeFunctions.GetDatumErsterTagWoche(Date.Today)
-                Dim datumEnde As Date = DateAdd(DateInterval.Day, radsldÜbersichtWochen.Value * 7, datum)
-                With radtliJahresübersicht
-                    .PeriodStart = datum
-                    .PeriodEnd = datumEnde
-                    .VisiblePeriodStart = DateAdd(DateInterval.Year, -1, datum)
-                    .VisiblePeriodEnd = DateAdd(DateInterval.Year, 1, datumEnde)
-                    .ItemsSource = _JahresübersichtItems
-                    .AnnotationsSource = CreateAnnotationsSource()
-                End With
-
-                txbInfos.Text = "Projektübersicht Zeitraum: " & datum.ToString("dd.MM.yy") & "-" & datumEnde.ToString("dd.MM.yy")
+                Call SetDataJahresübersicht()
             End If
         Catch ex As Exception
             Call Common.VB.Dialogs.CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
