@@ -95,7 +95,7 @@ Partial Public Class Main
                     If strProjektArt <> "Reparatur" Then
                         lstProjektArten = AppSettings.ProjektÜbersichtBauphasen.FindAll(
                                 Function(m As CommonPlanBZP.DataObjects.Bauphase)
-                                    Return AppSettings.ProjektArten.Exists(Function(pa) pa.PA_Index = m.PA_Index AndAlso pa.Bezeichnung = strProjektArt)
+                                    Return m.PrjNr = strProjektArt AndAlso Not m.Reparatur
                                 End Function)
                     End If
 
