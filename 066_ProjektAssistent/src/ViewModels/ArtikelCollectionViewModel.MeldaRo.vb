@@ -226,6 +226,7 @@ Namespace ViewModels
                 ' Order numbers are rewritten as 1..n with no gaps or duplicates, e.g. 3, 3, 7
                 ' becomes 1, 2, 3. ReihenfolgeGeaendert depends on this.
                 For i As Integer = 0 To lisArtikel.Count - 1
+                    If IsNothing(lisArtikel.ElementAtOrDefault(i).Reihenfolge) Then lisArtikel.ElementAtOrDefault(i).Reihenfolge = New ArtikelReihenfolge
                     lisArtikel.ElementAtOrDefault(i).Reihenfolge.ReihenfolgeNr = i + 1
                 Next
 

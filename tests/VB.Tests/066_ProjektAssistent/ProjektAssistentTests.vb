@@ -39,5 +39,11 @@ Namespace ProjektAssistentPositionen
             Assert.Equal("Fallrohr", lisPos(1).Element("Bez").Value)
             Assert.Equal(12.5, Double.Parse(lisPos(0).Element("SollMenge").Value, Globalization.CultureInfo.InvariantCulture))
         End Sub
+
+        <Fact>
+        Public Sub ArtikelOhneReihenfolge_WerdenGeladen()
+            Dim vmArtikel As New ArtikelCollectionViewModel(New List(Of Artikel) From {New Artikel With {.ArtikelNr = "A-2"}, New Artikel With {.ArtikelNr = "A-1"}}, False)
+            Assert.Equal({"A-1", "A-2"}, vmArtikel.Artikel.Select(Function(vm) vm.Model.ArtikelNr))
+        End Sub
     End Class
 End Namespace
