@@ -525,6 +525,7 @@ Public Class LeistungCollectionViewModel
             lisLeistungen = lisLeistungen.OrderBy(Function(l) If(IsNothing(l.Reihenfolge), 0, l.Reihenfolge.ReihenfolgeNr)). _
                                                         ThenBy(Function(l) l.LeistNr).ToList
             For I As Integer = 0 To lisLeistungen.Count - 1
+                If IsNothing(lisLeistungen(I).Reihenfolge) Then lisLeistungen(I).Reihenfolge = New LeistungReihenfolge
                 lisLeistungen(I).Reihenfolge.ReihenfolgeNr = I + 1
             Next
             Dim lisVMs As List(Of LeistungViewModel) = (From l As Leistung In lisLeistungen Select

@@ -45,5 +45,11 @@ Namespace ProjektAssistentPositionen
             Dim vmArtikel As New ArtikelCollectionViewModel(New List(Of Artikel) From {New Artikel With {.ArtikelNr = "A-2"}, New Artikel With {.ArtikelNr = "A-1"}}, False)
             Assert.Equal({"A-1", "A-2"}, vmArtikel.Artikel.Select(Function(vm) vm.Model.ArtikelNr))
         End Sub
+
+        <Fact>
+        Public Sub LeistungenOhneReihenfolge_WerdenGeladen()
+            Dim vmLeistungen As New LeistungCollectionViewModel(New List(Of Leistung) From {New Leistung With {.LeistNr = "L-2"}, New Leistung With {.LeistNr = "L-1"}}, False, Nothing)
+            Assert.Equal({"L-1", "L-2"}, vmLeistungen.Leistungen.Select(Function(vm) vm.Model.LeistNr))
+        End Sub
     End Class
 End Namespace
