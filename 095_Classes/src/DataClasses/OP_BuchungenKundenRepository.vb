@@ -284,9 +284,8 @@ Public Class OP_BuchungenKundenRepository
                       ByRef prefstrErrMsg As String)
         prefstrErrMsg = ""
         Try
-            ' Every column is set, and rows are matched by ProjektNr alone. An empty or Nothing
-            ' project number also matches rows whose ProjektNr is null.
-            Dim strSQL = SQLUpdateString + " where (" + "[ProjektNr] = @ProjektNr" + If(String.IsNullOrEmpty(pEntity.ProjektNr), " or [ProjektNr] is null)", ")")
+            ' Every column is set, and the row is matched by its key BuchungsNr.
+            Dim strSQL = SQLUpdateString + " where (" + "[BuchungsNr] = @BuchungsNr" + ")"
             Dim dict = CreateParamsDictFromEntity(pEntity)
 
             DA.DBNonQuery(DBName, strSQL, dict)

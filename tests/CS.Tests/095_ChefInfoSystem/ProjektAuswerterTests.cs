@@ -93,6 +93,24 @@ namespace CS.Tests.ChefInfoSystemTests
         }
 
         [Fact]
+        public void Updating_one_booking_leaves_the_other_bookings_of_its_project()
+        {
+            Execute("INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, Betrag, MWST, Buchungsart) VALUES (1, 'P1001', 1190, 19, 'Zahlung')");
+            Execute("INSERT INTO OP_BuchungenKunden (BuchungsNr, ProjektNr, Betrag, MWST, Buchungsart) VALUES (2, 'P1001', 2380, 19, 'Rechnung')");
+            var repo = new ChefInfo::Classes.DataClasses.OP_BuchungenKundenRepository(Application.DataAccess);
+            string fehler = null;
+            var buchung = repo.GetByPrjNrList(new List<string> { "P1001" }, ref fehler).Find(b => b.BuchungsNr == 1);
+            buchung.Betrag = 595;
+
+            repo.Update(buchung, ref fehler);
+
+            Assert.Equal("", fehler);
+            var liste = repo.GetByPrjNrList(new List<string> { "P1001" }, ref fehler);
+            Assert.Equal(595, liste.Find(b => b.BuchungsNr == 1).Betrag);
+            Assert.Equal(2380, liste.Find(b => b.BuchungsNr == 2).Betrag);
+        }
+
+        [Fact]
         public void BWA_keeps_twelve_months_with_the_hours_and_mean_rate_of_the_current_one()
         {
             string monat = System.DateTime.Today.ToString("yyyy-MM-01");
