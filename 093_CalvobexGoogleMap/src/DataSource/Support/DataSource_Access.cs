@@ -140,11 +140,13 @@ namespace Calvobex.GoogleMap.DataSource.Support
                         }
                         var AReturnStatus_Return = DataSource_Encode_and_Decode.decode_the_return_information(PostResult);
                         // The decoded status is taken only if the reply names the same request
-                        // type as the one asked for. A null reply or a mismatch leaves the status
-                        // as unknown reasons.
+                        // type as the one asked for, and ends the attempts. A null reply or a
+                        // mismatch leaves the status as unknown reasons.
                         if (!(AReturnStatus_Return == null) && (AReturnStatus_Return.requestType == requestType.requestType))
                         {
                             AReturnStatus.returnStatusEnum = AReturnStatus_Return.returnStatusEnum;
+                            AReturnStatus.success = AReturnStatus_Return.success;
+                            return AReturnStatus;
                         }
                     }
                     catch (Exception ex)
