@@ -138,7 +138,7 @@ namespace Calvobex.GoogleMap.FeatureLayers
             for (int index = 0; index < this.Collection.Count; index++)
             {
                 // The clickable flag is passed to each polyline through the collection's
-                // highlight-mode update.
+                // clickable update.
                 await this.Collection.DoSetClickableAsync(index, clickable);
             }
         }
