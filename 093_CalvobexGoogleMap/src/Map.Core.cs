@@ -32,10 +32,10 @@ namespace Calvobex.GoogleMap
         #region Global Event for Async/Await
 
         /// <summary>
-        /// Static so that every map instance shares one completion channel; each async wrapper
+        /// One per map, and a reply reaches only the handler waiting for its request; each async wrapper
         /// subscribes a one-shot handler here and removes it once its task is completed.
         /// </summary>
-        private static event EventHandler<OnGmapLoadedEventArgs> OnGmapLoaded;
+        private event EventHandler<OnGmapLoadedEventArgs> OnGmapLoaded;
 
         private static event EventHandler<OnGmapLoadFailedEventArgs> OnGmapLoadFailed;
 
