@@ -46,6 +46,16 @@ namespace Calvobex.GoogleMap
 
         private MapWebView _webView => _webViewHost ?? (_webViewHost = new MapWebView(_webView2));
 
+        /// <summary>The request path each waiting handler of OnGmapLoaded was sent with (GmapGlobal.GmapLoaded).</summary>
+        private readonly Dictionary<Delegate, string> _requestPaths = new Dictionary<Delegate, string>();
+
+        /// <summary>Ties the handler just subscribed to OnGmapLoaded to the path of its request.</summary>
+        internal void AddRequestPath(string path)
+        {
+            var handlers = OnGmapLoaded.GetInvocationList();
+            lock (_requestPaths) _requestPaths[handlers[handlers.Length - 1]] = path;
+        }
+
         internal static async Task<bool> EvaluateJavaScriptAsync(string script)
         {
             var map = Current;
@@ -138,7 +148,15 @@ namespace Calvobex.GoogleMap
             switch (type as string)
             {
                 case "reply":
-                    OnGmapLoaded?.Invoke(this, new OnGmapLoadedEventArgs(json));
+                    // The reply names its request's path: only the first handler waiting for that path gets it.
+                    message.TryGetValue("path", out var path);
+                    Delegate handler;
+                    lock (_requestPaths)
+                    {
+                        handler = Array.Find(OnGmapLoaded?.GetInvocationList() ?? new Delegate[0], h => _requestPaths.TryGetValue(h, out var p) && p == path as string);
+                        if (handler != null) _requestPaths.Remove(handler);
+                    }
+                    (handler as EventHandler<OnGmapLoadedEventArgs>)?.Invoke(this, new OnGmapLoadedEventArgs(json));
                     return;
                 case "MapInitialized":
                     IsMapInitialized = true;
