@@ -65,6 +65,7 @@ namespace Calvobex.GoogleMap
 
         internal void GmapLoaded(Map map, WebView2 webView, FeatureFlags flags, string path)
         {
+            map.AddRequestPath(path);
             var serializer = new JavaScriptSerializer();
             _ = webView.Dispatcher.Invoke(() => webView.ExecuteScriptAsync(
                 "cgm.request(" + serializer.Serialize(path) + "," + (flags == FeatureFlags.EnableInvokingScript ? "true" : "false") + ");"));
