@@ -116,7 +116,7 @@ namespace Calvobex.GoogleMap.DataLayers
 
                     if( result )
                     {
-                        bool isEqual = true;
+                        bool isEqual = false;
                     
                         if( this.Geometry != null )
                         {
