@@ -5,7 +5,7 @@ namespace Calvobex.GoogleMap.DataLayers.Geometries
   public class MultiPoint : Geometry
   {
     public List<Point> Points { get; private set; }
-    public MultiPoint(List<Point> points) : base(GeometryTypeOption.Point)
+    public MultiPoint(List<Point> points) : base(GeometryTypeOption.MultiPoint)
     {
       this.Points = points ?? new List<Point>();
     }
