@@ -116,7 +116,7 @@ Namespace PlanData
                     '   ohne
                     '   ----
                     If strProjektNr = "99999999" Then
-                        Dim stdPrjIndex = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = CInt(row.Item("StdPrjIndex")))
+                        Dim stdPrjIndex = AppSettings.ProjektListStandard.Find(Function(fc) fc.StdPrjIndex = Common.VB.Classes.DataAccess.CInt(row.Item("StdPrjIndex")))
                         Projekt = If(IsNothing(stdPrjIndex), "", stdPrjIndex.Bezeichnung)
 
                     Else

@@ -388,5 +388,17 @@ namespace CS.Tests.WinPlanerTests
             Assert.Equal("", projekt.Element("RessourcenMo").Value);
             System.IO.File.Delete(datei);
         }
+
+        [Fact]
+        public void The_weekly_crew_report_keeps_an_absence_without_a_standard_project()
+        {
+            var err = "";
+            Planer.ProjektListStandard = ProjektData.GetDataProjektAuswahlStandard(ref err);
+            // Huber stands on the standard projects on Wednesday 11.03.2026 without a standard project chosen
+            Execute("INSERT INTO Plan_Projektdaten (GUID, PrjNr, Datum, Nummer, Typ, Reparatur) VALUES ('G-1', '99999999', '11.03.2026', '104', '0', 0)");
+            var daten = false;
+            var zeile = Assert.Single(ProjektData.GetDataReportKolonnenübersichtWoche(new DateTime(2026, 3, 9), ref daten));
+            Assert.Equal("99999999", Assert.Single(zeile.MittwochProjekte).PrjNr);
+        }
     }
 }
