@@ -193,9 +193,10 @@ Partial Public Class ProjektData
 				"FROM Plan_Projektdaten LEFT OUTER JOIN Plan_BZP_Projekte ON Plan_Projektdaten.PrjNr = Plan_BZP_Projekte.PrjNr " &
 				"LEFT OUTER JOIN Plan_BZP_Bauphasen ON Plan_Projektdaten.BZPGUID = Plan_BZP_Bauphasen.BZPGUID "
 
+		strSQL &= " WHERE (Plan_Projektdaten.Datum >= @DatumVon AND Plan_Projektdaten.Datum <= @DatumBis)"
 		' ggf. auf gewünschtes Projekt einschränken
 		If Not IsNothing(pstrPrjNr) Then
-			strSQL &= " WHERE (Plan_Projektdaten.PrjNr = @PrjNr)"
+			strSQL &= " AND (Plan_Projektdaten.PrjNr = @PrjNr)"
 		End If
 
 		' sortieren
@@ -209,6 +210,8 @@ Partial Public Class ProjektData
 		Try
 			objConnection = New SqlClient.SqlConnection(AppSettings.ConnectionString_SQLClient)
 			objCommand = New SqlClient.SqlCommand(strSQL, objConnection)
+			objCommand.Parameters.AddWithValue("@DatumVon", pdatStart)
+			objCommand.Parameters.AddWithValue("@DatumBis", pdatEnd)
 			If Not IsNothing(pstrPrjNr) Then
 				objCommand.Parameters.AddWithValue("@PrjNr", pstrPrjNr)
 			End If

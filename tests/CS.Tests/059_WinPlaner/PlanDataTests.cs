@@ -400,5 +400,14 @@ namespace CS.Tests.WinPlanerTests
             var zeile = Assert.Single(ProjektData.GetDataReportKolonnenübersichtWoche(new DateTime(2026, 3, 9), ref daten));
             Assert.Equal("99999999", Assert.Single(zeile.MittwochProjekte).PrjNr);
         }
+
+        [Fact]
+        public void The_project_overview_shows_the_booked_days_of_its_period_only()
+        {
+            Execute("INSERT INTO Plan_Projektdaten (GUID, PrjNr, Datum, Nummer, Typ, Reparatur) VALUES ('G-1', '1001', '10.03.2026', '104', '0', 0)");
+            Execute("INSERT INTO Plan_Projektdaten (GUID, PrjNr, Datum, Nummer, Typ, Reparatur) VALUES ('G-2', '1001', '10.03.2025', '104', '0', 0)");
+            var tage = ProjektData.GetDataProjektÜbersicht(new DateTime(2026, 3, 9), new DateTime(2026, 6, 1));
+            Assert.Equal(Tag, Assert.Single(tage).DatumVon);
+        }
     }
 }
