@@ -415,7 +415,7 @@ Partial Public Class ProjektData
                 lstData.Add(
                     New DataObjectAuswertungAbwesenheitJahresübersicht() With
                     {
-                           .Datum = CDate(row("Datum")), .StdPrjIndex = CInt(row("StdPrjIndex"))
+                           .Datum = CDate(row("Datum")), .StdPrjIndex = DataAccess.CInt(row("StdPrjIndex"))
                         })
             Next
 

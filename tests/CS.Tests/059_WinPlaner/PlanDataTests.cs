@@ -409,5 +409,14 @@ namespace CS.Tests.WinPlanerTests
             var tage = ProjektData.GetDataProjektÜbersicht(new DateTime(2026, 3, 9), new DateTime(2026, 6, 1));
             Assert.Equal(Tag, Assert.Single(tage).DatumVon);
         }
+
+        [Fact]
+        public void The_yearly_absence_overview_of_all_standard_projects_keeps_a_day_without_a_standard_project()
+        {
+            Execute("INSERT INTO Plan_Projektdaten (GUID, PrjNr, Datum, Nummer, Typ, Reparatur) VALUES ('G-1', '99999999', '11.03.2026', '104', '0', 0)");
+            var err = "";
+            var tag = Assert.Single(ProjektData.GetDataAuswertungFehlzeitenJahresübersicht("104", 0, 2026, ref err));
+            Assert.Equal(new DateTime(2026, 3, 11), tag.Datum);
+        }
     }
 }
