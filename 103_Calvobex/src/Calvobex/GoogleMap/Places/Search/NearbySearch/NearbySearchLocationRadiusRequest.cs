@@ -17,12 +17,16 @@ namespace Calvobex.GoogleMap.Places.Search.NearbySearch
         }
 
         /// <summary>
-        /// Sets the radius, in meters, within which results are searched. 
+        /// Gets or sets the radius, in meters, within which results are searched. 
         /// The value may not exceed 50_000 meters (31 miles). 
         /// Negative values are set to 0.
         /// </summary>
         public int Radius
         {
+            get
+            {
+                return _Radius;
+            }
             set
             {
                 if (value < 0)
