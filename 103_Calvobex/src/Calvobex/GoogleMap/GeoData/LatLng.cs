@@ -39,6 +39,11 @@ namespace Calvobex.GoogleMap.GeoData
             return other != null && Lat == other.Lat && Lng == other.Lng;
         }
 
+        public override int GetHashCode()
+        {
+            return Lat.GetHashCode() ^ Lng.GetHashCode();
+        }
+
         public override string ToString()
         {
             System.Text.StringBuilder sb = new System.Text.StringBuilder();
