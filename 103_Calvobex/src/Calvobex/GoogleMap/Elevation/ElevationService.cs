@@ -74,7 +74,9 @@ namespace Calvobex.GoogleMap.Elevation
 
         public override int GetHashCode()
         {
-            int hashCode = LocationCollection.GetHashCode();
+            int hashCode = 0;
+            foreach (var location in LocationCollection)
+                hashCode ^= location.GetHashCode();
 
             return hashCode;
         }
