@@ -248,7 +248,7 @@ namespace Calvobex.GoogleMap.Directions.Request
                 return;
             }
             System.TimeSpan timeSpan = DrivingChoice.DepartureTime - System.DateTime.Now;
-            bool num = timeSpan.TotalSeconds < 0.0;
+            bool num = timeSpan.TotalMinutes < -1.0;
             if (!num)
             {
                 return;
