@@ -189,8 +189,8 @@ namespace Calvobex.GoogleMap.DisplaySettings.GUI
       this.tableLayoutPanel.Controls.Add(this.additionalColorLabel, 0, 3);
       this.tableLayoutPanel.Controls.Add(this.pinStyleComboBox, 1, 0);
       this.tableLayoutPanel.Controls.Add(this.starTypeLabel, 0, 0);
-      this.tableLayoutPanel.Controls.Add(this.coreColorLabel, 0, 2);
-      this.tableLayoutPanel.Controls.Add(this.fillColorLabel, 0, 1);
+      this.tableLayoutPanel.Controls.Add(this.coreColorLabel, 0, 1);
+      this.tableLayoutPanel.Controls.Add(this.fillColorLabel, 0, 2);
       this.tableLayoutPanel.Controls.Add(this.charColorPicker, 1, 1);
       this.tableLayoutPanel.Controls.Add(this.fillColorPicker, 1, 2);
       this.tableLayoutPanel.Controls.Add(this.starFillColorPicker, 1, 3);
