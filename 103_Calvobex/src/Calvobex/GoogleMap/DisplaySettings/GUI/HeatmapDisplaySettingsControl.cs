@@ -95,8 +95,8 @@ namespace Calvobex.GoogleMap.DisplaySettings.GUI
             _displaySettings.Gradient.Clear();
             for (var i = 0; i < ColorItemListBox.GetItemCount(); ++i) _displaySettings.Gradient.Add(ColorItemListBox.GetItem(i));
 
-            _displaySettings.Radius = opacity;
-            _displaySettings.Opacity = maxRadius;
+            _displaySettings.Radius = maxRadius;
+            _displaySettings.Opacity = opacity;
         }
 
         protected override void Dispose(bool disposing)
