@@ -78,6 +78,8 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 
             ApplyOutstanding_RegisterControlChanges();
 
+            this.m_ClusterContentControl.ContentChanged += ClusterContent_ContentChanged;
+
             this.m_MarkerContentControl.ContentChanged += MarkerContent_ContentChanged;
 
             this.m_ApplyButton.Click += ApplyButton_Click;
@@ -168,6 +170,27 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
             m_Updating_Ui = false;
         }
 
+
+        private void ClusterContent_ContentChanged(object sender,
+                                                   ContentChangedEventArgs e)
+        {
+            int height_difference;
+            bool is_added;
+
+            height_difference = this.m_ClusterTabControl.Height;
+
+            is_added = e.Added;
+            this.m_ClusterTabControl.Visible = e.Added;
+
+            if (is_added == false)
+            {
+                this.Height -= height_difference;
+
+                return;
+            }
+
+            this.Height += height_difference;
+        }
 
         private void MarkerContent_ContentChanged(object sender,
                                                   ContentChangedEventArgs e)
