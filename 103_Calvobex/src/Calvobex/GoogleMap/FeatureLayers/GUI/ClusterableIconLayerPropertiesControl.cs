@@ -74,6 +74,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 
         public ClusterableIconLayerPropertiesControl()
         {
+            this.InitializeComponent();
             this.isLoading = false;
             this.draggableCheckBox.CheckedChanged += new EventHandler(this.OnLayerPropertyChanged);
             this.zIndexTextBox.TextChanged += new EventHandler(this.OnLayerPropertyChanged);
@@ -82,6 +83,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
             this.clusterInspectableCheckBox.CheckedChanged += new EventHandler(this.OnLayerPropertyChanged);
             this.additionalContentControl.ContentChanged += new EventHandler<ContentChangedEventArgs>(this.ApplyChanges);
             this.contentControl.ContentChanged += new EventHandler<ContentChangedEventArgs>(this.OnLayerPropertyChanged);
+            this.contentControl.ContentChanged += new EventHandler<ContentChangedEventArgs>(this.OnClusterContentChanged);
             this.showDescriptionCheckBox.CheckedChanged += new EventHandler(this.OnLayerPropertyChanged);
             this.clusterHighlightDisplaySettingsControl.DisplaySettingsChanged += new EventHandler(this.OnLayerPropertyChanged);
             this.highlightDisplaySettingsControl.DisplaySettingsChanged += new EventHandler(this.OnLayerPropertyChanged);
@@ -121,6 +123,19 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
             this.draggableCheckBox.Checked = this.layer.Draggable;
             this.zIndexTextBox.Text = this.layer.ZIndex.ToString();
             this.isLoading = false;
+        }
+
+        private void OnClusterContentChanged(object sender, ContentChangedEventArgs e)
+        {
+            this.clusterTabControl.Visible = e.Added;
+            if (e.Added)
+            {
+                this.Height += this.clusterTabControl.Height;
+            }
+            else
+            {
+                this.Height -= this.clusterTabControl.Height;
+            }
         }
 
         private void OnLayerPropertyChanged(object sender, EventArgs e)
