@@ -227,6 +227,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
         public DotPinLayer Layer
         {
             get { return layer; }
+            set { layer = value; this.LoadLayerIntoUi(); }
         }
 
         /// <summary>
