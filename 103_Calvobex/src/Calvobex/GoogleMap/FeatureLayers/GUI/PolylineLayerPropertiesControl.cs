@@ -123,6 +123,9 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 			{
 				bt_Apply.Text = UPDATE_BUTTON_NOT_ENABLED_MEMO;
 
+				dsc_ActualSettings.SaveDisplaySettingsFromUi();
+				dsc_DisplaySettings.SaveDisplaySettingsFromUi();
+
 				Layer.HighlightDisplaySettings = dsc_DisplaySettings.DisplaySettings;
 				
 				Layer.Draggable = cb_Draggable.Checked;
@@ -136,10 +139,6 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 				
 				Layer.Visible = cb_Visible.Checked;
 				Layer.Editable = cb_Editable.Checked;
-
-				//Finally
-				dsc_ActualSettings.SaveDisplaySettingsFromUi();
-				dsc_DisplaySettings.SaveDisplaySettingsFromUi();
 
 				//RaiseEvent
 				EventHandler boll_ForEvent = this.LayerPropertiesChanged;
@@ -302,7 +301,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 			lb_2Caption.Name = "lb_2Caption";
 			lb_2Caption.Size = new Size( 173, 38 );
 			lb_2Caption.TabIndex = 15;
-			lb_2Caption.Text = "Draggable:";
+			lb_2Caption.Text = "Inspectable";
 			lb_2Caption.TextAlign = ContentAlignment.MiddleRight;
 			// 
 			// cb_Inspectable
@@ -327,7 +326,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 			lb_10Caption.Name = "lb_10Caption";
 			lb_10Caption.Size = new Size( 173, 38 );
 			lb_10Caption.TabIndex = 25;
-			lb_10Caption.Text = "Inspectable";
+			lb_10Caption.Text = "Clickable";
 			lb_10Caption.TextAlign = ContentAlignment.MiddleRight;
 			// 
 			// cb_Clickable
@@ -351,7 +350,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 			lb_6Caption.Name = "lb_6Caption";
 			lb_6Caption.Size = new Size( 173, 38 );
 			lb_6Caption.TabIndex = 21;
-			lb_6Caption.Text = "Clickable";
+			lb_6Caption.Text = "Double-clickable";
 			lb_6Caption.TextAlign = ContentAlignment.MiddleRight;
 			// 
 			// cb_DoubleClickable
@@ -389,7 +388,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 			tabPage1.Padding = new Padding( 0, 4, 0, 4 );
 			tabPage1.Size = new Size( 391, 5 );
 			tabPage1.TabIndex = 0;
-			tabPage1.Text = "Highlight display";
+			tabPage1.Text = "Actual display";
 			// 
 			// dsc_ActualSettings
 			// 
@@ -414,7 +413,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.GUI
 			tabPage2.Padding = new Padding( 0, 4, 0, 4 );
 			tabPage2.Size = new Size( 391, 5 );
 			tabPage2.TabIndex = 1;
-			tabPage2.Text = "Actual display";
+			tabPage2.Text = "Highlight display";
 			// 
 			// dsc_PointDisplaySettings
 			// 
