@@ -262,7 +262,7 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
 			:
 			base(
 				owner,
-				FeatureLayerTypeOption.BubblePin,
+				FeatureLayerTypeOption.ClusterableDotPinLayer,
 				name,
 				tag)
 		{
