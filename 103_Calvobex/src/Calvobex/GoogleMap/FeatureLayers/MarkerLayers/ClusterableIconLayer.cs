@@ -114,10 +114,10 @@ namespace Calvobex.GoogleMap.FeatureLayers.MarkerLayers
             get { return _isVisible; }
             set
             {
+                _isVisible = value;
+
                 if (this.Collection.Count == 0)
                     return;
-
-                _isVisible = value;
 
                 this.Collection.SetVisible(value);
             }
