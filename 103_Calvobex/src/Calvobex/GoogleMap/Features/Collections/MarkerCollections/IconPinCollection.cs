@@ -178,14 +178,13 @@ namespace Calvobex.GoogleMap.Features.Collections.MarkerCollections
         /// <param name="zIndex">ZIndex。</param>
         public void SetZIndex(int index, int zIndex)
         {
-            this.Layer.Source.NotifyChanged();
-
             // A negative zIndex leaves the pin's stacking order unchanged; only zero or above
             // reaches the pin.
             if (zIndex >= 0)
             {
                 IconPinExtensions.SetPinZIndex(this, index, zIndex);
             }
+            this.Layer.Source.NotifyChanged();
         }
 
         /// <summary>
