@@ -90,9 +90,9 @@ namespace Calvobex.GoogleMap.Features.Collections
 
 		public void SetDisplayMode(int polygonIndex, DisplayModeOption displayMode)
 		{
+			this.Polygons[polygonIndex].DisplayMode = displayMode;
 			PolygonExtensions.UpdatePolygonStyle(this, polygonIndex);
 			((FeatureLayer)this.Layer).Source.RegisterUpdate();
-			this.Polygons[polygonIndex].DisplayMode = displayMode;
 		}
 
 		public void SetPaths(int polygonIndex, List<Path> paths)
