@@ -62,7 +62,7 @@ internal class ClusterColorEntry
         for (var index = 0; index < 5; index++)
         {
             innerRadius += borderRadius;
-            borderColorAlpha = (byte)(borderColorAlpha - 30);
+            borderColorAlpha = (byte)System.Math.Max(0, borderColorAlpha - 30);
 
             using (var brush = new SolidBrush(CalvobexColor.ConvertToDrawingColor(CalvobexColor.From(borderColorAlpha, Color))))
             using (var pen = new Pen(brush, (float)borderWidth))
