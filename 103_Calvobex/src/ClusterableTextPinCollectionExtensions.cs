@@ -69,7 +69,7 @@ internal static class ClusterableTextPinCollectionExtensions
     /// </summary>
     internal static void SetPinInspectable(this ClusterableTextPinCollection collection, int index, bool inspectable)
     {
-        ((FeatureLayer)collection.Layer).Source.ExecuteStringAsync("setTextPinDraggable", new object[] { collection.Layer.Id, index, inspectable });
+        ((FeatureLayer)collection.Layer).Source.ExecuteStringAsync("setTextPinInspectable", new object[] { collection.Layer.Id, index, inspectable });
         collection.Pins[index].Inspectable = inspectable;
     }
 
