@@ -101,7 +101,7 @@ internal static TransitFare ParseTransitFare(int level, string text)
         if (text.Equals(StringLookup.hyy("", 59863)))
             return null;
 
-        var parts = SegmentHelper.SplitBySegment(level + 1, text);
+        var parts = SegmentHelper.SplitBySegment(level, text);
         if (parts.Length != ItemCount)
             return null;
         var result = new TransitFare
