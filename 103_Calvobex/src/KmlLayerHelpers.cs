@@ -55,8 +55,7 @@ internal static class KmlLayerHelpers
             "const kmlLayer = window.kmlLayers.kml[{0}].layer;if(kmlLayer){{return JSON.stringify(kmlLayer.getMetadata());}}return '';",
             new object[] { JsonConvert.ToString(current.LayerId) }
             );
-        text = text.Replace("\\", "");
-        text = text.Substring(1, text.Length - 2);
+        text = JsonConvert.DeserializeObject<string>(text);
         metadata = JsonHelper.DeserializeJson<KmlLayerMetadata>(text);
 
         return metadata;
