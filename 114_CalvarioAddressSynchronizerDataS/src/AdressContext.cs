@@ -49,7 +49,7 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
                 var address = this.Adressen
                                       .FromSqlRaw($"Select RecordNr, KundenNr, AdressAnrede, BriefAnsprech, Name1, Name2, Name3, Name4, Straße, Postfach, NKZ, PLZ1, Ort, PLZ2,  Telefon1,Telefon2,  Telefax, Branche, Notizen, AnzahlBaustellen ,AngelegtWann, GeändertWann, AngelegtWer,GeändertWer,EigenKundenNr,DatanormKZ, eMail ,Homepage,SAPKundenNr,  UStID,Stadtteil,Mobil1, Mobil2, NotizenRTF,BildArchivDMSGUID, LeitwegID  from {TablePrefix}Adressen")
                                       .ToList()
-                                      .Where(adr => isFirstRun || (!String.IsNullOrEmpty(adr.GeändertWann) && DateTime.ParseExact(adr.GeändertWann, "dd.MM.yyyy", null) >= lastTimeStamp))
+                                      .Where(adr => isFirstRun || (!String.IsNullOrEmpty(adr.GeändertWann) && DateTime.ParseExact(adr.GeändertWann, "dd.MM.yyyy", null) >= lastTimeStamp.Date))
                                       .Select(adr => CreateContactFromAdrAndAsp(adr, null, Category));
 
                 // Contact persons without phone, fax, car phone, email or name are skipped in SQL.
@@ -66,7 +66,7 @@ namespace Calvario.AddressSynchronizer.DataSource.MsSqlDb
                             adr => adr.KundenNr,
                             (asp, adr) => new { adr, asp })
                         .ToList()
-                        .Where(an => isFirstRun || (!String.IsNullOrEmpty(an.adr.GeändertWann) && DateTime.ParseExact(an.adr.GeändertWann, "dd.MM.yyyy", null) >= lastTimeStamp))
+                        .Where(an => isFirstRun || (!String.IsNullOrEmpty(an.adr.GeändertWann) && DateTime.ParseExact(an.adr.GeändertWann, "dd.MM.yyyy", null) >= lastTimeStamp.Date))
                         .Select(an => CreateContactFromAdrAndAsp(an.adr, an.asp, Category));
                 // address and query are deferred: ToList runs the address query here, and the
                 // Count calls below run both queries again.

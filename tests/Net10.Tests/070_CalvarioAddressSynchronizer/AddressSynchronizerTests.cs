@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using Calvario.AddressSynchronizer.DataSource.MsSqlDb;
 using CS.Tests.Shared;
 using Microsoft.Data.SqlClient;
 using Xunit;
@@ -68,6 +69,17 @@ namespace Net10.Tests.Part070
             Assert.Equal(files, ContactFiles());
             var changed = files.Select((f, i) => (text: File.ReadAllText(f), before: texts[i])).Where(x => x.text != x.before).ToList();
             Assert.Contains("BusinessTelephoneNumber: +49 (511) 999", Assert.Single(changed).text);
+        }
+
+        [Fact]
+        public void ChangeLaterTheSameDay_IsReadWithTheReturnedStamp()
+        {
+            var cs = _sql.ConnectionString("Velvelor001") + ";Encrypt=false";
+            var (_, stamp) = new AdressContext(cs, "SKunde_").GetModifiedSince(DateTime.MinValue, "Velvelor");
+            Sql($"UPDATE SKunde_Adressen SET Telefon1 = '0511 999', GeändertWann = '{DateTime.Today:dd.MM.yyyy}' WHERE KundenNr = '10001'");
+
+            var (contacts, _) = new AdressContext(cs, "SKunde_").GetModifiedSince(stamp, "Velvelor");
+            Assert.Contains(contacts, c => c.businessTelephoneNumber == "+49 (511) 999");
         }
 
         [Fact]
