@@ -60,5 +60,16 @@ namespace CS.Tests.CalvobexGoogleMap
             Assert.NotEqual(path, PointIconDrawingUtility.GetIconPath(new BallPinDisplaySettings { FillColor = CalvobexColor.Red }, _root, "P1"));
             Assert.NotEqual(path, PointIconDrawingUtility.GetIconPath(new BallPinDisplaySettings { FillColor = CalvobexColor.Orange, Size = EMarkerSize.S36, TextPosition = EMarkerTextPosition.CM }, _root, "P1"));
         }
+
+        [Fact]
+        public void IconImage_OtherTextColour_IsDrawnAgain()
+        {
+            Directory.CreateDirectory(_root);
+            var icon = Path.Combine(_root, "icon.png");
+            using (var bitmap = new Bitmap(24, 24)) bitmap.Save(icon);
+            var blue = PointIconDrawingUtility.GetIconPath(new IconDisplaySettings { IconImagePath = icon }, _root, "A");
+            var red = PointIconDrawingUtility.GetIconPath(new IconDisplaySettings { IconImagePath = icon, TextColor = CalvobexColor.Red }, _root, "A");
+            Assert.NotEqual(blue, red);
+        }
     }
 }

@@ -34,7 +34,7 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
         }
 
         /// <summary>
-        /// Equality uses the path and the font settings only; text colour and fill colour are not
+        /// Equality uses the path, the font settings and the text colour; fill colour is not
         /// compared.
         /// </summary>
         public override bool Equals(object obj)
@@ -44,7 +44,8 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
                 : IconImagePath == ds.IconImagePath 
                     && TextFontSize == ds.TextFontSize 
                     && TextFontStyle == ds.TextFontStyle 
-                    && TextFontFamily == ds.TextFontFamily;
+                    && TextFontFamily == ds.TextFontFamily
+                    && TextColor == ds.TextColor;
         }
 
         public override int GetHashCode()
@@ -54,7 +55,8 @@ namespace Calvobex.GoogleMap.DisplaySettings.Markers
             return (IconImagePath ?? "").GetHashCode()
                 ^ TextFontSize.GetHashCode()
                 ^ TextFontStyle.GetHashCode()
-                ^ TextFontFamily.GetHashCode();
+                ^ TextFontFamily.GetHashCode()
+                ^ TextColor.GetHashCode();
         }
 
         public override string ToString()
