@@ -35,7 +35,7 @@ static class SegmentHelper
 
         for (int intCounter = 0; intCounter < 100; intCounter++)
         {
-            Segments.Add(BoolToText(intCounter));
+            Segments.Add(SegmentOpen + BoolToText(intCounter) + SegmentClose);
         }
     }
 
