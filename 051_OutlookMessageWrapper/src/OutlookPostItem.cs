@@ -381,8 +381,9 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
-            if (!disposing) { base.Dispose(disposing); return; }
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone;
+            // after a first Dispose, Item is null and there is nothing left to detach or release.
+            if (!disposing || Item == null) { base.Dispose(disposing); return; }
             UnRegisterEvents();
             base.Dispose(disposing);
             // Releases this wrapper's reference to the post. Objects already handed out through
@@ -390,8 +391,7 @@ namespace OutlookMessageWrapper
             // released here.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(Item);
             // Clearing Item makes any later member call fail with a NullReferenceException instead
-            // of reaching a released COM object. This method expects a single call, because a
-            // second pass would hand null to ReleaseComObject, which throws ArgumentNullException.
+            // of reaching a released COM object.
             Item = null;
         }
     }
