@@ -430,15 +430,16 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
-            if (!disposing) { base.Dispose(disposing); return; }
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone;
+            // after a first Dispose, Item is null and there is nothing left to detach or release.
+            if (!disposing || Item == null) { base.Dispose(disposing); return; }
             this.UnRegisterEvents();
 
             base.Dispose(disposing);
 
             // ReleaseComObject decrements the runtime callable wrapper's count. Any other holder
             // of the same RCW, for example code that read the Item property, will find it unusable
-            // afterward. A second Dispose would pass null here and throw.
+            // afterward.
             Marshal.ReleaseComObject(this.Item);
             this.Item = null;
         }
