@@ -851,8 +851,9 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
-            if (!disposing) { base.Dispose(disposing); return; }
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone;
+            // after a first Dispose, Item is null and there is nothing left to detach or release.
+            if (!disposing || Item == null) { base.Dispose(disposing); return; }
             this.UnRegisterEvents();
             base.Dispose(disposing);
             // ReleaseComObject lowers the runtime wrapper's reference count. Once it reaches zero,
