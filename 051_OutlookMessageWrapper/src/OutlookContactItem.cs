@@ -2452,8 +2452,9 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
-            if (!disposing) { base.Dispose(disposing); return; }
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone;
+            // after a first Dispose, Item is null and there is nothing left to detach or release.
+            if (!disposing || Item == null) { base.Dispose(disposing); return; }
             // This runs while Item still refers to the live contact, so the handlers can be
             // detached from the same object they were attached to.
             UnRegisterEvents();
