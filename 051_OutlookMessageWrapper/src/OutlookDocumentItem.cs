@@ -568,15 +568,14 @@ namespace OutlookMessageWrapper
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone.
-            if (!disposing) { base.Dispose(disposing); return; }
+            // On the finalizer thread (disposing false) the item and its events are managed objects that may be gone;
+            // after a first Dispose, Item is null and there is nothing left to detach or release.
+            if (!disposing || Item == null) { base.Dispose(disposing); return; }
             this.UnRegisterEvents();
             base.Dispose(disposing);
             // Releases this wrapper's reference to the runtime callable wrapper for the document
             // item. After this line, any property or method call on this instance throws, because
-            // Item is set to null just below. Dispose runs these steps again each time it is
-            // called, and with Item already null that call to ReleaseComObject does not succeed,
-            // so it should be called only once.
+            // Item is set to null just below.
             Marshal.ReleaseComObject(Item);
             Item = null;
         }
