@@ -162,6 +162,8 @@ Public Class frmImExport
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
+            Finally
+                SqlExport.Close()
             End Try
 
         Next
@@ -231,6 +233,8 @@ Public Class frmImExport
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
+            Finally
+                SQLImport.Close()
             End Try
 
         Next

@@ -119,6 +119,19 @@ Public Class ImExportTests
     End Sub
 
     <Fact>
+    Public Sub Export_IntoAMissingFolder_ReportsEachCheckedTable()
+        Dim strFolder As String = Path.Combine(NewFolder(), "fehlt")
+
+        WithForm(Sub(frm)
+                     Connect(frm, Database.User)
+                     ChooseTables(frm, strFolder, "Projek_Nachtrag", "Projek_Druckparameter2")
+                     Ctl(Of Button)(frm, "btnExportieren").PerformClick()
+                 End Sub)
+
+        Assert.Equal(2, _Messages.Where(Function(m) m.Contains("fehlt")).Count())
+    End Sub
+
+    <Fact>
     Public Sub Import_WithoutTheTablesXmlFile_StopsAndLeavesTheTableAlone()
         Exec("DELETE FROM Projek_Nachtrag; INSERT INTO Projek_Nachtrag (PrjNr, NachtragNr) VALUES ('P1', 1)")
 
