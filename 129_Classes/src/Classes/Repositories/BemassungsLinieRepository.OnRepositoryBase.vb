@@ -80,13 +80,13 @@ Public Class BemassungsLinieRepository
                       ByRef pstrErrMsg As String)
         cmd.CommandType = CommandType.Text
         If pModel.RecordNr <= 0 Then
-            cmd.CommandText = "INSERT INTO"
+            cmd.CommandText = "INSERT INTO " & Me.DA.strAdrTable(Me.AdressArt) & " (Sys_FirmenNr, Timestamp, Kundennr, Baustellennr, LinieBez, Position, Laenge, LattiStart, LongiStart, LattiEnde, LongiEnde)"
+            cmd.CommandText &= " VALUES (@Sys_FirmenNr, CURRENT_TIMESTAMP, @Kundennr, @Baustellennr, @LinieBez, @Position, @Laenge, @LattiStart, @LongiStart, @LattiEnde, @LongiEnde)"
         Else
-            cmd.CommandText = "Update"
+            cmd.CommandText = "Update " & Me.DA.strAdrTable(Me.AdressArt) & " SET"
+            cmd.CommandText &= " Timestamp=CURRENT_TIMESTAMP, Kundennr=@Kundennr, Baustellennr=@Baustellennr, LinieBez=@LinieBez, Position=@Position, Laenge=@Laenge,"
+            cmd.CommandText &= " LattiStart=@LattiStart, LongiStart=@LongiStart, LattiEnde=@LattiEnde, LongiEnde=@LongiEnde"
         End If
-        cmd.CommandText &= Me.strFromAdr
-        cmd.CommandText &= " Timestamp=CURRENT_TIMESTAMP, Kundennr=@Kundennr, Baustellennr=@Baustellennr, LinieBez=@LinieBez, Position=@Position, Laenge=@Laenge,"
-        cmd.CommandText &= " LattiStart=@LattiStart, LongiStart=@LongiStart, LattiEnde=@LattiEnde, LongiEnde=@LongiEnde"
         ' The OleDbType of each parameter must fit its column: Char for Kundennr, Integer for
         ' numbers, Double for length and coordinates.
         cmd.Parameters.Add("@Kundennr", OleDb.OleDbType.Char).Value = pModel.Kundennr : setParamNull("@Kundennr", pModel.Kundennr)
