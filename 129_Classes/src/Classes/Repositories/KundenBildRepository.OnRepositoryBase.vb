@@ -85,12 +85,12 @@ Public Class KundenBildRepository
                       ByRef pstrErrMsg As String)
         cmd.CommandType = CommandType.Text
         If pModel.RecordNr <= 0 Then
-            cmd.CommandText = "INSERT INTO"
+            cmd.CommandText = "INSERT INTO " & Me.DA.strAdrTable(Me.AdressArt) & " (Sys_FirmenNr, Timestamp, Kundennr, Baustellennr, Dateiname, Datum)"
+            cmd.CommandText &= " VALUES (@Sys_FirmenNr, CURRENT_TIMESTAMP, @Kundennr, @Baustellennr, @Dateiname, @Datum)"
         Else
-            cmd.CommandText = "Update"
+            cmd.CommandText = "Update " & Me.DA.strAdrTable(Me.AdressArt) & " SET"
+            cmd.CommandText &= " Timestamp=CURRENT_TIMESTAMP, Kundennr=@Kundennr, Baustellennr=@Baustellennr, Dateiname=@Dateiname, Datum=@Datum"
         End If
-        cmd.CommandText &= Me.strFromAdr
-        cmd.CommandText &= " Timestamp=CURRENT_TIMESTAMP, Kundennr=@Kundennr, Baustellennr=@Baustellennr, Dateiname=@Dateiname, Datum=@Datum"
         cmd.Parameters.Add("@Kundennr", OleDb.OleDbType.Char).Value = pModel.Kundennr : setParamNull("@Kundennr", pModel.Kundennr)
         cmd.Parameters.Add("@Baustellennr", OleDb.OleDbType.Integer).Value = pModel.Baustellennr : setParamNull("@Baustellennr", pModel.Baustellennr)
         cmd.Parameters.Add("@Dateiname", OleDb.OleDbType.VarChar).Value = pModel.Dateiname : setParamNull("@Dateiname", pModel.Dateiname)
