@@ -263,7 +263,7 @@ Public Class clsVelvelor
 
             If Not Me.KDAdresse.KdNr = "" Then
                 'Update einer Adresse
-                WherestrichVelvelor = "WHERE " & Me.KDAdresse.KdNr
+                WherestrichVelvelor = "WHERE KundenNr = '" & Me.KDAdresse.KdNr.Replace("'", "''") & "'"
                 Select Case pstrKDArt
                     Case "K"
                         pAdresseTable = LeseDatenAusDB_AlleFelder(cdDataBase.eDB.Kunden, "Adressen", WherestrichVelvelor, Editierbar:=True)
