@@ -472,7 +472,7 @@ Public Class SQLDBInterface
                         For Each row2 As DataRow In dsView.Tables(0).Rows
                             Dim strSQL2 As String = DBCast.CStr(row2.Item("Text"))
                             If strSQL2.ToUpper.Contains("FROM") Then
-                                strSQL2 = strSQL2.Substring(strSQL2.IndexOf("FROM"))
+                                strSQL2 = strSQL2.Substring(strSQL2.ToUpper.IndexOf("FROM") + 4)
                                 strSQL2 = strSQL2.Replace("FROM", "").Trim
                                 lisViews.Add(New ViewInfo With {.Name = strTableName, .Database = strSQL2})
                                 Exit For

@@ -67,5 +67,16 @@ namespace CS.Tests.SQLDBInterfaceTests
             Assert.Equal("K10001", Scalar("SELECT KundenNr FROM Plan_BZP_Projekte WHERE PrjNr = '1001'"));
             Assert.False(SQLDBInterface.HasError);
         }
+
+        [Fact]
+        public void CheckDatabase_RefreshesAViewWrittenInLowerCase()
+        {
+            Scalar("DROP TABLE Plan_Kolonne");
+            Scalar("INSERT INTO Plan_Kolonne (KO_Index, Bezeichnung, Kurzbezeichnung, Farbe) VALUES (1, 'Kolonne Huber', 'KH', 'Rot')", "Velvelor002");
+            Scalar("create view Plan_Kolonne as select KO_Index, Bezeichnung, Kurzbezeichnung from Velvelor002.dbo.Plan_Kolonne");
+
+            Assert.False(CheckConnection(out _));
+            Assert.Equal("Rot", Scalar("SELECT Farbe FROM Plan_Kolonne"));
+        }
     }
 }
