@@ -135,9 +135,8 @@ Namespace Classes
                 strDateiText = strLine
             Catch ex As Exception
                 ' Any exception, for example from CDate or CDbl on a value they cannot convert, is
-                ' shown and the method returns an empty string. InDateiSchreiben then writes an
-                ' empty file.
-                CdMsgBox.ShowErr(ex, "", MessageBoxButton.OK)
+                ' passed on, so InDateiSchreiben shows it and leaves the file as it was.
+                Throw
             End Try
             Return strDateiText
         End Function

@@ -129,6 +129,20 @@ Namespace DATEV
         End Sub
 
         <Fact>
+        Public Sub Buchungsstapel_DateTheHeaderCannotRead_EarlierFileIsKept()
+            Dim strDatei = Path.Combine(Path.GetTempPath(), "datev-" & Guid.NewGuid().ToString("N") & ".csv")
+            File.WriteAllText(strDatei, "Oktober")
+            Try
+                ' the range written like WJ_Beginn: the bookings are read, the header's date cannot be
+                Run(strDatei, _Buchungsstapel.Select(Function(a) a.Replace("01.11.2026", "20261101").Replace("30.11.2026", "20261130")).Concat({"AdressArt=Kunde",
+                    "BeiSchlussRechnungNurRestbetrag=0", "BuchungstypUebergabe=0", "AusgabeBemerkung=0", "BeiZahlungTRKundenkontoStattErloese=0"}).ToArray())
+                Assert.Equal("Oktober", File.ReadAllText(strDatei))
+            Finally
+                File.Delete(strDatei)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub Buchungsstapel_Lieferanten_InvoiceOnTheExpenseAccount_PaymentOnTheBank()
             Dim z = Export(_Buchungsstapel.Concat({"AdressArt=Lieferant", "GegenkontoStattLieferantenNr=0"}).ToArray())
 
