@@ -64,12 +64,12 @@ Namespace Classes
 
         Protected Overrides Function DateiTextErzeugen() As String
             Dim strReturnValue As String = ""
-            ' On any exception the error is shown and an empty string is returned, never a partial
-            ' file.
+            ' Any exception is passed on to InDateiSchreiben, which shows it and writes no file,
+            ' never a partial one.
             Try
                 strReturnValue = Me.Header.ToString & vbNewLine & MyBase.DateiTextErzeugen()
             Catch ex As System.Exception
-                CdMsgBox.ShowErr(ex, "", System.Windows.MessageBoxButton.OK)
+                Throw
             End Try
             Return strReturnValue
         End Function
