@@ -1356,6 +1356,7 @@ Namespace Classes
                 .Sachkontennummernlaenge = CStr(Sachkontenlaenge)
                 .Datum_von = Format(CDate(Datum_von), "yyyyMMdd")
                 .Datum_bis = Format(CDate(Datum_bis), "yyyyMMdd")
+                .Bezeichnung = BezeichnungBuchungsstapel
                 .Festschreibung = "1"
                 .WKZ = WKZ
 

@@ -117,7 +117,7 @@ Namespace DATEV
                                                    "AusgabeBemerkung=0", "BeiZahlungTRKundenkontoStattErloese=0"}).ToArray())
 
             Assert.StartsWith("""EXTF"";700;21;""Buchungsstapel"";9;", z(0))
-            Assert.Contains(";1001;42;20260101;4;20261101;20261130;", z(0))
+            Assert.Contains(";1001;42;20260101;4;20261101;20261130;""November"";", z(0))
             ' no WKZ argument: the currency defaults to EUR
             Assert.Contains(";""EUR"";", z(0))
             ' invoice, payment and credit note of November; the invoice of December 2025 is outside the range
