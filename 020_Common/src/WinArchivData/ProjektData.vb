@@ -1703,15 +1703,15 @@ Public Class ProjektData
                 End If
 
                 dic.Add("Mitarbeiter", pTätigkeit.Mitarbeiter)
-                AppSettings.DataAccess.DBNonQuery("Tat", strSql, dic)
 
-                ' The new record number is read back as the highest RecordNr in the table and
-                ' written into pTätigkeit.
-                strSql = "select max(RecordNr) as RecordNrNew from " & AppSettings.DataAccess.GetTableName("Tat", "Tätigkeiten")
-                Dim dsDaten As DataSet = AppSettings.DataAccess.DBSelectDS("Tat", strSql, Nothing)
-                If dsDaten.Tables(0).Rows.Count > 0 Then
-                    Dim dr As DataRow = dsDaten.Tables(0).Rows(0)
-                    pTätigkeit.RecordNr = If(IsDBNull(dr("RecordNrNew")), 0, CInt(dr("RecordNrNew")))
+                ' The new record number is read back as the identity of this insert and written
+                ' into pTätigkeit: SQL Server returns it in the same batch, JET on its shared
+                ' connection, so another user's insert cannot be taken for it.
+                If AppSettings.DataAccess.DBType = DataAccess.EnumDBType.SQL Then
+                    pTätigkeit.RecordNr = DataAccess.CInt(AppSettings.DataAccess.DBScalar("Tat", strSql & "; select scope_identity()", dic))
+                Else
+                    AppSettings.DataAccess.DBNonQuery("Tat", strSql, dic)
+                    pTätigkeit.RecordNr = DataAccess.CInt(AppSettings.DataAccess.DBScalar("Tat", "select @@identity"))
                 End If
 
             Else
