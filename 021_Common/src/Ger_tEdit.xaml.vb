@@ -229,10 +229,10 @@ Partial Public Class GerätEdit
                 End If
 
                 Dim strFileName As String = String.Empty
-                ' The file is copied under its own name into the shared picture folder. A file of
-                ' the same name already there is replaced, so every device pointing at that path
-                ' shows the new picture.
-                CopyGeräteBildToFile(dlg.SafeFileName, dlg.FileName, strFileName)
+                ' The file, the compressed one where compression succeeded, is copied under its
+                ' own name into the shared picture folder. A file of the same name already there
+                ' is replaced, so every device pointing at that path shows the new picture.
+                CopyGeräteBildToFile(IO.Path.GetFileName(strPath), strPath, strFileName)
                 ' An empty path means the copy did not happen, so the stored path and the preview
                 ' stay unchanged.
                 If strFileName <> String.Empty Then
