@@ -137,9 +137,9 @@ Public Class ProjektStdErfassung
                   strMitarbeiterDurchZeitAppGebucht &= objProjektPosition.Name & vbCrLf
                 Else
                   objProjektPosition.Stunden = sngStdSum
-                  ' Every updated position receives the same list object, so afterwards they share
-                  ' their wage-type rows rather than holding separate ones.
-                  objProjektPosition.StdLohnart = colLohnarten
+                  ' Every updated position receives its own copy of the rows, so a later edit of one
+                  ' employee leaves the others unchanged.
+                  objProjektPosition.StdLohnart = colLohnarten.ConvertAll(Function(fc) New DataObjectLohnart With {.Bezeichnung = fc.Bezeichnung, .Nummer = fc.Nummer, .RecordNr = fc.RecordNr, .Reihenfolge = fc.Reihenfolge, .Stunden = fc.Stunden})
                 End If
               End If
             Else
