@@ -1048,7 +1048,7 @@ Public Class WochenplanungMitarbeiter
 
                         Select Case optOptions
                             Case OptionsDeleteMitarbeiter.MitarbeiterSingle
-                                ProjektData.DeletePrjDatenByGUIDs(New List(Of String) From {lstSourceGleichProjekt(0).GUID})
+                                ProjektData.DeletePrjDatenByGUIDs(New List(Of String) From {CType(e.Appointment, Appointment).UniqueId})
                                 ' Leaving here keeps e.Cancel False, so the scheduler removes the
                                 ' appointment itself. WochenplanungList still holds the position
                                 ' until the next UpdateWeekView.
