@@ -324,7 +324,7 @@ Partial Public Class ProjektData
                 command.Parameters.AddWithValue("@PrjNr", If(objRow.PrjNr, ""))
                 ' Reparatur is compared as Boolean.ToString, that is "True" or "False".
                 command.Parameters.AddWithValue("@Reparatur", objRow.Reparatur.ToString)
-                command.Parameters.AddWithValue("@Datum", objRow.Datum.ToString("dd.MM.yy"))
+                command.Parameters.AddWithValue("@Datum", objRow.Datum.ToString("dd.MM.yyyy"))
                 command.Parameters.AddWithValue("@Nummer", If(objRow.Nummer, ""))
                 Dim intReturn As Integer = command.ExecuteNonQuery()
 
