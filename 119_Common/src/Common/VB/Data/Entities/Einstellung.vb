@@ -24,11 +24,7 @@ Public Class Einstellung
 	Private _UserID As String = ""
 	Private _Wert As String = ""
 
-	''' <summary>
-	''' This notifies under EinstellungPropertyName ("Einstellung"), not under the name acv, so
-	''' listeners must watch that name for this value.
-	''' </summary>
-	Public Property acv() As String
+	Public Property Einstellung() As String
 		Get
 			Return _Einstellung
 		End Get
