@@ -35,7 +35,7 @@ Namespace Common.VB.Data.Entities
 		''' Stores into _Einstellung and notifies under EinstellungPropertyName. Only Nothing is
 		''' replaced by "", and longer text is kept whole.
 		''' </summary>
-		Public Property aor() As String
+		Public Property Einstellung() As String
 			Get
 				Return _Einstellung
 			End Get
