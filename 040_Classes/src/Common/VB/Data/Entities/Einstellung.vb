@@ -23,7 +23,7 @@ Namespace Common.VB.Data.Entities
         Private _UserID As String = ""
         Private _Wert As String = ""
 
-        Public Property kc As String
+        Public Property Einstellung As String
             Get
                 Return _Einstellung
             End Get
@@ -35,7 +35,7 @@ Namespace Common.VB.Data.Entities
                     Return
                 End If
                 _Einstellung = value
-                OnPropertyChanged(NameOf(kc))
+                OnPropertyChanged(NameOf(Einstellung))
             End Set
         End Property
 
