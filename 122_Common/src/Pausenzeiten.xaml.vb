@@ -54,6 +54,7 @@ Class Pausenzeiten
             If Not String.IsNullOrEmpty(Me._Konfig.UeberstundenLohnartNr) Then
                 Lohnart_ÜStd = AppSettings.LohnartenStamm.Find(Function(fc) fc.Nummer = Me._Konfig.UeberstundenLohnartNr)
             End If
+            Me.radcboLohnartÜStd.ItemsSource = AppSettings.LohnartenStamm
             If IsNothing(Lohnart_ÜStd) Then
                 Me.chkÜberstdAuto.IsChecked = False
                 Me.radcboLohnartÜStd.IsEnabled = False
@@ -64,7 +65,6 @@ Class Pausenzeiten
                 Me.radcboLohnartÜStd.IsEnabled = True
                 Me.radcboLohnartÜStd.SelectedItem = Lohnart_ÜStd
             End If
-            Me.radcboLohnartÜStd.ItemsSource = AppSettings.LohnartenStamm
 
             ' Pausen
             Dim _ZeitPunkt, Tmp As Date
