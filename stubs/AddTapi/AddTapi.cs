@@ -76,7 +76,9 @@ namespace Traysoft.AddTapi
                 {
                     stream.Position = feedPosition;
                     text = new StreamReader(stream).ReadToEnd();
-                    feedPosition = stream.Position;
+                    // a line still being appended is left for the next tick
+                    text = text.Substring(0, text.LastIndexOf('\n') + 1);
+                    feedPosition += System.Text.Encoding.UTF8.GetByteCount(text);
                 }
             }
             foreach (var command in text.Split('\n').Select(l => l.Trim()).Where(l => l.Length > 0))
