@@ -34,6 +34,14 @@ namespace CS.Tests.WinTelefoniePlus
                                  "[AngelegtWer] nvarchar(50) NULL, [AngelegtWann] datetime NULL, [GeändertWer] nvarchar(50) NULL, [GeändertWann] datetime NULL)", null);
             da.DBNonQuery("cd1", "INSERT INTO cd1_Firma (RecordNr, Firmenname) VALUES (1, 'Dachbau Muster GmbH')", null);
             da.DBNonQuery("Velvelor", "INSERT INTO Velvelor_Passwd (Nummer, Name) VALUES (1, 'Anna Berger'), (2, 'Ben Kurz')", null);
+            // the Velvelor folder with calsavex.ini, found through the registry as installed (the call list's transaction
+            // scopes read DTC there, once a process; DTC=0: Mono's SqlClient takes part in no distributed transaction)
+            var folder = Path.Combine(Path.GetTempPath(), "telefonieplus-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "calsavex.ini"), "[Sonstiges]\r\nDTC=0\r\n");
+            using (var key = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32).CreateSubKey(@"Software\Codex\Pfade"))
+                key.SetValue("Velvelor", folder);
+            Common.VB.Classes.Transactions.TransactionScopeFactory.TransactionScopesEnabled = false;
             da.DBNonQuery("SKunde", "INSERT INTO SKunde_Adressen (KundenNr, Name1, [Straße], PLZ1, Ort, Telefon1) VALUES ('1001', 'Müller Bedachungen', 'Hauptstr. 1', '30159', 'Hannover', '0511 / 12 34 56')", null);
         }
 
